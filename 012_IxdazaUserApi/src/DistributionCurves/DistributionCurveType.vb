@@ -1,0 +1,12 @@
+Namespace DistributionCurves
+''' <summary>
+''' Explicit values 0 to 4 keep each member's number fixed if the lines are reordered.
+''' </summary>
+Public Enum DistributionCurveType
+    Graphic = 0
+    Points = 1
+    RelativePercent = 2
+    MonthlyPercent = 3
+    Peaks = 4
+End Enum
+End Namespace

@@ -1,0 +1,3 @@
+#Region "Ixdaza Interface for the macros context"
+
+#End Region

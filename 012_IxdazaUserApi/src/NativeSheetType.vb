@@ -1,0 +1,21 @@
+Public Enum NativeSheetType
+    Summary = 1
+    ''' <summary>
+    ''' Shares the value 1 with Summary, so the two cannot be told apart at run time.
+    ''' </summary>
+    Currencies = 1
+    Material_Set_Of_Field = 2
+    Workforce_Set_Of_Field = 3
+    Material_Time_Frame = 4
+    Workforce_Time_Frame = 5
+    Families = 6
+    Planner = 7
+    CashData = 8
+    Manufacturers = 9
+    Suppliers = 10
+    User_Defined_Fields = 11
+    Custom_Columns = 12
+    List_Box = 13
+    Names = 14
+    Wbs = 15
+End Enum

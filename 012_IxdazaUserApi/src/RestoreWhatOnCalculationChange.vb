@@ -1,0 +1,8 @@
+Public Enum RestoreWhatOnCalculationChange
+    ''' <summary>
+    ''' OverwriteOldFactors is 0, the value an unset variable of this type holds.
+    ''' </summary>
+    OverwriteOldFactors = 0
+    RestoreOldFactors = 1
+    RestoreOldFormulas = 2
+End Enum

@@ -1,0 +1,10 @@
+<Flags>
+Public Enum WbsSheets
+    None = 0
+    CondensedWbs = 1
+    ExpandedWbs = 2
+    ''' <summary>
+    ''' Equals CondensedWbs Or ExpandedWbs (1 Or 2 = 3), so HasFlag works on combined values.
+    ''' </summary>
+    CondensedAndExpandedWbs = 3
+End Enum

@@ -1,0 +1,42 @@
+#Region "Gantt State Management"
+
+''' <summary>
+''' All Gantt enums use implicit values from 0. An unset variable therefore holds the first member,
+''' such as NoGantt, EndStart or BranchOnly. Reordering members changes their numeric values.
+''' </summary>
+Public Enum GanttMode
+    NoGantt
+    GanttControlledOnlyByMinutes
+    GanttControlledByMinutesAndDatabaseOfEstimate
+    GanttControlledByWBS
+    GanttControlledByWBSWithPriorityToMinutes
+End Enum
+
+Public Enum GanttTaskDurationType
+    IsFullWorkingDays
+    IsWorkingHours
+End Enum
+
+Public Enum GanttTaskDurationMode
+    IsStatic
+    IsFixedDuration
+End Enum
+
+Public Enum GanttTaskRelationMode
+    Hard
+    Soft
+End Enum
+
+Public Enum GanttTaskRelationType
+    EndStart
+    StartEnd
+    EndEnd
+    StartStart
+End Enum
+
+Public Enum GanttTaskAssignationPropagationMode
+    BranchOnly
+    BranchAndSubBranches
+    BranchAndSubBranchesAndMinutes
+End Enum
+#End Region

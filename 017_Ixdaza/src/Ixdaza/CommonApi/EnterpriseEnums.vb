@@ -1,0 +1,66 @@
+Namespace Ixdaza.CommonApi
+    Public Enum EstimateTab
+        ExpandedWbs
+        CondensedWbs
+        Minutes
+        Nomenclatures
+        Overhead
+        Planner
+    End Enum
+
+    ''' <summary>
+    ''' This is ordered from shortest to longest with implicit values 0 to 7. Its numbers differ
+    ''' from TimeFramePeriodType for the same period, so convert by member, not by casting.
+    ''' </summary>
+    Public Enum PeakCurveUnit
+        Day
+        Week
+        Month
+        Quarter
+        Quadrimester
+        Semester
+        Year
+        Decade
+    End Enum
+
+    ''' <summary>
+    ''' This is stored as a Byte. Values run from 0 (Top) to 4, and the default 0 is Top.
+    ''' </summary>
+    Public Enum ColumnValign As Byte
+        Top
+        Center
+        Bottom
+        Justify
+        Distributed
+    End Enum
+
+    ''' <summary>
+    ''' This is stored as a Byte. The default 0 is General.
+    ''' </summary>
+    Public Enum ColumnHalign As Byte
+        General
+        Left
+        Center
+        Right
+        Fill
+        Justify
+        CenterAcrossSelection
+        Distributed
+    End Enum
+
+    Public Enum SetOfFieldType
+        Material
+        Workforce
+        TimeFrame
+        Field
+    End Enum
+
+    Public Enum ScenarioApplyToQuantityResult
+        OK
+        NoScenarioAvailable
+        ScenarioNotFound
+        SomeFiguresWrong
+        AppliedButNotAll
+        Canceled
+    End Enum
+End Namespace

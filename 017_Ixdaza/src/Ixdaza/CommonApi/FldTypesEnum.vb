@@ -1,0 +1,357 @@
+Imports SpreadsheetGear
+
+Namespace Ixdaza.CommonApi
+
+    ''' <summary>
+    ''' Type of basic data (in minutes, overhead, wbs, global variables and presumably soon sets)
+    ''' </summary>
+    Public Enum TypeOfFldConfig
+        ''' <summary>
+        ''' Values are implicit (Minutes = 0 to Overhead = 3), so inserting a member shifts the
+        ''' numbers of every later member.
+        ''' </summary>
+        Minutes
+        WBS
+        GlobalVariables
+        Overhead
+    End Enum
+
+    ''' <summary>
+    ''' Type of a field of a TimeFrame. The value we assign corresponds to the order of appearance.
+    ''' </summary>
+    Public Enum TypeOfTimeFrameField
+        ''' <summary>
+        ''' CostOnly, TimeOnly and CostAndTime take the implicit values 0, 1 and 2. NotRelevant is
+        ''' pinned to 3, which is the value it would get anyway.
+        ''' </summary>
+        CostOnly 'Cost
+        TimeOnly 'Time
+        CostAndTime 'CostTime
+        NotRelevant = 3 'For the cases where the TimeOrCosts field has no meaning (fields "Originator's remarks", "ImportedReference" and "formula on quantity")
+    End Enum
+
+    ''' <summary>
+    ''' What type of format the field can have. The structure we use here represents the order in gxQuantiteField.
+    ''' </summary>
+    Public Enum FieldFormat
+        ''' <summary>
+        ''' Numbering starts at 1, so the default value 0 of an unset FieldFormat matches no named
+        ''' member.
+        ''' </summary>
+        FldInteger = 1
+        FldDouble = 2
+        FldString = 3
+        FldDate = 4
+        FldLongText = 5
+        FldLongBinary = 6
+        FldBoolean = 7
+        FldGuid = 8
+        FldTablelink = 9
+    End Enum
+
+    ''' <summary>
+    ''' As a structure with no initialisers, a default instance has SourceOfField = Minutes (0), a
+    ''' Nothing name and UseEightLevels = False.
+    ''' </summary>
+    Public Structure FieldForIxdazaFldConfigFile
+        Public SourceOfField As TypeOfFldConfig
+        Public FieldMnemonicOrSheetName As String
+        Public UseEightLevels As Boolean
+    End Structure
+
+    ''' <summary>
+    ''' Position where a field to add will be inserted
+    ''' </summary>
+    Public Enum FieldPlacementPosition
+        ''' <summary>
+        ''' The values are explicit, so the declaration order does not matter. The default value 0
+        ''' is BeforeGivenField, not AtEnd.
+        ''' </summary>
+        AtEnd = 2
+        BeforeGivenField = 0
+        AfterGivenField = 1
+    End Enum
+
+    '''<Summary>
+    ''' List of possible values regarding "replace field values in imports", "replace field values in global variables", and "replace field values"
+    ''' </Summary>
+    Public Enum FieldReplaceWhenUpdatingKind
+        ''' <summary>
+        ''' WhenBlank is 0, so an unset value means "replace only when blank".
+        ''' </summary>
+        WhenBlank = 0
+        Yes = 1
+        No = 2
+    End Enum
+
+    ''' <summary>
+    ''' Kind of special field
+    ''' </summary>
+    Public Enum SpecialFieldKind
+        ''' <summary>
+        ''' All values are implicit and follow declaration order. Add new kinds at the end so
+        ''' anything holding these as numbers keeps its meaning.
+        ''' </summary>
+        DescriptionLanguage
+        UnitLanguage
+        ImportedReference
+        HasReferenceInBoQ
+        ThroughputPace
+        FormulaOnQuantity
+        VariablesForSets
+        EvaluatedQuantity
+        CommentAboutQuantity
+        IsHeaderOfSet
+        QuantityForEvaluationWBS
+        QuantityFactor
+        LocalThroughput
+        QuantityPercentage
+        QuantityForEvaluation
+        QuantityNumber
+        QuantityForQEval
+        QuantityXQwbs
+        RoundQuantity
+        RoundQuantityForQEval
+        QuantityForQEvalWBS
+        UnitsOfThroughput
+        FeedQuantityNumber1
+        FeedQuantityNumber2
+        FeedQuantityNumber3
+        FeedQuantityNumber4
+        CoreDatabaseOverhead
+        ExtraCostsToAllocateToWbs
+        PercentToAllocateToWbs
+        CollapseLevelOfSetsFromBase
+        ExternalGanttID
+        ExternalGanttFreeCol1
+        ExternalGanttFreeCol2
+        ExternalGanttFreeCol3
+        ExternalGanttFreeCol4
+        ExternalGanttFreeCol5
+        LastChangeUser
+        MustPurchase
+    End Enum
+
+    ''' <summary>
+    ''' Name of columns that can be used in units costing and time
+    ''' </summary>
+    Public Enum TimeFramePeriodType
+        ''' <summary>
+        ''' The numeric values do not follow period length. Semester (7) and Quadrimester (8) come
+        ''' after None (6), so compare periods by member, not by number.
+        ''' </summary>
+        Decade = 0
+        Year = 1
+        Quadrimester = 8
+        Semester = 7
+        Quarter = 2
+        Month = 3
+        Week = 4
+        Day = 5
+        None = 6
+    End Enum
+
+    ''' <summary>
+    ''' How time frame periods will be presented in the header
+    ''' </summary>
+    Public Enum TimeFrameHeaderFormat
+        FullName
+        ShortName
+        Numbers
+    End Enum
+
+    ''' <summary>
+    ''' Indicate if there is a lock for the definition of the fields at WBS or at Minutes level
+    ''' </summary>
+    Public Enum FieldIsPartOfKind
+        No
+        Costs
+        SellingPrices
+    End Enum
+
+    ''' <summary>
+    ''' Context of usage of a field (only at minutes or wbs level, no field, or any context)
+    ''' </summary>
+    Public Enum FieldEntryAllowedView
+        ''' <summary>
+        ''' In each pair from 4 onwards, the odd value is the NoPropagation variant, for example 6
+        ''' WBSAndMinutes and 7 WBSAndMinutesNoPropagation.
+        ''' </summary>
+        No = 0
+        MinutesOnly = 1
+        NomenclaturesOnly = 2
+        MinutesAndNomenclatures = 3
+        WBSOnly = 4
+        WBSOnlyNoPropagation = 5
+        WBSAndMinutes = 6
+        WBSAndMinutesNoPropagation = 7
+        WBSWithPrioToMinutes = 8
+        WBSWithPrioToMinutesNoPropagation = 9
+    End Enum
+
+    Public Enum FieldAllowedView
+        No
+        MinutesOnly
+        NomenclaturesOnly
+        ReportsOnly
+        MinutesAndNomenclatures
+        MinutesForDisplayOnly
+    End Enum
+
+    Public Enum FieldUserScope
+        AllUsers
+        AdminOnly
+        AdminAndThisUser
+        ThisUser
+    End Enum
+
+    ''' <summary>
+    ''' The various types of fields we use in Minutes or WBS
+    ''' </summary>
+    Public Enum FieldColumnType
+        ListMnemonicOnly
+        ListNameOnly
+        ListMnemonicAndName
+        ListNameAndMnemonic
+        ListTreeStructure
+        Numeric
+        [Date]
+        Text
+        WordDocument
+        OtherFile
+        [Integer]
+    End Enum
+
+    ''' <summary>
+    ''' ResultOfFormula is declared last but is 2. Values are explicit, so do not rely on
+    ''' declaration order.
+    ''' </summary>
+    Public Enum FieldShowInTotalsKind
+        [Nothing] = 0
+        Sum = 1
+        Minimum = 3
+        Maximum = 4
+        ResultOfFormula = 2
+    End Enum
+
+    Public Enum FieldShowRowsGroupedKind
+        No
+        Sum
+        Formula
+        SpecialFormula
+        ShowValue
+        ShowAndEditValue
+        TotalMinimum
+        TotalMaximum
+    End Enum
+
+    Public Enum WbsFieldKind
+        NativeField
+        FreeField
+        SpecialField
+        BreakdownField
+        ProgressFieldReference
+        DistributionField
+    End Enum
+
+    ''' <summary>
+    ''' This is a bit-flag set. Combine values with Or, for example Branches Or Totals = 5. A new
+    ''' context needs the next power of two (16). None (0) means no context is allowed.
+    ''' </summary>
+    <Flags>
+    Public Enum WbsFieldAllowedContext
+        None = 0
+        Branches = 1
+        Minutes = 2
+        Totals = 4
+        SharedEstimates = 8
+    End Enum
+
+    Public Enum WbsFieldDataType
+        Any = 0
+        Text = 1
+        Numeric = 2
+        [Date] = 3
+        AnyFile = 4
+    End Enum
+
+    Public Enum WbsBreakdownFieldKind
+        MasterBreakdownField
+        DiscreteValueColumn
+    End Enum
+
+    Public Enum WbsFieldValidationErrorKind
+        Unspecified
+        EditContextCannotBeAllowed
+        EditContextIsInvalid
+        DisplayContextIsInvalid
+        BreakdownMainFieldNotDefined
+        BreakdownMainFieldDoesntExist
+        BreakdownByFieldDoesntExist
+        BreakdownWithNativeCurrencyNotPossible
+        ''' <summary>
+        ''' This member is kept in place, because removing it would shift the implicit values of
+        ''' every member after it.
+        ''' </summary>
+        <ComponentModel.EditorBrowsable(ComponentModel.EditorBrowsableState.Never)>
+        <Obsolete("This was a wrong validation error in the previous versions of IXDAZA. In fact, exactly the opposite is not allowed, which is represented by BreakdownSingleColumnNotAllowedForNativeCurrency")>
+        BreakdownMultipleColumnsNotAllowedForNativeCurrency
+        BreakdownDiscreteValueMissing
+        BreakdownInvalidDiscreteValue
+        BreakdownDiscreteValueNotAllowed
+        BreakdownCannotSetUseUnitAndAlsoShowTotals
+        InvalidProgressStatement
+        ProgressFieldNotSpecified
+        ProgressFieldPointsToInvalidField
+        InvalidSpecialFieldMnemonic
+        MnemonicIsEmpty
+        MnemonicIsNotAplhanumeric
+        MnemonicStartsWithNumber
+        MnemonicIsNotUnique
+        MnemonicExistsInMinutesFields
+        SpecialFieldDefinedMultipleTimes
+        FormulaContainsInvalidReferenceToDeletedField
+        FormulaContainsInvalidReference
+        ConditionalFormulaContainsInvalidReferenceToDeletedField
+        ConditionalFormulaContainsInvalidReference
+        FormulaSyntaxIsWrong
+        TooManyFields
+        InvalidSynchronizedWhenLinked
+        DistributionSourceFieldNotSpecified
+        DistributionSourceFieldPointsToInvalidField
+        DistributionQuantityFieldNotSpecified
+        DistributionQuantityFieldPointsToInvalidField
+        InvalidShowInTotals
+        ''' <summary>
+        ''' The replacement kind is added at the end so that no earlier member changes value.
+        ''' </summary>
+        BreakdownSingleColumnNotAllowedForNativeCurrency
+    End Enum
+
+End Namespace
+
+
+Namespace Ixdaza.CommonApi.SetImageManagement
+
+    Public Enum SetImageType
+        None
+        InputsObject
+        ExcelFile
+    End Enum
+
+End Namespace
+
+Namespace Ixdaza.CommonApi.Sharing
+
+    Public Enum GanttTaskExportType
+        ''' <summary>
+        ''' The values are explicit, so these members can be reordered without changing their
+        ''' numbers.
+        ''' </summary>
+        CompleteGantt = 0
+        ChildTasks = 1
+        ChildTasksAndMyTasks = 2
+        ChildTasksAndRelatedTasks = 3
+    End Enum
+
+End Namespace

@@ -1,0 +1,33 @@
+Namespace QDAPI
+
+    ''' <summary>
+    ''' Tabs are spaced by 10. Two views of the same tab share a decade (30/31, 60/61). Other is far
+    ''' outside that range so new tabs can be added below it.
+    ''' </summary>
+    Public Enum CallingTabPage
+        NothingSelected = 0
+        CondensedWBS = 10
+        ExpandedWBS = 20
+        BoQBoQView = 30
+        BoQMinutesView = 31
+        Minutes = 40
+        Nomenclatures = 50
+        PlannerMinutesView = 60
+        PlannerGanttView = 61
+        Overhead = 70
+        ReportGenerator = 80
+        SetManager = 90
+        ArticleManager = 100
+        Other = 100000
+    End Enum
+
+    ''' <summary>
+    ''' Values are implicit (WithFormulas = 0), so the default is an export with formulas.
+    ''' </summary>
+    Public Enum IExportType
+        WithFormulas
+        WithoutFormulas
+        RawData
+    End Enum
+
+End Namespace

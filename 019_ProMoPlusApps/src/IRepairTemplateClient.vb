@@ -1,0 +1,3 @@
+Public Interface IRepairTemplateClient
+  Function CanAddPMMenuSheetPrompt() As Boolean
+End Interface

@@ -1,0 +1,24 @@
+''' <summary>
+''' Options applied to dynamic compiled code: compiling and loading
+''' </summary>
+<Flags>
+Public Enum CompileOptions
+    ''' <summary>
+    ''' None applied options
+    ''' </summary>
+    None = 0
+    ''' <summary>
+    ''' Fix references problems, for example missing 3rd party references
+    ''' </summary>
+    FixReferences = 1
+    ''' <summary>
+    ''' Good compile or not, just ignore it. Use in some cases like callbacks when the compiler should be use as a black box.
+    ''' </summary>
+    SilentOnCompilerErrors = 2
+
+    ''' <summary>
+    ''' Normal is an alias of FixReferences with value 1, so Normal Or SilentOnCompilerErrors
+    ''' equals 3, and HasFlag(Normal) is true for FixReferences.
+    ''' </summary>
+    Normal = FixReferences
+End Enum

@@ -1,0 +1,9 @@
+namespace Veldevik.Scripter.Debugger
+{
+    internal class ScriptDebuggerLog
+    {
+        public void Log(string message)
+        {
+        }
+    }
+}

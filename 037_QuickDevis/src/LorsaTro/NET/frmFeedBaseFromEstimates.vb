@@ -1,0 +1,8 @@
+Namespace LorsaTro.NET
+''' <summary>
+''' Controls live in the designer part; Close returns Cancel, Import sets no DialogResult.
+''' </summary>
+Public Class frmFeedBaseFromEstimates
+
+End Class
+End Namespace
