@@ -1,0 +1,35 @@
+#!/usr/bin/env bash
+# Builds, tests and starts the program under Debian's mono.
+#   ./run.sh test    build the solution and run all tests
+#   ./run.sh start   build and start the program under Xvfb (or on $DISPLAY when one is set)
+set -euo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+
+need() { command -v "$1" >/dev/null 2>&1; }
+if ! need mono || ! need xvfb-run; then
+  SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
+  $SUDO apt-get update
+  DEBIAN_FRONTEND=noninteractive $SUDO apt-get install -y mono-complete xvfb
+fi
+[ -e /usr/lib/x86_64-linux-gnu/libsqlite3.so.0 ] || [ -e /usr/lib/aarch64-linux-gnu/libsqlite3.so.0 ] || ls /usr/lib/*/libsqlite3.so.0 >/dev/null 2>&1 || {
+  SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
+  DEBIAN_FRONTEND=noninteractive $SUDO apt-get install -y libsqlite3-0
+}
+
+build() { dotnet build Estimating.sln -nologo -v:q -clp:NoSummary; }
+
+case "${1:-}" in
+  test)
+    build
+    RUNNER="$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472" -name xunit.console.exe | head -1)"
+    xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none
+    ;;
+  start)
+    build
+    echo "The executable (037_QuickDevis) does not compile yet: nothing to start." >&2
+    exit 1
+    ;;
+  *)
+    echo "usage: $0 test|start" >&2; exit 2 ;;
+esac
