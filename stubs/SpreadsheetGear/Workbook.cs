@@ -1,0 +1,160 @@
+// Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using NPOI.SS.UserModel;
+using NPOI.XSSF.UserModel;
+
+namespace SpreadsheetGear
+{
+    public interface IWorkbook : IPrintable
+    {
+        IWorkbookSet WorkbookSet { get; }
+        IWorksheets Worksheets { get; }
+        ISheets Sheets { get; }
+        INames Names { get; }
+        string Name { get; }
+        string FullName { get; }
+        FileFormat FileFormat { get; }
+        IWorksheet ActiveWorksheet { get; }
+        ISheet ActiveSheet { get; }
+        bool Saved { get; set; }
+        bool ProtectStructure { get; }
+        bool Date1904 { get; set; }
+        IWorkbookWindowInfo WindowInfo { get; }
+        void Activate();
+        void Save();
+        void SaveAs(string fileName, FileFormat fileFormat);
+        void SaveAs(string fileName, FileFormat fileFormat, string password);
+        byte[] SaveToMemory(FileFormat fileFormat);
+        void SaveToStream(Stream stream, FileFormat fileFormat);
+        void Close();
+        void Protect(string password);
+        void Unprotect(string password);
+        IRange Evaluate(string reference);
+        object EvaluateFormula(string formula);
+    }
+
+    /// <summary>A workbook whose cells live in an NPOI workbook (xlsx model by default).</summary>
+    internal sealed partial class Workbook : IWorkbook
+    {
+        internal NPOI.SS.UserModel.IWorkbook Book;
+        internal readonly WorkbookSet Set;
+        readonly Dictionary<NPOI.SS.UserModel.ISheet, Worksheet> wrappers = new Dictionary<NPOI.SS.UserModel.ISheet, Worksheet>();
+        IFormulaEvaluator evaluator;
+        DataFormatter formatter;
+        internal readonly FormatModel.Cache FormatCache = new FormatModel.Cache();
+        internal DataFormatter Formatter => formatter ?? (formatter = new DataFormatter(Set.Culture));
+        internal bool NeedsRecalc = true;
+        string fullName, name;
+        FileFormat fileFormat = FileFormat.OpenXMLWorkbook;
+        WorksheetList worksheets;
+        Names names;
+        WorkbookWindowInfo windowInfo;
+
+        internal Workbook(WorkbookSet set, NPOI.SS.UserModel.IWorkbook book, string bookName)
+        {
+            Set = set;
+            name = bookName;
+            if (book == null)
+            {
+                book = new XSSFWorkbook();
+                book.CreateSheet("Sheet1");
+            }
+            Book = book;
+            worksheets = new WorksheetList(this);
+        }
+
+        internal IFormulaEvaluator Evaluator
+        {
+            get
+            {
+                // A new evaluator after any change: NPOI's evaluator also keeps sheet and name lookups.
+                if (evaluator == null || NeedsRecalc) { evaluator = Book.GetCreationHelper().CreateFormulaEvaluator(); NeedsRecalc = false; }
+                return evaluator;
+            }
+        }
+
+        /// <summary>Called after any cell change: the evaluator forgets its cached results.</summary>
+        internal void Changed() { NeedsRecalc = true; Saved = false; }
+
+        internal bool AutomaticCalculation => Set.Calculation != Calculation.Manual;
+
+        internal Worksheet Wrap(NPOI.SS.UserModel.ISheet sheet)
+        {
+            if (sheet == null) return null;
+            if (!wrappers.TryGetValue(sheet, out var ws)) { ws = new Worksheet(this, sheet); wrappers[sheet] = ws; }
+            return ws;
+        }
+
+        internal List<Worksheet> SheetList
+        {
+            get
+            {
+                var list = new List<Worksheet>();
+                for (int i = 0; i < Book.NumberOfSheets; i++) list.Add(Wrap(Book.GetSheetAt(i)));
+                return list;
+            }
+        }
+
+        internal Worksheet FindSheet(string sheetName)
+        {
+            if (sheetName == null) return null;
+            foreach (var ws in SheetList) if (string.Equals(ws.Name, sheetName, StringComparison.OrdinalIgnoreCase)) return ws;
+            return null;
+        }
+
+        public IWorkbookSet WorkbookSet => Set;
+        public IWorksheets Worksheets => worksheets;
+        public ISheets Sheets => worksheets;
+        public INames Names => names ?? (names = new Names(this, null));
+        public IWorkbookWindowInfo WindowInfo => windowInfo ?? (windowInfo = new WorkbookWindowInfo(this));
+        public string Name => fullName != null ? Path.GetFileName(fullName) : name;
+        public string FullName => fullName ?? name;
+        public FileFormat FileFormat => fileFormat;
+        public bool Saved { get; set; } = true;
+        public bool ProtectStructure { get; private set; }
+        public bool Date1904 { get; set; }
+
+        public IWorksheet ActiveWorksheet => Book.NumberOfSheets == 0 ? null : Wrap(Book.GetSheetAt(Math.Min(Book.ActiveSheetIndex, Book.NumberOfSheets - 1)));
+        public ISheet ActiveSheet => ActiveWorksheet;
+
+        internal void SetActive(Worksheet ws)
+        {
+            int index = Book.GetSheetIndex(ws.Sheet);
+            if (index < 0) return;
+            for (int i = 0; i < Book.NumberOfSheets; i++) Book.GetSheetAt(i).IsSelected = i == index;
+            Book.SetActiveSheet(index);
+            Set.ActiveChanged(this);
+        }
+
+        public void Activate() => Set.ActiveChanged(this);
+
+        public void Protect(string password) => ProtectStructure = true;
+        public void Unprotect(string password) => ProtectStructure = false;
+
+        public void Close()
+        {
+            ((Workbooks)Set.Workbooks).List.Remove(this);
+            try { Book.Close(); } catch (Exception) { }
+        }
+
+        /// <summary>Recalculates every formula cell, storing the results in the cells (used by Calculate()).</summary>
+        internal void CalculateAll()
+        {
+            NeedsRecalc = true;
+            var ev = Evaluator;
+            foreach (var ws in SheetList)
+                foreach (IRow row in ws.Sheet)
+                    foreach (ICell cell in row.Cells)
+                        if (cell.CellType == CellType.Formula)
+                            CellAccess.EvaluateInto(this, cell);
+        }
+
+        public IRange Evaluate(string reference) => RangeResolver.Resolve(this, ActiveWorksheet as Worksheet, reference, false);
+
+        public object EvaluateFormula(string formula) => CellAccess.EvaluateFormulaText(this, ActiveWorksheet as Worksheet, formula);
+
+        internal void SetFile(string file, FileFormat format) { fullName = file; fileFormat = format; }
+    }
+}

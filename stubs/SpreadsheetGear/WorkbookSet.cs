@@ -1,0 +1,119 @@
+// Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Threading;
+
+namespace SpreadsheetGear
+{
+    public interface IWorkbookSet
+    {
+        IWorkbooks Workbooks { get; }
+        Calculation Calculation { get; set; }
+        CultureInfo Culture { get; }
+        IWorkbook ActiveWorkbook { get; }
+        bool BackgroundCalculation { get; set; }
+        int MaxChange { get; set; }
+        void Calculate();
+        void CalculateFull();
+        void CalculateFullRebuild();
+        void GetLock();
+        void ReleaseLock();
+    }
+
+    public interface IWorkbooks : IEnumerable
+    {
+        int Count { get; }
+        IWorkbook this[int index] { get; }
+        IWorkbook this[string name] { get; }
+        IWorkbookSet WorkbookSet { get; }
+        IWorkbook Add();
+        IWorkbook Open(string fileName);
+        IWorkbook Open(string fileName, string password);
+        IWorkbook OpenFromMemory(byte[] bytes);
+        IWorkbook OpenFromStream(Stream stream);
+        void Close();
+    }
+
+    internal sealed class WorkbookSet : IWorkbookSet
+    {
+        readonly Workbooks workbooks;
+        readonly object lockObject = new object();
+        Calculation calculation = Calculation.Automatic;
+
+        public WorkbookSet(CultureInfo culture) { Culture = culture; workbooks = new Workbooks(this); }
+
+        public IWorkbooks Workbooks => workbooks;
+        internal List<Workbook> List => workbooks.List;
+        public CultureInfo Culture { get; }
+        Workbook active;
+        public IWorkbook ActiveWorkbook => active != null && workbooks.List.Contains(active) ? active : (workbooks.List.Count > 0 ? workbooks.List[workbooks.List.Count - 1] : null);
+        internal void ActiveChanged(Workbook workbook) => active = workbook;
+        public bool BackgroundCalculation { get; set; }
+        public int MaxChange { get; set; }
+
+        public Calculation Calculation
+        {
+            get => calculation;
+            set { bool wasManual = calculation == Calculation.Manual; calculation = value; if (wasManual && value != Calculation.Manual) Calculate(); }
+        }
+
+        public void Calculate() { foreach (var wb in workbooks.List) wb.CalculateAll(); }
+        public void CalculateFull() => Calculate();
+        public void CalculateFullRebuild() => Calculate();
+
+        public void GetLock() => Monitor.Enter(lockObject);
+        public void ReleaseLock() { if (Monitor.IsEntered(lockObject)) Monitor.Exit(lockObject); }
+    }
+
+    internal sealed class Workbooks : IWorkbooks
+    {
+        internal readonly List<Workbook> List = new List<Workbook>();
+        readonly WorkbookSet set;
+        int created;
+
+        public Workbooks(WorkbookSet set) { this.set = set; }
+
+        public int Count => List.Count;
+        public IWorkbook this[int index] => List[index];
+        public IWorkbook this[string name] => List.Find(w => string.Equals(w.Name, name, StringComparison.OrdinalIgnoreCase) || string.Equals(w.FullName, name, StringComparison.OrdinalIgnoreCase));
+        public IWorkbookSet WorkbookSet => set;
+
+        public IWorkbook Add()
+        {
+            created++;
+            var wb = new Workbook(set, null, "Book" + created);
+            List.Add(wb);
+            return wb;
+        }
+
+        public IWorkbook Open(string fileName) => Open(fileName, null);
+
+        public IWorkbook Open(string fileName, string password)
+        {
+            var wb = Workbook.Load(set, File.ReadAllBytes(fileName), fileName);
+            List.Add(wb);
+            return wb;
+        }
+
+        public IWorkbook OpenFromMemory(byte[] bytes)
+        {
+            var wb = Workbook.Load(set, bytes, null);
+            List.Add(wb);
+            return wb;
+        }
+
+        public IWorkbook OpenFromStream(Stream stream)
+        {
+            var ms = new MemoryStream();
+            stream.CopyTo(ms);
+            return OpenFromMemory(ms.ToArray());
+        }
+
+        public void Close() { foreach (var wb in List.ToArray()) wb.Close(); }
+
+        public IEnumerator GetEnumerator() => List.ToArray().GetEnumerator();
+    }
+}

@@ -1,0 +1,184 @@
+// Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
+using System;
+using NPOI.SS.UserModel;
+
+namespace SpreadsheetGear
+{
+    public interface ISheet : IPrintable
+    {
+        string Name { get; set; }
+        int Index { get; }
+        SheetVisibility Visible { get; set; }
+        IWorkbook Workbook { get; }
+        IPageSetup PageSetup { get; }
+        bool ProtectContents { get; }
+        SheetType Type { get; }
+        void Select();
+        void Select(bool replace);
+        void Delete();
+        ISheet CopyAfter(ISheet sheet);
+        ISheet CopyBefore(ISheet sheet);
+        void MoveAfter(ISheet sheet);
+        void MoveBefore(ISheet sheet);
+        void Protect(string password);
+        void Unprotect(string password);
+    }
+
+    public interface IWorksheet : ISheet
+    {
+        IRange Cells { get; }
+        IRange Range { get; }
+        IRange UsedRange { get; }
+        INames Names { get; }
+        IWorksheetWindowInfo WindowInfo { get; }
+        Shapes.IShapes Shapes { get; }
+        double StandardWidth { get; set; }
+        double StandardHeight { get; set; }
+        Color Tab { get; set; }
+        bool ProtectDrawingObjects { get; }
+        bool ProtectScenarios { get; }
+        IOutline Outline { get; }
+        IHyperlinks Hyperlinks { get; }
+        bool DisplayPageBreaks { get; set; }
+        ISheet Copy();
+        object EvaluateValue(string formula);
+    }
+
+    /// <summary>A worksheet over one NPOI sheet.</summary>
+    internal sealed partial class Worksheet : IWorksheet
+    {
+        internal readonly Workbook Owner;
+        internal readonly NPOI.SS.UserModel.ISheet Sheet;
+        PageSetup pageSetup;
+        WorksheetWindowInfo windowInfo;
+        Names names;
+        Shapes.ShapeList shapes;
+
+        internal Worksheet(Workbook owner, NPOI.SS.UserModel.ISheet sheet) { Owner = owner; Sheet = sheet; }
+
+        internal Range Whole => new Range(this, new Area(0, 0, Ref.MaxRow, Ref.MaxColumn));
+
+        public string Name
+        {
+            get => Sheet.SheetName;
+            set { Owner.Book.SetSheetName(Index, value); Owner.Changed(); }
+        }
+
+        public int Index => Owner.Book.GetSheetIndex(Sheet);
+        public IWorkbook Workbook => Owner;
+        public IRange Cells => Whole;
+        public IRange Range => Whole;
+        public SheetType Type => SheetType.Worksheet;
+
+        public IRange UsedRange
+        {
+            get
+            {
+                int r1 = int.MaxValue, c1 = int.MaxValue, r2 = -1, c2 = -1;
+                foreach (IRow row in Sheet)
+                {
+                    if (row.FirstCellNum < 0 || row.LastCellNum <= 0) continue;
+                    r1 = Math.Min(r1, row.RowNum); r2 = Math.Max(r2, row.RowNum);
+                    c1 = Math.Min(c1, row.FirstCellNum); c2 = Math.Max(c2, row.LastCellNum - 1);
+                }
+                if (r2 < 0) return new Range(this, new Area(0, 0, 0, 0));
+                return new Range(this, new Area(r1, c1, r2, c2));
+            }
+        }
+
+        public SheetVisibility Visible
+        {
+            get
+            {
+                int i = Index;
+                if (Owner.Book.IsSheetVeryHidden(i)) return SheetVisibility.VeryHidden;
+                return Owner.Book.IsSheetHidden(i) ? SheetVisibility.Hidden : SheetVisibility.Visible;
+            }
+            set
+            {
+                var state = value == SheetVisibility.Visible ? SheetState.Visible : value == SheetVisibility.Hidden ? SheetState.Hidden : SheetState.VeryHidden;
+                Owner.Book.SetSheetHidden(Index, state);
+            }
+        }
+
+        public IPageSetup PageSetup => pageSetup ?? (pageSetup = new PageSetup(this));
+        public IWorksheetWindowInfo WindowInfo => windowInfo ?? (windowInfo = new WorksheetWindowInfo(this));
+        public INames Names => names ?? (names = new Names(Owner, this));
+        public Shapes.IShapes Shapes => shapes ?? (shapes = new Shapes.ShapeList(this));
+        IOutline outline;
+        public IOutline Outline => outline ?? (outline = new Outline(this));
+        internal readonly System.Collections.Generic.List<FormatCondition> Conditions = new System.Collections.Generic.List<FormatCondition>();
+        public IHyperlinks Hyperlinks => new Hyperlinks(this);
+        public bool DisplayPageBreaks { get; set; }
+
+        public double StandardWidth
+        {
+            get => Sheet.DefaultColumnWidth;
+            set => Sheet.DefaultColumnWidth = value;
+        }
+
+        public double StandardHeight
+        {
+            get => Sheet.DefaultRowHeightInPoints;
+            set => Sheet.DefaultRowHeightInPoints = (float)value;
+        }
+
+        public Color Tab { get; set; } = Color.Empty;
+        public bool ProtectContents { get; private set; }
+        public bool ProtectDrawingObjects { get; private set; }
+        public bool ProtectScenarios { get; private set; }
+        internal string Password;
+
+        public void Protect(string password)
+        {
+            ProtectContents = ProtectDrawingObjects = ProtectScenarios = true;
+            Password = password ?? "";
+        }
+
+        public void Unprotect(string password)
+        {
+            if (ProtectContents && !string.IsNullOrEmpty(Password) && Password != (password ?? ""))
+                throw new InvalidOperationException("The password is not correct.");
+            ProtectContents = ProtectDrawingObjects = ProtectScenarios = false;
+        }
+
+        public void Select() => Owner.SetActive(this);
+        public void Select(bool replace) => Owner.SetActive(this);
+
+        public void Delete()
+        {
+            int i = Index;
+            if (i < 0) return;
+            Owner.Book.RemoveSheetAt(i);
+            if (Owner.Book.NumberOfSheets > 0) Owner.Book.SetActiveSheet(Math.Min(i, Owner.Book.NumberOfSheets - 1));
+            Owner.Changed();
+        }
+
+        public ISheet Copy() => CopyAt(Owner.Book.NumberOfSheets);
+        public ISheet CopyAfter(ISheet sheet) => CopyAt(sheet.Index + 1);
+        public ISheet CopyBefore(ISheet sheet) => CopyAt(sheet.Index);
+
+        ISheet CopyAt(int position)
+        {
+            var clone = Owner.Book.CloneSheet(Index);
+            Owner.Book.SetSheetOrder(clone.SheetName, Math.Min(position, Owner.Book.NumberOfSheets - 1));
+            Owner.Changed();
+            var ws = Owner.Wrap(clone);
+            ws.Tab = Tab;
+            return ws;
+        }
+
+        public void MoveAfter(ISheet sheet) => MoveTo(sheet.Index + (sheet.Index < Index ? 1 : 0));
+        public void MoveBefore(ISheet sheet) => MoveTo(sheet.Index - (sheet.Index > Index ? 1 : 0));
+
+        void MoveTo(int position)
+        {
+            Owner.Book.SetSheetOrder(Name, Math.Max(0, Math.Min(position, Owner.Book.NumberOfSheets - 1)));
+            Owner.Changed();
+        }
+
+        public object EvaluateValue(string formula) => CellAccess.EvaluateFormulaText(Owner, this, formula);
+
+        public override string ToString() => Name;
+    }
+}
