@@ -224,7 +224,8 @@ public override int Depth
             }
             else
             {
-                return dict[0].Values.ElementAtOrDefault(ordinal).GetType();
+                object value = dict[0].Values.ElementAtOrDefault(ordinal);
+                return value == null ? typeof(object) : value.GetType();
             }
         }
 

@@ -476,5 +476,9 @@ Public Enum EProvider
     ''' </summary>
     Oledb = 3
     Oracle = 4
+    ''' <summary>
+    ''' SQL Server Compact Edition
+    ''' </summary>
+    MSSCE = 5
     WebServices = 6
 End Enum

@@ -3,8 +3,9 @@
 using System;
 using System.Collections.Generic;
 using System.Text;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     /// <summary>A rectangle of cells, 0-based rows and columns, both ends included.</summary>
     internal struct Area

@@ -3,8 +3,9 @@
 using System;
 using System.Globalization;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal static class CellAccess
     {

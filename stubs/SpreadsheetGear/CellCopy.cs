@@ -3,8 +3,9 @@
 using System;
 using System.Collections.Generic;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     /// <summary>What one cell held, taken before any cell is written (source and destination may overlap).</summary>
     internal sealed class CellSnapshot

@@ -1,6 +1,7 @@
 // Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
 using System.Globalization;
 using System.IO;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {

@@ -4,8 +4,9 @@ using System;
 using System.Globalization;
 using System.Text;
 using System.Text.RegularExpressions;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal static class FormulaText
     {

@@ -1,6 +1,7 @@
 // Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
 using System.Collections;
 using System.Data;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -13,6 +14,7 @@ namespace SpreadsheetGear
         IRange this[string address] { get; }
         IRange this[int index] { get; }
         IRange Cells { get; }
+        IRange Range { get; }
         IRange Rows { get; }
         IRange Columns { get; }
         IRange EntireRow { get; }
@@ -116,6 +118,17 @@ namespace SpreadsheetGear
         bool Locked { get; set; }
         bool FormulaHidden { get; set; }
         bool AddIndent { get; set; }
+        bool NumberFormatDefined { get; }
+        bool HorizontalAlignmentDefined { get; }
+        bool VerticalAlignmentDefined { get; }
+        bool WrapTextDefined { get; }
+        bool ShrinkToFitDefined { get; }
+        bool OrientationDefined { get; }
+        bool LockedDefined { get; }
+        bool FormulaHiddenDefined { get; }
+        bool MergeCellsDefined { get; }
+        bool ColumnWidthDefined { get; }
+        PageBreak PageBreak { get; set; }
 
         // Extras (Range.Extras.cs)
         IComment Comment { get; }
@@ -123,6 +136,7 @@ namespace SpreadsheetGear
         IValidation Validation { get; }
         bool HasValidation { get; }
         IFormatConditions FormatConditions { get; }
+        IHyperlinks Hyperlinks { get; }
     }
 
     /// <summary>The rectangles of a range.</summary>

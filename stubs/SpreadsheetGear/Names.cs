@@ -4,6 +4,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -27,7 +28,10 @@ namespace SpreadsheetGear
         IName Add(string name, string refersTo);
         IName Add(string name, string refersTo, ReferenceStyle referenceStyle);
     }
+}
 
+namespace SpreadsheetGear.Internal
+{
     internal sealed class Names : INames
     {
         readonly Workbook wb;

@@ -2,6 +2,7 @@
 // Page setup of a worksheet, kept in the NPOI sheet's print setup where NPOI has a place for it.
 using System;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -21,6 +22,8 @@ namespace SpreadsheetGear
         int Zoom { get; set; }
         bool PrintGridlines { get; set; }
         bool BlackAndWhite { get; set; }
+        bool CenterHorizontally { get; set; }
+        bool CenterVertically { get; set; }
         double LeftMargin { get; set; }
         double RightMargin { get; set; }
         double TopMargin { get; set; }
@@ -34,7 +37,10 @@ namespace SpreadsheetGear
         string CenterFooter { get; set; }
         string RightFooter { get; set; }
     }
+}
 
+namespace SpreadsheetGear.Internal
+{
     /// <summary>Margins are in points (NPOI keeps inches).</summary>
     internal sealed class PageSetup : IPageSetup
     {
@@ -93,6 +99,8 @@ namespace SpreadsheetGear
         public int Zoom { get => P.Scale == 0 ? 100 : P.Scale; set => P.Scale = (short)Math.Max(10, Math.Min(400, value)); }
         public bool PrintGridlines { get => S.IsPrintGridlines; set => S.IsPrintGridlines = value; }
         public bool BlackAndWhite { get => P.NoColor; set => P.NoColor = value; }
+        public bool CenterHorizontally { get => S.HorizontallyCenter; set => S.HorizontallyCenter = value; }
+        public bool CenterVertically { get => S.VerticallyCenter; set => S.VerticallyCenter = value; }
         public double LeftMargin { get => S.GetMargin(MarginType.LeftMargin) * 72; set => S.SetMargin(MarginType.LeftMargin, value / 72); }
         public double RightMargin { get => S.GetMargin(MarginType.RightMargin) * 72; set => S.SetMargin(MarginType.RightMargin, value / 72); }
         public double TopMargin { get => S.GetMargin(MarginType.TopMargin) * 72; set => S.SetMargin(MarginType.TopMargin, value / 72); }

@@ -4,8 +4,9 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal enum RangeKind { Cells, Rows, Columns }
 
@@ -71,6 +72,7 @@ namespace SpreadsheetGear
         }
 
         public IRange Cells => new Range(Ws, AreaList, RangeKind.Cells);
+        IRange IRange.Range => Cells;
         public IRange Rows => new Range(Ws, AreaList, RangeKind.Rows);
         public IRange Columns => new Range(Ws, AreaList, RangeKind.Columns);
         public IRange EntireRow => new Range(Ws, AreaList.Select(a => new Area(a.Row1, 0, a.Row2, Ref.MaxColumn)).ToArray(), RangeKind.Rows);

@@ -6,8 +6,86 @@ using System.Collections.Generic;
 using System.Linq;
 using NPOI.SS.UserModel;
 using NPOI.SS.Util;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
+{
+    public interface IComment
+    {
+        string Text();
+        void Text(string text);
+        string Author { get; set; }
+        Shapes.IShape Shape { get; }
+        void Delete();
+    }
+
+    public interface IValidation
+    {
+        ValidationType Type { get; }
+        ValidationAlertStyle AlertStyle { get; }
+        ValidationOperator Operator { get; }
+        string Formula1 { get; }
+        string Formula2 { get; }
+        bool ShowError { get; set; }
+        bool ShowInput { get; set; }
+        bool IgnoreBlank { get; set; }
+        bool InCellDropdown { get; set; }
+        bool Value { get; }
+        void Add(ValidationType type, ValidationAlertStyle alertStyle, ValidationOperator validationOperator, string formula1, string formula2);
+        void Modify(ValidationType type, ValidationAlertStyle alertStyle, ValidationOperator validationOperator, string formula1, string formula2);
+        void Delete();
+    }
+
+    public interface IFormatCondition
+    {
+        FormatConditionType Type { get; }
+        FormatConditionOperator Operator { get; }
+        string Formula2 { get; }
+        IFont Font { get; }
+        IInterior Interior { get; }
+        string Formula1 { get; }
+        void Delete();
+    }
+
+    public interface IFormatConditions : IEnumerable
+    {
+        int Count { get; }
+        IFormatCondition this[int index] { get; }
+        IFormatCondition Add(FormatConditionType type, FormatConditionOperator conditionOperator, string formula1, string formula2);
+        void Delete();
+    }
+
+    public enum FormatConditionType { CellValue, Expression }
+
+    public enum FormatConditionOperator { None, Between, NotBetween, Equal, NotEqual, Greater, Less, GreaterEqual, LessEqual }
+
+    public interface IHyperlink
+    {
+        string Address { get; set; }
+        string SubAddress { get; set; }
+        string ScreenTip { get; set; }
+        string TextToDisplay { get; set; }
+        string EmailSubject { get; set; }
+        IRange Range { get; }
+        void Delete();
+    }
+
+    public interface IHyperlinks : IEnumerable
+    {
+        int Count { get; }
+        IHyperlink this[int index] { get; }
+        IHyperlink Add(IRange anchor, string address, string subAddress, string screenTip, string textToDisplay);
+    }
+
+    public interface IOutline
+    {
+        SummaryRow SummaryRow { get; set; }
+        SummaryColumn SummaryColumn { get; set; }
+        void ShowLevels(int rowLevels, int columnLevels);
+    }
+}
+
+namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Range
     {
@@ -40,6 +118,27 @@ namespace SpreadsheetGear
         }
 
         public IFormatConditions FormatConditions => new FormatConditions(this);
+        public IHyperlinks Hyperlinks => new Hyperlinks(Ws, this);
+
+        /// <summary>A manual page break above the first row (or left of the first column for whole columns).</summary>
+        public PageBreak PageBreak
+        {
+            get
+            {
+                bool columns = IsEntireColumns && !IsEntireRows;
+                int at = columns ? A.Col1 - 1 : A.Row1 - 1;
+                if (at < 0) return PageBreak.None;
+                return (columns ? Ws.Sheet.IsColumnBroken(at) : Ws.Sheet.IsRowBroken(at)) ? PageBreak.Manual : PageBreak.None;
+            }
+            set
+            {
+                bool columns = IsEntireColumns && !IsEntireRows;
+                int at = columns ? A.Col1 - 1 : A.Row1 - 1;
+                if (at < 0) return;
+                if (value == PageBreak.None) { if (columns) Ws.Sheet.RemoveColumnBreak(at); else Ws.Sheet.RemoveRowBreak(at); }
+                else { if (columns) Ws.Sheet.SetColumnBreak(at); else Ws.Sheet.SetRowBreak(at); }
+            }
+        }
     }
 
     internal static class Comments
@@ -59,15 +158,6 @@ namespace SpreadsheetGear
         }
     }
 
-    public interface IComment
-    {
-        string Text();
-        void Text(string text);
-        string Author { get; set; }
-        Shapes.IShape Shape { get; }
-        void Delete();
-    }
-
     internal sealed class Comment : IComment
     {
         readonly Range range;
@@ -76,26 +166,9 @@ namespace SpreadsheetGear
         public string Text() => cell.CellComment?.String?.String ?? "";
         public void Text(string text) => Comments.Add(range.Ws.Sheet, cell, text ?? "", cell.CellComment?.Author);
         public string Author { get => cell.CellComment?.Author; set { if (cell.CellComment != null) cell.CellComment.Author = value; } }
-        public Shapes.IShape Shape => new Shapes.CommentShape(this, range);
+        public Shapes.IShape Shape => new CommentShape(this, range);
         public void Delete() { if (cell.CellComment != null) cell.RemoveCellComment(); }
         public override string ToString() => Text();
-    }
-
-    public interface IValidation
-    {
-        ValidationType Type { get; }
-        ValidationAlertStyle AlertStyle { get; }
-        ValidationOperator Operator { get; }
-        string Formula1 { get; }
-        string Formula2 { get; }
-        bool ShowError { get; set; }
-        bool ShowInput { get; set; }
-        bool IgnoreBlank { get; set; }
-        bool InCellDropdown { get; set; }
-        bool Value { get; }
-        void Add(ValidationType type, ValidationAlertStyle alertStyle, ValidationOperator validationOperator, string formula1, string formula2);
-        void Modify(ValidationType type, ValidationAlertStyle alertStyle, ValidationOperator validationOperator, string formula1, string formula2);
-        void Delete();
     }
 
     /// <summary>Data validation through NPOI's data validations (list, numbers, dates, text length, custom).</summary>
@@ -226,25 +299,6 @@ namespace SpreadsheetGear
         }
     }
 
-    public interface IFormatCondition
-    {
-        IFont Font { get; }
-        IInterior Interior { get; }
-        string Formula1 { get; }
-        void Delete();
-    }
-
-    public interface IFormatConditions : IEnumerable
-    {
-        int Count { get; }
-        IFormatCondition this[int index] { get; }
-        IFormatCondition Add(FormatConditionType type, FormatConditionOperator conditionOperator, string formula1, string formula2);
-        void Delete();
-    }
-
-    public enum FormatConditionType { CellValue, Expression }
-    public enum FormatConditionOperator { None, Between, NotBetween, Equal, NotEqual, Greater, Less, GreaterEqual, LessEqual }
-
     /// <summary>Conditional formats of a range, kept with the worksheet (shown by the view, not written to files).</summary>
     internal sealed class FormatConditions : IFormatConditions
     {
@@ -268,9 +322,9 @@ namespace SpreadsheetGear
     internal sealed class FormatCondition : IFormatCondition
     {
         internal readonly Range Range;
-        internal readonly FormatConditionType Type;
-        internal readonly FormatConditionOperator Operator;
-        internal readonly string Formula2;
+        public FormatConditionType Type { get; }
+        public FormatConditionOperator Operator { get; }
+        public string Formula2 { get; }
         internal readonly ConditionFont FontFormat = new ConditionFont();
         internal readonly ConditionInterior InteriorFormat = new ConditionInterior();
 
@@ -324,6 +378,18 @@ namespace SpreadsheetGear
         public UnderlineStyle Underline { get; set; }
         public Color Color { get; set; }
         public int ColorIndex { get => Palette.IndexOf(Color); set => Color = Palette.ColorAt(value); }
+        public bool OutlineFont { get; set; }
+        public bool Shadow { get; set; }
+        public int ThemeColor { get; set; }
+        public bool NameDefined => Name != null;
+        public bool SizeDefined => Size > 0;
+        public bool BoldDefined => true;
+        public bool ItalicDefined => true;
+        public bool StrikethroughDefined => true;
+        public bool UnderlineDefined => true;
+        public bool ColorDefined => !Color.IsEmpty;
+        public bool SuperscriptDefined => true;
+        public bool SubscriptDefined => true;
     }
 
     internal sealed class ConditionInterior : IInterior
@@ -332,38 +398,27 @@ namespace SpreadsheetGear
         public int ColorIndex { get => Palette.IndexOf(Color); set => Color = Palette.ColorAt(value); }
         public Pattern Pattern { get; set; } = Pattern.Solid;
         public Color PatternColor { get; set; }
-    }
-
-    public interface IHyperlink
-    {
-        string Address { get; set; }
-        string SubAddress { get; set; }
-        string ScreenTip { get; set; }
-        string TextToDisplay { get; set; }
-        string EmailSubject { get; set; }
-        IRange Range { get; }
-        void Delete();
-    }
-
-    public interface IHyperlinks : IEnumerable
-    {
-        int Count { get; }
-        IHyperlink this[int index] { get; }
-        IHyperlink Add(IRange anchor, string address, string subAddress, string screenTip, string textToDisplay);
+        public int PatternColorIndex { get => Palette.IndexOf(PatternColor); set => PatternColor = Palette.ColorAt(value); }
+        public bool ColorDefined => !Color.IsEmpty;
+        public bool PatternDefined => true;
+        public bool PatternColorDefined => !PatternColor.IsEmpty;
     }
 
     /// <summary>Hyperlinks kept as NPOI hyperlinks of the cells.</summary>
     internal sealed class Hyperlinks : IHyperlinks
     {
         readonly Worksheet ws;
-        public Hyperlinks(Worksheet ws) { this.ws = ws; }
+        readonly Range within;
+        public Hyperlinks(Worksheet ws, Range within = null) { this.ws = ws; this.within = within; }
 
         List<ICell> Cells
         {
             get
             {
                 var list = new List<ICell>();
-                foreach (IRow row in ws.Sheet) foreach (var cell in row.Cells) if (cell.Hyperlink != null) list.Add(cell);
+                foreach (IRow row in ws.Sheet)
+                    foreach (var cell in row.Cells)
+                        if (cell.Hyperlink != null && (within == null || within.AreaList.Any(a => a.Contains(cell.RowIndex, cell.ColumnIndex)))) list.Add(cell);
                 return list;
             }
         }
@@ -427,13 +482,6 @@ namespace SpreadsheetGear
 
         public IRange Range => new Range(ws, new Area(cell.RowIndex, cell.ColumnIndex, cell.RowIndex, cell.ColumnIndex));
         public void Delete() => cell.RemoveHyperlink();
-    }
-
-    public interface IOutline
-    {
-        SummaryRow SummaryRow { get; set; }
-        SummaryColumn SummaryColumn { get; set; }
-        void ShowLevels(int rowLevels, int columnLevels);
     }
 
     internal sealed class Outline : IOutline

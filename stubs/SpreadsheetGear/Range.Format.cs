@@ -1,10 +1,69 @@
 // Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
 // Range formatting: each setter changes the NPOI style of every cell (or of whole rows/columns) in the range.
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
+{
+    public interface IFont
+    {
+        string Name { get; set; }
+        double Size { get; set; }
+        bool Bold { get; set; }
+        bool Italic { get; set; }
+        bool Strikethrough { get; set; }
+        bool Superscript { get; set; }
+        bool Subscript { get; set; }
+        UnderlineStyle Underline { get; set; }
+        Color Color { get; set; }
+        int ColorIndex { get; set; }
+        bool OutlineFont { get; set; }
+        bool Shadow { get; set; }
+        int ThemeColor { get; set; }
+        bool NameDefined { get; }
+        bool SizeDefined { get; }
+        bool BoldDefined { get; }
+        bool ItalicDefined { get; }
+        bool StrikethroughDefined { get; }
+        bool UnderlineDefined { get; }
+        bool ColorDefined { get; }
+        bool SuperscriptDefined { get; }
+        bool SubscriptDefined { get; }
+    }
+
+    public interface IInterior
+    {
+        Color Color { get; set; }
+        int ColorIndex { get; set; }
+        Pattern Pattern { get; set; }
+        Color PatternColor { get; set; }
+        int PatternColorIndex { get; set; }
+        bool ColorDefined { get; }
+        bool PatternDefined { get; }
+        bool PatternColorDefined { get; }
+    }
+
+    public interface IBorder
+    {
+        LineStyle LineStyle { get; set; }
+        BorderWeight Weight { get; set; }
+        Color Color { get; set; }
+        int ColorIndex { get; set; }
+        bool LineStyleDefined { get; }
+        bool WeightDefined { get; }
+        bool ColorDefined { get; }
+    }
+
+    public interface IBorders : IBorder
+    {
+        IBorder this[BordersIndex index] { get; }
+    }
+}
+
+namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Range
     {
@@ -59,7 +118,7 @@ namespace SpreadsheetGear
                         }
                 }
             }
-            Book.Saved = false;
+            Book.Touch();
         }
 
         public IFont Font => new RangeFont(this);
@@ -76,41 +135,44 @@ namespace SpreadsheetGear
         public bool FormulaHidden { get => FirstFormat.FormulaHidden; set => ApplyFormat(f => f.FormulaHidden = value); }
         public ReadingOrder ReadingOrder { get; set; } = ReadingOrder.Context;
         public bool AddIndent { get; set; }
-    }
 
-    public interface IFont
-    {
-        string Name { get; set; }
-        double Size { get; set; }
-        bool Bold { get; set; }
-        bool Italic { get; set; }
-        bool Strikethrough { get; set; }
-        bool Superscript { get; set; }
-        bool Subscript { get; set; }
-        UnderlineStyle Underline { get; set; }
-        Color Color { get; set; }
-        int ColorIndex { get; set; }
-    }
+        /// <summary>True when every cell of the range has the same value of a format property.</summary>
+        internal bool Uniform(Func<CellFormat, object> part)
+        {
+            object first = part(FirstFormat);
+            IEnumerable<(int, int)> cells = CellCount <= 100000 ? Positions() : ExistingCells().Select(c => (c.RowIndex, c.ColumnIndex));
+            foreach (var (r, c) in cells) if (!Equals(part(FormatAt(r, c)), first)) return false;
+            return true;
+        }
 
-    public interface IInterior
-    {
-        Color Color { get; set; }
-        int ColorIndex { get; set; }
-        Pattern Pattern { get; set; }
-        Color PatternColor { get; set; }
-    }
+        public bool NumberFormatDefined => Uniform(f => f.NumberFormat);
+        public bool HorizontalAlignmentDefined => Uniform(f => f.HAlign);
+        public bool VerticalAlignmentDefined => Uniform(f => f.VAlign);
+        public bool WrapTextDefined => Uniform(f => f.WrapText);
+        public bool ShrinkToFitDefined => Uniform(f => f.ShrinkToFit);
+        public bool OrientationDefined => Uniform(f => f.Orientation);
+        public bool LockedDefined => Uniform(f => f.Locked);
+        public bool FormulaHiddenDefined => Uniform(f => f.FormulaHidden);
 
-    public interface IBorder
-    {
-        LineStyle LineStyle { get; set; }
-        BorderWeight Weight { get; set; }
-        Color Color { get; set; }
-        int ColorIndex { get; set; }
-    }
+        public bool MergeCellsDefined
+        {
+            get
+            {
+                bool first = MergeCells;
+                foreach (var (r, c) in Positions().Take(100000)) if (Ws.MergedAt(r, c).HasValue != first) return false;
+                return true;
+            }
+        }
 
-    public interface IBorders : IBorder
-    {
-        IBorder this[BordersIndex index] { get; }
+        public bool ColumnWidthDefined
+        {
+            get
+            {
+                double first = ColumnWidth;
+                for (int c = A.Col1; c <= Math.Min(A.Col2, A.Col1 + 1000); c++) if (Ws.ColumnWidth(c) != first) return false;
+                return true;
+            }
+        }
     }
 
     internal sealed class RangeFont : IFont
@@ -128,6 +190,18 @@ namespace SpreadsheetGear
         public UnderlineStyle Underline { get => F.Underline; set => range.ApplyFormat(f => f.Underline = value); }
         public Color Color { get => Color.FromNullable(F.FontColor, Colors.Black); set => range.ApplyFormat(f => f.FontColor = value.ToNullable()); }
         public int ColorIndex { get => Palette.IndexOf(Color); set => Color = Palette.ColorAt(value); }
+        public bool OutlineFont { get; set; }
+        public bool Shadow { get; set; }
+        public int ThemeColor { get; set; }
+        public bool NameDefined => range.Uniform(f => f.FontName);
+        public bool SizeDefined => range.Uniform(f => f.FontSize);
+        public bool BoldDefined => range.Uniform(f => f.Bold);
+        public bool ItalicDefined => range.Uniform(f => f.Italic);
+        public bool StrikethroughDefined => range.Uniform(f => f.Strikethrough);
+        public bool UnderlineDefined => range.Uniform(f => f.Underline);
+        public bool ColorDefined => range.Uniform(f => f.FontColor);
+        public bool SuperscriptDefined => true;
+        public bool SubscriptDefined => true;
     }
 
     internal sealed class RangeInterior : IInterior
@@ -156,6 +230,10 @@ namespace SpreadsheetGear
             set => range.ApplyFormat(f => { f.Pattern = value; if (value != Pattern.None && !f.InteriorColor.HasValue) f.InteriorColor = Colors.White.ToArgb(); });
         }
         public Color PatternColor { get; set; } = Colors.Black;
+        public int PatternColorIndex { get => Palette.IndexOf(PatternColor); set => PatternColor = Palette.ColorAt(value); }
+        public bool ColorDefined => range.Uniform(f => f.InteriorColor);
+        public bool PatternDefined => range.Uniform(f => f.Pattern);
+        public bool PatternColorDefined => true;
     }
 
     /// <summary>The borders of a range: edges, inside lines and diagonals.</summary>
@@ -172,6 +250,9 @@ namespace SpreadsheetGear
         public BorderWeight Weight { get => this[BordersIndex.EdgeTop].Weight; set { foreach (var i in All) this[i].Weight = value; } }
         public Color Color { get => this[BordersIndex.EdgeTop].Color; set { foreach (var i in All) this[i].Color = value; } }
         public int ColorIndex { get => Palette.IndexOf(Color); set => Color = Palette.ColorAt(value); }
+        public bool LineStyleDefined => this[BordersIndex.EdgeTop].LineStyleDefined;
+        public bool WeightDefined => this[BordersIndex.EdgeTop].WeightDefined;
+        public bool ColorDefined => this[BordersIndex.EdgeTop].ColorDefined;
     }
 
     internal sealed class RangeBorder : IBorder
@@ -224,5 +305,21 @@ namespace SpreadsheetGear
         public BorderWeight Weight { get => Current.Weight; set => Change(b => { b.Weight = value; if (b.LineStyle == LineStyle.None) b.LineStyle = LineStyle.Continuous; }); }
         public Color Color { get => Color.FromNullable(Current.Color, Colors.Black); set => Change(b => b.Color = value.ToNullable()); }
         public int ColorIndex { get => Palette.IndexOf(Color); set => Color = Palette.ColorAt(value); }
+
+        BorderFormat Side(CellFormat f)
+        {
+            switch (index)
+            {
+                case BordersIndex.EdgeLeft: return f.Left;
+                case BordersIndex.EdgeRight: case BordersIndex.InsideVertical: return f.Right;
+                case BordersIndex.EdgeTop: return f.Top;
+                case BordersIndex.EdgeBottom: case BordersIndex.InsideHorizontal: return f.Bottom;
+                default: return f.Diagonal;
+            }
+        }
+
+        public bool LineStyleDefined => range.Uniform(f => Side(f).LineStyle);
+        public bool WeightDefined => range.Uniform(f => Side(f).Weight);
+        public bool ColorDefined => range.Uniform(f => Side(f).Color);
     }
 }

@@ -5,8 +5,9 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Range
     {
@@ -112,9 +113,10 @@ namespace SpreadsheetGear
                     for (int r = a.Row1; r <= a.Row2; r++) Ws.AddMerged(new Area(r, a.Col1, r, a.Col2));
                 else Ws.AddMerged(a);
             }
+            Book.Touch();
         }
 
-        public void UnMerge() => Ws.RemoveMergedIn(this);
+        public void UnMerge() { Ws.RemoveMergedIn(this); Book.Touch(); }
 
         public void Sort(SortOrientation orientation, bool matchCase, params SortKey[] keys)
         {
@@ -240,6 +242,7 @@ namespace SpreadsheetGear
                 if (IsEntireColumns) { Ws.Sheet.DefaultRowHeightInPoints = (float)value; foreach (IRow row in Ws.Sheet) row.HeightInPoints = (float)value; return; }
                 foreach (var a in AreaList)
                     for (int r = a.Row1; r <= a.Row2; r++) (Ws.Sheet.GetRow(r) ?? Ws.Sheet.CreateRow(r)).HeightInPoints = (float)value;
+                Book.Touch();
             }
         }
 
@@ -251,6 +254,7 @@ namespace SpreadsheetGear
                 if (IsEntireRows) { Ws.Sheet.DefaultColumnWidth = value; return; }
                 foreach (var a in AreaList)
                     for (int c = a.Col1; c <= a.Col2; c++) Ws.Sheet.SetColumnWidth(c, Math.Max(0, Math.Min(255, value)) * 256);
+                Book.Touch();
             }
         }
 
@@ -276,6 +280,7 @@ namespace SpreadsheetGear
                             row.ZeroHeight = value;
                         }
                 }
+                Book.Touch();
             }
         }
 

@@ -6,8 +6,9 @@ using System.Data;
 using System.Globalization;
 using System.Linq;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Range
     {

@@ -1,6 +1,7 @@
 // Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
 // Window settings of worksheets and workbooks: selection, active cell, scroll, split/frozen panes, zoom, display flags.
 using System;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -49,7 +50,10 @@ namespace SpreadsheetGear
         bool DisplayVerticalScrollBar { get; set; }
         ISheet ActiveSheet { get; }
     }
+}
 
+namespace SpreadsheetGear.Internal
+{
     internal sealed class Pane : IPane
     {
         readonly WorksheetWindowInfo info;
@@ -73,13 +77,12 @@ namespace SpreadsheetGear
         public IRange RangeSelection => selection ?? (selection = new Range(ws, new Area(0, 0, 0, 0)));
         public IRange ActiveCell => activeCell ?? (activeCell = new Range(ws, new Area(0, 0, 0, 0)));
 
-        internal event EventHandler SelectionChanged;
 
         internal void Select(Range range, int row, int col)
         {
             selection = range;
             activeCell = new Range(ws, new Area(row, col, row, col));
-            SelectionChanged?.Invoke(this, EventArgs.Empty);
+            ws.Owner.RaiseSelectionChanged(ws);
         }
 
         public void SetSelection(IRange selection, IRange activeCell, int activeCellIndex)
@@ -121,7 +124,7 @@ namespace SpreadsheetGear
         }
 
         int zoom = 100;
-        public int Zoom { get => zoom; set => zoom = Math.Max(10, Math.Min(400, value)); }
+        public int Zoom { get => zoom; set { zoom = Math.Max(10, Math.Min(400, value)); ws.Owner.Version++; } }
         public bool DisplayHeadings { get; set; } = true;
         public bool DisplayGridlines { get => ws.Sheet.DisplayGridlines; set => ws.Sheet.DisplayGridlines = value; }
         public bool DisplayOutline { get; set; } = true;

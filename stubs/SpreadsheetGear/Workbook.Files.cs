@@ -8,8 +8,9 @@ using System.Text;
 using NPOI.HSSF.UserModel;
 using NPOI.SS.UserModel;
 using NPOI.XSSF.UserModel;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Workbook
     {

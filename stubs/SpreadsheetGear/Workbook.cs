@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.IO;
 using NPOI.SS.UserModel;
 using NPOI.XSSF.UserModel;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -14,12 +15,15 @@ namespace SpreadsheetGear
         ISheets Sheets { get; }
         INames Names { get; }
         string Name { get; }
-        string FullName { get; }
+        string FullName { get; set; }
         FileFormat FileFormat { get; }
         IWorksheet ActiveWorksheet { get; }
         ISheet ActiveSheet { get; }
         bool Saved { get; set; }
-        bool ProtectStructure { get; }
+        bool ProtectStructure { get; set; }
+        bool ProtectWindows { get; set; }
+        bool IsModified { get; set; }
+        IColors Colors { get; }
         bool Date1904 { get; set; }
         IWorkbookWindowInfo WindowInfo { get; }
         void Activate();
@@ -33,6 +37,16 @@ namespace SpreadsheetGear
         void Unprotect(string password);
         IRange Evaluate(string reference);
         object EvaluateFormula(string formula);
+    }
+}
+
+namespace SpreadsheetGear.Internal
+{
+    /// <summary>The 56 indexed colors of a workbook (0-based).</summary>
+    public interface IColors
+    {
+        Color this[int index] { get; set; }
+        int Count { get; }
     }
 
     /// <summary>A workbook whose cells live in an NPOI workbook (xlsx model by default).</summary>
@@ -63,6 +77,7 @@ namespace SpreadsheetGear
             }
             Book = book;
             worksheets = new WorksheetList(this);
+            try { Book.AddToolPack(set.Functions); } catch (Exception) { }
         }
 
         internal IFormulaEvaluator Evaluator
@@ -76,7 +91,15 @@ namespace SpreadsheetGear
         }
 
         /// <summary>Called after any cell change: the evaluator forgets its cached results.</summary>
-        internal void Changed() { NeedsRecalc = true; Saved = false; }
+        internal void Changed() { NeedsRecalc = true; Touch(); }
+
+        /// <summary>Counts changes of any kind (views repaint when it moves).</summary>
+        internal int Version;
+        internal void Touch() { Version++; Saved = false; }
+
+        /// <summary>Raised when a worksheet's selection is set (by code or by a view).</summary>
+        internal event EventHandler SelectionChanged;
+        internal void RaiseSelectionChanged(Worksheet ws) => SelectionChanged?.Invoke(ws, EventArgs.Empty);
 
         internal bool AutomaticCalculation => Set.Calculation != Calculation.Manual;
 
@@ -110,10 +133,14 @@ namespace SpreadsheetGear
         public INames Names => names ?? (names = new Names(this, null));
         public IWorkbookWindowInfo WindowInfo => windowInfo ?? (windowInfo = new WorkbookWindowInfo(this));
         public string Name => fullName != null ? Path.GetFileName(fullName) : name;
-        public string FullName => fullName ?? name;
+        public string FullName { get => fullName ?? name; set => fullName = value; }
+        public bool ProtectWindows { get; set; }
+        public bool IsModified { get => !Saved; set => Saved = !value; }
+        WorkbookColors colors;
+        public IColors Colors => colors ?? (colors = new WorkbookColors());
         public FileFormat FileFormat => fileFormat;
         public bool Saved { get; set; } = true;
-        public bool ProtectStructure { get; private set; }
+        public bool ProtectStructure { get; set; }
         public bool Date1904 { get; set; }
 
         public IWorksheet ActiveWorksheet => Book.NumberOfSheets == 0 ? null : Wrap(Book.GetSheetAt(Math.Min(Book.ActiveSheetIndex, Book.NumberOfSheets - 1)));
@@ -126,6 +153,7 @@ namespace SpreadsheetGear
             for (int i = 0; i < Book.NumberOfSheets; i++) Book.GetSheetAt(i).IsSelected = i == index;
             Book.SetActiveSheet(index);
             Set.ActiveChanged(this);
+            Version++;
         }
 
         public void Activate() => Set.ActiveChanged(this);
@@ -156,5 +184,16 @@ namespace SpreadsheetGear
         public object EvaluateFormula(string formula) => CellAccess.EvaluateFormulaText(this, ActiveWorksheet as Worksheet, formula);
 
         internal void SetFile(string file, FileFormat format) { fullName = file; fileFormat = format; }
+    }
+
+    internal sealed class WorkbookColors : IColors
+    {
+        readonly int[] rgb = (int[])Palette.Rgb.Clone();
+        public int Count => rgb.Length;
+        public Color this[int index]
+        {
+            get => Palette.ColorAt(rgb, index + 1);
+            set => rgb[index] = value.ToArgb() & 0xFFFFFF;
+        }
     }
 }

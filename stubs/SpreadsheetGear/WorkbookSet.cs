@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Threading;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -19,8 +20,15 @@ namespace SpreadsheetGear
         void Calculate();
         void CalculateFull();
         void CalculateFullRebuild();
+        bool HasLock { get; }
+        int MaxRows { get; }
+        int MaxColumns { get; }
+        ReferenceStyle ReferenceStyle { get; set; }
         void GetLock();
         void ReleaseLock();
+        void BeginUpdate();
+        void EndUpdate();
+        void Add(CustomFunctions.Function function);
     }
 
     public interface IWorkbooks : IEnumerable
@@ -36,14 +44,17 @@ namespace SpreadsheetGear
         IWorkbook OpenFromStream(Stream stream);
         void Close();
     }
+}
 
+namespace SpreadsheetGear.Internal
+{
     internal sealed class WorkbookSet : IWorkbookSet
     {
         readonly Workbooks workbooks;
         readonly object lockObject = new object();
         Calculation calculation = Calculation.Automatic;
 
-        public WorkbookSet(CultureInfo culture) { Culture = culture; workbooks = new Workbooks(this); }
+        public WorkbookSet(CultureInfo culture) { Culture = culture; workbooks = new Workbooks(this); Functions = new SetFunctions(this); }
 
         public IWorkbooks Workbooks => workbooks;
         internal List<Workbook> List => workbooks.List;
@@ -66,6 +77,23 @@ namespace SpreadsheetGear
 
         public void GetLock() => Monitor.Enter(lockObject);
         public void ReleaseLock() { if (Monitor.IsEntered(lockObject)) Monitor.Exit(lockObject); }
+        public bool HasLock => Monitor.IsEntered(lockObject);
+        public int MaxRows => Ref.MaxRow + 1;
+        public int MaxColumns => Ref.MaxColumn + 1;
+        public ReferenceStyle ReferenceStyle { get; set; } = ReferenceStyle.A1;
+
+        /// <summary>While above zero, views of this set do not repaint.</summary>
+        internal int UpdateDepth;
+        public void BeginUpdate() => UpdateDepth++;
+        public void EndUpdate() { if (UpdateDepth > 0) UpdateDepth--; if (UpdateDepth == 0) Updated?.Invoke(this, EventArgs.Empty); }
+        internal event EventHandler Updated;
+
+        internal readonly SetFunctions Functions;
+        public void Add(CustomFunctions.Function function)
+        {
+            Functions.Add(function);
+            foreach (var wb in workbooks.List) wb.NeedsRecalc = true;
+        }
     }
 
     internal sealed class Workbooks : IWorkbooks

@@ -5,8 +5,9 @@ using System.Collections.Generic;
 using System.Linq;
 using NPOI.SS.UserModel;
 using NPOI.SS.Util;
+using SpreadsheetGear.Internal;
 
-namespace SpreadsheetGear
+namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Worksheet
     {
@@ -164,6 +165,7 @@ namespace SpreadsheetGear
         /// <summary>Inserts (count &gt; 0) or deletes (count &lt; 0) whole rows at a row.</summary>
         internal void MoveRows(int at, int count)
         {
+            ShapeList.Moving(this, true, at, count);
             AdjustFormulas(true, at, count, 0, int.MaxValue);
             int last = Sheet.LastRowNum;
             if (count > 0)
@@ -185,12 +187,12 @@ namespace SpreadsheetGear
                 for (int r = end + 1; r <= last; r++) MoveRow(r, r + count);
             }
             MapMerged(m => { var s = MoveSpan(m.Row1, m.Row2, at, count, Ref.MaxRow); return s.HasValue ? new Area(s.Value.Item1, m.Col1, s.Value.Item2, m.Col2) : (Area?)null; });
-            SpreadsheetGear.Shapes.ShapeList.Moved(this, true, at, count);
         }
 
         /// <summary>Inserts (count &gt; 0) or deletes (count &lt; 0) whole columns at a column.</summary>
         internal void MoveColumns(int at, int count)
         {
+            ShapeList.Moving(this, false, at, count);
             AdjustFormulas(false, at, count, 0, int.MaxValue);
             int lastCol = Math.Min(Ref.MaxColumn, Math.Max(LastUsedColumn(), 255));
             foreach (IRow row in Sheet.Cast<IRow>().ToList()) MoveCellsInRow(row, at, count);
@@ -207,7 +209,6 @@ namespace SpreadsheetGear
                 if (w.Item3 != null) Sheet.SetDefaultColumnStyle(c, w.Item3);
             }
             MapMerged(m => { var s = MoveSpan(m.Col1, m.Col2, at, count, Ref.MaxColumn); return s.HasValue ? new Area(m.Row1, s.Value.Item1, m.Row2, s.Value.Item2) : (Area?)null; });
-            SpreadsheetGear.Shapes.ShapeList.Moved(this, false, at, count);
         }
 
         void MoveCellsInRow(IRow row, int at, int count, int firstCol = 0, int lastCol = Ref.MaxColumn)

@@ -1,6 +1,7 @@
 // Stand-in for the SpreadsheetGear library (outside code not served on NuGet), handing cells/formulas/files to NPOI.
 using System;
 using NPOI.SS.UserModel;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -11,7 +12,7 @@ namespace SpreadsheetGear
         SheetVisibility Visible { get; set; }
         IWorkbook Workbook { get; }
         IPageSetup PageSetup { get; }
-        bool ProtectContents { get; }
+        bool ProtectContents { get; set; }
         SheetType Type { get; }
         void Select();
         void Select(bool replace);
@@ -41,9 +42,14 @@ namespace SpreadsheetGear
         IHyperlinks Hyperlinks { get; }
         bool DisplayPageBreaks { get; set; }
         ISheet Copy();
+        IWorkbookSet WorkbookSet { get; }
+        void SaveAs(string fileName, FileFormat fileFormat);
         object EvaluateValue(string formula);
     }
+}
 
+namespace SpreadsheetGear.Internal
+{
     /// <summary>A worksheet over one NPOI sheet.</summary>
     internal sealed partial class Worksheet : IWorksheet
     {
@@ -52,7 +58,7 @@ namespace SpreadsheetGear
         PageSetup pageSetup;
         WorksheetWindowInfo windowInfo;
         Names names;
-        Shapes.ShapeList shapes;
+        ShapeList shapes;
 
         internal Worksheet(Workbook owner, NPOI.SS.UserModel.ISheet sheet) { Owner = owner; Sheet = sheet; }
 
@@ -104,7 +110,8 @@ namespace SpreadsheetGear
         public IPageSetup PageSetup => pageSetup ?? (pageSetup = new PageSetup(this));
         public IWorksheetWindowInfo WindowInfo => windowInfo ?? (windowInfo = new WorksheetWindowInfo(this));
         public INames Names => names ?? (names = new Names(Owner, this));
-        public Shapes.IShapes Shapes => shapes ?? (shapes = new Shapes.ShapeList(this));
+        public Shapes.IShapes Shapes => shapes ?? (shapes = new ShapeList(this));
+        internal ShapeList ShapeItems => shapes;
         IOutline outline;
         public IOutline Outline => outline ?? (outline = new Outline(this));
         internal readonly System.Collections.Generic.List<FormatCondition> Conditions = new System.Collections.Generic.List<FormatCondition>();
@@ -124,7 +131,18 @@ namespace SpreadsheetGear
         }
 
         public Color Tab { get; set; } = Color.Empty;
-        public bool ProtectContents { get; private set; }
+        public bool ProtectContents { get; set; }
+        public IWorkbookSet WorkbookSet => Owner.Set;
+
+        /// <summary>Saves this worksheet alone: a text format writes its cells, a workbook format a workbook holding only it.</summary>
+        public void SaveAs(string fileName, FileFormat fileFormat)
+        {
+            var copy = SpreadsheetGear.Internal.Workbook.Load(Owner.Set, Owner.SaveToMemory(FileFormat.OpenXMLWorkbook), null);
+            int keep = Index;
+            for (int i = copy.Book.NumberOfSheets - 1; i >= 0; i--) if (i != keep) copy.Book.RemoveSheetAt(i);
+            copy.Book.SetActiveSheet(0);
+            copy.SaveAs(fileName, fileFormat);
+        }
         public bool ProtectDrawingObjects { get; private set; }
         public bool ProtectScenarios { get; private set; }
         internal string Password;

@@ -2,6 +2,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using SpreadsheetGear.Internal;
 
 namespace SpreadsheetGear
 {
@@ -23,7 +24,10 @@ namespace SpreadsheetGear
         IWorksheet AddAfter(ISheet after);
         IWorksheet AddBefore(ISheet before);
     }
+}
 
+namespace SpreadsheetGear.Internal
+{
     /// <summary>The worksheets of a workbook, in the order NPOI keeps them.</summary>
     internal sealed class WorksheetList : IWorksheets, ISheets
     {
