@@ -616,7 +616,7 @@ namespace Ixdaza.Gantt
                 w = (int)((m_MaxDate - m_MinDate).TotalDays * PixelsPerDay);
             }
 
-            if (m_ItemTextDisplay != ItemTextDisplayTypes.None)
+            if (m_ItemTextDisplay != ItemTextDisplayModes.None)
             {
                 // w1 tracks the leftmost bar edge and w2 the furthest right edge of a bar plus its
                 // label. Bars at 100 (width 50) and 300 (width 80, label 40) give 420 - 100 = 320.

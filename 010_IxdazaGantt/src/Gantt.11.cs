@@ -259,23 +259,49 @@ namespace Ixdaza.Gantt
         public enum ZoomLevels
         {
             Granularity,
-            Minute
+            Minute,
+            SmartDayZoom = Granularity,
+            Days = Granularity,
+            Periods = Granularity,
+            ZoomLevel_0 = Granularity,
+            Low = Granularity,
+            Months = Minute
         }
         public enum DiagramTypes
         {
             Gantt,
-            ResourcePlan
+            ResourcePlan,
+            None = Gantt,
+            GanttChart = Gantt,
+            GanttDiagram = Gantt,
+            TaskPlan = Gantt
         }
         public enum SelectionModes
         {
             NoSelection,
             SingleSelection,
-            MultipleSelection
+            MultipleSelection,
+            None = NoSelection,
+            FullRow = MultipleSelection
         }
         public enum ViewModes
         {
             Tasks,
-            Resources
+            Resources,
+            Standard = Tasks,
+            Default = Tasks,
+            Gantt = Tasks,
+            GanttView = Tasks,
+            GanttChart = Tasks,
+            Normal = Tasks,
+            Waterfall = Tasks,
+            Tree = Tasks,
+            Resource = Resources,
+            ResourceChart = Resources,
+            Classic = Resources,
+            Graphic = Resources,
+            TimeTableView = Resources,
+            Project = Resources
         }
         public enum ResourceViewFilters
         {
@@ -285,7 +311,8 @@ namespace Ixdaza.Gantt
         public enum BarStyles
         {
             Normal,
-            Rounded
+            Rounded,
+            Box = Normal
         }
         public enum ResourceBarDrawModes
         {
@@ -318,7 +345,8 @@ namespace Ixdaza.Gantt
             None,
             Text,
             TextAndResources,
-            Custom
+            Custom,
+            OnBar = Text
         }
 
         private enum CalcResourceReturnTypes

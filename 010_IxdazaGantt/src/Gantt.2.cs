@@ -14,11 +14,9 @@ namespace Ixdaza.Gantt
 	using System.Windows.Forms.ComponentModel;
 	using System.Windows.Forms.Design;
 
-	using Ixdaza.Gantt.Calendar;
-	using Ixdaza.Gantt.Clipboard;
+	using Ixdaza.Gantt.Calendars;
 	using Ixdaza.Gantt.Headers;
 	using Ixdaza.Gantt.LayoutLogic;
-	using Ixdaza.Gantt.Taskbars;
 	#endregion // Using-Directives
 
 

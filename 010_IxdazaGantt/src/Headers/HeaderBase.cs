@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using ZoomSteps = Ixdaza.Gantt.Gantt.ZoomLevels;
 
 namespace Ixdaza.Gantt.Headers
 {

@@ -1,0 +1,84 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports Ixdaza.Gantt
+
+Public Class GanttTests
+
+    Private Shared ReadOnly Monday As New Date(2024, 3, 4)
+
+    Private Shared Sub Mouse(g As Gantt, name As String, x As Integer, y As Integer)
+        g.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, {GetType(MouseEventArgs)}, Nothing).
+            Invoke(g, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+    End Sub
+
+    Private Shared Function ShownGantt(f As Form) As Gantt
+        Dim g As New Gantt With {.Dock = DockStyle.Fill}
+        f.ClientSize = New Size(1000, 500)
+        f.Controls.Add(g)
+        f.Show()
+        Application.DoEvents()
+        Return g
+    End Function
+
+    <Fact>
+    Public Sub AutoArrangeSchedulesLinkedTasksOnWorkingDays()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            Dim design = g.AddTask(Monday, Monday.AddDays(2), "Design")
+            Dim build = g.AddTask(Monday, Monday.AddDays(3), "Build")
+            Dim test = g.AddTask(Monday, Monday.AddDays(1), "Test")
+            build.AddDependence(design)
+            test.AddDependence(build)
+            Dim phase = g.AddGroup("Phase")
+            phase.AddChild(design)
+            phase.AddChild(build)
+            design.AddResource(g.AddResource("Alice", "Engineer", 50))
+            g.AutoMoveItems()
+            Assert.Equal(New Date(2024, 3, 6), build.StartDate)
+            Assert.Equal(New Date(2024, 3, 11), test.StartDate) ' the weekend is skipped
+            Assert.Equal(design.StartDate, phase.StartDate)
+            Assert.Equal(build.EndDate, phase.EndDate)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MovingAndResizingABarChangesItsDatesWithUndoAndRedo()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            Dim first = g.AddTask(Monday, Monday.AddDays(1), "First")
+            Dim second = g.AddTask(Monday, Monday.AddDays(1), "Second")
+            second.AddDependence(first)
+            g.AutoMoveItems()
+            g.ZoomToFit()
+            g.Refresh()
+            Dim oldStart = first.StartDate, oldEnd = first.EndDate
+            Dim dx = CInt(g.PixelsPerDay) + 1
+            Dim p As New Point(first.Bounds.Left + first.Bounds.Width \ 2, first.Bounds.Top + first.Bounds.Height \ 2)
+            g.SelectGanttItem(first)
+            Mouse(g, "OnMouseDown", p.X, p.Y)
+            Mouse(g, "OnMouseMove", p.X + 5, p.Y)
+            Mouse(g, "OnMouseMove", p.X + dx, p.Y)
+            Mouse(g, "OnMouseUp", p.X + dx, p.Y)
+            Assert.True(first.StartDate > oldStart)
+            Assert.True(second.StartDate >= first.EndDate)
+            Dim movedStart = first.StartDate
+            g.Undo()
+            Assert.Equal(oldStart, g.Tasks.FindItemByKey(first.Key).StartDate)
+            Assert.Equal(oldEnd, g.Tasks.FindItemByKey(first.Key).EndDate)
+            g.Redo()
+            Assert.Equal(movedStart, g.Tasks.FindItemByKey(first.Key).StartDate)
+
+            Dim task = g.Tasks.FindItemByKey(second.Key)
+            g.SelectNone()
+            g.SelectGanttItem(task)
+            g.Refresh()
+            Dim oldTaskEnd = task.EndDate
+            Dim q As New Point(task.Bounds.Right, task.Bounds.Top + task.Bounds.Height \ 2)
+            Mouse(g, "OnMouseDown", q.X, q.Y)
+            Mouse(g, "OnMouseMove", q.X + dx * 2, q.Y)
+            Mouse(g, "OnMouseUp", q.X + dx * 2, q.Y)
+            Assert.True(task.EndDate > oldTaskEnd)
+        End Using
+    End Sub
+
+End Class
