@@ -427,31 +427,33 @@ namespace Elegant.Ui
     public class RibbonGroup : Control
     {
         private const int CaptionHeight = 16;
-        private readonly Button _launcher = new Button { Text = "", AutoSize = false, Size = new Size(14, 14), FlatStyle = FlatStyle.Flat };
+        // The dialog launcher is drawn in the caption's corner rather than kept as a child control,
+        // so that walks over the group's Controls only meet the controls the program placed there.
         private bool _launcherVisible;
-
-        public RibbonGroup()
-        {
-            _launcher.Visible = false;
-            base.Controls.Add(_launcher);
-        }
+        private bool _launcherEnabled = true;
 
         public bool DialogLauncherButtonVisible
         {
             get { return _launcherVisible; }
-            set { _launcherVisible = value; _launcher.Visible = value; }
+            set { _launcherVisible = value; Invalidate(); }
         }
 
-        public string DialogLauncherButtonCommandName
-        {
-            get { return _launcher.CommandName; }
-            set { _launcher.CommandName = value; }
-        }
+        public string DialogLauncherButtonCommandName { get; set; }
 
         public bool DialogLauncherButtonEnabled
         {
-            get { return _launcher.Enabled; }
-            set { _launcher.Enabled = value; }
+            get { return _launcherEnabled; }
+            set { _launcherEnabled = value; Invalidate(); }
+        }
+
+        private Rectangle LauncherBounds { get { return new Rectangle(Width - 16, Height - 15, 14, 14); } }
+
+        protected override void OnMouseClick(MouseEventArgs e)
+        {
+            base.OnMouseClick(e);
+            if (!_launcherVisible || !_launcherEnabled || !LauncherBounds.Contains(e.Location)) return;
+            Command command = CommandManager.FindCommand(DialogLauncherButtonCommandName);
+            if (command != null && command.Enabled) command.Execute(this);
         }
 
         /// <summary>Lays the children in columns from the top, wrapping when a column is full.</summary>
@@ -461,7 +463,7 @@ namespace Elegant.Ui
             int x = 3, y = 2, columnWidth = 0;
             foreach (System.Windows.Forms.Control child in Controls)
             {
-                if (child == _launcher || !child.Visible) continue;
+                if (!child.Visible) continue;
                 Size size = child.GetPreferredSize(Size.Empty);
                 if (size.Height > areaHeight) size.Height = areaHeight;
                 if (y > 2 && y + size.Height > areaHeight + 2)
@@ -488,7 +490,6 @@ namespace Elegant.Ui
         protected override void OnLayout(LayoutEventArgs levent)
         {
             foreach (var placed in Arrange(Height)) placed.Key.Bounds = placed.Value;
-            _launcher.Location = new Point(Width - _launcher.Width - 2, Height - _launcher.Height - 1);
         }
 
         protected override void OnControlAdded(ControlEventArgs e) { base.OnControlAdded(e); if (Parent != null) Parent.PerformLayout(); }
@@ -505,6 +506,12 @@ namespace Elegant.Ui
             TextRenderer.DrawText(e.Graphics, Text ?? "", Font, caption, Enabled ? SystemColors.GrayText : SystemColors.InactiveCaptionText,
                 TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine | TextFormatFlags.EndEllipsis);
             e.Graphics.DrawLine(SystemPens.ControlDark, Width - 1, 3, Width - 1, Height - 3);
+            if (_launcherVisible)
+            {
+                Rectangle box = LauncherBounds;
+                e.Graphics.DrawRectangle(_launcherEnabled ? SystemPens.ControlDarkDark : SystemPens.ControlDark, box.X, box.Y, box.Width - 1, box.Height - 1);
+                e.Graphics.DrawLine(SystemPens.ControlText, box.X + 4, box.Y + 4, box.Right - 4, box.Bottom - 4);
+            }
         }
     }
 
