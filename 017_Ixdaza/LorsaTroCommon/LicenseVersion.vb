@@ -52,9 +52,10 @@ Partial Public NotInheritable Class LicenseVersion
     End Enum
 
     ''' <summary>
-    ''' Product codes of the update tool: projects is the small business edition, estimates the
-    ''' enterprise edition.
+    ''' Product codes of the update tool: the first edition of version 7, projects is the small business
+    ''' edition, estimates the enterprise edition.
     ''' </summary>
+    Public Const QDV7Version As QDV7Versions = QDV7Versions.QDV7Version
     Public Const QDV7Projects As QDV7Versions = QDV7Versions.Small
     Public Const QDV7Devis As QDV7Versions = QDV7Versions.Enterprise
 
