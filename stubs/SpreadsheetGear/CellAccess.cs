@@ -79,7 +79,7 @@ namespace SpreadsheetGear.Internal
             switch (value)
             {
                 case string s:
-                    if (s.Length > 1 && s[0] == '=') SetFormula(cell, s.Substring(1));
+                    if (s.Length > 1 && s[0] == '=') SetFormula(ws.Owner, cell, s.Substring(1));
                     else cell.SetCellValue(s);
                     break;
                 case bool b: cell.SetCellValue(b); break;
@@ -110,8 +110,9 @@ namespace SpreadsheetGear.Internal
         /// Enters a formula. A formula naming a name or sheet that does not exist yet is kept as written
         /// (in xlsx workbooks) and shows #NAME? until the name exists, as spreadsheet programs do.
         /// </summary>
-        public static void SetFormula(ICell cell, string formula)
+        public static void SetFormula(Workbook wb, ICell cell, string formula)
         {
+            formula = FormulaText.FromCulture(formula, wb.Set.Culture);
             try { cell.SetCellFormula(formula); }
             catch (NPOI.SS.Formula.FormulaParseException ex) when (ex.Message.Contains("does not exist"))
             {
@@ -170,12 +171,12 @@ namespace SpreadsheetGear.Internal
         }
 
         /// <summary>The formula text: "=..." for formulas, else the constant as typed.</summary>
-        public static string GetFormula(ICell cell)
+        public static string GetFormula(ICell cell, Workbook wb = null)
         {
             if (cell == null) return "";
             switch (cell.CellType)
             {
-                case CellType.Formula: return "=" + cell.CellFormula;
+                case CellType.Formula: return "=" + (wb == null ? cell.CellFormula : FormulaText.ToCulture(cell.CellFormula, wb.Set.Culture));
                 case CellType.Numeric: return cell.NumericCellValue.ToString("R", CultureInfo.InvariantCulture);
                 case CellType.String: return cell.StringCellValue;
                 case CellType.Boolean: return cell.BooleanCellValue ? "TRUE" : "FALSE";
@@ -217,6 +218,7 @@ namespace SpreadsheetGear.Internal
         {
             if (ws == null) return null;
             if (formula.StartsWith("=")) formula = formula.Substring(1);
+            formula = FormulaText.FromCulture(formula, wb.Set.Culture);
             var sheet = ws.Sheet;
             bool hadRow = sheet.GetRow(Ref.MaxRow) != null;
             var row = sheet.GetRow(Ref.MaxRow) ?? sheet.CreateRow(Ref.MaxRow);

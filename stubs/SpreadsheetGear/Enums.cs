@@ -15,15 +15,15 @@ namespace SpreadsheetGear
     /// <summary>Error values; the numbers are the codes files use.</summary>
     public enum ValueError { Null = 0x00, Div0 = 0x07, Value = 0x0F, Ref = 0x17, Name = 0x1D, Num = 0x24, NA = 0x2A }
 
-    public enum PasteType { All, AllExceptBorders, AllMergingConditionalFormats, AllUsingSourceTheme, ColumnWidths, Comments, Formats, Formulas, FormulasAndNumberFormats, Validation, ValidationLists, Values, ValuesAndNumberFormats }
+    public enum PasteType { All, AllExceptBorders, AllMergingConditionalFormats, AllUsingSourceTheme, ColumnWidths, Comments, Formats, Formulas, FormulasAndNumberFormats, Validation, ValidationLists, Values, ValuesAndNumberFormats, PasteAll = All, PasteFormats = Formats, PasteValues = Values }
 
-    public enum PasteOperation { None, Add, Subtract, Multiply, Divide }
+    public enum PasteOperation { None, Add, Subtract, Multiply, Divide, PasteNone = None }
 
     public enum HAlign { General, Left, Center, Right, Fill, Justify, CenterAcrossSelection, Distributed }
 
     public enum VAlign { Top, Center, Bottom, Justify, Distributed }
 
-    public enum LineStyle { None, Continuous, Dash, DashDot, DashDotDot, Dot, Double, SlantDashDot }
+    public enum LineStyle { None, Continuous, Dash, DashDot, DashDotDot, Dot, Double, SlantDashDot, Continous = Continuous }
 
     public enum BorderWeight { Hairline, Thin, Medium, Thick }
 

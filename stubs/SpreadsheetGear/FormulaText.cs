@@ -70,6 +70,59 @@ namespace SpreadsheetGear.Internal
         static string CellPart(bool absCol, int col, bool absRow, int row) =>
             (col >= 0 ? (absCol ? "$" : "") + Ref.ColumnLetters(col) : "") + (row >= 0 ? (absRow ? "$" : "") + (row + 1) : "");
 
+        /// <summary>The separators a culture writes formulas with: its list separator (";" when that equals its decimal separator).</summary>
+        static (string List, string Decimal) Separators(CultureInfo culture)
+        {
+            string dec = culture.NumberFormat.NumberDecimalSeparator, list = culture.TextInfo.ListSeparator;
+            return (list == dec || string.IsNullOrEmpty(list) ? ";" : list, dec);
+        }
+
+        /// <summary>Applies a change to the parts of a formula outside "strings" and 'sheet names'.</summary>
+        static string OutsideQuotes(string formula, Func<string, string> change)
+        {
+            var sb = new StringBuilder();
+            var part = new StringBuilder();
+            char quote = '\0';
+            foreach (char ch in formula)
+            {
+                if (quote == '\0' && (ch == '"' || ch == '\''))
+                {
+                    sb.Append(change(part.ToString())); part.Clear();
+                    quote = ch; sb.Append(ch); continue;
+                }
+                if (quote != '\0') { sb.Append(ch); if (ch == quote) quote = '\0'; continue; }
+                part.Append(ch);
+            }
+            sb.Append(quote == '\0' ? change(part.ToString()) : part.ToString());
+            return sb.ToString();
+        }
+
+        /// <summary>Formula text written with the culture's separators to the comma/point form NPOI reads.</summary>
+        public static string FromCulture(string formula, CultureInfo culture)
+        {
+            var (list, dec) = Separators(culture);
+            if (list == "," && dec == ".") return formula;
+            return OutsideQuotes(formula, s =>
+            {
+                if (dec != ".") s = Regex.Replace(s, "(?<=\\d)" + Regex.Escape(dec) + "(?=\\d)", ".");
+                if (list != ",") s = s.Replace(list, ",");
+                return s;
+            });
+        }
+
+        /// <summary>Formula text in the comma/point form written with the culture's separators.</summary>
+        public static string ToCulture(string formula, CultureInfo culture)
+        {
+            var (list, dec) = Separators(culture);
+            if (list == "," && dec == ".") return formula;
+            return OutsideQuotes(formula, s =>
+            {
+                if (list != ",") s = s.Replace(",", list);
+                if (dec != ".") s = Regex.Replace(s, "(?<=\\d)\\.(?=\\d)", dec);
+                return s;
+            });
+        }
+
         /// <summary>The formula as it reads when copied rowOffset rows down and columnOffset columns right.</summary>
         public static string Shift(string formula, int rowOffset, int columnOffset)
         {

@@ -58,6 +58,7 @@ namespace SpreadsheetGear
         string Text { get; }
         ValueType ValueType { get; }
         bool HasFormula { get; }
+        bool HasFormulaDefined { get; }
         string NumberFormat { get; set; }
         NumberFormatType NumberFormatType { get; }
         void Clear();
@@ -128,6 +129,7 @@ namespace SpreadsheetGear
         bool FormulaHiddenDefined { get; }
         bool MergeCellsDefined { get; }
         bool ColumnWidthDefined { get; }
+        bool RowHeightDefined { get; }
         PageBreak PageBreak { get; set; }
 
         // Extras (Range.Extras.cs)

@@ -67,7 +67,7 @@ namespace SpreadsheetGear.Internal
                 if (sheetIndex >= 0) n.SheetIndex = sheetIndex;
                 n.NameName = name;
             }
-            string formula = (refersTo ?? "").TrimStart('=');
+            string formula = FormulaText.FromCulture((refersTo ?? "").TrimStart('='), wb.Set.Culture);
             if (referenceStyle == ReferenceStyle.R1C1) formula = FormulaText.FromR1C1(formula, 0, 0);
             n.RefersToFormula = formula;
             wb.Changed();

@@ -164,6 +164,16 @@ namespace SpreadsheetGear.Internal
             }
         }
 
+        public bool RowHeightDefined
+        {
+            get
+            {
+                double first = RowHeight;
+                for (int r = A.Row1; r <= Math.Min(A.Row2, A.Row1 + 10000); r++) if (Ws.RowHeight(r) != first) return false;
+                return true;
+            }
+        }
+
         public bool ColumnWidthDefined
         {
             get

@@ -82,7 +82,7 @@ namespace SpreadsheetGear.Internal
 
         public string Formula
         {
-            get => CellAccess.GetFormula(CellAccess.GetCell(Ws, A.Row1, A.Col1));
+            get => CellAccess.GetFormula(CellAccess.GetCell(Ws, A.Row1, A.Col1), Book);
             set
             {
                 string text = value ?? "";
@@ -147,6 +147,21 @@ namespace SpreadsheetGear.Internal
             {
                 foreach (var cell in ExistingCells()) if (cell.CellType == CellType.Formula) return true;
                 return false;
+            }
+        }
+
+        /// <summary>True when the cells of the range all have formulas or all have none.</summary>
+        public bool HasFormulaDefined
+        {
+            get
+            {
+                bool? first = null;
+                foreach (var (r, c) in CellCount <= 100000 ? Positions() : ExistingCells().Select(x => (x.RowIndex, x.ColumnIndex)))
+                {
+                    bool f = CellAccess.GetCell(Ws, r, c)?.CellType == CellType.Formula;
+                    if (first == null) first = f; else if (first != f) return false;
+                }
+                return true;
             }
         }
 
@@ -233,7 +248,7 @@ namespace SpreadsheetGear.Internal
             var comparison = matchCase ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
             foreach (var cell in ExistingCells().ToList())
             {
-                string text = CellAccess.GetFormula(cell);
+                string text = CellAccess.GetFormula(cell, Book);
                 if (text.Length == 0) continue;
                 string result;
                 if (lookAt == LookAt.Whole) result = string.Equals(text, what, comparison) ? replacement : text;
@@ -283,7 +298,7 @@ namespace SpreadsheetGear.Internal
             var hits = new List<(int Row, int Col)>();
             foreach (var cell in ExistingCells())
             {
-                string text = s.LookIn == FindLookIn.Formulas ? CellAccess.GetFormula(cell) : CellAccess.GetText(Ws, cell.RowIndex, cell.ColumnIndex);
+                string text = s.LookIn == FindLookIn.Formulas ? CellAccess.GetFormula(cell, Book) : CellAccess.GetText(Ws, cell.RowIndex, cell.ColumnIndex);
                 bool hit = s.LookAt == LookAt.Whole ? string.Equals(text, what, comparison) : text.IndexOf(what, comparison) >= 0;
                 if (hit) hits.Add((cell.RowIndex, cell.ColumnIndex));
             }

@@ -24,6 +24,7 @@ namespace SpreadsheetGear
         IRange ActiveCell { get; }
         void SetSelection(IRange selection, IRange activeCell, int activeCellIndex);
         IPanes Panes { get; }
+        IPane ActivePane { get; }
         int ScrollRow { get; set; }
         int ScrollColumn { get; set; }
         int SplitRows { get; set; }
@@ -61,7 +62,7 @@ namespace SpreadsheetGear.Internal
         public Pane(WorksheetWindowInfo info, int index) { this.info = info; this.index = index; }
         public int ScrollRow { get => info.PaneRows[index]; set => info.PaneRows[index] = Math.Max(0, value); }
         public int ScrollColumn { get => info.PaneColumns[index]; set => info.PaneColumns[index] = Math.Max(0, value); }
-        public void Activate() => info.ActivePane = index;
+        public void Activate() => info.ActivePaneIndex = index;
     }
 
     internal sealed class WorksheetWindowInfo : IWorksheetWindowInfo, IPanes
@@ -69,7 +70,7 @@ namespace SpreadsheetGear.Internal
         readonly Worksheet ws;
         Range selection, activeCell;
         internal readonly int[] PaneRows = new int[4], PaneColumns = new int[4];
-        internal int ActivePane;
+        internal int ActivePaneIndex;
         int splitRows, splitColumns;
 
         public WorksheetWindowInfo(Worksheet ws) { this.ws = ws; }
@@ -93,6 +94,7 @@ namespace SpreadsheetGear.Internal
         }
 
         public IPanes Panes => this;
+        public IPane ActivePane => new Pane(this, Math.Min(ActivePaneIndex, ((IPanes)this).Count - 1));
         int IPanes.Count => (splitRows > 0 ? 2 : 1) * (splitColumns > 0 ? 2 : 1);
         IPane IPanes.this[int index] => new Pane(this, Math.Max(0, Math.Min(3, index)));
 

@@ -36,6 +36,8 @@ namespace SpreadsheetGear
         void Protect(string password);
         void Unprotect(string password);
         IRange Evaluate(string reference);
+        /// <summary>The serial number (days since 1899-12-30, or 1904-01-01) for a date.</summary>
+        double DateTimeToNumber(DateTime dateTime);
         object EvaluateFormula(string formula);
     }
 }
@@ -178,6 +180,8 @@ namespace SpreadsheetGear.Internal
                         if (cell.CellType == CellType.Formula)
                             CellAccess.EvaluateInto(this, cell);
         }
+
+        public double DateTimeToNumber(DateTime dateTime) => Date1904 ? dateTime.ToOADate() - 1462 : dateTime.ToOADate();
 
         public IRange Evaluate(string reference) => RangeResolver.Resolve(this, ActiveWorksheet as Worksheet, reference, false);
 

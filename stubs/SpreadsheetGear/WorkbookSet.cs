@@ -21,6 +21,9 @@ namespace SpreadsheetGear
         void CalculateFull();
         void CalculateFullRebuild();
         bool HasLock { get; }
+        string StartupPath { get; set; }
+        string AltStartupPath { get; set; }
+        string LibraryPath { get; set; }
         int MaxRows { get; }
         int MaxColumns { get; }
         ReferenceStyle ReferenceStyle { get; set; }
@@ -78,6 +81,11 @@ namespace SpreadsheetGear.Internal
         public void GetLock() => Monitor.Enter(lockObject);
         public void ReleaseLock() { if (Monitor.IsEntered(lockObject)) Monitor.Exit(lockObject); }
         public bool HasLock => Monitor.IsEntered(lockObject);
+        /// <summary>Takes the lock if it comes free within the time (a view painting while another thread works).</summary>
+        internal bool TryLock(int milliseconds) => Monitor.TryEnter(lockObject, milliseconds);
+        public string StartupPath { get; set; } = "";
+        public string AltStartupPath { get; set; } = "";
+        public string LibraryPath { get; set; } = "";
         public int MaxRows => Ref.MaxRow + 1;
         public int MaxColumns => Ref.MaxColumn + 1;
         public ReferenceStyle ReferenceStyle { get; set; } = ReferenceStyle.A1;

@@ -25,6 +25,13 @@ namespace SpreadsheetGear
         void Unprotect(string password);
     }
 
+    /// <summary>The manual page breaks between rows.</summary>
+    public interface IHPageBreaks
+    {
+        int Count { get; }
+        void Add(IRange before);
+    }
+
     public interface IWorksheet : ISheet
     {
         IRange Cells { get; }
@@ -40,6 +47,7 @@ namespace SpreadsheetGear
         bool ProtectScenarios { get; }
         IOutline Outline { get; }
         IHyperlinks Hyperlinks { get; }
+        IHPageBreaks HPageBreaks { get; }
         bool DisplayPageBreaks { get; set; }
         ISheet Copy();
         IWorkbookSet WorkbookSet { get; }
@@ -116,6 +124,7 @@ namespace SpreadsheetGear.Internal
         public IOutline Outline => outline ?? (outline = new Outline(this));
         internal readonly System.Collections.Generic.List<FormatCondition> Conditions = new System.Collections.Generic.List<FormatCondition>();
         public IHyperlinks Hyperlinks => new Hyperlinks(this);
+        public IHPageBreaks HPageBreaks => new HPageBreaks(this);
         public bool DisplayPageBreaks { get; set; }
 
         public double StandardWidth
@@ -198,5 +207,13 @@ namespace SpreadsheetGear.Internal
         public object EvaluateValue(string formula) => CellAccess.EvaluateFormulaText(Owner, this, formula);
 
         public override string ToString() => Name;
+    }
+
+    internal sealed class HPageBreaks : IHPageBreaks
+    {
+        readonly Worksheet ws;
+        public HPageBreaks(Worksheet ws) { this.ws = ws; }
+        public int Count => ws.Sheet.RowBreaks.Length;
+        public void Add(IRange before) { if (before.Row > 0) ws.Sheet.SetRowBreak(before.Row - 1); }
     }
 }

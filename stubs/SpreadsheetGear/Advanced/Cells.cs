@@ -14,6 +14,10 @@ namespace SpreadsheetGear.Advanced.Cells
         string Text { get; }
         bool Logical { get; }
         ValueError Error { get; }
+        /// <summary>The formula of the cell ("=..."), or its constant as text.</summary>
+        string Formula { get; }
+        /// <summary>Appends the value as text (numbers as the culture writes them) to the builder.</summary>
+        void GetText(System.Text.StringBuilder text);
     }
 
     /// <summary>The cells of a worksheet by row and column; an empty cell gives Nothing.</summary>
@@ -26,6 +30,8 @@ namespace SpreadsheetGear.Advanced.Cells
         void SetError(int row, int column, ValueError error);
         void SetFormula(int row, int column, string formula);
         void Clear(int row, int column);
+        /// <summary>False for NaN and infinities, which no cell can hold.</summary>
+        bool IsValidNumber(double number);
     }
 }
 
@@ -36,7 +42,10 @@ namespace SpreadsheetGear.Internal
     internal sealed class CellValue : IValue
     {
         readonly object value;
-        public CellValue(object value) { this.value = value; }
+        readonly string formula;
+        public CellValue(object value, string formula) { this.value = value; this.formula = formula; }
+        public string Formula => formula;
+        public void GetText(System.Text.StringBuilder text) => text.Append(value is SpreadsheetGear.ValueError e ? CellAccess.ErrorText(e) : value is bool b ? (b ? "TRUE" : "FALSE") : ToString());
         public ValueType Type => value is double ? ValueType.Number : value is string ? ValueType.Text : value is bool ? ValueType.Logical : ValueType.Error;
         public double Number => value is double d ? d : 0;
         public string Text => value as string ?? "";
@@ -51,8 +60,9 @@ namespace SpreadsheetGear.Internal
         {
             get
             {
-                var v = CellAccess.GetValue(this, row, column);
-                return v == null ? null : new CellValue(v);
+                var cell = CellAccess.GetCell(this, row, column);
+                var v = CellAccess.GetValue(Owner, cell);
+                return v == null ? null : new CellValue(v, CellAccess.GetFormula(cell, Owner));
             }
         }
 
@@ -71,10 +81,11 @@ namespace SpreadsheetGear.Internal
         void IValues.SetFormula(int row, int column, string formula)
         {
             if (string.IsNullOrEmpty(formula)) { CellAccess.SetValue(this, row, column, null); return; }
-            CellAccess.SetFormula(CellAccess.GetOrCreate(this, row, column), formula.StartsWith("=") ? formula.Substring(1) : formula);
+            CellAccess.SetFormula(Owner, CellAccess.GetOrCreate(this, row, column), formula.StartsWith("=") ? formula.Substring(1) : formula);
             Owner.Changed();
         }
 
         void IValues.Clear(int row, int column) => CellAccess.SetValue(this, row, column, null);
+        bool IValues.IsValidNumber(double number) => !double.IsNaN(number) && !double.IsInfinity(number);
     }
 }

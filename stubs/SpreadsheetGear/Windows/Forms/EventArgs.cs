@@ -26,7 +26,12 @@ namespace SpreadsheetGear.Windows.Forms
 
     public class CellBeginEditEventArgs : CancelEventArgs { }
 
-    public class CellCancelEditEventArgs : CancelEventArgs { }
+    public class CellCancelEditEventArgs : CancelEventArgs
+    {
+        public CellCancelEditEventArgs(string entry) { Entry = entry; }
+        /// <summary>The text being dropped; a handler that cancels the cancel may change it.</summary>
+        public string Entry { get; set; }
+    }
 
     public class CellEndEditEventArgs : CancelEventArgs
     {
@@ -44,10 +49,18 @@ namespace SpreadsheetGear.Windows.Forms
         public bool Handled { get; set; }
     }
 
+    public enum ShapeActionType { Click, TextChanged }
+
     public class ShapeActionEventArgs : CancelEventArgs
     {
-        public ShapeActionEventArgs(Shapes.IShape shape) { Shape = shape; }
+        public ShapeActionEventArgs(Shapes.IShape shape, ShapeActionType shapeActionType, System.Windows.Forms.Control control)
+        {
+            Shape = shape; ShapeActionType = shapeActionType; Control = control;
+        }
         public Shapes.IShape Shape { get; }
+        /// <summary>The Windows Forms control that stands for a form control (a Button for a button, ...).</summary>
+        public System.Windows.Forms.Control Control { get; }
+        public ShapeActionType ShapeActionType { get; }
     }
 
     public class ShapeSelectionChangedEventArgs : EventArgs
@@ -91,6 +104,7 @@ namespace SpreadsheetGear.Shapes
     {
         int Count { get; }
         IShape this[int index] { get; }
+        void Delete();
     }
 }
 
@@ -103,5 +117,6 @@ namespace SpreadsheetGear.Internal
         public int Count => items.Count;
         public Shapes.IShape this[int index] => items[index];
         public System.Collections.IEnumerator GetEnumerator() => items.GetEnumerator();
+        public void Delete() { foreach (var s in items.ToArray()) s.Delete(); items.Clear(); }
     }
 }
