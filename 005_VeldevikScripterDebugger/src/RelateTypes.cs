@@ -32,10 +32,10 @@ namespace Veldevik.Scripter.Debugger
 		Startup,
 		Running,
 		/// <summary>
-		/// Stopped means the debuggee is paused, for example at a breakpoint or after a step, not
+		/// Break means the debuggee is paused, for example at a breakpoint or after a step, not
 		/// that debugging has ended.
 		/// </summary>
-		Stopped
+		Break
 	}
 
 	public class StackFrame

@@ -113,10 +113,10 @@ namespace Veldevik.Scripter.Debugger
         {
             var state = debugger.State;
 
-            if (state < DebuggerState.Run)
+            if (state < DebuggerState.Running)
                 return ErrorMessages.UnableToEvaluteExpressionWhenNotStarted;
 
-            if (state == DebuggerState.Run)
+            if (state == DebuggerState.Running)
                 return ErrorMessages.UnableToEvaluteExpressionWhileRunning;
 
             throw new Exception();
