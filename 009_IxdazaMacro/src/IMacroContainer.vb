@@ -51,7 +51,7 @@ Public Interface IMacroContainer
     Function CompileMacroForMiniEditor(MacroName As String, CodeText As String, MacroID As String, DLLFullPath As String, ForEvents As Boolean, ByRef compilerErrors As CompilerErrorCollection, Optional ByRef ErrorMetWhileCompiling As Boolean = False) As Object
     ''' <param name="MacroName">Null if macro button</param>
     ''' <param name="IsTheEventsMacro">True when macro is called with RunMacro(-1) (does only exist for button macros)</param>
-    Function RecompileMacro(FullPathToZipFile As String, MacroName As String, MacroID As String, FullPathToDLL As String, IsAMiniMacro As Boolean, IsTheEventsMacro As Boolean, TempZipFileName As String, Optional compileOptions As CompileOptions = CompileOptions.All) As Integer
+    Function RecompileMacro(FullPathToZipFile As String, MacroName As String, MacroID As String, FullPathToDLL As String, IsAMiniMacro As Boolean, IsTheEventsMacro As Boolean, TempZipFileName As String, Optional compileOptions As CompileOptions = CompileOptions.FixReferences Or CompileOptions.SilentOnCompilerErrors) As Integer
     Function StoreRecompiledMacro(ZipFileToStore As String, CompleteMacroID As String, MacroName As String) As Integer
     ''' <summary>
     ''' Displays a message telling that this macro cannot be recompiled

@@ -417,7 +417,7 @@ Public Class QdvMacro
 		Dim compWithRefErrors As Boolean = False
 		Dim compileErrors As System.CodeDom.Compiler.CompilerErrorCollection = Nothing
 		' Compiles in memory only. Errors are shown in a dialog owned by the active window.
-		macroContainer.CompileMacro(MacroName, MacroTmpFolder, c, macroDllName, languageName, macroDllPath, refs, CompileOptions.CompileMemory, compileErrors, compWithRefErrors, False)
+		macroContainer.CompileMacro(MacroName, MacroTmpFolder, c, macroDllName, languageName, macroDllPath, refs, CompileOptions.Normal, compileErrors, compWithRefErrors, False)
 		Dim compilationError As Boolean = False
 
 		If Not IsNothing(errorMessage) Then

@@ -46,7 +46,7 @@ Public Class VsProject
                 Directory.CreateDirectory(solutionFolder)
             End If
             ' Any language other than VisualBasic gets the C# template.
-            If macro.Language = ProgLangEnum.VisualBasic Then
+            If macro.Language = MacroLanguage.VbNet Then
                 solutionFile = CreateVbSolutionFromMacro(macro, solutionFolder)
             Else
                 solutionFile = CreateCsharpSolutionFromMacro(macro, solutionFolder)
@@ -125,7 +125,7 @@ Public Class VsProject
     ''' <param name="dstItem">The dst ProjectItemInfo</param>
     Private Shared Sub RetrieveProjectItemMetadata(srcItem As ProjectItemElement, dstItem As ProjectItemInfo)
         ' If a metadata name appears twice, the later value overwrites the earlier one.
-        For Each metadata In srcItem.Metadata
+        For Each metadata As ProjectMetadataElement In srcItem.Metadata
             dstItem.Metadata(metadata.Name) = metadata.Value
         Next
     End Sub
@@ -374,7 +374,7 @@ Public Class VsProject
                 ' DependentUpon is flattened the same way so it still names its parent.
                 If isEditable Then
                     item.Include = FlattenProjectHierarchyPath(item.Include)
-                    For Each metadata In item.Metadata
+                    For Each metadata As ProjectMetadataElement In item.Metadata
                         If projMetadataContainingPath.Contains(metadata.Name) Then
                             metadata.Value = FlattenProjectHierarchyPath(metadata.Value)
                         End If
@@ -706,7 +706,7 @@ Public Class VsProject
         If srcItem Is Nothing OrElse dstItem Is Nothing Then
             Return
         End If
-        For Each metadata In srcItem.Metadata
+        For Each metadata As ProjectMetadataElement In srcItem.Metadata
             dstItem.AddMetadata(metadata.Name, metadata.Value)
         Next
     End Sub

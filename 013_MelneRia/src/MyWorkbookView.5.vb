@@ -498,7 +498,7 @@ Partial Public Class MyWorkbookView
     Private Sub ListSelectedIndexChanged(sender As Object, e As EventArgs)
         ' To be used Selectedindexchanged has to be activated either by mouseclick or by
         ' a key arrow down or up into the list.
-        If myList.ValidationInfo.ListKind = ValidationListKind.SimpleList Then
+        If myList.ValidationInfo.ListKind = ValidationListKind.List Then
             ' Only simple lists react, and only after a mouse click. Arrow-key moves and
             ' multiselect lists never call ListLostFocus here.
             If ListMouseClicked Then

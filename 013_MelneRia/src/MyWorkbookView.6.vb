@@ -13,8 +13,6 @@ Imports System.Windows.Forms
 
 Partial Public Class MyWorkbookView
     Inherits WorkbookView
-    Public Property AutoFillList As SortedList(Of Integer, AutoFillListInfo)
-    Public Property estimate As QDAPI.Estimate
 
     Public Sub RepaintTextBox()
         ' RepaintBusy blocks re-entry while the box is being moved. Finally clears it even when an
@@ -588,7 +586,7 @@ Partial Public Class MyWorkbookView
         EditmodeInternal = True
     End Sub
 
-    Protected Overrides Sub OnDragOver(drgevent As Windows.Forms.DragEventArgs)
+    Protected Overrides Sub OnDragOver(drgevent As System.Windows.Forms.DragEventArgs)
         If Me.Behavior.OnDropableDestination IsNot Nothing Then
             OnDropableDestination(drgevent, Nothing)
         Else
@@ -598,11 +596,11 @@ Partial Public Class MyWorkbookView
         MyBase.OnDragOver(drgevent)
     End Sub
 
-    Protected Overrides Sub OnDragDrop(drgevent As Windows.Forms.DragEventArgs)
+    Protected Overrides Sub OnDragDrop(drgevent As System.Windows.Forms.DragEventArgs)
         ShiftPanel.Visible = False 'Do not show before DragDrop-Routines are ready
         drgevent.Effect = DdE '  DragDrop-Access is granted
         Dim range As SpreadsheetGear.IRange = Nothing
-        Dim myMouseEventArgs As New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)
+        Dim myMouseEventArgs As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)
         MyBase.OnMouseUp(myMouseEventArgs) ' this is to get back DragDrop-Access
         If Me.Behavior.OnDropableDestination IsNot Nothing Then
             If OnDropableDestination(drgevent, range) Then

@@ -63,12 +63,8 @@ Partial Public Class MyWorkbookView
     Private _DefaultValuesForColumns As Dictionary(Of Integer, String) = Nothing
     Private _QuantityFormulaColumnForEditOutsideUsingF2 As Integer = -1
     Private _VariablesForSetColumnForEditOutsideUsingF2 As Integer = -1
-    Private _StructuredList As New SortedList(Of Integer, StructuredListInfo)
-    Private _AutoFillList As New SortedList(Of Integer, AutoFillListInfo)
     Private _iMyWWMainform As LorsaTro.Common.IMyWWMainform
-    Private _IsEditSelectionWorkbook As Boolean = False
     Private _Bottomview As MyWorkbookView = Nothing
-    Private _AllowSums As Boolean = False
     Public AFterMouseUp As AfterMouseUpDelegate = Nothing
     Private Shared lastChange As DateTime
     Private WithEvents EditPicture As PictureBox

@@ -246,8 +246,8 @@ Public Class clCommandLauncher
         Return ExecuteExcelCommand(cmd)
     End Function
     Public Function ExcelPasteSpecial(ByVal range As IRange, ByVal pasteType As PasteType,
-                                      ByVal pasteOperation As PasteOperation,
-                                      ByVal skipBlanks As Boolean, ByVal transpose As Boolean) As Boolean
+                                      Optional ByVal pasteOperation As PasteOperation = PasteOperation.None,
+                                      Optional ByVal skipBlanks As Boolean = False, Optional ByVal transpose As Boolean = False) As Boolean
 
         Dim cmd As New MyPasteSpecialCommand2(range, pasteType, pasteOperation,
                                     skipBlanks, transpose, CommandManagerActive)

@@ -516,7 +516,6 @@ Public Class InterfaceMsProject
                 toInsert.ToTime = New TimeSpan(MyWorkingHours(Y).EndHour * 3600 * 10 ^ 7)
                 ThisDay.WorkingTimes.Add(toInsert)
             Next
-            myCal.WeekDays.Add(ThisDay)
         End If
 
         myCal.WeekDays.Add(ThisDay)

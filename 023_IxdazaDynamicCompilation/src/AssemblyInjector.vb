@@ -22,7 +22,7 @@ Public Class AssemblyInjector
         }
 
         Using mainModule = ModuleDefinition.ReadModule(assemblyPath, readerParams)
-            ' The flag is a static field added to IXDAZA_Macro.Startup. Nothing in this file
+            ' The flag is a static field added to QDV_Macro.Startup. Nothing in this file
             ' assigns it, and while it holds a default token IsCancellationRequested is false,
             ' so execution continues normally.
             Dim cancellationFlag As FieldDefinition = CreateCancellationFlag(mainModule)
@@ -171,8 +171,8 @@ Public Class AssemblyInjector
     End Function
 
     Private Shared Function CreateCancellationFlag(ByVal mainModule As ModuleDefinition) As FieldDefinition
-        ' Without a IXDAZA_Macro.Startup type, no field is created and Nothing is returned.
-        Dim startupType = mainModule.Types.SingleOrDefault(Function(t) t.FullName = "IXDAZA_Macro.Startup")
+        ' Without a QDV_Macro.Startup type, no field is created and Nothing is returned.
+        Dim startupType = mainModule.Types.SingleOrDefault(Function(t) t.FullName = "QDV_Macro.Startup")
 
         If startupType Is Nothing Then Return Nothing
 
@@ -193,7 +193,7 @@ Public Class AssemblyInjector
     ''' type is absent.
     ''' </summary>
     Private Shared Function CreateCancellationMethod(ByVal mainModule As ModuleDefinition) As MethodDefinition
-        Dim startupType = mainModule.Types.SingleOrDefault(Function(t) t.FullName = "IXDAZA_Macro.Startup")
+        Dim startupType = mainModule.Types.SingleOrDefault(Function(t) t.FullName = "QDV_Macro.Startup")
 
         If startupType Is Nothing Then Return Nothing
 

@@ -127,7 +127,7 @@ Public Class ComInteropProcessor : Implements IDisposable
 
             ' The "N" format gives 32 hex digits with no hyphens, so each call works in its
             ' own folder.
-            result._MacroTmpFolder = IO.Path.Combine(result.MacroTmpFolder, "IXDAZA_macro_ComInterop_" & Guid.NewGuid.ToString("N"))
+            result._MacroTmpFolder = IO.Path.Combine(result.MacroTmpFolder, "IXDAZA_macro_ComInterop_" & System.Guid.NewGuid.ToString("N"))
 
             IO.Directory.CreateDirectory(result.MacroTmpFolder)
 

@@ -60,7 +60,7 @@ Public Class DynamicCompiler
                 ftLine = srFile.ReadLine.Trim.ToLower()
 
                 ' In this loop, also search for special string in the code (Run_Macro(), Run_Request() calls)
-                CodeTextContainsRunMacroStatementsMessage = CodeTextContainsRunMacroStatements(ftLine)
+                If CodeTextContainsRunMacroStatementsMessage = "" Then CodeTextContainsRunMacroStatementsMessage = CodeTextContainsRunMacroStatements(ftLine)
 
                 '--------------------- looking for entry point
                 Select Case macroLanguage
@@ -71,15 +71,15 @@ Public Class DynamicCompiler
                             Continue Do    ' not the entry point
                         End If
                         EntryPointFileIndex = ifile
-                        ' we found it, exit
-                        Exit Do
+                        ' we found it; the lines after it are still searched for forbidden calls
+                        Continue Do
 
                     Case Else
                         If Left(ftLine, Len(entryMethodSignatureCsharp)) <> entryMethodSignatureCsharp.ToLower Then
                             Continue Do    ' not the entry point
                         End If
                         EntryPointFileIndex = ifile
-                        Exit Do
+                        Continue Do
                 End Select
 
             Loop
@@ -138,7 +138,7 @@ Public Class DynamicCompiler
                             ' becoming the first statements of the entry method.
                             If WriteString2File.Trim.StartsWith(entryMethodSignatureVB, StringComparison.OrdinalIgnoreCase) Then
                                 ' if the prject does not have license, append a nolicense message call at the begining of the main function
-                                targetStream.WriteLine("Dim NoLicenseForm As New IXDAZAUserAPI.NoLicense()")
+                                targetStream.WriteLine("Dim NoLicenseForm As New QDVUserAPI.NoLicense()")
                                 targetStream.WriteLine("NoLicenseForm.ShowDialog()")
                             End If
 
@@ -166,7 +166,7 @@ Public Class DynamicCompiler
                                             ' Example: "  {  int x;" is written as "  {", then the
                                             ' two notice lines, then "  int x;".
                                             targetStream.WriteLine(WriteString2File.Substring(0, indexOfCurlyBrace + 1))
-                                            targetStream.WriteLine("IXDAZAUserAPI.NoLicense NoLicenseForm = new IXDAZAUserAPI.NoLicense();")
+                                            targetStream.WriteLine("QDVUserAPI.NoLicense NoLicenseForm = new QDVUserAPI.NoLicense();")
                                             targetStream.WriteLine("NoLicenseForm.ShowDialog();")
 
                                             targetStream.WriteLine(WriteString2File.Substring(indexOfCurlyBrace + 1))
@@ -176,7 +176,7 @@ Public Class DynamicCompiler
                                 Else
                                     ' The brace was on the signature line, which is already
                                     ' written, so the notice follows it.
-                                    targetStream.WriteLine("IXDAZAUserAPI.NoLicense NoLicenseForm = new IXDAZAUserAPI.NoLicense();")
+                                    targetStream.WriteLine("QDVUserAPI.NoLicense NoLicenseForm = new QDVUserAPI.NoLicense();")
                                     targetStream.WriteLine("NoLicenseForm.ShowDialog();")
                                 End If
                             End If
@@ -203,7 +203,7 @@ Public Class DynamicCompiler
                     Case "VB.NET"
                         NewParameters.ReferencedAssemblies.Add("Microsoft.VisualBasic.dll")
                     Case Else
-                        NewParameters.ReferencedAssemblies.Add("Microsoft.Csharp.dll")
+                        NewParameters.ReferencedAssemblies.Add("Microsoft.CSharp.dll")
                 End Select
 
 

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Resources
-Imports QDAPI = LorsaTroAPI
 Imports System.CodeDom.Compiler
 Imports Microsoft.Build.Construction
 Imports Microsoft.Build.Evaluation

@@ -1,6 +1,6 @@
 Imports System.Collections.Generic
 
-Friend Class ProjectItemInfo
+Public Class ProjectItemInfo
 
     Private _Metadata As New Dictionary(Of String, String)
     Public ReadOnly Property Metadata As IDictionary(Of String, String)

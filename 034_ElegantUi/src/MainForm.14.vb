@@ -121,7 +121,7 @@ Partial Public Class MainForm
         If IO.File.Exists(CommonUtility.ApplicationStartupPath() & "\CheckUpdates.exe") Then
             Dim productCode As String = ""
             Select Case Version
-                Case LicenseVersion.QDV7Versions
+                Case LicenseVersion.QDV7Version
                     productCode = "/1"
                 Case LicenseVersion.QDV7Projects
                     productCode = "/2"

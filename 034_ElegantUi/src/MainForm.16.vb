@@ -490,7 +490,7 @@ Partial Public Class MainForm
                     End If
                 End If
             Else
-                Dim MyMenusControls As List(Of MySimpleControlImage) = Me.GetImageOfControlsForAPI
+                Dim MyMenusControls As List(Of QDVMenus_APIControl) = Me.GetImageOfControlsForAPI
                 Dim MyForm As New frmCustomizeRibbon(MyAPI, MyMenusControls, CurrentQDVModule)
                 MyForm.ShowDialog()
                 ' Hidden menus are applied again from the derogation file and the ribbon is

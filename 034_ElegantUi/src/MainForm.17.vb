@@ -631,7 +631,7 @@ Partial Public Class MainForm
     End Sub
 #End Region
 
-    Private Sub ButtonDownloadCEBEO_Click(sender As Object, e As EventArgs) Handles ButtonDownloadCEBEO.Click
+    Private Sub ButtonDownloadCEBEO_Click(sender As Object, e As EventArgs) Handles ButtonDownloadCEBEO.Click, ButtonDownloadREXEL.Click
         Process.Start("http://www.software.example/downloads/CEBEOREXEL2QDV.exe")
     End Sub
 

@@ -347,7 +347,7 @@ Partial Public Class MainForm
         ' on the object.
         If PrintObject.Gantt IsNot Nothing And PrintObject.GetPageSettingsCallBack IsNot Nothing Then
             If PrintObject.PageSettings Is Nothing Then PrintObject.PageSettings = PrintObject.GetPageSettingsCallBack(PrintObject.WorkSheet)
-            Dim dps As PageSettings = PrintObject.Gantt.Printing.PrintPageSettings
+            Dim dps As System.Drawing.Printing.PageSettings = PrintObject.Gantt.Printing.PrintPageSettings
             dps.Landscape = PrintObject.PageSettings.Landscape
             dps.Margins.Left = PrintObject.PageSettings.LeftMargin
             dps.Margins.Right = PrintObject.PageSettings.RightMargin

@@ -319,7 +319,7 @@ Partial Public Class MainForm
         ' QDVModuleSettings. Names missing from CtrlOverview, or mapped to a control with no
         ' Command, are dropped silently.
         Me.MainRibbon.QuickAccessToolbarControls.Clear()
-        For Each str In Me.QDVModuleSettings.QuickAccessControls
+        For Each str As String In Me.QDVModuleSettings.QuickAccessControls
             If Me.CtrlOverview.ContainsKey(str) Then
                 Dim item = Me.CtrlOverview(str)
                 If Not IsNothing(item.Command) Then Me.MainRibbon.QuickAccessToolbarControls.Add(item)

@@ -61,7 +61,7 @@ Partial Public Class MainForm
         MyBase.OnClosed(e)
     End Sub
 
-    Private Function GetThemeFromName(ByVal ThemeName As String) As EmbeddedTheme
+    Private Shared Function GetThemeFromName(ByVal ThemeName As String) As EmbeddedTheme
         Select Case ThemeName
             Case Office2010BlackTheme.Name : Return EmbeddedTheme.Office2010Black
             Case Office2010SilverTheme.Name : Return EmbeddedTheme.Office2010Silver

@@ -83,7 +83,7 @@ Partial Public Class MainForm
                         ' folder. For example, "..\img\m.png" becomes startup folder &
                         ' "\img\m.png". The test and the Mid both use the untrimmed value, so a
                         ' leading space stops the match.
-                        If Left(MacroButtonNewData.FullPathToPNGImage & Space(3), 3) = "..\" Then
+                        If Microsoft.VisualBasic.Left(MacroButtonNewData.FullPathToPNGImage & Space(3), 3) = "..\" Then
                             imageFullPath = CommonUtility.ApplicationStartupPath & "\" & Mid(MacroButtonNewData.FullPathToPNGImage, 4)
                         End If
                         ' A missing file falls back to the numbered built-in icon for this slot.

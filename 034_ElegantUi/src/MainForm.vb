@@ -25,7 +25,7 @@ Partial Public Class MainForm
     ''' Every non-standard size reports PaperKind.Custom, so all custom sizes compete for that
     ''' one key.
     ''' </summary>
-    Private PaperSizesReduced As Dictionary(Of PaperKind, PaperSize)
+    Private PaperSizesReduced As Dictionary(Of PaperKind, System.Drawing.Printing.PaperSize)
     ''' <summary>
     ''' Visual Basic names are not case-sensitive. In expressions inside this class, both
     ''' Printersettings and PrinterSettings name this field rather than the
@@ -77,11 +77,12 @@ Partial Public Class MainForm
     ''' </summary>
     Private IsEduOrLoan As String
     ''' <summary>
-    ''' Private events can be raised and handled only inside MainForm, including its other
-    ''' partial files. RaiseEvent with no handler attached does nothing.
+    ''' ColorClicked is private: it can be raised and handled only inside MainForm, including its
+    ''' other partial files. ZoomFactorChanged is public, so the estimate windows can follow the
+    ''' zoom. RaiseEvent with no handler attached does nothing.
     ''' </summary>
     Private Event ColorClicked As ColorClickedEventHandler
-    Private Event ZoomFactorChanged As ZoomFactorChangedEventHandler
+    Public Event ZoomFactorChanged As ZoomFactorChangedEventHandler
 #End Region
 
 #End Region

@@ -65,7 +65,7 @@ Partial Public Class MainForm
 	Public Delegate Sub MyMainformCreatedEventHandler(sender As MainForm, e As EventArgs)
 	Public Delegate Sub ZoomFactorChangedEventHandler(sender As Object, ZoomFactor As Integer)
 	Public Delegate Sub ColorClickedEventHandler(sender As Object, clr As Color)
-	Private Delegate Sub bgworkerEndedEventHandler(message As String)
+	Public Delegate Sub bgworkerEndedEventHandler(message As String)
 #End Region
 
 	''' <summary>

@@ -140,7 +140,7 @@ Partial Class ctrlPrintPreview
     Friend WithEvents ZoomButton As System.Windows.Forms.Button
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents lblPages As System.Windows.Forms.Label
-    Friend WithEvents btnCancel As Button
-    Friend WithEvents btnPreview As Button
-    Friend WithEvents chkOnDemand As CheckBox
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnPreview As System.Windows.Forms.Button
+    Friend WithEvents chkOnDemand As System.Windows.Forms.CheckBox
 End Class

@@ -82,10 +82,10 @@ Partial Class frmSelectExtendedFunctions
 
     End Sub
 
-    Friend WithEvents Button2 As Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
     Friend WithEvents ListView1 As ListView
-    Friend WithEvents Panel1 As Panel
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents Timer1 As Timer
     Friend WithEvents ImageList1 As ImageList
-    Friend WithEvents Button3 As Button
+    Friend WithEvents Button3 As System.Windows.Forms.Button
 End Class

@@ -232,7 +232,7 @@ Public Class frmReports
         If Not ButtonAddReport.Text = My.Resources.AddEstimateText Then
             FileDialog.Multiselect = True
             FileDialog.Filter = My.Resources.ReportTemplateFiles
-            If FileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+            If FileDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 If FileDialog.FileNames.Count > 0 Then
                     Dim lsiInserted As ListViewItem = Nothing
                     For Each FileName In FileDialog.FileNames
@@ -281,7 +281,7 @@ Public Class frmReports
         Else
             FileDialog.Multiselect = False
             FileDialog.Filter = My.Resources.FilterEstimates
-            If FileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+            If FileDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 Dim OpeningFileName As String = FileDialog.FileName
                 ' Only .qdv files are accepted; anything else just beeps.
                 If Path.GetExtension(OpeningFileName).ToLower = ".qdv" Then

@@ -3,7 +3,7 @@ Imports MelneRia.QdvEnums
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class EstimateUtility
-    Public Shared Function SelectMasterTemplate(ListOfMasterEstimates As List(Of String), fromProMo As Boolean, ByRef masterFile As String, adaptToSelectMyEstimate As Boolean) As frmEstimateSelect.SelectResult
+    Public Shared Function SelectMasterTemplate(ListOfMasterEstimates As List(Of String), fromProMo As Boolean, ByRef masterFile As String, Optional adaptToSelectMyEstimate As Boolean = False) As frmEstimateSelect.SelectResult
 
         'Select the master template
         Using frm As New frmEstimateSelect(ListOfMasterEstimates)

@@ -1,4 +1,3 @@
-Imports QDAPI = Ixdaza.CommonApi
 Imports System.Windows.Forms
 
 Public Class FavoritesUtility

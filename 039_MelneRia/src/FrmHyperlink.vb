@@ -192,7 +192,7 @@ Public Class FrmHyperlink
             End If
         Catch ex As Exception
             ' On failure the dialog stays open so the user can correct the settings.
-            MdlCommonQDV.MsgBox(My.Resources.Resources.InvalidSettings, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
+            MdlCommonIXDAZA.MsgBox(My.Resources.Resources.InvalidSettings, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
             Exit Sub
         End Try
 

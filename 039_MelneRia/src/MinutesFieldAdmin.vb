@@ -532,9 +532,9 @@ Public Class MinutesFieldAdmin : Implements IDisposable : Implements IMinutesFie
             ' This overload always appends at the end with no reference field.
             estimate.MakeFieldsVisible(fields, qdvView, forUsers, FieldPlacementPosition.AtTheEnd, "")
         Catch ex As Exception
-            ' Every failure, including argument errors, surfaces as QdvApiException with code
+            ' Every failure, including argument errors, surfaces as IxdazaApiException with code
             ' 500 and keeps the cause as the inner exception.
-            Throw New QdvApiException($"Couldn't change fields visibility. {ex.Message}", 500, ex)
+            Throw New IxdazaApiException($"Couldn't change fields visibility. {ex.Message}", 500, ex)
         End Try
 
     End Sub
@@ -544,7 +544,7 @@ Public Class MinutesFieldAdmin : Implements IDisposable : Implements IMinutesFie
             Dim qdvView As QDAPI.Estimate.View = ConvertEnumByName(Of QDAPI.Estimate.View)(view)
             estimate.MakeFieldsVisible(fields, qdvView, forUsers, fieldsPlacement, referenceField)
         Catch ex As Exception
-            Throw New QdvApiException($"Couldn't change fields visibility. {ex.Message}", 500, ex)
+            Throw New IxdazaApiException($"Couldn't change fields visibility. {ex.Message}", 500, ex)
         End Try
     End Sub
 
@@ -553,7 +553,7 @@ Public Class MinutesFieldAdmin : Implements IDisposable : Implements IMinutesFie
             Dim qdvView As QDAPI.Estimate.View = ConvertEnumByName(Of QDAPI.Estimate.View)(view)
             estimate.MakeFieldsInvisible(fields, qdvView, forUsers)
         Catch ex As Exception
-            Throw New QdvApiException($"Couldn't change fields visibility. {ex.Message}", 500, ex)
+            Throw New IxdazaApiException($"Couldn't change fields visibility. {ex.Message}", 500, ex)
         End Try
     End Sub
 

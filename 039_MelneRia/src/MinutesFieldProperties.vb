@@ -752,7 +752,7 @@ Public Class MinutesFieldProperties
 				columnName = ColumnIndexToPropertyName(CType(System.Enum.ToObject(GetType(frmFieldManager.Cols), columnIndex), frmFieldManager.Cols))
 			End If
 
-			Throw New Ixdaza.UserApi.QdvApiException(String.Format("Modifying the field property is not allowed: {0}", columnName), 510)
+			Throw New Ixdaza.UserApi.IxdazaApiException(String.Format("Modifying the field property is not allowed: {0}", columnName), 510)
 		End If
 	End Sub
 

@@ -667,7 +667,7 @@ Public Class PlannerSettings
         ' workforce or material line, or any progress statement entry. Answering No leaves without
         ' saving and keeps the dialog open.
         If NewInfo.DataType <> OldInfo.DataType AndAlso (NewInfo.DataType = QDAPI.Common.EDataType.Money Or OldInfo.DataType = QDAPI.Common.EDataType.Money) Then
-            Dim SqliteCommand As New Data.SQLite.SQLiteCommand("Select count(*) from Workforce Where SetOfFields = @SetOfField", estimate.EstimateConnection)
+            Dim SqliteCommand As New System.Data.SQLite.SQLiteCommand("Select count(*) from Workforce Where SetOfFields = @SetOfField", estimate.EstimateConnection)
             SqliteCommand.Parameters.AddWithValue("@SetOfField", SetOfField)
             Dim NrOfCostLines As Integer = CInt(SqliteCommand.ExecuteScalar)
             SqliteCommand.CommandText = "Select count(*) from Material Where SetOfFields = @SetOfField"
@@ -691,7 +691,7 @@ Public Class PlannerSettings
                 Dim NrOfValues As Integer
                 ' Only an Integer is concatenated into the SQL. Detail values with a Position
                 ' beyond the new last index would fall outside the new layout.
-                Dim SqliteCommand As New Data.SQLite.SQLiteCommand("Select count(*) from DataMinutesPLDetail where SetOfFields  = @SetOfField AND Position > " & NewTable.GetUpperBound(0), estimate.EstimateConnection)
+                Dim SqliteCommand As New System.Data.SQLite.SQLiteCommand("Select count(*) from DataMinutesPLDetail where SetOfFields  = @SetOfField AND Position > " & NewTable.GetUpperBound(0), estimate.EstimateConnection)
                 SqliteCommand.Parameters.AddWithValue("@SetOfField", SetOfField)
                 NrOfValues = CInt(SqliteCommand.ExecuteScalar)
                 If NrOfValues > 0 AndAlso MsgBox(My.Resources.DecreasingNrOfPeriods, MsgBoxStyle.YesNo + MsgBoxStyle.Question, My.Resources.General_Question, MsgBoxResult.Yes) = MsgBoxResult.No Then

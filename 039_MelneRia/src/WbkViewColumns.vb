@@ -360,7 +360,7 @@ Public Class WbkViewColumns
         Dim frmD As New frmDefaultColumnTitles
         ' Names are overwritten only after OK with at least one language chosen, and the form is
         ' disposed on both paths.
-        If frmD.ShowDialog() = Windows.Forms.DialogResult.OK And frmD.Languages.Count > 0 Then
+        If frmD.ShowDialog() = System.Windows.Forms.DialogResult.OK And frmD.Languages.Count > 0 Then
             Call UpdateShownNames.Invoke(frmD.Languages, True)
             Call frmD.Dispose()
             Return True

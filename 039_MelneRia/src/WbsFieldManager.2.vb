@@ -5,7 +5,7 @@ Imports QDAPI
 Imports LorsaTro.Common
 Imports LorsaTro.Data
 Imports Elegant.Ui
-Imports LorsaTro.WorkbookView
+Imports MelneRia
 Imports System.Drawing
 
 Partial Public Class WbsFieldManager

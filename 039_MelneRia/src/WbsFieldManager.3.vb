@@ -1,11 +1,10 @@
 Imports System.Collections.Generic
 Imports Elegant.Ui
-Imports MyWorkbookView = LorsaTro.WorkbookView.MyWorkbookView
+Imports MyWorkbookView = MelneRia.MyWorkbookView
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Windows.Forms
 Imports QD = LorsaTro.Data
 Imports System.Security.Permissions
-Imports QDAPI = LorsaTroAPI.LorsaTro
 Imports Ixdaza.CommonApi
 
 Partial Public Class WbsFieldManager
@@ -199,7 +198,7 @@ Partial Public Class WbsFieldManager
         lstVals.Add("")
         lstVals.Sort()
         Dim vali = New MyWorkbookView.ValidationListInfo
-        vali.ListKind = MyWorkbookView.ValidationListKind.Dynamic
+        vali.ListKind = MyWorkbookView.ValidationListKind.List
         vali.ValuesDelimiter = ""
         vali.ValidValues = lstVals
         Me.ValidationList.Add(13, vali)
@@ -212,7 +211,7 @@ Partial Public Class WbsFieldManager
             lstVals.Add(i.ToString())
         Next
         vali = New MyWorkbookView.ValidationListInfo
-        vali.ListKind = MyWorkbookView.ValidationListKind.Dynamic
+        vali.ListKind = MyWorkbookView.ValidationListKind.List
         vali.ValuesDelimiter = ""
         vali.ValidValues = lstVals
         Me.ValidationList.Add(14, vali)
@@ -223,7 +222,7 @@ Partial Public Class WbsFieldManager
         lstVals.Add(My.Resources.WbsFieldManager_AllowedTotals)
         lstVals.Add(My.Resources.WbsFieldManager_AllowedSharedEstimates)
         vali = New MyWorkbookView.ValidationListInfo
-        vali.ListKind = MyWorkbookView.ValidationListKind.MultiplesAllowed
+        vali.ListKind = MyWorkbookView.ValidationListKind.MultiselectList
         ' Several values can be combined in one cell, joined like "A + B".
         vali.ValuesDelimiter = " + "
         vali.ValidValues = lstVals
@@ -235,7 +234,7 @@ Partial Public Class WbsFieldManager
         lstVals.Add(My.Resources.WbsFieldManager_AllowedTotals)
         lstVals.Add(My.Resources.WbsFieldManager_AllowedSharedEstimates)
         vali = New MyWorkbookView.ValidationListInfo
-        vali.ListKind = MyWorkbookView.ValidationListKind.MultiplesAllowed
+        vali.ListKind = MyWorkbookView.ValidationListKind.MultiselectList
         vali.ValuesDelimiter = " + "
         vali.ValidValues = lstVals
         Me.ValidationList.Add(19, vali)

@@ -1,6 +1,6 @@
 Imports Elegant.Ui
-Imports MelneRia.QDAPI
-Imports MelneRia.QDAPI.Common
+Imports QDAPI
+Imports QDAPI.Common
 Imports Ixdaza.CommonApi
 Imports SpreadsheetGear.Windows
 

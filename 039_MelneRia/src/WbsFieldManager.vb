@@ -1,7 +1,6 @@
 Imports SpreadsheetGear
 Imports VF = LorsaTro.Common.FileOperations
 Imports LorsaTro.Common
-Imports QDAPI = LorsaTroAPI
 Imports LorsaTro.Data
 Imports LorsaTro.Common.FileOperations
 Imports System.Windows.Forms

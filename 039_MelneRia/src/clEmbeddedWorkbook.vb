@@ -2,7 +2,7 @@ Imports Elegant.Ui
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Drawing
 Imports Ixdaza.CommonApi
-Imports QDV_GUI
+Imports MelneRia
 Imports QDAPI
 Imports SpreadsheetGear.Shapes
 Imports MHUtility
@@ -609,7 +609,7 @@ Public Class clEmbeddedWorkbook
         ConnectToGUI()
     End Sub
 
-    Private Sub btnEdit_PressedChanged(ByVal sender As QDV_GUI.MyWorkbookView)
+    Private Sub btnEdit_PressedChanged(ByVal sender As MelneRia.MyWorkbookView)
         If wbView.EditEnabled Then EnableEditing() Else DisableEditing()
     End Sub
 
@@ -884,7 +884,7 @@ Public Class clEmbeddedWorkbook
     ''' </summary>
     Private Sub DefineNameToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DefineNameToolStripMenuItem.Click
         Dim fname As New frmNewName("", WorkBook, frmNameManager.GetPrefixes, "")
-        If fname.ShowDialog = Windows.Forms.DialogResult.OK Then MustBeStored = True
+        If fname.ShowDialog = System.Windows.Forms.DialogResult.OK Then MustBeStored = True
         fname.Dispose()
     End Sub
 
@@ -972,7 +972,7 @@ Public Class clEmbeddedWorkbook
             frm = New frmSelectFields(estimate, wbView, KindOfField, RowID, TaskIndex, LineNumber, ForWBS, BranchRow, TotalRow)
         End If
         If frm IsNot Nothing Then
-            If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then MustBeStored = True
+            If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then MustBeStored = True
             frm.Dispose()
         End If
     End Sub

@@ -39,7 +39,7 @@ Public Class clLocalization
             Return UILanguage
         Catch ex As Exception
 
-            MdlCommonQDV.MsgBox(String.Format(My.Resources.TheLanguageIsNotSupported, UILanguage, vbCrLf), MsgBoxStyle.Exclamation, My.Resources.LanguageNotSupported)
+            MdlCommonIXDAZA.MsgBox(String.Format(My.Resources.TheLanguageIsNotSupported, UILanguage, vbCrLf), MsgBoxStyle.Exclamation, My.Resources.LanguageNotSupported)
             System.Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo("EN-US")
             Return "EN-US"
         End Try

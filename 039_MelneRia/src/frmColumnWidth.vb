@@ -54,10 +54,10 @@ Public Class frmColumnWidth
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
         result = "OK"
         If Not IsNumeric(txtWidth.Text) Then
-            MdlCommonQDV.MsgBox(My.Resources.General_Msg_OnlyNumericAllowed, MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
+            MdlCommonIXDAZA.MsgBox(My.Resources.General_Msg_OnlyNumericAllowed, MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
             txtWidth.Text = ""
         ElseIf CInt(txtWidth.Text) < Me.MinValue Or CInt(txtWidth.Text) > Me.MaxValue Then
-            MdlCommonQDV.MsgBox(String.Format(My.Resources.General_ValueOutsideRange, Me.MyName, Me.MinValue.ToString(), Me.MaxValue.ToString), MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
+            MdlCommonIXDAZA.MsgBox(String.Format(My.Resources.General_ValueOutsideRange, Me.MyName, Me.MinValue.ToString(), Me.MaxValue.ToString), MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
         Else
             Me.ColumnWidth = CInt(txtWidth.Text)
             Me.Close()

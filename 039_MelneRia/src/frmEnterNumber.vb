@@ -56,7 +56,7 @@ Public Class frmEnterNumber
             Me.Close()
             Exit Sub
         ElseIf Not IsNumeric(txtRowHeight.Text) Then
-            MdlCommonQDV.MsgBox(My.Resources.General_Msg_OnlyNumericAllowed,
+            MdlCommonIXDAZA.MsgBox(My.Resources.General_Msg_OnlyNumericAllowed,
                    MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
             txtRowHeight.Text = ""
             txtRowHeight.Focus()
@@ -69,7 +69,7 @@ Public Class frmEnterNumber
             Me.Close()
             Exit Sub
         Else
-            MdlCommonQDV.MsgBox(String.Format(My.Resources.General_ValueOutsideRange,
+            MdlCommonIXDAZA.MsgBox(String.Format(My.Resources.General_ValueOutsideRange,
                                  MyName, MinValue.ToString, MaxValue.ToString),
                                  MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
             txtRowHeight.SelectAll()

@@ -1,4 +1,3 @@
-Imports QDAPI = QDV_API.LorsaTroAPI
 Imports System.Windows.Forms
 Imports SpreadsheetGear
 
@@ -93,7 +92,7 @@ Public Class frmFormulaWBSVariables
 
                 ' "][" is two variables with nothing between them. "[]" is an empty name.
                 If currFormula.Contains("][") Or currFormula.Contains("[]") Or isBad Then
-                    MdlCommonQDV.MsgBox(My.Resources.Resources.BoQ_Msg_InvalidFormula, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
+                    MdlCommonIXDAZA.MsgBox(My.Resources.Resources.BoQ_Msg_InvalidFormula, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
                     Me.TextBoxFormulaWBSVariables.Select()
                     Exit Sub
                 End If

@@ -88,7 +88,7 @@ Public Class frmNewName
                Me._DefName.RefersTo = Me.txtRefersto.Text
                Me._DefName.Comment = Me.txtComment.Text
             End If
-            Me.DialogResult = Windows.Forms.DialogResult.OK
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
          End If
          Me.Close()
       Catch ex As Exception
@@ -99,7 +99,7 @@ Public Class frmNewName
    End Sub
 
    Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-      Me.DialogResult = Windows.Forms.DialogResult.Cancel
+      Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
       Me.Close()
    End Sub
 

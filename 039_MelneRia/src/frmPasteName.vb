@@ -181,7 +181,7 @@ Public Class frmPasteName
                 Else
                     Me.SelectedValue = "=" & n2
                 End If
-                Me.DialogResult = Windows.Forms.DialogResult.OK
+                Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 Me.Close()
             End If
         Catch ex As Exception
@@ -191,7 +191,7 @@ Public Class frmPasteName
     End Sub
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub
 
@@ -212,19 +212,19 @@ Public Class frmPasteName
         Dim sort_order As System.Windows.Forms.SortOrder
         If m_SortingColumn Is Nothing Then
             ' New column. Sort ascending.
-            sort_order = SortOrder.Ascending
+            sort_order = System.Windows.Forms.SortOrder.Ascending
         Else
             ' See if this is the same column.
             If new_sorting_column.Equals(m_SortingColumn) Then
                 ' Same column. Switch the sort order.
                 If m_SortingColumn.Text.StartsWith(">>") Then
-                    sort_order = SortOrder.Descending
+                    sort_order = System.Windows.Forms.SortOrder.Descending
                 Else
-                    sort_order = SortOrder.Ascending
+                    sort_order = System.Windows.Forms.SortOrder.Ascending
                 End If
             Else
                 ' New column. Sort ascending.
-                sort_order = SortOrder.Ascending
+                sort_order = System.Windows.Forms.SortOrder.Ascending
             End If
 
             ' Remove the old sort indicator.
@@ -236,9 +236,9 @@ Public Class frmPasteName
         m_SortingColumn = new_sorting_column
         ' The StartsWith check keeps the two-character prefix from being added twice, since only
         ' two characters are removed later.
-        If sort_order = SortOrder.Ascending And Not m_SortingColumn.Text.StartsWith(">") Then
+        If sort_order = System.Windows.Forms.SortOrder.Ascending And Not m_SortingColumn.Text.StartsWith(">") Then
             m_SortingColumn.Text = ">>" & m_SortingColumn.Text
-        ElseIf sort_order = SortOrder.Descending And Not m_SortingColumn.Text.StartsWith("<") Then
+        ElseIf sort_order = System.Windows.Forms.SortOrder.Descending And Not m_SortingColumn.Text.StartsWith("<") Then
             m_SortingColumn.Text = "<<" & m_SortingColumn.Text
         End If
 

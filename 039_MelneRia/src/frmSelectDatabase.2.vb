@@ -6,9 +6,9 @@ Imports Elegant.Ui
 Imports Microsoft.VisualBasic.FileIO
 Imports LorsaTro.Common
 Imports LorsaTro.Data
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports Ixdaza.CommonApi
-Imports LorsaTro.WorkbookView
+Imports MelneRia
 Imports LorsaTro_ODBC_API
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Windows.Forms

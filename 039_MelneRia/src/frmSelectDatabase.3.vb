@@ -5,7 +5,6 @@ Imports LorsaTro.Common
 Partial Public Class frmSelectDatabase
     Inherits System.Windows.Forms.Form
 
-    Public Property JustAddedDatabases As List(Of String)
 
     Public Property SelectPathMode() As Boolean
         Get
@@ -431,8 +430,6 @@ Partial Public Class frmSelectDatabase
                     Else
                         Utility.CreateArticleDatabase(qdvDbPath, True, _myAPI, Nothing)
                     End If
-                    ' JustAddedDatabases must be assigned by the caller before this runs, or Add
-                    ' throws.
                     JustAddedDatabases.Add(dlg.FileName)
                     If Path.GetDirectoryName(dlg.FileName) = Path.GetDirectoryName(.InitialDirectory) Then
                         ' The item is looked up first so that overwriting an existing file does

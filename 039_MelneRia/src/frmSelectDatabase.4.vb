@@ -1,6 +1,5 @@
 Imports LorsaTro.Data
 Imports System.ComponentModel
-Imports QDAPI=LorsaTroAPI
 Imports LorsaTro.Common
 Imports SpreadsheetGear
 Imports MelneRia.Utility
@@ -276,7 +275,7 @@ Partial Public Class frmSelectDatabase
                 Catch ex As Exception
                     ' Just let conMgr be nothing
                 End Try
-                If tmpDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                If tmpDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                     ' The password is encrypted with Crypto.EncryptData before it goes into the
                     ' stored path string.
                     Dim qdvPath As New QDAPI.QdvDatabasePath(QDAPI.Common.RemoteDatabaseServiceProviderName, tmpDialog.ServerName, tmpDialog.DatabaseName, tmpDialog.UserName, LorsaTro.Common.Crypto.EncryptData(tmpDialog.Password), False, "", tmpDialog.Proxy)
@@ -295,7 +294,7 @@ Partial Public Class frmSelectDatabase
             If lwPaths.SelectedItems.Count > 0 AndAlso
                     MessageBox.Show(My.Resources.DoYouWantToClearThisPath,
                                     My.Resources.ClearPath, MessageBoxButtons.YesNo, MessageBoxIcon.Question) =
-                        Windows.Forms.DialogResult.Yes Then
+                        System.Windows.Forms.DialogResult.Yes Then
                 ' Clearing a slot writes an empty path for it and saves the settings.
                 SavePath("")
                 LoadPaths(True)
@@ -433,7 +432,7 @@ Partial Public Class frmSelectDatabase
                                           newDatabaseName),
                             My.Resources.MsgBox_RenameSelectedDatabase_Title,
                             MessageBoxButtons.YesNo,
-                            MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
+                            MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
                         Dim newDatabaseFileName As String = newDatabaseName & IO.Path.GetExtension(selectedDatabase)
                         Dim newDatabaseFullName = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(selectedDatabase), newDatabaseFileName)
                         ' RenameFile takes a bare file name, not a path. The full name is built
@@ -533,7 +532,7 @@ Partial Public Class frmSelectDatabase
     Private Sub btnAdd_Click(sender As Object, e As EventArgs) Handles btnAdd.Click
         ' The favourites list is capped at NBFavoriteDatabase entries.
         If lwFavorites.Items.Count >= NBFavoriteDatabase Then
-            MdlCommonQDV.MsgBox(My.Resources.CannotSetMoreThan10Dbases, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
+            MdlCommonIXDAZA.MsgBox(My.Resources.CannotSetMoreThan10Dbases, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
             Exit Sub
         End If
         _addingFavoriteDb = True

@@ -529,8 +529,8 @@ Partial Public Class frmSelectDatabase
     End Sub
 
     Private Sub frmSelectDatabase_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' The database drop-down is disabled for main-form versions before Version60.
-        If _myAPI.Mainform.Version < Publication.Version60 Then ddDatabase.Enabled = False
+        ' The database drop-down is disabled for editions before the first version-7 edition.
+        If _myAPI.Mainform.Version < LorsaTro.Common.LicenseVersion.QDV7Versions.QDV7Version Then ddDatabase.Enabled = False
         SelectedPathNo = _myAPI.CommonSettings.LastDatabasePathNo
         Select Case TabToShow
             Case tabselect.Database

@@ -1,9 +1,8 @@
 Imports Elegant.Ui
-Imports Qdv.Common
 Imports QDAPI
 Imports System.Data.SQLite
 Imports Ixdaza.UserApi.Directory
-Imports Qdv.WorkbookView
+Imports MelneRia
 Imports LorsaTro.Data
 Imports LorsaTro.Common
 

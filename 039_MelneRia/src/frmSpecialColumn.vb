@@ -47,7 +47,7 @@ Public Class frmSpecialColumn
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         If (rbDescription.Checked Or rbUnit.Checked) Then
             If ReturnLanguage = "" Then
-                MdlCommonQDV.MsgBox(My.Resources.ALanguageMustBeSelected, MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
+                MdlCommonIXDAZA.MsgBox(My.Resources.ALanguageMustBeSelected, MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
             Else
                 If rbDescription.Checked Then
                     ' Hyphens become underscores, so "fr-FR" gives "DESCRIPTION_fr_FR".

@@ -17,7 +17,7 @@ Public Class frmTestFormatCells
 
         Dim dialog As New FormatCells.FormatCellsDialog(ww.RangeSelection, FormatCells.CategoryFlags.All, ct)
 
-        If dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
+        If dialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 
             ' Set ct so that we bring up the same category next time the Format Cells dialog is opened.
             ct = dialog.SelectedCategory

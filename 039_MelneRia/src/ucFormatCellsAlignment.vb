@@ -314,7 +314,7 @@ Public Partial Class ucFormatCellsAlignment
 
     Private Sub lblOrientation_MouseMove(sender As Object, e As MouseEventArgs) Handles lblOrientation.MouseMove
         ' Dragging with the left button keeps updating the angle.
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If e.Button = System.Windows.Forms.MouseButtons.Left Then
             _setOrientationDegreesFromLocation(e.Location)
         End If
     End Sub

@@ -19,6 +19,18 @@ Namespace QDAPI
         SetManager = 90
         ArticleManager = 100
         Other = 100000
+        NO_TAB_PAGE = 100001
+        pgArticles = 100002
+        Wbs_CommingFromEvent = 100003
+        Boq_CommingFromEvent = 100004
+        Wbs_Var_CommingFromEvent = 100005
+        Wbs_Sb_CommingFromEvent = 100006
+        Minutes_CommingFromEvent = 100007
+        Estutils_CommingFromEvent = 100008
+        Gen_Utils_CommingFromEvent = 100009
+        Nomenclatures_CommingFromEvent = 100010
+        Options_CommingFromEvent = 100011
+        Reports_CommingFromEvent = 100012
     End Enum
 
     ''' <summary>
@@ -28,6 +40,10 @@ Namespace QDAPI
         WithFormulas
         WithoutFormulas
         RawData
+        Normal = 3
+        NoPagesNoFooters = 4
+        XlsxWithLocalFormulas = 5
+        XlsxWithoutFormulas = 6
     End Enum
 
 End Namespace

@@ -21,6 +21,16 @@ Namespace Ixdaza.CommonApi
         Semester
         Year
         Decade
+        [Boolean] = 8
+        Monthly = Month
+        Daily = Day
+        Weekly = Week
+        Quarterly = Quarter
+        Quadrimesters = Quadrimester
+        Semesterly = Semester
+        Yearly = Year
+        Decadal = Decade
+        EndOfMonth = 17
     End Enum
 
     ''' <summary>
@@ -46,6 +56,11 @@ Namespace Ixdaza.CommonApi
         Justify
         CenterAcrossSelection
         Distributed
+        Centeracrosselection = CenterAcrossSelection
+        LeftAlign = Left
+        RightAlign = Right
+        CenterAlign = Center
+        JustifyAlign = Justify
     End Enum
 
     Public Enum SetOfFieldType
@@ -62,5 +77,10 @@ Namespace Ixdaza.CommonApi
         SomeFiguresWrong
         AppliedButNotAll
         Canceled
+        NoSScenarioFoundInEstimate = NoScenarioAvailable
+        TheScenarioWasNotFound = ScenarioNotFound
+        SomeFiguresReturnedErrors = SomeFiguresWrong
+        QuantitiesAppliedButNotAll = AppliedButNotAll
+        QuantitiesAppliedSuccessfully = OK
     End Enum
 End Namespace

@@ -14,6 +14,7 @@ Namespace Ixdaza.CommonApi
         WBS
         GlobalVariables
         Overhead
+        NamedRangesOverhead = 4
     End Enum
 
     ''' <summary>
@@ -47,6 +48,74 @@ Namespace Ixdaza.CommonApi
         FldBoolean = 7
         FldGuid = 8
         FldTablelink = 9
+        [Decimal] = 10
+        [Date] = FldDate
+        TypeString = 11
+        TypeNonValidatedString = 12
+        TypeDate = 13
+        TypeNumeric = 14
+        yUnformatted = 15
+        yLongText = 16
+        yValue = 17
+        yInteger = 18
+        yDate = 19
+        yBoolean = 20
+        yGUID = 21
+        yObject = 22
+        Unknown = 23
+        UnvisibleField = 24
+        UnvisibleFieldWithContent = 25
+        FREE_TEXT_LIST = 26
+        FREE_TEXT_WINDOW = 27
+        TxtFecha24Hora = 28
+        SmallText30c = 29
+        [Text] = 30
+        ProMoGuid = 31
+        Number = 32
+        DateTime = 33
+        SmallBoolean = 34
+        [Integer] = FldInteger
+        Blob = 35
+        Tree = 36
+        Numeric = 37
+        FieldDate = 38
+        DateYY = 39
+        Currency = 40
+        Amount_cy = 41
+        RangeVar = 42
+        DateField = 43
+        NumericInput = 44
+        TextInput = 45
+        Amount = 46
+        NumberFormat = 47
+        jcFF_Datetime = 48
+        DateFields = 49
+        Document = 50
+        EmbeddedWord = 51
+        Date_ = FldDate
+        Int = 52
+        ffFieldTypeCurrency = 53
+        ffFieldTypeNumber = 54
+        SelectionList = 55
+        Montant = 56
+        [Double] = FldDouble
+        ExpandableListOfViews = 57
+        GRID = 58
+        CustomDate = 59
+        CurrencyTwoDec = 60
+        CurrencyFourDec = 61
+        Mixed = 62
+        [String] = FldString
+        CrossedText = 63
+        Numerical = 64
+        Attachments = 65
+        LogicalValue = 66
+        Guid = FldGuid
+        List = 67
+        FieldFormatDate = 68
+        FieldFormatInteger = 69
+        FieldFormatDecimal = 70
+        Article = 71
     End Enum
 
     ''' <summary>
@@ -70,6 +139,7 @@ Namespace Ixdaza.CommonApi
         AtEnd = 2
         BeforeGivenField = 0
         AfterGivenField = 1
+        AtTheEnd = AtEnd
     End Enum
 
     '''<Summary>
@@ -82,6 +152,7 @@ Namespace Ixdaza.CommonApi
         WhenBlank = 0
         Yes = 1
         No = 2
+        NoReplace = No
     End Enum
 
     ''' <summary>
@@ -149,6 +220,7 @@ Namespace Ixdaza.CommonApi
         Week = 4
         Day = 5
         None = 6
+        no = [None]
     End Enum
 
     ''' <summary>
@@ -167,6 +239,9 @@ Namespace Ixdaza.CommonApi
         No
         Costs
         SellingPrices
+        [Nothing] = No
+        Cost = Costs
+        Selling = SellingPrices
     End Enum
 
     ''' <summary>
@@ -187,6 +262,14 @@ Namespace Ixdaza.CommonApi
         WBSAndMinutesNoPropagation = 7
         WBSWithPrioToMinutes = 8
         WBSWithPrioToMinutesNoPropagation = 9
+        MinutesAndNomenclature = MinutesAndNomenclatures
+        Minutes = MinutesOnly
+        Nomenclature = NomenclaturesOnly
+        WBS = WBSOnly
+        WBSNoPropagation = WBSOnlyNoPropagation
+        WBSAndMinutesPriority = WBSWithPrioToMinutes
+        WBSAndMinutesPriorityNoPropagation = WBSWithPrioToMinutesNoPropagation
+        NotAllowed = No
     End Enum
 
     Public Enum FieldAllowedView
@@ -196,6 +279,11 @@ Namespace Ixdaza.CommonApi
         ReportsOnly
         MinutesAndNomenclatures
         MinutesForDisplayOnly
+        MinutesAndNomenclature = MinutesAndNomenclatures
+        Minutes = MinutesOnly
+        Nomenclature = NomenclaturesOnly
+        NotAllowed = No
+        Reports = ReportsOnly
     End Enum
 
     Public Enum FieldUserScope
@@ -220,6 +308,15 @@ Namespace Ixdaza.CommonApi
         WordDocument
         OtherFile
         [Integer]
+        [Double] = Numeric
+        List = ListMnemonicOnly
+        List_KindName = ListMnemonicAndName
+        List_NameKind = ListNameAndMnemonic
+        List_NameOnly = ListNameOnly
+        TreeView = ListTreeStructure
+        ExcelData = 16
+        Word = WordDocument
+        Other = 18
     End Enum
 
     ''' <summary>
@@ -232,6 +329,12 @@ Namespace Ixdaza.CommonApi
         Minimum = 3
         Maximum = 4
         ResultOfFormula = 2
+        Formula = ResultOfFormula
+        Min = Minimum
+        Max = Maximum
+        SumOfChildren = Sum
+        TotalFormula = ResultOfFormula
+        [None] = [Nothing]
     End Enum
 
     Public Enum FieldShowRowsGroupedKind
@@ -243,6 +346,9 @@ Namespace Ixdaza.CommonApi
         ShowAndEditValue
         TotalMinimum
         TotalMaximum
+        [Nothing] = No
+        Min = TotalMinimum
+        Max = TotalMaximum
     End Enum
 
     Public Enum WbsFieldKind
@@ -252,6 +358,31 @@ Namespace Ixdaza.CommonApi
         BreakdownField
         ProgressFieldReference
         DistributionField
+        Builtin = 6
+        UserNumber = 7
+        UserText = 8
+        Progress = 9
+        Formula = 10
+        EdiText = 11
+        FieldBasedOnOtherField = 12
+        User = 13
+        Hotspot = 14
+        Condensed = 15
+        Financial = 16
+        Quantitative = 17
+        CalculatedField = 18
+        wfkBreakdown = 19
+        wfkSpecial = 20
+        UserField = 21
+        NativeBreakdownField = 22
+        ProgressField = 23
+        Breakdown = 24
+        BreakdownKind = 25
+        Free = 26
+        WbsKind = 27
+        ProgressCalculation = 28
+        LinkToField = 29
+        FromExpandedWbs = 30
     End Enum
 
     ''' <summary>
@@ -265,6 +396,18 @@ Namespace Ixdaza.CommonApi
         Minutes = 2
         Totals = 4
         SharedEstimates = 8
+        Free = 9
+        [Structure] = 10
+        InGlobal = 11
+        InMaster = 12
+        InTotals = 13
+        InSecondaries = 14
+        GROUP_HEADER_ROW = 15
+        WBS_ITEM_ROW = 16
+        GROUP_FOOTER_ROW = 17
+        ADMIN_KEY_OVERRIDE = 18
+        BreakdownMaster = 19
+        OtherEstimates = 20
     End Enum
 
     Public Enum WbsFieldDataType
@@ -273,11 +416,25 @@ Namespace Ixdaza.CommonApi
         Numeric = 2
         [Date] = 3
         AnyFile = 4
+        Number = Numeric
+        Date_ = [Date]
+        Text_ = [Text]
+        Undefined = Any
     End Enum
 
     Public Enum WbsBreakdownFieldKind
         MasterBreakdownField
         DiscreteValueColumn
+        Master = 2
+        Normal = 3
+        bfkSingleColumn = 4
+        MasterFieldForSubBreakdowns = 5
+        DiscreteValueMaster = 6
+        Free = 7
+        FieldPerLevelExpanded = 8
+        MultiColumn = 9
+        Undefined = 10
+        [None] = 11
     End Enum
 
     Public Enum WbsFieldValidationErrorKind
@@ -326,6 +483,30 @@ Namespace Ixdaza.CommonApi
         ''' The replacement kind is added at the end so that no earlier member changes value.
         ''' </summary>
         BreakdownSingleColumnNotAllowedForNativeCurrency
+        MnemonicNull = MnemonicIsEmpty
+        MnemonicContainsIllegalChars = MnemonicIsNotAplhanumeric
+        MnemonicStartsWithNonLetter = MnemonicStartsWithNumber
+        MnemonicNotUnique = MnemonicIsNotUnique
+        MnemonicRefersToMinutes = MnemonicExistsInMinutesFields
+        LorsatroScopeInvalid = 41
+        ValueValidityPeriodDescriptionInvalid = 42
+        ProgressFieldMissingField = 43
+        NumericIDInvalid = 44
+        NumericIDNotUnique = 45
+        InvalidFieldKind = 46
+        InvalidFieldDefaultValueValidityPeriod = 47
+        InvalidFieldBreakdownByFieldMissing = 48
+        InvalidFieldBreakdownDiscreteValueMissing = 49
+        InvalidFieldBreakdownDiscreteValueNotAllowed = 50
+        InvalidFieldBreakdownDiscreteValueYN = 51
+        InvalidFieldMainFieldDoesntExist = 52
+        InvalidFieldMainFieldKindNull = 53
+        InvalidFieldMultipleColumnsForNativeCurrency = 54
+        InvalidFieldNativeCurrencyForQuantityField = 55
+        InvalidFormulaDependsOnNullField = 56
+        InvalidFormulaDependsOnDeletedField = 57
+        InvalidSpreadsheetFormulaDependsOnNullField = 58
+        InvalidSpreadsheetFormulaDependsOnDeletedField = 59
     End Enum
 
 End Namespace
@@ -337,6 +518,8 @@ Namespace Ixdaza.CommonApi.SetImageManagement
         None
         InputsObject
         ExcelFile
+        SetImage = 3
+        FromOldDatabase = 4
     End Enum
 
 End Namespace
@@ -352,6 +535,14 @@ Namespace Ixdaza.CommonApi.Sharing
         ChildTasks = 1
         ChildTasksAndMyTasks = 2
         ChildTasksAndRelatedTasks = 3
+        All = CompleteGantt
+        MyAndChildTasks = ChildTasksAndMyTasks
+        MyAndRelatedSummaryTasks = ChildTasksAndRelatedTasks
+        OnlyChildTasks = ChildTasks
+        AllTasks = CompleteGantt
+        OwnerTasks = 9
+        OwnerAndChildTasks = ChildTasksAndMyTasks
+        OwnerAndRelatedTasks = ChildTasksAndRelatedTasks
     End Enum
 
 End Namespace

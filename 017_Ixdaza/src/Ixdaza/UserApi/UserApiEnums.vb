@@ -10,6 +10,14 @@ Namespace Ixdaza.UserApi
         MergeDataSourceAndEditReportButton = 4
         MergeDataSourceAndOpenBlankDesignerButton = 5
         ViewReportButtonMerge = 6
+        BuildFromStandardDSUI = 7
+        BaseReportCurrentDataSource = 8
+        BaseReportNone = 9
+        BlankReportCurrentDataSource = 10
+        DataSourceManager = 11
+        CreateDataSource = 12
+        [nothing] = None
+        MergeAllVersions = 14
     End Enum
 
     ''' <summary>
