@@ -42,6 +42,11 @@ namespace SpreadsheetGear
         public override int GetHashCode() => argb;
         public static bool operator ==(Color a, Color b) => a.Equals(b);
         public static bool operator !=(Color a, Color b) => !a.Equals(b);
+        // A color compared with a System.Drawing.Color (either side) compares as this kind of color.
+        public static bool operator ==(Color a, System.Drawing.Color b) => a.Equals((Color)b);
+        public static bool operator !=(Color a, System.Drawing.Color b) => !a.Equals((Color)b);
+        public static bool operator ==(System.Drawing.Color a, Color b) => b.Equals((Color)a);
+        public static bool operator !=(System.Drawing.Color a, Color b) => !b.Equals((Color)a);
         public override string ToString() => set ? "Color [A=" + A + ", R=" + R + ", G=" + G + ", B=" + B + "]" : "Color [Empty]";
 
         public static Color AliceBlue => Known(KnownColor.AliceBlue);

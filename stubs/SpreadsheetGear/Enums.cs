@@ -4,7 +4,8 @@ namespace SpreadsheetGear
 {
     public enum Calculation { Automatic, Manual, SemiAutomatic }
 
-    public enum FileFormat { OpenXMLWorkbook, Xlsx = OpenXMLWorkbook, XLSX = OpenXMLWorkbook, OpenXMLWorkbookMacroEnabled, Excel8, XLS97 = Excel8, CSV, UnicodeText, SpreadsheetGear2012 }
+    /// <summary>File kinds. Callers also pass numbers: 2 is the .xlsx workbook (037 frmSummary saves "CType(2, FileFormat)" as .xlsx).</summary>
+    public enum FileFormat { SpreadsheetGear2012 = 0, Excel8 = 1, XLS97 = Excel8, OpenXMLWorkbook = 2, Xlsx = OpenXMLWorkbook, XLSX = OpenXMLWorkbook, OpenXMLWorkbookMacroEnabled = 3, CSV = 4, UnicodeText = 5 }
 
     public enum SheetVisibility { Visible, Hidden, VeryHidden }
 
@@ -23,13 +24,19 @@ namespace SpreadsheetGear
 
     public enum VAlign { Top, Center, Bottom, Justify, Distributed }
 
-    public enum LineStyle { None, Continuous, Dash, DashDot, DashDotDot, Dot, Double, SlantDashDot, Continous = Continuous }
+    /// <summary>Line styles; Thin and Medium, as some callers write them, set a continuous line of that weight.</summary>
+    public enum LineStyle { None, Continuous, Dash, DashDot, DashDotDot, Dot, Double, SlantDashDot, Continous = Continuous, Thin, Medium }
 
     public enum BorderWeight { Hairline, Thin, Medium, Thick }
 
     public enum BordersIndex { DiagonalDown, DiagonalUp, EdgeLeft, EdgeTop, EdgeBottom, EdgeRight, InsideVertical, InsideHorizontal }
 
-    public enum Pattern { None, Solid, Gray50, Gray75, Gray25, Horizontal, Vertical, Down, Up, Checker, SemiGray75, LightHorizontal, LightVertical, LightDown, LightUp, Grid, CrissCross, Gray16, Gray8 }
+    public enum Pattern { None, Solid, Gray50, Gray75, Gray25, Horizontal, Vertical, Down, Up, Checker, SemiGray75, LightHorizontal, LightVertical, LightDown, LightUp, Grid, CrissCross, Gray16, Gray8,
+        // The same patterns under the names of the pattern pickers.
+        HorizontalStripe = Horizontal, VerticalStripe = Vertical, ReverseDiagonalStripe = Down, DiagonalStripe = Up,
+        DiagonalCrosshatch = Checker, ThickDiagonalCrosshatch = SemiGray75, ThinHorizontalStripe = LightHorizontal,
+        ThinVerticalStripe = LightVertical, ThinReverseDiagonalStripe = LightDown, ThinDiagonalStripe = LightUp,
+        ThinHorizontalCrosshatch = Grid, ThinDiagonalCrosshatch = CrissCross }
 
     public enum UnderlineStyle { None, Single, Double, SingleAccounting, DoubleAccounting }
 

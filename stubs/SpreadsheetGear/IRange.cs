@@ -37,7 +37,7 @@ namespace SpreadsheetGear
         string Name { get; }
         IWorksheet Worksheet { get; }
         IWorkbookSet WorkbookSet { get; }
-        string GetAddress(bool rowAbsolute, bool columnAbsolute, ReferenceStyle referenceStyle, bool external, IRange relativeTo);
+        string GetAddress(bool rowAbsolute = true, bool columnAbsolute = true, ReferenceStyle referenceStyle = ReferenceStyle.A1, bool external = false, IRange relativeTo = null);
         IRange Offset(int rowOffset, int columnOffset);
         IRange Resize(int rowCount, int columnCount);
         IRange Intersect(IRange range);
@@ -70,7 +70,7 @@ namespace SpreadsheetGear
         void FillDown();
         void FillRight();
         bool Replace(string what, string replacement, LookAt lookAt, SearchOrder searchOrder, bool matchCase);
-        IRange Find(object what, IRange after, FindLookIn lookIn, LookAt lookAt, SearchOrder searchOrder, SearchDirection searchDirection, bool matchCase);
+        IRange Find(object what, IRange after = null, FindLookIn lookIn = FindLookIn.Formulas, LookAt lookAt = LookAt.Part, SearchOrder searchOrder = SearchOrder.ByRows, SearchDirection searchDirection = SearchDirection.Next, bool matchCase = false);
         IRange FindNext(IRange after);
         IRange FindPrevious(IRange after);
         void CopyFromDataTable(DataTable dataTable, Data.SetDataFlags flags);
@@ -117,6 +117,8 @@ namespace SpreadsheetGear
         int IndentLevel { get; set; }
         ReadingOrder ReadingOrder { get; set; }
         bool Locked { get; set; }
+        /// <summary>False when the worksheet is protected and a cell of the range is locked.</summary>
+        bool AllowEdit { get; }
         bool FormulaHidden { get; set; }
         bool AddIndent { get; set; }
         bool NumberFormatDefined { get; }

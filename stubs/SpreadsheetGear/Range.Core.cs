@@ -119,7 +119,7 @@ namespace SpreadsheetGear.Internal
             }
         }
 
-        public string GetAddress(bool rowAbsolute, bool columnAbsolute, ReferenceStyle referenceStyle, bool external, IRange relativeTo)
+        public string GetAddress(bool rowAbsolute = true, bool columnAbsolute = true, ReferenceStyle referenceStyle = ReferenceStyle.A1, bool external = false, IRange relativeTo = null)
         {
             string text;
             if (referenceStyle == ReferenceStyle.R1C1)

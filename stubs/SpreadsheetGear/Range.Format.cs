@@ -132,6 +132,7 @@ namespace SpreadsheetGear.Internal
         public int Orientation { get => FirstFormat.Orientation; set => ApplyFormat(f => f.Orientation = value); }
         public int IndentLevel { get => FirstFormat.Indent; set => ApplyFormat(f => f.Indent = value); }
         public bool Locked { get => FirstFormat.Locked; set => ApplyFormat(f => f.Locked = value); }
+        public bool AllowEdit => !Ws.ProtectContents || Positions().All(p => !FormatAt(p.Row, p.Col).Locked);
         public bool FormulaHidden { get => FirstFormat.FormulaHidden; set => ApplyFormat(f => f.FormulaHidden = value); }
         public ReadingOrder ReadingOrder { get; set; } = ReadingOrder.Context;
         public bool AddIndent { get; set; }
@@ -311,7 +312,15 @@ namespace SpreadsheetGear.Internal
             }
         }
 
-        public LineStyle LineStyle { get => Current.LineStyle; set => Change(b => b.LineStyle = value); }
+        public LineStyle LineStyle
+        {
+            get => Current.LineStyle;
+            set => Change(b =>
+            {
+                if (value == LineStyle.Thin || value == LineStyle.Medium) { b.LineStyle = LineStyle.Continuous; b.Weight = value == LineStyle.Medium ? BorderWeight.Medium : BorderWeight.Thin; }
+                else b.LineStyle = value;
+            });
+        }
         public BorderWeight Weight { get => Current.Weight; set => Change(b => { b.Weight = value; if (b.LineStyle == LineStyle.None) b.LineStyle = LineStyle.Continuous; }); }
         public Color Color { get => Color.FromNullable(Current.Color, Colors.Black); set => Change(b => b.Color = value.ToNullable()); }
         public int ColorIndex { get => Palette.IndexOf(Color); set => Color = Palette.ColorAt(value); }

@@ -282,7 +282,7 @@ namespace SpreadsheetGear.Internal
             public object What; public FindLookIn LookIn; public LookAt LookAt; public SearchOrder Order; public bool MatchCase;
         }
 
-        public IRange Find(object what, IRange after, FindLookIn lookIn, LookAt lookAt, SearchOrder searchOrder, SearchDirection searchDirection, bool matchCase)
+        public IRange Find(object what, IRange after = null, FindLookIn lookIn = FindLookIn.Formulas, LookAt lookAt = LookAt.Part, SearchOrder searchOrder = SearchOrder.ByRows, SearchDirection searchDirection = SearchDirection.Next, bool matchCase = false)
         {
             lastFind = new FindSettings { What = what, LookIn = lookIn, LookAt = lookAt, Order = searchOrder, MatchCase = matchCase };
             return Search(lastFind, after as Range, searchDirection != SearchDirection.Previous);

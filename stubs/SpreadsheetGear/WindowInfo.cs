@@ -20,9 +20,9 @@ namespace SpreadsheetGear
 
     public interface IWorksheetWindowInfo
     {
-        IRange RangeSelection { get; }
+        IRange RangeSelection { get; set; }
         IRange ActiveCell { get; }
-        void SetSelection(IRange selection, IRange activeCell, int activeCellIndex);
+        void SetSelection(IRange selection, IRange activeCell, int activeCellIndex = 0);
         IPanes Panes { get; }
         IPane ActivePane { get; }
         int ScrollRow { get; set; }
@@ -75,7 +75,12 @@ namespace SpreadsheetGear.Internal
 
         public WorksheetWindowInfo(Worksheet ws) { this.ws = ws; }
 
-        public IRange RangeSelection => selection ?? (selection = new Range(ws, new Area(0, 0, 0, 0)));
+        /// <summary>The selected cells; setting a range selects it with its top-left cell active.</summary>
+        public IRange RangeSelection
+        {
+            get => selection ?? (selection = new Range(ws, new Area(0, 0, 0, 0)));
+            set { if (value is Range range) Select(range, range.Row, range.Column); }
+        }
         public IRange ActiveCell => activeCell ?? (activeCell = new Range(ws, new Area(0, 0, 0, 0)));
 
 
@@ -86,7 +91,7 @@ namespace SpreadsheetGear.Internal
             ws.Owner.RaiseSelectionChanged(ws);
         }
 
-        public void SetSelection(IRange selection, IRange activeCell, int activeCellIndex)
+        public void SetSelection(IRange selection, IRange activeCell, int activeCellIndex = 0)
         {
             var sel = (Range)selection;
             var act = (Range)(activeCell ?? selection);

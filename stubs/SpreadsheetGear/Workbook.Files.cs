@@ -14,13 +14,23 @@ namespace SpreadsheetGear.Internal
 {
     internal sealed partial class Workbook
     {
-        internal static Workbook Load(WorkbookSet set, byte[] bytes, string fileName)
+        /// <summary>Reads a workbook file; an .xls encrypted with a password to open is read with the password given
+        /// (a wrong or missing one gives "Invalid password").</summary>
+        internal static Workbook Load(WorkbookSet set, byte[] bytes, string fileName, string password = null)
         {
             NPOI.SS.UserModel.IWorkbook book;
             FileFormat format;
             if (bytes.Length >= 4 && bytes[0] == 0xD0 && bytes[1] == 0xCF && bytes[2] == 0x11 && bytes[3] == 0xE0)
             {
-                book = new HSSFWorkbook(new MemoryStream(bytes));
+                if (new NPOI.POIFS.FileSystem.POIFSFileSystem(new MemoryStream(bytes)).Root.HasEntry("EncryptedPackage"))
+                    throw new NotSupportedException("An .xlsx workbook encrypted with a password to open cannot be read (NPOI cannot decrypt it).");
+                try
+                {
+                    NPOI.HSSF.Record.Crypto.Biff8EncryptionKey.CurrentUserPassword = string.IsNullOrEmpty(password) ? null : password;
+                    book = new HSSFWorkbook(new MemoryStream(bytes));
+                }
+                catch (NPOI.EncryptedDocumentException ex) { throw new InvalidOperationException("Invalid password.", ex); }
+                finally { NPOI.HSSF.Record.Crypto.Biff8EncryptionKey.CurrentUserPassword = null; }
                 format = FileFormat.Excel8;
             }
             else if (bytes.Length >= 2 && bytes[0] == (byte)'P' && bytes[1] == (byte)'K')
@@ -94,7 +104,7 @@ namespace SpreadsheetGear.Internal
 
         public void SaveAs(string fileName, FileFormat fileFormat, string password)
         {
-            File.WriteAllBytes(fileName, SaveToMemory(fileFormat));
+            File.WriteAllBytes(fileName, SaveToMemory(fileFormat, password));
             SetFile(fileName, fileFormat);
             Saved = true;
         }
@@ -105,7 +115,7 @@ namespace SpreadsheetGear.Internal
             stream.Write(bytes, 0, bytes.Length);
         }
 
-        public byte[] SaveToMemory(FileFormat fileFormat)
+        public byte[] SaveToMemory(FileFormat fileFormat = FileFormat.OpenXMLWorkbook)
         {
             if (AutomaticCalculation) CalculateAll();
             switch (fileFormat)
@@ -117,6 +127,13 @@ namespace SpreadsheetGear.Internal
                 default:
                     return Write(Book is XSSFWorkbook ? Book : CopyTo(new XSSFWorkbook()));
             }
+        }
+
+        /// <summary>Saves with a password to open; "" (or Nothing) saves without one. NPOI cannot encrypt workbooks, so a real password is refused.</summary>
+        public byte[] SaveToMemory(FileFormat fileFormat, string password)
+        {
+            if (!string.IsNullOrEmpty(password)) throw new NotSupportedException("Saving a workbook with a password to open is not supported.");
+            return SaveToMemory(fileFormat);
         }
 
         static byte[] Write(NPOI.SS.UserModel.IWorkbook book)

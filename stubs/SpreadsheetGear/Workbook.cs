@@ -30,7 +30,8 @@ namespace SpreadsheetGear
         void Save();
         void SaveAs(string fileName, FileFormat fileFormat);
         void SaveAs(string fileName, FileFormat fileFormat, string password);
-        byte[] SaveToMemory(FileFormat fileFormat);
+        byte[] SaveToMemory(FileFormat fileFormat = FileFormat.OpenXMLWorkbook);
+        byte[] SaveToMemory(FileFormat fileFormat, string password);
         void SaveToStream(Stream stream, FileFormat fileFormat);
         void Close();
         void Protect(string password);

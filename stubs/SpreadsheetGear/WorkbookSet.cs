@@ -129,7 +129,7 @@ namespace SpreadsheetGear.Internal
 
         public IWorkbook Open(string fileName, string password)
         {
-            var wb = Workbook.Load(set, File.ReadAllBytes(fileName), fileName);
+            var wb = Workbook.Load(set, File.ReadAllBytes(fileName), fileName, password);
             List.Add(wb);
             return wb;
         }

@@ -21,8 +21,8 @@ namespace SpreadsheetGear
         ISheet CopyBefore(ISheet sheet);
         void MoveAfter(ISheet sheet);
         void MoveBefore(ISheet sheet);
-        void Protect(string password);
-        void Unprotect(string password);
+        void Protect(string password = null);
+        void Unprotect(string password = null);
     }
 
     /// <summary>The manual page breaks between rows.</summary>
@@ -156,13 +156,13 @@ namespace SpreadsheetGear.Internal
         public bool ProtectScenarios { get; private set; }
         internal string Password;
 
-        public void Protect(string password)
+        public void Protect(string password = null)
         {
             ProtectContents = ProtectDrawingObjects = ProtectScenarios = true;
             Password = password ?? "";
         }
 
-        public void Unprotect(string password)
+        public void Unprotect(string password = null)
         {
             if (ProtectContents && !string.IsNullOrEmpty(Password) && Password != (password ?? ""))
                 throw new InvalidOperationException("The password is not correct.");

@@ -35,8 +35,10 @@ namespace SpreadsheetGear.Windows.Forms
 
     public class CellEndEditEventArgs : CancelEventArgs
     {
-        public CellEndEditEventArgs(IRange activeCell, string entry) { ActiveCell = activeCell; Entry = entry; }
+        public CellEndEditEventArgs(IRange activeCell, IRange rangeSelection, string entry) { ActiveCell = activeCell; RangeSelection = rangeSelection; Entry = entry; }
         public IRange ActiveCell { get; }
+        /// <summary>The selection while the cell was edited.</summary>
+        public IRange RangeSelection { get; }
         /// <summary>The text that will be entered; a handler may change it.</summary>
         public string Entry { get; set; }
     }
@@ -73,6 +75,8 @@ namespace SpreadsheetGear.Windows.Forms
     {
         public ActiveTabChangedEventArgs(ISheet activeSheet) { ActiveSheet = activeSheet; }
         public ISheet ActiveSheet { get; }
+        /// <summary>The index of the sheet whose tab is now active.</summary>
+        public int TabIndex => ActiveSheet?.Index ?? -1;
     }
 
     public class ScrollPositionChangedEventArgs : EventArgs { }
@@ -92,9 +96,10 @@ namespace SpreadsheetGear.Windows.Forms
 
 namespace SpreadsheetGear.Controls
 {
-    /// <summary>How RangeToLocation measures: the top-left (default) or lower-right corner of the cell.</summary>
+    /// <summary>How RangeToLocation measures: the top-left (default) or lower-right corner of the cell;
+    /// InvariantPosition measures as if the sheet were not scrolled.</summary>
     [Flags]
-    public enum RangeLocationFlags { None = 0, TopLeft = 0, LowerRight = 1, UseExactLocation = 2, PointAsReturned = 4, GridRelative = 8 }
+    public enum RangeLocationFlags { None = 0, TopLeft = 0, LowerRight = 1, UseExactLocation = 2, PointAsReturned = 4, GridRelative = 8, ColumnHeadings = 16, Overlap = 32, InvariantPosition = 64 }
 }
 
 namespace SpreadsheetGear.Shapes

@@ -59,7 +59,7 @@ namespace SpreadsheetGear.Windows.Forms
             try
             {
                 var cell = ActiveCell;
-                var e = new CellEndEditEventArgs(cell, editor.Text);
+                var e = new CellEndEditEventArgs(cell, RangeSelection, editor.Text);
                 OnCellEndEdit(e);
                 if (e.Cancel) { editor.Text = e.Entry; editor.SelectionStart = editor.Text.Length; return false; }
                 editor.Visible = false;

@@ -64,14 +64,37 @@ namespace SpreadsheetGear.Windows.Forms
             }
         }
 
+        /// <summary>The set of the shown workbook; setting a set shows its active workbook.</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public IWorkbookSet ActiveWorkbookSet => workbook?.WorkbookSet;
+        public IWorkbookSet ActiveWorkbookSet
+        {
+            get => workbook?.WorkbookSet;
+            set => ActiveWorkbook = value?.ActiveWorkbook;
+        }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public IWorksheet ActiveWorksheet => workbook?.ActiveWorksheet;
+        public IWorksheet ActiveWorksheet
+        {
+            get => workbook?.ActiveWorksheet;
+            set => ActiveSheet = value;
+        }
 
+        /// <summary>The shown sheet; setting one shows it (and its workbook, when it belongs to another).</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public ISheet ActiveSheet => workbook?.ActiveSheet;
+        public ISheet ActiveSheet
+        {
+            get => workbook?.ActiveSheet;
+            set
+            {
+                if (value == null || value == ActiveSheet) return;
+                EndEditIfEditing();
+                if (value.Workbook != workbook) ActiveWorkbook = value.Workbook;
+                value.Select();
+                shapeSelection = null;
+                UpdateScrollBars();
+                Invalidate();
+            }
+        }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public IWorksheetWindowInfo ActiveWorksheetWindowInfo => ActiveWorksheet?.WindowInfo;
@@ -102,9 +125,18 @@ namespace SpreadsheetGear.Windows.Forms
         public string DisplayReference { get => displayReference; set { displayReference = value ?? ""; UpdateScrollBars(); Invalidate(); } }
         string displayReference = "";
 
-        /// <summary>The designer's saved state of the workbook set; kept as given.</summary>
+        /// <summary>The designer's saved state: the base64 text of an .xlsx file holding the workbook to show
+        /// ("" = a new empty workbook). Reading it gives the shown workbook in the same form.</summary>
         [Browsable(false)]
-        public string WorkbookSetState { get; set; } = "";
+        public string WorkbookSetState
+        {
+            get => workbook == null ? "" : Convert.ToBase64String(workbook.SaveToMemory(FileFormat.OpenXMLWorkbook));
+            set
+            {
+                var set = Factory.GetWorkbookSet();
+                ActiveWorkbook = string.IsNullOrWhiteSpace(value) ? set.Workbooks.Add() : set.Workbooks.OpenFromMemory(Convert.FromBase64String(value));
+            }
+        }
 
         [DefaultValue(true)] public bool BackgroundCalculation { get; set; } = true;
         /// <summary>Draws the selection as an outline only.</summary>
@@ -249,6 +281,11 @@ namespace SpreadsheetGear.Windows.Forms
                 OnRangeChanged(new RangeChangedEventArgs(RangeSelection));
         }
 
+        /// <summary>Prints the active sheet after the print dialog.</summary>
+        public void Print() => Print(Printing.PrintWhat.ActiveSheet, true);
+
+        public void Print(bool showDialog) => Print(Printing.PrintWhat.ActiveSheet, showDialog);
+
         public void Print(Printing.PrintWhat printWhat, bool showDialog = true)
         {
             using (var doc = new Drawing.Printing.WorkbookPrintDocument(ActiveSheet, printWhat))
@@ -260,7 +297,7 @@ namespace SpreadsheetGear.Windows.Forms
             }
         }
 
-        public void PrintPreview(Printing.PrintWhat printWhat)
+        public void PrintPreview(Printing.PrintWhat printWhat = Printing.PrintWhat.ActiveSheet)
         {
             using (var doc = new Drawing.Printing.WorkbookPrintDocument(ActiveSheet, printWhat))
             using (var dialog = new PrintPreviewDialog { Document = doc })
@@ -332,14 +369,16 @@ namespace SpreadsheetGear.Windows.Forms
             return list;
         }
 
-        /// <summary>Pixel position of the top-left (or, with LowerRight, bottom-right) corner of a cell.</summary>
+        /// <summary>Pixel position of the top-left (or, with LowerRight, bottom-right) corner of a cell.
+        /// Row or column -1 is the line of the headings (the start of the row headings or of the column headings).</summary>
         public void RangeToLocation(int row, int column, out int x, out int y, SpreadsheetGear.Controls.RangeLocationFlags flags = SpreadsheetGear.Controls.RangeLocationFlags.None)
         {
             bool lower = (flags & SpreadsheetGear.Controls.RangeLocationFlags.LowerRight) != 0;
+            bool unscrolled = (flags & SpreadsheetGear.Controls.RangeLocationFlags.InvariantPosition) != 0;
             if (lower) { row++; column++; }
             var g = GridBounds;
-            x = (int)Math.Round(Offset(column, FrozenColumns, LeftColumn, ColumnPixels) + g.Left);
-            y = (int)Math.Round(Offset(row, FrozenRows, TopRow, RowPixels) + g.Top);
+            x = column < 0 ? g.Left - HeaderWidth : (int)Math.Round(Offset(column, FrozenColumns, unscrolled ? FrozenColumns : LeftColumn, ColumnPixels) + g.Left);
+            y = row < 0 ? g.Top - HeaderHeight : (int)Math.Round(Offset(row, FrozenRows, unscrolled ? FrozenRows : TopRow, RowPixels) + g.Top);
         }
 
         public void RangeToLocation(IRange range, out int x, out int y, SpreadsheetGear.Controls.RangeLocationFlags flags = SpreadsheetGear.Controls.RangeLocationFlags.None)
