@@ -68,6 +68,9 @@ Namespace Ixdaza.CommonApi
         Workforce
         TimeFrame
         Field
+        All = 4
+        MacroSetOfFields = 5
+        Fields = Field
     End Enum
 
     Public Enum ScenarioApplyToQuantityResult

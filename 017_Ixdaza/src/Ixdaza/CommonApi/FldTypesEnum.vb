@@ -29,6 +29,9 @@ Namespace Ixdaza.CommonApi
         TimeOnly 'Time
         CostAndTime 'CostTime
         NotRelevant = 3 'For the cases where the TimeOrCosts field has no meaning (fields "Originator's remarks", "ImportedReference" and "formula on quantity")
+        MoneyTimeFrame = CostOnly
+        TimeTimeFrame = TimeOnly
+        NumberTimeFrame = 4
     End Enum
 
     ''' <summary>
@@ -48,19 +51,19 @@ Namespace Ixdaza.CommonApi
         FldBoolean = 7
         FldGuid = 8
         FldTablelink = 9
-        [Decimal] = 10
+        [Decimal] = FldDouble
         [Date] = FldDate
-        TypeString = 11
+        TypeString = FldString
         TypeNonValidatedString = 12
-        TypeDate = 13
-        TypeNumeric = 14
+        TypeDate = FldDate
+        TypeNumeric = FldDouble
         yUnformatted = 15
-        yLongText = 16
+        yLongText = FldLongText
         yValue = 17
-        yInteger = 18
-        yDate = 19
-        yBoolean = 20
-        yGUID = 21
+        yInteger = FldInteger
+        yDate = FldDate
+        yBoolean = FldBoolean
+        yGUID = FldGuid
         yObject = 22
         Unknown = 23
         UnvisibleField = 24
@@ -68,54 +71,128 @@ Namespace Ixdaza.CommonApi
         FREE_TEXT_LIST = 26
         FREE_TEXT_WINDOW = 27
         TxtFecha24Hora = 28
-        SmallText30c = 29
-        [Text] = 30
-        ProMoGuid = 31
-        Number = 32
-        DateTime = 33
-        SmallBoolean = 34
+        SmallText30c = FldString
+        [Text] = FldString
+        ProMoGuid = FldGuid
+        Number = FldDouble
+        DateTime = FldDate
+        SmallBoolean = FldBoolean
         [Integer] = FldInteger
-        Blob = 35
+        Blob = FldLongBinary
         Tree = 36
-        Numeric = 37
-        FieldDate = 38
-        DateYY = 39
-        Currency = 40
-        Amount_cy = 41
+        Numeric = FldDouble
+        FieldDate = FldDate
+        DateYY = FldDate
+        Currency = FldDouble
+        Amount_cy = FldDouble
         RangeVar = 42
-        DateField = 43
-        NumericInput = 44
-        TextInput = 45
-        Amount = 46
+        DateField = FldDate
+        NumericInput = FldDouble
+        TextInput = FldString
+        Amount = FldDouble
         NumberFormat = 47
-        jcFF_Datetime = 48
-        DateFields = 49
-        Document = 50
+        jcFF_Datetime = FldDate
+        DateFields = FldDate
+        Document = FldLongBinary
         EmbeddedWord = 51
         Date_ = FldDate
-        Int = 52
-        ffFieldTypeCurrency = 53
-        ffFieldTypeNumber = 54
+        Int = FldInteger
+        ffFieldTypeCurrency = FldDouble
+        ffFieldTypeNumber = FldDouble
         SelectionList = 55
-        Montant = 56
+        Montant = FldDouble
         [Double] = FldDouble
         ExpandableListOfViews = 57
         GRID = 58
-        CustomDate = 59
-        CurrencyTwoDec = 60
-        CurrencyFourDec = 61
+        CustomDate = FldDate
+        CurrencyTwoDec = FldDouble
+        CurrencyFourDec = FldDouble
         Mixed = 62
         [String] = FldString
         CrossedText = 63
-        Numerical = 64
-        Attachments = 65
-        LogicalValue = 66
+        Numerical = FldDouble
+        Attachments = FldLongBinary
+        LogicalValue = FldBoolean
         Guid = FldGuid
         List = 67
-        FieldFormatDate = 68
-        FieldFormatInteger = 69
-        FieldFormatDecimal = 70
+        FieldFormatDate = FldDate
+        FieldFormatInteger = FldInteger
+        FieldFormatDecimal = FldDouble
         Article = 71
+        Tool = 72
+        Material = 73
+        ReadOnlyDecimal = 74
+        REAL = 75
+        FORMULA = 76
+        SET_LIST_SINGLESELECT = 77
+        SET_LIST_MULTISELECT = 78
+        [BOOLEAN] = FldBoolean
+        CheckBox = FldBoolean
+        IntegerNumberField = 80
+        NumberField = 81
+        TextField = 82
+        BigTextField = FldLongText
+        TimeInDay = 84
+        TimeInHour = 85
+        CostInEuro = FldDouble
+        SelectionDropDown = 87
+        TextVariable = 88
+        Flag = 89
+        Signal = 90
+        TimeInterval = 91
+        ffDouble = 92
+        ffInteger = 93
+        ffText = 94
+        LongText = FldLongText
+        DateFormat = FldDate
+        formatBoolCheckBox = 96
+        formatBoolBullet = 97
+        formatText = 98
+        MemoText = 99
+        TypeMultiCriteria = 100
+        TypeCurrency = 101
+        TypeComplexText = 102
+        TypeText = 103
+        Currency1 = FldDouble
+        Date1 = FldDate
+        BooleanFormat = FldBoolean
+        DayHourMinuteFormat = 107
+        DayTimeFormat = 108
+        VariableInNumberOfDaysFormat = 109
+        StringFormat = 110
+        ffFieldTypeDate = 111
+        TextBox = 112
+        DateBox = FldDate
+        ColorPicker = 114
+        Choice = 115
+        qdvEstimateNumbers = 116
+        ffString = 117
+        ffStringRequired = 118
+        Hyperlink = 119
+        Money = 120
+        ListOfTextShowingCode = 121
+        DoubleDefault = FldDouble
+        DoubleGeneral = FldDouble
+        DateGeneral = FldDate
+        TextDefault = 125
+        OneLine = 126
+        NUM = 127
+        TXT = 128
+        DT = FldDate
+        LOGICAL = 130
+        FieldFormatBool = 131
+        FieldFormatCombo = 132
+        FieldFormatText = 133
+        Dimensions = 134
+        YNBox = 135
+        Cutable = 136
+        ReferenceNumber = 137
+        Natural = 138
+        multilog = 139
+        jcFF_Image = 140
+        jcFF_Number = 141
+        jcFF_Currency = 142
+        jcFF_Description = 143
     End Enum
 
     ''' <summary>
@@ -153,6 +230,7 @@ Namespace Ixdaza.CommonApi
         Yes = 1
         No = 2
         NoReplace = No
+        Replace = Yes
     End Enum
 
     ''' <summary>
@@ -230,6 +308,9 @@ Namespace Ixdaza.CommonApi
         FullName
         ShortName
         Numbers
+        PerDay = 3
+        PerMonth = 4
+        PerYear = 5
     End Enum
 
     ''' <summary>
@@ -383,6 +464,11 @@ Namespace Ixdaza.CommonApi
         ProgressCalculation = 28
         LinkToField = 29
         FromExpandedWbs = 30
+        Standard = 31
+        NamedHotspot = 32
+        Variable = 33
+        ForSharedEstimateKind = 34
+        ForSharedProgressEstimateKind = 35
     End Enum
 
     ''' <summary>

@@ -1,0 +1,191 @@
+Imports System.Globalization
+Imports SpreadsheetGear
+
+Namespace QDAPI
+
+    Partial Public Class Estimate
+
+#Region "The native sheets of the overhead: layout and formulas"
+
+        ' Columns of a MATERIAL sheet (items from row 11):
+        ' A kind, B name, C public cost (from the minutes), D average rebate, E cost after rebate,
+        ' F negotiation, G net cost, H repartition, I relative margin, J absolute margin,
+        ' K selling price, L repartition.
+        ' Columns of a WORKFORCE sheet:
+        ' A kind, B name, C unit, D hours per unit, E rate, F currency, G rate in the currency of the
+        ' estimate, H gross time (unit, from the minutes), I gross time (hours), J efficiency,
+        ' K net time (unit), L net time (hours), M repartition of times, N net cost,
+        ' O repartition of costs, P relative margin, Q absolute margin, R selling rate,
+        ' S selling price, T repartition.
+        ' Columns of the sheet CURRENCIES (items from row 11): A currency, B name, C rate into the
+        ' currency of the estimate, D inverse rate, E total in that currency (from the minutes),
+        ' F total in the currency of the estimate, G repartition. F3 = the currency of the estimate.
+        ' The column IQ of an item row keeps, for the formulas, the rate of its currency.
+
+        Friend Const CurrencyRateHelperColumn As Integer = 250
+
+        ''' <summary>A new overhead workbook with the native sheets of an estimate.</summary>
+        Friend Function CreateDefaultOverheadWorkbook() As IWorkbook
+            Dim workbook = Factory.GetWorkbookSet(CultureInfo.CurrentCulture).Workbooks.Add()
+            Dim summary As IWorksheet = workbook.Worksheets(0)
+            summary.Name = "Summary"
+            BuildSummarySheet(summary)
+            BuildCurrenciesSheet(workbook.Worksheets.Add())
+            BuildKindSheet(workbook.Worksheets.Add(), "MATERIAL", "MATERIAL", "Material")
+            BuildKindSheet(workbook.Worksheets.Add(), "WORKFORCE", "WORKFORCE", "Workforce")
+            workbook.Worksheets(0).Select()
+            Return workbook
+        End Function
+
+        Private Shared Sub MarkNativeSheet(sheet As IWorksheet, kind As String, setOfFields As String)
+            sheet.Cells(1, MarkerColumn).Value = kind
+            sheet.Cells(2, MarkerColumn).Value = "NATIVE"
+            sheet.Cells(3, MarkerColumn).Value = setOfFields
+        End Sub
+
+        Private Shared Sub SetTexts(sheet As IWorksheet, row As Integer, firstColumn As Integer, ParamArray texts As String())
+            For i As Integer = 0 To texts.Length - 1
+                sheet.Cells(row, firstColumn + i).Value = texts(i)
+            Next
+        End Sub
+
+        Private Sub BuildSummarySheet(sheet As IWorksheet)
+            MarkNativeSheet(sheet, "SUMMARY", "")
+            sheet.Cells("B2").Value = "GLOBAL SETTINGS"
+            sheet.Cells("B9").Value = "GENERAL BREAKDOWN"
+            SetTexts(sheet, 10, 1, "ITEM", "COSTS", "FACTOR", "% OF SELLING PRICE", "SELLING PRICE")
+            sheet.Cells("B12").Value = "Materials"
+            sheet.Cells("B13").Value = "Workforce"
+            sheet.Cells("B15").Value = "Total"
+            sheet.Cells("O3").Value = 0
+        End Sub
+
+        Private Sub BuildCurrenciesSheet(sheet As IWorksheet)
+            sheet.Name = "Currencies"
+            MarkNativeSheet(sheet, "CURRENCIES", "")
+            sheet.Cells("A1").Value = "CURRENCIES"
+            sheet.Cells("E3").Value = "Currency of the estimate"
+            sheet.Cells("F3").Value = GetMasterCurrency()
+            sheet.Cells("A5").Value = "CURRENCY"
+            SetTexts(sheet, 5, 2, "Rate", "Inverse rate", "Total amount in currency", "Total amount", "Repartition")
+            sheet.Cells(FirstItemRow + 2, MarkerColumn).Value = TotalCoreEstimateMarker
+            ApplyNativeSheetFormulas(sheet)
+        End Sub
+
+        ''' <summary>Builds an empty MATERIAL or WORKFORCE sheet for a set of fields.</summary>
+        Friend Sub BuildKindSheet(sheet As IWorksheet, kind As String, setOfFields As String, sheetName As String)
+            Try
+                sheet.Name = sheetName
+            Catch ex As Exception
+                ' A name already used: the workbook keeps its own name for the sheet.
+            End Try
+            MarkNativeSheet(sheet, kind, setOfFields)
+            sheet.Cells("A1").Value = sheetName.ToUpperInvariant()
+            Select Case kind
+                Case "MATERIAL"
+                    sheet.Cells("A5").Value = "MATERIAL ITEM"
+                    SetTexts(sheet, 5, 2, "Public cost", "Average rebate", "Cost after rebate", "Negotiation", "Net cost", "Repartition", "Relative", "Absolute", "Selling price", "Repartition")
+                Case "WORKFORCE"
+                    sheet.Cells("A5").Value = "WORKFORCE ITEM"
+                    SetTexts(sheet, 5, 2, "Unit", "Number of hours per unit", "Rate", "Currency", "Rate", "Gross time (unit)", "Gross time (hour)", "Efficiency",
+                             "Net time (unit)", "Net time (hour)", "Repartition of times", "Net cost", "Repartition of costs", "Relative", "Absolute", "Rate", "Selling price", "Repartition")
+            End Select
+            ' One (empty) item row, then the total.
+            sheet.Cells(FirstItemRow + 2, MarkerColumn).Value = TotalCoreEstimateMarker
+            ApplyNativeSheetFormulas(sheet)
+        End Sub
+
+        ''' <summary>
+        ''' Writes the defaults and formulas of the items and of the total of a native sheet (after
+        ''' its items changed in number). Cells the user fills are given a value only when empty.
+        ''' </summary>
+        Friend Sub ApplyNativeSheetFormulas(sheet As IWorksheet)
+            Dim kind = SheetKindOf(sheet)
+            Dim count As Integer = ItemRowCount(sheet)
+            If count = 0 Then Return
+            Dim first As Integer = FirstItemRow + 1          ' Excel row of the first item
+            Dim last As Integer = FirstItemRow + count       ' Excel row of the last item
+            Dim total As Integer = last + 2                  ' Excel row of the total
+            Dim totalRow As Integer = total - 1              ' zero-based
+            Dim wasProtected As Boolean = sheet.ProtectContents
+            If wasProtected Then sheet.Unprotect("")
+            Select Case kind
+                Case "MATERIAL"
+                    For row As Integer = FirstItemRow To FirstItemRow + count - 1
+                        Dim r As String = (row + 1).ToString(CultureInfo.InvariantCulture)
+                        DefaultNumber(sheet, row, 2, 0)
+                        DefaultNumber(sheet, row, 3, 0)
+                        sheet.Cells(row, 4).Formula = "=C" & r & "*(1-D" & r & ")"
+                        DefaultNumber(sheet, row, 5, 0)
+                        sheet.Cells(row, 6).Formula = "=E" & r & "*(1-F" & r & ")"
+                        sheet.Cells(row, 7).Formula = "=IF(G" & total & "=0,0,G" & r & "/G" & total & ")"
+                        DefaultNumber(sheet, row, 8, 0)
+                        DefaultNumber(sheet, row, 9, 0)
+                        sheet.Cells(row, 10).Formula = "=G" & r & "*(1+I" & r & ")+J" & r
+                        sheet.Cells(row, 11).Formula = "=IF(K" & total & "=0,0,K" & r & "/K" & total & ")"
+                    Next
+                    sheet.Cells(totalRow, 1).Value = "Total"
+                    For Each column In New String() {"C", "E", "G", "K"}
+                        sheet.Range(column & total).Formula = "=SUM(" & column & first & ":" & column & last & ")"
+                    Next
+                Case "WORKFORCE"
+                    For row As Integer = FirstItemRow To FirstItemRow + count - 1
+                        Dim r As String = (row + 1).ToString(CultureInfo.InvariantCulture)
+                        DefaultNumber(sheet, row, 3, 1)
+                        DefaultNumber(sheet, row, 4, 0)
+                        DefaultNumber(sheet, row, CurrencyRateHelperColumn, 1)
+                        sheet.Cells(row, 6).Formula = "=E" & r & "*IQ" & r
+                        DefaultNumber(sheet, row, 7, 0)
+                        sheet.Cells(row, 8).Formula = "=H" & r & "*D" & r
+                        DefaultNumber(sheet, row, 9, 1)
+                        sheet.Cells(row, 10).Formula = "=H" & r & "*J" & r
+                        sheet.Cells(row, 11).Formula = "=K" & r & "*D" & r
+                        sheet.Cells(row, 12).Formula = "=IF(L" & total & "=0,0,L" & r & "/L" & total & ")"
+                        sheet.Cells(row, 13).Formula = "=L" & r & "*G" & r
+                        sheet.Cells(row, 14).Formula = "=IF(N" & total & "=0,0,N" & r & "/N" & total & ")"
+                        DefaultNumber(sheet, row, 15, 0)
+                        DefaultNumber(sheet, row, 16, 0)
+                        sheet.Cells(row, 17).Formula = "=IF(L" & r & "=0,G" & r & "*(1+P" & r & "),S" & r & "/L" & r & ")"
+                        sheet.Cells(row, 18).Formula = "=N" & r & "*(1+P" & r & ")+Q" & r
+                        sheet.Cells(row, 19).Formula = "=IF(S" & total & "=0,0,S" & r & "/S" & total & ")"
+                    Next
+                    sheet.Cells(totalRow, 1).Value = "Total"
+                    For Each column In New String() {"H", "I", "K", "L", "N", "S"}
+                        sheet.Range(column & total).Formula = "=SUM(" & column & first & ":" & column & last & ")"
+                    Next
+                Case "CURRENCIES"
+                    For row As Integer = FirstItemRow To FirstItemRow + count - 1
+                        Dim r As String = (row + 1).ToString(CultureInfo.InvariantCulture)
+                        DefaultNumber(sheet, row, 2, 1)
+                        sheet.Cells(row, 3).Formula = "=IF(C" & r & "=0,0,1/C" & r & ")"
+                        DefaultNumber(sheet, row, 4, 0)
+                        sheet.Cells(row, 5).Formula = "=E" & r & "*C" & r
+                        sheet.Cells(row, 6).Formula = "=IF(F" & total & "=0,0,F" & r & "/F" & total & ")"
+                    Next
+                    sheet.Cells(totalRow, 1).Value = "Total"
+                    sheet.Range("F" & total).Formula = "=SUM(F" & first & ":F" & last & ")"
+            End Select
+            ImplementFormulasForNestedOutlines(sheet)
+            If wasProtected Then sheet.Protect("")
+        End Sub
+
+        Private Shared Sub DefaultNumber(sheet As IWorksheet, row As Integer, column As Integer, value As Double)
+            If sheet.Cells(row, column).Formula = "" Then sheet.Cells(row, column).Value = value
+        End Sub
+
+        ''' <summary>A number of a cell (0 when empty or not a number).</summary>
+        Friend Shared Function CellNumber(sheet As IWorksheet, row As Integer, column As Integer) As Double
+            Dim value = sheet.Cells(row, column).Value
+            If value Is Nothing Then Return 0
+            If TypeOf value Is Double Then Return CDbl(value)
+            Dim number As Double
+            If Double.TryParse(CStr(value), NumberStyles.Any, CultureInfo.CurrentCulture, number) Then Return number
+            If Double.TryParse(CStr(value), NumberStyles.Any, CultureInfo.InvariantCulture, number) Then Return number
+            Return 0
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace
