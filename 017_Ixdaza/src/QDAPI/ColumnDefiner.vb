@@ -105,6 +105,24 @@ Namespace QDAPI
             OnlyEditable = 3
         End Enum
 
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A field described in one call (the columns a management database exposes).</summary>
+        Public Sub New(ByVal HardColumnName As String, ByVal ColumnId As String, ByVal FromWhichTable As FromWhichTableEnum, ByVal ShownFieldName As String,
+                       ByVal FieldFormat As Ixdaza.CommonApi.FieldFormat, ByVal FieldSize As Integer, ByVal DefaultValue As Object,
+                       ByVal AllowEntry As Common.AllowEntryE, ByVal MyAPI As Common)
+            Me.HardColumnName = If(HardColumnName, "")
+            Me.ColumnId = If(ColumnId, "")
+            Me.FromWhichTable = FromWhichTable
+            Me.ShownFieldName = If(ShownFieldName, "")
+            Me.FieldFormat = FieldFormat
+            Me.FieldSize = FieldSize
+            Me.DefaultValue = DefaultValue
+            Me.AllowEntry = CInt(AllowEntry)
+            Me.MyAPI = MyAPI
+        End Sub
+
         Public Property _ReservedForSystem As Boolean
             Get
                 Return ReservedForSystem
@@ -164,7 +182,7 @@ Namespace QDAPI
             Return If(UpperCase, result.ToUpper(), result)
         End Function
 
-        Public Function ShownFieldNameLCur(ByVal Language As String, ByVal WithSetName As Boolean, Optional ByVal UpperCase As Boolean = False) As String
+        Public Function ShownFieldNameLCur(Optional ByVal Language As String = "", Optional ByVal WithSetName As Boolean = False, Optional ByVal UpperCase As Boolean = False) As String
             Dim result As String = If(WithSetName, ShownNameCur(Language), ShownFieldNameL(If(Language = "", LocaliseUserSettingsAPI.CurrentLanguage, Language)))
             Return If(UpperCase, result.ToUpper(), result)
         End Function
@@ -313,6 +331,29 @@ Namespace QDAPI
 
     ''' <summary>A column of the management database as the view model shows it.</summary>
     Public Class ColumnVM
+        Public Property RowID As Integer
+        ''' <summary>The table (tab) of the management database the column belongs to.</summary>
+        Public Property BelongsToID As Integer
+        Public Property Mnemonic As String = ""
+        Public Property FirstHeader As String = ""
+        ''' <summary>The header in every language ("default{FR}texte").</summary>
+        Public Property FirstHeaderAll As String = ""
+        Public Property ParentColumn As String = ""
+        Public Property Formula As String = ""
+        Public Property DefaultValueNumericField As Double
+        Public Property DefaultValueTextField As String = ""
+        Public Property ListBoxData As String = ""
+        Public Property IDToShow As Integer
+        Public Property IsFreeField As Boolean
+        Public Property IsIdentifier As Boolean
+        Public Property IsVisible As Boolean = True
+        Public Property FormattingAllowed As Boolean = True
+        Public Property Position As Integer
+        ''' <summary>0 = read only, 1 = read/write.</summary>
+        Public Property ReadWrite As Integer
+        ''' <summary>The numbers of Database_Management_API.UseWhat and .WhichTotal (032).</summary>
+        Public Property UseWhatEnum As Integer
+        Public Property WhichTotalEnum As Integer
     End Class
 
     ''' <summary>Identifiers of native columns of the minutes.</summary>

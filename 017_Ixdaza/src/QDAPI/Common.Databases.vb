@@ -74,6 +74,13 @@ Namespace QDAPI
             Return info
         End Function
 
+        ''' <summary>The information of a database given by its full file name.</summary>
+        Public Shared Function GetDatabaseInfo(ByVal FileName As String) As QDVDatabaseInfo
+            Dim info As New QDVDatabaseInfo(0, FileName)
+            If File.Exists(FileName) Then info.Load()
+            Return info
+        End Function
+
         ''' <summary>The kind of a database file, by its extension (and, for other names, by its tables).</summary>
         Public Shared Function GetDatabaseType(ByVal FileName As String) As DatabaseType
             Select Case Path.GetExtension(If(FileName, "")).ToLowerInvariant()

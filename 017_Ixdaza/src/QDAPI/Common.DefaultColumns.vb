@@ -110,6 +110,7 @@ Namespace QDAPI
                         cd.SetOfFields = cd.ColumnId.Substring(0, cd.ColumnId.IndexOf("_"c))
                         cd.SetOfFieldName = NativeSets(cd.SetOfFields)
                         cd.IsPartOfCostPerUnit = If(cd.HardColumnName = "CostPerUnitMT" OrElse cd.HardColumnName = "CostForTimePerUnit", 1, 0)
+                        cd.IsPartOfSellingPricePerUnit = If(cd.HardColumnName = "RealSellingPricePerUnitMT" OrElse cd.HardColumnName = "RealSellingPricePerUnitWF", 1, 0)
                     End If
                     If cd.ReservedForSystem Then
                         cd.AllowEntry = 0

@@ -16,9 +16,10 @@ Namespace QDAPI
         End Property
 
         ''' <summary>The decimal separator of the current culture.</summary>
-        Public Shared ReadOnly Property DecimalSeparator As String
+        Public Shared ReadOnly Property DecimalSeparator As Char
             Get
-                Return CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+                Dim s = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+                Return If(s = "", "."c, s(0))
             End Get
         End Property
 
@@ -31,12 +32,12 @@ Namespace QDAPI
 
         ''' <summary>A formula written with US separators ("," between arguments, "." in numbers), in the current culture.</summary>
         Public Shared Function FormatFormulaToCurrentCulture(ByVal Formula As String) As String
-            Return SwapSeparators(Formula, ",", ".", ListSeparator, DecimalSeparator)
+            Return SwapSeparators(Formula, ",", ".", ListSeparator, CStr(DecimalSeparator))
         End Function
 
         ''' <summary>A formula of the current culture, written with US separators.</summary>
         Public Shared Function FormatFormulaToUS(ByVal Formula As String) As String
-            Return SwapSeparators(Formula, ListSeparator, DecimalSeparator, ",", ".")
+            Return SwapSeparators(Formula, ListSeparator, CStr(DecimalSeparator), ",", ".")
         End Function
 
         ''' <summary>Replaces the separators outside string literals.</summary>

@@ -31,9 +31,6 @@ Namespace QDAPI
         Public Shared Property CustomFunctionsImageObject As Object
         ''' <summary>An object of the customer's own connection rules (profiles of users), when installed.</summary>
         Public Shared Property CustomConnectionImageObject As Object
-        ''' <summary>The workbooks of the distribution curves of the system and of the user (loaded by clReadCurves).</summary>
-        Public Shared Property WorkbookForSystemCurves As IWorkbook
-        Public Shared Property WorkbookForCustomCurves As IWorkbook
 
         ''' <summary>Debugging output of the calculation is wanted (with DebugNr).</summary>
         Public Property Debugging As Boolean
@@ -239,7 +236,7 @@ Namespace QDAPI
             Try
                 es.EstimateConnection = New SQLiteConnection(Estimate.ConnectionStringFor(FileName))
                 es.EstimateConnection.Open()
-                es.UpgradeEstimate()
+                es.UpgradeTables()
                 Return True
             Catch ex As Exception
                 WriteToLog("UpgradeEstimateOrGlossary " & FileName & ": " & ex.Message)
@@ -273,10 +270,11 @@ Namespace QDAPI
         ''' <summary>
         ''' Brings a management database (tables Estimates, XtendedTableValues, Settings, ...) to the
         ''' latest version: the missing tables and columns are added, the version stored in Settings
-        ''' (Title DBVersion) is raised. True when the database is at the latest version.
+        ''' (Title DBVersion) is raised. True when something was upgraded (False for a database already
+        ''' at the latest version, or when the upgrade failed).
         ''' </summary>
         Public Shared Function UpgradeManagementToolsToLatestVersion(ByVal Connection As SQLiteConnection, ByVal VersionDB As Integer, ByVal Progress As Object) As Boolean
-            If VersionDB >= ManagementDatabaseVersion Then Return True
+            If VersionDB >= ManagementDatabaseVersion Then Return False
             Dim wasClosed = Connection.State <> ConnectionState.Open
             If wasClosed Then Connection.Open()
             Try

@@ -559,8 +559,11 @@ Namespace QDAPI
             ColID_PosID
         End Enum
 
+        ''' <summary>The rights on a column of a management database (ColumnDefiner.AllowEntry): 0 read only, 1 read/write, 3 write only.</summary>
         Public Enum AllowEntryE
-            NoLimits
+            ReadLicenseOnly = 0
+            NoLimits = 1
+            WriteLicenseOnly = 3
         End Enum
 
         Public Enum Usage
@@ -625,15 +628,59 @@ Namespace QDAPI
             BiFolder = 6
         End Enum
 
+        ''' <summary>What a column of the WBS sheet shows.</summary>
         Public Enum TypeOfBoQColumn
-            WBSSystemProperty
-            ColumnToFieldsDefinedIntoPrices
-            LOCKED
-            CoeffsAndValues
-            ItemBoQColumn
-            SuppColumn
-            Article
+            ''' <summary>A property of the WBS item itself (ColumnKey: SystemProperties_CapSpecific).</summary>
+            WBSSystemProperty = 0
+            ''' <summary>A field of the minutes summed up (ColumnToFieldsDefinedIntoPrices).</summary>
+            ColumnToFieldsDefinedIntoPrices = 1
+            LOCKED = 2
+            CoeffsAndValues = 3
+            ItemBoQColumn = 4
+            ''' <summary>A free (user) column of the WBS.</summary>
+            SuppColumn = 5
+            ''' <summary>The item, description and unit of the task (ColumnKey 0, 1, 2).</summary>
+            Article = 6
+            Fixed = 7
+            Product = 8
+            WBS = 9
         End Enum
+
+        ''' <summary>The properties of a WBS item (ColumnKey of the WBSSystemProperty columns); above 8 they are not offered in formulas.</summary>
+        Public Enum SystemProperties_CapSpecific
+            Item = 0
+            Description = 1
+            Unit = 2
+            Quantity = 3
+            InternalQuantity = 4
+            PricePerUnit = 5
+            TotalPrice = 6
+            SellingPricePerUnit = 7
+            SellingTotalPrice = 8
+            Coefficient = 9
+            ForcedPrice = 10
+            ForcedCoefficient = 11
+            Owner = 12
+            IsAnOption = 13
+            Guid = 14
+        End Enum
+
+        ''' <summary>A column of the WBS sheet (Estimate.GetColumnDefinitionWBS, by column number).</summary>
+        Public Class ColumnsWBS
+            ''' <summary>The field shown ("WBS_Description", a mnemonic of the minutes, a free column...).</summary>
+            Public ColumnID As String = ""
+            ''' <summary>The column of the WBS sheet.</summary>
+            Public Column As Integer
+            Public TypeOfColumn As TypeOfBoQColumn
+            ''' <summary>For properties and article columns: which one (see SystemProperties_CapSpecific).</summary>
+            Public ColumnKey As Integer
+            Public ShownName As String = ""
+            Public Visible As Boolean = True
+            ''' <summary>The column is computed by a formula (not entered).</summary>
+            Public HasFormula As Boolean
+            Public Width As Double = 12
+            Public NumberFormat As String = ""
+        End Class
 
         Public Enum MessageIndex
             MustBeNumeric
@@ -659,6 +706,10 @@ Namespace QDAPI
 
         ''' <summary>The state of the current selection, by which the main window enables its ribbon.</summary>
         Public Class CurrentSettings
+            ''' <summary>The horizontal alignment of the selection ("Left", "Center", "Right", "Justify"), Nothing when unknown.</summary>
+            Public Alignment As String
+            Public ZoomValue As Integer = 100
+            Public Editing As Boolean
             Public ExcelDocumentInRow As Boolean
             Public ManFeature As String
             Public ManDo As String

@@ -59,6 +59,11 @@ Namespace QDAPI
         End Function
 
         ''' <summary>The level of a task code (1 for a first-level task).</summary>
+        ''' <summary>The level of an item of the WBS (1 = the root), as GetLevel.</summary>
+        Public Shared Function GetTaskLevel(ByVal HexIndex As String) As Integer
+            Return GetLevel(HexIndex)
+        End Function
+
         Public Shared Function GetLevel(ByVal HexIndex As String) As Integer
             Return Common.SignificantLevel(HexIndex)
         End Function

@@ -190,6 +190,12 @@ Namespace QDAPI
             End Get
         End Property
 
+        ''' <summary>True when the database exists (a remote database is taken as existing).</summary>
+        Public Function Exists() As Boolean
+            If QdvDbPath.RemotePath Then Return True
+            Return File.Exists(FullName)
+        End Function
+
         Public Shared Function Exists(ByVal Directory As String, ByVal FileName As String) As Boolean
             Return File.Exists(Path.Combine(Directory, FileName))
         End Function

@@ -23,7 +23,84 @@ Namespace QDAPI
             Text4
             sTransport0_None
             sTransport = sTransport0_None
+            ''' <summary>The keys of an item of the classification tree: its value (code), its text, a prefix or a mask of codes.</summary>
+            FamilyValue = 20
+            FamilyText = 21
+            StartWith = 22
+            Mask = 23
         End Enum
+
+        ''' <summary>An item of the classification tree of a database (table TreeTable).</summary>
+        Public Class TreeTableItem
+            Public RowID As Long
+            Public TreeID As Integer
+            ''' <summary>The code of the family (the value the articles carry).</summary>
+            Public FamilyValue As String = ""
+            ''' <summary>The text in the current language.</summary>
+            Public FamilyText As String = ""
+            ''' <summary>The text in every language ("default{FR}texte"), as stored.</summary>
+            Public ShownNameFull As String = ""
+        End Class
+
+        ''' <summary>Writing the classification tree of a database (through its connection manager).</summary>
+        Public Class TreeTable
+
+            Private Shared Function Cmd(conMgr As ConnectionManager, sql As String, ParamArray nameAndValues() As Object) As DbCommand
+                Dim c = conMgr.CreateCommand(sql)
+                For i As Integer = 0 To nameAndValues.Length - 2 Step 2
+                    Dim p = c.CreateParameter()
+                    p.ParameterName = CStr(nameAndValues(i))
+                    p.Value = If(nameAndValues(i + 1), DBNull.Value)
+                    c.Parameters.Add(p)
+                Next
+                Return c
+            End Function
+
+            ''' <summary>Writes an item: a known RowID is updated, otherwise the item of the same code in the tree is replaced.</summary>
+            Public Shared Sub SetTreeItem(ByVal ConMgr As ConnectionManager, ByVal Item As TreeTableItem)
+                Dim text As String = If(String.IsNullOrEmpty(Item.ShownNameFull), If(Item.FamilyText, ""), Item.ShownNameFull)
+                If Item.RowID > 0 Then
+                    Using c = Cmd(ConMgr, "UPDATE TreeTable SET TreeID = @tree, FamilyValue = @value, FamilyText = @text WHERE RowID = @id",
+                                  "@tree", Item.TreeID, "@value", If(Item.FamilyValue, ""), "@text", text, "@id", Item.RowID)
+                        If c.ExecuteNonQuery() > 0 Then Return
+                    End Using
+                End If
+                Using c = Cmd(ConMgr, "DELETE FROM TreeTable WHERE TreeID = @tree AND FamilyValue = @value", "@tree", Item.TreeID, "@value", If(Item.FamilyValue, ""))
+                    c.ExecuteNonQuery()
+                End Using
+                Using c = Cmd(ConMgr, "INSERT INTO TreeTable (TreeID, FamilyValue, FamilyText) VALUES (@tree, @value, @text)", "@tree", Item.TreeID, "@value", If(Item.FamilyValue, ""), "@text", text)
+                    c.ExecuteNonQuery()
+                End Using
+            End Sub
+
+            Public Shared Sub DeleteTreeItem(ByVal ConMgr As ConnectionManager, ByVal RowID As Long)
+                Using c = Cmd(ConMgr, "DELETE FROM TreeTable WHERE RowID = @id", "@id", RowID)
+                    c.ExecuteNonQuery()
+                End Using
+            End Sub
+
+            Public Shared Sub DeleteAllTreeItems(ByVal ConMgr As ConnectionManager, ByVal TreeID As Integer)
+                Using c = Cmd(ConMgr, "DELETE FROM TreeTable WHERE TreeID = @tree", "@tree", TreeID)
+                    c.ExecuteNonQuery()
+                End Using
+            End Sub
+
+            ''' <summary>The items of a tree (every tree when TreeID &lt; 0), by code.</summary>
+            Public Shared Function GetTreeItems(ByVal ConMgr As ConnectionManager, ByVal TreeID As Integer) As List(Of TreeTableItem)
+                Dim result As New List(Of TreeTableItem)
+                Using c = Cmd(ConMgr, "SELECT RowID, TreeID, FamilyValue, FamilyText FROM TreeTable" & If(TreeID > -1, " WHERE TreeID = @tree", "") & " ORDER BY FamilyValue", "@tree", TreeID)
+                    Using r = c.ExecuteReader()
+                        While r.Read()
+                            Dim full = If(r.IsDBNull(3), "", CStr(r(3)))
+                            result.Add(New TreeTableItem With {.RowID = CLng(r(0)), .TreeID = If(r.IsDBNull(1), 0, CInt(r(1))), .FamilyValue = If(r.IsDBNull(2), "", CStr(r(2))),
+                                       .ShownNameFull = full, .FamilyText = LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(full, LocaliseUserSettingsAPI.CurrentLanguage)})
+                        End While
+                    End Using
+                End Using
+                Return result
+            End Function
+
+        End Class
 
         Public ReadOnly Property QdvApi As Common
         Public ReadOnly Property DatabaseInfo As QDVDatabaseInfo
@@ -188,6 +265,22 @@ Namespace QDAPI
             End If
         End Sub
 
+        ''' <summary>Removes fields: their definitions (native fields are kept) and their values (the physical columns stay, emptied).</summary>
+        Public Sub FieldsDelete(ByVal ColumnIDs As IEnumerable(Of String))
+            If IsReadOnlyDatabase Then Throw New QDAPIException(30004, "The database is opened read only: " & FullPathToDb)
+            Dim natives = DefaultColumns().Select(Function(c) c.ColumnId).ToList()
+            Dim map = GetColumnDefinitionMap()
+            Dim cols = Columns()
+            For Each id In ColumnIDs
+                If natives.Contains(id, StringComparer.OrdinalIgnoreCase) Then Continue For
+                Dim cd As ColumnDefiner = Nothing
+                If map.TryGetValue(id, cd) AndAlso cd.HardColumnName <> "" AndAlso cols.Contains(cd.HardColumnName, StringComparer.OrdinalIgnoreCase) Then
+                    Execute("UPDATE " & MainTable & " SET " & QuoteName(cd.HardColumnName) & " = NULL")
+                End If
+                Execute("DELETE FROM ColumnDefinitions WHERE ColumnID = @id", "@id", id)
+            Next
+        End Sub
+
         ''' <summary>The same, in the form the column layout code calls it.</summary>
         Public Sub SetColumnDefinition(ByVal View As Estimate.View, ByVal ColumnDefinition As ColumnDefiner, ByVal RecreateView As Boolean)
             SetColumnDefinition(ColumnDefinition, False, False)
@@ -331,6 +424,54 @@ Namespace QDAPI
             Return result
         End Function
 
+        ''' <summary>Something was written that the user has not saved (the macros of the database).</summary>
+        Public Property IsDirty As Boolean
+
+        Private Const MacroPrefix As String = "#MACRO#"
+
+        ''' <summary>Writes a macro kept in the database (its package) to a file. Nothing is written when the macro does not exist, or when the file exists and Replace is off.</summary>
+        Public Sub GetMacro(ByVal MacroID As String, ByVal SavingLocation As String, Optional ByVal Replace As Boolean = True)
+            Dim data = TryCast(Scalar("SELECT BinaryData FROM Environ WHERE ID = @id", "@id", MacroPrefix & MacroID), Byte())
+            If data Is Nothing Then Return
+            If File.Exists(SavingLocation) AndAlso Not Replace Then Return
+            Dim dir = Path.GetDirectoryName(Path.GetFullPath(SavingLocation))
+            If Not Directory.Exists(dir) Then Directory.CreateDirectory(dir)
+            File.WriteAllBytes(SavingLocation, data)
+        End Sub
+
+        ''' <summary>Keeps a macro (the package file given) in the database, under its display name.</summary>
+        Public Sub SaveMacro(ByVal MacroID As String, ByVal SourceLocation As String, Optional ByVal DisplayName As String = "")
+            If IsReadOnlyDatabase Then Throw New QDAPIException(30004, "The database is opened read only: " & FullPathToDb)
+            Dim name As String = DisplayName
+            If name = "" Then name = CStr(If(Scalar("SELECT FileName FROM Environ WHERE ID = @id", "@id", MacroPrefix & MacroID), MacroID))
+            Execute("INSERT OR REPLACE INTO Environ (ID, FileName, BinaryData) VALUES (@id, @name, @data)",
+                    "@id", MacroPrefix & MacroID, "@name", name, "@data", File.ReadAllBytes(SourceLocation))
+            IsDirty = True
+        End Sub
+
+        Public Sub RemoveMacro(ByVal MacroID As String)
+            If IsReadOnlyDatabase Then Throw New QDAPIException(30004, "The database is opened read only: " & FullPathToDb)
+            If Execute("DELETE FROM Environ WHERE ID = @id", "@id", MacroPrefix & MacroID) > 0 Then IsDirty = True
+        End Sub
+
+        Public Sub RenameMacro(ByVal MacroID As String, ByVal NewName As String)
+            If IsReadOnlyDatabase Then Throw New QDAPIException(30004, "The database is opened read only: " & FullPathToDb)
+            If Execute("UPDATE Environ SET FileName = @name WHERE ID = @id", "@id", MacroPrefix & MacroID, "@name", If(NewName, "")) > 0 Then IsDirty = True
+        End Sub
+
+        ''' <summary>The macros of the database: ID -> display name.</summary>
+        Public Function GetAllMacros() As Dictionary(Of String, String)
+            Dim result As New Dictionary(Of String, String)
+            For Each row As DataRow In Table("SELECT ID, FileName FROM Environ WHERE ID LIKE @prefix ORDER BY ID", "@prefix", MacroPrefix & "%").Rows
+                result(CStr(row(0)).Substring(MacroPrefix.Length)) = If(TypeOf row(1) Is DBNull, "", CStr(row(1)))
+            Next
+            Return result
+        End Function
+
+        Public Function MacroExists(ByVal MacroID As String) As Boolean
+            Return CLng(Scalar("SELECT COUNT(*) FROM Environ WHERE ID = @id", "@id", MacroPrefix & MacroID)) > 0
+        End Function
+
         ''' <summary>Adds (or renames) an item of the classification tree.</summary>
         Public Sub AddTreeItem(ByVal FamilyValue As String, ByVal FamilyText As String)
             Execute("DELETE FROM TreeTable WHERE TreeID = @tree AND FamilyValue = @value", "@tree", DatabaseInfo.TreeID, "@value", FamilyValue)
@@ -422,6 +563,12 @@ Namespace QDAPI
                 Public Quantity As Double
                 Public QuantityPerUnit As Double
                 Public SetDepth As Integer
+                ''' <summary>Flags of the row of a set (1 = set): always imported, bold, italic, underlined; its colour mark.</summary>
+                Public AlwaysImport As Integer
+                Public Bold As Integer
+                Public Italic As Integer
+                Public Underline As Integer
+                Public Color As Integer
                 Public Fields As New Dictionary(Of String, Object)
             End Class
 
@@ -695,6 +842,40 @@ Namespace QDAPI
             Next
         End Sub
 
+        ''' <summary>
+        ''' Finds a set by its reference (or, without one, by its description) and gives its fields
+        ''' (in Parameters) and its content: Workbooks receives a workbook set holding the workbook of
+        ''' the set. Returns the row id of the set (-1 when it is not found).
+        ''' </summary>
+        Public Function GetGroupInfo(ByVal Reference As String, ByVal Description As String, ByVal Family As String, ByVal Manufacturer As String, ByVal UserDefinedField As String,
+                                     ByVal Reserved1 As Object, ByVal Reserved2 As Object, ByVal Reserved3 As Object, ByRef Parameters As Dictionary(Of String, Object),
+                                     ByVal Reserved4 As Boolean, ByVal Depth As Integer, ByVal WithWorkbook As Boolean, ByVal Reserved5 As Boolean,
+                                     ByRef Workbooks As SpreadsheetGear.IWorkbookSet, Optional ByVal Reserved6 As Object = Nothing, Optional ByVal Reserved7 As Boolean = False,
+                                     Optional ByVal Quantity As Double = 1, Optional ByVal Reserved8 As Boolean = False) As Long
+            Dim id As Long = GetGroupRowID(Reference)
+            If id < 0 AndAlso String.IsNullOrEmpty(Reference) AndAlso Not String.IsNullOrEmpty(Description) Then
+                Dim v = Scalar("SELECT RowID FROM Groups WHERE Description = @d ORDER BY RowID LIMIT 1", "@d", Description)
+                If v IsNot Nothing AndAlso Not IsDBNull(v) Then id = CLng(v)
+            End If
+            If id < 0 Then Return -1
+            Dim fields As Dictionary(Of String, Object) = Nothing
+            GetGroupInfo(id, fields, False)
+            If Parameters Is Nothing Then Parameters = New Dictionary(Of String, Object)
+            For Each key In Parameters.Keys.ToList()
+                If fields.ContainsKey(key) Then Parameters(key) = fields(key)
+            Next
+            If WithWorkbook Then
+                Workbooks = SpreadsheetGear.Factory.GetWorkbookSet()
+                Dim blob = ReadBlob(id, "SetImage")
+                If blob IsNot Nothing AndAlso blob.Length > 0 Then
+                    Workbooks.Workbooks.OpenFromMemory(QdvApi.InflateByteArray(blob))
+                Else
+                    Workbooks.Workbooks.Add()
+                End If
+            End If
+            Return id
+        End Function
+
         Public Sub WriteGroupInfo(ByVal Parameters As Dictionary(Of String, Object))
             WriteRow(Parameters)
         End Sub
@@ -751,12 +932,55 @@ Namespace QDAPI
             End Set
         End Property
 
-        ''' <summary>Whether the macros of the set database fire on its events.</summary>
-        Public ReadOnly Property UserEventTriggering As Boolean
-            Get
-                Return GetFlag("UserEventTriggering")
-            End Get
-        End Property
+        ''' <summary>Raised on the events of a set (its macros run through the handler); Canceled stops the action.</summary>
+        Public Event UserEventTriggering(ByVal EventName As String, ByVal SetReference As String, ByVal SetID As Long, ByVal SetWorkbook As SpreadsheetGear.IWorkbook, ByRef Canceled As Boolean)
+
+        ''' <summary>Fires a user event of a set; True when a handler cancelled it.</summary>
+        Public Function FireUserEvent(ByVal EventName As String, ByVal SetReference As String, ByVal SetID As Long, ByVal SetWorkbook As SpreadsheetGear.IWorkbook) As Boolean
+            Dim canceled As Boolean = False
+            RaiseEvent UserEventTriggering(EventName, SetReference, SetID, SetWorkbook, canceled)
+            Return canceled
+        End Function
+
+        ''' <summary>
+        ''' The rows of the content of a set (its SetImage: the first sheet of a workbook, from row 3:
+        ''' quantity, description, reference, family, manufacturer, user field, path, database, depth,
+        ''' -, always/bold/italic/underline "Y", colour, colour number, then field name / - / value).
+        ''' </summary>
+        Public Function GetSetContent(ByVal SetID As Long) As ArticleDatabase.ArticlesImage
+            Dim result As New ArticleDatabase.ArticlesImage
+            Dim blob = ReadBlob(SetID, "SetImage")
+            If blob Is Nothing OrElse blob.Length = 0 Then Return result
+            Dim wb = SpreadsheetGear.Factory.GetWorkbookSet().Workbooks.OpenFromMemory(QdvApi.InflateByteArray(blob))
+            Try
+                Dim ws = wb.Worksheets(0)
+                Dim last = ws.UsedRange.Row + ws.UsedRange.RowCount - 1
+                For r = 2 To last
+                    Dim reference = ws.Cells(r, 2).Text
+                    Dim description = ws.Cells(r, 1).Text
+                    If reference = "" AndAlso description = "" Then Continue For
+                    Dim num = Function(c As Integer) As Double
+                                  Dim v = ws.Cells(r, c).Value
+                                  Return If(v IsNot Nothing AndAlso IsNumeric(v), CDbl(v), 0)
+                              End Function
+                    Dim a As New ArticleDatabase.ArticlesImage.ArticlesImg With {
+                        .Quantity = num(0), .QuantityPerUnit = num(0), .Description = description, .Reference = reference, .Family = ws.Cells(r, 3).Text,
+                        .Manufacturer = ws.Cells(r, 4).Text, .UserDefinedField = ws.Cells(r, 5).Text, .Path = CInt(num(6)), .DatabaseName = ws.Cells(r, 7).Text,
+                        .SetDepth = CInt(num(8)), .AlwaysImport = If(ws.Cells(r, 10).Text = "Y", 1, 0), .Bold = If(ws.Cells(r, 11).Text = "Y", 1, 0),
+                        .Italic = If(ws.Cells(r, 12).Text = "Y", 1, 0), .Underline = If(ws.Cells(r, 13).Text = "Y", 1, 0), .Color = CInt(num(15))}
+                    If a.DatabaseName = "VIRTUALARTICLE" Then a.DatabaseName = ""
+                    Dim c0 = 16
+                    While ws.Cells(r, c0).Text <> ""
+                        a.Fields(ws.Cells(r, c0).Text) = ws.Cells(r, c0 + 2).Value
+                        c0 += 3
+                    End While
+                    result.Articles.Add(a)
+                Next
+            Finally
+                wb.Close()
+            End Try
+            Return result
+        End Function
 
         Public ReadOnly Property KindOfBase As String
             Get

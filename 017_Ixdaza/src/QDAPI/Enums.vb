@@ -220,9 +220,16 @@ Namespace QDAPI
         Image
     End Enum
 
+    ''' <summary>Numbers of errors of the API (QDAPIException.ErrorNumber) that callers name.</summary>
     Public Enum QDAPIErrors
-        QDV_UnsupportedSetDepthReached
-        QDV_CircularReference
+        QDV_UnsupportedSetDepthReached = 30230
+        QDV_CircularReference = 30231
+    End Enum
+
+    ''' <summary>Numbers of errors of the API about files.</summary>
+    Public Enum QDAPIError
+        TargetFileCanNotBeFound = 30240
+        FailedToReadFile = 30241
     End Enum
 
     Public Enum GanttFeatureMode

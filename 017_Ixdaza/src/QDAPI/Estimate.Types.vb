@@ -460,6 +460,8 @@ Namespace QDAPI
             GanttticView
             TaskBuilder
             Database
+            Hat
+            Mirror
         End Enum
 
         Public Enum ColorMarking
@@ -576,6 +578,14 @@ Namespace QDAPI
         ''' <summary>How the price of a task is forced (same numbers as ForcedMode: both are stored in BOQForcedMode).</summary>
         Public Enum ForcedModeKind
             DontForceAValue = 0
+            ForcedPrice = 1
+            ForcedCoefficient = 2
+        End Enum
+
+        ''' <summary>The same numbers as ForcedMode (037 names it so).</summary>
+        Public Enum EForcedMode
+            NotForced = 0
+            EnforceSellingPricePerUnitOrTaskSellingPrice = 1
             ForcedPrice = 1
             ForcedCoefficient = 2
         End Enum
@@ -772,6 +782,9 @@ Namespace QDAPI
         Public Class ImportMinutesImage
             Public Class ImportMinutesImg
                 Public Fields As New Dictionary(Of String, Object)
+                ''' <summary>Where the row was read from (to tell the user): the sheet and its row.</summary>
+                Public SheetName As String = ""
+                Public RowIdx As Integer
             End Class
 
             Public Minutes As New List(Of ImportMinutesImg)

@@ -46,6 +46,61 @@ Namespace QDAPI
             If _Gui IsNot Nothing Then _Gui.EnableDisableControls(CurrentRange, CellToCheck, View, Context, CurrentSettings, DisableControls, Context2, User, Transparency, ProgressStatement, ProfileInfo, Spreading)
         End Sub
 
+        ' Members of the main window that are not in IGuiInterface are reached late-bound.
+
+        ''' <summary>The active document window of the main window.</summary>
+        Public ReadOnly Property ActiveMdiChild As Form
+            Get
+                Dim window = TryCast(_Gui, Form)
+                Return If(window Is Nothing, Nothing, window.ActiveMdiChild)
+            End Get
+        End Property
+
+        ''' <summary>The version of Word installed (0 when none).</summary>
+        Public ReadOnly Property WordVersion As Integer
+            Get
+                Try
+                    Dim window As Object = _Gui
+                    Return If(window Is Nothing, 0, CInt(window.WordVersion))
+                Catch
+                    Return 0
+                End Try
+            End Get
+        End Property
+
+        ''' <summary>The version of Excel installed (0 when none).</summary>
+        Public ReadOnly Property ExcelVersion As Integer
+            Get
+                Try
+                    Dim window As Object = _Gui
+                    Return If(window Is Nothing, 0, CInt(window.ExcelVersion))
+                Catch
+                    Return 0
+                End Try
+            End Get
+        End Property
+
+        ''' <summary>Opens a document in Word (WordUsage: "Articles", "Minutes", "TechDoc"...), merged with a data source when given.</summary>
+        Public Function EditFileInWord(ByVal FileName As String, ByVal WordUsage As String, Optional ByVal DataSourceFile As String = "", Optional ByVal KeepWordOpen As Boolean = False, Optional ByVal ColumnID As String = "") As Object
+            Dim window As Object = _Gui
+            If window Is Nothing Then Return Nothing
+            Return window.EditFileInWord(FileName, WordUsage, DataSourceFile, KeepWordOpen, ColumnID)
+        End Function
+
+        Public Sub SetZoomValue(ByVal ZoomValue As Integer, ByVal Enabled As Boolean)
+            If _Gui IsNot Nothing Then _Gui.SetZoomValue(ZoomValue, Enabled)
+        End Sub
+
+        Public Sub FillUndoMenu(ByVal UndoButtons As List(Of Elegant.Ui.Button))
+            Dim menus = TryCast(_Gui, ImacrosMDIMenus)
+            If menus IsNot Nothing Then menus.FillUndoMenu(UndoButtons)
+        End Sub
+
+        Public Sub FillRedoMenu(ByVal RedoButtons As List(Of Elegant.Ui.Button))
+            Dim menus = TryCast(_Gui, ImacrosMDIMenus)
+            If menus IsNot Nothing Then menus.FillRedoMenu(RedoButtons)
+        End Sub
+
         Public Sub AddRecentDocument(ByVal FileName As String, Optional ByVal Type As String = Nothing)
             If _Gui IsNot Nothing Then _Gui.AddRecentDocument(FileName, Type)
         End Sub

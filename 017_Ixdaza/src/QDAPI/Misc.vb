@@ -44,6 +44,10 @@ Namespace QDAPI
         NoPagesNoFooters = 4
         XlsxWithLocalFormulas = 5
         XlsxWithoutFormulas = 6
+        ''' <summary>For GetReport: the report as its profile defines it, the estimate report, the resource report.</summary>
+        LorsaTroReport = 0
+        EstimateReport = 1
+        ResourceReport = 2
     End Enum
 
 End Namespace

@@ -308,11 +308,16 @@ Namespace QDAPI
             clBoqDefaultInTotalMode
             WhatIfProductivity
             clFydHammockedTaskAllowed = 65
+            AutoFill_Reference = 66
+            AutoFill_Extended = 67
+            AutoFill_Description = 68
         End Enum
 
         Private ReadOnly _Flags As New HashSet(Of FL)
         ''' <summary>For a flag, the flags that are set with it.</summary>
         Public ReadOnly Property SetOthersWhenSet As New Dictionary(Of FL, List(Of FL))
+        ''' <summary>For a flag, the flags that cannot be set with it (setting it clears them).</summary>
+        Public ReadOnly Property Only1Allowed As New Dictionary(Of FL, List(Of FL))
         ''' <summary>Called after a flag changed (the estimate stores the options).</summary>
         Public Property OnChanged As Action
 
@@ -424,11 +429,15 @@ Namespace QDAPI
             PM_AddCash
             QDV_AddCash
             clBoqCompensateImmediatelyInWBS = 62
+            ''' <summary>The evaluated quantities are loaded in the detail.</summary>
+            FL_CHARG_DET_QTE_EXEC = 63
         End Enum
 
         Private ReadOnly _Flags As New HashSet(Of FL)
         ''' <summary>For a flag, the flags that are set with it.</summary>
         Public ReadOnly Property SetOthersWhenSet As New Dictionary(Of FL, List(Of FL))
+        ''' <summary>For a flag, the flags that cannot be set with it (setting it clears them).</summary>
+        Public ReadOnly Property Only1Allowed As New Dictionary(Of FL, List(Of FL))
         ''' <summary>Called after a flag changed (the estimate stores the options).</summary>
         Public Property OnChanged As Action
 
@@ -508,6 +517,8 @@ Namespace QDAPI
         Private ReadOnly _Flags As New HashSet(Of FL)
         ''' <summary>For a flag, the flags that are set with it.</summary>
         Public ReadOnly Property SetOthersWhenSet As New Dictionary(Of FL, List(Of FL))
+        ''' <summary>For a flag, the flags that cannot be set with it (setting it clears them).</summary>
+        Public ReadOnly Property Only1Allowed As New Dictionary(Of FL, List(Of FL))
         ''' <summary>Called after a flag changed (the estimate stores the options).</summary>
         Public Property OnChanged As Action
 
@@ -565,6 +576,8 @@ Namespace QDAPI
         Private ReadOnly _Flags As New HashSet(Of FL)
         ''' <summary>For a flag, the flags that are set with it.</summary>
         Public ReadOnly Property SetOthersWhenSet As New Dictionary(Of FL, List(Of FL))
+        ''' <summary>For a flag, the flags that cannot be set with it (setting it clears them).</summary>
+        Public ReadOnly Property Only1Allowed As New Dictionary(Of FL, List(Of FL))
         ''' <summary>Called after a flag changed (the estimate stores the options).</summary>
         Public Property OnChanged As Action
 

@@ -20,10 +20,28 @@ Namespace QDAPI
             Public ColumnID1 As String = ""
             Public ColumnID2 As String = ""
             Public ColumnID3 As String = ""
-            Public Visible As Boolean = True
-            Public Editable As Boolean = True
-            Public Formatting As Boolean = True
-            Public RowHandling As Boolean = True
+            Public Property Visible As Boolean = True
+            Public Property Editable As Boolean = True
+            Public Property Formatting As Boolean = True
+            Public Property RowHandling As Boolean = True
+
+            ''' <summary>Every right granted (the profile of the administrator, or of what no profile restricts).</summary>
+            Public Sub SetDefault()
+                Visible = True
+                Editable = True
+                Formatting = True
+                RowHandling = True
+            End Sub
+
+            ''' <summary>The document (workbook, Word document) may be edited: the same right as Editable.</summary>
+            Public Property EditAllowed As Boolean
+                Get
+                    Return Editable
+                End Get
+                Set(value As Boolean)
+                    Editable = value
+                End Set
+            End Property
 
             ''' <summary>Rows may be added and deleted (the same right as RowHandling).</summary>
             Public Property RowsAllowed As Boolean

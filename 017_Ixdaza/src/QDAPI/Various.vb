@@ -42,46 +42,6 @@ Namespace QDAPI
         End Function
     End Class
 
-    Public Class clScenarios
-        Public Class scenarioInfo
-        End Class
-    End Class
-
-    Public Class Scenarios
-        Public Class ScenarioInfo
-        End Class
-    End Class
-
-    Public Class NumberingRules
-    End Class
-
-    Public Class clNomenAPI
-        Public Enum ModeIds
-            OnlyRows
-        End Enum
-        Public Enum Filter1IDs
-            Departement
-        End Enum
-        Public Class NomenSettings
-        End Class
-    End Class
-
-    Public Class clReadCurves
-        Public Enum TypeOfRepartitionCurve
-            Linear
-            GraphicCurve
-            MonthlyPercentRepartitionCurve
-            PointsCurve
-            RelativePercentCurve
-            PeaksCurve
-            paints = 6
-            pics = 7
-            percentages = 8
-        End Enum
-        Public Class CurveDefinition
-        End Class
-    End Class
-
     Public Class clReportSettings
         Public Enum ReportTypes
             NotDefined
@@ -94,33 +54,27 @@ Namespace QDAPI
         End Enum
     End Class
 
-    Public Class TinyCurve
-    End Class
-
-    Public Class clInsertSet
-    End Class
-
-    Public Class clGemBoxForSets
-    End Class
-
-    Public Class SetPlannerCols
-        Public Enum WordShape
-            Full
-            [Short]
-            Number
-        End Enum
-        Public Enum Period
-            [None]
-            Day
-            Week
-            Month
-            Quater
-            Year
-            Decade
-        End Enum
-    End Class
-
+    ''' <summary>A description of an estimate for the programs working on it (the converter): written as XML.</summary>
+    <Serializable>
     Public Class EstimateDTO
+        Public Class TaskDTO
+            Public HexIndex As String = ""
+            Public Guid As String = ""
+            Public Label As String = ""
+            Public Description As String = ""
+            Public Unit As String = ""
+            Public Quantity As Double
+            Public IsAMinute As Boolean
+            Public IsAnOption As Boolean
+        End Class
+
+        Public FullPathOnDisk As String = ""
+        Public Title As String = ""
+        Public Currency As String = ""
+        Public Version As Integer
+        Public CreationDate As Date
+        Public Tasks As New List(Of TaskDTO)
+        Public GlobalVariables As New List(Of String)
     End Class
 
     Public Module ApiConstants
@@ -129,7 +83,4 @@ Namespace QDAPI
 
 End Namespace
 
-Namespace QDAPI.UiServices
-    Public Class MergeEstimate
-    End Class
-End Namespace
+

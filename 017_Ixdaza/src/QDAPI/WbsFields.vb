@@ -36,6 +36,9 @@ Namespace QDAPI
         Public HiddenByAdmin As Boolean
         Public HiddenByUser As Boolean
         Public DataFormatting As New WbsFieldDataFormatting
+        ''' <summary>The formatting of the two header rows of the column.</summary>
+        Public Header1Formatting As New WbsFieldDataFormatting
+        Public Header2Formatting As New WbsFieldDataFormatting
     End Class
 
     ''' <summary>A field (column) of the WBS.</summary>
@@ -248,28 +251,68 @@ Namespace QDAPI
     ''' <summary>The breakdown of a WBS field by another field (one column per value of that field, or one master column).</summary>
     Public Class WbsFieldBreakdownInfo
 
-        ''' <summary>The definition of the breakdown, held by the master field.</summary>
+        ''' <summary>
+        ''' The definition of the breakdown, held by the master field: one column (a field of its
+        ''' own, BreakdownByDiscreteValues) per value of the field it is broken down by.
+        ''' </summary>
         Public Class BreakdownMaster
             Public BreakdownMainField As String = ""
             Public BreakdownByField As String = ""
             Public ShowMultipleFields As Boolean
-            Public BreakdownByDiscreteValues As New List(Of String)
+            ''' <summary>The fields of the values (in the order of the values).</summary>
+            Public ReadOnly BreakdownByDiscreteValues As New List(Of WbsField)
+            ''' <summary>The master field.</summary>
+            Public Property Owner As WbsField
+            ''' <summary>The values read from storage before the master is known.</summary>
+            Friend ReadOnly PendingValues As New List(Of String)
 
-            Public Sub AddDiscreteValue(ByVal Value As String)
-                If Not BreakdownByDiscreteValues.Contains(Value) Then BreakdownByDiscreteValues.Add(Value)
-            End Sub
+            ''' <summary>The field of a value (created when missing).</summary>
+            Public Function AddDiscreteValue(ByVal Value As String) As WbsField
+                Dim existing = GetDiscreteValue(Value)
+                If existing IsNot Nothing Then Return existing
+                Dim child As New WbsField With {.Kind = WbsFieldKind.BreakdownField, .DataType = If(Owner Is Nothing, WbsFieldDataType.Any, Owner.DataType)}
+                If Owner IsNot Nothing Then
+                    child.NumericID = Owner.NumericID * 1000 + BreakdownByDiscreteValues.Count + 1
+                    child.Mnemonic = Owner.Mnemonic & "_" & New String(If(Value, "").Select(Function(c) If(Char.IsLetterOrDigit(c), c, "_"c)).ToArray())
+                    child.FieldName = Owner.FieldName
+                    child.Formatting.ColumnWidth = Owner.Formatting.ColumnWidth
+                    child.Formatting.ColumnPosition = Owner.Formatting.ColumnPosition + BreakdownByDiscreteValues.Count
+                    child.ShowInTotals = Owner.ShowInTotals
+                End If
+                child.SubHeader = Value
+                child.BreakdownInfo.Kind = WbsBreakdownFieldKind.DiscreteValueColumn
+                child.BreakdownInfo.DiscreteValue.Value = If(Value, "")
+                child.BreakdownInfo.MasterField = Owner
+                BreakdownByDiscreteValues.Add(child)
+                Return child
+            End Function
 
             Public Sub RemoveDiscreteValue(ByVal Value As String)
-                BreakdownByDiscreteValues.Remove(Value)
+                BreakdownByDiscreteValues.RemoveAll(Function(f) f.BreakdownInfo.DiscreteValue.Value = Value)
             End Sub
 
-            Public Function GetDiscreteValue(ByVal Index As Integer) As String
-                Return If(Index >= 0 AndAlso Index < BreakdownByDiscreteValues.Count, BreakdownByDiscreteValues(Index), "")
+            ''' <summary>The field of a value (Nothing when the breakdown has no such value).</summary>
+            Public Function GetDiscreteValue(ByVal Value As String) As WbsField
+                Return BreakdownByDiscreteValues.FirstOrDefault(Function(f) f.BreakdownInfo.DiscreteValue.Value = Value)
+            End Function
+
+            Public Function GetDiscreteValues() As List(Of String)
+                Return BreakdownByDiscreteValues.Select(Function(f) f.BreakdownInfo.DiscreteValue.Value).Concat(PendingValues).ToList()
             End Function
 
             Public Function GetDiscreteValuesAsString() As String
-                Return String.Join(";", BreakdownByDiscreteValues)
+                Return String.Join(";", GetDiscreteValues())
             End Function
+
+            ''' <summary>Makes the fields of the values once the master is known.</summary>
+            Friend Sub Attach(master As WbsField)
+                Owner = master
+                Dim values = PendingValues.ToList()
+                PendingValues.Clear()
+                For Each v In values
+                    AddDiscreteValue(v)
+                Next
+            End Sub
         End Class
 
         ''' <summary>The value a column of a multi-column breakdown stands for.</summary>
@@ -308,7 +351,7 @@ Namespace QDAPI
             End If
             If parts.Length >= 8 Then
                 b.MasterBreakdown = New BreakdownMaster With {.BreakdownMainField = parts(4), .BreakdownByField = parts(5), .ShowMultipleFields = parts(6) = "1"}
-                If parts(7) <> "" Then b.MasterBreakdown.BreakdownByDiscreteValues.AddRange(parts(7).Split(";"c))
+                If parts(7) <> "" Then b.MasterBreakdown.PendingValues.AddRange(parts(7).Split(";"c))
             End If
             Return b
         End Function
@@ -384,11 +427,9 @@ Namespace QDAPI
 
         Private Sub LinkBreakdownMasters()
             For Each f In _Fields.Values
-                If f.Kind = WbsFieldKind.BreakdownField OrElse f.Kind = WbsFieldKind.BreakdownKind OrElse f.Kind = WbsFieldKind.FieldBasedOnOtherField Then
-                    f.BreakdownInfo.MasterField = If(f.BreakdownInfo.MasterBreakdown IsNot Nothing, f,
-                        _Fields.Values.FirstOrDefault(Function(m) m.BreakdownInfo.MasterBreakdown IsNot Nothing AndAlso
-                                                                 m.BreakdownInfo.MasterBreakdown.BreakdownByDiscreteValues.Contains(f.BreakdownInfo.DiscreteValue.Value) AndAlso
-                                                                 f.Mnemonic.StartsWith(m.Mnemonic)))
+                If f.BreakdownInfo.MasterBreakdown IsNot Nothing Then
+                    f.BreakdownInfo.MasterField = f
+                    f.BreakdownInfo.MasterBreakdown.Attach(f)
                 End If
             Next
         End Sub
@@ -456,12 +497,26 @@ Namespace QDAPI
             Return Fields.Values.FirstOrDefault(Function(f) f.Mnemonic.Equals(Mnemonic, StringComparison.OrdinalIgnoreCase))
         End Function
 
+        ''' <summary>
+        ''' The kind of field an identifier names: a field of the estimate (by its mnemonic or its
+        ''' constructed id "mnemonic#number") keeps its kind; otherwise "WBS_..." names a native field,
+        ''' anything else a free field.
+        ''' </summary>
+        Public Function GetFieldKindByConstructedID(ByVal ColumnID As String) As WbsFieldKind
+            Dim mnemonic As String = If(ColumnID, "")
+            If mnemonic.Contains("#") Then mnemonic = mnemonic.Substring(0, mnemonic.IndexOf("#"c))
+            Dim existing = GetFieldByMnemonic(mnemonic)
+            If existing IsNot Nothing Then Return existing.Kind
+            If mnemonic.StartsWith("WBS_", StringComparison.OrdinalIgnoreCase) Then Return WbsFieldKind.NativeField
+            Return WbsFieldKind.FreeField
+        End Function
+
         ''' <summary>A new field of a kind (not added yet), with the next free numeric id.</summary>
         Public Function CreateFieldInstance(ByVal FieldKind As WbsFieldKind, ByVal Mnemonic As String) As WbsField
             Dim id As Integer = Math.Max(FirstUserFieldID, If(Fields.Count = 0, 0, Fields.Keys.Max() + 1))
             Dim f As New WbsField With {.NumericID = id, .Kind = FieldKind, .Mnemonic = Mnemonic, .FieldName = Mnemonic}
             If FieldKind = WbsFieldKind.BreakdownField OrElse FieldKind = WbsFieldKind.BreakdownKind Then
-                f.BreakdownInfo.MasterBreakdown = New WbsFieldBreakdownInfo.BreakdownMaster
+                f.BreakdownInfo.MasterBreakdown = New WbsFieldBreakdownInfo.BreakdownMaster With {.Owner = f}
                 f.BreakdownInfo.MasterField = f
             End If
             SetFieldDefaultAllowedContexts(f)
@@ -548,6 +603,13 @@ Namespace QDAPI
             For Each f In GetAllFields()
                 f.Formatting.ColumnPosition = position
                 If DefaultWidth > 0 Then f.Formatting.ColumnWidth = DefaultWidth
+                If f.BreakdownInfo.MasterBreakdown IsNot Nothing Then
+                    Dim i As Integer = 0
+                    For Each child In f.BreakdownInfo.MasterBreakdown.BreakdownByDiscreteValues
+                        child.Formatting.ColumnPosition = position + i
+                        i += 1
+                    Next
+                End If
                 position += If(f.IsMulticolumnBreakdownMasterField(), Math.Max(1, f.BreakdownInfo.MasterBreakdown.BreakdownByDiscreteValues.Count), 1)
                 Store(f)
             Next
@@ -717,6 +779,12 @@ Namespace QDAPI
             Return result
         End Function
 
+        ''' <summary>The fields a progress field may refer to: the fields that give a quantity of realisation (numeric, not progress fields themselves).</summary>
+        Public Function GetValidProgressFields(ByVal Fields As IEnumerable(Of WbsField)) As IEnumerable(Of WbsField)
+            Return Fields.Where(Function(f) f.Kind <> WbsFieldKind.ProgressFieldReference AndAlso f.Kind <> WbsFieldKind.ProgressField AndAlso
+                                            (f.ReturnValueToQuantityOfProgress OrElse f.ReturnValueToQuantityOfEstimate OrElse f.DataType = WbsFieldDataType.Number)).ToList()
+        End Function
+
         Public Function ValidateFieldsCount(ByVal Fields As IEnumerable(Of WbsField)) As ValidationResult
             Dim result As New ValidationResult
             If Fields.Count() > MaximumNumberOfFields Then
@@ -767,7 +835,7 @@ Namespace QDAPI
         Public Function GetValidDiscreteValuesForBreakdownByField(ByVal BreakdownByField As String) As IEnumerable(Of String)
             Dim f = _Repository.GetFieldByMnemonic(BreakdownByField)
             If f Is Nothing OrElse f.Formatting.ColumnPosition < 0 Then Return New List(Of String)
-            Return f.BreakdownInfo.MasterBreakdown?.BreakdownByDiscreteValues.ToList()
+            Return f.BreakdownInfo.MasterBreakdown?.GetDiscreteValues()
         End Function
 
         ''' <summary>A unit field and totals may be shown together for numeric main fields only.</summary>

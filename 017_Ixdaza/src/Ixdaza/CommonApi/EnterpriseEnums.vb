@@ -85,5 +85,9 @@ Namespace Ixdaza.CommonApi
         SomeFiguresReturnedErrors = SomeFiguresWrong
         QuantitiesAppliedButNotAll = AppliedButNotAll
         QuantitiesAppliedSuccessfully = OK
+        Success = OK
+        NoScenarioInClipboard = NoScenarioAvailable
+        ErrorsFound = SomeFiguresWrong
+        PartiallyApplied = AppliedButNotAll
     End Enum
 End Namespace

@@ -193,6 +193,17 @@ Namespace Ixdaza.CommonApi
         jcFF_Number = 141
         jcFF_Currency = 142
         jcFF_Description = 143
+        currencyFormat = FldDouble
+        Textformat = FldString
+        YesNoBool = FldBoolean
+        FldDecimal = [Decimal]
+        FldText = [Text]
+        CombinationProxy = 147
+        PictureProxy = 148
+        ReferToDetails = 149
+        AttachmentField = 150
+        FldInvisible = 151
+        DataXML = 152
     End Enum
 
     ''' <summary>
@@ -469,6 +480,11 @@ Namespace Ixdaza.CommonApi
         Variable = 33
         ForSharedEstimateKind = 34
         ForSharedProgressEstimateKind = 35
+        Muldim = 36
+        Normal = 37
+        Quest = 38
+        Bool = 39
+        Box = 40
     End Enum
 
     ''' <summary>

@@ -18,6 +18,9 @@ Namespace Ixdaza.UserApi
         CreateDataSource = 12
         [nothing] = None
         MergeAllVersions = 14
+        REPORTS_MENU = 15
+        DsOriginedByExcelTemplate = 16
+        DsMustNotChange = 17
     End Enum
 
     ''' <summary>

@@ -309,9 +309,10 @@ Namespace QDAPI
                 Throw
             End Try
             _MightNeedRecalc = False
-            MustRecalcDetailRows = True
-            MustRecalcDetailRowsSelling = True
-            MustRecalcBoQRows = True
+            ' The rows are calculated now: the windows read them again (MustRecalcReport...).
+            MustRecalcDetailRows = False
+            If Selling Then MustRecalcDetailRowsSelling = False
+            MustRecalcBoQRows = False
             MustRecalcReport = True
             MustRepaintReport = True
             MustReloadOverheadCosts = True
@@ -334,7 +335,8 @@ Namespace QDAPI
                 EndOwnTransaction(owned, False)
                 Throw
             End Try
-            MustRecalcBoQRows = True
+            MustRecalcBoQRows = False
+            MustRecalcReport = True
         End Sub
 
 #End Region
@@ -364,6 +366,7 @@ Namespace QDAPI
                 Dim quantity As Double = CDbl(row("BoQQuantity"))
                 Dim costPerUnit As Double
                 Dim sellingPerUnit As Double
+                Dim byTotal As Boolean = CLng(row("BoQByTotal")) <> 0
                 If CLng(row("BoQIsAMinute")) <> 0 OrElse Not IsWbsHexIndex(hex) Then
                     Dim minute As KeyValuePair(Of Double, Double)
                     Dim owner As String = CStr(row("BoQLinkedToParent"))
@@ -390,10 +393,12 @@ Namespace QDAPI
                     If selling Then
                         ExecSql("UPDATE BoQ SET BOQPricePerUnit = @Cost, BOQTotalPrice = @TotalCost, BOQSellingPricePerUnit = @Selling, BOQSellingTotalPrice = @TotalSelling, " &
                                 "BOQSPPerUnitAfterCoeffs = @After, BOQSPTotalAfterCoeffs = @TotalAfter, BOQCoeff = @Coeff, BOQForcedSellingPricePerUnit = @Forced, " &
-                                "BOQForcedSellingTotalPrice = @TotalForced, BOQDataIsWrong = 0, BOQSellingDataIsWrong = 0 WHERE RowID = @ID",
+                                "BOQForcedSellingTotalPrice = @TotalForced, BOQSellingDataFromMinute = @SellingFromMinute, BOQCostDataFromMinute = @CostFromMinute, " &
+                                "BOQDataIsWrong = 0, BOQSellingDataIsWrong = 0 WHERE RowID = @ID",
                                 P("@Cost", costPerUnit), P("@TotalCost", costPerUnit * quantity), P("@Selling", sellingPerUnit), P("@TotalSelling", sellingPerUnit * quantity),
                                 P("@After", afterCoeffs), P("@TotalAfter", afterCoeffs * quantity), P("@Coeff", coeff),
-                                P("@Forced", If(CInt(row("BOQForcedMode")) <> 0, afterCoeffs, 0.0)), P("@TotalForced", If(CInt(row("BOQForcedMode")) <> 0, afterCoeffs * quantity, 0.0)),
+                                P("@Forced", afterCoeffs), P("@TotalForced", afterCoeffs * quantity),
+                                P("@SellingFromMinute", If(byTotal, sellingPerUnit * quantity, sellingPerUnit)), P("@CostFromMinute", If(byTotal, costPerUnit * quantity, costPerUnit)),
                                 P("@ID", row("RowID")))
                     Else
                         ExecSql("UPDATE BoQ SET BOQPricePerUnit = @Cost, BOQTotalPrice = @TotalCost, BOQDataIsWrong = 0 WHERE RowID = @ID",
@@ -470,7 +475,7 @@ Namespace QDAPI
             End If
         End Sub
 
-        ''' <summary>The mode of calculation of the overhead (SUMMARY!O3: 0 overhead only, 1 overhead factors, 2 fixed factors, 3 calculated factors).</summary>
+        ''' <summary>The mode of calculation of the overhead (SUMMARY!O3: 1 overhead only, 2 overhead factors, 3 fixed factors, 4 calculated factors).</summary>
         Public ReadOnly Property CalculationMode As Integer
             Get
                 Dim summary = NativeSheetsOf(GetOverheadWorkbook(), "SUMMARY").FirstOrDefault()

@@ -216,9 +216,12 @@ Namespace QDAPI
             Return If(unit Is Nothing, "", unit.ColumnId)
         End Function
 
-        ''' <summary>The fields of the minutes the user APIs do not show (keys and bookkeeping of the rows).</summary>
+        ''' <summary>
+        ''' The fields of the minutes the user APIs do not show (keys and bookkeeping of the rows).
+        ''' LineNumber is not among them: the user API (014) finds the rows of a minute by it.
+        ''' </summary>
         Public ReadOnly Property MinutesFieldsNotToExposeToAPIs As New List(Of String) From {
-            "RowID", "TaskIndex", "LineNumber", "ProgressStatementItBelongs", "Guid", "FreeField", "DataIsWrong", "SellingDataIsWrong", "EmbeddedExcelNeedsCalc",
+            "RowID", "TaskIndex", "ProgressStatementItBelongs", "Guid", "FreeField", "DataIsWrong", "SellingDataIsWrong", "EmbeddedExcelNeedsCalc",
             "WorkbookID", "SetImage", "EmbeddedExcel", "EmbeddedWord", "InternalArticleName", "QuantityInBase", "QuantityInBaseFromHat", "SumForced"}
 
         ''' <summary>True when the field can be an input of a workbook embedded in a row (a value the user types, not a computed or binary one).</summary>

@@ -68,6 +68,76 @@ Namespace QDAPI
         End Sub
 
         ''' <summary>
+        ''' Turns values as the windows show them back into stored values (a search, a default value):
+        ''' a virtual column of a kind (its full name, "kind - name", "name - kind" or "name [kind]")
+        ''' becomes the kind column of its set, holding the kind; a list whose entries show "key
+        ''' text" (ListBox 3) or "text [key]" (ListBox 4 and 5) keeps its key. With SetOfFields only
+        ''' the fields of that set are turned ("" = every field).
+        ''' </summary>
+        Public Sub AdaptVirtualFields(Row As Dictionary(Of String, Object), SetOfFields As String)
+            If Row Is Nothing Then Return
+            Dim definitions = LoadMinuteFieldDefinitions()
+            For Each key In Row.Keys.ToList()
+                Dim definition As DataRow = Nothing
+                If Not definitions.TryGetValue(key, definition) Then Continue For
+                Dim setOfFieldsOfKey As String = CStr(definition("SetOfFields"))
+                If Not String.IsNullOrEmpty(SetOfFields) AndAlso Not setOfFieldsOfKey.Equals(SetOfFields, StringComparison.OrdinalIgnoreCase) Then Continue For
+                Dim text As String = If(Row(key) Is Nothing, "", Convert.ToString(Row(key)))
+                Dim hard As String = CStr(definition("HardColumnName"))
+                Dim kindColumn As String = ""
+                Dim kindsTable As String = ""
+                Select Case hard.ToUpperInvariant()
+                    Case "KINDANDNAMEMT", "NAMEANDKINDMT", "FULLNAMEMT"
+                        kindColumn = "MaterialKindID"
+                        kindsTable = "Material"
+                    Case "KINDANDNAMEWF", "NAMEANDKINDWF", "FULLNAMEWF"
+                        kindColumn = "TimeKindID"
+                        kindsTable = "Workforce"
+                End Select
+                If kindColumn <> "" Then
+                    Dim kind As String = KindOfShownText(hard, text)
+                    If hard.StartsWith("FullName", StringComparison.OrdinalIgnoreCase) AndAlso text <> "" AndAlso text.IndexOf("["c) < 0 Then
+                        Dim found = Scalar("SELECT " & kindColumn & " FROM " & kindsTable & " WHERE SetOfFields = @Set AND " & If(kindsTable = "Material", "FullNameMT", "FullNameWF") & " = @Name",
+                                           P("@Set", setOfFieldsOfKey), P("@Name", text))
+                        kind = If(found Is Nothing, text, CStr(found))
+                    End If
+                    Row.Remove(key)
+                    Row(If(setOfFieldsOfKey = "", kindColumn, setOfFieldsOfKey & "_" & kindColumn)) = kind
+                    Continue For
+                End If
+                Select Case CInt(definition("ListBox"))
+                    Case 3
+                        Dim space As Integer = text.IndexOf(" "c)
+                        If space > 0 Then Row(key) = text.Substring(0, space)
+                    Case 4, 5
+                        Dim first As Integer = text.IndexOf("["c) + 1
+                        Dim last As Integer = text.IndexOf("]"c)
+                        If first > 0 AndAlso last > first Then Row(key) = text.Substring(first, last - first)
+                End Select
+            Next
+        End Sub
+
+        ''' <summary>The kind in a text shown by a virtual column of a kind.</summary>
+        Private Shared Function KindOfShownText(hardColumnName As String, text As String) As String
+            If text = "" Then Return ""
+            Dim first As Integer = text.IndexOf("["c) + 1
+            Dim last As Integer = text.IndexOf("]"c)
+            If first > 0 AndAlso last > first Then Return text.Substring(first, last - first)
+            Dim separator As Integer
+            If hardColumnName.StartsWith("KindAndName", StringComparison.OrdinalIgnoreCase) Then
+                separator = text.IndexOf(" - ", StringComparison.Ordinal)
+                If separator > 0 Then Return text.Substring(0, separator)
+                Dim space As Integer = text.IndexOf(" "c)
+                Return If(space > 0, text.Substring(0, space), text)
+            End If
+            If hardColumnName.StartsWith("NameAndKind", StringComparison.OrdinalIgnoreCase) Then
+                separator = text.LastIndexOf(" - ", StringComparison.Ordinal)
+                If separator >= 0 Then Return text.Substring(separator + 3)
+            End If
+            Return text
+        End Function
+
+        ''' <summary>
         ''' The values of an article about to be written: the fields it leaves empty take the default
         ''' value of their field (with KeepEmpty they stay empty).
         ''' </summary>
@@ -103,7 +173,10 @@ Namespace QDAPI
             If fields.Count = 0 OrElse rows.Count = 0 Then Return
             Dim definitions = LoadMinuteFieldDefinitions()
             Dim places As New Dictionary(Of String, MinuteFieldPlace)(StringComparer.OrdinalIgnoreCase)
-            Dim takeFromOthers As Boolean = mode = ESynchroMode.Insert OrElse mode = ESynchroMode.SynchroAfterDelete
+            If mode = ESynchroMode.NoSynchro Then Return
+            ' A new row (or a merge where the parent wins) takes the values of the other rows; otherwise the row gives its values to them.
+            Dim takeFromOthers As Boolean = mode = ESynchroMode.Insert OrElse mode = ESynchroMode.SynchroAfterDelete OrElse
+                                            mode = ESynchroMode.enumSCHM_ParentOnly OrElse mode = ESynchroMode.enumSCHM_ParentThenChild
             For Each image In rows
                 Dim reference As String = CStr(image.Row("Reference"))
                 If reference = "" Then Continue For

@@ -255,8 +255,12 @@ Namespace QDAPI
             End Select
         End Function
 
-        ''' <summary>Sets or clears the flags "costs / selling prices to calculate" of the rows of the minutes meeting a condition (on the table Minutes).</summary>
-        Public Sub SetDataIsWrongFlags(Condition As String, Costs As Boolean, Value As Integer, Selling As Boolean, AlsoHeaders As Boolean, Params As List(Of SQLiteParameter))
+        ''' <summary>
+        ''' Sets or clears the flags "costs / selling prices to calculate" of the rows of the minutes
+        ''' meeting a condition (on the table Minutes); with AlsoHeaders, a flag set marks the header
+        ''' rows of their tasks too (the WBS shows those tasks as to be calculated).
+        ''' </summary>
+        Public Sub SetDataIsWrongFlags(Condition As String, Costs As Boolean, Value As Integer, Selling As Boolean, Optional AlsoHeaders As Boolean = True, Optional Params As List(Of SQLiteParameter) = Nothing)
             Dim assignments As New List(Of String)
             If Costs Then assignments.Add("DataIsWrong = @Value")
             If Selling Then assignments.Add("SellingDataIsWrong = @Value")
@@ -265,9 +269,10 @@ Namespace QDAPI
             If Params IsNot Nothing Then parameters.AddRange(Params)
             ExecSql("UPDATE Minutes SET " & String.Join(", ", assignments) & " WHERE ProgressStatementItBelongs = @Version AND (" & Condition & ")", parameters.ToArray())
             If Value <> 0 Then
-                ' The tasks of the flagged rows are calculated again too.
-                ExecSql("UPDATE Minutes SET DataIsWrong = 1, SellingDataIsWrong = 1 WHERE ProgressStatementItBelongs = @Version AND LineNumber = 0 AND TaskIndex IN " &
-                        "(SELECT TaskIndex FROM Minutes WHERE ProgressStatementItBelongs = @Version AND (" & Condition & "))", parameters.Select(Function(p) New SQLiteParameter(p.ParameterName, p.Value)).ToArray())
+                If AlsoHeaders Then
+                    ExecSql("UPDATE Minutes SET DataIsWrong = 1, SellingDataIsWrong = 1 WHERE ProgressStatementItBelongs = @Version AND LineNumber = 0 AND TaskIndex IN " &
+                            "(SELECT TaskIndex FROM Minutes WHERE ProgressStatementItBelongs = @Version AND (" & Condition & "))", parameters.Select(Function(p) New SQLiteParameter(p.ParameterName, p.Value)).ToArray())
+                End If
                 MustRecalcDetailRows = True
                 MustRecalcDetailRowsSelling = True
             End If

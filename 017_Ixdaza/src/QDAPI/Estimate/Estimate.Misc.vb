@@ -124,6 +124,7 @@ Namespace QDAPI
             StoreOptions()
             StoreWbsWorkbooks()
             StoreSlaveLists()
+            StoreOverheadAndGantt()
             Return True
         End Function
 

@@ -172,11 +172,11 @@ Namespace QDAPI
             Next
         End Sub
 
-        ''' <summary>Checks the sheet SUMMARY (its mode of calculation is a number from 0 to 3).</summary>
+        ''' <summary>Checks the sheet SUMMARY (its mode of calculation O3 is a number from 1 to 4).</summary>
         Public Sub OverheadVerifySummary(Sheet As IWorksheet)
             If Sheet Is Nothing Then Return
             Dim mode = CellNumber(Sheet, 2, 14)
-            If mode < 0 OrElse mode > 3 Then Sheet.Cells(2, 14).Value = 3
+            If mode < 1 OrElse mode > 4 Then Sheet.Cells(2, 14).Value = 3
         End Sub
 
         ''' <summary>
@@ -257,14 +257,9 @@ Namespace QDAPI
                 If wasProtected Then summary.Unprotect("")
                 summary.Cells("C12").Value = materialCost
                 summary.Cells("C13").Value = workforceCost
-                summary.Cells("C15").Formula = "=C12+C13"
                 summary.Cells("F12").Value = materialSelling
                 summary.Cells("F13").Value = workforceSelling
-                summary.Cells("F15").Formula = "=F12+F13"
-                For Each r In {12, 13, 15}
-                    summary.Cells("D" & r).Formula = "=IF(C" & r & "=0,0,F" & r & "/C" & r & ")"
-                    summary.Cells("E" & r).Formula = "=IF(F$15=0,0,F" & r & "/F$15)"
-                Next
+                SetSummaryTotalFormulas(summary)
                 If wasProtected Then summary.Protect("")
             Next
             workbook.WorkbookSet.CalculateFull()
@@ -279,7 +274,8 @@ Namespace QDAPI
                 Dim total As Double = 0
                 ' A parent of nested kinds sums its children (ImplementFormulasForNestedOutlines).
                 If sheet.Cells(r, column).HasFormula Then Continue For
-                If kind <> "" Then totals.TryGetValue(kind, total)
+                ' The first item row without kind is the kind of the rows without kind (LoadKindsFromOverhead).
+                If kind <> "" OrElse r = FirstItemRow Then totals.TryGetValue(kind, total)
                 sheet.Cells(r, column).Value = total
             Next
             If wasProtected Then sheet.Protect("")

@@ -56,8 +56,33 @@ Namespace QDAPI
             SetTexts(sheet, 10, 1, "ITEM", "COSTS", "FACTOR", "% OF SELLING PRICE", "SELLING PRICE")
             sheet.Cells("B12").Value = "Materials"
             sheet.Cells("B13").Value = "Workforce"
-            sheet.Cells("B15").Value = "Total"
-            sheet.Cells("O3").Value = 0
+            sheet.Cells("B15").Value = "Total of the estimate"
+            sheet.Cells("B17").Value = "Overhead"
+            sheet.Cells("C17").Value = 0
+            sheet.Cells("F17").Value = 0
+            sheet.Cells("B19").Value = "Total"
+            SetSummaryTotalFormulas(sheet)
+            ' O3 the mode of calculation (1 overhead only, 2 overhead factors, 3 fixed factors,
+            ' 4 calculated factors), O8 the mode last applied; Q3 = 1: no target price (its rows
+            ' 20 to 22 hidden), 2: target price handled.
+            sheet.Cells("O3").Value = 3
+            sheet.Cells("O8").Value = 3
+            sheet.Cells("Q3").Value = 1
+            sheet.Range(19, 1, 21, 1).Rows.EntireRow.Hidden = True
+        End Sub
+
+        ''' <summary>The totals of the sheet SUMMARY: row 15 the estimate (rows 12 and 13), row 19 the total with the overhead of row 17 (cells the user set are kept).</summary>
+        Private Shared Sub SetSummaryTotalFormulas(sheet As IWorksheet)
+            sheet.Cells("C15").Formula = "=C12+C13"
+            sheet.Cells("F15").Formula = "=F12+F13"
+            If sheet.Cells("C19").Formula = "" Then sheet.Cells("C19").Formula = "=C15+C17"
+            If sheet.Cells("F19").Formula = "" Then sheet.Cells("F19").Formula = "=F15+F17"
+            If sheet.Cells("D19").Formula = "" Then sheet.Cells("D19").Formula = "=IFERROR(IF(C19<>0,F19/C19,0),0)"
+            For Each r In {12, 13, 15, 17}
+                sheet.Cells("D" & r).Formula = "=IF(C" & r & "=0,0,F" & r & "/C" & r & ")"
+                sheet.Cells("E" & r).Formula = "=IF(F$19=0,0,F" & r & "/F$19)"
+            Next
+            sheet.Cells("E19").Formula = "=IF(F$19=0,0,F19/F$19)"
         End Sub
 
         Private Sub BuildCurrenciesSheet(sheet As IWorksheet)

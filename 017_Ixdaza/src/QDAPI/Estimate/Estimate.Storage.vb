@@ -11,8 +11,8 @@ Namespace QDAPI
         ''' <summary>The estimates opened with RecordEstimate (a second opening of the same file is refused).</summary>
         Friend Shared ReadOnly RecordedEstimates As New List(Of Estimate)
 
-        ''' <summary>The API that opened this estimate.</summary>
-        Public Property MyAPI As Common
+        ''' <summary>The API of the program (one per process), which opens the estimates.</summary>
+        Public Shared Property MyAPI As Common
         ''' <summary>The estimate file (.qdv) as the user knows it.</summary>
         Public Property FullPathOnDisk As String = ""
         ''' <summary>The working copy (.qdx) in the cache: every change goes there until the estimate is saved.</summary>
@@ -92,9 +92,9 @@ Namespace QDAPI
         ''' <summary>The rows every new estimate has.</summary>
         Private Shared Sub FillNewEstimate(cmd As SQLiteCommand)
             Dim today As Double = Common.JulianDayFromDateTime(Date.Now)
-            ' The root task: a task (it owns minutes) whose minute is its own.
+            ' The root task: a task (it owns minutes) whose minute is its own; it is the first row of the WBS on screen (position 1).
             RunSql(cmd, "INSERT INTO BoQ (ProgressStatementItBelongs, BoQGuid, BoQHexIndex, BoQLinkedToParent, BoQLabel, BoQIsAMinute, BoQPosOnScreen, BoQQuantity, BoQInternalQuantity, BoQInternalQuantityWithOptions) " &
-                        "VALUES (0, @Guid, @Index, @Index, '1', 1, 0, 1, 1, 1)",
+                        "VALUES (0, @Guid, @Index, @Index, '1', 1, 1, 1, 1, 1)",
                    New SQLiteParameter("@Guid", NewGuid()), New SQLiteParameter("@Index", RootTaskIndex))
             ' Its minute: the header row (line 0) and one empty detail row.
             RunSql(cmd, "INSERT INTO Minutes (ProgressStatementItBelongs, TaskIndex, LineNumber, Guid, Description) VALUES (0, @Index, 0, @Guid, '')",
@@ -118,7 +118,7 @@ Namespace QDAPI
             For i As Integer = 0 To numberVars.GetLength(0) - 1
                 Dim sysVar = New Object() {numberVars(i, 0), numberVars(i, 1)}
                 RunSql(cmd, "INSERT OR IGNORE INTO GlobalVars (ProgressStatementItBelongs, VarName, Type, Access, StringValue, DoubleValue) VALUES (0, @Name, @Type, @Access, '', @Value)",
-                       New SQLiteParameter("@Name", sysVar(0)), New SQLiteParameter("@Type", CInt(If(CStr(sysVar(0)).EndsWith("Date"), EGlobalVarType.Date, EGlobalVarType.Double))),
+                       New SQLiteParameter("@Name", sysVar(0)), New SQLiteParameter("@Type", CInt(If(CStr(sysVar(0)).Contains("Date"), EGlobalVarType.Date, EGlobalVarType.Double))),
                        New SQLiteParameter("@Access", CInt(EGlobalVarAccess.ReadOnly)), New SQLiteParameter("@Value", sysVar(1)))
             Next
             ' When it was made.
@@ -170,16 +170,24 @@ Namespace QDAPI
                 ' An estimate opened for reading only gets its own copy, so the recorded one is untouched.
                 cacheFile = Path.Combine(api.GetCacheDir, Path.GetFileNameWithoutExtension(fileName) & "_" & NewGuid().Substring(0, 8) & ".qdx")
             End If
+            ' A compressed estimate (a zip holding the database) is expanded into the cache instead of copied.
+            Dim copyToCache = Sub()
+                                  If Common.IsCompressedEstimate(fullName) Then
+                                      If Not api.ExpandEstimateTo(fullName, cacheFile, If(password, "")) Then Throw New IOException(String.Format("The estimate {0} cannot be expanded.", fullName))
+                                  Else
+                                      File.Copy(fullName, cacheFile, True)
+                                  End If
+                              End Sub
             Select Case mode
                 Case 0
-                    If Not File.Exists(cacheFile) Then File.Copy(fullName, cacheFile, True)
+                    If Not File.Exists(cacheFile) Then copyToCache()
                 Case 2
                     If File.Exists(cacheFile) AndAlso File.GetLastWriteTimeUtc(cacheFile) > File.GetLastWriteTimeUtc(fullName) Then
                         Throw New QDAPIException(30031)
                     End If
-                    File.Copy(fullName, cacheFile, True)
+                    copyToCache()
                 Case Else
-                    File.Copy(fullName, cacheFile, True)
+                    copyToCache()
             End Select
             Dim attributes = File.GetAttributes(cacheFile)
             If (attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then File.SetAttributes(cacheFile, attributes And Not FileAttributes.ReadOnly)
@@ -189,7 +197,15 @@ Namespace QDAPI
             es.FullPathInCache = cacheFile
             es.PassWord = If(password, "")
             es.OpenConnection()
-            es.UpgradeEstimate()
+            If es.GetEstimateFileVersion() < EstimateFileVersion Then
+                Dim cancel As Boolean = False
+                RaiseEvent UpgradeEstimate(es, cancel)
+                If cancel Then
+                    es.CloseEstimate()
+                    Throw New QDAPIException(30111)
+                End If
+            End If
+            es.UpgradeTables()
             es.ProgressStatement = progressStatement
             es.Initialize(False)
             If recordEstimate Then
@@ -213,10 +229,16 @@ Namespace QDAPI
         End Sub
 
         ''' <summary>
+        ''' Raised while an estimate of an older file version is opening, before its tables are upgraded;
+        ''' setting cancel refuses the upgrade and the opening fails with error 30111.
+        ''' </summary>
+        Public Shared Event UpgradeEstimate(estimate As Estimate, ByRef cancel As Boolean)
+
+        ''' <summary>
         ''' Brings a file of an older version to the current tables: missing tables, indexes and columns
         ''' are added (columns with their default).
         ''' </summary>
-        Public Function UpgradeEstimate() As Boolean
+        Public Function UpgradeTables() As Boolean
             Dim changed As Boolean = False
             Using cmd As New SQLiteCommand("", EstimateConnection)
                 For Each statement In EstimateSchema

@@ -230,11 +230,14 @@ Namespace QDAPI
             End If
         End Sub
 
-        ''' <summary>Numbers the rows of the WBS on screen in the order of the tree (special rows keep their negative position).</summary>
+        ''' <summary>
+        ''' Numbers the rows of the WBS on screen in the order of the tree, from 1 without gaps (the
+        ''' window shows position p on sheet row p + 1); special rows keep their negative position.
+        ''' </summary>
         Friend Sub RenumberPositionsOnScreen()
             Using dt = GetDataTable("SELECT RowID FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQPosOnScreen >= 0 AND BoQHexIndex NOT LIKE 'Y%' AND BoQHexIndex NOT LIKE 'Z%' ORDER BY BoQHexIndex",
                                     P("@Version", ProgressStatement))
-                Dim position As Integer = 0
+                Dim position As Integer = 1
                 Using cmd = NewCommand("UPDATE BoQ SET BoQPosOnScreen = @Position WHERE RowID = @RowID")
                     Dim pPosition = cmd.Parameters.Add("@Position", DbType.Int32)
                     Dim pRowID = cmd.Parameters.Add("@RowID", DbType.Int64)
