@@ -15,6 +15,11 @@ Public Enum MacroContainerKinds
     ArticlesDb
     ManagementDb
     Other
+    ' Names the macro owners use for the same kinds.
+    SetDatabase = SetsDb
+    ArticleDatabase = ArticlesDb
+    ManagementDatabase = ManagementDb
+    MacroIsInManagementDB = ManagementDb
 End Enum
 
 Public Interface IMacroContainer

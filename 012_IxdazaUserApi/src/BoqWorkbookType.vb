@@ -5,4 +5,11 @@ Public Enum BoqWorkbookType
     BoQWorkbook = 3
     OriginalBoQWorkbook = 4
     OriginalBoQWorkbookWithFormulas = 5
+    ' Names the user API implementation (014) uses for these values.
+    SimplifiedContentWithoutFormulas = BoQWorkbook
+    CalculatedWithComments = BoQWorkbook
+    OriginalContent = OriginalBoQWorkbook
+    MergedOriginalComments = OriginalBoQWorkbook
+    OriginalContentWithFormulas = OriginalBoQWorkbookWithFormulas
+    MergedOriginalFormulas = OriginalBoQWorkbookWithFormulas
 End Enum

@@ -6,4 +6,9 @@ Public Enum CalculationMode
     OverheadAndFactors = 1
     FixedFactors = 2
     CalculatedFactors = 3
+    ' Names the user API implementation (014) uses for these values.
+    NoMargin = OverheadOnly
+    WithDiscount = OverheadAndFactors
+    WithMargin = FixedFactors
+    Gross = CalculatedFactors
 End Enum

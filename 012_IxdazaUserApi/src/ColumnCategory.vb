@@ -9,4 +9,14 @@ Public Enum ColumnCategory
     WorkforceSetOfFields
     PlannerSetOfFields
     Unknown
+    ' Names the user API implementation (014) uses for these values.
+    ForBuilt_in = NativeField
+    System = NativeField
+    ForUserValues = FreeField
+    Custom = FreeField
+    BoQ = MaterialSetOfFields
+    BuildingBlock = WorkforceSetOfFields
+    Timeframe = PlannerSetOfFields
+    [None] = Unknown
+    Wbs = 6
 End Enum

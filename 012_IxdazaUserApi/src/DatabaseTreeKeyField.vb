@@ -6,4 +6,9 @@ Public Enum DatabaseTreeKeyField
     Family
     UserField
     Manufacturer
+    ' Names the user API implementation (014) uses for these values.
+    Text = 4
+    StartWith = 5
+    Mask = 6
+    Value = 7
 End Enum

@@ -6,4 +6,9 @@ Public Enum ForceSellingPricesKind
     WBSIncidence
     MinutesPrices
     MinutePricesWithGroups
+    ' Names the user API implementation (014) uses for these values.
+    AllTotals = WBSPrices
+    EntireEstimate = WBSIncidence
+    AllMinutes = MinutesPrices
+    SelectedMinutes = MinutePricesWithGroups
 End Enum

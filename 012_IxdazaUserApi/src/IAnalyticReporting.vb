@@ -3,15 +3,15 @@ Imports SpreadsheetGear
 
  
 Public Interface IAnalyticReporting
-    Function GetStimulsoftReportFields(reportPath As String) As IEnumerable(Of FieldForIxdazaFldConfigFile)
+    Function GetStimulsoftReportFields(reportPath As String) As IEnumerable(Of FieldForQdvFldConfigFile)
 
-    Function GetExcelReportFields(reportPath As String) As IEnumerable(Of FieldForIxdazaFldConfigFile)
+    Function GetExcelReportFields(reportPath As String) As IEnumerable(Of FieldForQdvFldConfigFile)
 
     ''' <summary>
     ''' Optional defaults are compiled into each caller. Changing the headBranchIdentifier or
     ''' displayProgressWindows default here leaves already-built callers on the old values.
     ''' </summary>
-    Function GetDataSource(fields As List(Of FieldForIxdazaFldConfigFile), groupsAreCollapsed As Boolean, Optional headBranchIdentifier As String = "001000000000000000000000", Optional displayProgressWindows As Boolean = False) As SpreadsheetGear.IWorkbook
+    Function GetDataSource(fields As List(Of FieldForQdvFldConfigFile), groupsAreCollapsed As Boolean, Optional headBranchIdentifier As String = "001000000000000000000000", Optional displayProgressWindows As Boolean = False) As SpreadsheetGear.IWorkbook
 
     Sub DisplayStimulsoftReport(reportPath As String, dataSourcePath As String)
 
@@ -26,7 +26,7 @@ Public Interface IAnalyticReporting
     ''' <summary>
     ''' groupsAreCollapsed is ByRef, so the value set by the method reaches the caller.
     ''' </summary>
-    Function GetImageOfFieldsForDataSource(IxdazaFldConfigFilePath As String, ByRef groupsAreCollapsed As Boolean) As List(Of FieldForIxdazaFldConfigFile)
+    Function GetImageOfFieldsForDataSource(IxdazaFldConfigFilePath As String, ByRef groupsAreCollapsed As Boolean) As List(Of FieldForQdvFldConfigFile)
 
     Function MergeDataSources(dataSourcesPaths As IEnumerable(Of String), showWaitingForm As Boolean) As String
 

@@ -162,6 +162,10 @@ Public Interface IEstimate
     Function GetIDsOfAllDistributionCurves() As List(Of String)
 #End Region
 
+    ''' <summary>
+    ''' Shows the anomalies to the user in the anomaly list of the estimate.
+    ''' </summary>
+    Sub DisplayAnomalies(anomalies As IEnumerable(Of Anomaly))
 End Interface
 
 #End Region

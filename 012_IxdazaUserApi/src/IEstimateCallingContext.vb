@@ -10,4 +10,5 @@ Public Interface IEstimateCallingContext
     ''' <returns>The active estimate or Nothing</returns>
     ReadOnly Property Estimate As IEstimate
 
+    ReadOnly Property ManagementDbInfo As ManagementDbContextInfo
 End Interface

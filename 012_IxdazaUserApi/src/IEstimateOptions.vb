@@ -20,6 +20,7 @@ Public Interface IEstimateOptions
     ''' <returns>An instance of <see cref="ICalculationOptions"/></returns>
     ReadOnly Property Calculation As ICalculationOptions
 
+    ReadOnly Property Rounding As IRoundingOptions
 End Interface
 
 #End Region

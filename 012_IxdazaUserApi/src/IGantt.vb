@@ -61,4 +61,5 @@ Public Interface IGantt
     Function WriteItemToGanttDiagram(Item As IGanttItemInfo, Optional existingItemUniqueIdentifier As String = "") As String
     Function GetNewItem() As IGanttItemInfo
 
+    ReadOnly Property HammockTasksAllowed As Boolean
 End Interface

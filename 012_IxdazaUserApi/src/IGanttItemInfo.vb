@@ -127,4 +127,14 @@ Public Interface IGanttItemInfo
     ''' <param name="relationMode">The mode of that relation</param>
     ''' <returns>An object containing all relation parameters</returns>
     Function AddTaskRelation(relatedTaskID As String, relationType As GanttTaskRelationType, relationMode As GanttTaskRelationMode) As IGanttTaskRelation
+    ''' <summary>
+    ''' Same as the overload above, the successor starting delayDays days after the relation allows.
+    ''' </summary>
+    Function AddTaskRelation(relatedTaskID As String, relationType As GanttTaskRelationType, relationMode As GanttTaskRelationMode, delayDays As Double) As IGanttTaskRelation
+    ''' <summary>
+    ''' The IDs of the tasks a hammock task spans (empty for another task).
+    ''' </summary>
+    ReadOnly Property HammockChildTasks As IEnumerable(Of String)
+    Sub AddHammockChildTask(childTaskID As String)
+    Sub RemoveAllHammockChildTasks()
 End Interface

@@ -57,6 +57,7 @@ Public Interface IMinute
 
     Sub GroupRows(firstRow As Integer, lastRow As Integer)
     Sub UngroupRows(firstRow As Integer, lastRow As Integer)
+    Sub StoreSetImageAsObject(row As Integer, inputFields As InputFieldsFromSetImage)
 End Interface
 
 #End Region

@@ -57,4 +57,8 @@ Public Interface ISetDatabase
     ''' argument.
     ''' </summary>
     Sub RunIxdazaMacro(macroName As String, ByRef executionError As MacroExecutionError, context As ICallingContext)
+    Function ReadWorkbookForSet(setId As Long) As IWorkbook
+    Sub WriteWorkbookForSet(setId As Long, wbook As IWorkbook)
+    Function GetFieldValueForSet(setID As Long, mnemonic As String) As Object
+    Sub SetFieldValueForSet(setID As Long, mnemonic As String, value As Object)
 End Interface

@@ -102,4 +102,9 @@ Public Interface IWbs
     Sub SetColumnFormula(ByVal columnNameOrUniqueIdentifier As String, ByVal formulaInEnglish As String, Optional ByVal useUniqueIdentifierInstead As Boolean = False)
     <Obsolete("Use Ixdaza.UserApi.Fields.IWbsField.Formatting property and then get ColumnPosition property instead." & vbCrLf & "This is a newer and more flexible API that was introduced in IXDAZA 7.18.655. Access the WBS fields via Ixdaza.UserApi.IEstimate.WbsFieldsRepository property.")>
     Function GetColumnPosition(ByVal columnNameOrUniqueIdentifier As String, Optional ByVal useUniqueIdentifierInstead As Boolean = False) As Integer
+    Function GetTaskByGuid(guid As String) As ITask
+    ''' <summary>
+    ''' Reads the task tree of the WBS again from the estimate.
+    ''' </summary>
+    Sub UpdateTaskTree()
 End Interface

@@ -4,4 +4,8 @@
 Public Enum LocationOfTotals
     TotalsOnTop
     TotalsBelowChapters
+    ' Names the user API implementation (014) uses for these values.
+    Visible = TotalsBelowChapters
+    NewLocation = TotalsBelowChapters
+    Collapsed = TotalsOnTop
 End Enum

@@ -18,4 +18,12 @@ Public Enum NativeSheetType
     List_Box = 13
     Names = 14
     Wbs = 15
+    ' Names the user API implementation (014) uses for these values.
+    MATERIAL = Material_Set_Of_Field
+    WORKFORCE = Workforce_Set_Of_Field
+    TIMEFRAMEM = Material_Time_Frame
+    TIMEFRAMEW = Workforce_Time_Frame
+    USERDEFINEDFIELDS = User_Defined_Fields
+    CUSTOMCOLUMNS = Custom_Columns
+    LIST = List_Box
 End Enum

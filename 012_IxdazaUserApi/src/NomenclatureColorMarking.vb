@@ -10,4 +10,13 @@ Public Enum NomenclatureColorMarking
     Orange = 5
     Purple = 6
     Red = 7
+    ' Names the user API implementation (014) uses for these values.
+    [None] = AllColors
+    Knowledge = Yellow
+    Volume = Green
+    TestCondition = Blue
+    Completion = Pink
+    Management = Orange
+    OptionalOption = Purple
+    MandatoryOption = Red
 End Enum

@@ -11,4 +11,14 @@ Public Enum PositionInNativeSheet
     TopOfOptionArea = 21
     BottomOfOptionArea = 22
     TotalOfOptionArea = 23
+    ' Names the user API implementation (014) uses for these values.
+    FirstHeader = 30
+    BeforeStartCoreEstimate = 31
+    StartCoreEstimate = 32
+    AfterStartCoreEstimate = 33
+    BeforeEndOverheadTask = 34
+    EndOverheadTask = 35
+    AfterEndOverheadTask = 36
+    BeforeEndOptionalArea = 37
+    EndOptionalArea = 38
 End Enum

@@ -5,4 +5,12 @@ Public Enum PositionInWbsBranch
     Auto
     Top
     Bottom
+    ' Names the user API implementation (014) uses for these values.
+    InTheHead = Auto
+    entireBranch = Auto
+    CurrentTaskOnly = Auto
+    CalculationRow = Top
+    TotalRow = Bottom
+    InTheRow = Bottom
+    InBoth = 3
 End Enum

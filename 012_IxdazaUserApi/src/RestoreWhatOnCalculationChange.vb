@@ -5,4 +5,7 @@ Public Enum RestoreWhatOnCalculationChange
     OverwriteOldFactors = 0
     RestoreOldFactors = 1
     RestoreOldFormulas = 2
+    ' Names the user API implementation (014) uses for these values.
+    RestoreTotals = RestoreOldFactors
+    ComputeAll = RestoreOldFormulas
 End Enum

@@ -5,4 +5,8 @@ Public Enum SharingUniqueFieldsSynchroMode
     ParentEstimate = 0
     ChildEstimate = 1
     ParentThenChildEstimate = 2
+    ' Names the user API implementation (014) uses for these values.
+    DoNotSynchronize = 3
+    Synchronize = 4
+    Alerts = 5
 End Enum

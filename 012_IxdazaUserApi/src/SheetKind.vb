@@ -5,4 +5,7 @@ Public Enum SheetKind
     Native = 0
     UserDefined = 1
     Free = 2
+    ' Names the user API implementation (014) uses for these values.
+    Custom = UserDefined
+    BuiltFromScratch = Free
 End Enum

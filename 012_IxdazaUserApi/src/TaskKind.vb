@@ -6,4 +6,8 @@ Public Enum TaskKind
     Branch
     Task
     Invalid
+    ' Names the user API implementation (014) uses for these values.
+    Minute = Task
+    Deleted = Invalid
+    Article = 4
 End Enum

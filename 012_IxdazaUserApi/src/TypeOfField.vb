@@ -5,4 +5,16 @@ Public Enum TypeOfField
     TypeText
     TypeNumeric
     TypeDateTime
+    ' Names the user API implementation (014) uses for these values.
+    TypeString = TypeText
+    TypeNumber = TypeNumeric
+    TypeDate = TypeDateTime
+    Text = TypeText
+    Numeric = TypeNumeric
+    Real = TypeNumeric
+    [Boolean] = 3
+    Unknown = 4
+    ' Management database columns (014 ManagementDatabaseTableColumn): a number column, and a column computed by a formula.
+    NumericValue = TypeNumeric
+    Formula = 5
 End Enum

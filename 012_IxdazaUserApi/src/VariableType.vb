@@ -5,4 +5,8 @@ Public Enum VariableType
     TypeString
     TypeNumeric
     TypeDate
+    ' Names the user API implementation (014) uses for these values.
+    CommentZone = TypeString
+    ValueZone = TypeNumeric
+    DateZone = TypeDate
 End Enum

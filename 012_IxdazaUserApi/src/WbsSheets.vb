@@ -7,4 +7,8 @@ Public Enum WbsSheets
     ''' Equals CondensedWbs Or ExpandedWbs (1 Or 2 = 3), so HasFlag works on combined values.
     ''' </summary>
     CondensedAndExpandedWbs = 3
+    ' Names the user API implementation (014) uses for these values.
+    SheetCondensed = CondensedWbs
+    SheetExpanded = ExpandedWbs
+    MinutesView = CondensedAndExpandedWbs
 End Enum

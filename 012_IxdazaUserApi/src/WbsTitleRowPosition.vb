@@ -6,4 +6,6 @@
 Public Enum WbsTitleRowPosition
     TitleRowOnTop = 0
     TitleRowAtBottom = 1
+    ' Names the user API implementation (014) uses for these values.
+    FirstRow = TitleRowOnTop
 End Enum

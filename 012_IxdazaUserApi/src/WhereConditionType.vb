@@ -7,4 +7,8 @@ Public Enum WhereConditionType
     StartsWith = 3
     EndsWith = 4
     Differs = 5
+    ' Names the user API implementation (014) uses for these values.
+    exactMatch = Equal
+    containsMatch = Contains
+    NotEqual = Differs
 End Enum

@@ -4,4 +4,8 @@ Public Enum WorkbookFileFormat
     ''' </summary>
     Excel8 = 0
     OpenXML = 1
+    ' Names the user API implementation (014) uses for these values.
+    Xls = Excel8
+    Xlsx = OpenXML
+    ExcelOOXML_XLSX = OpenXML
 End Enum

@@ -20,6 +20,10 @@ End Enum
 Public Enum GanttTaskDurationMode
     IsStatic
     IsFixedDuration
+    ' Names the user API implementation (014) uses for the other planner duration modes.
+    IsFixedUnits
+    IsFixedWork
+    IsHammock
 End Enum
 
 Public Enum GanttTaskRelationMode

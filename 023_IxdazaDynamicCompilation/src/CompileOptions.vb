@@ -21,4 +21,11 @@ Public Enum CompileOptions
     ''' equals 3, and HasFlag(Normal) is true for FixReferences.
     ''' </summary>
     Normal = FixReferences
+
+    ''' <summary>
+    ''' Names the macro owners (014) use when a macro's dll is rebuilt from its package (recompiling,
+    ''' converting to another file version): references fixed, errors not shown (the caller reports).
+    ''' </summary>
+    DllCreation = FixReferences Or SilentOnCompilerErrors
+    DllCreationCheckCompilation = FixReferences Or SilentOnCompilerErrors
 End Enum

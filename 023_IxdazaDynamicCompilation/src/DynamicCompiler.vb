@@ -281,6 +281,8 @@ Public Class DynamicCompiler
                 End If
 
                 NewParameters.GenerateInMemory = True
+                ' Warnings off: the callers take any entry of Errors as a failure (obsolete API members in legacy and generated code warn).
+                NewParameters.WarningLevel = 0
                 NewParameters.OutputAssembly = pathToDLL
 
 
@@ -536,6 +538,8 @@ Public Class DynamicCompiler
                 "/" & platformString & " "
 
             NewParameters.GenerateInMemory = True
+            ' Warnings off: the callers take any entry of Errors as a failure (obsolete API members in legacy and generated code warn).
+            NewParameters.WarningLevel = 0
 
             ' With an empty path no OutputAssembly is set and the assembly exists only in memory.
             If tempDLLFullPath <> "" Then NewParameters.OutputAssembly = tempDLLFullPath

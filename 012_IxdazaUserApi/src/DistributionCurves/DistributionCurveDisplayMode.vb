@@ -5,5 +5,8 @@ Public Enum DistributionCurveDisplayMode
     ''' </summary>
     Line = 0
     Curve = 1
+    ' Names the user API implementation (014) uses for these values.
+    Manual = Line
+    Visual = Curve
 End Enum
 End Namespace

@@ -8,5 +8,11 @@ Public Enum DistributionCurveType
     RelativePercent = 2
     MonthlyPercent = 3
     Peaks = 4
+    ' Names the user API implementation (014) uses for the kinds of curves of the estimate.
+    None = 5
+    PeaksDistributed = 6
+    PeaksPresence = 7
+    PeaksPercent = 8
+    Periods = 9
 End Enum
 End Namespace

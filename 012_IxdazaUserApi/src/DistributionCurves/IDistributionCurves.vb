@@ -14,5 +14,6 @@ Public Interface IDistributionCurves
     ''' </summary>
     Function GetCurveByMnemonic(mnemonic As String) As IDistributionCurve
 
+    Sub Refresh()
 End Interface
 End Namespace

@@ -74,5 +74,6 @@ Public Interface IWbsFieldsRepository
 
     Sub ImportWbsFieldsFromRepository(sourceRepository As IWbsFieldsRepository)
 
+    ReadOnly Property ReservedVirtualFields As IEnumerable(Of IWbsField)
 End Interface
 End Namespace

@@ -16,5 +16,6 @@ Public Interface IUserProfiles
 
     Function GetProfileByID(ByVal profileID As String) As IUserProfile
 
+    Sub Refresh()
 End Interface
 End Namespace

@@ -964,4 +964,20 @@ Namespace QDAPI
 
     End Class
 
+    ''' <summary>
+    ''' Opens the report designer on a new, blank report. When a data source file is given, the report
+    ''' gets it as its QDV database (an Excel database "QDV" whose sheet WBSData holds the data).
+    ''' </summary>
+    Public Class StimulsoftReportDesigner
+
+        Public Sub LaunchBlankReportDesigner(ByVal MyAPI As Common, ByVal DataSourcePath As String)
+            Dim report As New StiReport
+            If Not String.IsNullOrEmpty(DataSourcePath) Then
+                report.Dictionary.Databases.Add(New Stimulsoft.Report.Dictionary.StiExcelDatabase("QDV", DataSourcePath))
+            End If
+            report.Design()
+        End Sub
+
+    End Class
+
 End Namespace

@@ -55,6 +55,8 @@ Namespace QDAPI
         Public Allowed As Integer = 1
         Public AllowedDef As Integer = 1
         Public AllowedInBottom As Integer = 1
+        ''' <summary>1 when the field is shown in the bottom pane of the minutes.</summary>
+        Public VisibleInBottom As Integer = 1
         Public AllowedInHeadersAndWBS As Boolean
         Public ListBox As Integer
         Public ListBoxData As String = ""
@@ -79,6 +81,8 @@ Namespace QDAPI
         Public IsCurrencyField As Boolean
         Public IsUniqueField As Boolean
         Public ForArticles As Integer
+        ''' <summary>1 when the field is also a field of the sets (group databases), as ForArticles for the article databases.</summary>
+        Public ForSets As Integer
         Public ForNomsInsteadOfMins As Integer
         Public DontTakeWhileSortingNoms As Integer
         Public DifferentiatorForArticles As Boolean
@@ -122,6 +126,15 @@ Namespace QDAPI
             Me.AllowEntry = CInt(AllowEntry)
             Me.MyAPI = MyAPI
         End Sub
+
+        Public Property _AllowEntry As Integer
+            Get
+                Return AllowEntry
+            End Get
+            Set(value As Integer)
+                AllowEntry = value
+            End Set
+        End Property
 
         Public Property _ReservedForSystem As Boolean
             Get

@@ -106,6 +106,9 @@ Namespace QDAPI
                         Case Else : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldString
                     End Select
                     If cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldDouble Then cd.FieldSize = 8
+                    ' Costs and prices are amounts of money (in the currency of the estimate or of their set).
+                    cd.IsCurrencyField = cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldDouble AndAlso
+                        (cd.HardColumnName.Contains("Cost") OrElse cd.HardColumnName.Contains("Price") OrElse cd.HardColumnName = "TotalMaterial")
                     If cd.FromWhichTable <> FromWhichTableEnum.Minutes Then
                         cd.SetOfFields = cd.ColumnId.Substring(0, cd.ColumnId.IndexOf("_"c))
                         cd.SetOfFieldName = NativeSets(cd.SetOfFields)

@@ -229,6 +229,16 @@ Namespace QDAPI
 
 #Region "Versions of files"
 
+        ''' <summary>The version of the files this API writes (estimates, glossaries), as a whole number: 288 for 288.06.</summary>
+        Public Shared Function GetAPIVersion() As Integer
+            Return CInt(Math.Floor(Estimate.EstimateFileVersion))
+        End Function
+
+        ''' <summary>The full version of the files this API writes (288.06).</summary>
+        Public Shared Function GetFullAPIVersion() As Decimal
+            Return Estimate.EstimateFileVersion
+        End Function
+
         ''' <summary>Brings an estimate (or a glossary, which is an estimate file) to the tables of this version. True when done.</summary>
         Public Shared Function UpgradeEstimateOrGlossary(ByVal FileName As String) As Boolean
             If Not File.Exists(FileName) Then Return False

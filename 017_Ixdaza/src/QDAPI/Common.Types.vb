@@ -4,6 +4,11 @@ Namespace QDAPI
 
     Partial Public Class Common
 
+        ''' <summary>How a feature is shown (with the numbers of Estimate.EGantt: None = not shown).</summary>
+        Public Enum DisplayMode
+            [None] = 0
+        End Enum
+
         Public Enum Context
             RowsExpanded
             KbSn
@@ -412,6 +417,22 @@ Namespace QDAPI
             ProgressStatement
             TasksForbiddenNumber
             wContexteSS
+            FormClosed
+            BoQPartOfTotal
+            BoQPrice
+            BoQUnit
+            BoQRate
+            BoQAmount
+            BoQDescription
+            BoQAllInOfTask
+            BoQAllIn
+            BoQAllins
+            BoQTask
+            BoQTaskDefinition
+            BoQTaskFreeArea
+            BoQTaskStart
+            BoQTaskStartAccountView
+            BoQHeader
         End Enum
 
         Public Enum QDVView
@@ -717,8 +738,8 @@ Namespace QDAPI
             Public TabEstimate As Boolean
             Public FontName As String
             Public WordDocument As Boolean
-            Public BackColor As Color
-            Public ForeColor As Color
+            Public BackColor As System.Drawing.Color
+            Public ForeColor As System.Drawing.Color
             Public FontSize As Integer
             Public FromBase As Boolean
             Public FreezePanes As Boolean

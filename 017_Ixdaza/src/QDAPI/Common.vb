@@ -70,13 +70,13 @@ Namespace QDAPI
         Public Shared Property PreventEstimatesDowngradeOrUpgrade As Boolean
         Public Shared Property ProjectManagementDisabled As Boolean
 
-        ''' <summary>Raised while estimates are read in a loop (value 0 to 100).</summary>
-        Public Shared Event Progress(ByVal Value As Integer, ByVal Text As String)
+        ''' <summary>Raised while estimates are read in a loop (LoadingData with the file read), as Estimate.Progress is by one estimate.</summary>
+        Public Shared Event Progress(ByVal ProgressId As Estimate.ProgressEvents, ByVal Text As String)
         ''' <summary>Raised when an opened estimate uses fixed durations: the handler chooses the mode.</summary>
         Public Shared Event FixedDurationUsed(ByRef UseNewMode As Boolean)
 
-        Friend Shared Sub RaiseProgress(value As Integer, text As String)
-            RaiseEvent Progress(value, text)
+        Friend Shared Sub RaiseProgress(progressId As Estimate.ProgressEvents, text As String)
+            RaiseEvent Progress(progressId, text)
         End Sub
 
         Friend Shared Function AskFixedDurationMode() As Boolean
@@ -161,10 +161,15 @@ Namespace QDAPI
             Return Path.Combine(dir, usage.ToString() & ".log")
         End Function
 
-        ''' <summary>The file the error handlers append their reports to.</summary>
+        ''' <summary>The file the error handlers of the given usage of the API append their reports to (beside its log).</summary>
+        Public Shared Function GetErrorFileName(usage As Usage) As String
+            Return Path.Combine(Path.GetDirectoryName(GetLogFileName(usage)), usage.ToString() & "Errors.log")
+        End Function
+
+        ''' <summary>The file the error handlers of this usage of the API append their reports to.</summary>
         Public Shared ReadOnly Property ErrorFileName As String
             Get
-                Return GetLogFileName(Usage.NotSet).Replace("NotSet.log", "Errors.log")
+                Return GetErrorFileName(UsageOfAPI)
             End Get
         End Property
 

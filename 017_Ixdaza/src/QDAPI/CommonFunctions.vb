@@ -215,16 +215,29 @@ Namespace QDAPI
             Next
         End Sub
 
-        ''' <summary>The date formats offered to the user, in the notation of the current culture.</summary>
-        Public Shared Function GetDateTimeFormatsNative() As List(Of String)
+        ''' <summary>
+        ''' The date formats offered to the user, keyed by their number format of a spreadsheet cell (the
+        ''' format a date field stores), each with its .NET format of the current culture.
+        ''' </summary>
+        Public Shared Function GetDateTimeFormatsNative() As Dictionary(Of String, String)
             Dim dtf = CultureInfo.CurrentCulture.DateTimeFormat
-            Return New List(Of String) From {dtf.ShortDatePattern, dtf.LongDatePattern, dtf.ShortDatePattern & " " & dtf.ShortTimePattern,
-                                             dtf.ShortDatePattern & " " & dtf.LongTimePattern, dtf.ShortTimePattern, dtf.YearMonthPattern}
+            Dim result As New Dictionary(Of String, String)
+            For Each native In {dtf.ShortDatePattern, dtf.LongDatePattern, dtf.ShortDatePattern & " " & dtf.ShortTimePattern,
+                                dtf.ShortDatePattern & " " & dtf.LongTimePattern, dtf.ShortTimePattern, dtf.YearMonthPattern}
+                Dim excel = DateFormatNativeToExcel(native)
+                If Not result.ContainsKey(excel) Then result.Add(excel, native)
+            Next
+            Return result
         End Function
 
-        ''' <summary>The same formats as number formats of a spreadsheet cell.</summary>
-        Public Shared Function GetDateTimeFormatsForExcel() As List(Of String)
-            Return GetDateTimeFormatsNative().Select(Function(f) f.Replace("tt", "AM/PM")).ToList()
+        ''' <summary>The same formats (same keys), each with its number format of a spreadsheet cell.</summary>
+        Public Shared Function GetDateTimeFormatsForExcel() As Dictionary(Of String, String)
+            Return GetDateTimeFormatsNative().ToDictionary(Function(f) f.Key, Function(f) f.Key)
+        End Function
+
+        ''' <summary>A .NET date format as a cell number format: AM/PM for the designator, hours in one case, literal texts in double quotes.</summary>
+        Private Shared Function DateFormatNativeToExcel(ByVal native As String) As String
+            Return native.Replace("tt", "AM/PM").Replace("H", "h").Replace("'", """")
         End Function
 
         Private Shared Function SwapFormatSeparators(format As String, fromDecimal As String, fromGroup As String, toDecimal As String, toGroup As String) As String

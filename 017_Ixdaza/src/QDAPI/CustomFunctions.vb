@@ -142,6 +142,57 @@ Namespace QDAPI
         End Function
     End Class
 
+    ''' <summary>
+    ''' Amounts written in words with their currency and cents (NUM2WORDS of the Word documents):
+    ''' English, or French for a language code starting with "FR". With no currency the cents follow
+    ''' "point" / "virgule" as in the NUM2WORDS function of the workbooks.
+    ''' </summary>
+    Public Class ConvertNumToWords
+
+        Public Enum Gender
+            genMasculine = 0
+            genFeminine = 1
+            genNeuter = 2
+        End Enum
+
+        Public Function NumToText(ByVal Value As Double, ByVal LanguageCode As String, ByVal PluralCurrency As String, ByVal SingularCurrency As String,
+                                  ByVal GenderCurrency As Gender, ByVal PluralCents As String, ByVal SingularCents As String, ByVal GenderCents As Gender) As String
+            Dim french As Boolean = If(LanguageCode, "").Trim().ToUpperInvariant().StartsWith("FR")
+            Dim amount As Double = Math.Round(Math.Abs(Value), 2)
+            Dim whole As Long = CLng(Math.Truncate(amount))
+            Dim cents As Integer = CInt(Math.Round((amount - whole) * 100))
+            If cents >= 100 Then whole += 1 : cents = 0
+            Dim text As String
+            If If(SingularCurrency, "") = "" AndAlso If(PluralCurrency, "") = "" Then
+                text = Words(whole, french, Gender.genMasculine)
+                If cents > 0 Then text &= If(french, " virgule ", " point ") & Words(cents, french, Gender.genMasculine)
+            Else
+                text = Words(whole, french, GenderCurrency) & " " & UnitName(whole, french, SingularCurrency, PluralCurrency)
+                If cents > 0 AndAlso (If(SingularCents, "") <> "" OrElse If(PluralCents, "") <> "") Then
+                    text &= If(french, " et ", " and ") & Words(cents, french, GenderCents) & " " & UnitName(cents, french, SingularCents, PluralCents)
+                End If
+            End If
+            If Value < 0 AndAlso (whole > 0 OrElse cents > 0) Then text = If(french, "moins ", "minus ") & text
+            Return text
+        End Function
+
+        Private Shared Function Words(ByVal n As Long, ByVal french As Boolean, ByVal gender As Gender) As String
+            If Not french Then Return Num2Words.English(n)
+            Dim text As String = Num2Words.French(n)
+            ' "un" agrees with a feminine noun: une, vingt et une.
+            If gender = Gender.genFeminine AndAlso (text = "un" OrElse text.EndsWith(" un") OrElse text.EndsWith("-un")) Then text &= "e"
+            Return text
+        End Function
+
+        ''' <summary>The singular for one (for zero and one in French), the plural otherwise (the singular when no plural is given).</summary>
+        Private Shared Function UnitName(ByVal n As Long, ByVal french As Boolean, ByVal singular As String, ByVal plural As String) As String
+            Dim isSingular As Boolean = If(french, n < 2, n = 1)
+            If isSingular OrElse If(plural, "").Trim() = "" Then Return If(singular, "").Trim()
+            Return plural.Trim()
+        End Function
+
+    End Class
+
     ''' <summary>SPREADCASHONROW(amount, curve, period, periods [, first factor, last factor]): the part of an amount spread along a curve that falls in a period (1-based).</summary>
     Public Class SpreadCashOnRow
         Inherits QDVFunction

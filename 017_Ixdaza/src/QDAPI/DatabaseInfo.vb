@@ -24,6 +24,8 @@ Namespace QDAPI
         Public ReadOnly Property Psw As String = ""
         Public ReadOnly Property WindowsAuthentication As Boolean
         Public ReadOnly Property Proxy As String = ""
+        ''' <summary>For a remote database: the name of the database of articles or sets it holds ("All Articles.qdb"), "" for the whole.</summary>
+        Public ReadOnly Property FileName As String = ""
 
         Private Shared ReadOnly DatedName As New Regex("^(?<name>.*?)_(?<date>\d{8})(_v(?<version>\d+))?$", RegexOptions.IgnoreCase)
 
@@ -31,17 +33,18 @@ Namespace QDAPI
             Me.PathNo = PathNo
             Me.FullPath = If(FullPath, "")
             If IsRemotePath(Me.FullPath) Then
-                Dim m = Regex.Match(Me.FullPath, "^(?<provider>[^:]+)://(?<server>[^/]*)/(?<db>.*)$")
+                Dim m = Regex.Match(Me.FullPath, "^(?<provider>[^:]+)://(?<server>[^/]*)/(?<db>[^/]*)(/(?<file>.*))?$")
                 If m.Success Then
                     ProviderName = m.Groups("provider").Value
                     Server = m.Groups("server").Value
                     DatabaseName = m.Groups("db").Value
+                    FileName = m.Groups("file").Value
                 End If
             End If
         End Sub
 
         Public Sub New(ByVal ProviderName As String, ByVal Server As String, ByVal DatabaseName As String, ByVal UserName As String, ByVal EncryptedPassword As String,
-                       ByVal WindowsAuthentication As Boolean, Optional ByVal Proxy As String = "")
+                       ByVal WindowsAuthentication As Boolean, Optional ByVal FileName As String = "", Optional ByVal Proxy As String = "")
             Me.ProviderName = ProviderName
             Me.Server = Server
             Me.DatabaseName = DatabaseName
@@ -49,7 +52,8 @@ Namespace QDAPI
             Me.Psw = EncryptedPassword
             Me.WindowsAuthentication = WindowsAuthentication
             Me.Proxy = If(Proxy, "")
-            Me.FullPath = ProviderName & "://" & Server & "/" & DatabaseName
+            Me.FileName = If(FileName, "")
+            Me.FullPath = ProviderName & "://" & Server & "/" & DatabaseName & If(Me.FileName = "", "", "/" & Me.FileName)
         End Sub
 
         Public Shared Function IsRemotePath(ByVal FullPath As String) As Boolean
@@ -65,7 +69,7 @@ Namespace QDAPI
         ''' <summary>The name shown to the user: the file name without extension, or "database on server".</summary>
         Public ReadOnly Property FriendlyName As String
             Get
-                If RemotePath Then Return DatabaseName & " (" & Server & ")"
+                If RemotePath Then Return If(FileName = "", DatabaseName, Path.GetFileNameWithoutExtension(FileName)) & " (" & Server & ")"
                 Return Path.GetFileNameWithoutExtension(FullPath.TrimEnd("\"c, "/"c))
             End Get
         End Property

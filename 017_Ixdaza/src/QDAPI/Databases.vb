@@ -100,6 +100,69 @@ Namespace QDAPI
                 Return result
             End Function
 
+            ''' <summary>
+            ''' Fills a tree view with a classification tree: one node per code (Tag = the code, Text = its
+            ''' text in the language given, after the code unless HideCode); the parent of a code is the
+            ''' longest other code it starts with. With filters (wildcards * % ? _), only the codes or
+            ''' texts matching one of them are shown, with their parents. The expanded and selected
+            ''' nodes (known by their tag through GetTag) stay so.
+            ''' </summary>
+            Public Shared Sub LoadTree(ByVal ConMgr As ConnectionManager, ByVal TreeID As Integer, ByVal Tree As TreeView, ByVal GetTag As Func(Of TreeNode, String),
+                                       ByVal LanguageCode As String, ByVal HideCode As Boolean, Optional ByVal Filters As List(Of String) = Nothing)
+                Dim expanded As New HashSet(Of String)
+                Dim selected As String = Nothing
+                Dim remember As Action(Of TreeNodeCollection) = Nothing
+                remember = Sub(nodes As TreeNodeCollection)
+                               For Each n As TreeNode In nodes
+                                   If n.IsExpanded Then expanded.Add(GetTag(n))
+                                   remember(n.Nodes)
+                               Next
+                           End Sub
+                remember(Tree.Nodes)
+                If Tree.SelectedNode IsNot Nothing Then selected = GetTag(Tree.SelectedNode)
+
+                Dim items = GetTreeItems(ConMgr, TreeID).Where(Function(i) i.FamilyValue <> "").ToList()
+                Dim patterns = If(Filters, New List(Of String)).Where(Function(f) f.Trim() <> "").
+                    Select(Function(f) New Text.RegularExpressions.Regex("^" & Text.RegularExpressions.Regex.Escape(f.Trim()).Replace("\*", ".*").Replace("%", ".*").Replace("\?", ".").Replace("_", ".") & "$",
+                                                                         Text.RegularExpressions.RegexOptions.IgnoreCase)).ToList()
+                Dim textOf = Function(i As TreeTableItem) LocaliseUserSettingsAPI.GetLocalizedStringFromMultiLanguage(i.ShownNameFull, If(LanguageCode, ""), False)
+                Dim parentOf As New Dictionary(Of String, String)
+                Dim codes = items.Select(Function(i) i.FamilyValue).Distinct().OrderBy(Function(c) c, StringComparer.Ordinal).ToList()
+                For Each code In codes
+                    parentOf(code) = codes.Where(Function(o) o.Length < code.Length AndAlso code.StartsWith(o, StringComparison.Ordinal)).
+                                           OrderByDescending(Function(o) o.Length).FirstOrDefault()
+                Next
+                Dim shown As New HashSet(Of String)
+                For Each i In items
+                    If patterns.Count = 0 OrElse patterns.Any(Function(p) p.IsMatch(i.FamilyValue) OrElse p.IsMatch(textOf(i))) Then
+                        Dim code As String = i.FamilyValue
+                        While code IsNot Nothing AndAlso shown.Add(code)
+                            code = parentOf(code)
+                        End While
+                    End If
+                Next
+
+                Tree.BeginUpdate()
+                Try
+                    Tree.Nodes.Clear()
+                    Dim nodes As New Dictionary(Of String, TreeNode)
+                    For Each i In items.OrderBy(Function(x) x.FamilyValue, StringComparer.Ordinal)
+                        If Not shown.Contains(i.FamilyValue) OrElse nodes.ContainsKey(i.FamilyValue) Then Continue For
+                        Dim text As String = textOf(i)
+                        Dim node As New TreeNode(If(HideCode AndAlso text <> "", text, (i.FamilyValue & " " & text).Trim())) With {.Tag = i.FamilyValue, .Name = i.FamilyValue}
+                        Dim parent As String = parentOf(i.FamilyValue)
+                        If parent IsNot Nothing AndAlso nodes.ContainsKey(parent) Then nodes(parent).Nodes.Add(node) Else Tree.Nodes.Add(node)
+                        nodes(i.FamilyValue) = node
+                    Next
+                    For Each kvp In nodes
+                        If patterns.Count > 0 OrElse expanded.Contains(kvp.Key) Then kvp.Value.Expand()
+                    Next
+                    If selected IsNot Nothing AndAlso nodes.ContainsKey(selected) Then Tree.SelectedNode = nodes(selected)
+                Finally
+                    Tree.EndUpdate()
+                End Try
+            End Sub
+
         End Class
 
         Public ReadOnly Property QdvApi As Common

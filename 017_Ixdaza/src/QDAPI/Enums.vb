@@ -204,6 +204,24 @@ Namespace QDAPI
         Pink
     End Enum
 
+    ''' <summary>A bit of ColumnDefiner.AllowEntryDef: the field is entered in the WBS (the BoQ view) - 8 beside 1 minutes, 2 nomenclatures, 4 without propagation.</summary>
+    <Flags>
+    Public Enum FieldEntryType
+        BoqView = 8
+    End Enum
+
+    ''' <summary>
+    ''' The kinds of list of a field (ColumnDefiner.ListBox), numbered as the field manager writes them:
+    ''' 1 a plain list (ListBoxData), 2 to 5 the kinds of a kind sheet shown with their names.
+    ''' </summary>
+    Public Enum ListBoxType
+        Clb = 1
+        StructuredListKindsAndId = 2
+        StructuredListIdAndKinds = 3
+        StructuredListKindsId = 4
+        StructuredListKindsParentId = 5
+    End Enum
+
     Public Enum UseWhatEnum
         InRowDocument
         Personalized

@@ -426,6 +426,7 @@ Namespace QDAPI
             Blank
             Copy
             CollapsedAtLast
+            Insert = Inline
         End Enum
 
         Public Enum KindOfColumns
@@ -507,10 +508,8 @@ Namespace QDAPI
             Small
         End Enum
 
-        Public Enum PromptSynchroMode
-            NoPrompt
-            Prompt
-        End Enum
+        ''' <summary>Asks the user how the unique fields of a shared estimate are synchronised (called when the mode says so).</summary>
+        Public Delegate Function PromptSynchroMode() As ESynchroMode
 
         Public Enum UserInfoSelection
             AllLevels
@@ -575,25 +574,25 @@ Namespace QDAPI
             MINUTES
         End Enum
 
-        ''' <summary>How the price of a task is forced (same numbers as ForcedMode: both are stored in BOQForcedMode).</summary>
+        ''' <summary>How the price of a task is forced (same numbers as ForcedMode: both are stored in BOQForcedMode; 1 coefficient, 2 price).</summary>
         Public Enum ForcedModeKind
             DontForceAValue = 0
-            ForcedPrice = 1
-            ForcedCoefficient = 2
+            ForcedCoefficient = 1
+            ForcedPrice = 2
         End Enum
 
         ''' <summary>The same numbers as ForcedMode (037 names it so).</summary>
         Public Enum EForcedMode
             NotForced = 0
-            EnforceSellingPricePerUnitOrTaskSellingPrice = 1
-            ForcedPrice = 1
-            ForcedCoefficient = 2
+            ForcedCoefficient = 1
+            EnforceSellingPricePerUnitOrTaskSellingPrice = 2
+            ForcedPrice = 2
         End Enum
 
         Public Enum ForcedMode
             NotForced = 0
-            ForcedPrice = 1
-            ForcedCoefficient = 2
+            ForcedCoefficient = 1
+            ForcedPrice = 2
         End Enum
 
         ''' <summary>A time frame sheet of the overhead (TIMEFRAMEM/TIMEFRAMEW), as the calculation reads it.</summary>
@@ -785,6 +784,11 @@ Namespace QDAPI
                 ''' <summary>Where the row was read from (to tell the user): the sheet and its row.</summary>
                 Public SheetName As String = ""
                 Public RowIdx As Integer
+                ''' <summary>The font of the description of the imported row.</summary>
+                Public DescriptionFieldBold As Boolean
+                Public DescriptionFieldItalic As Boolean
+                Public DescriptionFieldUnderline As Boolean
+                Public DescriptionFieldStrikethrough As Boolean
             End Class
 
             Public Minutes As New List(Of ImportMinutesImg)

@@ -20,6 +20,9 @@ Namespace QDAPI
             MainWaitingBar = New APIWaitingBar(WaitingBar)
         End Sub
 
+        ''' <summary>The API the window of the estimate works with, given to the main window before it enables its ribbon.</summary>
+        Public Property MyAPI_for_web As Common
+
         Public ReadOnly Property GuiInterface As IGuiInterface
             Get
                 Return _Gui

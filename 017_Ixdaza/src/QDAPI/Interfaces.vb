@@ -95,10 +95,10 @@ Namespace QDAPI
         Function SaveEstimate(filename As String) As Boolean
         Function SelectMainView(View As String) As Common.ContextInfo
         Function SelectRange(Sheet As String, StartRow As Integer, StartColumn As Integer, EndRow As Integer, EndColumn As Integer) As Common.ContextInfo
-        Sub SetBackgroundColor(color As Color)
+        Sub SetBackgroundColor(color As System.Drawing.Color)
         Sub SetBorder(Border As String)
         Sub SetCompensationRow()
-        Sub SetForegroundColor(color As Color)
+        Sub SetForegroundColor(color As System.Drawing.Color)
         Sub SetHorizontalAlignment(Align As String)
         Sub SwitchView()
         Sub UnHideRows()
@@ -173,8 +173,8 @@ Namespace QDAPI
     Public Interface ImacrosMDIMenus
         ReadOnly Property IsActive As Boolean
         Sub CompleteListPrintMenu()
-        Sub FillBackColors(ByVal colors() As Color)
-        Sub FillForeColors(ByVal colors() As Color)
+        Sub FillBackColors(ByVal colors() As System.Drawing.Color)
+        Sub FillForeColors(ByVal colors() As System.Drawing.Color)
         Sub FillHideTotals(ByVal HideTotalsList As SortedList(Of String, Integer), ByVal selection As Integer)
         Sub FillNomenColor(ByVal ColorList As SortedList(Of String, Integer), ByVal selection As Integer)
         Sub FillNomenFilter(ByVal FilterList As SortedList(Of String, Integer), ByVal selection As Integer)

@@ -24,6 +24,8 @@ Namespace QDAPI
             Public NB_start As String
             ''' <summary>A text written before the number at this level.</summary>
             Public NB_Variable As String
+            ''' <summary>A text written after the number at this level.</summary>
+            Public NB_End As String
             ''' <summary>Letters and Roman figures in upper case.</summary>
             Public NB_Ucase As Boolean
             Public NB_Type As Type_NB
@@ -101,7 +103,7 @@ Namespace QDAPI
                 Case Else : text = value.ToString(CultureInfo.InvariantCulture)
             End Select
             If kind <> Type_NB.Numeric Then text = If(rule.NB_Ucase AndAlso Not rule.LowerCasing, text.ToUpperInvariant(), text.ToLowerInvariant())
-            Return If(rule.NB_Variable, "") & text
+            Return If(rule.NB_Variable, "") & text & If(rule.NB_End, "")
         End Function
 
         ''' <summary>The label of an item from the counters of its levels (counters(1) = its place at level 1...).</summary>
@@ -119,7 +121,7 @@ Namespace QDAPI
         Public Function ToStorageString() As String
             Return String.Join("|", NumberingArray.Select(Function(r) String.Join(";", {r.NB_Level.ToString(CultureInfo.InvariantCulture), Comments.Escape(If(r.NB_start, "")),
                 Comments.Escape(If(r.NB_Variable, "")), If(r.NB_Ucase, "1", "0"), CInt(r.NB_Type).ToString(CultureInfo.InvariantCulture),
-                r.NB_Pas.ToString(CultureInfo.InvariantCulture), Comments.Escape(If(r.Separator, "")), If(r.Alphanumeric, "1", "0"), If(r.LowerCasing, "1", "0")})))
+                r.NB_Pas.ToString(CultureInfo.InvariantCulture), Comments.Escape(If(r.Separator, "")), If(r.Alphanumeric, "1", "0"), If(r.LowerCasing, "1", "0"), Comments.Escape(If(r.NB_End, ""))})))
         End Function
 
         Public Shared Function FromStorageString(ByVal Text As String) As NumberingRules
@@ -130,7 +132,8 @@ Namespace QDAPI
                 Dim f = parts(i).Split(";"c)
                 If f.Length < 9 Then Continue For
                 result.NumberingArray(i) = New Rules With {.NB_Level = CInt(f(0)), .NB_start = Comments.Unescape(f(1)), .NB_Variable = Comments.Unescape(f(2)), .NB_Ucase = f(3) = "1",
-                                                           .NB_Type = CType(CInt(f(4)), Type_NB), .NB_Pas = CInt(f(5)), .Separator = Comments.Unescape(f(6)), .Alphanumeric = f(7) = "1", .LowerCasing = f(8) = "1"}
+                                                           .NB_Type = CType(CInt(f(4)), Type_NB), .NB_Pas = CInt(f(5)), .Separator = Comments.Unescape(f(6)), .Alphanumeric = f(7) = "1", .LowerCasing = f(8) = "1",
+                                                           .NB_End = If(f.Length > 9, Comments.Unescape(f(9)), "")}
             Next
             Return result
         End Function

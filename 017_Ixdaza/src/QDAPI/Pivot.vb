@@ -1,3 +1,4 @@
+Imports System.Runtime.Serialization
 Imports System.Data
 Imports System.IO
 Imports System.Runtime.Serialization.Formatters.Binary
@@ -36,6 +37,8 @@ Namespace QDAPI
             Public BackColor As Color = Color.Empty
             Public PositionOfField As Integer
             Public Currency As String = ""
+            ''' <summary>An amount of money (costs, prices): its name shows the currency.</summary>
+            <OptionalField> Public IsCurrencyField As Boolean
             Public TimeUnit As String = ""
             Public Period As EPeriod = EPeriod.Month
 
@@ -46,7 +49,7 @@ Namespace QDAPI
                 If name = "" Then name = FieldName
                 Dim setName = LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(SetOfFieldName, language)
                 If setName <> "" Then name = setName & " " & name
-                If Currency <> "" AndAlso IsSum Then name &= " (" & Currency & ")"
+                If Currency <> "" AndAlso IsCurrencyField Then name &= " (" & Currency & ")"
                 Return name.Replace("/", " ").Replace("  ", " ").Trim()
             End Function
 
@@ -90,6 +93,7 @@ Namespace QDAPI
                                           .PositionOfField = cd.PositionOfField, .Currency = currency, .TimeUnit = cd.UnitOfTheList, .Period = cd.Period}
             Dim align As Ixdaza.CommonApi.ColumnHalign
             If [Enum].TryParse(cd.HAlign.ToString(), align) Then fi.HAlign = align
+            fi.IsCurrencyField = cd.IsCurrencyField
             fi.IsSum = cd.NeedsSum OrElse cd.SumType = ColumnDefiner.ESumType.cumulativeSum OrElse cd.SumType = ColumnDefiner.ESumType.Sum
             fi.IsListOrKindId = cd.ListBox <> 0 OrElse cd.HardColumnName.EndsWith("KindID", StringComparison.OrdinalIgnoreCase)
             fi.Sum = fi.IsSum
@@ -181,14 +185,12 @@ Namespace QDAPI
             Else
                 sources.AddRange(EstimateFiles)
             End If
-            Dim n As Integer = 0
             For Each file In sources
-                n += 1
                 Dim es As Estimate = Estimate
                 Dim opened As Boolean = False
                 Try
                     If file IsNot Nothing Then
-                        RaiseProgress(CInt(100 * (n - 1) / sources.Count), file)
+                        RaiseProgress(Estimate.ProgressEvents.LoadingData, file)
                         es = OpenEstimate(file, True, "")
                         opened = True
                     End If
@@ -197,7 +199,6 @@ Namespace QDAPI
                     If opened AndAlso es IsNot Nothing Then es.CloseEstimate()
                 End Try
             Next
-            RaiseProgress(100, "")
             Return dt
         End Function
 

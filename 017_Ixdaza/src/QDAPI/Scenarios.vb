@@ -5,9 +5,9 @@ Namespace QDAPI
     ''' <summary>
     ''' The scenarios of quantities of an estimate: the scenarios workbook (blob "#SCENARIOS#" of the
     ''' estimate, or the workbook the scenarios window has open). Its first sheet: one row per WBS
-    ''' item from row 3 (column A its index), then, right of the WBS columns (from column AA), one
-    ''' column per scenario: row 2 the name of the scenario, row 3 the WBS column it feeds (the
-    ''' quantity when empty). A scenario is named "WBS COLUMN / SCENARIO" in upper case. The
+    ''' item from row index 3 (column A the guid of the item); from column AA, one column per
+    ''' scenario: row index 1 the heading (merged over the columns of its scenarios), row index 2 the
+    ''' name of the scenario. A scenario is named "HEADING / NAME" in upper case. The
     ''' pseudo-scenario "[CURRENT_QUANTITIES]" stands for the quantities of the estimate.
     ''' </summary>
     Public Class clScenarios
@@ -49,8 +49,8 @@ Namespace QDAPI
             _Workbook = Workbook
             If _Workbook Is Nothing AndAlso Estimate IsNot Nothing Then
                 Try
-                    Dim blob = Estimate.GetBlobFromEnviron("#SCENARIOS#", -1, False)
-                    If blob IsNot Nothing Then _Workbook = Factory.GetWorkbookSet().Workbooks.OpenFromMemory(Estimate.MyAPI.InflateByteArray(blob))
+                    Dim blob = Estimate.GetBlobFromEnviron("#SCENARIOS#", 0, False)
+                    If blob IsNot Nothing Then _Workbook = Factory.GetWorkbookSet().Workbooks.OpenFromMemory(blob)
                 Catch ex As Exception
                     Common.WriteToLog("Scenarios: " & ex.Message)
                 End Try
@@ -64,10 +64,10 @@ Namespace QDAPI
             If _Workbook Is Nothing Then Return result
             Dim ws = _Workbook.Worksheets(0)
             For c = FirstScenarioColumn To ws.UsedRange.Column + ws.UsedRange.ColumnCount - 1
-                Dim name = ws.Cells(1, c).Text.Trim()
+                Dim name = ws.Cells(2, c).Text.Trim()
                 If name = "" Then Continue For
-                Dim parent = ws.Cells(2, c).Text.Trim()
-                If parent = "" Then parent = "WBS_Quantity"
+                ' The heading of row 1 is merged over the columns of its scenarios.
+                Dim parent = ws.Cells(1, c).EntireMergeArea.Cells(0, 0).Text.Trim()
                 Dim id = (parent & " / " & name).ToUpperInvariant()
                 If Not result.ContainsKey(id) Then result(id) = New ScenarioInfo With {.Name = name, .ParentName = parent, .Column = c}
             Next
@@ -87,8 +87,16 @@ Namespace QDAPI
                 Return result
             End If
             Dim ws = _Workbook.Worksheets(0)
+            ' Column A holds the guid of the item of each row (the window of the scenarios writes it).
+            Dim hexOfGuid As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+            For Each row As System.Data.DataRow In _Estimate.GetDataTable("SELECT BoQGuid, BoQHexIndex FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQGuid <> ''",
+                                                                           Estimate.P("@Version", _Estimate.ProgressStatement)).Rows
+                hexOfGuid(CStr(row(0))) = CStr(row(1))
+            Next
             For r = FirstDataRow To ws.UsedRange.Row + ws.UsedRange.RowCount - 1
-                Dim hex = ws.Cells(r, 0).Text
+                Dim key = ws.Cells(r, 0).Text
+                Dim hex As String = Nothing
+                If Not hexOfGuid.TryGetValue(key, hex) Then hex = key
                 Dim v = ws.Cells(r, info.Column).Value
                 If hex.Length = 24 AndAlso v IsNot Nothing AndAlso IsNumeric(v) Then result(hex) = CDbl(v)
             Next

@@ -106,13 +106,28 @@ Namespace QDAPI
         Public Property GoToFieldHeight As Integer
         Public Property BoqFormulaEditorWidth As Integer
         Public Property BoqFormulaEditorHeight As Integer
+        ''' <summary>The recent documents of the backstage ("path" or "path;type"), the pinned ones and the pinned places.</summary>
+        Public Property RecentDocumentsList As New List(Of String)
+        Public Property RecentDocumentsPinList As New List(Of String)
+        Public Property RecentPlacesPinList As New List(Of String)
     End Class
 
     ''' <summary>The settings of the main module (folders, prompts, sizes of the dialogs, search).</summary>
     Public Class QDVSettingsMain
         Inherits QDVSettingsModule
 
-        Public Shared Property ELastReportType As Integer
+        ''' <summary>The kind of the last report made (numbered in the order of the ribbon).</summary>
+        Public Enum ELastReportType
+            WBS = 2
+            Nomen = 3
+            Nomenclatures = 3
+            WBS_MINUTES = 4
+            Minutes = 4
+            Overhead = 5
+            Pivot = 6
+            CallOff = 7
+            CallOffContract = 7
+        End Enum
 
         Public Property DirEstimates As String = ""
         Public Property DirColumnLayouts As String = ""
@@ -146,6 +161,18 @@ Namespace QDAPI
         Public Property GlossaryBoQRow As Integer
         Public Property SearchNTGroupsPattern As String = ""
         Public Property ProMoDomain As String = ""
+
+        ''' <summary>The view shown beside the WBS (the name of its control, "" for none) and whether it shows the overhead minute.</summary>
+        Public Property Secondview As String = ""
+        Public Property HatInSecondView As Boolean
+        ''' <summary>The positions of the splitters of the estimate window (-1 = not set yet).</summary>
+        Public Property ViewSplitterDistance As Integer
+        Public Property TreeviewSplitterDistanceBoQ As Integer = -1
+        Public Property TreeviewSplitterDistancePlanner As Integer = -1
+        Public Property TreeviewSplitterDistanceElse As Integer = -1
+        ''' <summary>The time the program was used, in seconds.</summary>
+        Public Property TimeUsed As Integer
+        Public Property DirConsolidatedEstimates As String = ""
 
         Public Property SearchLastText As String = ""
         Public Property SearchLastReplace As String = ""
@@ -311,6 +338,9 @@ Namespace QDAPI
             AutoFill_Reference = 66
             AutoFill_Extended = 67
             AutoFill_Description = 68
+            useTagsForRefInOutOnCurrent = AutoFill_Reference
+            useTagsForRefInMacros = AutoFill_Extended
+            useTagsForDescriInCols = AutoFill_Description
         End Enum
 
         Private ReadOnly _Flags As New HashSet(Of FL)
@@ -431,6 +461,8 @@ Namespace QDAPI
             clBoqCompensateImmediatelyInWBS = 62
             ''' <summary>The evaluated quantities are loaded in the detail.</summary>
             FL_CHARG_DET_QTE_EXEC = 63
+            CompensateWbsFactor = CompensateInWbs
+            CompensateQuantityFactor = CompensateInMinutes
         End Enum
 
         Private ReadOnly _Flags As New HashSet(Of FL)

@@ -272,9 +272,14 @@ Namespace QDAPI
         End Sub
 
         ''' <summary>The rights on a tab ("M" minutes, "B" WBS, "O" overheads, "N" nomenclatures, "R" reports...).</summary>
-        Public Function GetTabProfile(ByVal TabID As String, ByVal ForEditing As Boolean) As Profile
+        Public Function GetTabProfile(ByVal TabID As String, Optional ByVal ForEditing As Boolean = False) As Profile
             If Admin Then Return New Profile With {.TabID = TabID}
             Return Lookup(Key("T", TabID))
+        End Function
+
+        ''' <summary>Whether the tab is shown to this profile.</summary>
+        Public Function TabVisible(ByVal TabID As String) As Boolean
+            Return GetTabProfile(TabID).Visible
         End Function
 
         ''' <summary>The rights on a sheet of a tab, by its identifiers.</summary>

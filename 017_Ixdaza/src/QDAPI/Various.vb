@@ -42,18 +42,6 @@ Namespace QDAPI
         End Function
     End Class
 
-    Public Class clReportSettings
-        Public Enum ReportTypes
-            NotDefined
-            WBS
-            Minutes
-            Nomenclatures
-            Overhead
-            Pivot
-            CallOffContract
-        End Enum
-    End Class
-
     ''' <summary>A description of an estimate for the programs working on it (the converter): written as XML.</summary>
     <Serializable>
     Public Class EstimateDTO

@@ -86,9 +86,29 @@ Namespace QDAPI
         Public Property NumericID As Integer
         Public Property Kind As WbsFieldKind = WbsFieldKind.FreeField
         Public Property Mnemonic As String = ""
-        ''' <summary>The title of the column (a multi-language text, or a formula starting with "=").</summary>
-        Public Property FieldName As String = ""
-        Public Property SubHeader As String = ""
+        ''' <summary>
+        ''' The title of the column in the language of the user (or a formula starting with "="); setting
+        ''' it writes the text of that language into the multi-language title (FieldNameMultilingual).
+        ''' </summary>
+        Public Property FieldName As String
+            Get
+                Return _FieldNameMultilingual.GetText()
+            End Get
+            Set(value As String)
+                _FieldNameMultilingual.SetText(value)
+            End Set
+        End Property
+        ''' <summary>The second row of the title, as FieldName.</summary>
+        Public Property SubHeader As String
+            Get
+                Return _SubHeaderMultilingual.GetText()
+            End Get
+            Set(value As String)
+                _SubHeaderMultilingual.SetText(value)
+            End Set
+        End Property
+        Private ReadOnly _FieldNameMultilingual As New MultilingualText
+        Private ReadOnly _SubHeaderMultilingual As New MultilingualText
         Public Property Comment As String = ""
         Public Property DataType As WbsFieldDataType = WbsFieldDataType.Any
         Public Property HasFormula As Boolean
@@ -118,17 +138,33 @@ Namespace QDAPI
             End Get
         End Property
 
-        Public ReadOnly Property FieldNameMultilingual As String
+        ''' <summary>The title in every language (RawString "default{FR}texte{DE}Text").</summary>
+        Public ReadOnly Property FieldNameMultilingual As MultilingualText
             Get
-                Return LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(FieldName, LocaliseUserSettingsAPI.CurrentLanguage)
+                Return _FieldNameMultilingual
             End Get
         End Property
 
-        Public ReadOnly Property SubHeaderMultilingual As String
+        Public ReadOnly Property SubHeaderMultilingual As MultilingualText
             Get
-                Return LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(SubHeader, LocaliseUserSettingsAPI.CurrentLanguage)
+                Return _SubHeaderMultilingual
             End Get
         End Property
+
+        ''' <summary>A text in several languages kept in one string (see LocaliseUserSettingsAPI).</summary>
+        Public Class MultilingualText
+            Public Property RawString As String = ""
+
+            ''' <summary>The text in the language of the user (the default text when that language has none).</summary>
+            Public Function GetText() As String
+                Return LocaliseUserSettingsAPI.GetLocalizedStringFromMultiLanguage(RawString, LocaliseUserSettingsAPI.CurrentLanguage, False)
+            End Function
+
+            ''' <summary>Writes the text of the language of the user (the default text while there is none).</summary>
+            Public Sub SetText(ByVal Text As String)
+                RawString = LocaliseUserSettingsAPI.WriteLocalizedStringToMultiLanguage(If(Text, ""), If(RawString, ""), LocaliseUserSettingsAPI.CurrentLanguage, True)
+            End Sub
+        End Class
 
         ''' <summary>The name a formula uses for the field: "[Mnemonic]".</summary>
         Public ReadOnly Property GetMnemonicForFormulas As String
@@ -152,7 +188,7 @@ Namespace QDAPI
 
         Public ReadOnly Property SimpleName As String
             Get
-                Dim n As String = FieldNameMultilingual
+                Dim n As String = FieldName
                 Return If(n.StartsWith("="), Mnemonic, n)
             End Get
         End Property
@@ -201,7 +237,11 @@ Namespace QDAPI
             Dim sb As New Text.StringBuilder
             For Each p In GetType(WbsField).GetProperties()
                 If Not p.CanWrite OrElse p.PropertyType Is GetType(WbsFieldFormatting) OrElse p.PropertyType Is GetType(WbsFieldBreakdownInfo) Then Continue For
-                sb.Append(p.Name).Append("="c).Append(Comments.Escape(Convert.ToString(If(p.PropertyType.IsEnum, CObj(Convert.ToInt64(p.GetValue(Me))), p.GetValue(Me)), Globalization.CultureInfo.InvariantCulture))).Append(vbLf)
+                Dim value As Object = If(p.PropertyType.IsEnum, CObj(Convert.ToInt64(p.GetValue(Me))), p.GetValue(Me))
+                ' The titles are kept in every language.
+                If p.Name = NameOf(FieldName) Then value = FieldNameMultilingual.RawString
+                If p.Name = NameOf(SubHeader) Then value = SubHeaderMultilingual.RawString
+                sb.Append(p.Name).Append("="c).Append(Comments.Escape(Convert.ToString(value, Globalization.CultureInfo.InvariantCulture))).Append(vbLf)
             Next
             sb.Append("Breakdown=").Append(Comments.Escape(BreakdownInfo.ToStorageString())).Append(vbLf)
             If WithFormatting Then
@@ -227,6 +267,8 @@ Namespace QDAPI
                 Dim value As String = Comments.Unescape(line.Substring(eq + 1))
                 Select Case name
                     Case "Breakdown" : f.BreakdownInfo = WbsFieldBreakdownInfo.FromStorageString(value)
+                    Case "FieldName" : f.FieldNameMultilingual.RawString = value
+                    Case "SubHeader" : f.SubHeaderMultilingual.RawString = value
                     Case "ColumnPosition" : f.Formatting.ColumnPosition = Integer.Parse(value, inv)
                     Case "ColumnWidth" : f.Formatting.ColumnWidth = Double.Parse(value, inv)
                     Case "Header" : f.Formatting.Header = value
@@ -274,7 +316,7 @@ Namespace QDAPI
                 If Owner IsNot Nothing Then
                     child.NumericID = Owner.NumericID * 1000 + BreakdownByDiscreteValues.Count + 1
                     child.Mnemonic = Owner.Mnemonic & "_" & New String(If(Value, "").Select(Function(c) If(Char.IsLetterOrDigit(c), c, "_"c)).ToArray())
-                    child.FieldName = Owner.FieldName
+                    child.FieldNameMultilingual.RawString = Owner.FieldNameMultilingual.RawString
                     child.Formatting.ColumnWidth = Owner.Formatting.ColumnWidth
                     child.Formatting.ColumnPosition = Owner.Formatting.ColumnPosition + BreakdownByDiscreteValues.Count
                     child.ShowInTotals = Owner.ShowInTotals
@@ -378,6 +420,13 @@ Namespace QDAPI
 
         Private ReadOnly _Estimate As Estimate
         Private _Fields As Dictionary(Of Integer, WbsField)
+
+        ''' <summary>The estimate the fields belong to.</summary>
+        Friend ReadOnly Property OwnerEstimate As Estimate
+            Get
+                Return _Estimate
+            End Get
+        End Property
 
         Public ReadOnly Property Validator As WbsFieldValidator
         ''' <summary>True until the fields were read from the estimate.</summary>
@@ -587,7 +636,7 @@ Namespace QDAPI
         ''' <summary>Gives a field a title and sub header that no other field has (its mnemonic).</summary>
         Public Sub SetFieldDefaultNameAndSubheader(ByVal Field As WbsField, ByVal OtherFields As IEnumerable(Of WbsField), ByVal MultiLanguage As Boolean)
             If Field.FieldName = "" OrElse OtherFields.Any(Function(o) o IsNot Field AndAlso o.FieldName = Field.FieldName) Then Field.FieldName = Field.Mnemonic
-            If MultiLanguage Then Field.FieldName = LocaliseUserSettingsAPI.WriteLocalizedStringToMultiLanguage(Field.FieldName, "", "")
+            If MultiLanguage Then Field.FieldNameMultilingual.RawString = LocaliseUserSettingsAPI.WriteLocalizedStringToMultiLanguage(Field.FieldName, "", "")
         End Sub
 
         ''' <summary>The field a progress field refers to.</summary>
@@ -640,6 +689,49 @@ Namespace QDAPI
         Public Sub RepaintWbsWithChanges()
             If _Estimate._InterfaceFrmEstimate IsNot Nothing Then _Estimate._InterfaceFrmEstimate.RepaintCurrentView(False, False, True)
         End Sub
+
+        ''' <summary>What RepairIncorrectlyImportedFields found on a field: repaired, or to be mended by the user (RepairText tells what).</summary>
+        Public Class RepairedField
+            Public Property FieldNumericID As Integer
+            Public Property IsRepaired As Boolean
+            Public Property RepairText As String = ""
+        End Class
+
+        ''' <summary>
+        ''' Checks the fields read from the estimate as an import of an older file may have left them: a
+        ''' mnemonic another field already has is given a unique one (repaired and stored); a progress field
+        ''' pointing at no field and a breakdown of a field the minutes no longer have cannot be mended here
+        ''' (reported for the field manager). Returns one entry per field found.
+        ''' </summary>
+        Public Function RepairIncorrectlyImportedFields() As List(Of RepairedField)
+            Dim result As New List(Of RepairedField)
+            Dim all = GetAllFields().ToList()
+            Dim minuteFields = _Estimate.GetColumnDefinitionMap()
+            Dim seen As New HashSet(Of String)(all.Where(Function(f) f.IsNative).Select(Function(f) f.Mnemonic), StringComparer.OrdinalIgnoreCase)
+            For Each f In all.Where(Function(x) Not x.IsNative)
+                If Not seen.Add(f.Mnemonic) Then
+                    Dim old As String = f.Mnemonic
+                    f.Mnemonic = Validator.GenerateUniqueMnemonic(f, all)
+                    seen.Add(f.Mnemonic)
+                    UpdateField(f)
+                    result.Add(New RepairedField With {.FieldNumericID = f.NumericID, .IsRepaired = True,
+                                                       .RepairText = String.Format("The mnemonic {0} was used twice: the field {1} is now {2}.", old, f.NumericID, f.Mnemonic)})
+                    Continue For
+                End If
+                If (f.Kind = WbsFieldKind.ProgressFieldReference) AndAlso f.ProgressField <> "" AndAlso
+                   Not all.Any(Function(o) o.Mnemonic.Equals(f.ProgressField, StringComparison.OrdinalIgnoreCase)) Then
+                    result.Add(New RepairedField With {.FieldNumericID = f.NumericID,
+                                                       .RepairText = String.Format("The progress field {0} refers to {1}, which no WBS field is.", f.Mnemonic, f.ProgressField)})
+                    Continue For
+                End If
+                Dim main As String = If(f.BreakdownInfo?.MasterBreakdown?.BreakdownMainField, "")
+                If main <> "" AndAlso Not minuteFields.ContainsKey(main) AndAlso Not main.Equals(ColumnId.GroupSellingTotalPrice, StringComparison.OrdinalIgnoreCase) Then
+                    result.Add(New RepairedField With {.FieldNumericID = f.NumericID,
+                                                       .RepairText = String.Format("The field {0} breaks down {1}, which the minutes no longer have.", f.Mnemonic, main)})
+                End If
+            Next
+            Return result
+        End Function
 
         ''' <summary>Copies the user fields of another estimate's repository (fields of the same mnemonic are replaced).</summary>
         Public Sub ImportWbsFieldsFromRepository(ByVal Source As WbsFieldsRepository)
@@ -817,31 +909,86 @@ Namespace QDAPI
             Return candidate
         End Function
 
-        ''' <summary>The numeric fields a breakdown may split.</summary>
-        Public Function GetValidBreakdownMainFields() As List(Of String)
-            Return _Repository.GetAllFields().Where(Function(f) f.DataType = WbsFieldDataType.Numeric).Select(Function(f) f.Mnemonic).ToList()
+        ''' <summary>The numeric fields of the minutes a breakdown may sum, keyed by their ColumnID; GroupSellingTotalPrice (the selling price of the groups) shares the definition of LineSellingTotalPrice.</summary>
+        Public Function GetValidBreakdownMainFields() As Dictionary(Of String, ColumnDefiner)
+            Dim result As New Dictionary(Of String, ColumnDefiner)
+            Dim map = _Repository.OwnerEstimate.GetColumnDefinitionMap()
+            For Each kvp In map
+                If Not kvp.Value.ReservedForSystem AndAlso IsNumberFormat(kvp.Value.FieldFormat) Then result(kvp.Key) = kvp.Value
+            Next
+            If map.ContainsKey(ColumnId.LineSellingTotalPrice) Then result(ColumnId.GroupSellingTotalPrice) = map(ColumnId.LineSellingTotalPrice)
+            Return result
         End Function
 
-        ''' <summary>The text fields a breakdown may split by.</summary>
-        Public Function GetValidBreakdownByFields() As List(Of String)
-            Return _Repository.GetAllFields().Where(Function(f) f.DataType = WbsFieldDataType.Text OrElse f.DataType = WbsFieldDataType.Any).Select(Function(f) f.Mnemonic).ToList()
+        ''' <summary>
+        ''' The text fields of the minutes a breakdown may split by, keyed by their ColumnID; a field holding
+        ''' a currency code is offered twice, the second time as "ColumnID#" (the amounts kept in their own currency).
+        ''' </summary>
+        Public Function GetValidBreakdownByFields() As Dictionary(Of String, ColumnDefiner)
+            Dim result As New Dictionary(Of String, ColumnDefiner)
+            For Each kvp In _Repository.OwnerEstimate.GetColumnDefinitionMap()
+                If kvp.Value.ReservedForSystem OrElse Not IsTextFormat(kvp.Value.FieldFormat) Then Continue For
+                result(kvp.Key) = kvp.Value
+                If kvp.Value.HardColumnName.StartsWith("Currency", StringComparison.OrdinalIgnoreCase) Then result(kvp.Key & "#") = kvp.Value
+            Next
+            Return result
         End Function
 
-        Public Function IsAllowedBreakdownByField(ByVal Mnemonic As String) As Boolean
-            Return GetValidBreakdownByFields().Contains(Mnemonic, StringComparer.OrdinalIgnoreCase)
+        ''' <summary>Whether a breakdown of this main field may be split by the values of another field (the fields of the minute rows; not the grouped selling price nor the fields of the WBS).</summary>
+        Public Function IsAllowedBreakdownByField(ByVal BreakdownMainField As String) As Boolean
+            Dim cd = MainFieldDefinition(BreakdownMainField)
+            If cd Is Nothing OrElse String.Equals(BreakdownMainField, ColumnId.GroupSellingTotalPrice, StringComparison.OrdinalIgnoreCase) Then Return False
+            Return Not IsFieldOfTheWbs(cd)
         End Function
 
-        ''' <summary>The values a breakdown-by field has in the estimate (its values in the WBS).</summary>
+        ''' <summary>The values a breakdown-by field has in the minutes of the loaded version (without the "#" of a currency field).</summary>
         Public Function GetValidDiscreteValuesForBreakdownByField(ByVal BreakdownByField As String) As IEnumerable(Of String)
-            Dim f = _Repository.GetFieldByMnemonic(BreakdownByField)
-            If f Is Nothing OrElse f.Formatting.ColumnPosition < 0 Then Return New List(Of String)
-            Return f.BreakdownInfo.MasterBreakdown?.GetDiscreteValues()
+            Dim result As New List(Of String)
+            Dim id As String = If(BreakdownByField, "").TrimEnd("#"c)
+            If id = "" Then Return result
+            Dim es = _Repository.OwnerEstimate
+            Dim columns As New Dictionary(Of String, Integer) From {{id, 0}}
+            Const ViewName As String = "WbsBreakdownValues"
+            Try
+                es.CreateMinutesView(CType(0, Estimate.ViewType), columns, ViewName)
+                Dim table = es.GetDataTable("SELECT DISTINCT [" & id.Replace("]", "]]") & "] AS V FROM temp." & ViewName &
+                                            " WHERE ProgressStatementItBelongs = @Version AND LineNumber > 0", Estimate.P("@Version", es.ProgressStatement))
+                For Each row As DataRow In table.Rows
+                    Dim text = If(IsDBNull(row("V")), "", Convert.ToString(row("V"), Globalization.CultureInfo.CurrentCulture)).Trim()
+                    If text <> "" AndAlso Not result.Contains(text) Then result.Add(text)
+                Next
+            Finally
+                es.ExecSql("DROP VIEW IF EXISTS temp." & ViewName)
+            End Try
+            result.Sort(StringComparer.CurrentCultureIgnoreCase)
+            Return result
         End Function
 
-        ''' <summary>A unit field and totals may be shown together for numeric main fields only.</summary>
+        ''' <summary>A unit field and the quantity of the WBS may be used with main fields that are numbers of the minute rows.</summary>
         Public Function IsAllowedShowTotalsAndUseUnit(ByVal BreakdownMainField As String) As Boolean
-            Dim f = _Repository.GetFieldByMnemonic(BreakdownMainField)
-            Return f IsNot Nothing AndAlso f.DataType = WbsFieldDataType.Numeric
+            Dim cd = MainFieldDefinition(BreakdownMainField)
+            Return cd IsNot Nothing AndAlso IsNumberFormat(cd.FieldFormat) AndAlso Not IsFieldOfTheWbs(cd)
+        End Function
+
+        Private Function MainFieldDefinition(ByVal BreakdownMainField As String) As ColumnDefiner
+            Dim cd As ColumnDefiner = Nothing
+            If String.IsNullOrEmpty(BreakdownMainField) Then Return Nothing
+            GetValidBreakdownMainFields().TryGetValue(BreakdownMainField, cd)
+            Return cd
+        End Function
+
+        Private Shared Function IsFieldOfTheWbs(ByVal cd As ColumnDefiner) As Boolean
+            Return cd.WBSOrientedReturnField OrElse cd.ColumnId = "WBS_Level" OrElse cd.FromWhichTable = FromWhichTableEnum.WBSTable OrElse
+                   cd.FromWhichTable = FromWhichTableEnum.PSPTable OrElse cd.FromWhichTable = FromWhichTableEnum.BoQTableItself
+        End Function
+
+        Private Shared Function IsNumberFormat(ByVal Format As FieldFormat) As Boolean
+            Return Format = FieldFormat.FldDouble OrElse Format = FieldFormat.FldInteger OrElse Format = FieldFormat.yValue
+        End Function
+
+        Private Shared Function IsTextFormat(ByVal Format As FieldFormat) As Boolean
+            Return Format = FieldFormat.FldString OrElse Format = FieldFormat.FldLongText OrElse Format = FieldFormat.TypeNonValidatedString OrElse
+                   Format = FieldFormat.FREE_TEXT_LIST OrElse Format = FieldFormat.FREE_TEXT_WINDOW
         End Function
 
     End Class

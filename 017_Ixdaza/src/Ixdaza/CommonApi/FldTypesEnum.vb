@@ -57,9 +57,9 @@ Namespace Ixdaza.CommonApi
         TypeNonValidatedString = 12
         TypeDate = FldDate
         TypeNumeric = FldDouble
-        yUnformatted = 15
+        yUnformatted = FldString
         yLongText = FldLongText
-        yValue = 17
+        yValue = FldDouble
         yInteger = FldInteger
         yDate = FldDate
         yBoolean = FldBoolean
@@ -122,7 +122,7 @@ Namespace Ixdaza.CommonApi
         Tool = 72
         Material = 73
         ReadOnlyDecimal = 74
-        REAL = 75
+        REAL = FldDouble
         FORMULA = 76
         SET_LIST_SINGLESELECT = 77
         SET_LIST_MULTISELECT = 78
@@ -204,6 +204,15 @@ Namespace Ixdaza.CommonApi
         AttachmentField = 150
         FldInvisible = 151
         DataXML = 152
+        EString = FldString
+        ELongString = FldLongText
+        ENumber = FldDouble
+        EPrice = FldDouble
+        PercentageBetween0And1 = FldDouble
+        [Char] = 153
+        Clob = FldLongText
+        Denary = FldDouble
+        File_ = FldLongBinary
     End Enum
 
     ''' <summary>
@@ -450,33 +459,33 @@ Namespace Ixdaza.CommonApi
         BreakdownField
         ProgressFieldReference
         DistributionField
-        Builtin = 6
-        UserNumber = 7
-        UserText = 8
-        Progress = 9
+        Builtin = NativeField
+        UserNumber = FreeField
+        UserText = FreeField
+        Progress = ProgressFieldReference
         Formula = 10
         EdiText = 11
         FieldBasedOnOtherField = 12
-        User = 13
-        Hotspot = 14
+        User = FreeField
+        Hotspot = SpecialField
         Condensed = 15
         Financial = 16
         Quantitative = 17
         CalculatedField = 18
-        wfkBreakdown = 19
-        wfkSpecial = 20
-        UserField = 21
+        wfkBreakdown = BreakdownField
+        wfkSpecial = SpecialField
+        UserField = FreeField
         NativeBreakdownField = 22
-        ProgressField = 23
-        Breakdown = 24
-        BreakdownKind = 25
-        Free = 26
-        WbsKind = 27
+        ProgressField = ProgressFieldReference
+        Breakdown = BreakdownField
+        BreakdownKind = BreakdownField
+        Free = FreeField
+        WbsKind = NativeField
         ProgressCalculation = 28
         LinkToField = 29
         FromExpandedWbs = 30
-        Standard = 31
-        NamedHotspot = 32
+        Standard = NativeField
+        NamedHotspot = SpecialField
         Variable = 33
         ForSharedEstimateKind = 34
         ForSharedProgressEstimateKind = 35
@@ -485,6 +494,23 @@ Namespace Ixdaza.CommonApi
         Quest = 38
         Bool = 39
         Box = 40
+        NativeCol = NativeField
+        FreeCol = FreeField
+        MeasuringColumn = ProgressFieldReference
+    End Enum
+
+    ''' <summary>Where a WBS field is edited, with the bits of WbsFieldAllowedContext (the WBS tree, the minutes, the totals).</summary>
+    <Flags>
+    Public Enum EditContextEnum
+        FromDecompositionScreen = WbsFieldAllowedContext.Branches
+        FromDetailsScreen = WbsFieldAllowedContext.Minutes
+        FromNomenclature = WbsFieldAllowedContext.Totals
+    End Enum
+
+    ''' <summary>A bit of ColumnDefiner.AllowEntryDef: the default value of the field is shown (and taken) only where the column is empty.</summary>
+    <Flags>
+    Public Enum EntryCondition
+        EmptyColumn = 16
     End Enum
 
     ''' <summary>
