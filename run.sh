@@ -24,7 +24,8 @@ case "${1:-}" in
   test)
     build
     RUNNER="$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472" -name xunit.console.exe | head -1)"
-    xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none
+    # Microsoft.Build (macros with a project file) looks for an msbuild executable under mono
+    MSBUILD_EXE_PATH=/usr/lib/mono/4.5/xbuild.exe xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none
     ;;
   start)
     build
