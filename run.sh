@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Builds, tests and starts the program under Debian's mono.
 #   ./run.sh test    build the solution and run all tests
-#   ./run.sh start   build and start the program under Xvfb (or on $DISPLAY when one is set)
+#   ./run.sh start [file]   build and start the program under Xvfb (or on $DISPLAY when one is set)
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
@@ -29,8 +29,14 @@ case "${1:-}" in
     ;;
   start)
     build
-    echo "The executable (037_QuickDevis) does not compile yet: nothing to start." >&2
-    exit 1
+    shift
+    EXE=037_QuickDevis/start/bin/Debug/QuickDevis.exe
+    export MSBUILD_EXE_PATH=/usr/lib/mono/4.5/xbuild.exe
+    if [ -n "${DISPLAY:-}" ]; then
+      exec mono "$EXE" "$@"
+    else
+      exec xvfb-run -a -s "-screen 0 1600x1000x24" mono "$EXE" "$@"
+    fi
     ;;
   *)
     echo "usage: $0 test|start" >&2; exit 2 ;;

@@ -470,7 +470,7 @@ Partial Public Class MainForm
         Try
             ' The visual style state is captured before a PrintDocument is created and put back
             ' afterwards if it changed.
-            Dim visualstyle As Windows.Forms.VisualStyles.VisualStyleState = Application.VisualStyleState
+            Dim visualstyle As System.Windows.Forms.VisualStyles.VisualStyleState = Application.VisualStyleState
             Dim printDocument As New PrintDocument
             Dim defaultPrinter As String = printDocument.PrinterSettings.PrinterName ' Store the default printer
             If Application.VisualStyleState <> visualstyle Then Application.VisualStyleState = visualstyle 'Restore the previous state

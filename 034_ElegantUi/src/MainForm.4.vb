@@ -339,6 +339,7 @@ Partial Public Class MainForm
         Me.MyAPI.MainWaitingBar = Me.MainWaitingBar
         Me.MyAPI.Mainform = New QDAPI.clGuiWrapper(Me, Me.WaitingBar)
         Me.RecentDocuments = New RecentDocuments(Me.PinListRecentDocuments, Me.PinListRecentPlaces, AddressOf getRecentDocumentImage)
+        LoadRecentDocumentLists()
         ' Any other module value gets no tab or orb adaptation, so the current tab is whatever the
         ' designer left selected.
         Select Case Me.CurrentQDVModule

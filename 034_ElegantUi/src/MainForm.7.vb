@@ -186,13 +186,13 @@ Partial Public Class MainForm
             End Try
             ' Drops every runtime reference to the workbook so the Excel process can exit; Close
             ' and Quit are attempted first and their failures ignored.
-            Marshal.FinalReleaseComObject(_xlsWB)
+            If Marshal.IsComObject(_xlsWB) Then Marshal.FinalReleaseComObject(_xlsWB)
             _xlsWB = Nothing
             Try
                 xlsApp.Quit()
             Catch ex As Exception
             End Try
-            Marshal.FinalReleaseComObject(xlsApp)
+            If Marshal.IsComObject(xlsApp) Then Marshal.FinalReleaseComObject(xlsApp)
             xlsApp = Nothing
             ' Collects any other runtime wrappers still holding Excel.
             GC.Collect()
@@ -205,13 +205,13 @@ Partial Public Class MainForm
                 WordDoc.Close(False)
             Catch ex As Exception
             End Try
-            Marshal.FinalReleaseComObject(WordDoc)
+            If Marshal.IsComObject(WordDoc) Then Marshal.FinalReleaseComObject(WordDoc)
             _WordDoc = Nothing
             Try
                 WordApp.Quit()
             Catch ex As Exception
             End Try
-            Marshal.FinalReleaseComObject(WordApp)
+            If Marshal.IsComObject(WordApp) Then Marshal.FinalReleaseComObject(WordApp)
             WordApp = Nothing
             ' Collects any other runtime wrappers still holding Word.
             GC.Collect()

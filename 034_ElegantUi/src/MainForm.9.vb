@@ -472,8 +472,8 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Duplicate names are ignored. The list must exist before this is called. Only
-    ''' "ButtonOpenFavoriteDatabase" changes an icon, and only the large one.
+    ''' Duplicate names are ignored. Only "ButtonOpenFavoriteDatabase" changes an icon, and only
+    ''' the large one.
     ''' </summary>
     Public Sub AddToDisableList(ByVal ctrl As String) Implements QDAPI.IGuiInterface.AddToDisableList
         If Not AllwaysDisableControls.Contains(ctrl) Then AllwaysDisableControls.Add(ctrl)

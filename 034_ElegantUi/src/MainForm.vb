@@ -331,7 +331,7 @@ Partial Public Class MainForm
     Private LastViewIsMinutes As Boolean
     Private ShowShortcuts As Boolean
 
-    Private AllwaysDisableControls As List(Of String)
+    Private AllwaysDisableControls As New List(Of String)
 
     ''' <summary>
     ''' Friend members are visible to the whole assembly, so code outside this form can replace

@@ -133,7 +133,7 @@ Partial Public Class MainForm
 
                     ' The write time is taken after the last save made here, so a later, newer
                     ' time reflects edits made in Word.
-                    LastWriteTimeWord = New IO.FileInfo(FileName).LastWriteTime
+                    LastWriteTimeWord = New System.IO.FileInfo(FileName).LastWriteTime
 
                     ' Usage and column are stored so the edited file can be matched to its purpose
                     ' later.

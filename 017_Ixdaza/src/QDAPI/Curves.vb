@@ -10,13 +10,13 @@ Namespace QDAPI
 
         ''' <summary>
         ''' The distribution curves of the system: the first sheet of SystemCurves.xlsx in the folder
-        ''' of the program (a workbook with no curve when there is none). From row 4 one curve per
-        ''' row: A mnemonic, B name, C "CURVE"/"LINE", D owner, E type (TypeOfRepartitionCurve
-        ''' name), from column AK (36) the x/y pairs of its points.
+        ''' of the program (without that file, a workbook holding the linear curve only). From row 4
+        ''' one curve per row: A mnemonic, B name, C "CURVE"/"LINE", D owner, E type
+        ''' (TypeOfRepartitionCurve name), from column AK (36) the x/y pairs of its points, -1 after the last.
         ''' </summary>
         Public Shared Property WorkbookForSystemCurves As IWorkbook
             Get
-                If _WorkbookForSystemCurves Is Nothing Then _WorkbookForSystemCurves = OpenCurvesWorkbook(Path.Combine(Path.GetDirectoryName(GetQdvApplicationExecutablePath()), "SystemCurves.xlsx"))
+                If _WorkbookForSystemCurves Is Nothing Then _WorkbookForSystemCurves = OpenCurvesWorkbook(Path.Combine(Path.GetDirectoryName(GetQdvApplicationExecutablePath()), "SystemCurves.xlsx"), True)
                 Return _WorkbookForSystemCurves
             End Get
             Set(value As IWorkbook)
@@ -27,7 +27,7 @@ Namespace QDAPI
         ''' <summary>The distribution curves of the user (CustomCurves.xlsx in the user folder), same layout.</summary>
         Public Shared Property WorkbookForCustomCurves As IWorkbook
             Get
-                If _WorkbookForCustomCurves Is Nothing Then _WorkbookForCustomCurves = OpenCurvesWorkbook(Path.Combine(SingleAPI().GetUserPath(), "CustomCurves.xlsx"))
+                If _WorkbookForCustomCurves Is Nothing Then _WorkbookForCustomCurves = OpenCurvesWorkbook(Path.Combine(SingleAPI().GetUserPath(), "CustomCurves.xlsx"), False)
                 Return _WorkbookForCustomCurves
             End Get
             Set(value As IWorkbook)
@@ -35,7 +35,7 @@ Namespace QDAPI
             End Set
         End Property
 
-        Private Shared Function OpenCurvesWorkbook(fileName As String) As IWorkbook
+        Private Shared Function OpenCurvesWorkbook(fileName As String, withLinearCurve As Boolean) As IWorkbook
             Try
                 If File.Exists(fileName) Then Return Factory.GetWorkbook(fileName)
             Catch ex As Exception
@@ -48,6 +48,18 @@ Namespace QDAPI
             ws.Cells(2, 2).Value = "Line"
             ws.Cells(2, 3).Value = "Owner"
             ws.Cells(2, 4).Value = "Type"
+            If withLinearCurve Then
+                ' The straight line from (0, 0) to (100, 100): the curve every estimate has.
+                ws.Cells(3, 0).Value = "LINEAR"
+                ws.Cells(3, 1).Value = "Linear"
+                ws.Cells(3, 2).Value = "LINE"
+                ws.Cells(3, 4).Value = "PointsCurve"
+                ws.Cells(3, 36).Value = 0
+                ws.Cells(3, 37).Value = 0
+                ws.Cells(3, 38).Value = 100
+                ws.Cells(3, 39).Value = 100
+                ws.Cells(3, 40, 3, 145).Value = -1
+            End If
             Return wb
         End Function
 
@@ -148,6 +160,7 @@ Namespace QDAPI
             For row = 3 To last
                 Dim mnemonic = ws.Cells(row, 0).Text.Trim()
                 If mnemonic = "" Then Continue For
+                If curves.Any(Function(x) x.CurveMnemonic.Equals(prefix & mnemonic, StringComparison.OrdinalIgnoreCase)) Then Continue For
                 Dim c As New CurveDefinition With {.CurveMnemonic = prefix & mnemonic, .CurveFullName = ws.Cells(row, 1).Text,
                                                    .CurveType = If(ws.Cells(row, 2).Text = "LINE", 0, 1), .CurveOwner = ws.Cells(row, 3).Text}
                 If c.CurveFullName = "" Then c.CurveFullName = mnemonic
@@ -155,13 +168,15 @@ Namespace QDAPI
                 For col = 36 To 144 Step 2
                     Dim x = NumberAt(ws, row, col)
                     Dim y = NumberAt(ws, row, col + 1)
-                    If x.HasValue Then points.Add({x.Value, If(y, 0)})
+                    ' The columns after the last pair hold -1.
+                    If x.HasValue AndAlso x.Value >= 0 AndAlso If(y, 0) >= 0 Then points.Add({x.Value, If(y, 0)})
                 Next
-                Select Case ws.Cells(row, 4).Text
-                    Case TypeOfRepartitionCurve.PointsCurve.ToString() : c.CurveMode = TypeOfRepartitionCurve.PointsCurve
-                    Case TypeOfRepartitionCurve.RelativePercentCurve.ToString() : c.CurveMode = TypeOfRepartitionCurve.RelativePercentCurve
-                    Case TypeOfRepartitionCurve.MonthlyPercentRepartitionCurve.ToString() : c.CurveMode = TypeOfRepartitionCurve.MonthlyPercentRepartitionCurve
-                    Case TypeOfRepartitionCurve.PeaksCurve.ToString() : c.CurveMode = TypeOfRepartitionCurve.PeaksCurve
+                ' The type is written by its name (the enum has other names for the same kinds).
+                Dim mode As TypeOfRepartitionCurve
+                If Not [Enum].TryParse(ws.Cells(row, 4).Text.Trim(), True, mode) Then mode = TypeOfRepartitionCurve.GraphicCurve
+                Select Case mode
+                    Case TypeOfRepartitionCurve.PointsCurve, TypeOfRepartitionCurve.RelativePercentCurve, TypeOfRepartitionCurve.MonthlyPercentRepartitionCurve, TypeOfRepartitionCurve.PeaksCurve
+                        c.CurveMode = mode
                     Case Else : c.CurveMode = TypeOfRepartitionCurve.GraphicCurve
                 End Select
                 If c.CurveMode = TypeOfRepartitionCurve.PeaksCurve Then

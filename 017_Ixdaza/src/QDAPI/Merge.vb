@@ -13,11 +13,13 @@ Namespace QDAPI.EstimateData
         ''' <summary>Every item of the WBS of the current version of an estimate, in the order of the screen.</summary>
         Public Shared Function ReadAll(ByVal Estimate As Estimate) As List(Of BoQRow)
             Dim result As New List(Of BoQRow)
-            For Each r As DataRow In Estimate.GetDataTable("SELECT BoQHexIndex, BoQIsAMinute, BoQLabel, BoQDataMemo FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQPosOnScreen >= 0 AND LENGTH(BoQHexIndex) = 24 ORDER BY BoQPosOnScreen, BoQHexIndex",
+            For Each r As DataRow In Estimate.GetDataTable("SELECT BoQHexIndex, BoQIsAMinute, BoQLabel, BoQDataMemo, BoQDescription FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQPosOnScreen >= 0 AND LENGTH(BoQHexIndex) = 24 ORDER BY BoQPosOnScreen, BoQHexIndex",
                                                           Estimate.P("@Version", Estimate.ProgressStatement)).Rows
                 Dim row As New BoQRow With {.BOQHexIndex = CStr(r(0)), .BOQIsAMinute = CInt(If(IsDBNull(r(1)), 0, r(1))) <> 0, .BOQLabel = CStr(If(IsDBNull(r(2)), "", r(2)))}
+                ' The description of the item; the first row of its memo when the column is empty.
+                row.BOQDescription = CStr(If(IsDBNull(r(4)), "", r(4)))
                 Dim memo = TryCast(r(3), Byte())
-                If memo IsNot Nothing Then
+                If row.BOQDescription = "" AndAlso memo IsNot Nothing Then
                     Try
                         Dim img = BlobManager.GetBoqTaskImage(memo)
                         If img IsNot Nothing AndAlso img.BoQTaskBuffer IsNot Nothing AndAlso img.BoQTaskBuffer.Length > 0 Then row.BOQDescription = img.BoQTaskBuffer(0).Description

@@ -75,7 +75,7 @@ Public Class WaitingBar
     ''' The bar is created only by the first process, and only when a main form was given. Any
     ''' exception stops every process.
     ''' </summary>
-    Public Sub StartProcess(ByVal name As String, Optional ByVal maxValue As Integer = 100, Optional ByVal autoProgress As Boolean = True, Optional ByVal stopRunningProcess As Boolean = False, Optional ByVal timeBeforeShowing As Integer = 5000)
+    Public Sub StartProcess(ByVal name As String, Optional ByVal maxValue As Integer = 100, Optional ByVal autoProgress As Boolean = True, Optional ByVal stopRunningProcess As Boolean = False, Optional ByVal timeBeforeShowing As Integer = 5000) Implements QDAPI.INotifyProgress.StartProcess
 
         Try
             If stopRunningProcess Then StopProcess()
@@ -126,7 +126,7 @@ Public Class WaitingBar
     ''' Popping the last entry, or calling this with an empty stack, ends in StopAllProcesses. That
     ''' hides the bar and restores the default cursor.
     ''' </summary>
-    Public Sub StopProcess()
+    Public Sub StopProcess() Implements QDAPI.INotifyProgress.StopProcess
         Try
 
 
@@ -158,7 +158,7 @@ Public Class WaitingBar
         End If
     End Sub
 
-    Public Sub StopAllProcesses()
+    Public Sub StopAllProcesses() Implements QDAPI.INotifyProgress.StopAllProcesses
 
         ' Exceptions are swallowed, so this can serve as the fallback in the other methods' Catch
         ' blocks. Open blocks are forgotten too.
