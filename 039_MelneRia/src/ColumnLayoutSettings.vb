@@ -1,7 +1,7 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Linq
-Imports QDV_GUI.Items
+Imports MelneRia.Items
 Imports System.Xml.Serialization
 Imports System.Windows.Forms
 Imports QDAPI

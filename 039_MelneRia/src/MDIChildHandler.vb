@@ -181,11 +181,11 @@ Public Class MDIChildHandler
         If mdiModeOn Then
             ' Children are hidden while the form is attached. They are then shown again in their
             ' earlier child-index order at their earlier locations.
-            CType(MainFormInstance, Control).SuspendLayout()
+            CType(MainFormInstance, System.Windows.Forms.Control).SuspendLayout()
             Dim IndexList As New SortedList(Of Integer, Form)
             Dim LocationList As New Dictionary(Of Form, Point)
             For Each MDIChild In MDIChildForms
-                IndexList.Add(CType(MainFormInstance, Control).Controls(5).Controls.GetChildIndex(MDIChild), MDIChild)
+                IndexList.Add(CType(MainFormInstance, System.Windows.Forms.Control).Controls(5).Controls.GetChildIndex(MDIChild), MDIChild)
                 LocationList.Add(MDIChild, MDIChild.Location)
             Next
 
@@ -204,7 +204,7 @@ Public Class MDIChildHandler
             PositionNewForm(frm)
             frm.Activate()
 
-            CType(MainFormInstance, Control).ResumeLayout()
+            CType(MainFormInstance, System.Windows.Forms.Control).ResumeLayout()
         Else
             ' Removed from the list before detaching. As an owned form it stays above the main
             ' form.

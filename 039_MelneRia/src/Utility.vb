@@ -79,7 +79,7 @@ Public Class Utility
         Dim dr As DbDataReader = Nothing
         Dim newcmds(2) As String
         Try
-            If conMgr.Provider <> LorsaTro.Data.EProvider.SQLiteNet Then
+            If conMgr.Provider <> LorsaTro.Data.EProvider.SQLite Then
                 newcmds(0) = cmdText
             Else
                 newcmds = cmdText.Split(CChar(";"))
@@ -96,7 +96,7 @@ Public Class Utility
 
             EndMeasurePerformance(perfID2, $"Reader row count({rowCount})", False)
 
-            If conMgr.Provider <> LorsaTro.Data.EProvider.SQLiteNet Then
+            If conMgr.Provider <> LorsaTro.Data.EProvider.SQLite Then
                 Dim perfId3 As Integer = StartMeasurePerformance()
                 dr.NextResult()
                 EndMeasurePerformance(perfId3, "Reader get data", True)
@@ -141,7 +141,7 @@ Public Class Utility
         rowCount = dt.Rows.Count
 
         ' ordering by in cmdText is not working with System.Data/SQLite
-        If conMgr.Provider = EProvider.SQLiteNet AndAlso rowCount > 1 Then
+        If conMgr.Provider = EProvider.SQLite AndAlso rowCount > 1 Then
             ' The lookup only matches a lower-case "order by". The text after it, skipping
             ' "order by " (9 characters), is handed to DataTable.Select as its sort
             ' expression, which re-sorts the rows in memory.

@@ -225,7 +225,7 @@ Partial Public Class WbsFieldManager
 
         ' Version 11 gets the legacy .xls format; every other value gets .xlsx. The file is then
         ' opened with whatever application is associated with that extension.
-        If MainForm.ExcelVersion = 11 Then
+        If Elegant.Ui.MainForm.ExcelVersion = 11 Then
             tmp = qdvApi.GetQdvTempFileName("xls", "QDVtemp_", True)
             wbView.ActiveWorkbook.SaveAs(tmp, SpreadsheetGear.FileFormat.Excel8)
         Else
@@ -430,7 +430,7 @@ Partial Public Class WbsFieldManager
 
         ' A ToolStripMenuItem is not a Control, so when the menu raises this event the form's own
         ' location positions the dialog.
-        Dim c As Control = TryCast(sender, Control)
+        Dim c As System.Windows.Forms.Control = TryCast(sender, System.Windows.Forms.Control)
         If c Is Nothing Then
             c = Me
         End If

@@ -347,7 +347,7 @@ Public Class WebForm
                     ClientConnection.Log("ShowDialog: " & Text)
                     With ClientConnection.GetClientConnectionFromCurrentThread
                         Callbacks = .Callbacks
-                        Callbacks.dispatchToCaller(action)
+                        Callbacks.dispatchToCaller.Invoke(action)
                         With .WorkQueuesConnection
                             .Add(DialogID.ToString, New WorkQueue(New System.Collections.Concurrent.ConcurrentQueue(Of WorkTask)))
                             ' Blocks this thread until the client posts to the queue registered
@@ -376,7 +376,7 @@ Public Class WebForm
             ' Sends the same action type with no data to close the form on the client, along with
             ' the dialog result.
             action.payload = New With {.name = Name, .data = Nothing, .result = DialogResult.ToString}
-            Callbacks.dispatchToCaller(action)
+            Callbacks.dispatchToCaller.Invoke(action)
             Return DialogResult
         Else
             If Owner Is Nothing Then
@@ -410,7 +410,7 @@ Public Class WebForm
             ClientConnection.Log("Show: " & Text)
             With ClientConnection.GetClientConnectionFromCurrentThread
                 With .Callbacks
-                    .dispatchToCaller(action)
+                    .dispatchToCaller.Invoke(action)
                 End With
             End With
             isVisible = True
@@ -449,7 +449,7 @@ Public Class WebForm
                     ClientConnection.Log("HandleEvent: " & Text)
                     With ClientConnection.GetClientConnectionFromCurrentThread
                         With .Callbacks
-                            .dispatchToCaller(action)
+                            .dispatchToCaller.Invoke(action)
                         End With
                     End With
                 End If
@@ -469,7 +469,7 @@ Public Class WebForm
                 ClientConnection.Log("Hide: " & Text)
                 With ClientConnection.GetClientConnectionFromCurrentThread
                     With .Callbacks
-                        .dispatchToCaller(action)
+                        .dispatchToCaller.Invoke(action)
                     End With
                 End With
                 isVisible = False

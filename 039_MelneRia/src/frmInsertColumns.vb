@@ -199,13 +199,12 @@ Public Class frmInsertColumns
                 Next
 
                 If columnIdToInsert.Count > 0 Then
-                    Success = _grid.ColumnsInsert(columnIdToInsert.Values.ToArray)
+                    _grid.ColumnsInsert(columnIdToInsert.Values.ToArray)
                 End If
             Else
-                If List.Count > 0 Then Success = _grid.ColumnsInsert(List.ToArray)
+                If List.Count > 0 Then _grid.ColumnsInsert(List.ToArray)
             End If
-            ' The dialog closes whether or not anything was inserted and whatever ColumnsInsert
-            ' returned.
+            ' The dialog closes whether or not anything was inserted.
             Close()
 
         Catch ex As Exception

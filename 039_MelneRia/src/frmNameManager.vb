@@ -138,7 +138,7 @@ Partial Public Class frmNameManager
                 Next
                 If Add Then Values.Add(key, GlobalVars(key).Value)
             Next
-        ElseIf Filters.Contains(namefilters.System) Then
+        ElseIf Filters IsNot Nothing AndAlso Filters.Contains(namefilters.System) Then
             If Not Values.ContainsKey("SYS_Lang_UI") Then Values.Add("SYS_Lang_UI", MyAPI.CommonSettings.UserInterfaceLanguageCode)
             If Not Values.ContainsKey("SYS_UserName") Then Values.Add("SYS_UserName", Environment.UserName)
         End If

@@ -344,7 +344,7 @@ Friend Class frmRebateEditor
                     ' is written with the invariant culture so a comma decimal separator never
                     ' reaches the SQL.
                     dt = cnxM.GetDataTable($"SELECT RebateCode, CASE WHEN UseDerogation=1 THEN DerogationRebate ELSE null END As DerogationRebate2, Rebate, RebateLabel, RebateComment, RowID " &
-                                           $"FROM Rebates WHERE ManufacturerCode = {DataUtility.SQLString(manufacturerCode)} AND Version = {rebatesVersion} AND Date = {cnxM.ToDbDateAsNumber(rebateDate).ToString(Globalization.CultureInfo.InvariantCulture)}", Nothing)
+                                           $"FROM Rebates WHERE ManufacturerCode = {DataUtility.SQLString(manufacturerCode)} AND Version = {rebatesVersion} AND Date = {cnxM.ToDbDateAsNumber(rebateDate).ToString(Globalization.CultureInfo.InvariantCulture)}")
                 End Using
 
                 ' Fills from row 1 down, under the header row. Column order must match

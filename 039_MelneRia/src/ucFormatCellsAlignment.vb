@@ -145,7 +145,7 @@ Public Partial Class ucFormatCellsAlignment
         Get
             ' 255 stands for the vertical-text toggle (lblVertText drawn inverted), not an angle.
             ' Otherwise the box value, from -90 to 90, is returned.
-            Return If(lblVertText.ForeColor = Drawing.Color.Black, nupDegrees.Value, 255)
+            Return If(lblVertText.ForeColor = System.Drawing.Color.Black, nupDegrees.Value, 255)
         End Get
         Set(value As Integer)
             ' Degrees go to 0 first. nupDegrees_ValueChanged only turns vertical text off for a
@@ -201,7 +201,7 @@ Public Partial Class ucFormatCellsAlignment
     Private Sub lblVertText_Click(sender As Object, e As EventArgs) Handles lblVertText.Click
         ' Vertical text and an angle rule each other out. Toggling sets the angle to 0, and any
         ' later nonzero angle turns the toggle off again.
-        InvertVertText(lblVertText.ForeColor = Drawing.Color.Black)
+        InvertVertText(lblVertText.ForeColor = System.Drawing.Color.Black)
         nupDegrees.Value = 0
     End Sub
 

@@ -13,7 +13,12 @@ namespace SpreadsheetGear.Internal
 
         public static ICell GetOrCreate(Worksheet ws, int row, int col)
         {
-            var r = ws.Sheet.GetRow(row) ?? ws.Sheet.CreateRow(row);
+            var r = ws.Sheet.GetRow(row);
+            if (r == null)
+            {
+                r = ws.Sheet.CreateRow(row);
+                if (row >= ws.HiddenRowsFrom) r.ZeroHeight = true;
+            }
             var cell = r.GetCell(col);
             if (cell == null)
             {
@@ -79,7 +84,8 @@ namespace SpreadsheetGear.Internal
             switch (value)
             {
                 case string s:
-                    if (s.Length > 1 && s[0] == '=') SetFormula(ws.Owner, cell, s.Substring(1));
+                    // A cell formatted as text ("@") keeps an entry starting with "=" as text.
+                    if (s.Length > 1 && s[0] == '=' && FormatModel.Read(ws.Owner, cell).NumberFormat != "@") SetFormula(ws.Owner, cell, s.Substring(1));
                     else cell.SetCellValue(s);
                     break;
                 case bool b: cell.SetCellValue(b); break;

@@ -273,12 +273,7 @@ namespace SpreadsheetGear.Internal
                     if (a.IsEntireColumns && !a.IsEntireRows)
                         for (int c = a.Col1; c <= a.Col2; c++) Ws.Sheet.SetColumnHidden(c, value);
                     else
-                        for (int r = a.Row1; r <= a.Row2; r++)
-                        {
-                            var row = Ws.Sheet.GetRow(r);
-                            if (row == null) { if (!value) continue; row = Ws.Sheet.CreateRow(r); }
-                            row.ZeroHeight = value;
-                        }
+                        Ws.SetRowsHidden(a.Row1, a.Row2, value);
                 }
                 Book.Touch();
             }

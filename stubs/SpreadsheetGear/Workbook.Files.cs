@@ -168,9 +168,12 @@ namespace SpreadsheetGear.Internal
             var into = new Workbook(Set, target, Name);
             while (target.NumberOfSheets > 0) target.RemoveSheetAt(0);
             var limits = target.SpreadsheetVersion;
+            // The sheets and then the names come first, so that formulas naming them can be copied.
+            var sheets = SheetList.Select(ws => target.CreateSheet(ws.Name)).ToList();
+            CopyNamesTo(target);
             foreach (var ws in SheetList)
             {
-                var sheet = target.CreateSheet(ws.Name);
+                var sheet = sheets[ws.Index];
                 var dst = into.Wrap(sheet);
                 int lastCol = Math.Min(limits.LastColumnIndex, ws.LastUsedColumn());
                 for (int c = 0; c <= lastCol; c++)
@@ -212,6 +215,12 @@ namespace SpreadsheetGear.Internal
                 string area = Book.GetPrintArea(ws.Index);
                 if (!string.IsNullOrEmpty(area)) { try { Ref.SplitSheet(area, out string rest); target.SetPrintArea(index, rest); } catch (Exception) { } }
             }
+            if (target.NumberOfSheets > 0) target.SetActiveSheet(Math.Min(Book.ActiveSheetIndex, target.NumberOfSheets - 1));
+            return target;
+        }
+
+        void CopyNamesTo(NPOI.SS.UserModel.IWorkbook target)
+        {
             foreach (var name in Book.GetAllNames())
             {
                 if (name.IsDeleted || name.NameName.StartsWith("_xlnm", StringComparison.OrdinalIgnoreCase)) continue;
@@ -224,8 +233,6 @@ namespace SpreadsheetGear.Internal
                 }
                 catch (Exception) { }
             }
-            if (target.NumberOfSheets > 0) target.SetActiveSheet(Math.Min(Book.ActiveSheetIndex, target.NumberOfSheets - 1));
-            return target;
         }
     }
 }

@@ -24,7 +24,34 @@ namespace SpreadsheetGear.Internal
         /// <summary>True when a row has a height of its own (NPOI's xlsx rows do not answer HasCustomHeight).</summary>
         internal static bool HasOwnHeight(IRow row) => row.Height != row.Sheet.DefaultRowHeight;
 
-        internal bool RowHidden(int row) => Sheet.GetRow(row)?.ZeroHeight ?? false;
+        /// <summary>Rows from this one down that have no row of their own are hidden (rows hidden down to the last row of the
+        /// sheet are kept as this mark, not as a million rows).</summary>
+        internal int HiddenRowsFrom = int.MaxValue;
+
+        internal bool RowHidden(int row) { var r = Sheet.GetRow(row); return r != null ? r.ZeroHeight : row >= HiddenRowsFrom; }
+
+        /// <summary>Hides or shows rows; a range reaching the last row of the sheet is kept as a mark past the rows that exist.</summary>
+        internal void SetRowsHidden(int row1, int row2, bool value)
+        {
+            int upTo = row2;
+            if (row2 >= Ref.MaxRow)
+            {
+                upTo = Math.Min(row2, Sheet.LastRowNum);
+                if (value) HiddenRowsFrom = Math.Min(HiddenRowsFrom, Math.Max(row1, upTo + 1));
+                else if (row1 <= HiddenRowsFrom) HiddenRowsFrom = int.MaxValue;
+            }
+            else if (!value && row1 <= HiddenRowsFrom && row2 >= HiddenRowsFrom) HiddenRowsFrom = row2 + 1;
+            for (int r = row1; r <= upTo; r++)
+            {
+                var row = Sheet.GetRow(r);
+                if (row == null)
+                {
+                    if (value == (r >= HiddenRowsFrom)) continue;
+                    row = Sheet.CreateRow(r);
+                }
+                row.ZeroHeight = value;
+            }
+        }
         internal bool ColumnHidden(int col) => Sheet.IsColumnHidden(col);
         internal double RowHeight(int row) => Sheet.GetRow(row)?.HeightInPoints ?? Sheet.DefaultRowHeightInPoints;
         internal double RowHeightShown(int row) => RowHidden(row) ? 0 : RowHeight(row);
@@ -168,6 +195,7 @@ namespace SpreadsheetGear.Internal
             ShapeList.Moving(this, true, at, count);
             AdjustFormulas(true, at, count, 0, int.MaxValue);
             int last = Sheet.LastRowNum;
+            if (HiddenRowsFrom != int.MaxValue && at <= HiddenRowsFrom) HiddenRowsFrom = Math.Max(at, HiddenRowsFrom + count);
             if (count > 0)
             {
                 for (int r = last; r >= at; r--) MoveRow(r, r + count);

@@ -15,6 +15,7 @@ namespace SpreadsheetGear.Windows.Forms
     public partial class WorkbookView : Control
     {
         IWorkbook workbook;
+        IWorkbookSet workbookSet;
         CommandManager commandManager;
         readonly VScrollBar vScroll = new VScrollBar();
         readonly HScrollBar hScroll = new HScrollBar();
@@ -51,31 +52,51 @@ namespace SpreadsheetGear.Windows.Forms
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public IWorkbook ActiveWorkbook
         {
-            get => workbook;
+            get
+            {
+                // Once the shown workbook is closed, the view shows the active workbook of its set
+                // (a workbook opened in the set afterwards).
+                if (workbookSet is WorkbookSet set && (workbook == null || (workbook is Internal.Workbook shown && !set.List.Contains(shown))))
+                {
+                    var active = set.ActiveWorkbook;
+                    if (active != workbook) Show(active);
+                }
+                return workbook;
+            }
             set
             {
-                if (workbook is Internal.Workbook old) old.SelectionChanged -= WorkbookSelectionChanged;
-                workbook = value;
-                if (workbook is Internal.Workbook wb) wb.SelectionChanged += WorkbookSelectionChanged;
-                commandManager = null;
-                shapeSelection = null;
-                UpdateScrollBars();
-                Invalidate();
+                Show(value);
+                if (value != null) workbookSet = value.WorkbookSet;
             }
         }
 
-        /// <summary>The set of the shown workbook; setting a set shows its active workbook.</summary>
+        void Show(IWorkbook value)
+        {
+            if (workbook is Internal.Workbook old) old.SelectionChanged -= WorkbookSelectionChanged;
+            workbook = value;
+            if (workbook is Internal.Workbook wb) wb.SelectionChanged += WorkbookSelectionChanged;
+            commandManager = null;
+            shapeSelection = null;
+            UpdateScrollBars();
+            Invalidate();
+        }
+
+        /// <summary>The set of the shown workbook; setting a set shows its active workbook. The set stays the view's set while it has no workbook.</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public IWorkbookSet ActiveWorkbookSet
         {
-            get => workbook?.WorkbookSet;
-            set => ActiveWorkbook = value?.ActiveWorkbook;
+            get => workbookSet ?? workbook?.WorkbookSet;
+            set
+            {
+                workbookSet = value;
+                Show(value?.ActiveWorkbook);
+            }
         }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public IWorksheet ActiveWorksheet
         {
-            get => workbook?.ActiveWorksheet;
+            get => ActiveWorkbook?.ActiveWorksheet;
             set => ActiveSheet = value;
         }
 
@@ -83,12 +104,12 @@ namespace SpreadsheetGear.Windows.Forms
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public ISheet ActiveSheet
         {
-            get => workbook?.ActiveSheet;
+            get => ActiveWorkbook?.ActiveSheet;
             set
             {
                 if (value == null || value == ActiveSheet) return;
                 EndEditIfEditing();
-                if (value.Workbook != workbook) ActiveWorkbook = value.Workbook;
+                if (value.Workbook != ActiveWorkbook) ActiveWorkbook = value.Workbook;
                 value.Select();
                 shapeSelection = null;
                 UpdateScrollBars();
@@ -100,7 +121,7 @@ namespace SpreadsheetGear.Windows.Forms
         public IWorksheetWindowInfo ActiveWorksheetWindowInfo => ActiveWorksheet?.WindowInfo;
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public IWorkbookWindowInfo ActiveWorkbookWindowInfo => workbook?.WindowInfo;
+        public IWorkbookWindowInfo ActiveWorkbookWindowInfo => ActiveWorkbook?.WindowInfo;
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public IRange RangeSelection
@@ -130,7 +151,7 @@ namespace SpreadsheetGear.Windows.Forms
         [Browsable(false)]
         public string WorkbookSetState
         {
-            get => workbook == null ? "" : Convert.ToBase64String(workbook.SaveToMemory(FileFormat.OpenXMLWorkbook));
+            get => ActiveWorkbook == null ? "" : Convert.ToBase64String(ActiveWorkbook.SaveToMemory(FileFormat.OpenXMLWorkbook));
             set
             {
                 var set = Factory.GetWorkbookSet();
@@ -147,7 +168,7 @@ namespace SpreadsheetGear.Windows.Forms
         public int ActiveTabIndex
         {
             get => ActiveSheet?.Index ?? -1;
-            set { if (workbook != null && value >= 0 && value < workbook.Sheets.Count) ActivateTab(workbook.Sheets[value]); }
+            set { if (ActiveWorkbook != null && value >= 0 && value < ActiveWorkbook.Sheets.Count) ActivateTab(ActiveWorkbook.Sheets[value]); }
         }
         [DefaultValue(true)] public bool AllowEditCommands { get; set; } = true;
         [DefaultValue(true)] public bool AllowWorkbookExplorer { get; set; } = true;
@@ -176,7 +197,7 @@ namespace SpreadsheetGear.Windows.Forms
 
         void RefreshIfChanged()
         {
-            var wb = workbook as Internal.Workbook;
+            var wb = ActiveWorkbook as Internal.Workbook;
             if (wb == null || updateDepth > 0 || wb.Set.UpdateDepth > 0) return;
             int version = wb.Version + (ActiveWorksheet?.Index ?? 0) * 7919;
             if (version == shownVersion) return;
