@@ -585,6 +585,12 @@ Partial Public Class MyWorkbookView
         Left = 3
         Right = 4
         Cell = 5
+        ' The names the estimate windows (part 037) use for the same places.
+        InCell = Cell
+        SelectedCell = Cell
+        InRange = Cell
+        BeforeRow = Above
+        InBottom = Below
     End Enum
 
     Public Delegate Function DropableDestination(ByVal data As System.Windows.Forms.IDataObject, ByVal selection As IRange, ByRef PositionToDrop As DropPosition) As Boolean

@@ -22,6 +22,20 @@ Public Class StructuredListBox
         MnemonicsAndNames
         NamesOnly
         NamesAndMnemonics
+        ' The names the estimate windows (part 037) use for the same shapes; a kind or ID is a
+        ' mnemonic. The WBS names follow the list box settings 2 to 5 as the others do.
+        OnlyID = MnemonicsOnly
+        KindID = MnemonicsOnly
+        KindsAndIDsAndParentIDs = MnemonicsOnly
+        IDAndName = MnemonicsAndNames
+        KindName = MnemonicsAndNames
+        KindsAndParentIDs = MnemonicsAndNames
+        NameAndID = NamesAndMnemonics
+        NameKind = NamesAndMnemonics
+        IDsAndKinds = NamesAndMnemonics
+        OnlyName = NamesOnly
+        Name = NamesOnly
+        KindsAndIDs = NamesOnly
     End Enum
     Private Sheet As IWorksheet
 

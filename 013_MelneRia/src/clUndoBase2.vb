@@ -100,7 +100,7 @@ Public Class clUndoBase2
     ''' raise the depth. An empty name still opens the database transaction but records no step,
     ''' so the matching commit stores nothing.
     ''' </summary>
-    Public Sub BeginTransaction(ByVal Name As String, Optional PositionInfo As PositionInfo = Nothing, Optional GlobalUndoRedo As Boolean = False)
+    Public Sub BeginTransaction(Optional ByVal Name As String = "", Optional PositionInfo As PositionInfo = Nothing, Optional GlobalUndoRedo As Boolean = False)
         If NestedTransactionDepth > 0 Then
             NestedTransactionDepth += 1
             Exit Sub

@@ -2,7 +2,7 @@ Option Strict On
 Imports QDAPI.clGlobalization
 Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views
-Imports Qdv.CommonAPi
+Imports Ixdaza.CommonApi
 Imports DevExpress.XtraPivotGrid
 Imports DevExpress.Data
 Imports DevExpress.Data.PivotGrid

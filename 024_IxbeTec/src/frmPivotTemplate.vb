@@ -119,7 +119,7 @@ Public Class frmPivotTemplate
     End Sub
 
     Private Sub btnInfo_MouseHover(sender As Object, e As EventArgs) Handles btnInfo.MouseHover
-        Dim Point As Drawing.Point
+        Dim Point As System.Drawing.Point
         ' Places the help label just left of the button, with a 3 pixel gap.
         Point.X = btnInfo.Location.X - lblText.Width - 3
         Point.Y = btnInfo.Location.Y
@@ -132,7 +132,7 @@ Public Class frmPivotTemplate
     End Sub
 
     Private Sub btnInfo2_MouseHover(sender As Object, e As EventArgs) Handles btnInfo2.MouseHover
-        Dim Point As Drawing.Point
+        Dim Point As System.Drawing.Point
         Point.X = btnInfo2.Location.X - lblText2.Width - 3
         Point.Y = btnInfo2.Location.Y
         lblText2.Location = Point
@@ -325,7 +325,7 @@ Public Class frmPivotTemplate
     End Sub
 
     Private Sub wbView_Click(sender As Object, e As EventArgs) Handles wbView.Click
-        Dim mp As Drawing.Point = wbView.PointToClient(System.Windows.Forms.Cursor.Position)
+        Dim mp As System.Drawing.Point = wbView.PointToClient(System.Windows.Forms.Cursor.Position)
         Dim curCell As IRange = wbView.LocationToRange(mp)
 
         ' Only clicks on the header row sort. While rows are being reloaded, clicks are ignored.

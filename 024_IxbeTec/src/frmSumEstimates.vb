@@ -136,7 +136,7 @@ Public Class frmSumEstimates
     Private Sub btnEditTemplate_Click(sender As Object, e As EventArgs) Handles btnEditTemplate.Click
         Dim templateDialog As New frmPivotTemplate(commonApi, Settings, cmbTemplate.Text)
 
-        If templateDialog.ShowDialog(Me) = Windows.Forms.DialogResult.OK And templateDialog.template <> "" Then
+        If templateDialog.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK And templateDialog.template <> "" Then
             AdaptTemplateCombo(templateDialog.template)
             LoadedFromFile = ""
         End If
@@ -146,7 +146,7 @@ Public Class frmSumEstimates
     Private Sub btnNewTemplate_Click(sender As Object, e As EventArgs) Handles btnNewTemplate.Click
         Dim templateDialog As New frmPivotTemplate(commonApi, Settings, "")
 
-        If templateDialog.ShowDialog(Me) = Windows.Forms.DialogResult.OK And templateDialog.template <> "" Then
+        If templateDialog.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK And templateDialog.template <> "" Then
             AdaptTemplateCombo(templateDialog.template)
             LoadedFromFile = ""
         End If
@@ -261,7 +261,7 @@ retry:
             piv = New frmPivotGrid(dt, cmbTemplate.Text, False, commonApi, Settings.DirPivotTemplates, commonApi.GetUserPath() & "RecentPivotTemplates.dat", Nothing)
 
             'If the result is DialogResult.Retry
-            If piv.ShowDialog(Me) = Windows.Forms.DialogResult.Retry Then
+            If piv.ShowDialog(Me) = System.Windows.Forms.DialogResult.Retry Then
                 Dim template As String = piv.WantedTemplate
                 Settings.DirPivotTemplates = piv.LastUsedTemplatePath
                 piv.Dispose()
@@ -301,7 +301,7 @@ retry:
 
             piv = New frmPivotGrid(dt, cmbTemplate.Text, True, commonApi, Settings.DirPivotTemplates, commonApi.GetUserPath() & "RecentPivotTemplates.dat", Nothing)
             'If the result is DialogResult.Retry
-            If piv.ShowDialog(Me) = Windows.Forms.DialogResult.Retry Then
+            If piv.ShowDialog(Me) = System.Windows.Forms.DialogResult.Retry Then
                 Dim template As String = piv.WantedTemplate
                 Settings.DirPivotTemplates = piv.LastUsedTemplatePath
                 piv.Dispose()

@@ -15,6 +15,12 @@ Public Class clShowHide
         Overhead
         OverheadReport
         Nomenclatures
+        ' The names the estimate windows (part 037) use for the same sheets: the overhead views
+        ' (their active sheet, all their sheets), the nomenclatures, the overhead reports.
+        ActiveSheet = Overhead
+        AllSheets = Overhead
+        Nomen = Nomenclatures
+        Report = OverheadReport
     End Enum
     Private m_wbView As MyWorkbookView
     Private m_estimate As Estimate

@@ -8,6 +8,12 @@ Public Class frmInsertColumns
     Public Enum InsertType
         UserFields
         SetOfFields
+        ' The names the estimate windows (part 037) use: each inserts columns of single fields.
+        Column = UserFields
+        Columns = UserFields
+        DefaultColumns = UserFields
+        ListOfKnownNames = UserFields
+        WithBreakdown = UserFields
     End Enum
 
     Private Enum Status

@@ -73,6 +73,9 @@ Public Class frmInsertDeleteCells
         CellsVertical = 1
         EntireRow = 2
         EntireColumn = 3
+        ' The names the estimate windows (part 037) use: cells shifted sideways.
+        SHIFT_RIGHT = CellsHorizontal
+        SHIFT_LEFT = CellsHorizontal
     End Enum
 
 

@@ -14,12 +14,22 @@ Partial Public Class frmSelectDatabase
         Favorite
         Prefix
         Settings
+        ' The names the estimate windows (part 037) use for the same tabs.
+        Alldatabases = Database
+        DatabasesPaths = Path
+        FavoriteDatabases = Favorite
+        SetPrefixDef = Prefix
     End Enum
 
     Public Enum EAllowedDatabaseTypes
         All
         Articles
         Groups
+        ' The names the estimate windows (part 037) use for the same choices.
+        ArticleBasesAndGroupBases = All
+        FreeGroupDatabase = All
+        Dbase = Articles
+        ONLY_QDB = Articles
     End Enum
 
     Private Enum ESelectedDatabaseType

@@ -13,6 +13,30 @@ Public Class frmSpecialColumn
         None = 0
         DescriptionLanguage = 1
         UnitLanguage = 2
+        ' The names the estimate windows (part 037) use for the same kinds of column.
+        Description = DescriptionLanguage
+        DescriptionColumn = DescriptionLanguage
+        BEDescription = DescriptionLanguage
+        DescriptionExtension = DescriptionLanguage
+        ColumnLanguage = DescriptionLanguage
+        Language = DescriptionLanguage
+        Languages = DescriptionLanguage
+        Unit = UnitLanguage
+        UnitColumn = UnitLanguage
+        BEUnit = UnitLanguage
+        UnitExtension = UnitLanguage
+        ' Other special columns the estimate windows know; GetSpecialColumnType does not give them.
+        FunctionColumn = 3
+        LetterColumn = 4
+        UsedByBottomUp = 5
+        UsedByCoeffSpread = 6
+        InputColumn = 7
+        InputColumnMass = 8
+        RoundedColumn = 9
+        ManualGroupNumber = 10
+        ColumnTotal = 11
+        ColumnNormalMinutes = 12
+        ColumnAlternateMinutes = 13
     End Enum
     Public Sub New(ByVal Location As Point)
         Me.New(Location, False)

@@ -15,6 +15,12 @@ Public Partial Class ucFormatCellsAlignment
         TextDirection = 32 '	Indicates the text direction.
         Orientation = 64
         All = HorizontalAlignment Or VerticalAlignment Or WrapText Or ShrinkToFit Or MergeCells Or TextDirection Or Orientation
+        ' The names the estimate windows (part 037) use.
+        Alignment = HorizontalAlignment Or VerticalAlignment
+        Alignement = Alignment
+        NotAllowed = All
+        RowHeight = 128 ' The row height, which this control does not offer.
+        General = 256 ' The general settings of a sheet, which this control does not offer.
     End Enum
 
     ''' <summary>

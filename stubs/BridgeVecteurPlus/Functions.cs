@@ -28,6 +28,25 @@ namespace BridgeVecteurPlus
             return -1;
         }
 
+        /// <summary>
+        /// Lets the user choose a project of the service and gives its identifier (with whether the
+        /// signing in was refused and whether every WBS part is a minute). Without a reachable
+        /// service the user is told so and no project ("") is given.
+        /// </summary>
+        public static string GetProjectIdentifier(ref bool credentialInvalid, ref bool allWbsPartsAreMinutes)
+        {
+            credentialInvalid = false;
+            allWbsPartsAreMinutes = false;
+            MessageBox.Show(Unreachable, "Partner service", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+            return "";
+        }
+
+        /// <summary>Downloads the price file of a project into the working directory; the service is unreachable, so it throws.</summary>
+        public static string GetQdvFile(string apiUrl, string projectId, string connectionString, string workingDirectory)
+        {
+            throw new WebException(Unreachable + " (" + apiUrl + ")", WebExceptionStatus.ConnectFailure);
+        }
+
         /// <summary>Uploads a price file; the service is unreachable, so it throws.</summary>
         public static string UploadQdvFile(string route, string identifier, string token, string file)
         {

@@ -333,5 +333,12 @@ namespace Elegant.Ui
         {
             FullOpen = true;
         }
+
+        /// <summary>The custom colours of the dialog, as colours (the WinForms dialog keeps them as BGR integers).</summary>
+        public new System.Drawing.Color[] CustomColors
+        {
+            get { return System.Linq.Enumerable.ToArray(System.Linq.Enumerable.Select(base.CustomColors, c => System.Drawing.ColorTranslator.FromWin32(c))); }
+            set { base.CustomColors = value == null ? null : System.Linq.Enumerable.ToArray(System.Linq.Enumerable.Select(value, c => System.Drawing.ColorTranslator.ToWin32(c))); }
+        }
     }
 }

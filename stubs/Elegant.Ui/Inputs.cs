@@ -347,7 +347,7 @@ namespace Elegant.Ui
 
         public string Id { get; set; }
         public string CommandName { get; set; }
-        public int ItemPadding { get; set; }
+        public System.Windows.Forms.Padding ItemPadding { get; set; }
 
         /// <summary>Raised on a double click, before the list handles it.</summary>
         public event EventHandler PreviewMouseDoubleClick;

@@ -49,7 +49,7 @@ namespace SpreadsheetGear
         bool DisplayWorkbookTabs { get; set; }
         bool DisplayHorizontalScrollBar { get; set; }
         bool DisplayVerticalScrollBar { get; set; }
-        ISheet ActiveSheet { get; }
+        ISheet ActiveSheet { get; set; }
     }
 }
 
@@ -177,6 +177,10 @@ namespace SpreadsheetGear.Internal
         public bool DisplayWorkbookTabs { get; set; } = true;
         public bool DisplayHorizontalScrollBar { get; set; } = true;
         public bool DisplayVerticalScrollBar { get; set; } = true;
-        public ISheet ActiveSheet => wb.ActiveSheet;
+        public ISheet ActiveSheet
+        {
+            get => wb.ActiveSheet;
+            set { if (value is Worksheet ws && ws.Owner == wb) wb.SetActive(ws); }
+        }
     }
 }

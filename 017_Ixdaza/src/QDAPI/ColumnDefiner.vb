@@ -145,6 +145,48 @@ Namespace QDAPI
             End Set
         End Property
 
+        ''' <summary>The parent name in every language, as stored ("default{FR}texte").</summary>
+        Public ReadOnly Property ParentNameMultiLang As String
+            Get
+                Return If(ParentName, "")
+            End Get
+        End Property
+
+        ''' <summary>The languages the names of the field are written in (the default text first, as "").</summary>
+        Private Function NameLanguages() As List(Of String)
+            Dim result As New List(Of String) From {""}
+            For Each name In {ShownFieldName, ParentName, SetOfFieldName}
+                For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(If(name, ""), "\{([^}]+)\}")
+                    Dim code = m.Groups(1).Value.ToUpperInvariant()
+                    If Not result.Contains(code) Then result.Add(code)
+                Next
+            Next
+            Return result
+        End Function
+
+        ''' <summary>The shown name in every language of the field ("default{FR}texte"); with WithSetName, "set / field" in each language.</summary>
+        Public Function ShownFieldNameMultilang(Optional ByVal WithSetName As Boolean = False) As String
+            If Not WithSetName Then Return If(ShownFieldName, "")
+            Dim result As String = ""
+            For Each code In NameLanguages()
+                result = LocaliseUserSettingsAPI.WriteLocalizedStringToMultiLanguage(ShownName(code), result, code)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' A formula (without "=") giving the shown name in the language held by a name of the workbook:
+        ''' MULTILANG(LanguageVariable; "default"; "{FR}texte"...), as the reports write their titles.
+        ''' </summary>
+        Public Function ShownNameAsMultiLangFormula(ByVal LanguageVariable As String, Optional ByVal WithoutSetName As Boolean = False) As String
+            Dim parts As New List(Of String)
+            For Each code In NameLanguages()
+                Dim text = ShownNameNoSlash(code, WithoutSetName, False)
+                parts.Add("""" & If(code = "", "", "{" & code & "}") & text.Replace("""", """""") & """")
+            Next
+            Return "MULTILANG(" & LanguageVariable & Common.ListSeparator & String.Join(Common.ListSeparator, parts) & ")"
+        End Function
+
         ''' <summary>The mnemonic as formulas write it: "[ColumnId]".</summary>
         Public ReadOnly Property ColumnIDWithBrackets As String
             Get

@@ -184,8 +184,8 @@ Namespace QDAPI
             Return cm
         End Function
 
-        ''' <summary>Adds a parameter to a command.</summary>
-        Public Shared Sub AddParameter2Cmd(ByVal Command As IDbCommand, ByVal Name As String, ByVal Type As DbType, ByVal Size As Integer, ByVal Value As Object)
+        ''' <summary>Adds a parameter to a command (without a value, the caller sets it before each execution).</summary>
+        Public Shared Sub AddParameter2Cmd(ByVal Command As IDbCommand, ByVal Name As String, ByVal Type As DbType, ByVal Size As Integer, Optional ByVal Value As Object = Nothing)
             Dim p = Command.CreateParameter()
             p.ParameterName = Name
             p.DbType = Type

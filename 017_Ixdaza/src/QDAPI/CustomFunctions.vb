@@ -66,7 +66,12 @@ Namespace QDAPI
 
     End Class
 
-    ''' <summary>MULTILANG(text [, language]): the text of a multi-language text ("default{FR}texte") in the language of the user (or the one given).</summary>
+    ''' <summary>
+    ''' MULTILANG(language; "default"; "{FR}texte"; ...): the text in the language given (a name such as
+    ''' SYS_LANG_REPORT holding the code) among the texts that follow (the default text when that
+    ''' language has none, else English, else the first). MULTILANG(text) alone gives a multi-language
+    ''' text in the language of the user.
+    ''' </summary>
     Public Class MultiLang
         Inherits QDVFunction
         Private ReadOnly _API As Common
@@ -75,8 +80,19 @@ Namespace QDAPI
             _API = API
         End Sub
         Protected Overrides Function Compute(arguments As IArguments) As Object
-            Dim language = ArgText(arguments, 1, LocaliseUserSettingsAPI.CurrentLanguage)
-            Return LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(ArgText(arguments, 0), language)
+            If arguments.Count < 2 Then Return LocaliseUserSettingsAPI.GetLocalizedStringFromMultiLanguage(ArgText(arguments, 0), LocaliseUserSettingsAPI.CurrentLanguage, False)
+            Dim language = ArgText(arguments, 0, LocaliseUserSettingsAPI.CurrentLanguage).Trim()
+            Dim texts As String = ""
+            For i As Integer = 1 To arguments.Count - 1
+                texts &= ArgText(arguments, i)
+            Next
+            Dim result = LocaliseUserSettingsAPI.GetLocalizedStringFromMultiLanguage(texts, language, False)
+            If result = "" Then result = LocaliseUserSettingsAPI.GetLocalizedStringFromMultiLanguage(texts, "EN", False)
+            If result = "" AndAlso texts.StartsWith("{") Then
+                Dim close = texts.IndexOf("}"c), nextOpen = texts.IndexOf("{"c, Math.Max(close, 0))
+                If close > 0 Then result = If(nextOpen < 0, texts.Substring(close + 1), texts.Substring(close + 1, nextOpen - close - 1))
+            End If
+            Return result
         End Function
     End Class
 

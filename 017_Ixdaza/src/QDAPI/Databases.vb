@@ -535,8 +535,11 @@ Namespace QDAPI
             Return CLng(Scalar("SELECT COUNT(*) FROM Environ WHERE ID = @id", "@id", MacroPrefix & MacroID)) > 0
         End Function
 
-        ''' <summary>Adds (or renames) an item of the classification tree.</summary>
-        Public Sub AddTreeItem(ByVal FamilyValue As String, ByVal FamilyText As String)
+        ''' <summary>
+        ''' Adds (or renames) an item of the classification tree. Its place in the tree comes from its
+        ''' code (the child of the longest code it starts with), so the level given needs no storing.
+        ''' </summary>
+        Public Sub AddTreeItem(ByVal FamilyValue As String, ByVal FamilyText As String, Optional ByVal Level As Integer = 1)
             Execute("DELETE FROM TreeTable WHERE TreeID = @tree AND FamilyValue = @value", "@tree", DatabaseInfo.TreeID, "@value", FamilyValue)
             Execute("INSERT INTO TreeTable (TreeID, FamilyValue, FamilyText) VALUES (@tree, @value, @text)", "@tree", DatabaseInfo.TreeID, "@value", FamilyValue, "@text", If(FamilyText, ""))
         End Sub
@@ -887,8 +890,13 @@ Namespace QDAPI
             Return CLng(Scalar("SELECT last_insert_rowid()"))
         End Function
 
-        ''' <summary>The row id of the set with this reference; -1 when there is none.</summary>
-        Public Function GetGroupRowID(ByVal GroupReference As String, Optional ByVal Reserved As Object = Nothing) As Long
+        ''' <summary>
+        ''' The row id of the set with this reference; -1 when there is none. A reference names one set
+        ''' (CreateGroup refuses another), so the description and other fields callers give as well are
+        ''' not needed to find it.
+        ''' </summary>
+        Public Function GetGroupRowID(ByVal GroupReference As String, Optional ByVal Description As String = Nothing, Optional ByVal Family As String = Nothing,
+                                      Optional ByVal Manufacturer As String = Nothing, Optional ByVal UserDefinedField As String = Nothing) As Long
             Dim v = Scalar("SELECT RowID FROM Groups WHERE Reference = @ref ORDER BY RowID LIMIT 1", "@ref", If(GroupReference, ""))
             Return If(v Is Nothing OrElse TypeOf v Is DBNull, -1, CLng(v))
         End Function

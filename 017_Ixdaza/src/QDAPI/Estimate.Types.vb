@@ -855,6 +855,12 @@ Namespace QDAPI
             End Sub
         End Class
 
+        ''' <summary>Raises EstimateChanged with the details given (the changes of the fields of the WBS).</summary>
+        Friend Sub RaiseEstimateChanged(e As EstimateChangedEventArgs)
+            MustBeSaved = True
+            RaiseEvent EstimateChanged(Me, e)
+        End Sub
+
         Public Class ViewInfo
             Public ViewName As String = ""
             Public Columns As New List(Of String)

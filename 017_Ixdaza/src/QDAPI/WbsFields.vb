@@ -404,6 +404,30 @@ Namespace QDAPI
     ''' The WBS fields of an estimate, kept in its table WbsFields (one row per field, with its
     ''' definition as text). Native fields have numeric ids below 1000, user fields from 1000.
     ''' </summary>
+        ''' <summary>
+        ''' What changed in the fields of the WBS (EstimateChanged with EstimateInfo): the fields deleted
+        ''' (numeric ids), updated (new and former definitions) and added; UnspecifiedChange when the
+        ''' fields changed as a whole (they must be read again).
+        ''' </summary>
+    Public Class WbsFieldChangedEventArgs
+        Inherits Estimate.EstimateChangedEventArgs
+
+        ''' <summary>A field as it was and as it is now.</summary>
+        Public Class UpdatedFieldInfo
+            Public Property NewFieldDefinition As WbsField
+            Public Property OldFieldDefinition As WbsField
+        End Class
+
+        Public Property UnspecifiedChange As Boolean
+        Public Property DeletedFields As New List(Of Integer)
+        Public Property UpdatedFields As New List(Of UpdatedFieldInfo)
+        Public Property AddedFields As New List(Of WbsField)
+
+        Public Sub New()
+            MyBase.New(Estimate.WhatIsChanged.EstimateInfo)
+        End Sub
+    End Class
+
     Public Class WbsFieldsRepository
 
         Public Enum WbsFieldUpdateMode
@@ -576,6 +600,7 @@ Namespace QDAPI
             If Fields.ContainsKey(Field.NumericID) Then Throw New QDAPIException(30217, "A WBS field already has the id " & Field.NumericID)
             Fields(Field.NumericID) = Field
             Store(Field)
+            _Estimate.RaiseEstimateChanged(New WbsFieldChangedEventArgs With {.AddedFields = New List(Of WbsField) From {Field}})
         End Sub
 
         ''' <summary>Writes a changed field (with Formatting modes only its formatting counts).</summary>
@@ -585,9 +610,23 @@ Namespace QDAPI
             If Mode = WbsFieldUpdateMode.AllowJustCosmeticChanges AndAlso Not existing.FieldDefinitionEquals(Field) AndAlso existing.IsNative Then
                 Throw New QDAPIException(30217, "Only the formatting of the native field " & Field.Mnemonic & " may change.")
             End If
+            ' The definition as stored before (the caller may have changed the very object it got).
+            Dim former As WbsField = StoredDefinition(Field.NumericID)
             Fields(Field.NumericID) = Field
             Store(Field)
+            _Estimate.RaiseEstimateChanged(New WbsFieldChangedEventArgs With {
+                .UpdatedFields = New List(Of WbsFieldChangedEventArgs.UpdatedFieldInfo) From {New WbsFieldChangedEventArgs.UpdatedFieldInfo With {.NewFieldDefinition = Field, .OldFieldDefinition = If(former, existing)}}})
         End Sub
+
+        ''' <summary>A field as the estimate keeps it (Nothing when it is not stored).</summary>
+        Private Function StoredDefinition(ByVal FieldNumericID As Integer) As WbsField
+            Using cmd = Command("SELECT Definition FROM WbsFields WHERE NumericID = @id")
+                cmd.Parameters.AddWithValue("@id", FieldNumericID)
+                Dim v = cmd.ExecuteScalar()
+                If v Is Nothing OrElse IsDBNull(v) Then Return Nothing
+                Return WbsField.FromStorageString(CStr(v))
+            End Using
+        End Function
 
         Public Sub UpdateField(ByVal Field As WbsField, ByVal Mode As WbsFieldUpdateMode)
             UpdateField(Field, "", Mode)
@@ -602,7 +641,7 @@ Namespace QDAPI
                 cmd.Parameters.AddWithValue("@id", FieldNumericID)
                 cmd.ExecuteNonQuery()
             End Using
-            _Estimate.MustBeSaved = True
+            _Estimate.RaiseEstimateChanged(New WbsFieldChangedEventArgs With {.DeletedFields = New List(Of Integer) From {FieldNumericID}})
         End Sub
 
         ''' <summary>Every field the admin may manage (all fields; native fields too).</summary>
@@ -743,6 +782,7 @@ Namespace QDAPI
                 Store(copy)
             Next
             LinkBreakdownMasters()
+            _Estimate.RaiseEstimateChanged(New WbsFieldChangedEventArgs With {.UnspecifiedChange = True})
         End Sub
 
         ''' <summary>A title or sub header: a formula ("=...") is computed in the WBS workbook, a text is given in the language of the user.</summary>

@@ -142,7 +142,7 @@ namespace GemBox.Document
                         var rel = ctx.Main.HyperlinkRelationships.FirstOrDefault(h => h.Id == rid);
                         if (rel != null) address = rel.Uri.OriginalString;
                     }
-                    var link = new Hyperlink(ctx.Doc, address ?? "", null) { IsBookmarkLink = e.Attribute(W + "anchor") != null };
+                    var link = new Hyperlink(ctx.Doc, address ?? "", (string)null) { IsBookmarkLink = e.Attribute(W + "anchor") != null };
                     ReadInlines(e.Elements(), link.DisplayInlines, ctx);
                     target.Add(link);
                 }

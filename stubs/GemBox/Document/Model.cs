@@ -442,6 +442,11 @@ namespace GemBox.Document
             DisplayInlines = new InlineCollection(this);
             if (!string.IsNullOrEmpty(displayText)) DisplayInlines.Add(new Run(document, displayText));
         }
+        /// <summary>A link shown as the given inlines.</summary>
+        public Hyperlink(DocumentModel document, string address, params Inline[] displayInlines) : this(document, address, (string)null)
+        {
+            if (displayInlines != null) foreach (var i in displayInlines) DisplayInlines.Add(i);
+        }
         public override ElementType ElementType => ElementType.Hyperlink;
         public string Address { get; set; }
         public bool IsBookmarkLink { get; set; }
@@ -450,7 +455,7 @@ namespace GemBox.Document
         internal override IEnumerable<Element> Children => DisplayInlines;
         protected override Element CloneCore(bool cloneChildren)
         {
-            var h = new Hyperlink(Document, Address, null) { IsBookmarkLink = IsBookmarkLink, ToolTip = ToolTip };
+            var h = new Hyperlink(Document, Address, (string)null) { IsBookmarkLink = IsBookmarkLink, ToolTip = ToolTip };
             foreach (var i in DisplayInlines) h.DisplayInlines.Add((Inline)i.Clone(true));
             return h;
         }

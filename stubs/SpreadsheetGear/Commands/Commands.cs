@@ -161,6 +161,10 @@ namespace SpreadsheetGear.Commands
         public event EventHandler CommandDataChanged;
         protected virtual void OnCommandDataChanged(EventArgs e) => CommandDataChanged?.Invoke(this, e);
 
+        public virtual Command CreateCommandCopy(IRange range) => new CommandRange.Copy(range);
+
+        public virtual Command CreateCommandClearContents(IRange range) => new CommandRange.ClearContents(range);
+
         public virtual Command CreateCommandPaste(IRange range) => new CommandRange.Paste(range);
 
         public virtual Command CreateCommandPasteSpecial(IRange range, PasteType pasteType, PasteOperation pasteOperation, bool skipBlanks, bool transpose) =>
@@ -188,7 +192,7 @@ namespace SpreadsheetGear.Commands
             return true;
         }
 
-        public bool Undo()
+        public virtual bool Undo()
         {
             if (undo.Count == 0) return false;
             var command = undo.Last.Value;
@@ -202,7 +206,7 @@ namespace SpreadsheetGear.Commands
             return ok;
         }
 
-        public bool Redo()
+        public virtual bool Redo()
         {
             if (redo.Count == 0) return false;
             var command = redo.Pop();

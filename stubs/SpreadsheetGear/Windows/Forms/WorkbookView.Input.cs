@@ -156,7 +156,7 @@ namespace SpreadsheetGear.Windows.Forms
                     break;
                 case Keys.F2: BeginEdit(null); break;
                 case Keys.Delete:
-                    if (AllowEditCommands && RangeSelection != null && CanChange(RangeSelection) && ActiveCommandManager.Execute(new CommandRange.ClearContents(RangeSelection)))
+                    if (AllowEditCommands && RangeSelection != null && CanChange(RangeSelection) && ActiveCommandManager.Execute(ActiveCommandManager.CreateCommandClearContents(RangeSelection)))
                         OnRangeChanged(new RangeChangedEventArgs(RangeSelection));
                     break;
                 case Keys.C when e.Control && AllowEditCommands: Copy(); break;

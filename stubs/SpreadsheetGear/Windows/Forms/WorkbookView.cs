@@ -285,7 +285,7 @@ namespace SpreadsheetGear.Windows.Forms
 
         // ---- commands of the view ----
 
-        public void Copy() { if (RangeSelection != null) ActiveCommandManager?.Execute(new CommandRange.Copy(RangeSelection)); }
+        public void Copy() { if (RangeSelection != null) ActiveCommandManager?.Execute(ActiveCommandManager.CreateCommandCopy(RangeSelection)); }
         public void Cut() { if (RangeSelection != null) ActiveCommandManager?.Execute(new CommandRange.Cut(RangeSelection)); }
 
         public void Paste()
