@@ -318,4 +318,34 @@ Public Enum ErrorIDs
     GET_LOCK_ON_WORKBOOK_FAILED = CannotGetWorkbookLock
     MUST_LOCK_WORKBOOK = CannotGetWorkbook
     REFRESH_PLANNER_AND_CASH_SHEETS = CannotRefreshOverheadSheets
+    ' Names the estimate sharing of the program (037) uses for these values.
+    NoError = OK
+    Success = OK
+    OdhHasErrors = ProblemInOverheadWorkbook
+    UserCanceledOperation = 30170
+    PastingAnOwnedTaskInNonTransparent = SharingCannotCreateNonTrasnparentChildFromNonTransparent
+    NoSharingCols = SharingNoFieldsAvailable
+    SharingAddFieldsFirst = SharingFieldsNeedFormula
+    ErrorWithMgmtBridge = SharingCannotConnectToProMo
+    ErrorOldPMProject = SharingOldProMoDatabase
+    SharingMustShareTaskChildByTotal = SharingContainsTasksByTotal
+    SharingMustShareLinkedTask = SharingInvalidLinks
+    SharingHasReturned0Tasks = SharingCannotCreateChildWhenNoTasks
+    ChildEstimateMustBeCalculated = SharingChildMustBeCalculatedBeforeImport
+    EstimateMustBeCalculatedBeforeCreatingOfParentFile = SharingEstimateMustBeCalculatedBeforeCreatingParentFile
+    MaxTooManySharedFieldsSelected = SharingTooManySharedFields
+    ErrorCurrenciesAreDifferent = SharingImportCurrencyMismatch
+    SharingImportingFromLockedFile = SharingImportChildEstimateIsLocked
+    SharingMergingNotValidChildFile = SharingImportNotSharedEstimate
+    ErrorChildEstimateInvalid = SharingImportChildEstimateInvalidUser
+    SharingUserNotAChild = SharingImportChildEstimateWrongUser
+    SharingOnlyDirectChildrenAllowed = SharingImportOnlyFromDirectChildrenAllowed
+    SharingImportingFromNonDirectChildrenUserNotAllowed = SharingImportNotAllowedFromGrandchild
+    SharingSourceIssuedEarlierThanSynchronized = SharingImportChildIsOutdated
+    SharingInvalidLinksInChild = SharingImportInvalidLinks
+    SharingChildFileNotRegistered = SharingImportChildNotRegisteredInProMo
+    SharingGuidNoLongerExistsOrOwnerHasChanged = SharingImportSharedGuidNoLongerExists
+    SharingNoTaskForGuidInChild = SharingImportNoTaskWithGuidInChild
+    SharingInvalidSubTasksCreated = SharingImportSubtasksCreatedWhileNotAllowed
+    SharingSourceHasChangedATaskIntoABranch = SharingImportParentChangedTaskToBranch
 End Enum

@@ -33,6 +33,18 @@ Public Interface IIxdazaEnvironment
     ''' </summary>
     Function GetDatabasePath(PathNumber As Integer) As String
     Function GetLatestDatabaseInDirectory(FullPathToDatabase As String) As String
+    ''' <summary>
+    ''' The id of the program's process (the macro editor's debugger attaches to it).
+    ''' </summary>
+    ReadOnly Property MainApplicationProcessId As Integer
+    ''' <summary>
+    ''' The full path of the program's executable; macros can refer to the libraries beside it.
+    ''' </summary>
+    ReadOnly Property MainApplicationExecutablePath As String
+    ''' <summary>
+    ''' The program's temporary folder (where macros are extracted and compiled).
+    ''' </summary>
+    ReadOnly Property QdvTemDirectory As String
 End Interface
 
 #End Region

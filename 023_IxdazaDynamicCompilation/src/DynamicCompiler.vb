@@ -232,12 +232,15 @@ Public Class DynamicCompiler
 
                 For Each libelement As String In CustomLibResolved
                     Dim dllName As String = libelement & ".dll"
-                    Dim dllPath As String = IO.Path.Combine(AppPath, dllName)
+                    Dim dllPath As String = FindLibraryIgnoringCase(AppPath, dllName)
                     ' The copy in the application folder is preferred. Otherwise the bare name is
                     ' passed and the compiler's own search, including the lib path below, resolves
                     ' it.
                     If IO.File.Exists(dllPath) Then
                         dllName = dllPath
+                    Else
+                        dllPath = FindLibraryIgnoringCase(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), dllName)
+                        If IO.File.Exists(dllPath) Then dllName = dllPath
                     End If
 
                     NewParameters.ReferencedAssemblies.Add(dllName)
@@ -573,6 +576,19 @@ Public Class DynamicCompiler
 
         Return NewResults
 
+    End Function
+
+    ''' <summary>
+    ''' The library of that name in the folder: the file itself, else one whose name differs only in
+    ''' case (macro projects keep their library names in lower case; some file systems tell case).
+    ''' </summary>
+    Private Shared Function FindLibraryIgnoringCase(folder As String, fileName As String) As String
+        Dim exact As String = IO.Path.Combine(folder, fileName)
+        If IO.File.Exists(exact) OrElse Not IO.Directory.Exists(folder) Then Return exact
+        For Each candidate As String In IO.Directory.GetFiles(folder)
+            If String.Equals(IO.Path.GetFileName(candidate), fileName, StringComparison.OrdinalIgnoreCase) Then Return candidate
+        Next
+        Return exact
     End Function
 
 End Class

@@ -172,9 +172,9 @@ Friend Class VBCodeProvider
         For Each reference As CommandLineReference In commandLineReferences
             Dim fileName As String = reference.Reference
             If Not Path.IsPathRooted(fileName) Then
-                Dim found As String = searchDirectories.Select(Function(folder) Path.Combine(folder, fileName)).FirstOrDefault(Function(candidate) File.Exists(candidate))
+                Dim found As String = searchDirectories.Select(Function(folder) FindIgnoringCase(folder, fileName)).FirstOrDefault(Function(candidate) candidate IsNot Nothing)
                 If found Is Nothing AndAlso Not fileName.EndsWith(".dll", StringComparison.OrdinalIgnoreCase) Then
-                    found = searchDirectories.Select(Function(folder) Path.Combine(folder, fileName & ".dll")).FirstOrDefault(Function(candidate) File.Exists(candidate))
+                    found = searchDirectories.Select(Function(folder) FindIgnoringCase(folder, fileName & ".dll")).FirstOrDefault(Function(candidate) candidate IsNot Nothing)
                 End If
                 If found IsNot Nothing Then fileName = found
             End If
@@ -188,6 +188,16 @@ Friend Class VBCodeProvider
             End If
         Next
         Return resolved
+    End Function
+
+    ''' <summary>
+    ''' The file of that name in the folder, or one whose name differs only in case; Nothing when none.
+    ''' </summary>
+    Private Shared Function FindIgnoringCase(folder As String, fileName As String) As String
+        Dim exact As String = Path.Combine(folder, fileName)
+        If File.Exists(exact) Then Return exact
+        If Not Directory.Exists(folder) Then Return Nothing
+        Return Directory.GetFiles(folder).FirstOrDefault(Function(candidate) String.Equals(Path.GetFileName(candidate), fileName, StringComparison.OrdinalIgnoreCase))
     End Function
 
 End Class

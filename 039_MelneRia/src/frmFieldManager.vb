@@ -66,7 +66,7 @@ Partial Public Class frmFieldManager
 
     Private qdvApi As QDAPI.Common
     Private estimate As QDAPI.Estimate
-    Private articleDatabase As QDAPI.ArticleDatabase
+    Private articleDatabase As QDAPI.QDVDatabase
     Private setOfFields As String
     Private followPlanner As Boolean
     Private forAPI As Boolean
@@ -101,9 +101,9 @@ Partial Public Class frmFieldManager
     End Sub
 
     ''' <summary>
-    ''' The fields of an article database.
+    ''' The fields of an article or set database.
     ''' </summary>
-    Public Sub New(api As QDAPI.Common, articleDatabase As QDAPI.ArticleDatabase, setOfFields As String)
+    Public Sub New(api As QDAPI.Common, articleDatabase As QDAPI.QDVDatabase, setOfFields As String)
         InitializeComponent()
         Me.qdvApi = api
         Me.articleDatabase = articleDatabase

@@ -296,6 +296,20 @@ namespace Ixdaza.Gantt
         {
         }
 
+        /// <summary>
+        /// Adds copies (with the same keys) of the resources of another list; resources whose key is
+        /// already present are left out.
+        /// </summary>
+        public void AddRangeCloned(ResourceItemCollection resources)
+        {
+            if (resources == null) return;
+            foreach (ResourceItem r in new List<ResourceItem>(resources))
+            {
+                if (ContainsKey(r.Key)) continue;
+                Add((ResourceItem)r.Clone());
+            }
+        }
+
         public void ResetSelected()
         {
             foreach (ResourceItem r in new List<ResourceItem>(this)) r.Selected = false;

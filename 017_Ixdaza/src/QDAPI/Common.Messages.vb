@@ -32,6 +32,7 @@ Namespace QDAPI
         ''' <summary>The messages kept while MustBeSilent was set, oldest first.</summary>
         Public Shared Function GetSilentMessageStack() As String()
             SyncLock _SilentMessages
+                If _SilentMessages.Count = 0 Then Return Nothing
                 Return _SilentMessages.ToArray()
             End SyncLock
         End Function

@@ -864,11 +864,27 @@ Namespace QDAPI
             MyBase.New(api, info, readOnlyDatabase)
         End Sub
 
+        ''' <summary>
+        ''' The native fields of the sets, placed as the set manager shows them: column 0 is its selection
+        ''' column, then quantity, description, reference, family, user defined field, manufacturer, unit,
+        ''' keep depths, the dates and the documents; the row id is a system column (101), not shown.
+        ''' </summary>
         Friend Shared Function NativeColumns() As List(Of ColumnDefiner)
-            Dim cols = ArticleDatabase.NativeColumns()
-            cols.Add(NativeColumn("Quantity", "Quantity", Ixdaza.CommonApi.FieldFormat.FldDouble, 12))
-            cols.Add(NativeColumn("KeepDepths", "Keep depths", Ixdaza.CommonApi.FieldFormat.FldBoolean, 13))
-            cols.Add(NativeColumn("SetImage", "Content", Ixdaza.CommonApi.FieldFormat.FldLongBinary, -1))
+            Dim f = Ixdaza.CommonApi.FieldFormat.FldString
+            Dim cols As New List(Of ColumnDefiner) From {
+                NativeColumn("RowID", "Row", Ixdaza.CommonApi.FieldFormat.FldInteger, 0),
+                NativeColumn("Quantity", "Quantity", Ixdaza.CommonApi.FieldFormat.FldDouble, 1), NativeColumn("Description", "Description", f, 2),
+                NativeColumn("Reference", "Reference", f, 3, 50), NativeColumn("Family", "Family", f, 4, 100),
+                NativeColumn("UserDefinedField", "User defined field", f, 5), NativeColumn("Manufacturer", "Manufacturer", f, 6, 100),
+                NativeColumn("Unit", "Unit", f, 7, 20), NativeColumn("KeepDepths", "Keep depths", Ixdaza.CommonApi.FieldFormat.FldBoolean, 8),
+                NativeColumn("ArticleDate", "Date", Ixdaza.CommonApi.FieldFormat.FldDate, 9), NativeColumn("AlterDate", "Modified", Ixdaza.CommonApi.FieldFormat.FldDate, 10),
+                NativeColumn("LastUserInformation", "Modified by", f, 11),
+                NativeColumn("EmbeddedExcel", "Workbook", Ixdaza.CommonApi.FieldFormat.FldLongBinary, 12), NativeColumn("EmbeddedWord", "Document", Ixdaza.CommonApi.FieldFormat.FldLongBinary, 13),
+                NativeColumn("SetImage", "Content", Ixdaza.CommonApi.FieldFormat.FldLongBinary, -1)}
+            cols(0).ReservedForSystem = True
+            cols(0).SystemPositionOfField = 101
+            cols(10).AllowEntry = 0
+            cols(11).AllowEntry = 0
             cols.Last().ReservedForSystem = True
             Return cols
         End Function

@@ -75,12 +75,12 @@ Namespace QDAPI
         Public Property NewUserInterfaceLanguageCode As String = ""
         Public Property DirEstimatesCommon As String = ""
         Public Property DevenvPathForMacros As String = ""
-        Public Property MiniEditorMainWindowWidth As Integer
-        Public Property MiniEditorMainWindowHeight As Integer
-        Public Property MiniEditorMainWindowLeft As Integer
-        Public Property MiniEditorMainWindowTop As Integer
-        Public Property MiniEditorLeftDockWidth As Integer
-        Public Property MiniEditorBottomDockHeight As Integer
+        Public Property MiniEditorMainWindowWidth As Integer = -1
+        Public Property MiniEditorMainWindowHeight As Integer = -1
+        Public Property MiniEditorMainWindowLeft As Integer = Int32.MinValue
+        Public Property MiniEditorMainWindowTop As Integer = Int32.MinValue
+        Public Property MiniEditorLeftDockWidth As Integer = -1
+        Public Property MiniEditorBottomDockHeight As Integer = -1
         Public Property RegisterChildrenToProMo As Boolean
         Public Property RegisterChildProtec As Boolean
         ''' <summary>Minutes between two automatic saves (0: none).</summary>

@@ -15,7 +15,7 @@ using TextSourceType = Veldevik.Editor.TextSource.TextSource;
 namespace Veldevik.Editor
 {
     /// <summary>What callers use of a code editor.</summary>
-    public interface ISyntaxEdit
+    public interface ISyntaxEdit : IControl
     {
         event CodeCompletionEvent NeedCodeCompletion;
 
@@ -54,7 +54,10 @@ namespace Veldevik.Editor
 
         void MoveCharLeft();
 
-        bool Focus();
+        new bool Focus();
+
+        /// <summary>Whether the editor shows its own context menu (cut, copy, paste, ...).</summary>
+        bool UseDefaultMenu { get; set; }
 
         bool LoadFile(string fileName);
 
@@ -221,6 +224,21 @@ namespace Veldevik.Editor
 
         [Browsable(false)]
         public ContextMenuStrip DefaultMenu { get; private set; }
+
+        /// <summary>Whether DefaultMenu is the editor's context menu; off, the editor has none
+        /// unless the host gives it one.</summary>
+        [DefaultValue(true)]
+        public bool UseDefaultMenu
+        {
+            get { return ContextMenuStrip == DefaultMenu; }
+            set
+            {
+                if (value)
+                    ContextMenuStrip = DefaultMenu;
+                else if (ContextMenuStrip == DefaultMenu)
+                    ContextMenuStrip = null;
+            }
+        }
 
         [Browsable(false)]
         public SearchDialog SearchDialog => searchDialog ?? (searchDialog = new SearchDialog(this));

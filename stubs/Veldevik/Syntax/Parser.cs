@@ -65,6 +65,16 @@ namespace Veldevik.Syntax
 
     public delegate void CodeCompletionEvent(object sender, CodeCompletionArgs e);
 
+    /// <summary>How a parser treats its text.</summary>
+    [Flags]
+    public enum SyntaxOptions
+    {
+        None = 0,
+        /// <summary>Parse text that is not a whole compilation unit (for example a method body)
+        /// and keep going after errors. The Roslyn-based parsers always recover from errors.</summary>
+        AllowInvalidInput = 1,
+    }
+
     public interface ILexer
     {
         IStringList Strings { get; set; }
@@ -137,6 +147,10 @@ namespace Veldevik.Syntax
 
         public string FileName { get; set; }
 
+        /// <summary>How the text is parsed.</summary>
+        [DefaultValue(SyntaxOptions.None)]
+        public SyntaxOptions Options { get; set; }
+
         public ISyntaxTree SyntaxTree => syntaxTree;
 
         public virtual bool CaseSensitive => false;
@@ -164,6 +178,7 @@ namespace Veldevik.Syntax
                 return;
             XmlScheme = source.XmlScheme;
             FileName = source.FileName;
+            Options = source.Options;
             Strings = new StringList(source.Strings);
         }
 

@@ -96,6 +96,13 @@ namespace Veldevik.Syntax
         /// <summary>The errors found in this node (not in its children).</summary>
         ISyntaxError[] Errors { get; }
 
+        bool HasErrors { get; }
+
+        bool HasChildren { get; }
+
+        /// <summary>The child nodes (the same as Nodes).</summary>
+        IList<ISyntaxNode> ChildList { get; }
+
         void AddAttribute(SyntaxAttribute attribute);
 
         SyntaxAttribute FindAttribute(string name);
@@ -193,6 +200,12 @@ namespace Veldevik.Syntax.Advanced
         public IList<SyntaxAttribute> Attributes { get; private set; }
 
         public ISyntaxError[] Errors => errors.ToArray();
+
+        public bool HasErrors => errors.Count > 0;
+
+        public bool HasChildren => Nodes.Count > 0;
+
+        public IList<ISyntaxNode> ChildList => Nodes;
 
         public void AddAttribute(SyntaxAttribute attribute)
         {

@@ -545,12 +545,22 @@ Namespace QDAPI
             Next
         End Sub
 
-        ''' <summary>Items of the BoQ with a quantity of 0 get the quantity 1 (after an import).</summary>
-        Public Sub ForceQuantitiesTo1IfNeeded()
-            ExecSql("UPDATE BoQ SET BoQQuantity = 1, BOQDataIsWrong = 1, BOQSellingDataIsWrong = 1 WHERE ProgressStatementItBelongs = @Version AND BoQQuantity = 0 AND BoQPosOnScreen >= 0",
-                    P("@Version", ProgressStatement))
+        ''' <summary>
+        ''' Items of the BoQ whose quantity the editing options fix at 1 get it: the tasks when their
+        ''' quantities are edited as percents, the branches when the quantities are edited as internal
+        ''' quantities. True when a quantity was changed.
+        ''' </summary>
+        Public Function ForceQuantitiesTo1IfNeeded() As Boolean
+            Dim kinds As New List(Of String)
+            If EditingOptions.GetFlag(clEditingOptions.FL.EditedByPercent) Then kinds.Add("1")
+            If EditingOptions.GetFlag(clEditingOptions.FL.EditedQtyAsInternal) Then kinds.Add("0")
+            If kinds.Count = 0 Then Return False
+            Dim changed = ExecSql("UPDATE BoQ SET BoQQuantity = 1, BOQDataIsWrong = 1, BOQSellingDataIsWrong = 1 WHERE ProgressStatementItBelongs = @Version AND BoQQuantity <> 1 AND BoQPosOnScreen >= 0 " &
+                                  "AND BoQIsAMinute IN (" & String.Join(",", kinds) & ")", P("@Version", ProgressStatement))
+            If changed = 0 Then Return False
             RecalcInternalQuantities(True)
-        End Sub
+            Return True
+        End Function
 
 #End Region
 

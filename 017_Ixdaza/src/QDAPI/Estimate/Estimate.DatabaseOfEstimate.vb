@@ -15,7 +15,7 @@ Namespace QDAPI
         ''' The tree of the internal articles of the database of the estimate (declared here, beside
         ''' the members using it): where the rows of each internal article are.
         ''' </summary>
-        Public Class DatabaseOfEstimateTree
+        Partial Public Class DatabaseOfEstimateTree
             Private ReadOnly _Lines As New Dictionary(Of String, KeyValuePair(Of Integer, Integer))(StringComparer.OrdinalIgnoreCase)
 
             Friend Sub New(estimate As Estimate)
@@ -68,12 +68,17 @@ Namespace QDAPI
                 End Get
             End Property
 
-            ''' <summary>The first and last lines of an internal article (-1, -1 when it does not exist).</summary>
+            ''' <summary>
+            ''' The first and last lines of an internal article, or of a node of the tree ("#Branch#",
+            ''' "#Articles#" or "#NotNamed#" before its key); -1, -1 when it does not exist.
+            ''' </summary>
             Public Sub GetLineNrsFromArticleName(ByRef ArticleName As String, ByRef FirstLineNr As Integer, ByRef LastLineNr As Integer)
                 Dim lines As KeyValuePair(Of Integer, Integer)
                 If ArticleName IsNot Nothing AndAlso _Lines.TryGetValue(ArticleName, lines) Then
                     FirstLineNr = lines.Key
                     LastLineNr = lines.Value
+                ElseIf ArticleName IsNot Nothing AndAlso ArticleName.StartsWith("#") Then
+                    GetLineNrsOfNode(ArticleName, FirstLineNr, LastLineNr)
                 Else
                     FirstLineNr = -1
                     LastLineNr = -1
@@ -232,8 +237,9 @@ Namespace QDAPI
         ''' Moves rows of a minute into the database of the estimate as an internal article: they are
         ''' copied after the line StartingRowInDB of the database (the first row named ArticleName),
         ''' and the source rows then refer to it. With MoveEntireMinute the whole minute is moved.
+        ''' True when rows were moved.
         ''' </summary>
-        Public Sub MoveRowsFromMinuteToDatabaseOfEstimate(SourceTaskIndex As String, ArticleName As String, StartingRowInDB As Integer, MoveEntireMinute As Boolean,
+        Public Function MoveRowsFromMinuteToDatabaseOfEstimate(SourceTaskIndex As String, ArticleName As String, StartingRowInDB As Integer, MoveEntireMinute As Boolean,
                                                           FirstRowInSource As Integer, NrRowsInSource As Integer, LastRowToFlagWrong As Integer)
             If Not DatabaseOfEstimate Then CreateDataBaseOfEstimate()
             Dim owned = BeginOwnTransaction()
@@ -244,7 +250,7 @@ Namespace QDAPI
                 End If
                 If NrRowsInSource < 1 Then
                     EndOwnTransaction(owned, True)
-                    Return
+                    Return False
                 End If
                 If StartingRowInDB < 0 Then StartingRowInDB = GetTaskMaxLineNumber(DatabaseOfEstimateIndex)
                 ShiftMinuteLines(DatabaseOfEstimateIndex, StartingRowInDB + 1, NrRowsInSource)
@@ -274,7 +280,8 @@ Namespace QDAPI
             _DbaseTree = Nothing
             MustAdaptDbaseTree = True
             mustrecord = True
-        End Sub
+            Return True
+        End Function
 
 #End Region
 

@@ -23,7 +23,11 @@ Namespace QDAPI
             Public Family As String = ""
             Public UserField As String = ""
             Public DbaseNotExisting As Boolean
+            ''' <summary>The full name of the database the row would be recorded in.</summary>
+            Public DbaseFullPath As String = ""
             Public WrongReferences As Boolean
+            ''' <summary>With WrongReferences: True when the row has no reference, False when its reference holds characters a reference cannot have.</summary>
+            Public ReferenceRecognitionFlag As Boolean
             Public RecordArticleAllowed As Boolean = True
             Public AlreadyExists As Boolean
             Public ExcelInArticle As Boolean
@@ -150,7 +154,7 @@ Namespace QDAPI
         ''' <summary>
         ''' Fills rows of a task with the articles their reference names (in the database DbaseInfo, or
         ''' in the database whose search prefix starts the reference: "PREFIX.REFERENCE"). Returns False
-        ''' when an article could not be found; Reference then receives its reference.
+        ''' when an article could not be found; Reference then receives its reference and DbaseInfoLocal the database it was looked for in.
         ''' </summary>
         Public Function InsertReference(Task As String, LineNrs As List(Of Integer), Fields As Dictionary(Of String, Object), DbaseInfo As QDVDatabaseInfo,
                                         Optional ByRef DbaseInfoLocal As QDVDatabaseInfo = Nothing, Optional ByRef Reference As String = "") As Boolean
@@ -158,13 +162,13 @@ Namespace QDAPI
             For Each line In LineNrs
                 references.Add(New TaskReference With {.Taskindex = Task, .Linenumber = line})
             Next
-            Return InsertReference(references, Fields, DbaseInfo, LineNrs.Count = 1, Nothing, Reference)
+            Return InsertReference(references, Fields, DbaseInfo, LineNrs.Count = 1, DbaseInfoLocal, Reference)
         End Function
 
         Public Function InsertReference(TaskRefs As List(Of TaskReference), Fields As Dictionary(Of String, Object), DbaseInfo As QDVDatabaseInfo, SingleRow As Boolean,
-                                        Optional ByRef HandledTaskRefs As List(Of TaskReference) = Nothing, Optional ByRef Reference As String = "") As Boolean
+                                        Optional ByRef DbaseInfoLocal As QDVDatabaseInfo = Nothing, Optional ByRef Reference As String = "") As Boolean
             Dim allFound As Boolean = True
-            If HandledTaskRefs Is Nothing Then HandledTaskRefs = New List(Of TaskReference)
+            Dim HandledTaskRefs As New List(Of TaskReference)
             Dim prefixes As Dictionary(Of String, QDVDatabaseInfo) = Nothing
             For Each taskRef In TaskRefs
                 Dim current As New Dictionary(Of String, Object) From {{"Reference", Nothing}}
@@ -195,6 +199,7 @@ Namespace QDAPI
                 Else
                     allFound = False
                     Reference = text
+                    DbaseInfoLocal = info
                 End If
             Next
             Return allFound
@@ -285,7 +290,9 @@ Namespace QDAPI
             result.ExcelBlob = TypeOf row("EmbeddedExcel") Is Byte()
             result.WordBlob = TypeOf row("EmbeddedWord") Is Byte()
             result.WrongReferences = result.Reference.Trim() = "" OrElse result.Reference.Contains("'")
+            result.ReferenceRecognitionFlag = result.Reference.Trim() = ""
             Dim fullName = DatabaseFullName(DatabasePath, DatabaseSource)
+            result.DbaseFullPath = fullName
             result.DbaseNotExisting = fullName = "" OrElse Not File.Exists(fullName)
             If Not result.DbaseNotExisting AndAlso Not result.WrongReferences Then
                 Dim values As New Dictionary(Of String, Object) From {{"EmbeddedExcel", Nothing}, {"EmbeddedWord", Nothing}}

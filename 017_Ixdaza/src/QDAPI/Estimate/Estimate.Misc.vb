@@ -49,11 +49,19 @@ Namespace QDAPI
         ''' <summary>In a consolidated file made for a parent, the currency the child used.</summary>
         Public Property CurrencyUsedByTheChildToCreateThisFile As String = ""
 
-        ''' <summary>True when the column definitions may be edited (the estimate is not frozen and not a protected child).</summary>
-        Public ReadOnly Property EditEnabled As Boolean
+        Private _EditEnabled As Boolean = True
+
+        ''' <summary>
+        ''' True when the column definitions may be edited (the window showing the estimate is in edit
+        ''' mode, the estimate is not frozen and not a protected child). The window sets its edit mode.
+        ''' </summary>
+        Public Property EditEnabled As Boolean
             Get
-                Return Not VersionFrozen AndAlso Not (UserPath <> "" AndAlso GetInformationValue("ChildEstimateIsProtected") <> 0)
+                Return _EditEnabled AndAlso Not VersionFrozen AndAlso Not (UserPath <> "" AndAlso GetInformationValue("ChildEstimateIsProtected") <> 0)
             End Get
+            Set(value As Boolean)
+                _EditEnabled = value
+            End Set
         End Property
 
         ''' <summary>True when the items of the WBS are numbered automatically.</summary>

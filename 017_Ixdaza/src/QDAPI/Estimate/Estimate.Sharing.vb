@@ -152,7 +152,7 @@ Namespace QDAPI
         ''' Writes the owner and the guid of the WBS items into their columns (_Owner, _MergeId) of the
         ''' expanded WBS sheet (rows found by the index in column 220); only the item of Guid when given.
         ''' </summary>
-        Public Sub AdaptOwnerAndGuidInExpanded(Guid As String)
+        Public Sub AdaptOwnerAndGuidInExpanded(Optional Guid As String = "")
             Dim sheet = GetWBSWorkbook(-1).Worksheets(1)
             Dim used = sheet.UsedRange
             Dim lastRow = used.Row + used.RowCount - 1

@@ -233,7 +233,7 @@ Namespace QDAPI
         ''' The WBS variables of a branch or task (keyed by name). Unless IgnoreInherited, those of the
         ''' parent branches are included (a variable of the item itself hides one of a parent).
         ''' </summary>
-        Public Function GetWBSVariablesForBranchOrTask(HexID As String, IgnoreInherited As Boolean, Optional Version As Integer = -1, Optional WithWritingInfo As Boolean = False) As Dictionary(Of String, WBSVarInfo)
+        Public Function GetWBSVariablesForBranchOrTask(HexID As String, Optional IgnoreInherited As Boolean = False, Optional Version As Integer = -1, Optional WithWritingInfo As Boolean = False) As Dictionary(Of String, WBSVarInfo)
             Dim result As New Dictionary(Of String, WBSVarInfo)(StringComparer.OrdinalIgnoreCase)
             Dim items As New List(Of String)
             If IgnoreInherited OrElse HexID.Length <> 24 OrElse HexID.StartsWith("Y") OrElse HexID.StartsWith("Z") Then
@@ -296,27 +296,27 @@ Namespace QDAPI
             mustrecord = True
         End Sub
 
-        ''' <summary>For each WBS item of the branch (hex index), whether it has WBS variables of its own.</summary>
-        Public Function GetHasWBSVariables(Optional HexID As String = "") As Dictionary(Of String, Boolean)
-            Dim result As New Dictionary(Of String, Boolean)
+        ''' <summary>The WBS items of the branch (hex indexes) that have WBS variables of their own.</summary>
+        Public Function GetHasWBSVariables(Optional HexID As String = "") As List(Of String)
+            Dim result As New List(Of String)
             Using dt = GetDataTable("SELECT b.BoQHexIndex, (SELECT COUNT(*) FROM LocalVars l WHERE l.IDInWBS = b.RowID AND l.VarName <> '') AS NbVars FROM BoQ b " &
                                     "WHERE b.ProgressStatementItBelongs = @Version AND b.BoQHexIndex LIKE @Branch",
                                     P("@Version", ProgressStatement), P("@Branch", SignificantPartOf(HexID) & "%"))
                 For Each row As DataRow In dt.Rows
-                    result(CStr(row(0))) = CLng(row(1)) > 0
+                    If CLng(row(1)) > 0 Then result.Add(CStr(row(0)))
                 Next
             End Using
             Return result
         End Function
 
-        ''' <summary>For each WBS item of the branch (hex index), whether it has a variables workbook (free column _Workbook).</summary>
-        Public Function GetHasVariablesWorkbook(Optional HexID As String = "") As Dictionary(Of String, Boolean)
-            Dim result As New Dictionary(Of String, Boolean)
-            Using dt = GetDataTable("SELECT b.BoQHexIndex, (SELECT COUNT(*) FROM DataBoQFreeCols d WHERE d.IDInBoQ = b.RowID AND d.ColumnID = '_Workbook') AS NbBooks FROM BoQ b " &
+        ''' <summary>The WBS items of the branch (hex indexes) that have a variables workbook (free column _VariablesWorkbook).</summary>
+        Public Function GetHasVariablesWorkbook(Optional HexID As String = "") As List(Of String)
+            Dim result As New List(Of String)
+            Using dt = GetDataTable("SELECT b.BoQHexIndex, (SELECT COUNT(*) FROM DataBoQFreeCols d WHERE d.IDInBoQ = b.RowID AND d.ColumnID = '_VariablesWorkbook') AS NbBooks FROM BoQ b " &
                                     "WHERE b.ProgressStatementItBelongs = @Version AND b.BoQHexIndex LIKE @Branch",
                                     P("@Version", ProgressStatement), P("@Branch", SignificantPartOf(HexID) & "%"))
                 For Each row As DataRow In dt.Rows
-                    result(CStr(row(0))) = CLng(row(1)) > 0
+                    If CLng(row(1)) > 0 Then result.Add(CStr(row(0)))
                 Next
             End Using
             Return result

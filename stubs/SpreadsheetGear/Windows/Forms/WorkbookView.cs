@@ -127,7 +127,14 @@ namespace SpreadsheetGear.Windows.Forms
         public IRange RangeSelection
         {
             get => ActiveWorksheetWindowInfo?.RangeSelection;
-            set { if (value != null) SetSelection(value, value[0, 0]); }
+            // Set by code: not the user's selection, so RangeSelectionChanging is not raised.
+            set
+            {
+                var info = ActiveWorksheetWindowInfo;
+                if (value == null || info == null) return;
+                info.SetSelection(value, value[0, 0], 0);
+                EnsureVisible(value.Row, value.Column);
+            }
         }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
