@@ -36,6 +36,8 @@ Public Class MainWindowTests
             Assert.True(licenceManagerShown)
             Assert.False(homeTabEnabled)
         End Using
+        ' without a licence the main window asks the application to quit: let that pass here
+        Application.DoEvents()
     End Sub
 
 End Class

@@ -223,5 +223,14 @@ namespace ProMoPlus_API
         string SalesComBUCode { get; set; }
         string ProjectDirectory();
         DateTime GetServerDate();
+        /// <summary>
+        /// The currencies of the management database, keyed by currency number.
+        /// </summary>
+        Dictionary<string, PMCurrency> GetCurrencies();
+        bool CalculationWorkbookExists(int pid);
+        /// <summary>
+        /// The password of the Excel editor's workbooks, used by every later save and load.
+        /// </summary>
+        string EEP { set; }
     }
 }

@@ -32,7 +32,7 @@ Module Module1
 
         ' On SQL Server "concat(a,b)" becomes "a + b": Substring skips the 7 characters of
         ' "concat(" and drops the closing parenthesis.
-        If PMGlobal.MasterConMgr.IsSQLServer AndAlso field Like "concat(*,*)" Then
+        If PMGlobal.MasterConMgr.Provider = LorsaTro.Data.EProvider.SQLServer AndAlso field Like "concat(*,*)" Then
             result = result.Substring(7, field.Length - 8).Replace(",", " + ")
         End If
         result = result.Replace("&", " + ").Replace("""", "'").Replace(table.ToLower & ".", tblAlias & ".").Replace("[", "").Replace("]", "")

@@ -353,7 +353,7 @@ Public Class PMApplication
         ' unauthenticated user in place of the previous one.
         _currentUser = New PMUser
 
-        If userType = ProMoPlus.Common.PMUserType.Application Then
+        If userType = PMUserType.Application Then
             _currentUser.LoadUserByLogin(login, password, userType, True)
         Else
             _currentUser.LoadUserBySID(login, userType)
@@ -1493,8 +1493,8 @@ Public Class PMApplication
     ''' <summary>
     ''' No connection is opened here, so _conMgr must already be open.
     ''' </summary>
-    Public Sub InsertNewProjectVersion(projectGuid As Guid, projectVer As Integer)
-        Using cmd = _conMgr.CreateCommand("dbo.InsertNewProjectVersion")
+    Public Sub InsertNewProjectVersion(projectGuid As Guid, projectVer As Integer, Optional transaction As DbTransaction = Nothing)
+        Using cmd = _conMgr.CreateCommand("dbo.InsertNewProjectVersion", transaction)
             cmd.CommandType = CommandType.StoredProcedure
             cmd.AddParameter("@projectID", DbType.Guid, projectGuid)
             cmd.AddParameter("@projectVer", DbType.Int32, projectVer)
@@ -1994,7 +1994,7 @@ Public Class PMApplication
 
         If UCC IsNot Nothing AndAlso Directory.Exists(UCC.ProjectDirectory() & "\UCC\") Then
             Try
-                For Each dir In Directory.GetDirectories(UCC.ProjectDirectory() & "\UCC\")
+                For Each dir As String In Directory.GetDirectories(UCC.ProjectDirectory() & "\UCC\")
                     LorsaTro.Common.CommonUtility.CleanDirectory("*", dir)
                     Dim di As New DirectoryInfo(dir)
                     If di.GetFiles().Length = 0 Then
@@ -2290,7 +2290,7 @@ where uccp_dest.pid = @destPID and uccp_source.pid = @sourcePID
 
         Dim ir As PMUserImportResult
         Dim usersList As New List(Of PMUserImportResult)()
-        Dim userType As PMUserType = If(fd.CreateWhichUsers = Common4Server.CommonFunctions.FileDescriptor.WhichUsers.PMtransferViaNT, PMUserType.WindowsAuthentication, PMUserType.Application)
+        Dim userType As PMUserType = If(fd.CreateWhichUsers = Common4Server.CommonFunctions.FileDescriptor.WhichUsers.NTUsers, PMUserType.WindowsAuthentication, PMUserType.Application)
 
         Using pConMgr
             pConMgr.OpenConnection()
@@ -2344,7 +2344,7 @@ where uccp_dest.pid = @destPID and uccp_source.pid = @sourcePID
                                 .SetListPermission(MainTableName, PMListPermission.All, True)
                             End If
 
-                            If fd.Fields.Contains(Common4Server.CommonFunctions.FileDescriptor.MappedField.UserName) Then .UserName = If(ud.Name, "")
+                            If fd.Fields.Contains(Common4Server.CommonFunctions.FileDescriptor.MappedField.Name) Then .UserName = If(ud.Name, "")
                             If fd.Fields.Contains(Common4Server.CommonFunctions.FileDescriptor.MappedField.Password) Then .Password = Crypto.EncryptData(If(ud.Password, ""))
                             If fd.Fields.Contains(Common4Server.CommonFunctions.FileDescriptor.MappedField.Email) Then .Email = If(ud.Email, "")
                             If fd.Fields.Contains(Common4Server.CommonFunctions.FileDescriptor.MappedField.Telephone) Then .Telephone = If(ud.Telephone, "")
@@ -2408,7 +2408,7 @@ where uccp_dest.pid = @destPID and uccp_source.pid = @sourcePID
         Dim sidList As New List(Of String)
         Using connMgr = _conMgr
             connMgr.OpenConnection()
-            Using reader = connMgr.GetDataReader(String.Format("select sid from users where user_type = {0}", CInt(PMUserType.WindowsAuthenticationGroup)))
+            Using reader = connMgr.GetDataReader(String.Format("select sid from users where user_type = {0}", CInt(PMUserType.NTGroup)))
                 While reader.Read()
                     sidList.Add(reader.GetString(0))
                 End While

@@ -8,6 +8,9 @@ Public Structure PMColumn
 		Read_Write = 1
 		Delete_Only = 2
 		Write_Only = 3
+		ReadLicenseOnly = Read_Only
+		NoLimits = Read_Write
+		WriteLicenseOnly = Write_Only
 	End Enum
 
 	Public ReadOnly TableName As String

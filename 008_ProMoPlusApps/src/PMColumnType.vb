@@ -11,4 +11,12 @@ Public Enum PMColumnType
     type_multipletablelink = 6
     type_memo = 7
     type_boolean = 8
+    Text = type_varchar
+    Number = type_integer
+    Series = type_tablelink
+    Logical = type_boolean
+    DateTime = type_date
+    SubData_OneToMany = type_multipletablelink
+    Blob = 9
+    SpecialColumnData = 10
 End Enum

@@ -60,7 +60,7 @@ Public Class PMNumber
         ' current base, or when, in manual mode, the user answers No (the default button). AndAlso
         ' binds tighter than OrElse, so the prompt appears only when the base differs.
         If Not String.IsNullOrEmpty(originalNumber) AndAlso Not originalNumber.Contains("-#") Then
-            If originalNumber.StartsWith(NumberSuffix, StringComparison.Ordinal) OrElse Me.PMapp.GLB_StatusModify = PMApplication.ModifyStatus.Manual AndAlso MsgBox(My.Resources.LesDonneesComposant + vbCrLf + vbCrLf _
+            If originalNumber.StartsWith(NumberSuffix, StringComparison.Ordinal) OrElse Me.PMapp.GLB_StatusModify = PMApplication.ModifyNumberOption.Ask AndAlso MsgBox(My.Resources.LesDonneesComposant + vbCrLf + vbCrLf _
                                                                                                      + String.Format(My.Resources.QVoulezVousChangerLeNumeroDeProjet, originalNumber, numberEstim + "-" + New String("#", GLB_NumberLen)), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, My.Resources.QModifierLeNumeroDeProjet) = MsgBoxResult.No Then
                 Return originalNumber
             Else

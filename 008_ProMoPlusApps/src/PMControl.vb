@@ -255,9 +255,11 @@ Public Class PMControl
 
     ''' <summary>
     ''' Unless addValue is True, existing selections are replaced. A Nothing or DBNull code adds
-    ''' nothing but still refreshes, so AddValue(Nothing, Nothing) empties the control.
+    ''' nothing but still refreshes, so AddValue(Nothing, Nothing) empties the control. isVirtual
+    ''' marks values the program sets itself (loaded, default or looked-up values); they are
+    ''' stored like the others.
     ''' </summary>
-    Public Sub AddValue(code As Object, value As Object, Optional addValue As Boolean = False, Optional refreshCellDisplayValue As Boolean = True)
+    Public Sub AddValue(code As Object, value As Object, Optional addValue As Boolean = False, Optional refreshCellDisplayValue As Boolean = True, Optional isVirtual As Boolean = False)
         If TypeOf code Is IList Then
             ' A list code is taken as List(Of Object), and the values must be a List(Of Object) of
             ' matching length.
@@ -306,7 +308,7 @@ Public Class PMControl
         If codes.Count > 0 Then
             Dim addValue As Boolean = False
             For i As Integer = 0 To codes.Count - 1
-                AddValue(codes(i), values(i), addValue, If(i = codes.Count - 1, True, False))
+                Me.AddValue(codes(i), values(i), addValue, If(i = codes.Count - 1, True, False))
                 addValue = True
             Next
         Else
@@ -603,6 +605,15 @@ Public Class PMControl
     ''' Errors are not thrown. They are logged and recorded as a failed validation, and the defaults
     ''' keep whatever was assigned before the failure.
     ''' </summary>
+    ''' <summary>
+    ''' For NT account controls: a default naming NT groups (separated by ";") gives the groups
+    ''' whose members the control accepts, and the control then starts empty.
+    ''' </summary>
+    Public Sub SetDefaultValue()
+        If Not String.IsNullOrEmpty(CStr(Me._defaultValue)) Then Me.NTGroupNames = CStr(Me._defaultValue).Split(";"c)
+        SetDefaultValue(Nothing, Nothing)
+    End Sub
+
     Public Sub SetDefaultValue(ByVal code As Object, ByVal value As Object)
         Try
             Select Case Me.Type

@@ -1,5 +1,4 @@
 Imports System.Linq
-Imports LorsaTro.Common
 Imports ProMoPlus.Common
 Imports System.DirectoryServices.AccountManagement
 Imports LorsaTro.Data
@@ -369,7 +368,7 @@ Public Class PMDescriptor
         ' before FROM is appended.
         request = request.Substring(0, request.Length - 3) + Environment.NewLine + "FROM " & MainTableName & " p"
         joins.Add(" LEFT JOIN list_tree tr ON tr.id = p.whoown AND tr.source = 'users'")
-        For Each join In joins
+        For Each join As String In joins
             request += join + Environment.NewLine
         Next
 
@@ -652,7 +651,7 @@ Public Class PMDescriptor
         End If
         ' Removes the last comma and line break (3 characters) before FROM.
         request = String.Format("{0}{1}FROM {2} p", request.Substring(0, request.Length - 3), Environment.NewLine, tableName)
-        For Each join In joins
+        For Each join As String In joins
             request += join + Environment.NewLine
         Next
 

@@ -186,7 +186,7 @@ Public Class AnalyticReporting
     ''' <param name="GroupsAreCollapsed">Whether or not the flag "GroupsAreCollapsed" found in .qdvfld file</param>
     ''' <returns>A list of items (FieldInFldConfigFile) or nothing.</returns>
     ''' <remarks>In case of error, call ErrorHandling.GetGlobalErrorMessage() to get error message.</remarks>
-    Function GetImageOfFieldsForDataSource(FullPathQDVFldConfigFile As String, ByRef GroupsAreCollapsed As Boolean) As List(Of FieldForQdvFldConfigFile)
+    Function GetImageOfFieldsForDataSource(FullPathQDVFldConfigFile As String, ByRef GroupsAreCollapsed As Boolean) As List(Of FieldForQdvFldConfigFile) Implements Ixdaza.UserApi.IAnalyticReporting.GetImageOfFieldsForDataSource
         Try
             GroupsAreCollapsed = False
             ' Unlike the interface methods, this one reports failure by returning Nothing and
@@ -351,7 +351,7 @@ Public Class AnalyticReporting
         End Try
     End Function
 
-    Function GetDataSource(ListOfFields As List(Of FieldForQdvFldConfigFile), GroupsAreCollapsed As Boolean, Optional HeadBranchIdentifier As String = "001000000000000000000000", Optional DisplayProgressWindows As Boolean = False) As SpreadsheetGear.IWorkbook
+    Function GetDataSource(ListOfFields As List(Of FieldForQdvFldConfigFile), GroupsAreCollapsed As Boolean, Optional HeadBranchIdentifier As String = "001000000000000000000000", Optional DisplayProgressWindows As Boolean = False) As SpreadsheetGear.IWorkbook Implements Ixdaza.UserApi.IAnalyticReporting.GetDataSource
 
         ' Must match the 24-character IDs that the WBS scan below compares against column 0.
         If HeadBranchIdentifier.Length <> 24 Then

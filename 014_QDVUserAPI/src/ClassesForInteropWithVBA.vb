@@ -85,7 +85,7 @@ Public Class clQDVSharing
             ' A call that yields no result at all returns without error. Only a result
             ' carrying an ErrorID other than _NONE is turned into an exception.
             If (result IsNot Nothing AndAlso result.ErrorID <> Ixdaza.UserApi.ErrorIDs._NONE) Then
-                Throw New Ixdaza.UserApi.QdvApiException(result.Message, result.ErrorID)
+                Throw New Ixdaza.UserApi.IxdazaApiException(result.Message, result.ErrorID)
             End If
         Finally
             ' This runs on success and on a thrown error alike, so messages queued during the
@@ -117,8 +117,7 @@ Public Class clQDVSharing
                     syncModeConverted = QDAPI.Estimate.ESynchroMode.SynchroWithAlerts
             End Select
 
-            Dim importAborted As Boolean = False
-            sharing.ImportSharedEstimate(childEstimateFile, syncModeConverted, importOptions, Nothing, True, mustCancel, errorMessage, importAborted)
+            sharing.ImportSharedEstimate(childEstimateFile, syncModeConverted, importOptions, Nothing, True, mustCancel, errorMessage)
         Finally
             QDAPI.Common.EmptySilentMessageStack()
         End Try
@@ -571,13 +570,13 @@ Public Class QDVAPIFunctions
             End Set
         End Property
 
-        Public ReadOnly Property DisplayName As String
+        Public ReadOnly Property DisplayName As String Implements IColumnMapping.DisplayName
             Get
                 Return PrivateFieldDisplayedName
             End Get
         End Property
 
-        Public ReadOnly Property Mnemonic As String
+        Public ReadOnly Property Mnemonic As String Implements IColumnMapping.Mnemonic
             Get
                 Return PrivateFieldMnemonic
             End Get
@@ -599,7 +598,7 @@ Public Class QDVAPIFunctions
             End Get
         End Property
 
-        Public ReadOnly Property PositionInExpanded As Integer
+        Public ReadOnly Property PositionInExpanded As Integer Implements IColumnMapping.PositionInExpanded
             Get
                 Return ColPosInExpanded
             End Get

@@ -25,7 +25,7 @@ Friend Class DatabaseTreeItemList
 
     End Sub
 
-    Public Property Item(index As Integer) As IDatabaseTreeItem Implements IList(Of IDatabaseTreeItem).Item
+    Public Property Item(index As Integer) As IDatabaseTreeItem Implements IList(Of IDatabaseTreeItem).Item, IReadOnlyList(Of IDatabaseTreeItem).Item
         Get
             SortIfNeeded()
             Return innerList(index)

@@ -73,8 +73,8 @@ Friend Class DistributionCurve
         If internalCurve.CurveData Is Nothing Then
             _GraphicalData = Nothing
         Else
-            ' ToList copies the bytes, so later changes to CurveData are not seen here.
-            _GraphicalData = internalCurve.CurveData.ToList()
+            ' ToList copies the heights (0..clReadCurves.CurveHeight, kept as doubles by the API) as bytes, so later changes to CurveData are not seen here.
+            _GraphicalData = internalCurve.CurveData.Select(Function(height) CByte(Math.Max(0, Math.Min(255, Math.Round(height))))).ToList()
         End If
 
         If internalCurve.CurveAsPoints Is Nothing Then

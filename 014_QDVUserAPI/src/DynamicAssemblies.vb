@@ -35,7 +35,7 @@ Friend Class DynamicAssemblies
 
 
 #Region "Properties"
-    Private ReadOnly Property QdvProxy As Ixdaza.UserApi.QdvProxy
+    Private ReadOnly Property QdvProxy As QdvProxy
         Get
             Return executionContextProvider.QdvProxy
         End Get

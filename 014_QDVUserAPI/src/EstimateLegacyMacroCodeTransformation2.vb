@@ -30,7 +30,7 @@ Friend Class EstimateLegacyMacroCodeTransformation2
 
     Private Shared Sub SetDefaultReferences(ByVal references As Dictionary(Of String, String))
         Dim defaultReferences As List(Of String) = New List(Of String)
-        MacroCodeAnalyser.FixReferencedLibrariesIfNeeded(defaultReferences, UserApiVersion.Default, False, -1D)
+        MacroCodeAnalyser.FixReferencedLibrariesIfNeeded(defaultReferences, UserApiVersion.Api2, False, -1D)
         references.Clear()
         For Each ref As String In defaultReferences
             references.Add(ref, "")

@@ -117,15 +117,40 @@ Public Interface IMacroOwner
     ''' </summary>
     Sub SpeedUpMiniMacroCode(macroCode As System.Text.StringBuilder, declarationCode As System.Text.StringBuilder, endCode As System.Text.StringBuilder)
 
-End Interface
+    ''' <summary>
+    ''' What runs the macros: calling contexts, cancelling, the proxy of the user API.
+    ''' </summary>
+    ReadOnly Property ExecutionContextProvider As IExecutionContextProvider
 
-''' <summary>
-''' Value type: only callers passing it ByRef, as e is above, see what a method writes into it.
-''' </summary>
-Public Structure MacroExecutionError
-    Public ErrorMessage As String
-    Public ErrorNumber As Integer
-End Structure
+    ''' <summary>
+    ''' True once the events macro has been extracted and run in this edit session, so that later
+    ''' events run its dll directly; set False to have it extracted again.
+    ''' </summary>
+    Property AvoidLoadingEventsMacro As Boolean
+
+    ''' <summary>
+    ''' Fields and global variables written by the last macro run, and the anomalies it reported.
+    ''' </summary>
+    ReadOnly Property ChangedFieldsCount As Integer
+    ReadOnly Property ChangedGlobalVariablesCount As Integer
+    ReadOnly Property Anomalies As Dictionary(Of String, String)
+
+    ''' <summary>
+    ''' Converts the mini-macro language of this owner into VB code.
+    ''' </summary>
+    ReadOnly Property MiniMacroProcessor As MiniMacroPreprocessor
+
+    ''' <summary>
+    ''' Compiles a normal macro extracted from its package into its dll without running it.
+    ''' </summary>
+    Function CompileNormalMacro(macro As QdvMacro, compileOptions As Ixdaza.DynamicCompilation.CompileOptions, ByRef compilerErrors As System.CodeDom.Compiler.CompilerErrorCollection, Optional ByRef ErrorMetWhileCompiling As Boolean = False, Optional AvoidLicenseMessage As Boolean = False) As Object
+
+    ''' <summary>
+    ''' Rewrites every macro of the owner for an estimate file of an older version.
+    ''' </summary>
+    Sub ConvertAllMacrosToEstimateFileVersion(estimateFileVersion As Decimal)
+
+End Interface
 
 ''' <summary>
 ''' Values are explicit, so NeedsRecompilation stays 9 and inserting a member will not shift it.

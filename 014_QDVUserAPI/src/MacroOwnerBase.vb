@@ -23,10 +23,10 @@ Friend MustInherit Class MacroOwnerBase
 	Public MustOverride Property IsDirty As Boolean Implements IMacroContainer.IsDirty
 	Public MustOverride ReadOnly Property Name As String Implements IMacroContainer.Name
 	Public MustOverride ReadOnly Property FullName As String Implements IMacroContainer.FullName
-	Public MustOverride Sub GetMacroZipFile(macroID As String, savingLocation As String, Optional replace As Boolean = True) Implements IMacroContainer.GetMacroZipFile
+	Public MustOverride Sub GetMacroZipFile(macroID As String, savingLocation As String, Optional replace As Boolean = True) Implements IMacroContainer.GetMacroZipFile, IMacroContainer.GetMacro
 	Public MustOverride Sub RemoveMacro(macroID As String) Implements IMacroContainer.RemoveMacro
 	Public MustOverride Sub RenameMacro(macroID As String, newMacroName As String) Implements IMacroContainer.RenameMacro
-	Public MustOverride Sub SaveMacroFromZipFile(macroID As String, sourceLocation As String, Optional displayName As String = "") Implements IMacroContainer.SaveMacroFromZipFile
+	Public MustOverride Sub SaveMacroFromZipFile(macroID As String, sourceLocation As String, Optional displayName As String = "") Implements IMacroContainer.SaveMacroFromZipFile, IMacroContainer.SaveMacro
 	Public MustOverride Function GetAllMacros() As System.Collections.Generic.Dictionary(Of String, String) Implements IMacroContainer.GetAllMacros
 	Public MustOverride Function MacroExists(macroID As String) As Boolean Implements IMacroContainer.MacroExists
 
@@ -153,7 +153,7 @@ Friend MustInherit Class MacroOwnerBase
 		Try
 
 			' Any failure leaves the macro editable.
-			Using macro As QdvMacro = QdvMacro.CreateFromMacroContainer(macroName, macroID, Me, QdvApi.GeneralTempDirectory, 3)
+			Using macro As QdvMacro = QdvMacro.CreateFromMacroContainer(macroName, macroID, Me, 3)
 				editable = macro.IsMacroEditableInQdv()
 			End Using
 		Catch ex As Exception
@@ -371,7 +371,7 @@ Friend MustInherit Class MacroOwnerBase
 		Return IO.Path.Combine(QdvApi.GeneralTempDirectory, IO.Path.GetFileName(externalMacroFile).Trim() & ".blob\")
 	End Function
 
-	Private Function RecompileMacro(originalMacroZipPath As String, MacroName As String, MacroID As String, recompiledDllPath As String, isMiniMacro As Boolean, isEventsMacro As Boolean, recompiledMacroZipFilename As String, Optional compileOptions As CompileOptions = CompileOptions.DllCreation) As Integer
+	Private Function RecompileMacro(originalMacroZipPath As String, MacroName As String, MacroID As String, recompiledDllPath As String, isMiniMacro As Boolean, isEventsMacro As Boolean, recompiledMacroZipFilename As String, Optional compileOptions As CompileOptions = CompileOptions.DllCreation) As Integer Implements IMacroContainer.RecompileMacro
 		Try
 
 			' The events prefix takes priority over the mini prefix when both flags are set.
@@ -509,7 +509,7 @@ Friend MustInherit Class MacroOwnerBase
 		Return 1
 	End Function
 
-	Private Function StoreRecompiledMacro(ZipFileToStore As String, CompleteMacroID As String, MacroName As String) As Integer
+	Private Function StoreRecompiledMacro(ZipFileToStore As String, CompleteMacroID As String, MacroName As String) As Integer Implements IMacroContainer.StoreRecompiledMacro
 		Try
 			SaveMacroFromZipFile(CompleteMacroID, ZipFileToStore, MacroName)
 
@@ -785,7 +785,7 @@ Friend MustInherit Class MacroOwnerBase
 		Return targetCode
 	End Function
 
-	Private Sub ShowCannotRecompileMessage(name As String, ForMiniLanguage As Boolean, context As ICommonCallingContext)
+	Private Sub ShowCannotRecompileMessage(name As String, ForMiniLanguage As Boolean, context As ICommonCallingContext) Implements IMacroContainer.ShowCannotRecompileMessage
 		Dim MacroType As String = ""
 		Dim MacroErrorsDescription As String = ""
 		If ForMiniLanguage = False Then
@@ -836,10 +836,10 @@ Friend MustInherit Class MacroOwnerBase
 
 	Protected Function CreateFieldsDeclaration(fld As Generic.KeyValuePair(Of String, MiniMacroPreprocessor.FieldAssociatedType)) As String
 		Select Case fld.Value.FieldType
-			Case FieldFormat.yUnformatted, FieldFormat.yLongText
+			Case FieldFormat.yUnformatted, FieldFormat.yLongText, FieldFormat.TypeString, FieldFormat.TypeNonValidatedString
 				Return "Public [" & fld.Key & "] As String = """" "
 
-			Case FieldFormat.yValue
+			Case FieldFormat.yValue, FieldFormat.TypeNumeric
 				Return "Public [" & fld.Key & "] As Double = 0"
 			Case FieldFormat.yInteger
 				Return "Public [" & fld.Key & "] As Integer = 0"
@@ -897,7 +897,7 @@ Friend MustInherit Class MacroOwnerBase
 			' Only macros with these three prefixes are converted. The version is only lowered,
 			' never raised.
 			If macroID.StartsWith("#NORMAL#") OrElse macroID.StartsWith("#MINI#") OrElse macroID.StartsWith("#EVENTS#") Then
-				Using macro = Ixdaza.Macro.QdvMacro.CreateFromMacroContainer(macroName, macroID, Me, Me.QdvApi.GeneralTempDirectory, 3)
+				Using macro = Ixdaza.Macro.QdvMacro.CreateFromMacroContainer(macroName, macroID, Me, 3)
 					Dim proxyVersion As Integer = QDVUserAPI.ProxyVersion.GetProxyVersionFromEstimateFileVersion(estimateFileVersion)
 					If macro.MacroVersion > proxyVersion Then
 						macro.MacroVersion = proxyVersion
@@ -937,7 +937,7 @@ Friend MustInherit Class MacroOwnerBase
 
 										' After restoring the old dll, it is marked so the next
 										' run asks for recompilation.
-										Ixdaza.DynamicCompilation.AssemblyInjector.MarkQdvMacroAssemblyForRecompilation(dllFile)
+										Ixdaza.DynamicCompilation.AssemblyInjector.MarkIxdazaMacroAssemblyForRecompilation(dllFile)
 									Catch ex As Exception
 
 									End Try

@@ -29,7 +29,7 @@ Public Module MacroOwnerExtensionMethods
     ''' <param name="articleDB">Die Artikeldatenbank für die auszuwertenden Makros.</param>
     ''' <returns>Einen neuen MacroOwner für die Artikeldatenbank, falls sie angegeben ist, ansonsten Nothing</returns>
     <EditorBrowsable(EditorBrowsableState.Never)>
-    Public Function GetMacroOwner(articleDB As QDVArticleDatabase, qdvApi As QDAPI.Common, callingContextProvider As Ixdaza.UserApi.Macros.IExecutionContextProvider) As IMacroOwner
+    Public Function GetMacroOwner(articleDB As QDVArticleDatabase, qdvApi As QDAPI.Common, callingContextProvider As IExecutionContextProvider) As IMacroOwner
         ' The provider builds a fresh owner on each call, so callers comparing owners by
         ' reference will see different objects for the same database.
         Return MacroOwnerProvider.GetMacroOwner(articleDB, qdvApi, callingContextProvider)

@@ -28,7 +28,7 @@ Friend Class MacroOwnerProvider
     ''' </summary>
     ''' <param name="articleDB">Die Artikeldatenbank für die auszuwertenden Makros.</param>
     ''' <returns>Einen neuen MacroOwner für die Artikeldatenbank, falls sie angegeben ist, ansonsten Nothing</returns>
-    Public Shared Function GetMacroOwner(articleDB As QDVArticleDatabase, qdvApi As QDAPI.Common, callingContextProvider As Ixdaza.UserApi.Macros.IExecutionContextProvider) As IMacroOwner
+    Public Shared Function GetMacroOwner(articleDB As QDVArticleDatabase, qdvApi As QDAPI.Common, callingContextProvider As IExecutionContextProvider) As IMacroOwner
         If articleDB Is Nothing Then
             Return Nothing
         End If

@@ -22,7 +22,7 @@ Friend Class ManagementDatabase
     ''' <summary>
     ''' Path of the database.
     ''' </summary>
-    Friend ReadOnly Property Path As String
+    Friend ReadOnly Property Path As String Implements IManagementDatabase.Path
         Get
             Return Me.UnderlyingManagementDB.DbPath
         End Get
@@ -52,7 +52,7 @@ Friend Class ManagementDatabase
     ''' </summary>
     Public ReadOnly Property Database As String Implements IManagementDatabase.Database
         Get
-            Return UnderlyingManagementDB.ManagementConnection.Database
+            Return UnderlyingManagementDB.Connection.Database
         End Get
     End Property
 
@@ -87,7 +87,7 @@ Friend Class ManagementDatabase
     ''' </summary>
     Public ReadOnly Property DbConnection As System.Data.Common.DbConnection Implements IManagementDatabase.DbConnection
         Get
-            Return UnderlyingManagementDB.ManagementConnection
+            Return UnderlyingManagementDB.Connection
         End Get
     End Property
 
@@ -226,7 +226,7 @@ Friend Class ManagementDatabase
     ''' <summary>
     ''' Runs a macro and reports its errors.
     ''' </summary>
-    Public Sub RunQdvMacro(macroName As String, ByRef errorInfo As Ixdaza.UserApi.MacroExecutionError, context As Ixdaza.UserApi.IManagementDbCallingContext) Implements MicroLanguageApi.IManagementDatabaseForMicroLang.RunQdvMacro
+    Public Sub RunQdvMacro(macroName As String, ByRef errorInfo As Ixdaza.UserApi.MacroExecutionError, context As Ixdaza.UserApi.IManagementDbCallingContext) Implements IManagementDatabase.RunIxdazaMacro
         MacroOwner.RunCompiledNormalMacroWithRecompile(macroName, errorInfo, context)
         ' The message box is shown only when the error has both a message and a nonzero
         ' number. errorInfo is returned to the caller either way.

@@ -39,7 +39,7 @@ Friend Class ManagementDatabaseCustomTable
 
                 For Each dRow As Database_Management_API.DatabaseRow In workbookInfo.LstDRows(False)
 
-                    Dim result As New ManagementDatabaseTableRow(Me, dRow, isNewBornRow:=False)
+                    Dim result As New ManagementDatabaseTableRow(Me, dRow, isDirty:=False)
 
                     ' Dictionary.Add throws ArgumentException if two loaded rows share a GUID.
                     _allRows.Add(result.Guid, result)
@@ -166,7 +166,7 @@ Friend Class ManagementDatabaseCustomTable
 
             Dim result As IManagementDatabaseTableRow = Nothing
 
-            result = New ManagementDatabaseTableRow(Me, dRow, isNewBornRow:=True)
+            result = New ManagementDatabaseTableRow(Me, dRow, isDirty:=True)
             allRows.Add(result.Guid, result)
 
             Return result
@@ -237,7 +237,7 @@ Friend Class ManagementDatabaseCustomTable
 
                 lastDeletedRow = deletedRow
 
-                UnderlyingDb.DeleteDatabaseRow(deletedRow, True)
+                UnderlyingDb.DeleteDatabaseRow(deletedRow, throwOnError:=True)
                 deletedRows.Remove(deletedRow)
 
             Next

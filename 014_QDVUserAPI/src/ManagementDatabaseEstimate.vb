@@ -30,13 +30,13 @@ Friend Class ManagementDatabaseEstimate
         End Get
     End Property
 
-    Public ReadOnly Property Version As Integer Implements IManagementDatabaseEstimate.Version, IManagementDatabaseTableRow.Version
+    Public ReadOnly Property Version As Integer Implements IManagementDatabaseEstimate.Version
         Get
             Return underlyingEstimate.Layer
         End Get
     End Property
 
-    Public ReadOnly Property VersionLetter As String Implements IManagementDatabaseEstimate.VersionLetter, IManagementDatabaseTableRow.VersionLetter
+    Public ReadOnly Property VersionLetter As String Implements IManagementDatabaseEstimate.VersionLetter
         Get
             Return underlyingEstimate.LayerColumn
         End Get
@@ -198,26 +198,26 @@ Friend Class ManagementDatabaseEstimate
         End Set
     End Property
 
-    Public ReadOnly Property Table As IManagementDatabaseTable Implements IManagementDatabaseEstimate.Table, IManagementDatabaseTableRow.Table
+    Public ReadOnly Property Table As IManagementDatabaseTable Implements IManagementDatabaseEstimate.Table
         Get
             Return _Table
         End Get
     End Property
 
-    Public ReadOnly Property Guid As String Implements IManagementDatabaseEstimate.Guid, IManagementDatabaseTableRow.Guid
+    Public ReadOnly Property Guid As String Implements IManagementDatabaseEstimate.Guid
         Get
             Return _Guid
         End Get
     End Property
 
-    Public ReadOnly Property ParentRowGuid As String Implements IManagementDatabaseEstimate.ParentRowGuid, IManagementDatabaseTableRow.ParentRowGuid
+    Public ReadOnly Property ParentRowGuid As String Implements IManagementDatabaseEstimate.ParentRowGuid
         Get
             ' Estimates are top-level rows, so there is never a parent GUID.
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property IsDirty As Boolean Implements IManagementDatabaseEstimate.IsDirty, IManagementDatabaseTableRow.IsDirty
+    Public ReadOnly Property IsDirty As Boolean Implements IManagementDatabaseEstimate.IsDirty
         Get
             Return _IsDirty
         End Get
@@ -243,7 +243,7 @@ Friend Class ManagementDatabaseEstimate
         Me._IsDirty = isDirty
     End Sub
 
-    Public Sub Save() Implements IManagementDatabaseEstimate.Save, IManagementDatabaseTableRow.Save
+    Public Sub Save() Implements IManagementDatabaseEstimate.Save
         Dim hasValidEstimateNumber As Boolean = False
 
         ' Save refuses an empty estimate number and throws before calling the database.
@@ -259,7 +259,7 @@ Friend Class ManagementDatabaseEstimate
         Try
             ' IsDirty is cleared only after the database save returns. On failure it keeps its
             ' value and the error is wrapped with ID 25016.
-            UnderlyingDb.Save(underlyingEstimate, True, True)
+            UnderlyingDb.Save(underlyingEstimate, throwOnError:=True)
             _IsDirty = False
         Catch ex As Exception
             Throw New QdvApiException("Couldn't save the estimate.", 25016, ex)

@@ -9,7 +9,7 @@ Friend Class ManagementDatabaseMacroOwner
     Inherits MacroOwnerBase
 
     Private managementDb As ManagementDatabase
-    Private underlyingManagementDB As QDBAPI.ManagementDatabaseAPI
+    Private underlyingManagementDB As Database_Management_API.DB_API
     ''' <summary>
     ''' Counts runs in progress on this owner. OnBeforeMacroExecute and OnAfterMacroExecute fire
     ''' only when the count is 1, so a macro that starts another macro on the same owner does
@@ -30,8 +30,8 @@ Friend Class ManagementDatabaseMacroOwner
     ''' to keep the namespace, the Startup class and the EntryMethod signature, which the runner
     ''' looks up by name.
     ''' </summary>
-    Private _DefaultStartupCodeVb As String = "Imports Qdv.UserApi" & vbCrLf &
-        "Imports Qdv.UserApi.ManagementDatabase" & vbCrLf &
+    Private _DefaultStartupCodeVb As String = "Imports Ixdaza.UserApi" & vbCrLf &
+        "Imports Ixdaza.UserApi.ManagementDatabase" & vbCrLf &
         "Imports System" & vbCrLf &
         "Imports System.IO" & vbCrLf &
         "Imports System.Windows.Forms" & vbCrLf &
@@ -51,7 +51,7 @@ Friend Class ManagementDatabaseMacroOwner
         vbTab & vbTab & "''' <param name=""managementDb"">The calling management database. When the macro is not attached to a" & vbCrLf &
         vbTab & vbTab & "''' management database, this parameter is set to <see langword=""null""/></param>" & vbCrLf &
         vbTab & vbTab & "''' <param name=""context"">The calling context containing additional information.</param>" & vbCrLf &
-        vbTab & vbTab & "Public Shared Sub EntryMethod(ByVal managementDb As Qdv.UserApi.ManagementDatabase.IManagementDatabase, ByVal context as Qdv.UserApi.IManagementDbCallingContext)" & vbCrLf & vbCrLf &
+        vbTab & vbTab & "Public Shared Sub EntryMethod(ByVal managementDb As Ixdaza.UserApi.ManagementDatabase.IManagementDatabase, ByVal context as Ixdaza.UserApi.IManagementDbCallingContext)" & vbCrLf & vbCrLf &
         vbTab & vbTab & vbTab & "Try 'This is recommended to catch all errors to deliver proper error messages" & vbCrLf & vbCrLf &
         vbTab & vbTab & vbTab & "'This is the entry point of your macro" & vbCrLf &
         vbTab & vbTab & vbTab & "'You can add your code here below..." & vbCrLf & vbCrLf &
@@ -71,8 +71,8 @@ Friend Class ManagementDatabaseMacroOwner
     Private _DefaultStartupCodeCsharp As String = "using System;" & vbCrLf &
         "using System.Collections.Generic;" & vbCrLf &
         "using System.Text;" & vbCrLf &
-        "using Qdv.UserApi;" & vbCrLf &
-        "using Qdv.UserApi.ManagementDatabase;" & vbCrLf &
+        "using Ixdaza.UserApi;" & vbCrLf &
+        "using Ixdaza.UserApi.ManagementDatabase;" & vbCrLf &
         "using System.Windows.Forms;" & vbCrLf & vbCrLf &
         "// YOU MUST KEEP QDV_Macro AS NAMESPACE'S NAME" & vbCrLf &
         "namespace QDV_Macro" & vbCrLf &
@@ -86,7 +86,7 @@ Friend Class ManagementDatabaseMacroOwner
         vbTab & vbTab & "/// management database, this parameter is set to <see langword=""null""/></param>" & vbCrLf &
         vbTab & vbTab & "/// <param name=""context"">The calling context containing additional information.</param>" & vbCrLf &
         vbTab & vbTab & "[STAThread]" & vbCrLf &
-        vbTab & vbTab & "public static void EntryMethod(Qdv.UserApi.ManagementDatabase.IManagementDatabase managementDb, Qdv.UserApi.IManagementDbCallingContext context)" & vbCrLf &
+        vbTab & vbTab & "public static void EntryMethod(Ixdaza.UserApi.ManagementDatabase.IManagementDatabase managementDb, Ixdaza.UserApi.IManagementDbCallingContext context)" & vbCrLf &
         vbTab & vbTab & "{" & vbCrLf &
         vbTab & vbTab & vbTab & "try {" & vbCrLf & vbCrLf &
         vbTab & vbTab & vbTab & "//Above Try statement is recommended to catch all errors to deliver proper error messages" & vbCrLf & vbCrLf &
@@ -132,8 +132,8 @@ Friend Class ManagementDatabaseMacroOwner
         underlyingManagementDB = managementDb.UnderlyingManagementDB
         ' FullName comes from the connection's database, while Name comes from the connection
         ' manager's database name. The two values can differ.
-        _FullName = underlyingManagementDB.ManagementConnection.Database
-        _Name = underlyingManagementDB.ConMgr.DatabaseName
+        _FullName = underlyingManagementDB.Connection.Database
+        _Name = underlyingManagementDB.ConnectionManager.DatabaseName
     End Sub
 
 
@@ -216,9 +216,9 @@ Friend Class ManagementDatabaseMacroOwner
         ' These strings match the EntryMethod lines in both startup templates character for
         ' character. A change to one must be made to the other.
         Dim vbMinimumSignature As String =
-            "Public Shared Sub EntryMethod(ByVal managementDb As Qdv.UserApi.ManagementDatabase.IManagementDatabase, ByVal context as Qdv.UserApi.IManagementDbCallingContext)"
+            "Public Shared Sub EntryMethod(ByVal managementDb As Ixdaza.UserApi.ManagementDatabase.IManagementDatabase, ByVal context as Ixdaza.UserApi.IManagementDbCallingContext)"
         Dim csMinimumSignature As String =
-            "public static void EntryMethod(Qdv.UserApi.ManagementDatabase.IManagementDatabase managementDb, Qdv.UserApi.IManagementDbCallingContext context)"
+            "public static void EntryMethod(Ixdaza.UserApi.ManagementDatabase.IManagementDatabase managementDb, Ixdaza.UserApi.IManagementDbCallingContext context)"
 
         Dim macroCompiler As New DynamicCompiler(QdvApi)
         Dim cr = macroCompiler.CompileMacro(MacroName, MacroID, macroFolder, FilesToCompile, MacroLanguage, PathToDLL, LinkedLibraries,
@@ -499,8 +499,8 @@ Friend Class ManagementDatabaseMacroOwner
 
         Dim sb1 As New System.Text.StringBuilder
         sb1.AppendLine("Imports Microsoft.VisualBasic")
-        sb1.AppendLine("Imports Qdv.UserApi.ManagementDatabase")
-        sb1.AppendLine("Imports Qdv.UserApi")
+        sb1.AppendLine("Imports Ixdaza.UserApi.ManagementDatabase")
+        sb1.AppendLine("Imports Ixdaza.UserApi")
         sb1.AppendLine("Imports QDVUserAPI")
         sb1.AppendLine("Imports System.Windows.Forms")
         sb1.AppendLine("Imports System")
@@ -510,10 +510,10 @@ Friend Class ManagementDatabaseMacroOwner
         sb1.AppendLine()
         sb1.AppendLine("Public Class Startup")
         sb1.AppendLine("Private Shared _RequestForExit as Boolean = False")
-        sb1.AppendLine("Private Shared _ReturnedError As Qdv.UserApi.MacroExecutionError")
+        sb1.AppendLine("Private Shared _ReturnedError As Ixdaza.UserApi.MacroExecutionError")
 
         sb1.AppendLine(
-            "Public Shared Sub EntryMethod(managementDB As Qdv.UserApi.ManagementDatabase.IManagementDatabase, eventName as String, ByRef canceled as boolean, context as  Qdv.UserApi.IManagementDbCallingContext)")
+            "Public Shared Sub EntryMethod(managementDB As Ixdaza.UserApi.ManagementDatabase.IManagementDatabase, eventName as String, ByRef canceled as boolean, context as  Ixdaza.UserApi.IManagementDbCallingContext)")
         ' The generated class keeps its state in Shared fields. EntryMethod resets the cancel
         ' flag, the global error, the exit request and the returned error before every call,
         ' so values from an earlier run do not carry over.
@@ -525,7 +525,7 @@ Friend Class ManagementDatabaseMacroOwner
         sb1.AppendLine("End Sub")
         sb1.AppendLine()
         sb1.AppendLine(
-            "Private Shared Sub ProceedWithEvents(managementDB As Qdv.UserApi.ManagementDatabase.IManagementDatabase, eventName as String, ByRef canceled as boolean, context as  Qdv.UserApi.IManagementDbCallingContext)")
+            "Private Shared Sub ProceedWithEvents(managementDB As Ixdaza.UserApi.ManagementDatabase.IManagementDatabase, eventName as String, ByRef canceled as boolean, context as  Ixdaza.UserApi.IManagementDbCallingContext)")
         sb1.AppendLine("  _ReturnedError.ErrorMessage = """"")
         sb1.AppendLine("  _ReturnedError.ErrorNumber = 0")
         sb1.AppendLine("'Custom lines start here")

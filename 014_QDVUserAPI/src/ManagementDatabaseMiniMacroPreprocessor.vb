@@ -39,7 +39,7 @@ Friend Class ManagementDatabaseMiniMacroPreprocessor
         LineStr = ReplaceFunction(LineStr, " And ", " AndAlso ", True)
 
         ' Compute verbs.
-        Select Case AdaptVerb(LineStr, "Run_Macro", "managementDb.RunQdvMacro(", ", _ReturnedError, Context)",
+        Select Case AdaptVerb(LineStr, "Run_Macro", "managementDb.RunIxdazaMacro(", ", _ReturnedError, Context)",
                               My.Resources.Mini_Verb_pRUNMACRO.ToLower, False)
             ' Any verb check returning "CANCEL" makes that the whole result, dropping the
             ' converted code, so callers must test for it.

@@ -20,7 +20,7 @@ Friend Class ManagementDatabaseTableColumn
     Public ReadOnly Property Category As ColumnCategory Implements IColumnMapping.Category
     Private TableToShowId As Integer = 0
     Private _TableToShow As IManagementDatabaseCustomTable = Nothing
-    Public ReadOnly Property TableToShow As IManagementDatabaseCustomTable Implements IColumnMapping.TableToShow
+    Public ReadOnly Property TableToShow As IManagementDatabaseCustomTable Implements IManagementDatabaseColumnMapping.TableToShow
         Get
             ' An ID of zero or less means there is no linked table, so this returns Nothing. A
             ' positive ID that matches no custom table also stays Nothing and is searched again on

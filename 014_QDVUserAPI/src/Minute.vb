@@ -15,6 +15,7 @@ Partial Friend Class Minute
     End Class
 
     Private ReadOnly underlyingEstimate As QDAPI.Estimate
+    Private ReadOnly apiEstimate As QDVEstimate
     Private ReadOnly _Task As Task
 
     Public ReadOnly Property Task As ITask Implements IMinute.Task

@@ -52,7 +52,7 @@ Friend Class Nomenclatures
     ''' <remarks>
     ''' ColumnsMappings is a list of fields exposed as columns to the public. They are read from the GDI
     ''' </remarks>
-    Friend Property ColumnMappings As List(Of IColumnMapping)
+    Friend Property ColumnMappings As List(Of IColumnMapping) Implements INomenclatures.ColumnMappings
         Get
             ' Nothing means the mappings must be read again. Refresh and the setter can both
             ' force this, and a read failure surfaces here as QdvApiException 10847.

@@ -6,7 +6,7 @@ Imports Ixdaza.UserApi
 ''' is private, so GetOrCreateQdvManager is the only way to obtain one.
 ''' </summary>
 Friend Class ProxyQdvManager
-    Inherits Global.Ixdaza.UserApi.QdvManager
+    Inherits Global.Ixdaza.UserApi.IxdazaManager
 
 #Region "Class constructors and initializer"
 
@@ -100,6 +100,9 @@ Friend Class ProxyQdvManager
 
     Public Overrides ReadOnly Property ActiveDirectoryManager As IActiveDirectoryManager
         Get
+            ' Built on first use, so the directory types (System.DirectoryServices.AccountManagement,
+            ' which mono does not ship) are loaded only by the macros that use the directory.
+            If _ActiveDirectoryManager Is Nothing Then _ActiveDirectoryManager = New QDVAPIFunctions(Me.QdvApi)
             Return _ActiveDirectoryManager
         End Get
     End Property
@@ -121,18 +124,18 @@ Friend Class ProxyQdvManager
     Public Shared Function GetOrCreateQdvManager(ByVal api As QDAPI.Common, ByVal internalFactory As InternalEstimateFactory, ByVal licenseMgr As ILicenseManager) As QdvManager
         Dim res As QdvManager = QdvManager.GetRegisteredManager(api)
         If res Is Nothing Then
-            Ixdaza.WebDispatcher.Logger.LogEventToAzure("after GetRegisteredManager1", Nothing, Nothing)
+            Dispatcher.Logger.LogEventToAzure("after GetRegisteredManager1", Nothing, Nothing)
 
             Dim proxyRes As New ProxyQdvManager(api)
             ' Registration happens before Initialize. A later call for the same api finds this
             ' instance even while its services are still being built.
             QdvManager.RegisterManager(api, proxyRes)
             proxyRes.Initialize(internalFactory, licenseMgr)
-            Ixdaza.WebDispatcher.Logger.LogEventToAzure("after proxyRes.Initialize", Nothing, Nothing)
+            Dispatcher.Logger.LogEventToAzure("after proxyRes.Initialize", Nothing, Nothing)
 
             res = proxyRes
         Else
-            Ixdaza.WebDispatcher.Logger.LogEventToAzure("after GetRegisteredManager2", Nothing, Nothing)
+            Dispatcher.Logger.LogEventToAzure("after GetRegisteredManager2", Nothing, Nothing)
 
             ' A registered manager of another type is returned unchanged, and both arguments are
             ' ignored.
@@ -146,22 +149,22 @@ Friend Class ProxyQdvManager
                     changed = True
                 End If
 
-                Ixdaza.WebDispatcher.Logger.LogEventToAzure("after GetRegisteredManager2 A", Nothing, Nothing)
+                Dispatcher.Logger.LogEventToAzure("after GetRegisteredManager2 A", Nothing, Nothing)
                 If licenseMgr IsNot Nothing AndAlso (proxyRes._LicenseManager Is Nothing OrElse Not Object.ReferenceEquals(proxyRes._LicenseManager, licenseMgr)) Then
                     proxyRes._LicenseManager = licenseMgr
                     changed = True
                 End If
 
-                Ixdaza.WebDispatcher.Logger.LogEventToAzure("after GetRegisteredManager2 B", Nothing, Nothing)
+                Dispatcher.Logger.LogEventToAzure("after GetRegisteredManager2 B", Nothing, Nothing)
                 ' Any change rebuilds every service, not just the one whose dependency changed.
                 If changed Then
-                    Ixdaza.WebDispatcher.Logger.LogEventToAzure("before GetRegisteredManager Initialize", Nothing, Nothing)
+                    Dispatcher.Logger.LogEventToAzure("before GetRegisteredManager Initialize", Nothing, Nothing)
                     proxyRes.Initialize(internalFactory, licenseMgr)
                 End If
             End If
         End If
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("GetOrCreateQdvManager end", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("GetOrCreateQdvManager end", Nothing, Nothing)
 
         Return res
     End Function
@@ -174,33 +177,31 @@ Friend Class ProxyQdvManager
         _InternalEstimateFactory = internalFactory
         _LicenseManager = licenseMgr
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("t1", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("t1", Nothing, Nothing)
         Dim env As QdvEnvironment = New QdvEnvironment(Me.QdvApi)
         _Environment = env
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("t2", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("t2", Nothing, Nothing)
         ' One UserApiObjectFactory serves as the estimate, article database and set database
         ' factory.
         Dim estFct As UserApiObjectFactory = New UserApiObjectFactory(Me.QdvApi, internalFactory, Me.LicenseManager)
         _EstimateFactory = estFct
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("t3", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("t3", Nothing, Nothing)
         _ArticleDatabaseFactory = estFct
         _SetDatabaseFactory = estFct
 
         Dim wksheetMgr As WorksheetManager = New WorksheetManager()
         _WorksheetManager = wksheetMgr
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("t4", Nothing, Nothing)
-        Dim adMgr As QDVAPIFunctions = New QDVAPIFunctions(Me.QdvApi)
-        _ActiveDirectoryManager = adMgr
+        Dispatcher.Logger.LogEventToAzure("t4", Nothing, Nothing)
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("t5", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("t5", Nothing, Nothing)
         Dim zf As ZipFile = New ZipFile(Me.QdvApi)
         _ZipFileManager = zf
 
 
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("t6", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("t6", Nothing, Nothing)
     End Sub
 
 #End Region
@@ -241,9 +242,9 @@ Friend Class QdvEnvironment
 
     Public Function GetQdvTempFileName(Optional ByVal [extension] As String = ".tmp",
                         Optional ByVal filePrefix As String = "QDVtemp_",
-                        Optional ByVal getAlternateTemp As Boolean = False) As String Implements IQdvEnvironment.GetQdvTempFileName
+                        Optional ByVal getAlternateTemp As Boolean = False) As String Implements IQdvEnvironment.GetIxdazaTempFileName
         Try
-            Return qdvApi.GetQdvTempFileName([extension], filePrefix, getAlternateTemp)
+            Return qdvApi.GetIxdazaTempFileName([extension], filePrefix, getAlternateTemp)
         Catch ex As Exception
             ' Any failure is rethrown with code 10860, and the original exception is kept as the
             ' inner exception.
@@ -268,5 +269,24 @@ Friend Class QdvEnvironment
             Throw New QdvApiException(String.Format(My.Resources.ErrorGettingLatestDatabase, FullPathToDatabase), 10862, ex)
         End Try
     End Function
+
+
+    Public ReadOnly Property MainApplicationProcessId As Integer Implements IQdvEnvironment.MainApplicationProcessId
+        Get
+            Return System.Diagnostics.Process.GetCurrentProcess().Id
+        End Get
+    End Property
+
+    Public ReadOnly Property MainApplicationExecutablePath As String Implements IQdvEnvironment.MainApplicationExecutablePath
+        Get
+            Return System.Windows.Forms.Application.ExecutablePath
+        End Get
+    End Property
+
+    Public ReadOnly Property QdvTemDirectory As String Implements IQdvEnvironment.QdvTemDirectory
+        Get
+            Return qdvApi.GeneralTempDirectory
+        End Get
+    End Property
 
 End Class

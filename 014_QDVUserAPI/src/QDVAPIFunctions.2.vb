@@ -6,8 +6,7 @@ Imports LorsaTro.Data
 ''' <summary>
 ''' Kept so that legacy macros naming QDVUserAPI.QDVAPIFunctions.CallingContext still compile.
 ''' </summary>
-<Obsolete("Removed.")>
-Public Class QDVAPIFunctions : Implements ILegacyQDVAPIFunctions, IActiveDirectoryManager
+Partial Public Class QDVAPIFunctions
 
     <Obsolete("Use Qdv.UserApi.ICallingContext instead.")>
     Public class CallingContext : inherits QDVUserAPI.CallingContext
@@ -16,7 +15,7 @@ Public Class QDVAPIFunctions : Implements ILegacyQDVAPIFunctions, IActiveDirecto
         ''' foreign calls.
         ''' </summary>
         <EditorBrowsable(EditorBrowsableState.Never)>
-        public Sub New(byval qdvManager As Ixdaza.UserApi.QdvManager)
+        public Sub New(byval qdvManager As Ixdaza.UserApi.IxdazaManager)
             MyBase.New(qdvManager)
         End Sub
     End Class

@@ -11,7 +11,7 @@ Partial Public Class QDVArticleDatabase
     Implements IArticleDatabaseForMicroLang
 
     Private API_Common As Common = Nothing
-    Private _CurrentArticleDatabase As ArticleDatabase = Nothing
+    Friend _CurrentArticleDatabase As ArticleDatabase = Nothing
     Private articlesDictionary As New Dictionary(Of Long, QdvArticleInfo)
     Private _FamilyTree As IDatabaseTree = Nothing
     Private _ChangedFieldsCount As Integer = 0
@@ -21,13 +21,13 @@ Partial Public Class QDVArticleDatabase
     ''' <summary>
     ''' Obtains the managed connection to the article database.
     ''' </summary>
-    Public ReadOnly Property DbConnection As Data.Common.DbConnection Implements Ixdaza.UserApi.IArticleDatabase.GetOpenDatabaseConnection
+    Public ReadOnly Property DbConnection As Data.Common.DbConnection Implements Ixdaza.UserApi.IArticleDatabase.DbConnection
         Get
             Return CType(_CurrentArticleDatabase, QDVDatabase).ConMgr.Connection
         End Get
     End Property
 
-    Friend ReadOnly Property FamilyTree As IDatabaseTree
+    Friend ReadOnly Property FamilyTree As IDatabaseTree Implements IArticleDatabase.FamilyTree
         Get
             If _FamilyTree Is Nothing Then
                 Dim articleTree = New ArticleDatabaseTree(_CurrentArticleDatabase)
@@ -349,7 +349,7 @@ Partial Public Class QDVArticleDatabase
     ''' <returns>The row 's information fields or Nothing (Nil) if the row is invalid.</returns>
     ''' <remarks>From QDSYS4.HLP - Routine GetArticleInfo for Article database</remarks>
     <Obsolete("Use Qdv.UserApi.IArticleDatabase.GetArticleInfo instead.")>
-    Public Function GetArticleInfo(articleRowID As Long) As QdvArticleInfo
+    Public Function GetArticleInfo(articleRowID As Long) As QdvArticleInfo Implements ILegacyQDVArticleDatabase.GetArticleInfo
         'Check if the current RowID is already added in the dictionary
         If articlesDictionary IsNot Nothing AndAlso articlesDictionary.ContainsKey(articleRowID) Then
             'Return QdvArticleInfo
@@ -582,7 +582,7 @@ Partial Public Class QDVArticleDatabase
     ''' <param name="fields">a dictionary with the fields and their new values to be set </param>
     ''' <remarks> </remarks>
     Public Sub SetArticleFieldValues(articleRowID As Long,
-                                    fields As IDictionary(Of String, Object))
+                                    fields As IDictionary(Of String, Object)) Implements IArticleDatabase.SetArticleFieldValues
         Try
 
 

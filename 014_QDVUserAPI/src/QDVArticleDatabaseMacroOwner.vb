@@ -9,7 +9,7 @@ Friend Class QdvArticleDatabaseMacroOwner
     Inherits MacroOwnerBase
 
     Private articleDB As QDVArticleDatabase
-    Private underlyingArticleDB As Ixdaza.QDVDatabase
+    Private underlyingArticleDB As QDAPI.QDVDatabase
     Private _MiniMacroProcessor As New ArticleDatabaseMiniMacroPreprocessor
     ''' <summary>
     ''' Built once per instance on first use. Entries are compared against the column map keys with

@@ -78,6 +78,7 @@ Partial Public Class QDVEstimate
 
 
     Private _CurrentWBS As QDVWBS = Nothing
+    Private qdvApi As QDAPI.Common
 
   
     ''' <summary>
@@ -89,8 +90,8 @@ Partial Public Class QDVEstimate
     Friend _CurrentEstimate As QDAPI.Estimate = Nothing
 
     'Ce paramètre compte le nombre de données écrites
-    Private _CounterFieldsChanged As Integer = 0
-    Private _CounterGLVChanged As Integer = 0
+    Friend _CounterFieldsChanged As Integer = 0
+    Friend _CounterGLVChanged As Integer = 0
 
     Private _LastErrorText As String = ""
     Public ReadOnly Property LastErrorText As String Implements ILegacyQdvEstimate.LastErrorText
@@ -99,8 +100,8 @@ Partial Public Class QDVEstimate
         End Get
     End Property
 
-    Private _RestrictFieldsFromWBSToSpeedUp As List(Of String) = Nothing
-    Private _RestrictFieldsFromMinutesToSpeedUp As List(Of String) = Nothing
+    Friend _RestrictFieldsFromWBSToSpeedUp As List(Of String) = Nothing
+    Friend _RestrictFieldsFromMinutesToSpeedUp As List(Of String) = Nothing
     Private _EstimateSchemaChanged As Boolean = False
 
     Friend ReadOnly Property Sharing As Ixdaza.UserApi.ISharing Implements Ixdaza.UserApi.IEstimate.Sharing
@@ -197,6 +198,8 @@ Partial Public Class QDVEstimate
         Get
             If _executionContextProvider Is Nothing Then
                 _executionContextProvider = TryCast(CurrentEstimate._InterfaceFrmEstimate, IExecutionContextProvider)
+                ' An estimate opened without its window (external client, server) runs macros without a calling tab.
+                If _executionContextProvider Is Nothing Then _executionContextProvider = New NoContextExecutionContextProvider(qdvApi)
             End If
             Return _executionContextProvider
         End Get
@@ -253,7 +256,7 @@ Partial Public Class QDVEstimate
         End Get
     End Property
 
-    Public ReadOnly Property EstimateVersions() As Dictionary(Of String, Integer) Implements ILegacyQdvEstimate.EstimateVersions
+    Public ReadOnly Property EstimateVersions() As Dictionary(Of String, Integer) Implements ILegacyQdvEstimate.EstimateVersions, IEstimate.EstimateVersions
         Get
             Return _EstimateVersions
         End Get
@@ -266,7 +269,7 @@ Partial Public Class QDVEstimate
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
-    Public ReadOnly Property GetCounterFieldsWritten() As Integer Implements ILegacyQdvEstimate.GetCounterFieldsWritten
+    Public ReadOnly Property GetCounterFieldsWritten() As Integer Implements ILegacyQdvEstimate.GetCounterFieldsWritten, IEstimate.ModifiedFieldsCount
         Get
             Return _CounterFieldsChanged
         End Get
@@ -278,7 +281,7 @@ Partial Public Class QDVEstimate
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
-    Public ReadOnly Property GetCounterGLVWritten() As Integer Implements ILegacyQdvEstimate.GetCounterGLVWritten
+    Public ReadOnly Property GetCounterGLVWritten() As Integer Implements ILegacyQdvEstimate.GetCounterGLVWritten, IEstimate.ModifiedGlobalVarsCount
         Get
             Return _CounterGLVChanged
         End Get
@@ -288,7 +291,7 @@ Partial Public Class QDVEstimate
     ''' Generation of an array composed of the entire list of macros available in the estimate.
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property MacroList As Dictionary(Of String, String) Implements ILegacyQdvEstimate.MacroList
+    Public ReadOnly Property MacroList As Dictionary(Of String, String) Implements ILegacyQdvEstimate.MacroList, IMacroProvider.MacroList
         Get
             Return MacroOwner.GetAllMacros()
         End Get
@@ -351,7 +354,7 @@ Partial Public Class QDVEstimate
     '''<summary>  
     ''' The list of anomalies found while computing estimate. This is a Key/Value collection, where Key is the Hexa ID of task + the line number, and the Value is a Combine of text anomalies found for this task, separated by "|"
     ''' </summary>
-    Public ReadOnly Property GetAnomalyList() As Dictionary(Of String, String) Implements ILegacyQdvEstimate.GetAnomalyList
+    Public ReadOnly Property GetAnomalyList() As Dictionary(Of String, String) Implements ILegacyQdvEstimate.GetAnomalyList, IEstimateForMicroLanguage.AnomalyList
         Get
             Return AnomalyListDictionary
         End Get
@@ -618,11 +621,11 @@ Partial Public Class QDVEstimate
     End Sub
 
 
-    Private Sub RunQdvRequest2(RequestName As String, ScopeWBS As Integer, ScopeDatabaseOfEstimate As Integer, ScopeOverheadMinute As Integer, ByRef e As MacroExecutionError) Implements IEstimate.RunQdvRequest
+    Private Sub RunQdvRequest2(RequestName As String, ScopeWBS As Integer, ScopeDatabaseOfEstimate As Integer, ScopeOverheadMinute As Integer, ByRef e As MacroExecutionError) Implements IEstimate.RunIxdazaRequest
         RunQdvRequest2(RequestName, ScopeWBS, ScopeDatabaseOfEstimate, ScopeOverheadMinute, e, True)
     End Sub
 
-    Private Sub RunQdvRequest2(RequestName As String, ScopeWBS As Integer, ScopeDatabaseOfEstimate As Integer, ScopeOverheadMinute As Integer, ByRef e As MacroExecutionError, showAnomalies As Boolean) Implements IEstimate.RunQdvRequest
+    Private Sub RunQdvRequest2(RequestName As String, ScopeWBS As Integer, ScopeDatabaseOfEstimate As Integer, ScopeOverheadMinute As Integer, ByRef e As MacroExecutionError, showAnomalies As Boolean) Implements IEstimate.RunIxdazaRequest
 
         If ScopeWBS <> 1 Then
             ScopeWBS = 0
@@ -637,7 +640,7 @@ Partial Public Class QDVEstimate
         RunQdvRequest2(RequestName, IIf(ScopeWBS = 1, "001", "").ToString, ScopeDatabaseOfEstimate = 1, ScopeOverheadMinute = 1, e, showAnomalies)
     End Sub
 
-    Private Sub RunQdvRequest2(requestName As String, wbsScope As String, includeDbOfEstimate As Boolean, includeOverheadMinute As Boolean, ByRef executionError As MacroExecutionError, showAnomalies As Boolean) Implements IEstimate.RunQdvRequest
+    Private Sub RunQdvRequest2(requestName As String, wbsScope As String, includeDbOfEstimate As Boolean, includeOverheadMinute As Boolean, ByRef executionError As MacroExecutionError, showAnomalies As Boolean)
 
         Dim postCommandExecution As String() = Nothing
 
@@ -778,7 +781,7 @@ Partial Public Class QDVEstimate
         End If
     End Sub
 
-    Private Sub RunQdvMacro2(MacroName As String, ByRef e As MacroExecutionError, ByVal context As ICallingContext) Implements IEstimate.RunQdvMacro
+    Private Sub RunQdvMacro2(MacroName As String, ByRef e As MacroExecutionError, ByVal context As ICallingContext) Implements IEstimate.RunIxdazaMacro
 
         MacroName = LorsaTro.Common.CommonUtility.AdaptPathWithUserNameAndOtherStuff(MacroName)
         MacroOwner.RunCompiledNormalMacroWithRecompile(MacroName, e, context)
@@ -860,7 +863,7 @@ Partial Public Class QDVEstimate
                 If bWrongIfFormat Then
                     Dim text As String = "Error in StoreFileToEstimate: " + String.Format("The ID: {0} must be 32 Hex chars!", FileId)
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", String.Format("The ID: {0} must be 32 Hex chars!", FileId), -1)
-                    Throw New Ixdaza.UserApi.QdvApiException(text, 223)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(text, 223)
                 End If
 
             Else
@@ -871,7 +874,7 @@ Partial Public Class QDVEstimate
                 If Not System.IO.File.Exists(FullPathToFile) Then
                     Dim text As String = "Error in StoreFileToEstimate: " + String.Format("The file: {0} doesn't exist!", FullPathToFile)
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", String.Format("The file: {0} doesn't exist!", FullPathToFile), -1)
-                    Throw New Ixdaza.UserApi.QdvApiException(text, 213)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(text, 213)
                 End If
                 FileId = strID
             End If
@@ -890,7 +893,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in StoreFileToEstimate: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.QdvApiException(text, 214, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, 214, ex)
         End Try
     End Function
 
@@ -908,7 +911,7 @@ Partial Public Class QDVEstimate
                 If File.Exists(FullPathToFile) Then
                     Dim text As String = "Error in ExtractFileFromEstimate: " + String.Format("The file: {0} already exists!", FullPathToFile)
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractFileFromEstimate", String.Format("The file: {0} already exists!", FullPathToFile), -1)
-                    Throw New Ixdaza.UserApi.QdvApiException(text, 211)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(text, 211)
                 End If
             End If
 
@@ -917,7 +920,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in ExtractFileFromEstimate: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractFileFromEstimate", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.QdvApiException(text, 212, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, 212, ex)
         End Try
     End Sub
 
@@ -927,7 +930,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in RemoveFileFromEstimate: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveFileFromEstimate", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.QdvApiException(text, 215, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, 215, ex)
         End Try
     End Sub
 
@@ -950,7 +953,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in GetListOfEmbeddedFiles: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetListOfEmbeddedFiles", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.QdvApiException(text, 217, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, 217, ex)
         End Try
     End Function
 
@@ -987,7 +990,7 @@ Partial Public Class QDVEstimate
         Try
             Return CurrentEstimate._InterfaceFrmEstimate.GetReport(Me.qdvApi, Me.CurrentEstimate, "", profileFile, props, exportType)
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.QdvApiException(My.Resources.CannotCreateReportProfile + vbCrLf + vbCrLf + ex.Message, 10839, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(My.Resources.CannotCreateReportProfile + vbCrLf + vbCrLf + ex.Message, 10839, ex)
         End Try
     End Function
 
@@ -1075,14 +1078,14 @@ Partial Public Class QDVEstimate
             Dim ErrMsg As String = My.Resources.CannotReadFromManagement + vbCrLf + vbCrLf + ex.Message
             Dim errNum As Integer = 400
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ReadFromManagementDatabase", ErrMsg, -1)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, errNum, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum, ex)
         End Try
 
         If res = False Then
             Dim ErrMsg As String = My.Resources.CannotReadFromManagement
             Dim errNum As Integer = 400
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ReadFromManagementDatabase", ErrMsg, -1)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, errNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum)
         End If
 
     End Sub
@@ -1100,14 +1103,14 @@ Partial Public Class QDVEstimate
             Dim ErrMsg As String = My.Resources.CannotWriteToManagement + vbCrLf + vbCrLf + ex.Message
             Dim errNum As Integer = 401
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteToManagementDatabase", ErrMsg, -1)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, errNum, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum, ex)
         End Try
 
         If res = False Then
             Dim ErrMsg As String = My.Resources.CannotWriteToManagement
             Dim errNum As Integer = 401
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteToManagementDatabase", ErrMsg, -1)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, errNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum)
         End If
 
     End Sub
@@ -1135,14 +1138,14 @@ Partial Public Class QDVEstimate
                 Dim ErrMsg As String = My.Resources.CannotSaveEstimateToDisk
                 Dim errNum As Integer = 402
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("SaveEstimateToDisk", My.Resources.CannotSaveEstimateToDisk, -1)
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, errNum)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum)
             End If
 
         Catch ex As Exception
             Dim ErrMsg As String = My.Resources.CannotSaveEstimateToDisk + vbCrLf + vbCrLf + ex.Message
             Dim errNum As Integer = 402
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SaveEstimateToDisk", My.Resources.CannotSaveEstimateToDisk + vbCrLf + vbCrLf + ex.Message, -1)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, errNum, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum, ex)
         End Try
     End Sub
 
@@ -1476,11 +1479,11 @@ Partial Public Class QDVEstimate
 
                     Return version.Wbs.GetReadOnlyCopyOfWorkbook(params, Ixdaza.UserApi.WbsSheets.MinutesView, True)
                 Case SelectWorkbook.BOQWorkbook
-                    Return CType(New Boq(Me.CurrentEstimate, VersionIndex:=VersionIndex, LicenseManager:=Me.LicenseManager), Ixdaza.UserApi.IBoq).GetReadOnlyCopyOfWorkbook(Ixdaza.UserApi.BoqWorkbookType.SimplifiedContentWithoutFormulas, params)
+                    Return CType(New Boq(Me.CurrentEstimate, VersionIndex:=VersionIndex, licenseMgr:=Me.LicenseManager), Ixdaza.UserApi.IBoq).GetReadOnlyCopyOfWorkbook(Ixdaza.UserApi.BoqWorkbookType.SimplifiedContentWithoutFormulas, params)
                 Case QDVEstimate.SelectWorkbook.OriginalBOQWorkbook
-                    Return CType(New Boq(Me.CurrentEstimate, VersionIndex:=VersionIndex, LicenseManager:=Me.LicenseManager), Ixdaza.UserApi.IBoq).GetReadOnlyCopyOfWorkbook(Ixdaza.UserApi.BoqWorkbookType.OriginalContent, params)
+                    Return CType(New Boq(Me.CurrentEstimate, VersionIndex:=VersionIndex, licenseMgr:=Me.LicenseManager), Ixdaza.UserApi.IBoq).GetReadOnlyCopyOfWorkbook(Ixdaza.UserApi.BoqWorkbookType.OriginalContent, params)
                 Case QDVEstimate.SelectWorkbook.OriginalBOQWorkbookWithFormulas
-                    Return CType(New Boq(Me.CurrentEstimate, VersionIndex:=VersionIndex, LicenseManager:=Me.LicenseManager), Ixdaza.UserApi.IBoq).GetReadOnlyCopyOfWorkbook(Ixdaza.UserApi.BoqWorkbookType.OriginalContentWithFormulas, params)
+                    Return CType(New Boq(Me.CurrentEstimate, VersionIndex:=VersionIndex, licenseMgr:=Me.LicenseManager), Ixdaza.UserApi.IBoq).GetReadOnlyCopyOfWorkbook(Ixdaza.UserApi.BoqWorkbookType.OriginalContentWithFormulas, params)
                 Case Else
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("GetReadOnlyImageOfWorkbook", "Unknown workbook provided!", -1)
                     Return Nothing
@@ -1704,7 +1707,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             ReadFromManagementDatabase2()
-        Catch e As Ixdaza.UserApi.QdvApiException
+        Catch e As Ixdaza.UserApi.IxdazaApiException
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ReadFromManagementDatabase", e.Message, -1)
             Return False
         Catch e As Exception
@@ -1720,7 +1723,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             WriteToManagementDatabase2(GlobalVariablesInError)
-        Catch e As Ixdaza.UserApi.QdvApiException
+        Catch e As Ixdaza.UserApi.IxdazaApiException
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteToManagementDatabase", e.Message, -1)
             Return False
         Catch e As Exception
@@ -1736,7 +1739,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             SaveEstimateToDisk2(FullPath, OverwriteExistingFile)
-        Catch e As Ixdaza.UserApi.QdvApiException
+        Catch e As Ixdaza.UserApi.IxdazaApiException
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SaveEstimateToDisk", e.Message, -1)
             Return False
         Catch e As Exception
@@ -1762,7 +1765,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             Return StoreFileToEstimate(FullPathToFile, PassedID, DisplayName)
-        Catch e As Ixdaza.UserApi.QdvApiException
+        Catch e As Ixdaza.UserApi.IxdazaApiException
             ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", e.Message, -1)
             Return ""
         Catch e As Exception
@@ -1787,7 +1790,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             ExtractFileFromEstimate(IDofFile, FullPathToFile, ReplaceIfExist)
-        Catch ex As Ixdaza.UserApi.QdvApiException
+        Catch ex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = ex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractFileFromEstimate", ErrorMessage, -1)
             Return ex.Id
@@ -1813,7 +1816,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             RemoveFileFromEstimate(IDofFile)
-        Catch ex As Ixdaza.UserApi.QdvApiException
+        Catch ex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = ex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveFileFromEstimate", ErrorMessage, -1)
             Return ex.Id
@@ -1839,7 +1842,7 @@ Partial Public Class QDVEstimate
 #Enable Warning BC40000 ' Type or member is obsolete
         Try
             Return GetListOfEmbeddedFiles()
-        Catch ex As Ixdaza.UserApi.QdvApiException
+        Catch ex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = ex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetListOfEmbeddedFiles", ErrorMessage, -1)
             ErrorNumber = ex.Id
@@ -1967,7 +1970,7 @@ Partial Public Class QDVEstimate
             props.SortBy = SortBy
 
             Return ver.Nomenclatures.GetWorkbook(props, Scope, WithFormulas, FontName, FontSize, ShowGridLines, HeadColor)
-        Catch ex As Ixdaza.UserApi.QdvApiException
+        Catch ex As Ixdaza.UserApi.IxdazaApiException
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetNomenclaturesWorkbook", ex.Message, -1)
             Return Nothing
         Catch ex As Exception

@@ -2,7 +2,6 @@ Imports QDVEnumeration
 Imports QDVDataStructures.ProjectWBS
 Imports Ixdaza.UserApi
 
-<Obsolete("Use Qdv.UserApi.IGantt instead.")>
 Partial Public Class QDVGantt : Implements ILegacyQdvGantt, Ixdaza.UserApi.IGantt
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports Fennelor.Libs
 Imports Fennelor.Libs.TFVersionSystem
 
@@ -13,6 +13,7 @@ Partial Public Class QDVGantt
     ''' error number and message.
     ''' </summary>
     Private _Estimate As QDAPI.Estimate
+    Private _CallingQDVEstimate As QDVEstimate
     Private _Version As Integer = 0
     ''' <summary>
     ''' Starts True and is cleared only for version 0 in the constructor.
@@ -63,7 +64,7 @@ Partial Public Class QDVGantt
         ' Check -            
         If IsNothing(parentGroup) Then
             Dim errorNum2 As Integer = 20009
-            Throw New Ixdaza.UserApi.QdvApiException(ErrorHandling.PostError("GetChildIDsOfGroup", errorNum2, parentGroupIdentifier), errorNum2)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrorHandling.PostError("GetChildIDsOfGroup", errorNum2, parentGroupIdentifier), errorNum2)
         End If
 
         ' add tasks :
@@ -88,14 +89,14 @@ Partial Public Class QDVGantt
         If _ClassIsReadOnly Then
             ErrNum = 20005
             ErrMsg = ErrorHandling.PostError("AddChildToGroup", ErrNum, parentGroupIdentifier)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' Estimate is open?
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             ErrNum = 20004
             ErrMsg = ErrorHandling.PostError("AddChildToGroup", ErrNum, parentGroupIdentifier)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
 
@@ -109,7 +110,7 @@ Partial Public Class QDVGantt
             ErrMsg = "Identifier: " & parentGroupIdentifier & " doesn't match any existing group!"
             ErrNum = 20009
             ErrorHandling.SetGlobalErrorMessageIfEmpty("AddChildToGroup", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' second check Does it already include task 
@@ -160,14 +161,14 @@ Partial Public Class QDVGantt
                     ErrMsg = "Item whose identifier is: " & childItemIdentifier & " cannot be found!"
                     ErrNum = 20013
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("AddChildToGroup", ErrMsg)
-                    Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
                 End If
             Catch ue As System.Exception
                 ErrMsg = "Cannot add item whose identifier is: " & childItemIdentifier & "!" & vbCrLf _
                          & vbCrLf & ue.Message
                 ErrNum = 20014
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("AddChildToGroup", ErrMsg)
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, ue)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, ue)
             End Try
             ' Reached only when the child was actually added.
             _GanttDiagram.SetModified()
@@ -183,7 +184,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", errorMsg)
             Dim ErrNum As Integer = 20005
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, ErrNum)
         End If
 
         ' check if estimate is opened
@@ -191,7 +192,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", errorMsg)
             Dim errorNum As Integer = 20004
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, errorNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
         ' look if group exists :
@@ -204,7 +205,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "Identifier: " & parentGroupIdentifier & " doesn't match any existing group!"
             Dim ErrNum As Integer = 20009
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' look if Child item exists :
@@ -229,7 +230,7 @@ Partial Public Class QDVGantt
                                        & vbCrLf & ue.Message
                 Dim ErrNum As Integer = 20025
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", ErrMsg)
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, ue)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, ue)
             Finally
                 _Estimate._InterfaceFrmEstimate._CalledFromMacros = False
             End Try
@@ -253,7 +254,7 @@ Partial Public Class QDVGantt
             ' Errors from this method are posted under the legacy name ClearAllChildFromGroup.
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ClearAllChildFromGroup", ErrMsg)
             ErrNum = 20005
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' check if estimate is opened
@@ -261,7 +262,7 @@ Partial Public Class QDVGantt
             ErrMsg = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ClearAllChildFromGroup", ErrMsg)
             ErrNum = 20004
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' look if group exists :
@@ -274,7 +275,7 @@ Partial Public Class QDVGantt
             ErrMsg = "Identifier: " & parentGroupIdentifier & " doesn't match any existing group!"
             ErrNum = 20009
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ClearAllChildFromGroup", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' Remove child item if necessary :
@@ -300,7 +301,7 @@ Partial Public Class QDVGantt
             ErrMsg = "GetAllGanttTasks must be called from an open estimate!"
             ErrNum = 20004
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         Dim TasksCollection As New List(Of Ixdaza.UserApi.IGanttItemInfo)
@@ -438,7 +439,7 @@ Partial Public Class QDVGantt
                 & uex.Message
             ErrNum = 20023
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, uex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         End Try
 
         Return TasksCollection
@@ -659,8 +660,8 @@ Partial Public Class QDVGantt
                 ' Earliest dates go to the minimum, latest dates to the maximum, and both date
                 ' rules to automatic. This leaves no date constraint on the hammock, so it can
                 ' take the span computed from its children.
-                destKSGanttTask.StartDateRule = DateRules.Automatic
-                destKSGanttTask.EndDateRule = DateRules.Automatic
+                destKSGanttTask.StartDateRule = TaskItem.DateRules.None
+                destKSGanttTask.EndDateRule = TaskItem.DateRules.None
 
                 destKSGanttTask.SetProperty("IsHammock", "x")
 
@@ -831,7 +832,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "GetGanttItemIdentifierAtPosition must be called from an open estimate!"
             Dim ErrNum As Integer = 20004
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         Try
@@ -844,14 +845,14 @@ Partial Public Class QDVGantt
                 Dim ErrMsg As String = String.Format("No Gantt item match row number {0}!", RowPosition.ToString)
                 Dim ErrNum As Integer = 20022
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrMsg)
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
             End If
         Catch uex As Exception
             Dim ErrMsg As String = String.Format("Cannot get Gantt item identifier whose row number is {0}!", RowPosition.ToString) & vbCrLf & vbCrLf _
                 & uex.Message
             Dim ErrNum As Integer = 20024
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, uex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         End Try
 
         Return result
@@ -864,7 +865,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "GetGanttItemFromIdentifier must be called from an open estimate!"
             Dim ErrNum As Integer = 20004
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         Dim result As Ixdaza.UserApi.IGanttItemInfo = Nothing
@@ -972,14 +973,14 @@ Partial Public Class QDVGantt
                 Dim ErrMsg As String = String.Format("No Gantt item match the identifier {0}!", uniqueIdentifier)
                 Dim ErrNum As Integer = 20013
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrMsg)
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
             End If
         Catch uex As Exception
             Dim ErrMsg As String = String.Format("Cannot get Gantt item whose identifier is {0}!", uniqueIdentifier) & vbCrLf & vbCrLf _
                 & uex.Message
             Dim ErrNum As Integer = 20026
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End Try
 
         Return result
@@ -995,7 +996,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGanttWithConfirmation", errorMsg)
             Dim errorNum As Integer = 20005
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, errorNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
         ' Estimate is open?
@@ -1003,7 +1004,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGanttWithConfirmation", errorMsg)
             Dim errorNum As Integer = 20004
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, errorNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
         ' _CalledFromMacros is raised only when no confirmation is requested. The Finally below
@@ -1031,7 +1032,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "Cannot delete all Gantt tasks!" & vbCrLf & uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGantt", ErrMsg)
             Dim ErrNum As Integer = 20003
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, uex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         Finally
             ' --- the next lines are needed to avoid dependent item to prompt its parent when the item is moved in Gantt 
             _Estimate._InterfaceFrmEstimate._CalledFromMacros = False
@@ -1046,7 +1047,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", errorMsg)
             Dim errorNum As Integer = 20005
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, errorNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
         ' Estimate is open?
@@ -1054,7 +1055,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", errorMsg)
             Dim errorNum As Integer = 20004
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, errorNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
         Dim ErrMsg As String = ""
@@ -1116,7 +1117,7 @@ Partial Public Class QDVGantt
                 ErrMsg = String.Format("Cannot delete Gantt item {0}!", itemName) & vbCrLf & vbCrLf & uex.Message
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", ErrMsg)
                 Dim ErrNum As Integer = 20025
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, uex)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
             Finally
                 _Estimate._InterfaceFrmEstimate._CalledFromMacros = False
 
@@ -1127,7 +1128,7 @@ Partial Public Class QDVGantt
             ErrMsg = String.Format("Cannot get Gantt item whose reference is: {0}!", uniqueIdentifier)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", ErrMsg)
             Dim ErrNum As Integer = 20013
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' The diagram is marked modified only after a removal that did not throw.
@@ -1328,7 +1329,7 @@ Partial Public Class QDVGantt
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteItemToGanttDiagram", errorMsg)
             Dim errorNum As Integer = 20005
-            Throw New Ixdaza.UserApi.QdvApiException(errorMsg, errorNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
         Try
@@ -1496,7 +1497,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "Cannot write to Gantt Item" & vbCrLf & vbCrLf & uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteTaskToGantt", ErrMsg)
             Dim ErrNum As Integer = 20027
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, uex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         End Try
 
         ' Adapt total properties
@@ -1538,7 +1539,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "GetAllGanttTasks must be called from an open estimate!"
             Dim ErrNum As Integer = 20004
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrMsg)
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         Dim ItemsCollection As New List(Of Ixdaza.UserApi.IGanttItemInfo)
@@ -1609,7 +1610,7 @@ Partial Public Class QDVGantt
                        & uex.Message
                 Dim ErrNum As Integer = 20028
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrMsg)
-                Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum, uex)
+                Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
             End Try
         Else
             ' Nothing is returned, not an empty list, when the diagram has no selection
@@ -1700,7 +1701,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = "WriteGanttAssignationToWBS must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteGanttAssignationToWBS", ErrMsg)
             Dim ErrNum As Integer = 20004
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
         ' BranchOnly and any unlisted value write to the current WBS task only.
@@ -1723,7 +1724,7 @@ Partial Public Class QDVGantt
             Dim ErrMsg As String = String.Format("Cannot assign Gantt task {0} to WBS!", ganttTaskUniqueID)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteGanttAssignationToWBS", ErrMsg)
             Dim ErrNum As Integer = 20094
-            Throw New Ixdaza.UserApi.QdvApiException(ErrMsg, ErrNum)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
         ' Set modified
         _Estimate.MustBeSaved = True
@@ -1746,7 +1747,7 @@ Partial Public Class QDVGantt
         ' both cases the wrapper swallows the exception instead of rethrowing it.
         Try
             AddChildToGroup(IdentifierToParentGroup, IdentifierToChildItem)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("AddChildToGroup", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1764,7 +1765,7 @@ Partial Public Class QDVGantt
 
         Try
             RemoveAllChildrenFromGroup(IdentifierToParentGroup)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ClearAllChildFromGroup", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1781,7 +1782,7 @@ Partial Public Class QDVGantt
 
         Try
             Return EmptyGantt(PostConfirmationMessage)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGantt", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1798,7 +1799,7 @@ Partial Public Class QDVGantt
     Public Function GetChildIDsOfGroup(IdentifierToParentGroup As String, Optional ByRef ErrorNumber As Integer = 0, Optional ByRef ErrorMessage As String = "") As List(Of String) Implements ILegacyQdvGantt.GetChildIDsOfGroup
         Try
             Return GetChildIDsOfGroup(IdentifierToParentGroup)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetChildIDsOfGroup", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1818,7 +1819,7 @@ Partial Public Class QDVGantt
 
         Try
             RemoveChildFromGroup(IdentifierToParentGroup, IdentifierToChildItem)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1835,7 +1836,7 @@ Partial Public Class QDVGantt
 
         Try
             Return ConvertToLegacyApi(GetAllGanttItems())
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1880,7 +1881,7 @@ Partial Public Class QDVGantt
                                                Optional ByRef ErrorMessage As String = "") As GanttItemInfo Implements ILegacyQdvGantt.GetGanttItemFromIdentifier
         Try
             Return ConvertToLegacyApi(GetGanttItemFromIdentifier(UniqueIdentifier))
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1900,7 +1901,7 @@ Partial Public Class QDVGantt
                                                      Optional ByRef ErrorMessage As String = "") As String Implements ILegacyQdvGantt.GetGanttItemIdentifierAtPosition
         Try
             Return GetGanttItemIdentifierAtPosition(RowPosition)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1921,7 +1922,7 @@ Partial Public Class QDVGantt
         Try
             ' get tasks : 
             Return ConvertToLegacyApi(GetSelectedGanttItems())
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetSelectedGanttItems", ErrorMessage)
             ErrorNumber = uex.Id
@@ -1944,7 +1945,7 @@ Partial Public Class QDVGantt
         Try
             RemoveGanttItem(ShowConfirmationMessage, UniqueIdentifier)
             Return 0
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", ErrorMessage)
             Return uex.Id
@@ -1989,7 +1990,7 @@ Partial Public Class QDVGantt
                                        Converter.ConvertEnumByName(Of Ixdaza.UserApi.GanttTaskAssignationPropagationMode) _
                           (Propagation), AdaptParentInWBS)
             Return 0
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteGanttAssignationToWBS", ErrorMessage)
             Return uex.Id
@@ -2008,7 +2009,7 @@ Partial Public Class QDVGantt
                                             Optional ByRef ErrorMessage As String = "") As String Implements ILegacyQdvGantt.WriteItemToGanttDiagram
         Try
             Return WriteItemToGanttDiagram(CType(Item, Ixdaza.UserApi.IGanttItemInfo), UniqueIdentifierToExistingItem)
-        Catch uex As Ixdaza.UserApi.QdvApiException
+        Catch uex As Ixdaza.UserApi.IxdazaApiException
             ErrorMessage = uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteItemToGanttDiagram", ErrorMessage)
             ErrorNumber = uex.Id

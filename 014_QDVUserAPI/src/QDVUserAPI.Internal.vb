@@ -36,74 +36,74 @@ Public Class CallingContext
     ''' Provides access to the internal QdvManager class
     ''' </summary>
     ''' <returns></returns>
-    Friend Property QdvManager As QdvManager = Nothing
+    Friend Property QdvManager As QdvManager = Nothing Implements ICommonCallingContext.IxdazaManager
 
     ''' <summary>
     ''' Identifies the context of the callee at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingTabPage As QDAPI.CallingTabPage = Nothing
+    Public Property CallingTabPage As QDAPI.CallingTabPage = Nothing Implements ICallingContext.CallingTabPage
 
     ''' <summary>
     ''' Identifies the current WBS entry at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextWBS As New QDAPI.ContextWBS
+    Public Property CallingContextWBS As New QDAPI.ContextWBS Implements ICallingContext.CallingContextWBS
 
     ''' <summary>
     ''' Identifies the minutes at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextMinutes As New QDAPI.ContextMinutes
+    Public Property CallingContextMinutes As New QDAPI.ContextMinutes Implements ICallingContext.CallingContextMinutes
 
     ''' <summary>
     ''' Identifies the current BoQ entry at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextBOQ As New QDAPI.ContextBOQ
+    Public Property CallingContextBOQ As New QDAPI.ContextBOQ Implements ICallingContext.CallingContextBOQ
 
     ''' <summary>
     ''' Identifies the current nomenclatures entry at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextNomenclatures As New QDAPI.ContextNomenclatures
+    Public Property CallingContextNomenclatures As New QDAPI.ContextNomenclatures Implements ICallingContext.CallingContextNomenclatures
 
     ''' <summary>
     ''' Identifies the current planner entry at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextPlanner As New QDAPI.ContextPlanner
+    Public Property CallingContextPlanner As New QDAPI.ContextPlanner Implements ICallingContext.CallingContextPlanner
 
     ''' <summary>
     ''' Identifies the entry selected in the Overhead/Risk page at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextOverhead As New QDAPI.ContextOverhead
+    Public Property CallingContextOverhead As New QDAPI.ContextOverhead Implements ICallingContext.CallingContextOverhead
 
     ''' <summary>
     ''' Identifies the entry selected in the Report Generator page at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextReportGenerator As New QDAPI.ContextReportGenerator
+    Public Property CallingContextReportGenerator As New QDAPI.ContextReportGenerator Implements ICallingContext.CallingContextReportGenerator
 
     ''' <summary>
     ''' Identifies an entry selected in the info/set page at the time of calling.
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextSetInfo As New QDAPI.ContextSetInfo
+    Public Property CallingContextSetInfo As New QDAPI.ContextSetInfo Implements ICallingContext.CallingContextSetInfo
 
     ''' <summary>
     ''' Identifies the state of the calling context
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingContextAnalyticReporting As New Ixdaza.UserApi.ContextAnalyticReporting
+    Public Property CallingContextAnalyticReporting As New Ixdaza.UserApi.ContextAnalyticReporting Implements ICallingContext.CallingContextAnalyticReporting
 
     ''' <summary>
     ''' Defines the information from where a macro is launched from Management Context. Such a macro is not applied to
     ''' a certain estimate but to a collection of estimates.
     ''' </summary>
     ''' <returns></returns>
-    Public Property ManagementDbInfo As ManagementDbContextInfo Implements IEstimateCallingContext.ManagementDbInfo
+    Public Property ManagementDbInfo As ManagementDbContextInfo Implements IEstimateCallingContext.ManagementDbInfo, IManagementDbCallingContext.ManagementDbInfo
 
     ''' <summary>
     ''' Identifies the event that the calling context is generating
@@ -133,31 +133,31 @@ Public Class CallingContext
     ''' Identifies the current presentation mode if in edit mode
     ''' </summary>
     ''' <returns></returns>
-    Public Property EditModeActive As Boolean
+    Public Property EditModeActive As Boolean Implements ICommonCallingContext.EditModeActive
 
     ''' <summary>
     ''' Identifies whether the context is part of an event launched macro
     ''' </summary>
     ''' <returns></returns>
-    Public Property IsFromEventMacro As Boolean
+    Public Property IsFromEventMacro As Boolean Implements ICommonCallingContext.IsFromEventMacro
 
     ''' <summary>
     ''' Identifies the user that is currently logged on
     ''' </summary>
     ''' <returns></returns>
-    Public Property CallingUserID As String
+    Public Property CallingUserID As String Implements ICommonCallingContext.CallingUserID
 
     ''' <summary>
     ''' Provides access to the macro execution context for toolbar/ribbon callin gmacros
     ''' </summary>
     ''' <returns></returns>
-    Public Property ActiveEstimateContext As IEstimateCallingContext = Nothing
+    Public Property ActiveEstimateContext As IEstimateCallingContext = Nothing Implements ICallingContext.ActiveEstimateContext
 
     ''' <summary>
     ''' Defines the outputting estimate for this macro
     ''' </summary>
     ''' <returns></returns>
-    Public Property Estimate As IEstimate = Nothing
+    Public Property Estimate As IEstimate = Nothing Implements IEstimateCallingContext.Estimate
 End Class
 
 

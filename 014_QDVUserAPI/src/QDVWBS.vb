@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports Ixdaza.CommonApi
 Imports Ixdaza.UserApi
 Imports Ixdaza.UserApi.Internal
-Imports QDVAPIFunctions
+Imports QDVUserAPI.QDVAPIFunctions
 Imports QDVAPIFunctions.WbsFunctionsAPI
 
 <Obsolete("Use Qdv.UserApi.IEstimateVersion instead.")>
@@ -381,7 +381,7 @@ Partial Public Class QDVWBS
         End If
     End Sub
 
-    Private Sub IEstimateVersion_SetCalculationMode(CalculationMode As CalculationMode, RestoreWhat As RestoreWhatOnCalculationChange) Implements IEstimateVersion.SetCalculationMode
+    Private Sub IEstimateVersion_SetCalculationMode(CalculationMode As Ixdaza.UserApi.CalculationMode, RestoreWhat As Ixdaza.UserApi.RestoreWhatOnCalculationChange) Implements IEstimateVersion.SetCalculationMode
         QDVUserAPI.Wbs.EnsureEstimateVersionIsEditable(Me)
 
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
@@ -404,9 +404,9 @@ Partial Public Class QDVWBS
         End Select
         RestoreWhatAsInteger = 0 ' No restore
         Select Case RestoreWhat
-            Case RestoreWhatOnCalculationChange.RestoreTotals
+            Case Ixdaza.UserApi.RestoreWhatOnCalculationChange.RestoreTotals
                 RestoreWhatAsInteger = 1
-            Case RestoreWhatOnCalculationChange.ComputeAll
+            Case Ixdaza.UserApi.RestoreWhatOnCalculationChange.ComputeAll
                 RestoreWhatAsInteger = 2
         End Select
         Dim result As String = ""
@@ -427,7 +427,7 @@ Partial Public Class QDVWBS
             Throw New QdvApiException(errorMessage, errorCode)
         End If
     End Sub
-    Private Function IEstimateVersion_GetCalculationMode() As CalculationMode Implements IEstimateVersion.GetCalculationMode
+    Private Function IEstimateVersion_GetCalculationMode() As Ixdaza.UserApi.CalculationMode Implements IEstimateVersion.GetCalculationMode
         Dim previousProgressStatement As Integer = underlyingEstimate.ProgressStatement
         Try
             underlyingEstimate.ProgressStatement = Version
@@ -460,7 +460,7 @@ Partial Public Class QDVWBS
     End Function
 
     <EditorBrowsable(EditorBrowsableState.Never)>
-    Public Sub RemoveAllLinks(CopyContentsToLinkedTasks As Integer)
+    Public Sub RemoveAllLinks(CopyContentsToLinkedTasks As Integer) Implements MicroLanguageApi.IEstimateVersionForMicroLang.RemoveAllLinks
         Try
             underlyingEstimate.DeleteAllLinks(CBool(CopyContentsToLinkedTasks))
             underlyingEstimate.MustReindex = True
@@ -470,7 +470,7 @@ Partial Public Class QDVWBS
     End Sub
 
     <EditorBrowsable(EditorBrowsableState.Never)>
-    Public Sub SetUseTargetValue(UseTargetValue As Integer)
+    Public Sub SetUseTargetValue(UseTargetValue As Integer) Implements MicroLanguageApi.IEstimateVersionForMicroLang.SetUseTargetValue
         Try
             SetUseTargetValue(UseTargetValue <> 0)
         Catch ex As Exception
@@ -553,12 +553,13 @@ Partial Public Class QDVWBS
                                  FieldFormat.FORMULA,
                                  FieldFormat.FREE_TEXT_LIST,
                                  FieldFormat.SET_LIST_SINGLESELECT,
-                                 FieldFormat.SET_LIST_MULTISELECT
-                                oneMapping.PrivateFieldType = TypeOfField.Real
+                                 FieldFormat.SET_LIST_MULTISELECT,
+                                 FieldFormat.FldDouble, FieldFormat.FldInteger
+                                oneMapping.PrivateFieldType = Ixdaza.UserApi.TypeOfField.Real
                             Case FieldFormat.BOOLEAN
-                                oneMapping.PrivateFieldType = TypeOfField.Boolean
+                                oneMapping.PrivateFieldType = Ixdaza.UserApi.TypeOfField.Boolean
                             Case Else
-                                oneMapping.PrivateFieldType = TypeOfField.Text
+                                oneMapping.PrivateFieldType = Ixdaza.UserApi.TypeOfField.Text
                         End Select
                         oneMapping.MustReadField = True
 
@@ -946,7 +947,7 @@ Partial Public Class QDVWBS
     ''' <param name="VisibleInProgress">1 if the column must be visible in Progress view, 0 otherwise</param>
     ''' <remarks></remarks>
     <EditorBrowsable(EditorBrowsableState.Never)>
-    Public Sub SetMinuteColumnVisibleModeForMicroLanguage(ColumnID As String, VisibleInEstimate As Integer, VisibleInProgress As Integer)
+    Public Sub SetMinuteColumnVisibleModeForMicroLanguage(ColumnID As String, VisibleInEstimate As Integer, VisibleInProgress As Integer) Implements MicroLanguageApi.IEstimateVersionForMicroLang.SetMinuteColumnVisibleModeForMicroLanguage
         Try
             SetMinuteColumnVisibleMode(ColumnID, VisibleInEstimate <> 0, VisibleInProgress <> 0)
         Catch ex As Exception
@@ -962,7 +963,7 @@ Partial Public Class QDVWBS
     ''' <param name="Formula">Formula that will be set into the column</param> 
     ''' <remarks></remarks>
     <EditorBrowsable(EditorBrowsableState.Never)>
-    Public Sub SetMinuteColumnFormulaForMicroLanguage(ColumnID As String, Formula As String)
+    Public Sub SetMinuteColumnFormulaForMicroLanguage(ColumnID As String, Formula As String) Implements MicroLanguageApi.IEstimateVersionForMicroLang.SetMinuteColumnFormulaForMicroLanguage
         Try
             SetMinuteColumnFormula(ColumnID, Formula)
         Catch ex As Exception
@@ -973,7 +974,7 @@ Partial Public Class QDVWBS
 
     <EditorBrowsable(EditorBrowsableState.Never)>
     Public Sub RemoveAllLinksToDbOfEstimateForMicroLanguage(Optional RemoveDbOfEstimateAfterward As Integer = 0,
-                                                            Optional WithMessage As Integer = 1)
+                                                            Optional WithMessage As Integer = 1) Implements MicroLanguageApi.IEstimateVersionForMicroLang.RemoveAllLinksToDbOfEstimateForMicroLanguage
         Dim removeDB As Boolean = False
         If RemoveDbOfEstimateAfterward = 1 Then
             removeDB = True
@@ -1043,7 +1044,7 @@ Partial Public Class QDVWBS
         End Try
     End Sub
 
-    Public Function UpdateSets(entireEstimate As Boolean, Optional restrictToDatabases As IEnumerable(Of String) = Nothing, Optional dontUpdateEmptyFields As Boolean = True, Optional removeBoqReferences As Boolean = False) As SpreadsheetGear.IWorkbook
+    Public Function UpdateSets(entireEstimate As Boolean, Optional restrictToDatabases As IEnumerable(Of String) = Nothing, Optional dontUpdateEmptyFields As Boolean = True, Optional removeBoqReferences As Boolean = False) As SpreadsheetGear.IWorkbook Implements IEstimateVersion.UpdateSets
         Dim llrestrictToDatabases As List(Of String) = Nothing
         If Not restrictToDatabases Is Nothing Then
             llrestrictToDatabases = New List(Of String)(restrictToDatabases)
@@ -1059,7 +1060,7 @@ Partial Public Class QDVWBS
 
     End Function
 
-    Public Function UpdateSets(taskID As String, fromRow As Integer, toRow As Integer, Optional restrictToDatabases As IEnumerable(Of String) = Nothing, Optional dontUpdateEmptyFields As Boolean = True, Optional removeBoqReferences As Boolean = False) As SpreadsheetGear.IWorkbook
+    Public Function UpdateSets(taskID As String, fromRow As Integer, toRow As Integer, Optional restrictToDatabases As IEnumerable(Of String) = Nothing, Optional dontUpdateEmptyFields As Boolean = True, Optional removeBoqReferences As Boolean = False) As SpreadsheetGear.IWorkbook Implements IEstimateVersion.UpdateSets
         Dim llrestrictToDatabases As List(Of String) = Nothing
         If Not restrictToDatabases Is Nothing Then
             llrestrictToDatabases = New List(Of String)(restrictToDatabases)
@@ -1142,7 +1143,7 @@ Partial Public Class QDVWBS
 
     <Obsolete("Use Qdv.UserApi.IWbs.GetFullData instead.")>
     Public Function GetFullDataForWBS(ForceRefresh As Boolean) As DataTable Implements ILegacyQdvWbs.GetFullDataForWBS
-        Return Me.Wbs.GetFullData(ForceRefresh, LocationOfTotals.NewLocation)
+        Return Me.Wbs.GetFullData(ForceRefresh, Ixdaza.UserApi.LocationOfTotals.NewLocation)
     End Function
 
     <Obsolete("Use Qdv.UserApi.IMinute.GetFullData instead.")>

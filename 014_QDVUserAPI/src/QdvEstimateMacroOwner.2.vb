@@ -43,10 +43,10 @@ Partial Friend Class QdvEstimateMacroOwner
         Dim apiVersion As UserApiVersion = MacroCodeAnalyser.GetUserApiVersionUsedInMacro(macroFolder, FilesToCompile, MacroLanguage)
 
         Dim resultObject = Nothing
-        Dim methodSignatureVB = "Public Shared Sub EntryMethod(ByVal Es As Qdv.UserApi.IEstimate, ByVal Context As Qdv.UserApi.ICallingContext)"
-        Dim methodSignatureCsharp = "public static void EntryMethod(Qdv.UserApi.IEstimate es, Qdv.UserApi.ICallingContext context)"
+        Dim methodSignatureVB = "Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)"
+        Dim methodSignatureCsharp = "public static void EntryMethod(Ixdaza.UserApi.IEstimate es, Ixdaza.UserApi.ICallingContext context)"
 
-        If apiVersion = UserApiVersion.Legacy Then
+        If apiVersion = UserApiVersion.Api1 Then
             methodSignatureVB = "Public Shared Sub EntryMethod(ByRef Es As QDVUserAPI.QDVEstimate, ByRef Context as QDVUserAPI.QDVAPIFunctions.CallingContext)"
             methodSignatureCsharp = "public static void EntryMethod(ref QDVUserAPI.QDVEstimate es, ref QDVUserAPI.QDVAPIFunctions.CallingContext context)"
         End If

@@ -49,7 +49,7 @@ Partial Friend Class QdvEstimateMacroOwner
         "Imports SpreadsheetGear" & vbCrLf &
         "Imports SpreadsheetGear.Advanced.Cells" & vbCrLf &
         "Imports Qdv.CommonApi" & vbCrLf &
-        "Imports Qdv.UserApi" & vbCrLf &
+        "Imports Ixdaza.UserApi" & vbCrLf &
         vbCrLf &
         "'YOU MUST KEEP QDV_Macro AS NAMESPACE'S NAME" & vbCrLf &
         "Namespace QDV_Macro" & vbCrLf &
@@ -62,10 +62,10 @@ Partial Friend Class QdvEstimateMacroOwner
         vbTab & vbTab & "' DO NOT REMOVE OR CHANGE THE SIGNATURE OF THE EntryMethod METHOD" & vbCrLf &
         vbTab & vbTab & "' YOUR MACRO WILL NOT RUN IF REMOVED OR CHANGED" & vbCrLf &
         vbTab & vbTab & "' If you want your macro to be compatible with older versions – before 7.12.445," & vbCrLf &
-        vbTab & vbTab & "' you can switch to the legacy API format by removing all occurrences of the 'Qdv.UserApi' text in the macro" & vbCrLf &
+        vbTab & vbTab & "' you can switch to the legacy API format by removing all occurrences of the 'Ixdaza.UserApi' text in the macro" & vbCrLf &
         vbTab & vbTab & "' and by replacing the signature with this one:" & vbCrLf &
         vbTab & vbTab & "' Public Shared Sub EntryMethod(ByRef Es As QDVUserAPI.QDVEstimate, ByRef Context as QDVUserAPI.QDVAPIFunctions.CallingContext)" & vbCrLf &
-        vbTab & vbTab & "Public Shared Sub EntryMethod(ByVal Es As Qdv.UserApi.IEstimate, ByVal Context As Qdv.UserApi.ICallingContext)" & vbCrLf &
+        vbTab & vbTab & "Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)" & vbCrLf &
         vbCrLf &
         vbTab & vbTab & vbTab & "Try 'This is recommended to catch all errors to deliver proper error messages" & vbCrLf &
         vbCrLf &
@@ -101,7 +101,7 @@ Partial Friend Class QdvEstimateMacroOwner
         "using System.Text;" & vbCrLf &
         "using System.Windows.Forms;" & vbCrLf &
         "using Qdv.CommonApi;" & vbCrLf &
-        "using Qdv.UserApi;" & vbCrLf &
+        "using Ixdaza.UserApi;" & vbCrLf &
         vbCrLf &
         "// YOU MUST KEEP QDV_Macro AS NAMESPACE'S NAME" & vbCrLf &
         "namespace QDV_Macro" & vbCrLf &
@@ -114,11 +114,11 @@ Partial Friend Class QdvEstimateMacroOwner
         vbTab & vbTab & "// DO NOT REMOVE OR CHANGE THE SIGNATURE OF THE EntryMethod METHOD" & vbCrLf &
         vbTab & vbTab & "// YOUR MACRO WILL NOT RUN IF REMOVED OR CHANGED" & vbCrLf &
         vbTab & vbTab & "// If you want your macro to be compatible with older versions – before 7.12.445," & vbCrLf &
-        vbTab & vbTab & "// you can switch to the legacy API format by removing all occurrences of the 'Qdv.UserApi' text in the macro" & vbCrLf &
+        vbTab & vbTab & "// you can switch to the legacy API format by removing all occurrences of the 'Ixdaza.UserApi' text in the macro" & vbCrLf &
         vbTab & vbTab & "// and by replacing the signature with this one:" & vbCrLf &
         vbTab & vbTab & "// public static void EntryMethod(ref QDVUserAPI.QDVEstimate es, ref QDVUserAPI.QDVAPIFunctions.CallingContext context)" & vbCrLf &
         vbTab & vbTab & "[STAThread]" & vbCrLf &
-        vbTab & vbTab & "public static void EntryMethod(Qdv.UserApi.IEstimate es, Qdv.UserApi.ICallingContext context)" & vbCrLf &
+        vbTab & vbTab & "public static void EntryMethod(Ixdaza.UserApi.IEstimate es, Ixdaza.UserApi.ICallingContext context)" & vbCrLf &
         vbTab & vbTab & "{" & vbCrLf &
         vbTab & vbTab & vbTab & "try {" & vbCrLf &
         vbCrLf &

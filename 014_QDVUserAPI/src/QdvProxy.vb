@@ -5,7 +5,7 @@
 <System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)>
 Public Class QdvProxy
 
-    Private _QdvManager As Ixdaza.UserApi.QdvManager = Nothing
+    Private _QdvManager As Ixdaza.UserApi.IxdazaManager = Nothing
     Private _QdvApi As QDAPI.Common
     ''' <summary>
     ''' The names of the macros currently executing; the one started last is on top.
@@ -15,7 +15,7 @@ Public Class QdvProxy
     Private _DoNotFireEvents As Boolean = False
 
     <System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)>
-    Public ReadOnly Property QdvManager As Ixdaza.UserApi.QdvManager
+    Public ReadOnly Property QdvManager As Ixdaza.UserApi.IxdazaManager
         Get
             Return _QdvManager
         End Get
@@ -45,7 +45,7 @@ Public Class QdvProxy
     Public Sub New(ByVal internalApi As QDAPI.Common, internalEstimateFactory As InternalEstimateFactory, licenseMgr As ILicenseManager)
 
         _QdvApi = internalApi
-        Ixdaza.WebDispatcher.Logger.LogEventToAzure("before GetOrCreateQdvManager", Nothing, Nothing)
+        Dispatcher.Logger.LogEventToAzure("before GetOrCreateQdvManager", Nothing, Nothing)
         ' The manager comes from GetOrCreateQdvManager, so several proxies may share one instance,
         ' while the macro stack and the event flag belong to this proxy alone.
         _QdvManager = ProxyQdvManager.GetOrCreateQdvManager(internalApi, internalEstimateFactory, licenseMgr)

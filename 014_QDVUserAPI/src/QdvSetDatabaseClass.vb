@@ -7,7 +7,7 @@ Imports System.Collections.Generic
 Imports System.ComponentModel
 Imports System.Data.Common
 Imports System.Globalization
-Imports KS.Gantt.Const
+Imports Ixdaza.Gantt.Const
 
 ''' <summary>
 ''' Wraps one GroupDatabase behind the legacy, current and micro-language set interfaces. The
@@ -34,7 +34,7 @@ Friend Class QdvSetDatabaseClass
     End Get
   End Property
 
-  Friend ReadOnly Property FamilyTree As IDatabaseTree
+  Friend ReadOnly Property FamilyTree As IDatabaseTree Implements ISetDatabase.FamilyTree
       Get
           ' Initialize runs before the field is assigned, so if it throws, the next access
           ' builds a new tree.
@@ -228,7 +228,7 @@ Friend Class QdvSetDatabaseClass
       End Function
 
 
-      Public Sub RunQdvMacro(ByVal MacroName As String, ByRef e As Ixdaza.UserApi.MacroExecutionError, ByVal context As ICallingContext) Implements ISetDatabase.RunQdvMacro
+      Public Sub RunQdvMacro(ByVal MacroName As String, ByRef e As Ixdaza.UserApi.MacroExecutionError, ByVal context As ICallingContext) Implements ISetDatabase.RunIxdazaMacro
           MacroOwner.RunCompiledNormalMacroWithRecompile(MacroName, e, context)
           If Not String.IsNullOrEmpty(e.ErrorMessage) Then
               Select Case e.ErrorNumber
@@ -274,7 +274,7 @@ Friend Class QdvSetDatabaseClass
       ''' </summary>
       Public Sub RunQdvMacro(ByVal MacroName As String, ByRef e As MacroExecutionError, ByRef context As QDVAPIFunctions.CallingContext) Implements MicroLanguageApi.ISetDatabaseForMicroLang.RunQdvMacro
           Dim newContext As New Ixdaza.UserApi.MacroExecutionError() With {.ErrorMessage = e.ErrorMessage, .ErrorNumber = e.ErrorNumber}
-          RunQdvMacro(MacroName, newContext, context)
+          RunQdvMacro(MacroName, newContext, DirectCast(context, ICallingContext))
           e.ErrorMessage = newContext.ErrorMessage
           e.ErrorNumber = newContext.ErrorNumber
       End Sub

@@ -16,7 +16,7 @@ Class QdvSetDatabaseMacroOwner : Inherits MacroOwnerBase
     ''' </summary>
     Private executionNestingLevel As Integer = 0
     Dim setDB As QDVSetDatabaseClass
-    Dim underlyingSetDB As Ixdaza.UserApi.ISetDatabase
+    Dim underlyingSetDB As QDAPI.GroupDatabase
     Dim _FullName As String
     Dim _Name As String
     Dim _MiniMacroProcessor As New QdvSetDatabaseMiniMacroPreprocessor
@@ -26,7 +26,7 @@ Class QdvSetDatabaseMacroOwner : Inherits MacroOwnerBase
     ''' files.
     ''' </summary>
     Dim _DefaultStartupCodeVb As String =
-"Imports Qdv.UserApi
+"Imports Ixdaza.UserApi
 Imports System
 Imports System.IO
 Imports System.Windows.Forms
@@ -46,10 +46,10 @@ Namespace QDV_Macro
 		' DO NOT REMOVE OR CHANGE THE SIGNATURE OF THE EntryMethod METHOD
 		' YOUR MACRO WILL NOT RUN IF REMOVED OR CHANGED
 		' If you want your macro to be compatible with older versions – before 7.12.445,
-		' you can switch to the legacy API format by removing all occurrences of the 'Qdv.UserApi' text in the macro
+		' you can switch to the legacy API format by removing all occurrences of the 'Ixdaza.UserApi' text in the macro
 		' and by replacing the signature with this one:
 		' Public Shared Sub EntryMethod(ByVal setDB As QDVUserAPI.QdvSetDatabase, ByRef Context as QDVUserAPI.QDVAPIFunctions.CallingContext)
-		Public Shared Sub EntryMethod(ByVal setDB As Qdv.UserApi.ISetDatabase, ByVal context as Qdv.UserApi.ICallingContext)
+		Public Shared Sub EntryMethod(ByVal setDB As Ixdaza.UserApi.ISetDatabase, ByVal context as Ixdaza.UserApi.ICallingContext)
 
 			Try 'This is recommended to catch all errors to deliver proper error messages
 
@@ -81,7 +81,7 @@ End Namespace
 "using System;
 using System.Collections.Generic;
 using System.Text;
-using Qdv.UserApi;
+using Ixdaza.UserApi;
 using System.Windows.Forms;
 
 // YOU MUST KEEP QDV_Macro AS NAMESPACE'S NAME
@@ -95,11 +95,11 @@ namespace QDV_Macro
 		// DO NOT REMOVE OR CHANGE THE SIGNATURE OF THE EntryMethod METHOD
 		// YOUR MACRO WILL NOT RUN IF REMOVED OR CHANGED
 		// If you want your macro to be compatible with older versions – before 7.12.445,
-		// you can switch to the legacy API format by removing all occurrences of the 'Qdv.UserApi' text in the macro
+		// you can switch to the legacy API format by removing all occurrences of the 'Ixdaza.UserApi' text in the macro
 		// and by replacing the signature with this one:
 		// public static void EntryMethod(QDVUserAPI.QdvSetDatabase setDB, ref QDVUserAPI.QDVAPIFunctions.CallingContext context)
 		[STAThread]
-		public static void EntryMethod(Qdv.UserApi.ISetDatabase setDB, Qdv.UserApi.ICallingContext context)
+		public static void EntryMethod(Ixdaza.UserApi.ISetDatabase setDB, Ixdaza.UserApi.ICallingContext context)
 		{
 			try {
 
@@ -224,9 +224,9 @@ namespace QDV_Macro
         Dim version = Ixdaza.Macro.MacroCodeAnalyser.GetUserApiVersionUsedInMacro(macroFolder, FilesToCompile, MacroLanguage)
         ' The expected entry signature depends on the API version detected in the macro files.
         ' Legacy macros take a QdvSetDatabase and a ByRef legacy CallingContext.
-        Dim signatureVb = "Public Shared Sub EntryMethod(ByVal setDB As Qdv.UserApi.ISetDatabase, ByVal context as Qdv.UserApi.ICallingContext)"
-        Dim signatureCs = "public static void EntryMethod(Qdv.UserApi.ISetDatabase setDB, Qdv.UserApi.ICallingContext context)"
-        If version = UserApiVersion.Legacy Then
+        Dim signatureVb = "Public Shared Sub EntryMethod(ByVal setDB As Ixdaza.UserApi.ISetDatabase, ByVal context as Ixdaza.UserApi.ICallingContext)"
+        Dim signatureCs = "public static void EntryMethod(Ixdaza.UserApi.ISetDatabase setDB, Ixdaza.UserApi.ICallingContext context)"
+        If version = UserApiVersion.Api1 Then
             signatureVb = "Public Shared Sub EntryMethod(ByVal setDB As QDVUserAPI.QdvSetDatabase, ByRef Context as QDVUserAPI.QDVAPIFunctions.CallingContext)"
             signatureCs = "public static void EntryMethod(QDVUserAPI.QdvSetDatabase setDB, ref QDVUserAPI.QDVAPIFunctions.CallingContext context)"
         End If
@@ -389,7 +389,7 @@ namespace QDV_Macro
     ''' Runs an already compiled DLL. If the DLL needs recompilation and its referenced assemblies
     ''' are not OK, NeedsRecompilation is returned before anything runs.
     ''' </summary>
-    Public Overrides Function RunCompiledNormalOrMiniMacro(ByVal FullPathToDLL As String, ByVal SelectedScope As String, ByVal IncludeDbOfEstimate As Boolean, ByVal IncludeOverheadMinute As Boolean, ByVal ForMicroLanguage As Boolean, ByVal EventIdentifier As String, ByRef WasCanceled As Boolean, ByRef MessageStack() As String, ByVal context As Ixdaza.UserApi.ICommonCallingContext, ByVal RefreshMacroOwnerFirst As Boolean, ByVal PostMessageWhenNeedRecompilation As Boolean) As Ixdaza.Macro.MacroExecutionResult
+    Public Overrides Function RunCompiledNormalOrMiniMacro(ByVal FullPathToDLL As String, ByVal SelectedScope As String, ByVal IncludeDbOfEstimate As Boolean, ByVal IncludeOverheadMinute As Boolean, ByVal ForMicroLanguage As Boolean, ByVal EventIdentifier As String, ByRef WasCanceled As Boolean, ByRef MessageStack() As String, ByVal context As Ixdaza.UserApi.ICommonCallingContext, ByVal RefreshMacroOwnerFirst As Boolean, ByVal PostMessageWhenNeedRecompilation As Boolean) As MacroExecutionResult
         Dim needRecompilation As Boolean = False
         Dim dynAssembly As System.Reflection.Assembly = DynamicAssemblies.GetOrCreateAssembly(FullPathToDLL, needRecompilation)
         If needRecompilation AndAlso Not DynamicAssemblies.ReferencedAssembliesAreOK(dynAssembly) Then Return MacroExecutionResult.NeedsRecompilation

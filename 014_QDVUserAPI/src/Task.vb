@@ -6,6 +6,7 @@ Partial Friend Class Task
     Implements ITask
 
     Protected ReadOnly underlyingEstimate As QDAPI.Estimate
+    Protected ReadOnly apiEstimate As QDVEstimate
 
     Private ReadOnly wbsSheets As WbsSheets
 
@@ -54,13 +55,13 @@ Partial Friend Class Task
         End Get
     End Property
 
-    Private _Kind As TaskKind = TaskKind.Task
+    Private _Kind As TaskKind = TaskKind.Branch
     Public Overridable ReadOnly Property Kind As TaskKind Implements ITask.Kind
         Get
             ' Minute and Task are re-evaluated on every read because sub-tasks can be added or
             ' removed later. Root and Deleted are final once set.
             Select Case _Kind
-                Case TaskKind.Minute, TaskKind.Task
+                Case TaskKind.Minute, TaskKind.Branch
                     ' Update the task kind
                     If _HexID = "001000000000000000000000" Then
                         _Kind = TaskKind.Root
@@ -74,7 +75,7 @@ Partial Friend Class Task
                         ' parent's Kind.
                         _Kind = TaskKind.Minute
                     Else
-                        _Kind = TaskKind.Task
+                        _Kind = TaskKind.Branch
                     End If
                 Case TaskKind.Root
                 Case TaskKind.Deleted

@@ -2,7 +2,7 @@ Imports Ixdaza.CommonApi
 
 Imports Ixdaza.UserApi
 
-Imports Qdv.WebDispatcher
+Imports Dispatcher
 
 ''' <summary>
 ''' Hidden from editor completion. One object serves as the estimate, article database and set
@@ -29,7 +29,7 @@ Public Class UserApiObjectFactory
         End Get
     End Property
 
-    Private _LicenseManager As Ixdaza.CommonApi.ILicenseManager = Nothing
+    Private _LicenseManager As ILicenseManager = Nothing
     Private ReadOnly Property LicenseManager As ILicenseManager
         Get
             ' With no licence manager supplied, a NullLicenceManager is used, so estimates
@@ -41,13 +41,13 @@ Public Class UserApiObjectFactory
         End Get
     End Property
 
-    Friend Sub New(ByVal internalApi As QDAPI.Common, internalEstimateFactory As InternalEstimateFactory, licenseMgr As Ixdaza.CommonApi.ILicenseManager)
+    Friend Sub New(ByVal internalApi As QDAPI.Common, internalEstimateFactory As InternalEstimateFactory, licenseMgr As ILicenseManager)
         _InternalEstimateFactory = internalEstimateFactory
         _LicenseManager = licenseMgr
         qdvApi = internalApi
     End Sub
 
-    Public Shared Function CreateQdvEstimate(ByVal es As QDAPI.Estimate, licenseMgr As Ixdaza.CommonApi.ILicenseManager) As QDVEstimate
+    Public Shared Function CreateQdvEstimate(ByVal es As QDAPI.Estimate, licenseMgr As ILicenseManager) As QDVEstimate
         Return New QDVEstimate(es, es.MyAPI, licenseMgr)
     End Function
 

@@ -17,6 +17,7 @@ Partial Friend Class Wbs
 
 #Region "Member variables"
     Private underlyingEstimate As QDAPI.Estimate
+    Private apiEstimate As QDVEstimate
 
     ''' <summary>
     ''' The same WbsSheets object is handed to every Task. Refresh assigns its fields instead of
@@ -323,10 +324,10 @@ Partial Friend Class Wbs
                 TmpMapping.PrivateFieldType = GetWbsFieldDataType(wbsField, wbsSheets._WBSWorkbook)
 
                 Select Case wbsField.Kind
-                    Case Ixdaza.CommonApi.WbsFieldKind.Builtin
+                    Case Ixdaza.CommonApi.WbsFieldKind.NativeField
                         TmpMapping._Category = ColumnCategory.ForBuilt_in
 
-                    Case Ixdaza.CommonApi.WbsFieldKind.UserNumber, Ixdaza.CommonApi.WbsFieldKind.UserText
+                    Case Ixdaza.CommonApi.WbsFieldKind.FreeField
                         TmpMapping._Category = ColumnCategory.ForUserValues
 
                     Case Else
@@ -355,7 +356,7 @@ Partial Friend Class Wbs
         Dim fieldName = field.Mnemonic
         Dim fieldKind As Ixdaza.CommonApi.WbsFieldKind = field.Kind
         Select Case fieldKind
-            Case Ixdaza.CommonApi.WbsFieldKind.UserNumber, Ixdaza.CommonApi.WbsFieldKind.UserText
+            Case Ixdaza.CommonApi.WbsFieldKind.FreeField
                 ' User fields whose mnemonic starts with DESCRIPTION_ or UNIT_ (any case) start as
                 ' text. All other user fields start as numbers.
                 If Left(UCase(fieldName) & Space(20), Len("DESCRIPTION_")) = "DESCRIPTION_" Or _
@@ -380,7 +381,7 @@ Partial Friend Class Wbs
                     End If
                 End If
 
-            Case Ixdaza.CommonApi.WbsFieldKind.Builtin
+            Case Ixdaza.CommonApi.WbsFieldKind.NativeField
                 Select Case UCase(fieldName)
                     Case "WBS_ITEM", "WBS_DESCRIPTION", "WBS_UNIT"
                         DataTypeOfCell = TypeOfField.TypeString
@@ -390,7 +391,7 @@ Partial Friend Class Wbs
 
             ' A progress field takes the type of the field it references. When there is none it is
             ' text.
-            Case Ixdaza.CommonApi.WbsFieldKind.Progress
+            Case Ixdaza.CommonApi.WbsFieldKind.ProgressFieldReference
                 Dim field2 = underlyingEstimate.WbsFieldsRepository.GetReferencedFieldOfProgressField(field)
                 If field2 IsNot Nothing Then
                     Return GetWbsFieldDataType(field2, WbsWorkbook)
@@ -804,7 +805,7 @@ Partial Friend Class Wbs
             For Each wbsField In fieldsToBeChanged
                 ' Only UserNumber fields that already have a formula are changed. Others are
                 ' skipped without notice, and an empty formulaInEnglish changes nothing.
-                If wbsField.Kind <> Ixdaza.CommonApi.WbsFieldKind.UserNumber OrElse Not wbsField.HasFormula Then Continue For
+                If wbsField.Kind <> Ixdaza.CommonApi.WbsFieldKind.FreeField OrElse Not wbsField.HasFormula Then Continue For
                 Dim formulaInFieldFormat As String = ""
                 Dim allFieldDefinitions = underlyingEstimate.WbsFieldsRepository.GetAllFields
                 If Not String.IsNullOrEmpty(formulaInEnglish) Then
@@ -1145,7 +1146,7 @@ Partial Friend Class Wbs
                     Dim SumOfAllColumns As Double = 0
                     For i = 0 To UBound(columnsToSum)
                         If columnsToSum(i).Trim = "" Then Continue For
-                        Dim CurrValue As Object = CurrTask.GetFieldValue(columnsToSum(i))
+                        Dim CurrValue As Object = CurrTask.GetFieldValue(columnsToSum(i), SumWhereForBranches)
                         ' A blank non-numeric value counts as 0. Any other non-numeric value makes
                         ' CDbl throw, which aborts with error 24. With A = 3 and B blank the sum
                         ' is 3.
@@ -1385,7 +1386,7 @@ Partial Friend Class Wbs
     ''' <param name="pasteAfterTaskHexId">The task hex id that will be the parent of the copied branch.</param>
     ''' <param name="pasteToNextLevel">If true, the branch will be added to the next sibling of the pasteAfterTask. Otherwise it will be added to the children of the pasteAfterTask.</param>
     ''' <returns>Hex Id of the root of pasted branch.</returns>
-    Public Function PasteBranchWithoutRefresh(ByVal pasteAfterTaskHexId As String, ByVal pasteToNextLevel As Boolean) As String
+    Public Function PasteBranchWithoutRefresh(ByVal pasteAfterTaskHexId As String, ByVal pasteToNextLevel As Boolean) As String Implements IWbs.PasteBranchWithoutRefresh
         ' Leaves the task tree and caches untouched. Call UpdateTaskTree after a series of pastes
         ' so the new tasks appear.
         EnsureEstimateVersionIsEditable(Version)
@@ -1635,7 +1636,7 @@ Partial Friend Class Wbs
         Return ""
     End Function
 
-    Public Function GetCellValueFromWorkbook(ByVal WorksheetName As String, ByVal RangeReference As String) As Object
+    Public Function GetCellValueFromWorkbook(ByVal WorksheetName As String, ByVal RangeReference As String) As Object Implements IWbs.GetCellValueFromWorkbook
         LicenseManager.CheckLicense()
         Return GetCellValueFromWorkbookInternal(WorksheetName, 0, 0, RangeReference)
     End Function
@@ -1643,7 +1644,7 @@ Partial Friend Class Wbs
     ''' <summary>
     ''' Row and column numbers are zero-based, as in SpreadsheetGear.
     ''' </summary>
-    Public Function GetCellValueFromWorkbook(ByVal WorksheetName As String, ByVal RowNumber As Integer, ByVal ColumnNumber As Integer) As Object
+    Public Function GetCellValueFromWorkbook(ByVal WorksheetName As String, ByVal RowNumber As Integer, ByVal ColumnNumber As Integer) As Object Implements IWbs.GetCellValueFromWorkbook
         LicenseManager.CheckLicense()
         Return GetCellValueFromWorkbookInternal(WorksheetName, RowNumber, ColumnNumber, "")
     End Function
@@ -1911,7 +1912,7 @@ Partial Friend Class Wbs
     Private Function GetAdditionalWbsDataFromDb() As IDictionary(Of String, QDAPI.Estimate.TaskInfo)
         Dim result = New Dictionary(Of String, QDAPI.Estimate.TaskInfo)
 
-        Dim dbReader As Data.Common.DbDataReader = Nothing
+        Dim dbReader As System.Data.Common.DbDataReader = Nothing
         Try
             Dim fieldName As String = "BOQGuid"
             ' Only rows of this version are read. Add throws if the table holds a hex index twice.
@@ -2517,7 +2518,7 @@ Partial Friend Class Wbs
         Return True
     End Function
 
-    Public Sub RefreshValidationLists()
+    Public Sub RefreshValidationLists() Implements IWbs.RefreshValidationLists
         ' Repainting DVs works good when setup user form is in small mode, but not when in full size mode
         ' However, in small mode, when users clicks the "more" command bar button, it crashes
         ' The only solution is adding checkings every time users clicks a row in the WBS (calling estimate.OnClick VBA code)

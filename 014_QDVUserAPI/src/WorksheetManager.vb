@@ -203,7 +203,7 @@ Friend Class WorksheetManager
         Catch ex As Exception
             ' Any failure, including a Nothing sheet, is rethrown as QdvApiException with the
             ' original as the inner exception.
-            Throw New Ixdaza.UserApi.QdvApiException(ex.Message, 10837, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, 10837, ex)
         End Try
     End Function
 
@@ -264,7 +264,7 @@ Friend Class WorksheetManager
     ''' Shows the headings and gridlines.
     ''' </summary>
     ''' <param name="wbook">The wbook.</param>
-    Public Sub ShowHeadingsAndGridlines(ByVal wbook As IWorkbook)
+    Public Sub ShowHeadingsAndGridlines(ByVal wbook As IWorkbook) Implements IWorksheetManager.ShowHeadingsAndGridlines
         ' Applies to every worksheet in the collection, hidden ones included. Nothing is switched
         ' off here.
         wbook.WindowInfo.DisplayWorkbookTabs = True

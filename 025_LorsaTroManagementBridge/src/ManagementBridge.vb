@@ -1,5 +1,4 @@
 Imports System.Environment
-Imports QDAPI = LorsaTro.LorsaTroAPI
 Imports DBManagement = LorsaTro.Data.DBManagement
 Imports System.Data.SQLite
 Imports Ixdaza.CommonApi

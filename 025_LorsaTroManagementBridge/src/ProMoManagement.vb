@@ -45,7 +45,7 @@ Public Class ProMoManagement
                     _pmApp.LogOn(.ConnectLogin, .ConnectPassword, .UserType, False)
                 End With
             Else
-                _pmApp.LogOn(login, Crypto.EncryptData(psw), PMUserType.User, False)
+                _pmApp.LogOn(login, Crypto.EncryptData(psw), PMUserType.Application, False)
             End If
         End Using
 
@@ -259,7 +259,7 @@ Public Class ProMoManagement
                 If col.ColumnType = PMColumnType.SubData_OneToMany OrElse col.ColumnType = PMColumnType.SpecialColumnData Then
                     Throw New ProjectSubDataUpdateNotSupportedException
                 End If
-                Dim control As PMControl = _pmDesc.GetPMControldByColumnName(col.ColumnName, PMDescriptor.ViewModeE.Normal)
+                Dim control As PMControl = _pmDesc.GetPMControldByColumnName(col.ColumnName, PMDescriptor.ViewModeE.projects)
                 If control IsNot Nothing AndAlso control.HasList AndAlso Not _pmDesc.PMseries(control.ControlName).ContainsKey(values(col.ColumnId)) Then
                     'Check if the value is actually an existing element in the list for the series
                     If row(col.ColumnName) <> values(col.ColumnId) Then
@@ -315,7 +315,7 @@ Public Class ProMoManagement
                 Dim lst As Dictionary(Of String, String) = Nothing
                 'Check if is a main table column and if is a series to set the list
                 If tableName = _pmDesc.MainTableName Then
-                    Dim control As PMControl = _pmDesc.GetPMControldByColumnName(col.ColumnName, PMDescriptor.ViewModeE.Normal)
+                    Dim control As PMControl = _pmDesc.GetPMControldByColumnName(col.ColumnName, PMDescriptor.ViewModeE.projects)
                     If control IsNot Nothing AndAlso control.HasList Then
                         lst = _pmDesc.PMseries(control.ControlName)
                     End If
@@ -353,11 +353,11 @@ Public Class ProMoManagement
                 Return FieldFormat.DateTime
             Case PMColumnType.Series
                 Return FieldFormat.Integer
-            Case PMColumnType.Number
+            Case PMColumnType.Number, PMColumnType.type_float
                 Return FieldFormat.Number
             Case PMColumnType.Blob
                 Return FieldFormat.Blob
-            Case PMColumnType.Text
+            Case PMColumnType.Text, PMColumnType.type_memo
                 Return FieldFormat.Text
             Case PMColumnType.SubData_OneToMany
                 Return FieldFormat.Tree
@@ -368,11 +368,11 @@ Public Class ProMoManagement
 
     Private Shared Function DbTypeFromPMColumnType(colType As PMColumnType) As DbType
         Select Case colType
-            Case PMColumnType.Text
+            Case PMColumnType.Text, PMColumnType.type_memo
                 Return DbType.String
             Case PMColumnType.Number, PMColumnType.SubData_OneToMany, PMColumnType.SpecialColumnData
                 Return DbType.Int32
-            Case PMColumnType.Series
+            Case PMColumnType.Series, PMColumnType.type_float
                 Return DbType.Double
             Case PMColumnType.Logical
                 Return DbType.Boolean

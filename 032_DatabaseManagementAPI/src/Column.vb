@@ -112,7 +112,7 @@ Public Class Column
                 ' BelongsToID does not repeat it. A lookup that finds nothing is not cached
                 ' and is retried on each read.
                 If info Is Nothing Then
-                    info = DB_APIShared(filename).LstWorkBooks.Values.FirstOrDefault(Function(i)
+                    info = DB_API.DB_APIShared(filename).LstWorkBooks.Values.FirstOrDefault(Function(i)
                         Return i.BelongsToID = BelongsToID
                     End Function)
                 End If
@@ -134,7 +134,7 @@ Public Class Column
         Get
             Try
                 If info Is Nothing Then
-                    info = DB_APIShared(filename).LstWorkBooks.Values.FirstOrDefault(Function(i)
+                    info = DB_API.DB_APIShared(filename).LstWorkBooks.Values.FirstOrDefault(Function(i)
                         Return i.BelongsToID = BelongsToID
                     End Function)
                 End If
@@ -429,7 +429,7 @@ Public Class Column
             Try
                 ' Finds the first column whose mnemonic contains "sub totals" and whose header
                 ' contains this column's header.
-                Dim list = DB_APIShared(filename).LstColumns.Where(Function(col) col.Mnemonic.Contains("sub totals") And col.FirstHeader.Contains(FirstHeader)).Select(Function(col) col)
+                Dim list = DB_API.DB_APIShared(filename).LstColumns.Where(Function(col) col.Mnemonic.Contains("sub totals") And col.FirstHeader.Contains(FirstHeader)).Select(Function(col) col)
                 Dim i = list.Count
                 Return list.FirstOrDefault
             Catch ex As Exception
@@ -596,7 +596,7 @@ Public Class Column
             If estimatedPriceCurrency IsNot Nothing Then
                 stFormula = stFormula.Replace("[" & estimatedPriceCurrency.Mnemonic & "]", estimatedPriceCurrency.PositionVisible)
             End If
-            For Each col As Column In DB_APIShared(filename).LstColumns
+            For Each col As Column In DB_API.DB_APIShared(filename).LstColumns
                 stFormula = stFormula.Replace("[" & col.Mnemonic & "]", col.PositionVisible)
             Next
             Return stFormula

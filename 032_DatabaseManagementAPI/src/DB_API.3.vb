@@ -510,7 +510,7 @@ Partial Public Class DB_API
         Try
             ' An unknown ID reaches CInt(""), which throws. The error is logged and 0 is
             ' returned.
-            Dim sWorkBook As WorkbookInfo = LstWorkBooks.Values.FirstOrDefault(Function(sb) sb.ID = belongsToID)
+            Dim sWorkBook As WorkbookInfo = LstWorkBooks.Values.FirstOrDefault(Function(sb) sb.BelongsToID = belongsToID)
             If sWorkBook IsNot Nothing Then
                 Return CInt(sWorkBook.BelongsTo)
             Else

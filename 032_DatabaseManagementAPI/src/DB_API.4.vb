@@ -40,7 +40,7 @@ Partial Public Class DB_API
                 ' All nineteen DatabaseRow columns are always written, so on update a slot whose
                 ' rowID has no matching row is set to an empty string.
                 For i As Integer = 1 To 19
-                    Dim element As DatabaseRow = estimate.DatabaseRows.FirstOrDefault(Function(eo) eo.rowID = i)
+                    Dim element As DatabaseRow = estimate.DatabaseRows.FirstOrDefault(Function(eo) eo.BelongsToID = i)
                     Dim g As String = ""
                     If element IsNot Nothing Then g = element.Guid
                     temp &= ", DatabaseRow" & i
@@ -57,7 +57,7 @@ Partial Public Class DB_API
             Else 'it means that object is already in table, you must UPDATE it
                 Dim startAdd As String = ""
                 For i As Integer = 1 To 19
-                    Dim element As DatabaseRow = estimate.DatabaseRows.FirstOrDefault(Function(eo) eo.rowID = i)
+                    Dim element As DatabaseRow = estimate.DatabaseRows.FirstOrDefault(Function(eo) eo.BelongsToID = i)
                     Dim g As String = ""
                     If element IsNot Nothing Then g = element.Guid
                     startAdd &= ", DatabaseRow" & i & " = @DatabaseRow" & i

@@ -103,12 +103,12 @@ Partial Public Class DB_API
             For Each deleteCol In deleteCols
                 ' A filter whose only condition uses the deleted column is removed entirely. A
                 ' filter with more conditions loses just that one condition.
-                filters = LstFilters.Where(Function(x) x.ColumnFilters.FirstOrDefault(Function(y) (y.ColumnRowID = deleteCol.RowID)) IsNot Nothing)
+                filters = LstFilters.Where(Function(x) x.ColumnFilters.FirstOrDefault(Function(y) (y.Col.RowID = deleteCol.RowID)) IsNot Nothing)
                 For Each itemFilter In filters.ToList
                     If itemFilter.ColumnFilters.Count = 1 Then
                         Messenger.sharedMessage.NotifyMessage("DeleteFilter", itemFilter)
                     Else
-                        Dim column = itemFilter.ColumnFilters.FirstOrDefault(Function(x) x.ColumnRowID = deleteCol.RowID)
+                        Dim column = itemFilter.ColumnFilters.FirstOrDefault(Function(x) x.Col.RowID = deleteCol.RowID)
                         Dim message As New KeyValuePair(Of Filter, ColumnFilter)(itemFilter, column)
                         Messenger.sharedMessage.NotifyMessage("DeleteColumnFilter", message)
                     End If

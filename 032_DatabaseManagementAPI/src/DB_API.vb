@@ -103,7 +103,7 @@ Partial Public Class DB_API
 
         Catch ex As Exception
             MyError(ex, False)
-            sharedMessage.NotifyMessage("error", ex.ToString())
+            Messenger.sharedMessage.NotifyMessage("error", ex.ToString())
         Finally
             If Connection.State = ConnectionState.Open Then
                 Connection.Close()

@@ -24,7 +24,7 @@ Public Class DatabaseRow
         Me.filename = filename
     End Sub
 
-    Public Property Guid As String
+    Public Property Guid As String Implements IDatabaseRow.Guid
         Get
             Try
                 If Me.guidValue IsNot Nothing Then
@@ -51,7 +51,7 @@ Public Class DatabaseRow
         End Set
     End Property
 
-    Public Property GUIDParent As String
+    Public Property GUIDParent As String Implements IDatabaseRow.GUIDParent
         Get
             Try
                 If Me.guidParentValue IsNot Nothing Then

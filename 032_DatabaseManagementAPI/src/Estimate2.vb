@@ -87,7 +87,7 @@ Public Class Estimate2
         End Set
     End Property
 
-    Public Property Guid As String
+    Public Property Guid As String Implements IDatabaseRow.Guid
         Get
             Return guidValue
         End Get
@@ -96,7 +96,7 @@ Public Class Estimate2
         End Set
     End Property
 
-    Public Property GUIDParent As String
+    Public Property GUIDParent As String Implements IDatabaseRow.GUIDParent
         Get
             Return parentGUIDValue
         End Get

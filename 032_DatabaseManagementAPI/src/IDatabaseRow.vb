@@ -6,6 +6,8 @@ Public Interface IDatabaseRow
 
 
     Property BelongsToID As Integer
+    Property Guid As String
+    Property GUIDParent As String
     ReadOnly Property IsNew As Boolean
 
     ''' <summary>

@@ -655,7 +655,7 @@ Public Class WorkbookInfo
                 Dim bea = TotalOpens
                 Dim bool = Book.ActiveWorksheet.ProtectContents
                 Dim lst = EstimateRowObjects
-                For Each val In lst
+                For Each val As Object In lst
                     If TypeOf val Is Estimate2 Then
                         val.Expanded = False
                     End If

@@ -11,6 +11,11 @@ Public Enum UseWhat
     formula
     datum
     list
+    real = numeric
+    number = numeric
+    Content = numeric
+    common = numeric
+    NoUseWhat = numeric
 End Enum
 
 ''' <summary>
@@ -21,6 +26,7 @@ Public Enum WhichTotal
 
     Sum ' sum of cells from row below until the next IsTotal 
     Result 'result of the formula value is put in IsTotal cell
+    None = Nothingg
 End Enum
 
 Public Enum Gender

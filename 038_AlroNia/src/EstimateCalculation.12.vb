@@ -83,6 +83,16 @@ Partial Public Class EstimateCalculation
         Unassign
         Open
         InitialSaveAs
+        ' The names the estimate windows (part 037) use: the same points under other names, and
+        ' points of their own (project handling not required by the settings there).
+        OpenAQDVEstimate = Open
+        SaveAsSaveEstimateStatus = Saving
+        BuildManagementDatabase = MenuButton
+        CurrentCode_99 = 7
+        FillEstDataFromPM = 8
+        ReinitializeMgmtSession = 9
+        SharingChild = 10
+        UserMacros = 11
     End Enum
 
     Private Structure RowInfo

@@ -42,10 +42,10 @@ Partial Public Class EstimateCalculation
     Private Sub StoreTotalsInGlobals()
         ' Each total is written only when the condensed cell holds a number. Otherwise the global
         ' keeps its earlier value.
-        If CondensedValues(2, 5).Type = ValueType.Number Then
+        If CondensedValues(2, 5).Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
             estimate.WriteGlobalVariable("SYS_TotalCost", Estimate.EGlobalVarType.Number, CondensedValues(2, 5).Number, Estimate.EGlobalVarAccess.ReadOnly, False, True, False, False)
         End If
-        If CondensedValues(2, 8).Type = ValueType.Number Then
+        If CondensedValues(2, 8).Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
             estimate.WriteGlobalVariable("SYS_TotalSellingPrice", Estimate.EGlobalVarType.Number, CondensedValues(2, 8).Number, Estimate.EGlobalVarAccess.ReadOnly, False, True, False, False)
         End If
         Select Case estimate.IdiqMode
@@ -54,7 +54,7 @@ Partial Public Class EstimateCalculation
                 ' rather than left with an older value.
                 estimate.DeleteGlobalVariable("SYS_TotalSellingPriceAfterCOFFactors")
             Case Estimate.IdiqModeKind.IdiqNew2017, Estimate.IdiqModeKind.IdiqNewPostn
-                If CondensedValues(2, 16).Type = ValueType.Number Then
+                If CondensedValues(2, 16).Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
                     estimate.WriteGlobalVariable("SYS_TotalSellingPriceAfterCOFFactors", Estimate.EGlobalVarType.Number, CondensedValues(2, 16).Number, Estimate.EGlobalVarAccess.ReadOnly, False, True, False, False)
                 End If
         End Select

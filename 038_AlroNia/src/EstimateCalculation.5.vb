@@ -1,4 +1,4 @@
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports LorsaTro.Data
 Imports LorsaTroWVApearence
 Imports Ixdaza.CommonApi

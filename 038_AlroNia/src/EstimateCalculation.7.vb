@@ -9,7 +9,7 @@ Imports LorsaTro.ManagementBridge
 Imports Ixdaza.CommonApi
 Imports LorsaTroAPI
 Imports MelneRia
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 
 Partial Public Class EstimateCalculation
 

@@ -1232,5 +1232,29 @@ Namespace My.Resources
                 Return ResourceManager.GetString("ZipExtractionFailed", resourceCulture)
             End Get
         End Property
+        
+        Public ReadOnly Property General_Error() As String
+            Get
+                Return ResourceManager.GetString("General_Error", resourceCulture)
+            End Get
+        End Property
+        
+        Public ReadOnly Property General_Information() As String
+            Get
+                Return ResourceManager.GetString("General_Information", resourceCulture)
+            End Get
+        End Property
+        
+        Public ReadOnly Property NotAllowedWhenCoCActivated() As String
+            Get
+                Return ResourceManager.GetString("NotAllowedWhenCoCActivated", resourceCulture)
+            End Get
+        End Property
+        
+        Public ReadOnly Property Manage_TimeTracking() As String
+            Get
+                Return ResourceManager.GetString("Manage_TimeTracking", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

@@ -1,0 +1,72 @@
+Imports System.IO
+Imports Database_Management_API
+Imports LorsaTro.ManagementBridge
+
+Public Class ManagementTests
+
+    ''' <summary>A new management database holding one estimate (project) "E-001" with the extended field Budget = 1234.5.</summary>
+    Private Shared Function NewManagementDatabase(folder As String, ByRef projectGuid As String) As String
+        Dim file = Path.Combine(folder, "management.db")
+        Dim db As New DB_API(file)
+        db.CreateDatabase(file)
+        db.FillColumns()
+        db.SaveColumnToDB(New Column(file) With {.Mnemonic = "Budget", .FirstHeader = "Budget", .BelongsToID = 0, .UseWhatEnum = UseWhat.numeric, .IsFreeField = True, .Position = 20, .Width = 15})
+        db.FillColumns()
+        Dim estimate As New Estimate2(file) With {.EstimateNumber = "E-001", .Title = "Bridge"}
+        db.Save(estimate)
+        estimate.SetFieldValue(db.LstColumns.First(Function(c) c.Mnemonic = "Budget"), "1234.5")
+        db.Save(estimate)
+        projectGuid = estimate.Guid
+        db.RemoveAll()
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub TheManagementDatabaseListsAnEstimateWithItsExtendedFields()
+        Dim folder As String = Nothing, projectGuid As String = Nothing
+        Dim api = QdapiTests.NewApi(folder)
+        Dim file = NewManagementDatabase(folder, projectGuid)
+
+        Dim db As New DB_API(file)
+        db.FillColumns()
+        db.LstWorkBooks = db.FillTables()
+        db.LstEstimates.Refresh(file)
+        Dim budget = db.LstColumns.First(Function(c) c.Mnemonic = "Budget")
+        Assert.Equal("E-001", Assert.Single(db.LstEstimates).EstimateNumber)
+        Assert.Equal(1234.5, CDbl(db.LstEstimates(0).GetFieldValue(budget)))
+
+        ' the same through the user API macros use
+        Dim userDb = QDVUserAPI.UserApiObjectFactory.CreateManagementDatabase(db, api, Nothing)
+        Dim listed = Assert.Single(userDb.EstimateTable.Estimates)
+        Assert.Equal("Bridge", listed.Title)
+        Assert.Equal(1234.5, CDbl(listed.GetFieldValue("Budget")))
+        db.RemoveAll()
+    End Sub
+
+    <Fact>
+    Public Sub AnEstimateIsLinkedToAManagedProjectThroughTheBridge()
+        Dim folder As String = Nothing, projectGuid As String = Nothing
+        Dim api = QdapiTests.NewApi(folder)
+        Dim management = NewManagementDatabase(folder, projectGuid)
+        Dim file = Path.Combine(folder, "linked.qdv")
+        api.CreateEstimate(file, True)
+        Dim es = api.OpenEstimate(file, 1, True)
+        es.StoreProjectInfo(0, management, projectGuid)
+
+        ' as the calculation engine (038 InitializeMgmtBridge, CodePoint.Initial) joins them
+        Dim source As Integer, database As String = Nothing, projectID As String = Nothing
+        es.GetProjectInfo(source, database, projectID)
+        Dim bridge As IManagementBridge = New DatabaseManagement(es.MyAPI)
+        bridge.Initialize(database, True, "", "")
+        Assert.Contains("projects.budget", bridge.GetProjectColumns("").Keys)
+        bridge.AssignProject(New Guid(projectID), es.FullPathOnDisk)
+        Dim data = bridge.GetProjectData(New Guid(projectID), -1, New List(Of String) From {"projects.lastqdvpath", "projects.budget"})
+        Assert.Equal(es.FullPathOnDisk, CStr(data("projects.lastqdvpath")))
+        Assert.Equal(1234.5, CDbl(data("projects.budget")))
+        bridge.UnAssignProject(New Guid(projectID))
+        Assert.Equal("", CStr(bridge.GetProjectData(New Guid(projectID), -1, New List(Of String) From {"projects.lastqdvpath"})("projects.lastqdvpath")))
+        bridge.CloseConnection()
+        es.CloseEstimate()
+    End Sub
+
+End Class
