@@ -25,7 +25,7 @@ case "${1:-}" in
     build
     RUNNER="$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472" -name xunit.console.exe | head -1)"
     # Microsoft.Build (macros with a project file) looks for an msbuild executable under mono
-    MSBUILD_EXE_PATH=/usr/lib/mono/4.5/xbuild.exe xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none
+    MSBUILD_EXE_PATH=/usr/lib/mono/4.5/xbuild.exe xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none -noshadow
     ;;
   start)
     build

@@ -26,7 +26,7 @@ Partial Public Class EditorMini
     ''' Declared WithEvents, so any Handles clause on edit is rebound to the new object whenever the
     ''' field is reassigned.
     ''' </summary>
-    Private WithEvents edit As IQdvEdit
+    Private WithEvents edit As IQdvEdit = New QdvEdit()
 
     Private ReadOnly Property QdvTempDirectory As String
         Get

@@ -233,7 +233,7 @@ Partial Public Class EditorMini
     End Sub
 
     Private Sub LoadFieldsList()
-        Me.FieldList = MacroOwner.GetFieldsList()
+        Me.FieldList = MacroOwner.GetMiniMacrosFieldsList()
     End Sub
 
 #End Region 'Prepare the macro's directory
@@ -440,17 +440,17 @@ Partial Public Class EditorMini
             ' Fill the list control with field data
             For Each kvp In _GlobalVariables
                 Dim itm = Me.LstGlobalVariables.Items.Add(kvp.Key)
-                ' The first column reads Yes only for AgreementRead access.
-                If kvp.Value.Access = EGlobalVarAccess.AgreementRead Then
+                ' The first column reads Yes only for read-only access.
+                If kvp.Value.Access = EGlobalVarAccess.Access_ReadOnly Then
                     itm.SubItems.Add(My.Resources.GeneralYes)
                 Else
                     itm.SubItems.Add(My.Resources.GeneralNo)
                 End If
                 ' Numeric and Date get their own labels. Every other type is shown as text.
                 Select Case kvp.Value.VarType
-                    Case EGlobalVarType.Numeric
+                    Case EGlobalVarType.TypeNumeric
                         itm.SubItems.Add(My.Resources.IsNumeric)
-                    Case EGlobalVarType.Date
+                    Case EGlobalVarType.TypeDate
                         itm.SubItems.Add(My.Resources.IsDate)
                     Case Else
                         itm.SubItems.Add(My.Resources.IsText)

@@ -439,7 +439,7 @@ Partial Public Class EditorMini
             Dim ErrorList As CodeDom.Compiler.CompilerErrorCollection = Nothing
 
             'Compile the macro.
-            MacroOwner.CompileAndRunMacroForMiniEditor(_MacroName, _scope, DALModule.ToString(), _MacroID, FieldUpdated, _AddDbOfEstimate, _AddOverheadMinute, BinSaveFile, Me.IsEventsManagerMode, "", ErrorList, False)
+            MacroOwner.CompileAndRunMiniMacro(_MacroName, _scope, DALModule.ToString(), _MacroID, FieldUpdated, _AddDbOfEstimate, _AddOverheadMinute, BinSaveFile, Me.IsEventsManagerMode, "", ErrorList, False)
             ' Success needs both an empty error list and the binary on disk. No errors but no file
             ' still falls through to False.
             If ErrorList.Count = 0 Then
@@ -455,7 +455,7 @@ Partial Public Class EditorMini
                     parsedEventsMacros = EventMacro.ParseUnifiedEventsMacro(newCode)
                 End If
 
-                'Count the number of '\r' before the macro edit zone
+                'Count the number of line breaks ('\n') before the macro edit zone
                 Dim nbremacros As Integer = 0
                 Dim StrLinReadOnly As String = DALModule.ToString.ToLower
                 ' Both the module and the marker are lower-cased, so case does not matter. InStr
@@ -463,7 +463,7 @@ Partial Public Class EditorMini
                 Dim FirstPos As Integer = InStr(StrLinReadOnly, "'Custom lines start here".ToLower)
                 If FirstPos > 0 Then
                     For BNB As Integer = 1 To FirstPos
-                        If Mid(StrLinReadOnly, BNB, 1) = Chr(13) Then
+                        If Mid(StrLinReadOnly, BNB, 1) = Chr(10) Then
                             nbremacros = nbremacros + 1
                         End If
                     Next

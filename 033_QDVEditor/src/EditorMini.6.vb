@@ -57,7 +57,7 @@ Partial Public Class EditorMini
                         ' The handler is added just before the run and removed in Finally, so
                         ' repeated runs never stack up ProgressTick subscriptions.
                         AddHandler MacroOwner.ExecutionProgressTick, AddressOf ProgressTick
-                        ErrCode = MacroOwner.RunCompiledMacro(dllName,
+                        ErrCode = MacroOwner.RunCompiledNormalOrMiniMacro(dllName,
                                                              _scope,
                                                              _AddDbOfEstimate,
                                                              _AddOverheadMinute,
@@ -165,7 +165,7 @@ Partial Public Class EditorMini
 
                 AddHandler MacroOwner.ExecutionProgressTick, AddressOf ProgressTick
 
-                MacroOwner.CompileAndRunMacroForMiniEditor(_MacroName,
+                MacroOwner.CompileAndRunMiniMacro(_MacroName,
                                                            _scope,
                                                            sBefore.ToString(),
                                                            _MacroID,
@@ -191,7 +191,7 @@ Partial Public Class EditorMini
 
                 ProgressBar1.Visible = False
 
-                If MsgBox(My.Resources.ErrorOccured & vbCrLf & vbCrLf &
+                If QDAPI.Common.MsgBox(My.Resources.ErrorOccured & vbCrLf & vbCrLf &
                 IIf(ErrorHandling.GetGlobalErrorMessage <> "", ErrorHandling.GetGlobalErrorMessage & vbCrLf & vbCrLf, "") &
                 My.Resources.CheckMessageList & vbCrLf & vbCrLf &
                 My.Resources.CopyNativeCode, MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, My.Resources.ErrorWarning, MsgBoxResult.No) = vbYes Then
@@ -205,7 +205,7 @@ Partial Public Class EditorMini
 
                 btnProceed.Image = My.Resources.ApplicationButtonStyleRose
 
-                ' nbOffset is the number of carriage returns before the "'Custom lines start here"
+                ' nbOffset is the number of line breaks before the "'Custom lines start here"
                 ' marker, searched without case. For example, four lines above the marker give
                 ' nbOffset 4 and colNumber 9. With no marker it stays 0 and colNumber is 5.
                 Dim nbOffset As Integer = 0
@@ -216,7 +216,7 @@ Partial Public Class EditorMini
                     For i As Integer = 1 To temp3
                         Dim temp2 As String
                         temp2 = Mid(temp, i, 1)
-                        If temp2 = vbCr Then
+                        If temp2 = vbLf Then
                             nbOffset += 1
                         End If
 
@@ -241,7 +241,7 @@ Partial Public Class EditorMini
                 Next
 
             ElseIf ErrorHandling.GetGlobalErrorMessage <> "" Then 'Global configured error (not related to the compiler)
-                If MsgBox(My.Resources.ErrorsWhileExecuting & vbCrLf & vbCrLf &
+                If QDAPI.Common.MsgBox(My.Resources.ErrorsWhileExecuting & vbCrLf & vbCrLf &
                 ErrorHandling.GetGlobalErrorMessage & vbCrLf & vbCrLf &
                 My.Resources.CopyNativeCode, MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, My.Resources.ErrorWarning, MsgBoxResult.No) = MsgBoxResult.Yes Then
                     Try
@@ -256,7 +256,7 @@ Partial Public Class EditorMini
                 tmpMsg = errorList2(0)
                 ' The count shown is UBound plus one, the number of entries. Only the first
                 ' entry's text is displayed.
-                If MsgBox(String.Format(My.Resources.ErrorStackReportsErrors, UBound(errorList2) + 1.ToString) & vbCrLf & vbCrLf & tmpMsg & vbCrLf & vbCrLf &
+                If QDAPI.Common.MsgBox(String.Format(My.Resources.ErrorStackReportsErrors, UBound(errorList2) + 1.ToString) & vbCrLf & vbCrLf & tmpMsg & vbCrLf & vbCrLf &
                     My.Resources.CopyNativeCode, MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, My.Resources.ErrorWarning, MsgBoxResult.No) = MsgBoxResult.Yes Then
                     Try
                         Clipboard.SetText(sBefore.ToString)
@@ -374,15 +374,15 @@ Partial Public Class EditorMini
     ''' </summary>
     Private Function CheckMacro() As Boolean
         If uiLang = "" Then
-            MessageBox.Show(My.Resources.NoLanguageSet, My.Resources.LanguageMissing, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            System.Windows.Forms.MessageBox.Show(My.Resources.NoLanguageSet, My.Resources.LanguageMissing, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             Return False
 
         ElseIf edit.Source.Text = "" Then
-            MessageBox.Show(My.Resources.NoCode, My.Resources.CodeMissing, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            System.Windows.Forms.MessageBox.Show(My.Resources.NoCode, My.Resources.CodeMissing, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             Return False
         ElseIf _scope = "" And _AddDbOfEstimate = False And _AddOverheadMinute = False Then
             If Not IsEventsManagerMode Then
-                If MsgBox(String.Format(My.Resources.SelectScope, vbCrLf), MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, My.Resources.ScopeMissing, MsgBoxResult.No) <> MsgBoxResult.Yes Then
+                If QDAPI.Common.MsgBox(String.Format(My.Resources.SelectScope, vbCrLf), MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, My.Resources.ScopeMissing, MsgBoxResult.No) <> MsgBoxResult.Yes Then
                     tbTabs.SelectedTab = TabScope
                     Return False
                 Else
@@ -473,7 +473,7 @@ Partial Public Class EditorMini
                     Dim reply As MsgBoxResult
                     ' Question + OkCancel + AbortRetryIgnore adds up to 35, the YesNoCancel button
                     ' set. Cancel keeps the current script open unsaved.
-                    reply = MsgBox(String.Format(My.Resources.DoYouSaveTheScript, _MacroName),
+                    reply = QDAPI.Common.MsgBox(String.Format(My.Resources.DoYouSaveTheScript, _MacroName),
                     MsgBoxStyle.Question + MsgBoxStyle.OkCancel + MsgBoxStyle.AbortRetryIgnore, My.Resources.SaveScript, MsgBoxResult.Yes)
 
                     If reply = MsgBoxResult.Yes Then
@@ -567,7 +567,7 @@ Partial Public Class EditorMini
         If SelectedRequestName <> "" Then
             Dim txt As String = SelectedRequestName
 
-            If MsgBox(String.Format(My.Resources.RemoveRequest, txt), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.RemoveRequest2, MsgBoxResult.No) = MsgBoxResult.Yes Then
+            If QDAPI.Common.MsgBox(String.Format(My.Resources.RemoveRequest, txt), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.RemoveRequest2, MsgBoxResult.No) = MsgBoxResult.Yes Then
                 Dim miniMacroType As Integer = 3
                 Dim miniMacroProject As New MacroProject(miniMacroType, QdvTempDirectory)
                 Dim ID As String = CType(LstFiles.SelectedItems(0).Tag, String)

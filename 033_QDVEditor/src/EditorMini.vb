@@ -20,8 +20,6 @@ Partial Public Class EditorMini
         MyBase.Dispose(disposing)
     End Sub
 
-    'Requise par le Concepteur Windows Form
-    Private components As System.ComponentModel.IContainer
 
     Private imageList As System.Windows.Forms.ImageList
     Friend WithEvents pnlCenter As System.Windows.Forms.Panel
@@ -117,53 +115,18 @@ Partial Public Class EditorMini
     Friend WithEvents RequestOrEventNameLbl As Label
 
     Private methodParser As CodeAnalysis.MiniMacroParser
-    Private partialParser As Veldevik.Syntax.Parsers.Roslyn.VbParser
 
-    Private _FieldsList As Dictionary(Of String, QDVUserAPI.MiniMacroPreprocessor.FieldAssociatedType)
     Private _GlobalVariables As Dictionary(Of String, QDVUserAPI.GlobalVariableInfo)
 
     Private Const sPartialMethodName = "EntryMethod"
 
-    Private _scope As String
-    Private _AddDbOfEstimate As Boolean
-    Private _AddOverheadMinute As Boolean
-    ''' <summary>
-    ''' ReadOnly allows assignment only in a constructor or an initializer, so the UI language is
-    ''' fixed for the lifetime of the form.
-    ''' </summary>
-    Private ReadOnly uiLang As String
     Private _SmallName As String
-    Private Anomalies As Dictionary(Of String, String)
-    Private ContextIsForRun As Boolean
 
-    Private IsEventsManagerMode As Boolean
-    ''' <summary>
-    ''' This starts False like every Boolean field, so a new form instance begins with no abort
-    ''' pending.
-    ''' </summary>
-    Private requestExecutionAborted As Boolean
 
-    ''' <summary>
-    ''' A Hashtable stores keys and values as Object, so each read needs a cast. A missing key
-    ''' returns Nothing instead of throwing, so callers must test for Nothing.
-    ''' </summary>
-    Private editors As Hashtable
     Private globalEditOptions As Veldevik.Editor.Dialogs.SyntaxSettings
     Private references As Veldevik.Syntax.SyntaxNodes
-    Private FileIsDirty As Boolean
-    Private MacroOwner As IMacroOwner
-    ''' <summary>
-    ''' This starts at 0 until it is assigned, which is a valid index and not a "none" marker.
-    ''' </summary>
-    Private errImageIndex As Integer
     Private _MacroProject As MacroProject
     Private _MacroName As String
     Private _MacroID As String
-    Private API_Common As QDAPI.Common
-    ''' <summary>
-    ''' An Integer field starts at 0, not -1, so before any selection is recorded this reads as the
-    ''' first entry of the list.
-    ''' </summary>
-    Private LstEvents_LastSelectedIndex As Integer
 
 End Class

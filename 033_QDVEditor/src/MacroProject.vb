@@ -253,7 +253,7 @@ Public Class MacroProject
     End Sub
 
     Public Function GetUserApiVersion() As Ixdaza.Macro.UserApiVersion
-        Dim VersionToUse As Ixdaza.Macro.UserApiVersion = Ixdaza.Macro.UserApiVersion.QdvUserApi_V4_0_0
+        Dim VersionToUse As Ixdaza.Macro.UserApiVersion = Ixdaza.Macro.UserApiVersion.Api2
         Try
             ' Every code file in the folder is scanned, not only those of this macro's ID. ".vb"
             ' files are preferred and ".cs" files are used only when there is no ".vb" file. Any
@@ -352,7 +352,7 @@ Public Class MacroProject
             Dim theType As EditorTreeNode.NodeTypeEnum
             If Not Me.MacroOwner Is Nothing Then
                 Select Case Me.MacroOwner.Kind
-                    Case Ixdaza.Macro.MacroContainerKinds.Estimate, Ixdaza.Macro.MacroContainerKinds.ExternalEstimate
+                    Case Ixdaza.Macro.MacroContainerKinds.Estimate, Ixdaza.Macro.MacroContainerKinds.QdvEstimate
                         theType = EditorTreeNode.NodeTypeEnum.NODE_ESTIMATE
                     Case Ixdaza.Macro.MacroContainerKinds.SetDatabase
                         theType = EditorTreeNode.NodeTypeEnum.NODE_SET_DB
@@ -751,7 +751,7 @@ Public Class MacroProject
             Dim theType As EditorTreeNode.NodeTypeEnum
             If Not Me.MacroOwner Is Nothing Then
                 Select Case Me.MacroOwner.Kind
-                    Case Ixdaza.Macro.MacroContainerKinds.Estimate, Ixdaza.Macro.MacroContainerKinds.ExternalEstimate
+                    Case Ixdaza.Macro.MacroContainerKinds.Estimate, Ixdaza.Macro.MacroContainerKinds.QdvEstimate
                         theType = EditorTreeNode.NodeTypeEnum.NODE_ESTIMATE
                     Case Ixdaza.Macro.MacroContainerKinds.SetDatabase
                         theType = EditorTreeNode.NodeTypeEnum.NODE_SET_DB
@@ -1138,7 +1138,7 @@ Public Class MacroProject
             ' Extracted files are removed only after the package has been stored.
             If CleanUp Then CleanUpMacroFiles()
             If SavingMode = SaveMode.SaveAsEvents Then
-                MacroOwner.NoNeedForLoadingEventsMacro = False
+                MacroOwner.AvoidLoadingEventsMacro = False
             End If
         Catch ex As Exception
             Dim Message As String = String.Empty

@@ -118,7 +118,7 @@ Friend Class QdvEdit
   ''' </summary>
   Private ReadOnly Property Debugger As IScriptDebugger
     Get
-      Return Me.MacroDebugger.Debugger
+      Return If(Me.MacroDebugger IsNot Nothing, Me.MacroDebugger.Debugger, Nothing)
     End Get
   End Property
 

@@ -119,7 +119,7 @@ Friend Class ScriptDebuggerEx
             Sub()
                 ' The IP is moved only while paused and with no unhandled stack overflow.
                 ' Otherwise the initial failure Result is returned.
-                If Not stackOverflowExceptionUnhandled AndAlso State = DebuggerState.Paused Then
+                If Not stackOverflowExceptionUnhandled AndAlso State = DebuggerState.Break Then
                     Try
                         res = TrySetNextStatementAtIP(ip)
                         If res.IsSuccess Then
@@ -143,7 +143,7 @@ Friend Class ScriptDebuggerEx
                                 .StartLine = ip,
                                 .EndLine = ip
                             },
-                                .StopReason = ExecutionStopReason.StepCompleted
+                                .StopReason = ExecutionStopReason.StepComplete
                             })
                         End If
                     Catch ex As Exception

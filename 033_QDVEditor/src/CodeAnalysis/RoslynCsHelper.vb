@@ -142,7 +142,7 @@ Partial Class RoslynCsHelper
     ''' Nothing.
     ''' </summary>
     Public Shared Sub GetNodeList(ByRef list As IList(Of SyntaxNode),
-            root As SyntaxNode, kinds As SyntaxKind())
+            root As SyntaxNode, ParamArray kinds As SyntaxKind())
         If root IsNot Nothing Then
             For Each kind As SyntaxKind In kinds
                 If root.Kind = kind Then

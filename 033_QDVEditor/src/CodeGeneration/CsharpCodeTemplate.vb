@@ -16,13 +16,13 @@ Friend Class CsharpCodeTemplate
         stringBuilder.AppendLine("using System.Windows.Forms;")
         stringBuilder.AppendLine("using System.Collections.Generic;")
 
-        ' Only Version1 imports QDVUserAPI. Every other version, including ones added later, gets
-        ' Qdv.UserApi.
+        ' Only Api1 imports QDVUserAPI. Every other version, including ones added later, gets
+        ' Ixdaza.UserApi.
         Select Case Me.apiVersion
-            Case UserApiVersion.Version1
+            Case UserApiVersion.Api1
                 stringBuilder.AppendLine("using QDVUserAPI;")
             Case Else
-                stringBuilder.AppendLine("using Qdv.UserApi;")
+                stringBuilder.AppendLine("using Ixdaza.UserApi;")
         End Select
         stringBuilder.AppendLine("")
 
@@ -81,10 +81,10 @@ Friend Class CsharpCodeTemplate
         stringBuilder.AppendLine("using System.Drawing;")
         stringBuilder.AppendLine("using System.Windows.Forms;")
         Select Case Me.apiVersion
-            Case Ixdaza.Macro.UserApiVersion.Version1
+            Case Ixdaza.Macro.UserApiVersion.Api1
                 stringBuilder.AppendLine("using QDVUserAPI;")
             Case Else
-                stringBuilder.AppendLine("using Qdv.UserApi;")
+                stringBuilder.AppendLine("using Ixdaza.UserApi;")
         End Select
         stringBuilder.AppendLine("")
         stringBuilder.AppendLine("namespace QDV_Macro")

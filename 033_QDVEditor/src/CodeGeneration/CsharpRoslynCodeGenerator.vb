@@ -205,12 +205,12 @@ Namespace CodeGeneration
             Dim sb = New StringBuilder
             sb.AppendLine("Imports System.Windows.Forms")
             sb.AppendLine("Imports System.Collections.Generic")
-            ' ApiSymbols imports QDVUserAPI; every other API version imports Qdv.UserApi.
+            ' Api1 imports QDVUserAPI; every other API version imports Ixdaza.UserApi.
             Select Case apiVersion
-                Case Ixdaza.Macro.UserApiVersion.ApiSymbols
+                Case Ixdaza.Macro.UserApiVersion.Api1
                     sb.AppendLine("Imports QDVUserAPI")
                 Case Else
-                    sb.AppendLine("Imports Qdv.UserApi")
+                    sb.AppendLine("Imports Ixdaza.UserApi")
             End Select
             sb.AppendLine("")
             sb.AppendLine("Namespace QDV_Macro")
@@ -269,10 +269,10 @@ Namespace CodeGeneration
             sb.AppendLine("Imports Microsoft.VisualBasic")
             sb.AppendLine("Imports System.Windows.Forms")
             Select Case apiVersion
-                Case Ixdaza.Macro.UserApiVersion.ApiSymbols
+                Case Ixdaza.Macro.UserApiVersion.Api1
                     sb.AppendLine("Imports QDVUserAPI")
                 Case Else
-                    sb.AppendLine("Imports Qdv.UserApi")
+                    sb.AppendLine("Imports Ixdaza.UserApi")
             End Select
             sb.AppendLine("")
             sb.AppendLine("Namespace QDV_Macro")
@@ -299,10 +299,10 @@ Namespace CodeGeneration
             sb.AppendLine("Imports System.Windows.Forms")
             sb.AppendLine("Imports System.Collections.Generic")
             Select Case apiVersion
-                Case Ixdaza.Macro.UserApiVersion.ApiSymbols
+                Case Ixdaza.Macro.UserApiVersion.Api1
                     sb.AppendLine("Imports QDVUserAPI")
                 Case Else
-                    sb.AppendLine("Imports Qdv.UserApi")
+                    sb.AppendLine("Imports Ixdaza.UserApi")
             End Select
             sb.AppendLine("")
             sb.AppendLine("Namespace QDV_Macro")

@@ -1,5 +1,5 @@
 Imports QDV_Editor
-Namespace Global.PrideDex
+Namespace Global.QDV_Editor
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class CodeElementSelector
     Inherits System.Windows.Forms.UserControl

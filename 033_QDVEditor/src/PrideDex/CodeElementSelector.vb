@@ -5,15 +5,15 @@ Imports System.Drawing
 Imports System.Reflection
 Imports Veldevik.Syntax.Parsers.Roslyn
 Imports Microsoft.VisualBasic
-Imports PrideDex.CodeAnalysis
-Imports PrideDex.CodeGeneration
+Imports QDV_Editor.CodeAnalysis
+Imports QDV_Editor.CodeGeneration
 Imports Microsoft.CodeAnalysis
 Imports Microsoft.CodeAnalysis.CSharp
 Imports Microsoft.CodeAnalysis.Diagnostics
 Imports Microsoft.CodeAnalysis.VisualBasic
 Imports Microsoft.CodeAnalysis.VisualBasic.Syntax
 
-Namespace Global.PrideDex
+Namespace Global.QDV_Editor
 ''' <summary>
 ''' Navigation bar with two owner-drawn lists. The left list holds types with their event sources,
 ''' and the right list holds the chosen type's members or the chosen source's events.

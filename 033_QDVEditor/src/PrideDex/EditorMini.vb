@@ -16,13 +16,13 @@ Imports PrideDex.Debugger
 Imports PrideDex.Dialogs
 Imports Ixdaza.Macro
 Imports IXDAZAUserAPI.MiniMacroPreprocessor
-Imports PrideDex.CodeAnalysis
+Imports QDV_Editor.CodeAnalysis
 Imports Veldevik.Scripter
 Imports Veldevik.Scripter.Common
 Imports Veldevik.Scripter.Debugger
 Imports Veldevik.Scripter.Debugger.UI
 
-Namespace Global.PrideDex
+Namespace Global.QDV_Editor
 
 
 
@@ -34,14 +34,7 @@ Partial Public Class EditorMini
 
     Private partialParser As VbParser = New VbParser()
 
-    Private sPartialClassName As String
-    Private sPartialMethodName As String
-
-    Private edit As IxdazaEdit = New IxdazaEdit()
-
     Public _FieldsList As New Dictionary(Of String, IXDAZAUserAPI.MiniMacroPreprocessor.FieldAssociatedType)
-
-    Public _GlobalVariables As List(Of String) = Nothing
 
     Public _scope As String = ""
 
@@ -186,7 +179,7 @@ Partial Public Class EditorMini
     Private Sub NewFile(ByVal fileName As String, ByVal index As Integer, ByVal ForReadOnly As Boolean, _
                 ByVal MacroProject As MacroProject, ByVal TabText As String)
 
-        Dim ts As New TextSource.TextSource()
+        Dim ts As New Veldevik.Editor.TextSource.TextSource()
         Me.edit.Source = ts
         Me.edit.ReadOnly = ForReadOnly
 
@@ -659,7 +652,7 @@ Partial Public Class EditorMini
         'Return value: True=OK, False= KO
         If MacroOwner IsNot Nothing Then
             Dim MacroID As Integer = 3
-            Dim MacroProject = New MacroProject(MacroID, IxdazaTempDirectory)
+            Dim MacroProject = New MacroProject(MacroID, QdvTempDirectory)
             If IsEventsManagerMode Then
                 MacroProject.MacroType = MacroProject.MacroTypeEnum.EVENTS
             Else

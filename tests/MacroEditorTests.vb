@@ -1,0 +1,86 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.Remoting.Messaging
+Imports System.Runtime.Remoting.Proxies
+
+Public Class MacroEditorTests
+
+    ''' <summary>An estimate window answering every call with its default (the estimate window is not needed here).</summary>
+    Private Class NullWindow
+        Inherits RealProxy
+        Public Sub New()
+            MyBase.New(GetType(QDAPI.IMacrosFrmEstimate))
+        End Sub
+        Public Overrides Function Invoke(msg As IMessage) As IMessage
+            Dim callMessage = CType(msg, IMethodCallMessage)
+            Dim method = CType(callMessage.MethodBase, MethodInfo)
+            Dim value As Object = If(method.ReturnType IsNot GetType(Void) AndAlso method.ReturnType.IsValueType, Activator.CreateInstance(method.ReturnType), Nothing)
+            Return New ReturnMessage(value, Nothing, 0, callMessage.LogicalCallContext, callMessage)
+        End Function
+    End Class
+
+    Private Shared Function Member(obj As Object, name As String) As Object
+        Dim t = obj.GetType()
+        While t IsNot Nothing
+            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return p.GetValue(obj)
+            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return f.GetValue(obj)
+            t = t.BaseType
+        End While
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub TheEditorCreatesAMacroListsItsCompileErrorsAndItsSymbols()
+        Dim folder As String = Nothing
+        Dim api = QdapiTests.NewApi(folder)
+        Dim file = Path.Combine(folder, "est.qdv")
+        api.CreateEstimate(file, True)
+        Dim es = api.OpenEstimate(file, 1, True)
+        es._InterfaceFrmEstimate = CType(New NullWindow().GetTransparentProxy(), QDAPI.IMacrosFrmEstimate)
+        Dim owner = QDVUserAPI.MacroOwnerExtensionMethods.GetMacroOwner(QDVUserAPI.UserApiObjectFactory.CreateQdvEstimate(es, Nothing))
+        ' the user names the new macro in the editor's dialog
+        Dim answer As New Timer With {.Interval = 150}
+        AddHandler answer.Tick, Sub()
+                                    For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "CreateMacro" AndAlso x.Tag Is Nothing).ToList()
+                                        f.Tag = "done"
+                                        CType(Member(f, "txtMacroName"), TextBox).Text = "Job1"
+                                        CType(Member(f, "btnSave"), Button).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        Dim provider As New QDV_Editor.LocalEditorProvider(New Ixdaza.EditorConnector.RemotingQdvEnvironment(api))
+        Dim client = provider.CreateEditor()
+        Assert.True(provider.WaitUntilEditorIsConnected(5))
+        client.OpenNewMacro(owner)
+        answer.Stop()
+        Dim editor = CType(Member(client, "editorForm"), Form)
+        Assert.Contains(owner.GetAllMacros().Values, Function(name) name = "Job1")
+        Dim edit = CType(Member(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)
+        edit.Source.Text = String.Join(vbCrLf, {"Imports Ixdaza.UserApi", "Namespace QDV_Macro", "    Public Class Startup",
+            "        Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)",
+            "            Dim total As Integer = Twice(3) + undefinedValue", "        End Sub",
+            "        Public Shared Function Twice(x As Integer) As Integer", "            Return x * 2", "        End Function",
+            "    End Class", "End Namespace", ""})
+        edit.Modified = True
+        CType(Member(editor, "mnuCompile"), ToolStripMenuItem).PerformClick()
+        Dim errors = CType(Member(editor, "lvErrors"), ListView).Items.Cast(Of ListViewItem)().
+            Select(Function(item) String.Join(";", item.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))
+        Assert.Contains(errors, Function(line) line.ToLower().Contains("undefinedvalue"))
+        editor.GetType().GetMethod("UpdateCodeViews", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, Type.EmptyTypes, Nothing).Invoke(editor, Nothing)
+        Dim symbols As New List(Of String)
+        Dim walk As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                        For Each n As TreeNode In nodes
+                                                            symbols.Add(n.Text.Trim())
+                                                            walk(n.Nodes)
+                                                        Next
+                                                    End Sub
+        walk(CType(Member(Member(editor, "codeExplorer"), "tvSyntax"), TreeView).Nodes)
+        Assert.Contains("Startup", symbols)
+        Assert.Contains(symbols, Function(s) s.StartsWith("Twice"))
+        editor.Close()
+        es.CloseEstimate()
+    End Sub
+
+End Class
