@@ -115,9 +115,9 @@ Friend Class ArticleWbkView
                             Select Case _conMgr.Provider
                                 Case EProvider.SQLite
                                     columns &= $", case when {colDef.ColumnId} = julianday('1900-01-01') then null else datetime({colDef.ColumnId}) end as {colDef.ColumnId}"
-                                Case EProvider.SqlClient
+                                Case EProvider.SQLServer
                                     columns &= $", case when {colDef.ColumnId} = 0 then null else convert(datetime,{colDef.ColumnId}) end as {colDef.ColumnId}"
-                                Case EProvider.Oracle_NET
+                                Case EProvider.Oracle
                                     ' The stored number is treated as days counted from
                                     ' 1899-12-30.
                                     columns &= $", case when {colDef.ColumnId} = 0 then null else to_timestamp('1899-12-30','YYYY-MM-DD') + numtodsinterval({colDef.ColumnId}, 'DAY') end as {colDef.ColumnId}"
@@ -1193,7 +1193,7 @@ Friend Class ArticleWbkView
                     End If
                 Else
                     'check if column is editable
-                    If Utility.ColDefOnPosition(VarCols, colIdx).AllowEntry <> Visibility.None AndAlso colIdx <> C_QUANTITY_COLIDX Then
+                    If Utility.ColDefOnPosition(VarCols, colIdx).AllowEntry <> ColumnDefiner.AllowedEntry.NoEntry AndAlso colIdx <> C_QUANTITY_COLIDX Then
                         ActiveCell.Locked = False
                     End If
                 End If
@@ -1421,7 +1421,7 @@ Friend Class ArticleWbkView
         End With
     End Sub
 
-    Public Function GetColumnDefinitionMap() As Dictionary(Of String, ColumnDefiner)
+    Public Function GetColumnDefinitionMap() As Dictionary(Of String, ColumnDefiner) Implements IEditColumns.GetColumnDefinitionMap
         Return VarCols
     End Function
 
@@ -1612,7 +1612,7 @@ Friend Class ArticleWbkView
         End If
 
         If mEditMode Then
-            Dim cd As ColumnDefiner = VarCols("RowID")
+            Dim cd As ColumnDefiner = VarCols("RowID").Clone()
 
             cd.ColumnId = "Quantity"
             cd.HardColumnName = "Quantity"
@@ -1682,7 +1682,7 @@ Friend Class ArticleWbkView
         End Get
     End Property
 
-    Public Sub FormatCells() Implements IEditColumns.FormatCells
+    Public Sub FormatCells()
         'needs to be initialized before being passed as referenced (ByRef) CategoryFlags only has OR semantica, so no need to deinitialize it
         Static _refToLastCategoryFlag As MelneRia.FormatCells.CategoryFlags = MelneRia.FormatCells.CategoryFlags.Number
 
@@ -1691,7 +1691,7 @@ Friend Class ArticleWbkView
             Dim rng As IRange = RangeSelection.EntireColumn.Intersect(ActiveWorksheet.UsedRange).Subtract(ActiveWorksheet.Range(0, 0, 1, 0).EntireRow)
             Dim dialog As MelneRia.FormatCells.FormatCellsDialog = WbkViewUtility.GetFormatCellsDialog(rng, VarCols, _refToLastCategoryFlag, True)
 
-            dialog.DisabledAlignmentCategory = ucFormatCellsAlignment.FormatDefinedFlags.Indent Or ucFormatCellsAlignment.FormatDefinedFlags.Orientation 'Disable when Vertical Align is Top or Bottom
+            dialog.DisabledAlignmentCategory = ucFormatCellsAlignment.FormatDefinedFlags.Orientation 'Disable when Vertical Align is Top or Bottom
             With dialog
                 If .ShowDialog = DialogResult.OK Then
                     _refToLastCategoryFlag = .SelectedCategory

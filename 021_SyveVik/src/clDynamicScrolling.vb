@@ -381,7 +381,7 @@ Public Class clDynamicScrolling
 
         Dim queryString As String
         Select Case _conMgr.Provider
-            Case EProvider.SQLSERVER, EProvider.AZURE
+            Case EProvider.SQLSERVER, EProvider.WebServices
                 queryString = selectMSSQLQueryAll
             Case EProvider.ORACLE
                 queryString = selectOracleQueryAll

@@ -359,7 +359,7 @@ Public Class frmArticleManager
     ''' </summary>
     Private Sub selectArtDB_Activate(sender As Object, e As EventArgs) Handles btnSelectArtDB.Click
         Try
-            Dim frmSelectDB As New frmSelectDatabase(MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.ArticleDatabases,
+            Dim frmSelectDB As New frmSelectDatabase(MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Articles,
                                                      False, MainForm.MainWaitingBar, Mainform)
             If frmSelectDB.ShowDialog() = DialogResult.OK AndAlso frmSelectDB.DatabaseCanBeOpened(frmSelectDB.SelectedDatabase, ww.FullPathToDb) Then
                 UpdateSettings()
@@ -488,7 +488,7 @@ Public Class frmArticleManager
                     DisplaySortColumnReduced()
                     Me.MaximizeBox = False
                     Me.MinimizeBox = False
-                    Me.FormBorderStyle = Windows.Forms.FormBorderStyle.Fixed3D
+                    Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Fixed3D
                     If _settings.WindowSettings(_currentViewMode) IsNot Nothing Then
                         Me.Location = _settings.WindowSettings(_currentViewMode).WindowLocation
                         Me.Bounds = CommonUtility.ConstrainToScreen(Me.Bounds)
@@ -503,11 +503,11 @@ Public Class frmArticleManager
                     Me.Size = New Size(1000, 550)
                     ww.EditMode = False
                     MelneRia.MDIChildHandler.SwitchMDIMode(Me, False)
-                    Me.FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
+                    Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Sizable
                     ApplySettings(_settings)
                 Case ViewMode.Edit
                     Me.Text = String.Format(My.Resources.Resources.FORM_TEXT, _dbInfo.QdvDbPath.FriendlyName)
-                    Me.StartPosition = Windows.Forms.FormStartPosition.WindowsDefaultLocation
+                    Me.StartPosition = System.Windows.Forms.FormStartPosition.WindowsDefaultLocation
                     Me.MinimumSize = New Size(0, 0)
                     Me.MaximumSize = New Size(0, 0)
                     ShowTree(False)
@@ -681,7 +681,7 @@ Public Class frmArticleManager
                 ' On no match the user is told and the filter is cleared. Index 0 with an
                 ' empty expression gives no message.
                 If (IsFromList = 1 OrElse filterExp <> String.Empty) Then
-                    MessageBox.Show(If(IsFromList = 1, My.Resources.MSGBOX_FILTER_SELECTION_NO_ARTICLES, String.Format(My.Resources.MSGBOX_FILTER_NO_ARTICLES, filterExp, ww.SortedColumnID)), My.Resources.MSGBOX_FILTER_NO_ARTICLES_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Question)
+                    System.Windows.Forms.MessageBox.Show(If(IsFromList = 1, My.Resources.MSGBOX_FILTER_SELECTION_NO_ARTICLES, String.Format(My.Resources.MSGBOX_FILTER_NO_ARTICLES, filterExp, ww.SortedColumnID)), My.Resources.MSGBOX_FILTER_NO_ARTICLES_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question)
                     ww.FilterArticles(ww.SortedColumnID, Nothing)
                 End If
             End If
@@ -810,13 +810,13 @@ Public Class frmArticleManager
         Set(value As Boolean)
             Try
                 If _dbInfo.QdvDbPath.RemotePath Then
-                    MessageBox.Show(My.Resources.EnableExternalRebatesWarningMSSQL, Application.ProductName,
-                                    MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.EnableExternalRebatesWarningMSSQL, Application.ProductName,
+                                    System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                     Return
                 End If
                 If _dbInfo.DatabaseVersion = -1 Then
-                    MessageBox.Show(My.Resources.EnableExternalRebatesWarning, Application.ProductName, MessageBoxButtons.OK,
-                                    MessageBoxIcon.Warning)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.EnableExternalRebatesWarning, Application.ProductName, System.Windows.Forms.MessageBoxButtons.OK,
+                                    System.Windows.Forms.MessageBoxIcon.Warning)
                     Exit Property
                 End If
                 ww.ActiveArticleDatabase.UseExternalRebates = value
@@ -870,9 +870,9 @@ Public Class frmArticleManager
             Try
                 ww.QueryForeignProgram = value
                 If value Then
-                    MessageBox.Show(My.Resources.ARTICLE_FOREIGN_PRSET, My.Resources.MSGBOX_TITLE_INFORMATION, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.ARTICLE_FOREIGN_PRSET, My.Resources.MSGBOX_TITLE_INFORMATION, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                 Else
-                    MessageBox.Show(My.Resources.ARTICLE_FOREIGN_PRNOTSET, My.Resources.MSGBOX_TITLE_INFORMATION, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.ARTICLE_FOREIGN_PRNOTSET, My.Resources.MSGBOX_TITLE_INFORMATION, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                 End If
             Catch ex As Exception
                 Utility.MyError(ex, True)
@@ -898,15 +898,15 @@ Public Class frmArticleManager
                 If value Then
                     Dim DuplicatedReference As String = MyUtility.ArticleCanUseReferenceOnlyIdentification(_conMgr)
                     If DuplicatedReference IsNot Nothing Then
-                        MessageBox.Show(String.Format(My.Resources.MSGBOX_REFRECFLAG_DUPLREF, DuplicatedReference), My.Resources.MSGBOX_REFRECFLAG_DUPLREF_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        System.Windows.Forms.MessageBox.Show(String.Format(My.Resources.MSGBOX_REFRECFLAG_DUPLREF, DuplicatedReference), My.Resources.MSGBOX_REFRECFLAG_DUPLREF_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                         Exit Property
                     End If
                 End If
                 ww.ReferenceRecognitionFlag = value
                 If value Then
-                    MessageBox.Show(My.Resources.MSGBOX_REFRECFLAG_ONLY, My.Resources.MSGBOX_TITLE_INFORMATION, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.MSGBOX_REFRECFLAG_ONLY, My.Resources.MSGBOX_TITLE_INFORMATION, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                 Else
-                    MessageBox.Show(My.Resources.MSGBOX_REFRECFLAG_ALL, My.Resources.MSGBOX_TITLE_INFORMATION, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.MSGBOX_REFRECFLAG_ALL, My.Resources.MSGBOX_TITLE_INFORMATION, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                 End If
             Catch ex As Exception
                 Utility.MyError(ex, True)
@@ -1031,7 +1031,7 @@ Public Class frmArticleManager
             Dim filterExp As String = tw.SelectedNode.Tag.ToString() & "*"
             Dim columnName As String = ww.TreeStructureBound.ToString
             If Not ww.FilterArticles(columnName, New String() {filterExp}) Then
-                MessageBox.Show(String.Format(My.Resources.MSGBOX_FILTER_NO_ARTICLES, tw.SelectedNode.Tag.ToString(), columnName), My.Resources.MSGBOX_FILTER_NO_ARTICLES_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                System.Windows.Forms.MessageBox.Show(String.Format(My.Resources.MSGBOX_FILTER_NO_ARTICLES, tw.SelectedNode.Tag.ToString(), columnName), My.Resources.MSGBOX_FILTER_NO_ARTICLES_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                 ww.FilterArticles(ww.SortedColumnID, Nothing)
             End If
 
@@ -1080,7 +1080,7 @@ Public Class frmArticleManager
             If ww.FilterArticles(columnName, filterList) Then
                 cmbFilter.Text = filterExp
             Else
-                MessageBox.Show(String.Format(My.Resources.MSGBOX_FILTER_NO_ARTICLES, filterExp, columnName), My.Resources.MSGBOX_FILTER_NO_ARTICLES_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                System.Windows.Forms.MessageBox.Show(String.Format(My.Resources.MSGBOX_FILTER_NO_ARTICLES, filterExp, columnName), My.Resources.MSGBOX_FILTER_NO_ARTICLES_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 ww.FilterArticles(ww.SortedColumnID, Nothing)
                 cmbFilter.Text = My.Resources.FILTER_ALL_ARTICLES
             End If
@@ -1256,7 +1256,7 @@ Public Class frmArticleManager
     ''' </summary>
     Public Sub InsertColumns()
         If WbkViewColumns.CheckIsColumnsInsertAllowed(ww.RangeSelection) Then
-            Dim myDialog As New frmInsertColumns(ww, frmInsertColumns.InsertType.Standard, Nothing)
+            Dim myDialog As New frmInsertColumns(ww, frmInsertColumns.InsertType.UserFields, Nothing)
             If myDialog.ListByName.Count > 0 Then
                 myDialog.Location = Cursor.Position
                 myDialog.ShowDialog()
@@ -1369,7 +1369,7 @@ Public Class frmArticleManager
             Exit Sub
         End If
         If ww.ActiveArticleDatabase.IsManaged AndAlso Not ww.ActiveArticleDatabase.IsOpenedByManager Then
-            MessageBox.Show(My.Resources.MANAGEDDB_INSERTARTICLENOTALLOWED, My.Resources.MANAGEDDB_MSGBOX_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            System.Windows.Forms.MessageBox.Show(My.Resources.MANAGEDDB_INSERTARTICLENOTALLOWED, My.Resources.MANAGEDDB_MSGBOX_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         Try
@@ -1395,7 +1395,7 @@ Public Class frmArticleManager
             If ww.SelectedArticlesCount = 0 Then
                 ww.SelectArticle(ww.ActiveCell.Row, ControlChars.NullChar, False)
             End If
-            If MessageBox.Show(String.Format(My.Resources.MsgBox_DeleteSelectedArticles, ww.SelectedArticlesCount), "", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
+            If System.Windows.Forms.MessageBox.Show(String.Format(My.Resources.MsgBox_DeleteSelectedArticles, ww.SelectedArticlesCount), "", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
                 ww.RemoveSelectedArticles()
             End If
         Catch ex As Exception
@@ -1411,7 +1411,7 @@ Public Class frmArticleManager
             Exit Sub
         End If
         If ww.ActiveArticleDatabase.IsManaged AndAlso Not ww.ActiveArticleDatabase.IsOpenedByManager Then
-            MessageBox.Show(My.Resources.MANAGEDDB_FIELDMANAGERNOTALLOWED, My.Resources.MANAGEDDB_MSGBOX_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            System.Windows.Forms.MessageBox.Show(My.Resources.MANAGEDDB_FIELDMANAGERNOTALLOWED, My.Resources.MANAGEDDB_MSGBOX_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         Dim fieldManager As New frmFieldManager(MyAPI, ww.ActiveArticleDatabase, "")
@@ -1436,7 +1436,7 @@ Public Class frmArticleManager
             Dim answer As DialogResult = exportDlg.ShowDialog()
             If answer = DialogResult.OK Then
                 If exportDlg.SelectedExportType = EExportType.Selection AndAlso ww.SelectedArticlesCount = 0 Then
-                    MessageBox.Show(My.Resources.MSGBOX_SELECT_ARTICLES_TO_EXPORT, My.Resources.MSGBOX_SELECT_ARTICLES_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    System.Windows.Forms.MessageBox.Show(My.Resources.MSGBOX_SELECT_ARTICLES_TO_EXPORT, My.Resources.MSGBOX_SELECT_ARTICLES_TITLE, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                 Else
                     MyAPI.MainWaitingBar.StartProcess(My.Resources.ARTICLEEXPORT_FORM_TEXT, 100, True, False, 5000)
                     ww.Export(exportDlg.SelectedExportType)
@@ -1839,7 +1839,7 @@ Public Class frmArticleManager
                     Next
                 End If
             Else
-                MessageBox.Show(My.Resources.MsgBox_PastingIsAllowedOnlyInOneColumn, My.Resources.MsgBox_Paste, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                System.Windows.Forms.MessageBox.Show(My.Resources.MsgBox_PastingIsAllowedOnlyInOneColumn, My.Resources.MsgBox_Paste, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             End If
         Finally
             _selectionInProgress = False
@@ -2176,7 +2176,7 @@ Public Class frmArticleManager
         _QdvProxy = New QDVUserAPI.QdvProxy(MyAPI, Nothing, Nothing)
 
         Dim articleDatabase As QDVArticleDatabase = UserApiObjectFactory.CreateQdvArticleDatabase(ww.ActiveArticleDatabase)
-        Dim editor As New EditorMini(MyAPI.CommonSettings.UserInterfaceLanguageCode, articleDatabase.GetMacroOwner(MyAPI, Me), ForRunOnly, False, MyAPI)
+        Dim editor As New EditorMini(MyAPI.CommonSettings.UserInterfaceLanguageCode, MacroOwnerExtensionMethods.GetMacroOwner(articleDatabase, MyAPI, Me), ForRunOnly, False, MyAPI)
         editor.SplitContainer1.Panel1Collapsed = True
         editor.OpenEditor()
         editor.Dispose()
@@ -2212,7 +2212,7 @@ Public Class frmArticleManager
     ''' Enabling needs no confirmation; disabling needs OK and then reloads the articles.
     ''' </summary>
     Public Sub SetMapNegotiationOnMaterial(value As Boolean)
-        If value OrElse MessageBox.Show(Me, My.Resources.MapNegotiationOnMaterial, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = DialogResult.OK Then
+        If value OrElse System.Windows.Forms.MessageBox.Show(Me, My.Resources.MapNegotiationOnMaterial, Application.ProductName, System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Warning) = DialogResult.OK Then
             Cursor = Cursors.WaitCursor
             Try
                 ww.ActiveArticleDatabase.SetMapNegotiationOnMaterial(value)
@@ -2230,7 +2230,7 @@ Public Class frmArticleManager
     ''' Enabling needs no confirmation; disabling needs OK and then reloads the articles.
     ''' </summary>
     Public Sub SetMapEfficiencyOnWorkforce(value As Boolean)
-        If value OrElse MessageBox.Show(Me, My.Resources.MapEfficiencyOnWorkforce, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = DialogResult.OK Then
+        If value OrElse System.Windows.Forms.MessageBox.Show(Me, My.Resources.MapEfficiencyOnWorkforce, Application.ProductName, System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Warning) = DialogResult.OK Then
             Cursor = Cursors.WaitCursor
             Try
                 ww.ActiveArticleDatabase.SetMapEfficiencyOnWorkforce(value)

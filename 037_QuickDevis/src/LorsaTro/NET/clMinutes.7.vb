@@ -16,7 +16,7 @@ Imports EditorConnector
 Imports LorsaTroAPI
 Imports QDVMacro
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
     Implements IEditColumns
 
@@ -107,7 +107,7 @@ Partial Public Class clMinutes
             Dim LineNr = GetLineNrAndPosition(selection.Row, Position)
             ' A Word item dragged from the builder is always tested against the task of the row
             ' itself, never the row above.
-            If data.GetDataPresent(DragDrop.DragWordFromBuilder) = False Then
+            If data.GetDataPresent(MelneRia.DragDrop.DragWordFromBuilder) = False Then
                 'En faisant un copy, via l'icone, si on a pas sélectionné la total ou la première ligne, alors
                 'on doit pouvoir ajouter une tâche en fin (en première)
                 If MinutesShowTotal = False AndAlso MinutesShowFirstRow = False AndAlso LineNr = 1 AndAlso selection.Row > 2 Then 'If not first row, cannot take the previous row (because empty)
@@ -126,25 +126,25 @@ Partial Public Class clMinutes
 
         ' The first matching format wins, so a data object carrying several formats is judged by
         ' the earliest one tested.
-        If data.GetDataPresent(DragDrop.DragArticleRefs) OrElse data.GetDataPresent(DragDrop.DragMinutes) _
-            OrElse data.GetDataPresent(DragDrop.DragLineFromBuilder) Then
+        If data.GetDataPresent(MelneRia.DragDrop.DragArticleRefs) OrElse data.GetDataPresent(MelneRia.DragDrop.DragMinutes) _
+            OrElse data.GetDataPresent(MelneRia.DragDrop.DragLineFromBuilder) Then
             PositionToDrop = MelneRia.MyWorkbookView.DropPosition.InRange
             Return CheckSelectionIsOK(selection, True) _
                 AndAlso frmEstimate.clUserProfile.GetTabProfile("M", False).RowsAllowed
 
-        ElseIf data.GetDataPresent(DragDrop.DragArticles) Then
+        ElseIf data.GetDataPresent(MelneRia.DragDrop.DragArticles) Then
             PositionToDrop = MelneRia.MyWorkbookView.DropPosition.InRange
             Return CheckSelectionIsOK(selection, True) _
                 AndAlso frmEstimate.clUserProfile.GetTabProfile("M", False).RowsAllowed
 
-        ElseIf data.GetDataPresent(DragDrop.DragWordFromBuilder) Then
+        ElseIf data.GetDataPresent(MelneRia.DragDrop.DragWordFromBuilder) Then
             ' Word items from the builder go below the selection and use the looser selection
             ' check (False), unlike the other formats.
             PositionToDrop = MelneRia.MyWorkbookView.DropPosition.InBottom
             Return CheckSelectionIsOK(selection, False) _
                 AndAlso frmEstimate.clUserProfile.GetTabProfile("M", False).RowsAllowed
 
-        ElseIf data.GetDataPresent(DragDrop.DragBufferID) Then
+        ElseIf data.GetDataPresent(MelneRia.DragDrop.DragBufferID) Then
             PositionToDrop = MelneRia.MyWorkbookView.DropPosition.InRange
             Return CheckSelectionIsOK(selection, True) _
                 AndAlso frmEstimate.clUserProfile.GetTabProfile("M", False).RowsAllowed
@@ -260,8 +260,8 @@ Partial Public Class clMinutes
                 End If
                 setmngr.BringToFront()
             Else
-                Dim articlemngr = clArticleManagement.OpenArticleManager(DbasePath, DbaseName, DbaseFullName, estimate.MyAPI)
-                If articlemngr.FormBorderStyle = Windows.Forms.FormBorderStyle.Fixed3D Then
+                Dim articlemngr = clArticleManagement.OpenArticleManager(DbasePath, DbaseName, DbaseFullName, estimate.MyAPI, False)
+                If articlemngr.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Fixed3D Then
                     articlemngr.SetArticlesView(ViewMode.EditMode)
                 End If
                 articlemngr.ShowRow(articleInfo)
