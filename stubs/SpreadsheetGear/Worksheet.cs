@@ -22,6 +22,12 @@ namespace SpreadsheetGear
         void MoveAfter(ISheet sheet);
         void MoveBefore(ISheet sheet);
         void Protect(string password = null);
+        /// <summary>Protects the sheet: what is protected (drawing objects, contents, scenarios) is kept; the
+        /// user-interface-only flag and the "allow" flags (formatting, inserting, deleting, sorting...) are stored.</summary>
+        void Protect(string password, bool drawingObjects, bool contents, bool scenarios, bool userInterfaceOnly,
+            bool allowFormattingCells, bool allowFormattingColumns, bool allowFormattingRows, bool allowInsertingColumns,
+            bool allowInsertingRows, bool allowInsertingHyperlinks, bool allowDeletingColumns, bool allowDeletingRows,
+            bool allowSorting, bool allowFiltering, bool allowUsingPivotTables);
         void Unprotect(string password = null);
     }
 
@@ -161,6 +167,22 @@ namespace SpreadsheetGear.Internal
             ProtectContents = ProtectDrawingObjects = ProtectScenarios = true;
             Password = password ?? "";
         }
+
+        public void Protect(string password, bool drawingObjects, bool contents, bool scenarios, bool userInterfaceOnly,
+            bool allowFormattingCells, bool allowFormattingColumns, bool allowFormattingRows, bool allowInsertingColumns,
+            bool allowInsertingRows, bool allowInsertingHyperlinks, bool allowDeletingColumns, bool allowDeletingRows,
+            bool allowSorting, bool allowFiltering, bool allowUsingPivotTables)
+        {
+            ProtectDrawingObjects = drawingObjects;
+            ProtectContents = contents;
+            ProtectScenarios = scenarios;
+            Password = password ?? "";
+            ProtectionAllows = new[] { userInterfaceOnly, allowFormattingCells, allowFormattingColumns, allowFormattingRows, allowInsertingColumns,
+                allowInsertingRows, allowInsertingHyperlinks, allowDeletingColumns, allowDeletingRows, allowSorting, allowFiltering, allowUsingPivotTables };
+        }
+
+        /// <summary>The user-interface-only flag and the "allow" flags of the last protection, in Protect's order.</summary>
+        internal bool[] ProtectionAllows = new bool[12];
 
         public void Unprotect(string password = null)
         {

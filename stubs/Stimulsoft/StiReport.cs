@@ -16,7 +16,7 @@ namespace Stimulsoft.Report
 {
     public enum StiReportLanguageType { CSharp, VB }
 
-    public class StiReport : Component
+    public partial class StiReport : Component
     {
         private readonly List<DataSet> _registeredData = new List<DataSet>();
         private readonly Dictionary<string, DataSet> _databaseCache = new Dictionary<string, DataSet>(StringComparer.OrdinalIgnoreCase);

@@ -15,7 +15,7 @@ namespace LorsaTro.Ui.Scenarios
     /// Permite crear el datasource que se incorporará al reporte Excel, para la salida gráfica
     /// del presupuesto.
     /// </summary>
-    internal class BIGenerator
+    internal partial class BIGenerator
     {
         /// <summary>
         /// Referencia al Estimate cuyos datos se desean capturar en el datasource.
@@ -152,7 +152,7 @@ namespace LorsaTro.Ui.Scenarios
                     new Dictionary<string, clQDVAnalytics.ReturnedColumnInfo>();
                 foreach (FieldForQdvFldConfigFile auxFieldForQdvFldConfigFile in listOfFields)
                 {
-                    if (auxFieldForQdvFldConfigFile.SourceOfField == TypeOfFldConfig.Wbs)
+                    if (auxFieldForQdvFldConfigFile.SourceOfField == TypeOfFldConfig.WBS)
                     {
                         // Available fields are keyed by source tag plus mnemonic, in lowercase.
                         // For example, Wbs field "Cost" is looked up as "{wbs}cost". The
@@ -276,7 +276,7 @@ namespace LorsaTro.Ui.Scenarios
                     // Sólo me sirven aquellos rangos nombrados que, como variables para el excel
                     // en el configurador, se han definido expresamente.
                     //
-                    if (auxFieldForQdvFldConfigFile.SourceOfField == TypeOfFldConfig.NamedRangeInOverhead)
+                    if (auxFieldForQdvFldConfigFile.SourceOfField == TypeOfFldConfig.NamedRangesOverhead)
                     {
                         //
                         // El nombre de la variable indica una hoja en el overhead donde buscar

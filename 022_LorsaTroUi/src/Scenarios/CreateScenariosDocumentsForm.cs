@@ -6,7 +6,7 @@ using System.Resources;
 using DevExpress.XtraEditors;
 using DevExpress.XtraGrid.Columns;
 using System.Collections;
-using QDAPI.Scenarios;
+using static QDAPI.clScenarios;
 
 
 

@@ -13,7 +13,7 @@ namespace LorsaTro.Ui.Scenarios
     {
 
         //Private variables required
-        Dictionary<string, QDAPI.Scenarios.ScenarioInfo> _scenariosInfo;
+        Dictionary<string, QDAPI.clScenarios.ScenarioInfo> _scenariosInfo;
         Dictionary<string, string> _targetFieldsForScenarios;
         string _profilePath;
         ScenariosToProcess _ObjectToProcess;
@@ -27,7 +27,7 @@ namespace LorsaTro.Ui.Scenarios
         }
 
         //The constructor
-        public ScenariosGenerator(Dictionary<string, QDAPI.Scenarios.ScenarioInfo> scenariosInfo, Dictionary<string, string> targetFieldsForScenarios, string profilePath, QDAPI.Estimate estimate)
+        public ScenariosGenerator(Dictionary<string, QDAPI.clScenarios.ScenarioInfo> scenariosInfo, Dictionary<string, string> targetFieldsForScenarios, string profilePath, QDAPI.Estimate estimate)
         {
             _scenariosInfo = scenariosInfo;
             _targetFieldsForScenarios = targetFieldsForScenarios;
@@ -282,7 +282,7 @@ namespace LorsaTro.Ui.Scenarios
                     wait(1000);
                     // Starts as a failure value, so a path that never sets the result counts as
                     // failed.
-                    Ixdaza.CommonApi.ScenarioApplyToQuantityResult result = Ixdaza.CommonApi.ScenarioApplyToQuantityResult.FileNotAvailable;
+                    Ixdaza.CommonApi.ScenarioApplyToQuantityResult result = Ixdaza.CommonApi.ScenarioApplyToQuantityResult.NoScenarioAvailable;
                     // This pseudo scenario keeps the quantities as they are. Only the progress bar
                     // moves, and it is always treated as applied.
                     if (aScenario == "[CURRENT_QUANTITIES]")
@@ -295,7 +295,7 @@ namespace LorsaTro.Ui.Scenarios
                     }
                     else
                     {
-                        QDAPI.Scenarios aScanarios = _estimate.Scenarios;
+                        QDAPI.clScenarios aScanarios = _estimate.Scenarios;
                         List<string> errorMessages = new List<string>();
                         result = aScanarios.ApplyScenarioToWbsField(aScenario, false, ref errorMessages,_ObjectToProcess.targetField);
                         progressWindow.progressBarMinor.Value++;
@@ -309,19 +309,19 @@ namespace LorsaTro.Ui.Scenarios
                         case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.OK:
                             AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.ScenarioAppliedSuccessfully, aScenario), progressWindow);
                             break;
-                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.FileNotAvailable:
+                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.NoScenarioAvailable:
                             AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.ScenarioNotAvailable, aScenario), progressWindow);
                             scenarioFailed = true;
                             break;
-                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.ScenarioFailed:
+                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.ScenarioNotFound:
                             AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.ScenarioNotFound, aScenario), progressWindow);
                             scenarioFailed = true;
                             break;
-                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.SomeErrors:
+                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.SomeFiguresWrong:
                             AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.SomefiguresWrong, aScenario), progressWindow);
                             scenarioFailed = true;
                             break;
-                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.Cancelled:
+                        case Ixdaza.CommonApi.ScenarioApplyToQuantityResult.Canceled:
                             AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.CannotApplyScenario, aScenario), progressWindow);
                             scenarioFailed = true;
                             break;
@@ -564,7 +564,7 @@ namespace LorsaTro.Ui.Scenarios
                             theType = QDAPI.IExportType.LorsaTroReport;
                             break;
                     }
-                    pflWorkbook = _estimate._InterfaceFrmEstimate.GetReport(_estimate.MyAPI, _estimate, "", fullPathTofile, null, theType);
+                    pflWorkbook = _estimate._InterfaceFrmEstimate.GetReport(QDAPI.Estimate.MyAPI, _estimate, "", fullPathTofile, null, theType);
                     if (pflWorkbook == null)
                     {
                         AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.ErrorCreatingXLSX, fullPathTofile), progressWindow);
@@ -581,7 +581,7 @@ namespace LorsaTro.Ui.Scenarios
             {
                 try
                 {
-                    pfl = _estimate._InterfaceFrmEstimate.GetPDFFromReport(_estimate.MyAPI, _estimate, "", fullPathTofile, null);
+                    pfl = _estimate._InterfaceFrmEstimate.GetPDFFromReport(QDAPI.Estimate.MyAPI, _estimate, "", fullPathTofile, null);
                     // An empty byte array is treated as a failure, the same as null.
                     if (pfl == null || pfl.Length == 0)
                     {
@@ -651,12 +651,12 @@ namespace LorsaTro.Ui.Scenarios
             {
                 _estimate._InterfaceFrmEstimate.DataSourceCallingReportFileName = "";
                 _estimate._InterfaceFrmEstimate.DataSourceFileName = "";
-                _estimate._InterfaceFrmEstimate.DataSourceCaller = Ixdaza.UserApi.DataSourceOrigin.NONE;
+                _estimate._InterfaceFrmEstimate.DataSourceCaller = Ixdaza.UserApi.DataSourceOrigin.None;
                 return LorsaTro.Ui.Properties.Resources.ErrorInEventCreateAnalyticReport;
             }
             _estimate._InterfaceFrmEstimate.DataSourceCallingReportFileName = "";
             _estimate._InterfaceFrmEstimate.DataSourceFileName = "";
-            _estimate._InterfaceFrmEstimate.DataSourceCaller = Ixdaza.UserApi.DataSourceOrigin.NONE;
+            _estimate._InterfaceFrmEstimate.DataSourceCaller = Ixdaza.UserApi.DataSourceOrigin.None;
             return "";
         }
 

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using SpreadsheetGear;
-using MinutesField = QDAPI.MinutesField;
+using MinutesField = QDAPI.ColumnDefiner;
 
 namespace LorsaTro.Ui.Solver
 {

@@ -1,7 +1,7 @@
 using System.Drawing;
 using System.Windows.Forms;
 using SpreadsheetGear;
-using MinutesField = QDAPI.MinutesField;
+using MinutesField = QDAPI.ColumnDefiner;
 
 namespace LorsaTro.Ui.Solver
 {

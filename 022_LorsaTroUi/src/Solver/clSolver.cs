@@ -3,8 +3,8 @@ using System.Windows.Forms;
 
 
 using QDAPI;
-using QdvCommonApi;
-using LorsaTro.Ui.WinForms;
+using QdvCommonApi = Ixdaza.CommonApi;
+using LorsaTro.Ui.WorkbookView;
 
 namespace LorsaTro.Ui.Solver
 {
@@ -14,7 +14,7 @@ namespace LorsaTro.Ui.Solver
     /// </summary>
     public class clSolver
     {
-        Dictionary<string, QDAPI.MinutesField> _ColsMinutes;
+        Dictionary<string, QDAPI.ColumnDefiner> _ColsMinutes;
         List<string> _FieldsEditable;
         List<string> _FieldsAdjustable;
         QDAPI.Estimate _Estimate;
@@ -31,7 +31,7 @@ namespace LorsaTro.Ui.Solver
         bool _RowBelongsToASet = false;
         bool _RowComesFromBase = false;
         double _QuantityOfParent = 1;
-        public clSolver(Dictionary<string, QDAPI.MinutesField> ColsMinutes, List<string> FieldsEditable, List<string> FieldsAdjustable, QDAPI.Estimate Estimate,
+        public clSolver(Dictionary<string, QDAPI.ColumnDefiner> ColsMinutes, List<string> FieldsEditable, List<string> FieldsAdjustable, QDAPI.Estimate Estimate,
                                 string taskIndex, int LineNumber, double qEval, double qEvalWBS, double qWBS, double quantityOfParent, bool rowBelongsToASet, bool rowComesFromBase)
         {
             _ColsMinutes = ColsMinutes;

@@ -1,6 +1,7 @@
 using QDAPI;
 using QDAPI.My.Resources;
-using QdvM2O;
+using QdvM2O = LorsaTro.Ui.WorkbookView;
+using MinutesField = QDAPI.ColumnDefiner;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -457,7 +458,7 @@ namespace LorsaTro.Ui.Solver
         {
             if (e.KeyCode == Keys.Decimal)
             {
-                if (Common.DecimalSeparator == ',')
+                if (QDAPI.Common.DecimalSeparator == ',')
                 {
                     var newKeyDown = new KeyEventArgs(Keys.Oemcomma);
                     KeysDecimal = true;
