@@ -30,7 +30,7 @@ case "${1:-}" in
   start)
     build
     shift
-    EXE=037_QuickDevis/start/bin/Debug/QuickDevis.exe
+    EXE=037_QuickDevis/src/bin/Debug/QuickDevis.exe
     export MSBUILD_EXE_PATH=/usr/lib/mono/4.5/xbuild.exe
     if [ -n "${DISPLAY:-}" ]; then
       exec mono "$EXE" "$@"

@@ -148,11 +148,17 @@ Public Class Utility
             Dim idx = cmdText.LastIndexOf("order by")
             If idx > -1 Then
                 Dim orderBy As String = cmdText.Substring(idx + 9)
-                Dim dtUnsorted As DataTable = dt.Clone()
-                For Each dr As DataRow In dt.Select("", orderBy)
-                    dtUnsorted.Rows.Add(dr.ItemArray)
-                Next
-                dt = dtUnsorted
+                ' A "limit" clause after the sort columns is no part of the sort expression.
+                Dim limitIdx = orderBy.IndexOf(" limit ", StringComparison.OrdinalIgnoreCase)
+                If limitIdx > -1 Then orderBy = orderBy.Substring(0, limitIdx)
+                ' Sorting by a column that is not selected (as the lowered search columns) is left to the database.
+                If orderBy.Split(","c).All(Function(part) dt.Columns.Contains(part.Trim().Split(" "c)(0))) Then
+                    Dim dtUnsorted As DataTable = dt.Clone()
+                    For Each dr As DataRow In dt.Select("", orderBy)
+                        dtUnsorted.Rows.Add(dr.ItemArray)
+                    Next
+                    dt = dtUnsorted
+                End If
             End If
         End If
 

@@ -14,6 +14,15 @@ Public Class clMyGuiConnector1
 
     Dim frmSetManager As frmSetManager
 
+    ''' <summary>
+    ''' Connects a sheet of the set manager to the ribbon; exports go through the temporary workbook
+    ''' XLTempSets.xlsx.
+    ''' </summary>
+    Public Sub New(ByVal mainform As Elegant.Ui.MainForm, ByVal wbview As MyWorkbookView, ByVal clUndo As clUndoBase2, ByVal frmSetManager As frmSetManager)
+        MyBase.New(frmSetManager.myAPI, mainform, wbview, clUndo, "XLTempSets.xlsx")
+        Me.frmSetManager = frmSetManager
+    End Sub
+
     'Initialisation of event tables in order to get connection between the tabbuttons 
     'and the devisform (also in order to change their properties)
     Protected Overrides Sub InitializeEventTables()
@@ -172,7 +181,7 @@ Public Class clMyGuiConnector1
                 ' and number or date formats only as the date-column check allows. An unknown
                 ' result leaves font only.
                 Case "DateAllowed"
-                    enabledCategories = FormatCells.CategoryFlags.Date Or FormatCells.CategoryFlags.font
+                    enabledCategories = FormatCells.CategoryFlags.DateFormats Or FormatCells.CategoryFlags.font
                 Case "Allowed"
                     enabledCategories = FormatCells.CategoryFlags.number Or FormatCells.CategoryFlags.font
                 Case "NotAllowed"
@@ -202,7 +211,7 @@ Public Class clMyGuiConnector1
         End Try
     End Sub
 
-    Public Overrides Sub SetBackgroundColor(ByVal color As Color)
+    Public Overrides Sub SetBackgroundColor(ByVal color As System.Drawing.Color)
         wbview.ActiveWorksheet.Unprotect("")
         MyBase.SetBackgroundColor(color)
         wbview.ActiveWorksheet.Protect("")

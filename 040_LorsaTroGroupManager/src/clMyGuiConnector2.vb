@@ -12,6 +12,15 @@ Public Class clMyGuiConnector2
 
     Dim frmSetManager As frmSetManager
 
+    ''' <summary>
+    ''' Connects a sheet of the set manager to the ribbon; exports go through the temporary workbook
+    ''' XLTempSets.xlsx.
+    ''' </summary>
+    Public Sub New(ByVal mainform As Elegant.Ui.MainForm, ByVal wbview As MyWorkbookView, ByVal clUndo As clUndoBase2, ByVal frmSetManager As frmSetManager)
+        MyBase.New(frmSetManager.myAPI, mainform, wbview, clUndo, "XLTempSets.xlsx")
+        Me.frmSetManager = frmSetManager
+    End Sub
+
     Public Overrides Function DeleteSheet() As Boolean
         ' Tabs 0 and 1 are the article sheet and the data sheet.
         If wbview.ActiveTabIndex < 2 Then

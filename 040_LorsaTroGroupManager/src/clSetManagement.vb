@@ -9,6 +9,10 @@ Public Class clSetManagement
     ''' </summary>
     Public Shared GroupManagers As New List(Of frmSetManager)
     ''' <summary>
+    ''' The main window the managers are shown in (MDI children in edit mode, owned windows otherwise).
+    ''' </summary>
+    Private Shared Mainform As Elegant.Ui.MainForm
+    ''' <summary>
     ''' Completed is passed by reference so a handler can report back to the raiser.
     ''' </summary>
     Public Shared Event MyInsertGroups(sender As frmSetManager, ByVal Groupimage As QDAPI.ArticleDatabase.ArticlesImage, Overwrite As Boolean, ByRef completed As Boolean)

@@ -16,6 +16,7 @@ Public Class frmCreateSet
     Private ArticlesImage As QDAPI.ArticleDatabase.ArticlesImage
     Private GroupDB As QDAPI.GroupDatabase
     Private estimate As QDAPI.Estimate
+    Private Mainform As Elegant.Ui.MainForm
     Private ValidSet As Boolean = True
     Public Structure GroupParams
         Public Description As String
@@ -503,7 +504,7 @@ Public Class frmCreateSet
         GroupSheet.Cells(EditRow, ColReference).Activate()
 
         GroupSheet.Cells(EditRow, ColDescription).EntireRow.Locked = False
-        GroupSheet.Cells(EditRow, ColDescription).EntireRow.Borders.LineStyle = MelneRia.clGroupSupport.XLBorderStyle.xlBorderTop
+        GroupSheet.Cells(EditRow, ColDescription).EntireRow.Borders.LineStyle = SpreadsheetGear.LineStyle.Continuous
         GroupSheet.Cells(EditRow, 0, EditRow, ColUnit).Interior.Color = Colors.LightGreen
     End Sub
 

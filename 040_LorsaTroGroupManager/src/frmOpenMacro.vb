@@ -15,6 +15,7 @@ Public Class frmOpenMacro
     Private MyJustToRun As Boolean
     Private MacroOwner As QDVUserAPI.IMacroOwner
     Dim MyAPI As QDAPI.Common
+    Private Mainform As Elegant.Ui.MainForm
     Private Settings As QDAPI.QDVSettingsMain
     Public ReadOnly OpenEditorRemotely As Boolean = True
 
@@ -346,7 +347,7 @@ Public Class frmOpenMacro
 
                     Dim ErrReturnCompile As Integer = DirectCast(MacroOwner, IMacroContainer) _
                                      .RecompileMacro(scriptTempDir & ZipPath, ShortFileName, MyString, scriptTempDir & DllPath, False, False,
-                                    NewZirPath, CompileOptions.CO_REMOTING_DOMAIN)
+                                    NewZirPath, CompileOptions.FixReferences Or CompileOptions.SilentOnCompilerErrors)
 
                     If ErrReturnCompile = CompileResults.CR_SUCCESSFUL Then
                         ' Try re-running macro
@@ -436,7 +437,7 @@ Public Class frmOpenMacro
          Dim id As Integer = 3
          Dim MacroTemp As New QDV_Editor.MacroProject(id, MyAPI.GeneralTempDirectory)
          MacroTemp.MacroOwner = MacroOwner
-         MacroTemp.MacroType = QDV_Editor.MacroProject.MacroTypeEnum.ME_NORMAL
+         MacroTemp.MacroType = QDV_Editor.MacroProject.MacroTypeEnum.NORMAL
          Try
             ' DeleteMacro takes the prefixed ID, and CloseMacro takes the bare ID. Any exception
             ' here is swallowed. The row is only removed if DeleteMacro returns without throwing.

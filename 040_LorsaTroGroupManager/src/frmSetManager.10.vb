@@ -122,7 +122,7 @@ Partial Public Class frmSetManager
                     If Range.Areas.Count = 1 And Range.CellCount = 1 And prefix = "QDV_Input_" Then
 
                         Dim frm = New MelneRia.frmNewName(prefix + CStr(KeyIndex), wbView2.ActiveWorkbook, frmNameManager.GetPrefixes(), prefix)
-                        If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                        If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                             frm.Dispose()
                             MustBeStored = True
                         Else
@@ -184,7 +184,7 @@ Partial Public Class frmSetManager
 
     End Sub
 
-    Public Sub AdaptGlobalVariables() Implements MelneRia.IMultipleSets.AdaptGlobalVariables
+    Public Sub AdaptGlobalVariables()
         ArticleSheet = wbView2.ActiveWorkbook.Worksheets(0)
         ArticleValues = ArticleSheet
         DataSheet = wbView2.ActiveWorkbook.Worksheets(1)

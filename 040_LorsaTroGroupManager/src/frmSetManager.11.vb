@@ -23,7 +23,7 @@ Partial Public Class frmSetManager
 
     'translate column numbers of cell area to name of variables.
 
-    Public Sub ColumnsAdd() Implements MelneRia.IEditColumns.ColumnsAdd
+    Public Sub ColumnsAdd()
 
         ' The insert stops when the current selection does not allow inserting columns.
         If WbkViewColumns.CheckIsColumnsInsertAllowed(wbView1.RangeSelection) = False Then
@@ -33,7 +33,7 @@ Partial Public Class frmSetManager
         Dim [Interface] As IEditColumns = Me
 
         'frmInsertColumns does its own checking of source and destination tables
-        Dim frmicolumns As New frmInsertColumns([Interface], frmInsertColumns.InsertType.Normal, Nothing)
+        Dim frmicolumns As New frmInsertColumns([Interface], frmInsertColumns.InsertType.UserFields, Nothing)
         ' The dialog opens at the cursor, and only when there are columns to offer.
         If frmicolumns.ListByName.Count > 0 Then
             frmicolumns.Location = System.Windows.Forms.Cursor.Position
@@ -131,7 +131,7 @@ Partial Public Class frmSetManager
         SortGroups()
     End Sub
 
-    Private Sub FieldManagerMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles FieldManagerMenuItem1.Click
+    Private Sub FieldManagerMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles FieldManagerMenuItem1.Click, FieldManagerToolStripMenuItem.Click
         FieldManagerLaunch()
     End Sub
 
@@ -448,7 +448,7 @@ Partial Public Class frmSetManager
 
     End Sub
 
-    Public Sub RunMacroFromFunctionButton(ByVal MacroID As String) Implements QDVUserAPI.IExecutionContextProvider.RunMacroFromFunctionButton
+    Public Sub RunMacroFromFunctionButton(ByVal MacroID As String)
         Dim bMDBmacro As Boolean = False
 
         Dim macroOwner As QDVUserAPI.IMacroOwner = SetDbMacroOwner
@@ -663,7 +663,7 @@ Partial Public Class frmSetManager
             ' is filled.
             mSelectionInProgress = True
 
-            Dim showlanguagecombobox As Boolean = DatabaseLanguage.FillLanguageComboBox(cmbLanguages, DatabaseLanguage.GetLanguages(VarCols), langCode)
+            DatabaseLanguage.FillLanguageComboBox(cmbLanguages, DatabaseLanguage.GetLanguages(VarCols), langCode)
 
             ' The label follows the visibility the fill gives the combo.
             lblLang.Visible = cmbLanguages.Visible

@@ -97,12 +97,12 @@ Partial Public Class frmSetManager
     Friend cancellationManager As New QDVUserAPI.ExecutionCancellationManager()
 
 
-    Public ReadOnly Property CurrentDataBase As frmSetManager._CurrentDbase Implements IEditColumns.CurrentDataBase
+    Public ReadOnly Property CurrentDataBase As frmSetManager._CurrentDbase
         Get
             Return CurrentDbase
         End Get
     End Property
-    Public ReadOnly Property CurrentViewMode As LorsaTro.Common.ViewMode Implements IMultipleSets.CurrentViewMode
+    Public ReadOnly Property CurrentViewMode As LorsaTro.Common.ViewMode
         Get
             Return Me._CurrentViewMode
         End Get
@@ -219,7 +219,7 @@ Partial Public Class frmSetManager
         Get
             ' Returns Nothing when no group database is set.
             If Me.SetDbInUserApiFormat IsNot Nothing Then
-                Return Me.SetDbInUserApiFormat.GetMacroOwner
+                Return MacroOwnerExtensionMethods.GetMacroOwner(Me.SetDbInUserApiFormat)
             End If
 
             Return Nothing

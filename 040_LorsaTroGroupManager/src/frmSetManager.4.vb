@@ -403,7 +403,7 @@ Partial Public Class frmSetManager
 
                 StoreWorkbook()
                 CloseGroupAndStoreSettings()
-                GroupManagerClosing(sender)
+                clSetManagement.GroupManagerClosing(sender)
             Else
                 e.Cancel = True
             End If

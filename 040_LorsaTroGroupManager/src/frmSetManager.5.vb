@@ -173,7 +173,7 @@ Partial Public Class frmSetManager
 
     Private Sub wbView1_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles wbView1.MouseDown
         If EmbeddedMode Then Exit Sub
-        If e.Button <> Windows.Forms.MouseButtons.Left Then Exit Sub
+        If e.Button <> System.Windows.Forms.MouseButtons.Left Then Exit Sub
         Dim PosInClient As Point = wbView1.PointToClient(Cursor.Position)
         Dim CurrentRange As IRange = wbView1.LocationToRange(PosInClient)
         If CurrentRange Is Nothing Then Exit Sub
@@ -196,7 +196,7 @@ Partial Public Class frmSetManager
         ' mouse-up never triggers a second toggle through Timer2_Tick.
         Timer2.Stop()
         ClickedRange = Nothing
-        If e.Button = Windows.Forms.MouseButtons.Right AndAlso CurrentViewMode <> ViewMode.Links Then
+        If e.Button = System.Windows.Forms.MouseButtons.Right AndAlso CurrentViewMode <> ViewMode.Links Then
             'Select the group if its rights to be selected
             If wbView1.RangeSelection.RowCount = 1 Then
                 SelectOrUnselectGroup(wbView1.ActiveCell.Row, False)
@@ -383,7 +383,7 @@ Partial Public Class frmSetManager
         If Not fields.ContainsKey("UserDefinedField") Then fields.Add("UserDefinedField", GroupSheet.Cells(row, ColUserField).Text)
         If Not fields.ContainsKey("Reference") Then fields.Add("Reference", GroupSheet.Cells(row, ColReference).Text)
     End Sub
-    Friend Function EndEdit(row As Integer, col As Integer, ByRef entry As String) As Boolean Implements IEditColumns.EndEdit
+    Friend Function EndEdit(row As Integer, col As Integer, ByRef entry As String) As Boolean
         ' Rows without a numeric RowID, such as headers or empty rows, accept the edit without
         ' writing anything to the database.
         If GroupValues(row, ColRowID) Is Nothing OrElse Not IsNumeric(GroupValues(row, ColRowID).Number) Then Return True

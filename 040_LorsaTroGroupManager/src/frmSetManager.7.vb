@@ -145,7 +145,7 @@ Partial Public Class frmSetManager
             ' Only the first dragged article is checked; it has to come from a .grp database and
             ' be dropped below row 0.
             If dragimage.Articles.Count >= 1 AndAlso dragimage.Articles(0).DatabaseName.ToLower.EndsWith(".grp") AndAlso selection.Row > 0 Then
-                PositionToDrop = MyWorkbookView.DropPosition.OnObject
+                PositionToDrop = MyWorkbookView.DropPosition.Cell
                 Return True
             End If
         End If
@@ -157,7 +157,7 @@ Partial Public Class frmSetManager
         If data.GetDataPresent(MelneRia.DragDrop.DragArticleRefs) Then
             ' Drops are accepted only on the article sheet, within rows 0 to MaxRow2.
             If selection.Worksheet.Index = 0 And selection.Row >= 0 And selection.Row <= MaxRow2 Then
-                PositionToDrop = MyWorkbookView.DropPosition.OnObject
+                PositionToDrop = MyWorkbookView.DropPosition.Cell
                 Return True
             Else
                 Return False
@@ -270,7 +270,7 @@ Partial Public Class frmSetManager
 
 #End Region
 
-    Public Sub ShowRow(ByVal ArticleImg As ArticleDatabase.ArticlesImage.ArticlesImg, ByVal blob() As Byte, ByVal rowtype As QDAPI.Common.RowType, ByVal ExactMatch As Boolean) Implements MelneRia.IMultipleSets.ShowRow
+    Public Sub ShowRow(ByVal ArticleImg As ArticleDatabase.ArticlesImage.ArticlesImg, ByVal blob() As Byte, ByVal rowtype As QDAPI.Common.RowType, ByVal ExactMatch As Boolean)
         If Not ExactMatch Then
             ' A loose match first switches to all sets sorted by Reference, so prefix matching
             ' runs over the full sorted list.
@@ -339,7 +339,7 @@ Partial Public Class frmSetManager
         Loop
     End Sub
 
-    Public Sub ShowRow(ByVal RowID As Int64) Implements MelneRia.IMultipleSets.ShowRow
+    Public Sub ShowRow(ByVal RowID As Int64)
         ' A negative RowID, or one that is not found, selects the first set row.
         If RowID < 0 Then
             If MaxRow >= 2 Then
@@ -374,12 +374,12 @@ Partial Public Class frmSetManager
         End If
     End Sub
 
-    Public Function GetdatabaseName() As String Implements MelneRia.IMultipleSets.GetdatabaseName
+    Public Function GetdatabaseName() As String
         Return CurrentDbase.fullpath
     End Function
 
 
-    Public Function LoadGroups(ByVal databaseInfo As QDVDatabaseInfo, Optional ByVal RowID As Int64 = -1) As Boolean Implements IMultipleSets.LoadGroups
+    Public Function LoadGroups(ByVal databaseInfo As QDVDatabaseInfo, Optional ByVal RowID As Int64 = -1) As Boolean
         ' The previous OwnChangesBusy value is restored in Finally, so nested calls keep the outer
         ' setting.
         Dim SaveOwnChanges As Boolean = OwnChangesBusy

@@ -13,7 +13,7 @@ Partial Public Class frmSetManager
     ''' and restored rather than cleared, so a caller that already set it keeps it after this
     ''' returns. The workbooks are re-protected in Finally, even when an error is reported.
     ''' </summary>
-    Public Sub AdaptToNrFields() Implements IEditColumns.AdaptToNrFields
+    Public Sub AdaptToNrFields()
         UnprotectWorkbooks()
         Dim d As Dictionary(Of String, QDAPI.ColumnDefiner)
         Dim DisplayName As String

@@ -21,7 +21,7 @@ Partial Public Class frmSetManager
 
   Implements IEditColumns
   Implements IMultipleSets
-  Implements IExecutionContextProvider
+  Implements QDVUserAPI.IExecutionContextProvider
 
   Private WithEvents splitterimageleft As clImageInSplitter
 
@@ -283,7 +283,7 @@ Partial Public Class frmSetManager
     OnAfterFillArticleSheet()
   End Sub
 
-  Private Sub OnAfterFillArticleSheet() Implements IEditColumns.OnAfterFillArticleSheet
+  Private Sub OnAfterFillArticleSheet()
     RaiseEvent AfterFillArticleSheet(Me, System.EventArgs.Empty)
   End Sub
 

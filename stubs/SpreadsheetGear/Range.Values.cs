@@ -347,7 +347,11 @@ namespace SpreadsheetGear.Internal
         public void CopyFromDataTable(DataTable dataTable, Data.SetDataFlags flags)
         {
             int r = A.Row1;
-            bool headers = (flags & Data.SetDataFlags.NoColumnHeaders) == 0;
+            // The column names take the first row unless NoColumnHeaders; a range sized to the
+            // table's rows exactly (021 ArticleWbkView) has no room for them and takes data only.
+            bool singleCell = A.Row1 == A.Row2 && A.Col1 == A.Col2;
+            bool headers = (flags & Data.SetDataFlags.NoColumnHeaders) == 0
+                && (singleCell || A.Row2 - A.Row1 + 1 > dataTable.Rows.Count);
             if (headers)
             {
                 for (int c = 0; c < dataTable.Columns.Count; c++) CellAccess.SetValue(Ws, r, A.Col1 + c, dataTable.Columns[c].ColumnName);

@@ -113,15 +113,20 @@ Namespace QDAPI
 
 #Region "Opening and creating databases"
 
-        ''' <summary>Opens an article database (by its full path or its information).</summary>
-        Public Function OpenArticleDatabase(ByVal FullPath As String, ByVal ReadOnlyDatabase As Boolean, Optional ByVal PermanentlyOpen As Boolean = False) As ArticleDatabase
-            Return OpenArticleDatabase(New QDVDatabaseInfo(FindPathNo(FullPath), FullPath), ReadOnlyDatabase, PermanentlyOpen)
+        ''' <summary>
+        ''' Opens an article database (by its full path or its information). SharedAccess opens it beside
+        ''' the others; without it the database is taken exclusively: while it is so held, the others
+        ''' that open it only read it.
+        ''' </summary>
+        Public Function OpenArticleDatabase(ByVal FullPath As String, ByVal SharedAccess As Boolean, Optional ByVal PermanentlyOpen As Boolean = False) As ArticleDatabase
+            Return OpenArticleDatabase(New QDVDatabaseInfo(FindPathNo(FullPath), FullPath), SharedAccess, PermanentlyOpen)
         End Function
 
-        Public Function OpenArticleDatabase(ByVal Info As QDVDatabaseInfo, ByVal ReadOnlyDatabase As Boolean, Optional ByVal PermanentlyOpen As Boolean = False) As ArticleDatabase
+        Public Function OpenArticleDatabase(ByVal Info As QDVDatabaseInfo, ByVal SharedAccess As Boolean, Optional ByVal PermanentlyOpen As Boolean = False) As ArticleDatabase
             If Info Is Nothing Then Throw New ArgumentNullException(NameOf(Info))
             If Not Info.QdvDbPath.RemotePath AndAlso File.Exists(Info.FullName) Then Info.Load()
-            Dim db As New ArticleDatabase(Me, Info, ReadOnlyDatabase) With {.PermanentlyOpen = PermanentlyOpen}
+            Dim heldByAnother = _ArticleDatabases.Any(Function(o) o.HoldsExclusiveAccess AndAlso String.Equals(o.FullPathToDb, Info.FullName, StringComparison.OrdinalIgnoreCase))
+            Dim db As New ArticleDatabase(Me, Info, heldByAnother) With {.PermanentlyOpen = PermanentlyOpen, .HoldsExclusiveAccess = Not SharedAccess AndAlso Not heldByAnother}
             If Not db.ConMgr.TableExists("Articles") Then
                 db.Close()
                 Throw New QDAPIException(30011, "The file is no article database: " & Info.FullName)

@@ -174,6 +174,8 @@ Namespace QDAPI
         Public Property PermanentlyOpen As Boolean
         ''' <summary>Opened by the article or set manager (not by an estimate).</summary>
         Public Property IsOpenedByManager As Boolean
+        ''' <summary>Taken exclusively (not shared) by this opening: the others opening it read it only.</summary>
+        Friend Property HoldsExclusiveAccess As Boolean
         Public ReadOnly Property IsEncrypted As Boolean = False
 
         ''' <summary>The main table (Articles or Groups).</summary>
@@ -233,11 +235,12 @@ Namespace QDAPI
             End Using
         End Function
 
+        ''' <summary>The columns of the main table that hold values (not the lowered copies for searching).</summary>
         Friend Function Columns() As List(Of String)
             Dim result As New List(Of String)
             Using r = ConMgr.GetDataReader("SELECT * FROM " & MainTable & " WHERE 1 = 0")
                 For i As Integer = 0 To r.FieldCount - 1
-                    result.Add(r.GetName(i))
+                    If Not ArticleDatabase.LoweredColumns.ContainsKey(r.GetName(i)) Then result.Add(r.GetName(i))
                 Next
             End Using
             Return result
@@ -383,7 +386,7 @@ Namespace QDAPI
 
         Friend Shared Function NativeColumn(id As String, name As String, format As Ixdaza.CommonApi.FieldFormat, position As Integer, Optional size As Integer = 255) As ColumnDefiner
             Return New ColumnDefiner With {.ColumnId = id, .HardColumnName = id, .ShownFieldName = name, .FieldFormat = format,
-                                           .FieldSize = size, .PositionOfField = position, .SystemPositionOfField = position}
+                                           .FieldSize = size, .PositionOfField = position}
         End Function
 
         Friend Shared Function SqlTypeOf(format As Ixdaza.CommonApi.FieldFormat) As String
@@ -424,6 +427,7 @@ Namespace QDAPI
             If dt.Rows.Count = 0 Then Return Nothing
             Dim result As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             For Each col As DataColumn In dt.Columns
+                If ArticleDatabase.LoweredColumns.ContainsKey(col.ColumnName) Then Continue For
                 Dim v = dt.Rows(0)(col)
                 If Not withBlobs AndAlso TypeOf v Is Byte() Then Continue For
                 result(col.ColumnName) = If(TypeOf v Is DBNull, Nothing, v)
@@ -646,10 +650,38 @@ Namespace QDAPI
         Friend Shared ReadOnly MainTableSql As String =
             "CREATE TABLE IF NOT EXISTS Articles (RowID INTEGER PRIMARY KEY AUTOINCREMENT, Reference TEXT DEFAULT '', Description TEXT DEFAULT '', " &
             "Family TEXT DEFAULT '', Manufacturer TEXT DEFAULT '', UserDefinedField TEXT DEFAULT '', Unit TEXT DEFAULT '', " &
-            "ArticleDate REAL DEFAULT 0, AlterDate REAL DEFAULT 0, LastUserInformation TEXT DEFAULT '', EmbeddedExcel BLOB, EmbeddedWord BLOB)"
+            "ArticleDate REAL DEFAULT 0, AlterDate REAL DEFAULT 0, LastUserInformation TEXT DEFAULT '', EmbeddedExcel BLOB, EmbeddedWord BLOB, " &
+            "LReference TEXT GENERATED ALWAYS AS (lower(Reference)) VIRTUAL, LDescription TEXT GENERATED ALWAYS AS (lower(Description)) VIRTUAL)"
+
+        ''' <summary>
+        ''' The lowered copies of the reference and the description (computed by the database) the article
+        ''' manager sorts and searches file databases by, with the column each copies.
+        ''' </summary>
+        Friend Shared ReadOnly LoweredColumns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"LReference", "Reference"}, {"LDescription", "Description"}}
 
         Friend Sub New(api As Common, info As QDVDatabaseInfo, readOnlyDatabase As Boolean)
             MyBase.New(api, info, readOnlyDatabase)
+            EnsureLoweredColumns()
+        End Sub
+
+        ''' <summary>Adds the lowered columns to an article file made before they existed.</summary>
+        Private Sub EnsureLoweredColumns()
+            If DatabaseInfo.QdvDbPath.RemotePath OrElse Not ConMgr.TableExists("Articles") Then Return
+            Try
+                Dim present As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+                Using r = ConMgr.GetDataReader("PRAGMA table_xinfo(Articles)")
+                    While r.Read()
+                        present.Add(CStr(r("name")))
+                    End While
+                End Using
+                For Each kvp In LoweredColumns
+                    If present.Contains(kvp.Key) Then Continue For
+                    ConMgr.ExecuteNonQuery("ALTER TABLE Articles ADD COLUMN " & kvp.Key & " TEXT GENERATED ALWAYS AS (lower(" & kvp.Value & ")) VIRTUAL")
+                Next
+            Catch ex As Exception
+                Common.WriteToLog("Lowered columns of " & FullPathToDb & ": " & ex.Message)
+            End Try
         End Sub
 
         Friend Shared Function NativeColumns() As List(Of ColumnDefiner)
@@ -750,7 +782,7 @@ Namespace QDAPI
             Dim c As Integer = 0
             Dim keep As New List(Of DataColumn)
             For Each col As DataColumn In dt.Columns
-                If col.DataType Is GetType(Byte()) Then Continue For
+                If col.DataType Is GetType(Byte()) OrElse LoweredColumns.ContainsKey(col.ColumnName) Then Continue For
                 ws.Cells(0, c).Value = col.ColumnName
                 keep.Add(col)
                 c += 1

@@ -4,25 +4,18 @@ Imports LorsaTro.Data
 Imports SpreadsheetGear
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Class GemBoxProcess
 
 #Region "Variables"
 
 #Region "Used"
 
-    Private document As DocumentModel
 
-    Private ds As DocumentSettings
-    Private estimate As QDAPI.Estimate
 
-    Private VarcolsMinutes As Dictionary(Of String, QDAPI.ColumnDefiner)
     'column variable for placing minutes fields during WBS printing
 
-    Private MessageMissingAppendixPosted As Boolean
 
-    Private PositionOfAppendixPathFieldWBSColumn As Integer
-    Private PositionOfAppendixTitleFieldWBSColumn As Integer
     'column variable for placing appendices title and path formulas to be stored and then use in hyperlink fields
 #End Region
 
@@ -30,9 +23,7 @@ Partial Class GemBoxProcess
 
 #Region "WBS"
 
-    Private ClGemBoxInAPI As QDAPI.clGemBoxForSets
 
-    Private ColLocDescr As Integer
 
     ''' <summary>
     ''' Fills one table row from one spreadsheet row, cell j for pattern field j, so the row needs

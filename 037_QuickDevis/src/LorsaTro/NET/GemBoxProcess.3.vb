@@ -5,7 +5,7 @@ Imports SpreadsheetGear.Advanced.Cells
 Imports System.Data.SQLite
 Imports System.IO
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 Partial Friend Class GemBoxProcess
 

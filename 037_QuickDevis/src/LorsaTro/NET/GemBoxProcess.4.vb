@@ -3,21 +3,8 @@ Imports GemBox.Document.Tables
 Imports GemBox.Document.Shapes
 Imports GemBox.Document.HeadersFooters
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Class GemBoxProcess
-    ''' <summary>
-    ''' Rows hold one appendix each: column 0 the item, 1 the normalised path list, 2 the generated
-    ''' name, 3 the chapter bookmark names, 4 their texts, 5 the hex index. It must be sized at
-    ''' least (10000, 5) before PushToAppendixArray runs.
-    ''' </summary>
-    Dim Appendixes As String(,)
-    ''' <summary>
-    ''' Next free row of Appendixes; rows 0 to 10000 are usable.
-    ''' </summary>
-    Dim PositionInAppendixesArray As Integer
-    Dim GetTrackOfChaptersInAppendixes As Boolean
-    Dim MyOwnBookmark As Integer
-    Dim MyOwnBookmarkText As String
     ''' <summary>
     ''' Walks up at most five parent levels to a Section. PositionInSection becomes the index of the
     ''' ancestor block that sits directly in that section. When no section is found, Nothing is

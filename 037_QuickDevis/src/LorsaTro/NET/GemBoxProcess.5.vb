@@ -4,7 +4,7 @@ Imports Ixdaza.Macro.SpreadsheetGear
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Drawing
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Friend Class GemBoxProcess
 
     Private Sub GetColumnPositionInAllWBS(ByRef ds As GemBoxProcess.DocumentSettings)

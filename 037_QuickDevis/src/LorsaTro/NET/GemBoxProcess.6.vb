@@ -8,11 +8,9 @@ Imports System.Globalization
 Imports SpreadsheetGear
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Friend Class GemBoxProcess
 
-    Private DescriptionField As String
-    Private UnitField As String
 
     ''' <summary>
     ''' The table must have at least one row; an empty table makes the index -1 and the lookup
@@ -573,8 +571,6 @@ Partial Friend Class GemBoxProcess
     ''' </summary>
     Partial Friend NotInheritable Class TocBuilder
 
-        Private ReadOnly document As DocumentModel
-        Private toc As TableOfEntries
         Private ReadOnly headings As New List(Of Heading)
         Private usedBookmarkNames As New Dictionary(Of String, Object)
         Private tocIdCounter As Integer

@@ -12,7 +12,7 @@ Imports Qdv.PdfLibrary
 Imports NewAllFieldsInPdf
 Imports Dispatcher
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Friend Class GemBoxProcess
 
 #Region "WBSs"

@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Class LoadSettings
     Inherits System.Windows.Forms.Form
 

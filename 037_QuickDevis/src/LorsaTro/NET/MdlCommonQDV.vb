@@ -3,7 +3,7 @@ Imports LorsaTro.Common
 Imports SpreadsheetGear
 Imports System.Text
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Module MdlCommonQDV
 
     Friend Mainform As Elegant.Ui.MainForm

@@ -1,8 +1,8 @@
-Imports KS.Gantt
-Imports KS.Gantt.LayoutLogic
+Imports Ixdaza.Gantt
+Imports Ixdaza.Gantt.LayoutLogic
 Imports QDAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class MyLayoutLogic : Inherits LayoutLogicStandard
 
     Dim RowIndex As Integer = 0

@@ -22,28 +22,18 @@ Imports qvc = Ixdaza.CommonApi.Constants
 Imports LorsaTro.Common.General
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clBoq
     Implements ISpecialCommands
 
-    Private CondensedRefs As SortedList(Of Integer, Integer) 'index in current worksheet, index in condensed worksheet
-
-    Private ColumnDesc As Integer
-    Private ColumnDescLanguages As Dictionary(Of Integer, String)
-
-    Private CondensedWorksheet As SpreadsheetGear.IWorksheet
-    Private ExpandedWorksheet As SpreadsheetGear.IWorksheet
-
-    Private CondensedValues As SpreadsheetGear.Advanced.Cells.IValues
-    Private DetailedValues As SpreadsheetGear.Advanced.Cells.IValues
 
 
-    Friend wbView As MelneRia.MyWorkbookView
 
 
-    Private commandLauncher As clCommandLauncherSpecial
 
-    Private State As ClassState
+
+
+
 
     Friend Sub UnHideRows()
         Try
@@ -375,7 +365,7 @@ Partial Public Class clBoq
     End Sub
 
 
-    Private Sub FontNameChangedUser(ByVal Fontname As String, ByVal TotalOrHeader As Boolean, Optional ByVal range As IRange = Nothing)
+    Private Sub FontNameChangedUser(ByVal Fontname As String, Optional ByVal TotalOrHeader As Boolean = False, Optional ByVal range As IRange = Nothing)
         Try
             frmEstimate.UnprotectBOQ()
             ' The transaction starts before the range is resolved, so a failure in GetValidRange
@@ -404,7 +394,7 @@ Partial Public Class clBoq
         End Try
     End Sub
 
-    Private Sub FontSizeChangedUser(ByVal Fontsize As Integer, ByVal TotalOrHeader As Boolean, Optional ByVal range As IRange = Nothing)
+    Private Sub FontSizeChangedUser(ByVal Fontsize As Integer, Optional ByVal TotalOrHeader As Boolean = False, Optional ByVal range As IRange = Nothing)
         Try
             frmEstimate.UnprotectBOQ()
             ' The undo label carries the font size.
@@ -431,7 +421,7 @@ Partial Public Class clBoq
         End Try
     End Sub
 
-    Private Sub ColorChangedUser(ByVal color As System.Drawing.Color, ByVal TotalOrHeader As Boolean, Optional ByVal range As IRange = Nothing)
+    Private Sub ColorChangedUser(ByVal color As System.Drawing.Color, Optional ByVal TotalOrHeader As Boolean = False, Optional ByVal range As IRange = Nothing)
         Try
             frmEstimate.UnprotectBOQ()
             clUndo.BeginTransaction(My.Resources.Resources.Undo_Color, GetPositionInfo(), False)

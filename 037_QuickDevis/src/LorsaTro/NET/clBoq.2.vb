@@ -10,24 +10,15 @@ Imports MelneRia
 Imports LorsaTro.Common
 Imports LorsaTro.Data
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 
     Partial Public Class clBoq
         Implements ISpecialCommands
 
-        ''' <summary>
-        ''' The last header column scanned, inclusive; header scans start at column 26.
-        ''' </summary>
-        Private MaxCol As Integer
 
 
-        ''' <summary>
-        ''' Rebuilt by MergeHeader. It holds the first visible column of every group it collapsed.
-        ''' </summary>
-        Private CollapsedColumns As List(Of Integer)
 
-        Private estimate As QDAPI.Estimate
 
 
         '==========================================================================================

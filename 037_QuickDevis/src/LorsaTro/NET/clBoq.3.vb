@@ -2,7 +2,7 @@ Imports SpreadsheetGear
 Imports MelneRia
 Imports Ixdaza.CommonApi
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clBoq
     Implements ISpecialCommands
 

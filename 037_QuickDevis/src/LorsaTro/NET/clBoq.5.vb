@@ -28,7 +28,7 @@ Imports QDV_GUI
 Imports QDVUserAPI
 Imports Ixdaza.UserApi
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
     Partial Public Class clBoq
         Implements ISpecialCommands
 #Region " Methods "

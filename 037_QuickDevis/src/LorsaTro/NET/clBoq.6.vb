@@ -12,15 +12,12 @@ Imports SGAdvancedCells = SpreadsheetGear.Advanced.Cells
 
 Imports Ixdaza.Macro
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clBoq
     Implements ISpecialCommands
 
-    Private ColumnRefs As Dictionary(Of Integer, Integer)
 
-    Private StoredSearchData As SearchData
 
-    Private _ActualTaskIndex As String
 
 
 #Region "Navigation in BoQ"

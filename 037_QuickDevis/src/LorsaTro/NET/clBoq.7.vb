@@ -4,21 +4,11 @@ Imports System.Data.Common
 Imports System.Data.SQLite
 Imports Elegant.Ui
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clBoq
     Implements ISpecialCommands
 
     'Column of the condensed row that contains the references of cells on the expanded line having to be summed
-    Private ColumnQty As Integer
-    ''' <summary>
-    ''' ColumnSourceFile and ColumnDocument are -1 when the column is absent, and writers test for
-    ''' that first.
-    ''' </summary>
-    Private ColumnSourceFile As Integer
-    Private ColumnHasWBSVariables As Integer
-    Private ColumnVariablesWorkbook As Integer
-    Private ColumnDocument As Integer
-    Private ColumnWorkbook As Integer
 
     Friend Sub AdaptSourceFileInExpanded(ByVal taskindex As String)
 

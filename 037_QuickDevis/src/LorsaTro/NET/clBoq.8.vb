@@ -24,16 +24,12 @@ Imports LorsaTro.Data
 Imports LorsaTro.Common
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clBoq
-    Implements LorsaTro.NET.ISpecialCommands
-    Private _MinutesFields As Dictionary(Of String, QDAPI.ColumnDefiner)
-
-    Private Invalidated As Boolean
-    Private ChangedTasks As List(Of String)
+    Implements Quick_Devis.NET.ISpecialCommands
 
 
-    Private RebuildTree As Boolean
+
     Friend Function DragDrop(ByVal sender As MyWorkbookView, ByVal data As WinForms.IDataObject,
                              ByVal range As IRange) As Boolean
         Dim ArticleRefs As ArticleDatabase.ArticlesImage

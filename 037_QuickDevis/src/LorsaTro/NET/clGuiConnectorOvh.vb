@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Connector for the overhead sheets. It restricts the base spreadsheet commands according to
 ''' whether the active sheet is a user sheet or a native one, and after each change it keeps

@@ -1,12 +1,11 @@
 Imports MelneRia.FormatCells
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
     Implements MelneRia.IEditColumns
 
 
 
-    Private FirstNonHeaderRow As Integer
 
 
 #Region "Toestand van formulier"

@@ -6,14 +6,11 @@ Imports System.Text.RegularExpressions
 Imports System.Data.SQLite
 Imports Microsoft.VisualBasic.ApplicationServices
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
     Implements IEditColumns
 
 
-    Dim LastRow As Integer
-    Dim ColReferenceToBase As Integer
-    Dim ColIsGrouped As Integer
 
     Private Function AdaptFormulaWithLocalVars(ByVal formula As String, ByVal localVars As Dictionary(Of String, QDAPI.Estimate.WBSVarInfo)) As String
         ' The whole formula is returned in upper case, including the parts that are not variables.

@@ -7,15 +7,10 @@ Imports Ixdaza.CommonApi.Analytics
 Imports SpreadsheetGear
 Imports Ixdaza.DynamicCompilation
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
     Partial Class clMinutes
         Implements IEditColumns
 
-        Private StoredLastLineNr As Integer
-        Friend QuantityRep As String
-        Private MinutesShowFirstRow As Boolean
-        Private MinutesShowTotal As Boolean
-        Friend ActualViewType As ViewType
 
         Private Function AdaptRow(ByVal fields As Dictionary(Of String, Object), ByVal Taskindex As String, ByVal Linenumber As Integer, ByVal row As Integer, Optional ByRef MustRepaint As Boolean = False) As String
             Dim errormessage As String = ""

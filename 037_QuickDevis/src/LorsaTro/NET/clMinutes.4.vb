@@ -22,25 +22,20 @@ Imports LorsaTro.Data
 Imports QDAPICore = QDAPI.APICore
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
 	Implements IEditColumns
 
 #Region "Declarations"
 
 
-	Dim State As ClassState
-	''' <summary>
-	''' Shared between ColumnsRemove with cut and ColumnsPaste.
-	''' </summary>
-	Dim ColumnsToPaste As String()
 
 #End Region
 
 
 #Region "Column Management"
 
-	Public Function GetAllColumns() As SortedList(Of String, String)
+	Public Function GetAllColumns() As SortedList(Of String, String) Implements IEditColumns.GetAllColumns
 		Try
 			Dim ColumnsCB As SortedList(Of String, String)
 			ColumnsCB = WbkViewColumns.GetAllColumns(VarColsMinutes, False, False)
@@ -81,7 +76,7 @@ Partial Public Class clMinutes
 		Return Me.GetAllSetOfFields
 	End Function
 
-	Public Function GetInvisibleColumns() As SortedList(Of String, String)
+	Public Function GetInvisibleColumns() As SortedList(Of String, String) Implements IEditColumns.GetInvisibleColumns
 		Try
 			Dim ColumnsCB As SortedList(Of String, String)
 			ColumnsCB = WbkViewColumns.GetInvisibleColumns(VarColsMinutes)

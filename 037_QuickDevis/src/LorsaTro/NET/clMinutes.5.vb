@@ -9,23 +9,15 @@ Imports SpreadsheetGear
 Imports SpreadsheetGear.Advanced.Cells
 Imports SpreadsheetGear.Windows.Forms
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
     Implements IEditColumns
 
 #Region " ---------------   Private variables  "
 
-    Private Invalidated As Boolean
 
 #Region " Search  "
-    Private StoredSearchData As SearchData
-    Private StoredSearchColumn As Integer
 
-    ''' <summary>
-    ''' Indicates if the call comes from the Replace method
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private ReplaceBusy As Boolean
 
 #End Region
 
@@ -66,10 +58,7 @@ Partial Public Class clMinutes
 
 #Region " --------------- Change font & fontsize "
 
-    Private ReinitFlag As Boolean
 
-    Private MinutesFontSize As Integer
-    Private MinutesFontName As String
 
     Friend Sub FontNameChanged(Fontname As String)
 
@@ -624,7 +613,7 @@ Partial Public Class clMinutes
     ''' Returns the key part of a list-box cell text and sets HardColumnName to the column that part
     ''' is compared with.
     ''' </summary>
-    Private Function AdaptVirtualFields(ByVal coldef As ColumnDefiner, ByVal TextFromCell As String, ByRef HardColumnName As String) As String
+    Private Function AdaptVirtualFields(ByVal coldef As ColumnDefiner, ByVal TextFromCell As String, Optional ByRef HardColumnName As String = "") As String
 
         'Virtual field list box (Article Type & Kind)
         HardColumnName = coldef.HardColumnName

@@ -4,31 +4,23 @@ Imports SpreadsheetGear.Advanced.Cells
 Imports QDAPI.Common
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes : Implements MelneRia.IEditColumns
 
 
 #Region "Properties"
 
 
-    Private CollapsedCols As List(Of WbkViewUtility.CollapsedColInfo)
-    Private RowsOnScreen As Integer
-    Private CheckExtension As Boolean
-    Friend controlPressedForControlClickInMinutes As Boolean
 
-    Private Const FirstSysCol As Integer = 1000
 
-    Private ColExcel As Integer
 
-    Public WithEvents clEmbed As MelneRia.clEmbeddedWorkbook
-    Private WithEvents DelayTimer As System.Windows.Forms.Timer
 
 #End Region
 
     'Le Sub DoubleClick capture le double-click
     '- soit dans la grille directement (cas general)
     '- soit dans l'éditeur de cellule lui-même appelé d'un double-click (le but etant de pouvoir ouvrir un document ou un embedded meme dans ce cas la)
-    Public Sub DoubleClick() Implements IEditColumns.DoubleClick
+    Public Sub DoubleClick()
 
         Dim vColName As String
         Dim FieldDef As QDAPI.ColumnDefiner
@@ -253,7 +245,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
         Dim frmGantt As New frmGanttAssign(frmEstimate)
         Dim Img As QDAPI.GanttImage = Nothing
         frmGantt.GanttImage = estimate.GetRowInfoGantt(GetParentTaskId(wbView.ActiveCell.Row), GetLineNr(wbView.ActiveCell.Row))
-        If frmGantt.ShowDialog() = Windows.Forms.DialogResult.OK Then
+        If frmGantt.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             Img = frmGantt.GanttImage
         End If
         frmGantt.Dispose()
@@ -470,7 +462,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                 End If
             Next
             frmField.NamesOfFields = DictOfField
-            If frmField.ShowDialog(frmEstimate) = Windows.Forms.DialogResult.OK AndAlso frmField.SelectedField <> "" AndAlso VarColsMinutes.ContainsKey(frmField.SelectedField) Then
+            If frmField.ShowDialog(frmEstimate) = System.Windows.Forms.DialogResult.OK AndAlso frmField.SelectedField <> "" AndAlso VarColsMinutes.ContainsKey(frmField.SelectedField) Then
                 If VarColsMinutes.ContainsKey(frmField.SelectedField) Then
                     Dim col As Integer = VarColsMinutes(frmField.SelectedField).PositionOfField
                     wbView.ActiveWorksheet.Cells(wbView.ActiveCell.Row, col).Select()

@@ -4,7 +4,7 @@ Imports SpreadsheetGear.Advanced.Cells
 Imports Spreadsheetgear.Shapes
 Imports MelneRia
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
     Implements MelneRia.IEditColumns
 
@@ -518,7 +518,6 @@ Partial Public Class clMinutes
 
 #Region "VariousFields"
 
-    Dim wbViewBottom As MelneRia.MyWorkbookView
 
 #End Region
 

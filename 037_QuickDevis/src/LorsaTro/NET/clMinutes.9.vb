@@ -6,15 +6,11 @@ Imports My.Resources
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Shapes
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMinutes
     Implements IEditColumns
 
-    Private clControls As MelneRia.clControls
 
-    Private EmbeddedBlob As Byte()
-    Private EmbeddedTask As String
-    Private EmbeddedLineNr As Integer
 
     Friend Sub SetResetTargetValue()
         Dim TaskIndex As String = ""

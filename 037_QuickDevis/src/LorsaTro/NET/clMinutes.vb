@@ -5,40 +5,16 @@ Imports Ixdaza.CommonApi.BlobManagement
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Controls
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Partial Class clMinutes
 	Implements IEditColumns
 
-	Dim estimate As Estimate
-	Dim wsheet As SpreadsheetGear.IWorksheet
-	Dim Cells As SpreadsheetGear.Advanced.Cells.IValues
-    Dim wbView As MyWorkbookView
-
-    Friend VarColsMinutes As Dictionary(Of String, ColumnDefiner)
-    Friend VarInfoOnPosition As SortedList(Of Integer, VarInfo)
-
-	Dim ColumnWidthMode As Boolean
-
-	Dim ColTaskId As Integer
-	Dim ColLineNr As Integer
-	Dim Coldesc As Integer
-	Dim ColUnit As Integer
-	Dim ColQuantity As Integer
-	Dim ColLabel As Integer
-	Dim Coldescs As SortedList(Of Integer, String)
-	Dim ColUnits As SortedList(Of Integer, String)
-	Dim ColWBSFields As SortedList(Of Integer, String)
-	Dim ColWBSFieldsFoundInWBS As Dictionary(Of Integer, String)
-
-	Dim FirstDescCol As Integer
 
 
-	Dim MinutesShowAll As Boolean
-	Dim MinutesTaskColor As Integer
-	Dim MinutesGrouped As Boolean
-	Dim SumFields As Dictionary(Of String, Object)
-	Dim ValidationList As SortedList(Of Integer, List(Of String))
-	Dim TasksLoaded As SortedList(Of String, LoadedTaskInfo)
+
+
+
+
 
 #Region "ROW FORMATTING"
 
@@ -315,19 +291,19 @@ Public Partial Class clMinutes
                     ' RowsNeededForDescriptions items. The text is picked from the multi-language
                     ' string in the language mapped to that column.
                     If tskinfo.DataMemo IsNot Nothing Then
-                        Cells.SetText(row, colnr, LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(bqTskS.BoQTaskBuffer.Item(count).Description, Coldescs(colnr)))
-                        wsheet.Cells(row, colnr).Font.Name = bqTskS.BoQTaskBuffer.Item(count).FontName
-                        wsheet.Cells(row, colnr).Font.Size = bqTskS.BoQTaskBuffer.Item(count).FontSize
-                        wsheet.Cells(row, colnr).Font.Bold = bqTskS.BoQTaskBuffer.Item(count).FontBold
-                        wsheet.Cells(row, colnr).Font.Italic = bqTskS.BoQTaskBuffer.Item(count).FontItalic
-                        wsheet.Cells(row, colnr).Font.Strikethrough = bqTskS.BoQTaskBuffer.Item(count).FontStrikeThrough
-                        wsheet.Cells(row, colnr).Font.Underline = IIf(bqTskS.BoQTaskBuffer.Item(count).FontUnderlined, SpreadsheetGear.UnderlineStyle.Single, SpreadsheetGear.UnderlineStyle.None)
-                        wsheet.Cells(row, colnr).WrapText = bqTskS.BoQTaskBuffer.Item(count).WrapText
-                        wsheet.Cells(row, colnr).Orientation = bqTskS.BoQTaskBuffer.Item(count).Orientation
-                        wsheet.Cells(row, colnr).HorizontalAlignment = bqTskS.BoQTaskBuffer.Item(count).Halign
+                        Cells.SetText(row, colnr, LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(bqTskS.BoQTaskBuffer(count).Description, Coldescs(colnr)))
+                        wsheet.Cells(row, colnr).Font.Name = bqTskS.BoQTaskBuffer(count).FontName
+                        wsheet.Cells(row, colnr).Font.Size = bqTskS.BoQTaskBuffer(count).FontSize
+                        wsheet.Cells(row, colnr).Font.Bold = bqTskS.BoQTaskBuffer(count).FontBold
+                        wsheet.Cells(row, colnr).Font.Italic = bqTskS.BoQTaskBuffer(count).FontItalic
+                        wsheet.Cells(row, colnr).Font.Strikethrough = bqTskS.BoQTaskBuffer(count).FontStrikeThrough
+                        wsheet.Cells(row, colnr).Font.Underline = IIf(bqTskS.BoQTaskBuffer(count).FontUnderlined, SpreadsheetGear.UnderlineStyle.Single, SpreadsheetGear.UnderlineStyle.None)
+                        wsheet.Cells(row, colnr).WrapText = bqTskS.BoQTaskBuffer(count).WrapText
+                        wsheet.Cells(row, colnr).Orientation = bqTskS.BoQTaskBuffer(count).Orientation
+                        wsheet.Cells(row, colnr).HorizontalAlignment = bqTskS.BoQTaskBuffer(count).Halign
                         ' The item's own font colour is adjusted against the task background
                         ' colour.
-                        Dim fcGroup As System.Drawing.Color = Utility.GetMatchingForeColor(bqTskS.BoQTaskBuffer.Item(count).ForeColor, tcolor)
+                        Dim fcGroup As System.Drawing.Color = Utility.GetMatchingForeColor(bqTskS.BoQTaskBuffer(count).ForeColor, tcolor)
                         wsheet.Cells(row, colnr).Font.Color = SpreadsheetGear.Drawing.Color.GetSpreadsheetGearColor(fcGroup)
                     Else
                         Cells.SetText(row, colnr, "")
@@ -336,7 +312,7 @@ Public Partial Class clMinutes
 
                 For Each kvp In ColUnits
                     Dim colnr = kvp.Key
-                    If tskinfo.DataMemo IsNot Nothing Then Cells.SetText(row, colnr, LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(bqTskS.BoQTaskBuffer.Item(count).Unit, ColUnits(colnr)))
+                    If tskinfo.DataMemo IsNot Nothing Then Cells.SetText(row, colnr, LocaliseUserSettingsAPI.GetExactStringFromMultiLanguage(bqTskS.BoQTaskBuffer(count).Unit, ColUnits(colnr)))
 
                 Next
 
@@ -344,7 +320,7 @@ Public Partial Class clMinutes
                 If count > 0 Then
                     cd = VarColsMinutes("LineNumber")
                     If cd.PositionOfField > 0 Then
-                        Cells.SetText(row, cd.PositionOfField, bqTskS.BoQTaskBuffer.Item(count).Item)
+                        Cells.SetText(row, cd.PositionOfField, bqTskS.BoQTaskBuffer(count).Item)
                     Else
                         Cells.SetText(row, cd.PositionOfField, "")
                     End If
@@ -354,10 +330,10 @@ Public Partial Class clMinutes
                     ' On continuation rows a quantity of "0" is cleared and any other value is
                     ' shown as text. On the first row the buffer quantity is shown only when the
                     ' task quantity is zero and the buffer value is neither empty nor "0".
-                    If count > 0 AndAlso bqTskS.BoQTaskBuffer.Item(count).Quantity = "0" Then
+                    If count > 0 AndAlso bqTskS.BoQTaskBuffer(count).Quantity = "0" Then
                         Cells.SetText(row, ColQuantity, "")
-                    ElseIf count > 0 OrElse ((bqTskS.BoQTaskBuffer IsNot Nothing AndAlso bqTskS.BoQTaskBuffer.Item(count).Quantity <> "" AndAlso bqTskS.BoQTaskBuffer.Item(count).Quantity <> "0") AndAlso tskinfo.Quantity = 0) Then
-                        Cells.SetText(row, ColQuantity, bqTskS.BoQTaskBuffer.Item(count).Quantity)
+                    ElseIf count > 0 OrElse ((bqTskS.BoQTaskBuffer IsNot Nothing AndAlso bqTskS.BoQTaskBuffer(count).Quantity <> "" AndAlso bqTskS.BoQTaskBuffer(count).Quantity <> "0") AndAlso tskinfo.Quantity = 0) Then
+                        Cells.SetText(row, ColQuantity, bqTskS.BoQTaskBuffer(count).Quantity)
                     End If
                 End If
 
@@ -457,7 +433,7 @@ Public Partial Class clMinutes
 			' default ColumnDefiner.
 			If VarColsMinutes.ContainsKey(VarInfoOnPosition(column).ColumnID) Then
 				cd = VarColsMinutes.Item(VarInfoOnPosition(column).ColumnID)
-				If cd.HardColumnName = "FullNameMT" OrElse cd.HardColumnName = "FullNameWF" OrElse cd.ListBox = FieldListBox.Combo_Editable_determines_WBS Then
+				If cd.HardColumnName = "FullNameMT" OrElse cd.HardColumnName = "FullNameWF" OrElse cd.ListBox = 5 Then
 					' Text that ends its name with 100 padding spaces before "[" is reduced to two
 					' spaces so that it matches the list entries.
 					text = text.Replace(" ".PadRight(100) & "[", "  [")

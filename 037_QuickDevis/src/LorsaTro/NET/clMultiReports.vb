@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clMultiReports
     Public Structure PartInfo
         Dim Guid As String

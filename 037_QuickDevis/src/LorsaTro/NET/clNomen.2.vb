@@ -5,17 +5,12 @@ Imports QDAPI
 Imports QDAPI.Common
 Imports SpreadsheetGear
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements MelneRia.IEditColumns
 
-    Private wsheet As IWorksheet
-    Private wbView As MelneRia.MyWorkbookView
 
-    Private VarInfoOnPosition As SortedList(Of Integer, MelneRia.VarInfo)
-    Friend ActualTaskIndex As String
 
-    Private FormulasAll As Dictionary(Of String, String)
 
     ''' <summary>
     ''' Copies each NomenView2$n into a temp table NomenView$n for the current progress statement

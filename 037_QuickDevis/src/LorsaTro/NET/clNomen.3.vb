@@ -4,12 +4,11 @@ Imports SpreadsheetGear.Controls
 Imports SpreadsheetGear.Windows.Forms
 Imports MelneRia
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements IEditColumns
 
     Private ValidationList As SortedList(Of Integer, List(Of String)) 'Store the validationlist for each column to avoid generating them at each entry of text
-    Private SumList As Dictionary(Of String, String)
 
     ''' <summary>
     ''' Writes the header rows that open a group at ActualRow and moves ActualRow past them. Linear
@@ -432,7 +431,7 @@ Partial Public Class clNomen
 
     End Sub
 
-    Friend Sub RangeChanged(range As IRange) Implements IEditColumns.RangeChanged
+    Friend Sub RangeChanged(range As IRange)
         ' On donne de la largeur aux colonnes
         ' Si elles en ont déjà on ne touche pas aux variables de classes regroupant les informations de largeur de colonnes
         ' Cependant, si on modifie des colonnes et qu'on quitte la feuille avant le calcul, il ne faudra pas demander leur sauvegarde à ce moment lié au chargement seulement
@@ -442,12 +441,12 @@ Partial Public Class clNomen
         Me.ColumnsWidthStore(range, False)
     End Sub
 
-    Friend Sub BeginEdit() Implements IEditColumns.BeginEdit
+    Friend Sub BeginEdit()
         'Similaire à @Spécif, mais plus besoin de calculer les verrous et validations (les données dans les cellules sont statiques (i.e. on affiche le résultat et pas les formules)
         ' Everything has already been done
     End Sub
 
-    Friend Function ValidationCheck(ByVal column As Integer, text As String, ByRef Index As Integer) As Boolean Implements IEditColumns.ValidationCheck
+    Friend Function ValidationCheck(ByVal column As Integer, text As String, ByRef Index As Integer) As Boolean
         If Me.ValidationList.ContainsKey(column) Then
             Dim flist As List(Of String) = Me.ValidationList(column)
             Dim col As QDAPI.ColumnDefiner

@@ -16,7 +16,7 @@ Imports IXDAZA_AnalyticsDB
 Imports Ixdaza.MacroApi
 Imports LorsaTro.WorkbookView
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
     Partial Public Class clNomen
         Implements IEditColumns
 
@@ -291,7 +291,7 @@ Namespace LorsaTro.NET
             Return colprofile
         End Function
 
-        Friend Sub ColumnBackground(ByVal bgColor As Color)
+        Friend Sub ColumnBackground(ByVal bgColor As System.Drawing.Color)
             frmEstimate.UnprotectBOQ()
             Try
                 Select Case RangeType(Nothing)
@@ -304,7 +304,7 @@ Namespace LorsaTro.NET
                                     ' catch then rolls back the whole transaction.
                                     Dim cdef As QDAPI.ColumnDefiner = VarColsNomen(VarInfoOnPosition(col).ColumnID)
                                     ' An empty colour is stored as white.
-                                    cdef.BackColor = If(bgColor = Color.Empty, Color.White, bgColor)
+                                    cdef.BackColor = If(bgColor = System.Drawing.Color.Empty, System.Drawing.Color.White, bgColor)
                                     estimate.SetColumnDefinition(ViewForColumnDefs, cdef, False, True, "", True)
                                 Next col
                             Next
@@ -353,7 +353,7 @@ Namespace LorsaTro.NET
             RepaintView(True, False, True)
         End Sub
 
-        Public Function GetAllColumns() As SortedList(Of String, String)
+        Public Function GetAllColumns() As SortedList(Of String, String) Implements IEditColumns.GetAllColumns
             ' Returns Nothing when the lookup fails, so callers must handle Nothing.
             Dim spvls As SortedList(Of String, String) = Nothing
             Try
@@ -379,7 +379,7 @@ Namespace LorsaTro.NET
             Return GetAllSetOfFields()
         End Function
 
-        Public Function GetInvisibleColumns() As SortedList(Of String, String)
+        Public Function GetInvisibleColumns() As SortedList(Of String, String) Implements IEditColumns.GetInvisibleColumns
             ' Returns Nothing when the lookup fails, so callers must handle Nothing.
             Dim spvls As SortedList(Of String, String) = Nothing
             Try

@@ -6,7 +6,7 @@ Imports MelneRia.MyWorkbookView
 Imports MelneRia.WbkViewUtility
 Imports SpreadsheetGear
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements MelneRia.IEditColumns
 

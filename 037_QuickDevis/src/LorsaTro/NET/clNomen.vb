@@ -1,14 +1,13 @@
 Imports System.Data
 Imports System.Data.SQLite
-Imports LorsaTro.NET.SQLStatements
-Imports LorsaTro.NET.QDVTypes
-Imports LorsaTro.NET.Classes
+Imports Quick_Devis.NET.SQLStatements
+Imports Quick_Devis.NET.QDVTypes
+Imports Quick_Devis.NET.Classes
 Imports My.Resources.Language
 Imports My.Resources.Templates
 
-Imports QDAPI = LorsaTroAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements MelneRia.IEditColumns
 
@@ -16,23 +15,13 @@ Partial Public Class clNomen
 
 #Region "     Properties"
 
-    Dim estimate As QDAPI.Estimate
 
-    Dim Cells As SpreadsheetGear.Advanced.Cells.IValues
-    Public VarColsNomen As Dictionary(Of String, QDAPI.ColumnDefiner)
 
-    Dim ReferenceColumnID As String
-    Dim LastRow As Integer
 
-    Dim LastMajorChange As Date
     Dim NomenView As String
     Dim NomenView2 As String
     Dim Nomenclatures2 As String
 
-    Dim GroupByList As Dictionary(Of String, Integer)
-    Dim TechnicalList As Dictionary(Of String, Integer)
-    Dim Formulas As Dictionary(Of String, String)
-    Dim ParenttaskList As Dictionary(Of String, String)
 #End Region
 
 #Region "    ReadMinutes"

@@ -6,11 +6,10 @@ Imports SpreadsheetGear
 Imports SpreadsheetGear.Advanced.Cells
 Imports SpreadsheetGear.Windows.Forms
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements IEditColumns
 
-    Private CollapsedCols As List(Of WbkViewUtility.CollapsedColInfo)
     Private cb As Boolean
 
     '--- IEditColumns implementation

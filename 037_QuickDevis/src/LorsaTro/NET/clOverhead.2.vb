@@ -4,9 +4,8 @@ Imports SpreadsheetGear
 Imports LorsaTro.Data
 Imports System.Security.Cryptography
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
-    Private wbView As MelneRia.MyWorkbookView
 
     Public Function IsLocked() As Boolean
         ' A selection mixing locked and unlocked cells counts as locked, but only on a protected

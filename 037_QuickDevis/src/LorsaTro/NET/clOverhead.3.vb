@@ -7,10 +7,9 @@ Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.Runtime.InteropServices
 
-Imports QDAPI = Ixdaza.CommonApi
-Imports QDC = Qdv.CommonWorkbook
+Imports QDC = MelneRia
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
 #Region "Adapt Ribbon"
     ''' <summary>

@@ -3,15 +3,9 @@ Imports SpreadsheetGear
 Imports SpreadsheetGear.Shapes
 Imports SpreadsheetGear.Windows.Forms
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
 
-    Friend estimate As QDAPI.Estimate
-    Private SharedOldCalculationFlag As SpreadsheetGear.Calculation
-    Private TabNameSummary As String
-    Private TabNameCurrency As String
-    Private ActionBusy As Boolean
-    Public WithEvents ChangeCalcModeTimer As System.Windows.Forms.Timer
 
     ' ****************************************************************************
     '  ChangeCalculationMode
@@ -92,7 +86,7 @@ Partial Public Class clOverhead
                              "Minutes m ON m.TaskIndex = b.BoQLinkedToParent WHERE b.ProgressStatementItBelongs = " & estimate.ProgressStatement &
                              " AND m.ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND substr(Freefield,12,1) = 'X'" &
                              " GROUP BY m.RowID", estimate.EstimateConnection)
-                        Dim MyDataAdapter As New Data.SQLite.SQLiteDataAdapter(MyCommand)
+                        Dim MyDataAdapter As New System.Data.SQLite.SQLiteDataAdapter(MyCommand)
                         Dim MyTable As New DataTable
                         MyDataAdapter.Fill(MyTable)
                         If MyTable.Rows.Count > 0 Then

@@ -4,20 +4,14 @@ Imports SpreadsheetGear.Windows.Forms
 Imports Microsoft.Office.Interop
 Imports MelneRia
 Imports QDAPI
-Imports LorsaTro.NET.Global
+Imports Quick_Devis.NET.Global
 Imports LorsaTro.WorkbookView
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
 
-    Private VarCols As Dictionary(Of String, ColumnDefiner)
 
-    Private WorkforceUnits() As String
-    Private RowTypesForMixedTimeFrames() As String
-    Private WorkforceUnitInHour() As Double
 
-    Private CurrentSheet As IWorksheet
-    Private CurrentlyEditingNonEdit As Boolean
 
     Private Sub PlausibilityCorrections()
         ' Cas 1 : Timeframes

@@ -9,7 +9,7 @@ Imports MelneRia
 Imports Elegant.Ui
 Imports System.Linq
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 
     Partial Public Class clOverhead
@@ -17,11 +17,6 @@ Namespace LorsaTro.NET
 
 
 
-        Friend Initialized As Boolean
-        ''' <summary>
-        ''' Set to True by every insert entry point, including attempts that are refused.
-        ''' </summary>
-        Private MustCheckOutlineAndFormulas As Boolean
 
 
 #Region " Insert Columns Section  "

@@ -1,7 +1,6 @@
 Imports System.Threading
 Imports howto_net_draw_curve
 Imports QDC = MelneRia
-Imports QDAPI = AlroNia.EstimateAPI
 Imports MelneRia
 
 Imports SpreadsheetGear
@@ -14,44 +13,24 @@ Imports System.Runtime
 Imports System.Security.Cryptography
 Imports System.Security.Permissions
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
 
-    Public clGuiConnector As clGuiConnectorOvh
 
-    Private clShowHide As MelneRia.clShowHide
 
-    Private busy As Boolean
 
 
     'Necesari pentru calculul selectiv
 
     ' Called from macro in ShapeEdit to properly change calc mode if it has been told to do it in the macro
-    Public CalledFromAdditionalShape As Boolean
-    ''' <summary>
-    ''' FactorPropagation is used only on the shape path, where it is passed to
-    ''' ChangeCalculationMode for the summary sheet.
-    ''' </summary>
-    Public FactorPropagation As Integer
-    Public MustPostAcknoledgeMessageOnFactorChange As Boolean
 
-    ''' <summary>
-    ''' MustStoreOverheadSheet is cleared only after a successful save in CloseView.
-    ''' </summary>
-    Private MustStoreOverheadSheet As Boolean
 
-    Friend AdaptDispRefBusy As Boolean
 
-    Private tinyCurve As QDAPI.TinyCurve
 
     ' Variable aparuta pentru ca SheetChanged apare de mai multe ori pentru aceeasi schimbare
-    Private InsertSheetPending As Boolean
-
-    Private SkipConsistencyCheck As Boolean
-    Private SheetEdited As Boolean
 
 
-    Private WithEvents HoverTimer As System.Windows.Forms.Timer
+
 
     Public Sub DeleteSelectedFields(Optional ByVal column As Integer = -1)
 

@@ -5,7 +5,7 @@ Imports QDAPI.GlobalVariables
 Imports QDAPI.UDF
 Imports SpreadsheetGear
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
 
 

@@ -1,18 +1,14 @@
 Imports System.Math
 Imports System.Windows.Forms
-Imports QDAPI = LorsaTroAPI
 Imports SG = SpreadsheetGear
 Imports SGWF = SpreadsheetGear.Windows.Forms
 Imports LorsaTroAPI
 Imports System.Collections.Generic
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clOverhead
 
-  Private MustCheckHidingShowing As Boolean
 
-    Private OldActionBusy As Boolean
-    Private FormulaMessageAlreadyGiven As Boolean
 
     Friend Sub RemoveFromGroup()
 

@@ -1,25 +1,16 @@
 #If VERSIONLORSATRONET Then
 Imports Ixdaza.CommonApi
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clPartnerApplications
-    Private Myestimate As QDAPI.Estimate
-    Private clMinutes As clMinutes
-    Private theAPI As QDAPI.Common               'API object
 
     Private TruePlanningFileBeingEdited As String = ""   'nom du fichier TruePlanning en cours d'édition
     Private TruePlanningFileBeingEdited_length As Long = 0     'longueur du fichier
-    Private TruePlanningFileBeingEdited_Date As Date           'date de création ou de modification
 
     Private childDomain As System.AppDomain = Nothing
     Private _dealGot As Long = 0
     Private _projectGot As String = ""
     Private _SpigaoInitialized As Boolean = False
 
-    Private Structure TraceObject
-        Dim NameAtTrace As String   'comportement au moment du cycle
-        Dim NameAtQDV As String        'comportement étendu dans la Moulinette
-        Dim PathAtQDV As Integer    'emplacement du comportement (chemin complet) dans la Moulinette
-    End Structure
 
 #Region "TruePlanning connection interface"
 

@@ -9,16 +9,14 @@ Imports LorsaTro.Common
 Imports System.Windows.Forms
 Imports Dispatcher
 Imports LorsaTro.Data
-Imports KS.Gantt.Components
+Imports Ixdaza.Gantt.Components
 Imports BridgeVecteurPlus
 Imports System.Threading
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
    Partial Public Class clPartnerApplications
 
-      Dim Myestimate As QDAPI.Estimate
-      Dim clMinutes As clMinutes
 
 
       'Fill up a list of columns WBS in a form

@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 Imports MelneRia
 Imports System.Runtime.InteropServices
 Imports LorsaTro.Common
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports LorsaTroInterfaceMSProject
 Imports QDBridgeVecteurPlus
 Imports LorsaTro.ManagementBridge
@@ -14,7 +14,7 @@ Imports LorsaTro.Dispatcher
 Imports System.Reflection
 Imports LorsaTroVsConnector
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clPlanner
 
     Friend Sub EditItem()

@@ -1,10 +1,10 @@
 Imports System.Collections.Generic
-Imports KS.Gantt
-Imports KS.Gantt.Dialogs
-Imports KS.Gantt.Dialogs.EditControls
+Imports Ixdaza.Gantt
+Imports Ixdaza.Gantt.Dialogs
+Imports Ixdaza.Gantt.Dialogs.EditControls
 Imports QDAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clPlanner
 
 #Region "Private Members"
@@ -363,7 +363,7 @@ Partial Public Class clPlanner
 
                             Else
 
-                                itT.ParentItem = Nothing
+                                If itT.ParentItem IsNot Nothing Then itT.ParentItem.RemoveChild(itT)
 
                             End If 'If ParentKey <> "" Then
                         End If 'If lstGrp.Contains(itT.ParentItemKey) = False Then

@@ -5,40 +5,18 @@ Imports SpreadsheetGear
 Imports System.Reflection
 Imports SpreadsheetGear.Advanced.Cells
 Imports SpreadsheetGear.Shapes
-Imports KS.Gantt
-Imports KS.Gantt.Dialogs.EditControls
+Imports Ixdaza.Gantt
+Imports Ixdaza.Gantt.Dialogs.EditControls
 Imports Elegant.Ui.QDV
 Imports Elegant.Ui
 Imports WBRIVI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 	Partial Public Class clPlanner
 
-		Private estimate As QDAPI.Estimate
 
-		Public Gantt1 As KS.Gantt.Gantt
 
-		Public _CalledFromMacros As Boolean
-		Private GanttDataGrid1 As GanttDataGrid
-		Public Initialized As Boolean
-		Private HandlersAdded As Boolean
-		Private MyModified As Boolean
-		Private UndoText As String
-		Private DlgChangedGantt As KS.Gantt.Dialogs.EditFormBase
-		Private CreationDate As Date
 
-		Private ListOfHiddenTabPages As List(Of TabPage)
-		Private ListOfTasksDependentOnHammock As KS.Gantt.Dialogs.EditControls.ucGroupChilds
-		Private ComboSelectTaskType As System.Windows.Forms.ComboBox
-		Private VirtualGroupItemForHammock As KS.Gantt.GroupItem
-		Private BlockAutoArrangeEvent As Boolean
-		Private AllowHammockTasks As Boolean
-		Private PlannerIsShownAsAWBS As Boolean
-		Private SortColResources As Integer
-		Private SortAscendingResources As Boolean
-		Private SortColSkills As Integer
-		Private SortAscendingSkills As Boolean
-		Private LastRow As Integer
 
 		Friend Sub MustInitialize()
 			' This does nothing until the first Initialize has run.
@@ -111,7 +89,7 @@ Namespace LorsaTro.NET
 
 				' Any chart already docked in the panel is taken out before the estimate's chart
 				' is added.
-				For Each co As Control In frmestimate.Panel7.Controls
+				For Each co As System.Windows.Forms.Control In frmestimate.Panel7.Controls
 					If TypeOf co Is Gantt Then
 						frmestimate.Panel7.Controls.Remove(co)
 					End If
@@ -225,7 +203,7 @@ Namespace LorsaTro.NET
 				' Fixed work and fixed units are offered only for version 4.0 and later. The
 				' hammock type depends on the flag captured when the estimate was loaded, not on
 				' the current setting.
-				If estimate.MyAPI.Mainform.Version >= MainFormRef.clMinorMajorVersion.V40 Then
+				If estimate.MyAPI.Mainform.Version >= LorsaTro.Common.LicenseVersion.QDV7Versions.QDV40Ultimate Then
 					ValueListType.Add(New KS.Gantt.ValueListItem(My.Resources.Resources.Fixed_Work))
 					ValueListType.Add(New KS.Gantt.ValueListItem(My.Resources.Resources.Fixed_Units))
 				End If

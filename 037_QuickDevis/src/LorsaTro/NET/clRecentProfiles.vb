@@ -3,7 +3,7 @@ Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports MelneRia
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 'Class used to stock recently used Report profiles
 Class clRecentProfiles
     Private _ProfileFiles As New List(Of String)

@@ -19,7 +19,7 @@ Imports System.Globalization
 Imports DevExpress.XtraSpreadsheet
 Imports DevExpress.Spreadsheet
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
     Partial Public MustInherit Class clReports
         Inherits clReportsBase
@@ -27,17 +27,6 @@ Namespace LorsaTro.NET
 
 
 #Region "class-level definitions"
-        Friend ExpandedWorksheet As IWorksheet
-        Friend clPageBreak As clPageBreak
-        Protected State As ClassState
-        Protected MaxCol As Integer
-        Protected ColumnWidthMode As Boolean
-        Protected HiddenColumns As List(Of Integer)
-        Private PaperSizes As Dictionary(Of PaperKind, System.Drawing.Printing.PaperSize)
-        Public EngineVars As FillEngine
-        Private StoreIsBusy As Boolean
-        Private SelectingHeader As Boolean
-        Private AllowColumnWidth As Boolean
 
 #End Region
 

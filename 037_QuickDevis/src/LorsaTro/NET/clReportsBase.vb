@@ -10,7 +10,7 @@ Imports Ixdaza.Macro
 Imports Ixdaza.CommonApi
 Imports Elegant.Ui
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public MustInherit Class clReportsBase
     ''' <summary>
     ''' Number of Unprotect calls not yet matched by Protect.
@@ -34,6 +34,8 @@ Partial Public MustInherit Class clReportsBase
         BottomHeader
         OptionHeader
         WBSBottomHeader
+        NoHeader = MainReport
+        None = MainReport
     End Enum
     Protected _Header As EHeader = EHeader.MainReport
     Public ReadOnly Property Header() As EHeader
@@ -64,7 +66,7 @@ Partial Public MustInherit Class clReportsBase
         If Not Me.frmEstimate Is Nothing Then
             If EditMode AndAlso Not ReportEditable AndAlso ReportSettings.ReportLocked AndAlso ReportSettings.ReportPassWord <> "" Then
                 Dim PassWordForm As New frmPassword(ReportSettings.ReportPassWord)
-                If PassWordForm.ShowDialog() = Windows.Forms.DialogResult.Cancel Then
+                If PassWordForm.ShowDialog() = System.Windows.Forms.DialogResult.Cancel Then
                     AdaptRibbonDelayed()
                     Exit Sub
                 End If
@@ -142,7 +144,7 @@ Partial Public MustInherit Class clReportsBase
     Friend Function PageSetup() As Boolean
         Dim NewForm As New frmPageSettings(Me.frmEstimate)
         Dim Response As DialogResult = NewForm.ShowDialog()
-        If Response = Windows.Forms.DialogResult.OK Then
+        If Response = System.Windows.Forms.DialogResult.OK Then
             MultiReport.SynchronizeCommonSettings(Guid, clMultiReports.ActionWhenChanged.Repaginate)
         End If
         NewForm.Dispose()
@@ -470,7 +472,7 @@ Partial Public MustInherit Class clReportsBase
             'prevent lockout when report type changed while protected report
             If ReportSettings.ReportLocked AndAlso ReportSettings.ReportPassWord <> "" Then
                 Dim PassWordForm As New frmPassword(ReportSettings.ReportPassWord)
-                If PassWordForm.ShowDialog = Windows.Forms.DialogResult.Cancel Then
+                If PassWordForm.ShowDialog = System.Windows.Forms.DialogResult.Cancel Then
                     Return False
                 End If
             End If
@@ -540,19 +542,19 @@ Partial Public MustInherit Class clReportsBase
         'See if the report's papersize is available in the selected printer 
         'currently we are using the Microsoft way:
 
-        Dim MyPrinterPaperSets As Dictionary(Of Drawing.Printing.PaperKind, Drawing.Printing.PaperSize) = PrinterCache.GetPaperSizesReduced(PrinterName)
-        For Each Key As Drawing.Printing.PaperKind In MyPrinterPaperSets.Keys
+        Dim MyPrinterPaperSets As Dictionary(Of System.Drawing.Printing.PaperKind, System.Drawing.Printing.PaperSize) = PrinterCache.GetPaperSizesReduced(PrinterName)
+        For Each Key As System.Drawing.Printing.PaperKind In MyPrinterPaperSets.Keys
             If Key = ReportSettings.PaperSize Then
                 Return True
             End If
         Next
         Dim PaperSize As PaperSize = ReportSettings.PaperSize
-        Dim NewPrinterDefaultSize As Drawing.Printing.PaperKind = PrinterCache.GetDefaultPaperKind(PrinterName)
+        Dim NewPrinterDefaultSize As System.Drawing.Printing.PaperKind = PrinterCache.GetDefaultPaperKind(PrinterName)
         If Not MyPrinterPaperSets.ContainsKey(NewPrinterDefaultSize) Then
-            If MyPrinterPaperSets.ContainsKey(Drawing.Printing.PaperKind.A4) Then
-                NewPrinterDefaultSize = Drawing.Printing.PaperKind.A4
-            ElseIf MyPrinterPaperSets.ContainsKey(Drawing.Printing.PaperKind.Letter) Then
-                NewPrinterDefaultSize = Drawing.Printing.PaperKind.Letter
+            If MyPrinterPaperSets.ContainsKey(System.Drawing.Printing.PaperKind.A4) Then
+                NewPrinterDefaultSize = System.Drawing.Printing.PaperKind.A4
+            ElseIf MyPrinterPaperSets.ContainsKey(System.Drawing.Printing.PaperKind.Letter) Then
+                NewPrinterDefaultSize = System.Drawing.Printing.PaperKind.Letter
             ElseIf MyPrinterPaperSets.Count > 0 Then
                 NewPrinterDefaultSize = MyPrinterPaperSets.Keys(0)
             End If
@@ -632,11 +634,11 @@ Partial Public MustInherit Class clReportsBase
     Friend Overridable Sub DeleteColumns()
 
     End Sub
-    Friend Overridable Sub BackgroundColor(ByVal color As Drawing.Color)
+    Friend Overridable Sub BackgroundColor(ByVal color As System.Drawing.Color)
 
     End Sub
 
-    Friend Overridable Sub ColorChanged(ByVal color As Drawing.Color)
+    Friend Overridable Sub ColorChanged(ByVal color As System.Drawing.Color)
 
     End Sub
 
@@ -944,7 +946,7 @@ Partial Public MustInherit Class clReportsBase
         ' code do not open the dialog.
         If Not MDIChildHandler.AdaptRibbonBusy Then
             Dim MyLockForm As New frmLockProfile(Me, True)
-            If MyLockForm.ShowDialog() = Windows.Forms.DialogResult.OK Then AdaptRibbon()
+            If MyLockForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then AdaptRibbon()
             MyLockForm.Dispose()
             ' Called in every case so the toggle shows the real lock state after the dialog,
             ' whatever the result.
@@ -965,7 +967,7 @@ Partial Public MustInherit Class clReportsBase
 
     Private Sub ReportAllowance_Executed(sender As Object, e As CommandExecutedEventArgs)
         Dim MyLockForm As New frmLockProfile(Me, Me.ReportSettings.ReportLocked)
-        If MyLockForm.ShowDialog() = Windows.Forms.DialogResult.OK Then
+        If MyLockForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             AdaptRibbon()
         Else
             AdaptRibbonDelayed()

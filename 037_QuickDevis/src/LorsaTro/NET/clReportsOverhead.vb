@@ -7,7 +7,7 @@ Imports MelneRia
 Imports AlroNia
 Imports CommonResources = My.Resources.Resources
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class clReportsOverhead
     Inherits clReportsBase
 

@@ -6,17 +6,13 @@ Imports SpreadsheetGear.Drawing.Color
 Imports System.Runtime.InteropServices
 Imports System.Drawing.Printing
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clReportsWBS
     Inherits clReports
     Implements MelneRia.IEditColumns
 
 #Region "Declarations"
-    Private CondensedWorksheet As IWorksheet
-    Private ColumnOwner As Integer
-    Friend VarColsMinutes As Dictionary(Of String, QDAPI.ColumnDefiner)
 
-    Private Const HeaderRow1 As Integer = 10
 
 #End Region
 
@@ -159,7 +155,7 @@ Partial Public Class clReportsWBS
 
     Private Function GetContext(Optional ByVal CellBased As Boolean = False) As Common.Context
         GetContext = Common.Context.RowsExpanded
-        If Header <> clPage.PrintType.Normal OrElse clPageBreak Is Nothing OrElse wbView.RangeSelection Is Nothing Then Exit Function
+        If Header <> EHeader.MainReport OrElse clPageBreak Is Nothing OrElse wbView.RangeSelection Is Nothing Then Exit Function
 
         Dim FreeArea = clPageBreak.GetFreeArea
         ' Subtract returns Nothing when nothing of the selection lies outside the free area, so
@@ -291,7 +287,7 @@ Partial Public Class clReportsWBS
     Private Function RangeType() As TypeOfRange
         Dim rng As IRange = wbView.RangeSelection
 
-        If Header = clPage.PrintType.Normal Then
+        If Header = EHeader.MainReport Then
 
             Dim iArea As Integer
             For iArea = 0 To rng.AreaCount - 1

@@ -6,17 +6,11 @@ Imports MelneRia
 Imports SpreadsheetGear
 Imports Elegant.Ui
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clReportsWBS
     Inherits clReports
     Implements IEditColumns
 
-    Private frmTreeview As frmTreeViewReport
-    Private ExpandedProgressStatements As Dictionary(Of Integer, SpreadsheetGear.IWorkbook)
-    Private TotalFields As Dictionary(Of Integer, String)
-    Private VisibleTotalFields As Dictionary(Of Integer, String)
-    Private SortingColumns As List(Of Integer)
-    Private Const HeaderRow2 As Integer = 11
 
     ''' <summary>
     ''' Writes the same row description into every description column, and into each language column

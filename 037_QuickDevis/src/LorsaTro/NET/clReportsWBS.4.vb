@@ -1,19 +1,10 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clReportsWBS
 	Inherits clReports
 	Implements MelneRia.IEditColumns
 
-	Private TreeStructureDic As SortedList(Of String, String) 'for XL TCE Structure
-    Private SellingUnitTotalPairs As Dictionary(Of Integer, Integer)
 
-    Private ColumnItem As Integer
 
-    Private TotalFieldsIncludingQty As Dictionary(Of Integer, String)
-    ''' <summary>
-    ''' Five factors per family; 1 means no adjustment.
-    ''' </summary>
-    Private FamilyCoefficients As Dictionary(Of String, Double())
-    Private NameCoefficients() As String
 
     Private Sub SortRows(ByVal FirstRow As Integer, ByVal LastRow As Integer, ByRef RowInExpanded As Integer, ByRef LastPointOfInsertion As Integer, ByVal Level As Integer)
         ' An empty range leaves the sheet and both row pointers untouched.

@@ -2,7 +2,7 @@ Imports SpreadsheetGear
 Imports SpreadsheetGear.Advanced.Cells
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clReportsWBS
     Inherits clReports
     Implements MelneRia.IEditColumns

@@ -4,26 +4,13 @@ Imports System.Math
 Imports MelneRia
 Imports My.Resources
 Imports SpreadsheetGear.Drawing
-Imports mdlCode = LorsaTro.NET.MdlCommonQDV
-Imports QDAPI=BridgeVecteurPlus.QDAPI
+Imports mdlCode = Quick_Devis.NET.MdlCommonQDV
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clReportsWBS
     Inherits clReports
     Implements MelneRia.IEditColumns
 
-    Dim Userfields As SortedList(Of Integer, String)
-    Dim WBSFields As SortedList(Of Integer, String)
-    Dim AllowedPosOnScreens As List(Of Integer)
-    Dim FirstMinuteRow As Integer
-    Dim CondensedRefs As SortedList(Of Integer, Integer)
-    Dim ColumnQty As Integer
-    Dim ColumnItems As Dictionary(Of Integer, Integer)  'Key = Index, Value = ColInExpanded
-    Dim ColumnDescs As Dictionary(Of Integer, Integer)  'Key = Index, Value = ColInExpanded
-    Dim ColumnUnits As Dictionary(Of Integer, Integer)  'Key = Index, Value = ColInExpanded
-    Dim ColumnDescLanguagesProgress As Dictionary(Of Integer, Dictionary(Of Integer, String))  'Key1 = language, Key2 = ColInExpanded, Value = desc
-    Dim ColumnUnitLanguagesProgress As Dictionary(Of Integer, Dictionary(Of Integer, String))  'Key1 = language, Key2 = ColInExpanded, Value = unit
-    Dim FillVars As FillVariables
 
     Protected Overrides Function FillInBooksNext() As Integer
 

@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ctrlPrintPreview
     Inherits System.Windows.Forms.UserControl
@@ -35,7 +35,7 @@ Partial Class ctrlPrintPreview
         Me.Label1 = New System.Windows.Forms.Label()
         Me.NumericUpDown1 = New System.Windows.Forms.NumericUpDown()
         Me.PanelPreview = New System.Windows.Forms.Panel()
-        Me.PrintPreviewControl = New LorsaTro.NET.CoolPrintPreviewControl()
+        Me.PrintPreviewControl = New Quick_Devis.NET.CoolPrintPreviewControl()
         Me.Button1 = New System.Windows.Forms.Button()
         Me.PanelControl.SuspendLayout()
         CType(Me.NumericUpDown1, System.ComponentModel.ISupportInitialize).BeginInit()

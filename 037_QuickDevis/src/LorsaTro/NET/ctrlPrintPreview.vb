@@ -2,7 +2,7 @@ Imports System.Drawing.Printing
 Imports System.Windows.Forms.VisualStyles
 Imports Elegant.Ui
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class ctrlPrintPreview
 
     Dim CurrentPage As Integer = -1

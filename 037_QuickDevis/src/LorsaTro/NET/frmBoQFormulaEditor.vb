@@ -5,7 +5,7 @@ Imports Ixdaza.EditorConnector
 Imports System.Data.SQLite
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmBoQFormulaEditor
     Dim editedCell As IRange
     Dim ownerOverhead As clOverhead
@@ -1143,7 +1143,7 @@ Public Class frmBoQFormulaEditor
     ''' </summary>
     Private Sub txtFormula_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txtFormula.MouseClick
         busy = True
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If e.Button = System.Windows.Forms.MouseButtons.Left Then
             If txtFormula.SelectionLength > 0 Or (txtFormula.SelectionStart > OldSelectionStart And txtFormula.SelectionStart < OldSelectionStart + OldSelectionLenght) Then
                 Selection(True)
             End If

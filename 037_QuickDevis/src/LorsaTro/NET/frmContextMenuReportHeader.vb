@@ -1,5 +1,5 @@
 Imports System.Windows.Forms
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 ''' <summary>
 ''' Holds the header context menu. Clipboard, name, row and Excel commands go to the GUI connector,

@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmContextMenuReportMain
 
   Private clReport As clReports

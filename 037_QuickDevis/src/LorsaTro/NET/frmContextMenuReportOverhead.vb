@@ -3,7 +3,7 @@ Imports QDAPI.Estimate
 Imports SpreadsheetGear
 Imports QDAPI.Common
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Holds ContextMenuHeader and hands it to the overhead report's workbook view; each item forwards
 ''' to the GUI connector or the report.

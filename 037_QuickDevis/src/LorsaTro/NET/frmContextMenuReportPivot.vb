@@ -1,5 +1,5 @@
 Imports SpreadsheetGear.Windows.Forms
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Partial Class frmContextMenuReportPivot
     Private clReport As clReportsPivot
     ''' <summary>

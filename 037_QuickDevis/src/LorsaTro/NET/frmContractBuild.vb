@@ -1,5 +1,5 @@
 Imports System.Windows.Forms
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmContractBuild
     Public Property RecordAll As Boolean
     ''' <summary>

@@ -4,7 +4,7 @@ Imports QDAPI
 Imports PrideDex
 Imports LorsaTro.Common.Lib
 Imports Ixdaza.CommonApi
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Test dialog that wipes the quote lines of the open estimate and refills it with generated tasks,
 ''' lines, column sets and lists sized from the text boxes.

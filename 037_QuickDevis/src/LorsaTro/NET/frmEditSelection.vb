@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Imports Ixdaza.CommonApi
 Imports QDAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Dialog with one grid row per entry of Values: column 0 holds the field name, column 1 the value.
 ''' Values is keyed by the estimate's column index and is updated in place, so the caller sees the

@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Dialog that edits the start date of one set of fields in the estimate and writes it back only
 ''' when OK is pressed.

@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmEnterMultipleField
     Public BreakdownField As String = ""
     Public UseUnitFieldInstead As Boolean = True

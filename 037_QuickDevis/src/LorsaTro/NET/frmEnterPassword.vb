@@ -3,7 +3,7 @@ Imports QDAPI.Estimate
 Imports System.Data.SQLite
 Imports LorsaTro.Common.Crypto
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmEnterPassword
     Private estimate As QDAPI.Estimate
     Public ProfileID As String = ""
@@ -33,7 +33,7 @@ Public Class frmEnterPassword
         Try
             Me.mUserSettings = New UserSettings(estimate, estimate.DefaultProfileID)
 
-            Dim currentSettings As UserSettings.Settings = mUserSettings.getsettings
+            Dim currentSettings As UserSettings.Settings = mUserSettings.hu
 
             Dim tmpSQLcmd As New SQLiteCommand("", estimate.EstimateConnection)
             If OnlyAdminAllowed Then

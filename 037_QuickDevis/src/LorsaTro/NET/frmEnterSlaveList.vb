@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports QDAPI.Estimate
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmEnterSlaveList
 
     Dim Cell As SpreadsheetGear.IRange

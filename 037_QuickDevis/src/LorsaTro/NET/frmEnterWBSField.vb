@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Dialog that picks a breakdown column and a progress level; callers read BreakdownField and
 ''' ProgressLevel after a DialogResult of OK.

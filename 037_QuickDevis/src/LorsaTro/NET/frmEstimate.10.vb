@@ -10,7 +10,7 @@ Imports SpreadsheetGear.Data
 Imports QDAPI
 Imports QDVUserAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Implements IEstimateOptions
     Implements IMacrosFrmEstimate
@@ -42,15 +42,15 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub ResetCellsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ResetCellsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ResetCellsToolStripMenuItem.Click
         clWBS.ResetCells()
     End Sub
 
-    Private Sub ShowMinutesOfCellF4ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ShowMinutesOfCellF4ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ShowMinutesOfCellF4ToolStripMenuItem.Click
         SwitchView()
     End Sub
 
-    Private Sub ShowSourceOfCellToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ShowSourceOfCellToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ShowSourceOfCellToolStripMenuItem.Click
         clWBS.ShowSourceOfCell()
     End Sub
 
@@ -139,43 +139,43 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub wbViewNomen_MyCheckBoxChecked(ByVal sender As MyWorkbookView)
+    Private Sub wbViewNomen_MyCheckBoxChecked(ByVal sender As MyWorkbookView) Handles wbViewNomen.MyCheckBoxChecked
         MyAPI.MainSettings.OverviewInNomen = True
         AdaptControlsToSelectedTab()
         clNomen.AdaptRibbon()
     End Sub
 
-    Private Sub wbViewGantt_MyCheckBoxChecked(ByVal sender As MyWorkbookView)
+    Private Sub wbViewGantt_MyCheckBoxChecked(ByVal sender As MyWorkbookView) Handles wbViewGantt.MyCheckBoxChecked
         MyAPI.MainSettings.OverviewInGantt = True
         AdaptControlsToSelectedTab()
         clGantt.AdaptRibbon()
     End Sub
 
-    Private Sub wbViewWBSMinutes_MyCheckBoxChecked(ByVal sender As MyWorkbookView)
+    Private Sub wbViewWBSMinutes_MyCheckBoxChecked(ByVal sender As MyWorkbookView) Handles wbViewWBSMinutes.MyCheckBoxChecked
         MyAPI.MainSettings.OverviewInWBSMinutes = True
         AdaptControlsToSelectedTab()
         clWBSMinutes.AdaptRibbon()
     End Sub
 
-    Private Sub wbViewNomen_MyCheckBoxUnChecked(ByVal sender As MyWorkbookView)
+    Private Sub wbViewNomen_MyCheckBoxUnChecked(ByVal sender As MyWorkbookView) Handles wbViewNomen.MyCheckBoxUnChecked
         MyAPI.MainSettings.OverviewInNomen = False
         AdaptControlsToSelectedTab()
         clNomen.AdaptRibbon()
     End Sub
 
-    Private Sub wbViewGantt_MyCheckBoxUnChecked(ByVal sender As MyWorkbookView)
+    Private Sub wbViewGantt_MyCheckBoxUnChecked(ByVal sender As MyWorkbookView) Handles wbViewGantt.MyCheckBoxUnChecked
         MyAPI.MainSettings.OverviewInGantt = False
         AdaptControlsToSelectedTab()
         clGantt.AdaptRibbon()
     End Sub
 
-    Private Sub wbViewWBSMinutes_MyCheckBoxUnChecked(ByVal sender As MyWorkbookView)
+    Private Sub wbViewWBSMinutes_MyCheckBoxUnChecked(ByVal sender As MyWorkbookView) Handles wbViewWBSMinutes.MyCheckBoxUnChecked
         MyAPI.MainSettings.OverviewInWBSMinutes = False
         AdaptControlsToSelectedTab()
         clWBSMinutes.AdaptRibbon()
     End Sub
 
-    Private Sub ViewSplitter_SplitterMoved(sender As Object, e As SplitterEventArgs)
+    Private Sub ViewSplitter_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles ViewSplitter.SplitterMoved
         Dim WhereAmI As String
 
         ' The distance is saved only after initialization, while the form is not minimized and
@@ -190,7 +190,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub TreeViewSplitter_SplitterMoved(sender As Object, e As SplitterEventArgs)
+    Private Sub TreeViewSplitter_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles TreeViewSplitter.SplitterMoved
         If Initialized AndAlso Not WindowState = FormWindowState.Minimized Then
             ' Three distances are kept: one for "C1", one for the planner places and one for all
             ' others. Only the last group resizes the tree level.
@@ -208,7 +208,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub PropertiesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PropertiesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PropertiesToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI = "A" OrElse WhereAmI = "B" Then
@@ -219,10 +219,10 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub BoqConditionalFormatToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub BoqConditionalFormatToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BoqConditionalFormatToolStripMenuItem.Click
     End Sub
 
-    Private Sub InsertColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertColumnsToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         ' Only the reports place "R" acts. The click does nothing anywhere else.
@@ -233,7 +233,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub InsertFreeColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertFreeColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertFreeColumnsToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "A" And WhereAmI <> "B" Then
@@ -245,7 +245,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub InsertColumnFromExpandedWBSToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertColumnFromExpandedWBSToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertColumnFromExpandedWBSToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -255,7 +255,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub OwnerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub OwnerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OwnerToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -265,7 +265,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub MergeIdToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MergeIdToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MergeIdToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -276,7 +276,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub MergingDateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MergingDateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MergingDateToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -286,7 +286,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub SourceFileToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SourceFileToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SourceFileToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -296,7 +296,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub TaskInGanttToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub TaskInGanttToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TaskInGanttToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -306,7 +306,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub DurationToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DurationToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DurationToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -316,7 +316,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub StartDateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub StartDateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StartDateToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -326,7 +326,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub EndDateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub EndDateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EndDateToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -336,7 +336,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub LanguagesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub LanguagesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LanguagesToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -346,7 +346,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub DocumentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DocumentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DocumentToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -356,7 +356,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub WorkbookToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub WorkbookToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WorkbookToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -366,7 +366,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub WBSVariablesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub WBSVariablesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WBSVariablesToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -376,7 +376,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub WBSVariablesWorkbooksToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub WBSVariablesWorkbooksToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WBSVariablesWorkbooksToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -386,7 +386,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub RemoveColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveColumnsToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "A" And WhereAmI <> "B" Then
@@ -396,7 +396,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub RemoveValuesAtBranchesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveValuesAtBranchesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveValuesAtBranchesToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         ' Removing values at branches applies only to place "B".
@@ -405,7 +405,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub MoveColumnsRightToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveColumnsRightToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveColumnsRightToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         ' Places "A" and "B" both work on the BoQ view selection, and "R" works on the reports
@@ -418,7 +418,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub ShowColumnWhenColumnsAreCollapsedToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub ShowColumnWhenColumnsAreCollapsedToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ShowColumnWhenColumnsAreCollapsedToolStripMenuItem1.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         ' Only place "B" has collapsible columns to act on.
@@ -427,7 +427,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub MoveColumnsLeftToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveColumnsLeftToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveColumnsLeftToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI = "A" OrElse WhereAmI = "B" Then
@@ -438,7 +438,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub HideColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub HideColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HideColumnsToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI = "A" OrElse WhereAmI = "B" Then
@@ -449,7 +449,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub UnhideColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub UnhideColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UnhideColumnsToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI = "A" OrElse WhereAmI = "B" Then
@@ -460,7 +460,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub NativeColumnTitlesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub NativeColumnTitlesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NativeColumnTitlesToolStripMenuItem.Click
         Dim WhereAmI As String = Me.WhereAmI(False, False)
 
         If WhereAmI <> "B" Then
@@ -470,7 +470,7 @@ Partial Public Class frmEstimate
         End If
 
     End Sub
-    Private Sub NativeColumnTitlesmultilanguageToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub NativeColumnTitlesmultilanguageToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NativeColumnTitlesmultilanguageToolStripMenuItem.Click
         Dim CurrentPlace As String = Me.WhereAmI(False, False)
 
         If CurrentPlace <> "B" Then
@@ -482,7 +482,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Public Function WriteGlobalVars(Optional ByVal ShowMessages As Boolean = True, Optional ByVal SettingOfCalculationFlags As Boolean = True) As Boolean Implements IEstimateOptions.WriteGlobalVars
+    Public Function WriteGlobalVars(Optional ByVal ShowMessages As Boolean = True, Optional ByVal SettingOfCalculationFlags As Boolean = True) As Boolean
 
         ' The view is repainted only when the values were written. The return value reports that
         ' same outcome.
@@ -495,18 +495,18 @@ Partial Public Class frmEstimate
     End Function
 
 
-    Private Sub wbViewMinutes_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub wbViewMinutes_MouseDown(sender As Object, e As MouseEventArgs) Handles wbViewMinutes.MouseDown
     End Sub
 
-    Private Sub CheckBoxToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CheckBoxToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CheckBoxToolStripMenuItem.Click
         clOverhead.InsertControl(SpreadsheetGear.Shapes.FormControlType.CheckBox)
     End Sub
 
-    Private Sub ComboBoxToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ComboBoxToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ComboBoxToolStripMenuItem.Click
         clOverhead.InsertControl(SpreadsheetGear.Shapes.FormControlType.DropDown)
     End Sub
 
-    Private Sub ListBoxToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ListBoxToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ListBoxToolStripMenuItem.Click
         clOverhead.InsertControl(SpreadsheetGear.Shapes.FormControlType.ListBox)
     End Sub
 
@@ -514,19 +514,19 @@ Partial Public Class frmEstimate
         clOverhead.InsertControl(SpreadsheetGear.Shapes.FormControlType.ScrollBar)
     End Sub
 
-    Private Sub SpinnerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SpinnerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SpinnerToolStripMenuItem.Click
         clOverhead.InsertControl(SpreadsheetGear.Shapes.FormControlType.Spinner)
     End Sub
 
-    Private Sub ChartToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ChartToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ChartToolStripMenuItem.Click
         clOverhead.InsertChart()
     End Sub
 
-    Private Sub ButtonWithFunctionToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonWithFunctionToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ButtonWithFunctionToolStripMenuItem.Click
         clOverhead.InsertControl(SpreadsheetGear.Shapes.FormControlType.Button)
     End Sub
 
-    Private Sub wbView_ShapeSelectionChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ShapeSelectionChangedEventArgs)
+    Private Sub wbView_ShapeSelectionChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ShapeSelectionChangedEventArgs) Handles wbViewMinutes.ShapeSelectionChanged, wbViewOverhead.ShapeSelectionChanged
         ' Selection changes are ignored while ShapeExplorerBusy is set. The same flag is handed to
         ' the shape, chart and button dialogs below.
         If Not ShapeExplorerBusy Then
@@ -557,7 +557,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteToolStripMenuItem.Click
         ' The editing state is reset only when the dialog reports a change. The same applies to
         ' the explorers below.
         If clControls.DeleteShapes(wbViewOverhead) Then
@@ -566,7 +566,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub ShapeExplorerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ShapeExplorerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ShapeExplorerToolStripMenuItem.Click
         If clControls.ShapeExplorer(wbViewOverhead, ShapeExplorerBusy) Then
             ' Changes made in the shape explorer can add or remove spinners and scroll bars, so
             ' that list is rebuilt.
@@ -574,14 +574,14 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub ChartExplorerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ChartExplorerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ChartExplorerToolStripMenuItem.Click
         If clControls.ChartExplorer(wbViewOverhead, ShapeExplorerBusy) Then
             clOverhead.SetCurrentlyEditingIfUserSheet(Nothing)
         End If
 
     End Sub
 
-    Private Sub ButtonFunctionsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonFunctionsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ButtonFunctionsToolStripMenuItem.Click
 
         ' CType throws InvalidCastException if MacroOwner does not implement IMacroContainer.
         Dim AllMacros As Dictionary(Of String, String) = CType(MacroOwner, Ixdaza.Macro.IMacroContainer).GetAllMacros()
@@ -591,7 +591,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub frmEstimate_SizeChanged(sender As Object, e As EventArgs)
+    Private Sub frmEstimate_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
         If Initialized Then
             If WindowState = FormWindowState.Maximized Then
                 ' Saving starts only after initialization, so window state changes during form
@@ -603,7 +603,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub BottomViewSplitter_SplitterMoved(sender As Object, e As SplitterEventArgs)
+    Private Sub BottomViewSplitter_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles BottomViewSplitter.SplitterMoved
         ' Splitter events raised while the form is being disposed are ignored.
         If MyDisposing Or Me.Disposing Then
             Exit Sub
@@ -646,7 +646,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub WorkbookView2_RangeSelectionChanging(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangingEventArgs)
+    Private Sub WorkbookView2_RangeSelectionChanging(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangingEventArgs) Handles wbViewGanttBottom.RangeSelectionChanging, wbViewMinutesBottom.RangeSelectionChanging, wbViewNomenBottom.RangeSelectionChanging, wbViewWBSMinutesBottom.RangeSelectionChanging
         If clBottom Is Nothing Then
             ' Without a bottom controller the bottom view takes no selection. Focus goes back to
             ' the main view of the current place, and any other place just cancels.
@@ -665,7 +665,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub ConfigureBottomPaneToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ConfigureBottomPaneToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ConfigureBottomPaneToolStripMenuItem.Click
         BottomActivate()
     End Sub
 End Class

@@ -1,6 +1,6 @@
 Imports MelneRia
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
 Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
     Public Function ChangeCalculationMode(CalculationMode As Integer, WhatToDoWithFactors As Integer) As String Implements QDAPI.IMacrosFrmEstimate.ChangeCalculationMode
@@ -103,7 +103,7 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
     End Function
 
 
-    Private Sub MessageTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub MessageTimer_Tick(sender As Object, e As EventArgs) Handles MessageTimer.Tick
         ' The timer is disabled before the modal message box, so Tick cannot fire again while the
         ' box is open.
         MessageTimer.Enabled = False
@@ -128,7 +128,7 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
     ''' Handlers are detached so the disposed form receives no more Progress or EstimateChanged
     ''' calls.
     ''' </summary>
-    Private Sub frmEstimate_Disposed(sender As Object, e As EventArgs)
+    Private Sub frmEstimate_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
         RemoveHandler QDAPI.Common.Progress, AddressOf ProgressEstimate
         If Not MatchingEstimate Is Nothing Then RemoveHandler MatchingEstimate.EstimateChanged, AddressOf EstimateChanged
     End Sub

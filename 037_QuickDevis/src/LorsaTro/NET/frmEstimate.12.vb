@@ -1,7 +1,7 @@
 Imports MelneRia
 Imports SpreadsheetGear
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
     Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate
@@ -62,11 +62,11 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub EditWBSVariablesWBSToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub EditWBSVariablesWBSToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles EditWBSVariablesWBSToolStripMenuItem.Click
         EditWBSVariablesFromWBS()
     End Sub
 
-    Private Sub EditTreeStructureToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub EditTreeStructureToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EditTreeStructureToolStripMenuItem.Click
         Try
             Dim BlobDatabaseOfEstimateTree() As Byte = MatchingEstimate.GetBlobFromEnviron("#DatabaseOfEstimateTree#", 0, False)
             Dim DatabaseOfEstimateTree As IWorkbook
@@ -113,14 +113,14 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub ExpandAllBranchesToolStripMenuItem2_Click(sender As Object, e As EventArgs)
+    Private Sub ExpandAllBranchesToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ExpandAllBranchesToolStripMenuItem2.Click
         ' BeginUpdate and EndUpdate hold back repainting while every node is expanded.
         TreeView3.BeginUpdate()
         TreeView3.ExpandAll()
         TreeView3.EndUpdate()
     End Sub
 
-    Private Sub CollapseAllBranchesToolStripMenuItem2_Click(sender As Object, e As EventArgs)
+    Private Sub CollapseAllBranchesToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles CollapseAllBranchesToolStripMenuItem2.Click
         TreeView3.CollapseAll()
     End Sub
 
@@ -227,13 +227,13 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub FloattingTooltipTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub FloattingTooltipTimer_Tick(sender As Object, e As EventArgs) Handles FloattingTooltipTimer.Tick
         FloattingTooltipTimer.Enabled = False
         PanelFloattingToolTip.Visible = False
         LabelToolTipLink.Visible = False
     End Sub
 
-    Private Sub LabelFloattingTooltip_Click(sender As Object, e As EventArgs)
+    Private Sub LabelFloattingTooltip_Click(sender As Object, e As EventArgs) Handles LabelFloattingTooltip.Click, LabelFloattingTooltip2.Click
         FloattingTooltipTimer.Enabled = False
         ' Disabling and re-enabling restarts the countdown, so the full 15 s count from the click.
         FloattingTooltipTimer.Interval = 15000

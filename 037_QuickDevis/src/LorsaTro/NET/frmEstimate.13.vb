@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports SpreadsheetGear
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports SpreadsheetGear.Drawing
 Imports SpreadsheetGear.Advanced.Cells
 Imports System.Windows.Forms
@@ -8,7 +8,7 @@ Imports MelneRia
 Imports System.Timers
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 Partial Public Class frmEstimate
     Inherits Form
@@ -559,13 +559,13 @@ Partial Public Class frmEstimate
                                                     ' the WBS evaluated quantity. Any other level, here
                                                     ' 2 for a units mismatch, is light pink.
                                                     If indiceTooltipTexte = 0 Then
-                                                        info2.BackColor = Color.White
+                                                        info2.BackColor = System.Drawing.Color.White
                                                     Else
                                                         If indiceTooltipTexte = 1 Then
-                                                            info2.BackColor = Color.LightGreen
+                                                            info2.BackColor = System.Drawing.Color.LightGreen
                                                         Else
                                                             'Unités output mismatch 
-                                                            info2.BackColor = Color.LightPink
+                                                            info2.BackColor = System.Drawing.Color.LightPink
 
                                                         End If
                                                     End If
@@ -784,7 +784,7 @@ Partial Public Class frmEstimate
                 ' The progress statement is concatenated into the query text, and the task index
                 ' goes in as a parameter. The query returns the stored position plus one.
                 Dim sQ As New SQLite.SQLiteCommand("Select BOQPosOnScreen + 1 from BoQ Where ProgressStatementItBelongs = " &
-                                                               CStr(ActiveEstimate.ProgressStatement) & " AND BoQHexIndex = @boqHexIndex", ActiveEstimate.EstimateConnection)
+                                                               CStr(MatchingEstimate.ProgressStatement) & " AND BoQHexIndex = @boqHexIndex", MatchingEstimate.EstimateConnection)
                 sQ.Parameters.AddWithValue("@boqHexIndex", sTask)
 
                 Dim retour As Object = sQ.ExecuteScalar()

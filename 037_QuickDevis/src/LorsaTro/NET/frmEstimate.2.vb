@@ -1,5 +1,5 @@
 Imports Elegant.Ui
-Imports LorsaTro.NET
+Imports Quick_Devis.NET
 Imports QDAPI
 Imports MelneRia
 Imports LorsaTroAPI
@@ -13,7 +13,7 @@ Imports LorsaTroGroupManager
 Imports SyveVik
 Imports LorsaTro.Data
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
     Implements IEstimateOptions
@@ -43,7 +43,7 @@ Partial Public Class frmEstimate
                 ' before any waiting bar is started.
                 fs = .FileName
                 .Dispose()
-                If Res <> Windows.Forms.DialogResult.OK Or fs = "" Then Exit Sub
+                If Res <> System.Windows.Forms.DialogResult.OK Or fs = "" Then Exit Sub
             End With
             ' A True return from the user event cancels the command after the file was chosen.
             ' This still happens before the waiting bar starts and before the folder is saved.
@@ -102,7 +102,7 @@ Partial Public Class frmEstimate
         Try
             ' Using disposes the form even if ShowDialog throws, and the view is repainted after
             ' any close.
-            Using frm As New frmContractDatabase(MatchingEstimate, MainWaitingBar)
+            Using frm As New frmContractDatabase(MatchingEstimate, MyAPI.MainWaitingBar)
                 frm.ShowDialog()
             End Using
             ' refresh view

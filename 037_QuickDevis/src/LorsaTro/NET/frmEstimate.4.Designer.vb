@@ -1,5 +1,4 @@
-Namespace LorsaTro.NET
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Namespace Quick_Devis.NET
 Partial Class frmEstimate
   Inherits System.Windows.Forms.Form
   Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider

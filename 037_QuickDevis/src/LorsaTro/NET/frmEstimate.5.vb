@@ -13,7 +13,7 @@ Imports LorsaTroGroupManager
 
 #End Region
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
     Implements IEstimateOptions
@@ -25,7 +25,7 @@ Partial Public Class frmEstimate
     ''' current view for this estimate. Any exception in the view refresh is reported through
     ''' MyError and not rethrown.
     ''' </summary>
-    Public Sub Form_Activate(sender As Object, e As EventArgs)
+    Public Sub Form_Activate(sender As Object, e As EventArgs) Handles Me.Activated
 
         ' Only an MDI child has a shell to refresh.
         If Me.MdiParent Is Nothing Then Return
@@ -259,7 +259,7 @@ Partial Public Class frmEstimate
         Return False
     End Function
 
-    Public Sub ESTIMATEForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Public Sub ESTIMATEForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         Try
             ' All closing work here is skipped when the MDI parent itself is closing.
@@ -405,7 +405,7 @@ Partial Public Class frmEstimate
         End Try
     End Sub
 
-    Public Sub CloseAndRelease() Implements IEstimateOptions.CloseAndRelease
+    Public Sub CloseAndRelease() Implements QDAPI.IMacrosFrmEstimate.CloseAndRelease
         ' A visible form goes through Close and its FormClosing event. A hidden one runs the
         ' handler directly with no event args and is then disposed in all cases, even when the
         ' handler returned early.

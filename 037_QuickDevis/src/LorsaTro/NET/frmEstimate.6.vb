@@ -21,8 +21,7 @@ Imports Ixdaza.Macro
 Imports Dispatcher
 
 
-Namespace LorsaTro.NET
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
     Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
@@ -207,69 +206,69 @@ Partial Public Class frmEstimate
             ' This snapshot is taken before any write below. The ContainsKey tests therefore
             ' reflect the state the estimate was opened with.
             Dim dGlobalVars As Dictionary(Of String, GlobalVarInfo) = MatchingEstimate.GetGlobalVariables(-1)
-            MatchingEstimate.WriteGlobalVariable("SYS_Lang_UI", EGlobalVarType.QDVText, MyAPI.CommonSettings.UserInterfaceLanguageCode, EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_Lang_UI", QDAPI.Estimate.EGlobalVarType.QDVText, MyAPI.CommonSettings.UserInterfaceLanguageCode, QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             MatchingEstimate.DeleteGlobalVariable("SYS_Lang_Settings")
-            MatchingEstimate.WriteGlobalVariable("SYS_FilePath", EGlobalVarType.QDVText, System.IO.Path.GetDirectoryName(MatchingEstimate.FullPathOnDisk), EGlobalVarAccess.QDVPublic, False, True, False, False)
-            MatchingEstimate.WriteGlobalVariable("SYS_FileName", EGlobalVarType.QDVText, System.IO.Path.GetFileName(MatchingEstimate.FullPathOnDisk), EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_FilePath", QDAPI.Estimate.EGlobalVarType.QDVText, System.IO.Path.GetDirectoryName(MatchingEstimate.FullPathOnDisk), QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_FileName", QDAPI.Estimate.EGlobalVarType.QDVText, System.IO.Path.GetFileName(MatchingEstimate.FullPathOnDisk), QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             ' The comparison is case-insensitive, giving 1 when the disk path lies under the
             ' user's temp folder and 0 otherwise.
-            MatchingEstimate.WriteGlobalVariable("SYS_Is_Temp_File", EGlobalVarType.QDVInteger, If(MatchingEstimate.FullPathOnDisk.ToLower.Contains(System.IO.Path.GetTempPath.ToLower()), 1, 0), EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_Is_Temp_File", QDAPI.Estimate.EGlobalVarType.QDVInteger, If(MatchingEstimate.FullPathOnDisk.ToLower.Contains(System.IO.Path.GetTempPath.ToLower()), 1, 0), QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
 
-            MatchingEstimate.WriteGlobalVariable("SYS_UserName", EGlobalVarType.QDVText, Environment.UserName, EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_UserName", QDAPI.Estimate.EGlobalVarType.QDVText, Environment.UserName, QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             ' An existing parents' user name is kept only for an estimate with a user path and
             ' Transparency. In every other case it is blanked.
             If MatchingEstimate.UserPath <> "" AndAlso MatchingEstimate.Transparency Then
                 If Not dGlobalVars.ContainsKey("SYS_UserNameOfParents") Then
-                    MatchingEstimate.WriteGlobalVariable("SYS_UserNameOfParents", EGlobalVarType.QDVText, "<Unknown>", EGlobalVarAccess.QDVPublic, False, True, False, False)
+                    MatchingEstimate.WriteGlobalVariable("SYS_UserNameOfParents", QDAPI.Estimate.EGlobalVarType.QDVText, "<Unknown>", QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
                 End If
             Else
-                MatchingEstimate.WriteGlobalVariable("SYS_UserNameOfParents", EGlobalVarType.QDVText, "", EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_UserNameOfParents", QDAPI.Estimate.EGlobalVarType.QDVText, "", QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             End If
             ' Trailing backslashes are trimmed and the last segment is dropped, e.g. "C:\a\b\"
             ' gives "C:\a". A path without a backslash, including "", stays as is.
             Dim s As String = MatchingEstimate.UserPath.TrimEnd("\"c)
             If s.Contains("\") Then s = s.Substring(0, s.LastIndexOf("\"))
-            MatchingEstimate.WriteGlobalVariable("SYS_NameOfParents", EGlobalVarType.QDVText, s, EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_NameOfParents", QDAPI.Estimate.EGlobalVarType.QDVText, s, QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             If Not dGlobalVars.ContainsKey("SYS_NameOfChild") Then
-                MatchingEstimate.WriteGlobalVariable("SYS_NameOfChild", EGlobalVarType.QDVText, "", EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_NameOfChild", QDAPI.Estimate.EGlobalVarType.QDVText, "", QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             Else
                 ' An existing child name keeps its value but is rewritten as public text.
                 Dim t As String = CStr(dGlobalVars("SYS_NameOfChild").Value)
-                MatchingEstimate.WriteGlobalVariable("SYS_NameOfChild", EGlobalVarType.QDVText, t, EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_NameOfChild", QDAPI.Estimate.EGlobalVarType.QDVText, t, QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             End If
             ' The stored creation date only moves later. It is written when missing or when the
             ' file on disk reports a newer creation time.
             If Not dGlobalVars.ContainsKey("SYS_File_Creation_Date") OrElse CDate(dGlobalVars("SYS_File_Creation_Date").Value) < System.IO.File.GetCreationTime(MatchingEstimate.FullPathOnDisk) Then
-                MatchingEstimate.WriteGlobalVariable("SYS_File_Creation_Date", EGlobalVarType.QDVDateTime, System.IO.File.GetCreationTime(MatchingEstimate.FullPathOnDisk), EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_File_Creation_Date", QDAPI.Estimate.EGlobalVarType.QDVDateTime, System.IO.File.GetCreationTime(MatchingEstimate.FullPathOnDisk), QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             End If
 
-            MatchingEstimate.WriteGlobalVariable("SYS_ProfileID", EGlobalVarType.QDVText, clUserProfile.ProfileID.ToString, EGlobalVarAccess.QDVPublic, False, True, False, False)
+            MatchingEstimate.WriteGlobalVariable("SYS_ProfileID", QDAPI.Estimate.EGlobalVarType.QDVText, clUserProfile.ProfileID.ToString, QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             ' Only the exact, case-sensitive ID "Admin" gives ADMIN.
             If clUserProfile.ProfileID = "Admin" Then
-                MatchingEstimate.WriteGlobalVariable("SYS_ProfileType", EGlobalVarType.QDVText, "ADMIN", EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_ProfileType", QDAPI.Estimate.EGlobalVarType.QDVText, "ADMIN", QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             Else
-                MatchingEstimate.WriteGlobalVariable("SYS_ProfileType", EGlobalVarType.QDVText, "USER", EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_ProfileType", QDAPI.Estimate.EGlobalVarType.QDVText, "USER", QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             End If
             FromTaskManagement = BV9Defaults
             ' At least ten paths are always written, named with two digits: SYS_PathToDatabases_01
             ' to _10, or up to _12 when LastUsedDatabasePathNo is 12.
             For iPath As Integer = 1 To Math.Max(MyAPI.LastUsedDatabasePathNo, 10)
                 Dim pPath = New QdvDatabasePath(iPath, MyAPI.GetDatabasePath(iPath, False, False))
-                MatchingEstimate.WriteGlobalVariable($"SYS_PathToDatabases_{Format(iPath, "00")}", EGlobalVarType.QDVText, pPath.FriendlyName, EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable($"SYS_PathToDatabases_{Format(iPath, "00")}", QDAPI.Estimate.EGlobalVarType.QDVText, pPath.FriendlyName, QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             Next
 
             ' These defaults are written only when missing, so values set in the estimate survive
             ' reopening.
             If Not dGlobalVars.ContainsKey("SYS_Prevent_From_Merging") Then
-                MatchingEstimate.WriteGlobalVariable("SYS_Prevent_From_Merging", EGlobalVarType.QDVInteger, 0, EGlobalVarAccess.QDVReadonly, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_Prevent_From_Merging", QDAPI.Estimate.EGlobalVarType.QDVInteger, 0, QDAPI.Estimate.EGlobalVarAccess.QDVReadonly, False, True, False, False)
             End If
 
             If Not dGlobalVars.ContainsKey("SYS_Status_Bar_Custom_Label") Then
-                MatchingEstimate.WriteGlobalVariable("SYS_Status_Bar_Custom_Label", EGlobalVarType.QDVText, "", EGlobalVarAccess.QDVPrivate, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_Status_Bar_Custom_Label", QDAPI.Estimate.EGlobalVarType.QDVText, "", QDAPI.Estimate.EGlobalVarAccess.QDVPrivate, False, True, False, False)
             End If
 
             If Not dGlobalVars.ContainsKey("SYS_Active_Scenario_Name") Then
-                MatchingEstimate.WriteGlobalVariable("SYS_Active_Scenario_Name", EGlobalVarType.QDVText, "", EGlobalVarAccess.QDVPublic, False, True, False, False)
+                MatchingEstimate.WriteGlobalVariable("SYS_Active_Scenario_Name", QDAPI.Estimate.EGlobalVarType.QDVText, "", QDAPI.Estimate.EGlobalVarAccess.QDVPublic, False, True, False, False)
             End If
 
             BV9Defaults = FromTaskManagement

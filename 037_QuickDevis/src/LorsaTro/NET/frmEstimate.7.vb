@@ -16,7 +16,7 @@ Imports SpreadsheetGear.Advanced.Cells
 Imports SpreadsheetGear.Drawing.Printing
 Imports SpreadsheetGear.Windows.Forms
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
     Partial Public Class frmEstimate
 

@@ -15,10 +15,10 @@ Imports AlroNia.EstimateCalculation
 Imports MelneRia.WbkViewColumns
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
-    Implements IEstimateOptions
+    Implements MelneRia.IEstimateOptions
     Implements QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
 
     ''' <summary>
@@ -117,15 +117,15 @@ Partial Public Class frmEstimate
         ComputeCosts()
     End Sub
 
-    Public Function ReadProjectDataFromUserAPI() As Boolean
+    Public Function ReadProjectDataFromUserAPI() As Boolean Implements QDAPI.IMacrosFrmEstimate.ReadProjectDataFromUserAPI
         Return EstimateCalc.ReadProjectData(CodePoint.UserMacros, True)
     End Function
 
-    Public Function WriteProjectDataFromUserAPI(Optional ByRef GlobalVariablesInError As List(Of String) = Nothing) As Boolean
+    Public Function WriteProjectDataFromUserAPI(Optional ByRef GlobalVariablesInError As List(Of String) = Nothing) As Boolean Implements QDAPI.IMacrosFrmEstimate.WriteProjectDataFromUserAPI
         Return EstimateCalc.WriteProjectData(CodePoint.UserMacros, True, GlobalVariablesInError)
     End Function
 
-    Public Function IsConnectedToManagement() As Boolean
+    Public Function IsConnectedToManagement() As Boolean Implements QDAPI.IMacrosFrmEstimate.IsConnectedToManagement
         Dim RefMgmt As Integer
         If EstimateCalc.Mgmt Is Nothing Then
             Return False
@@ -150,7 +150,7 @@ Partial Public Class frmEstimate
         End Try
     End Function
 
-    Public Sub InsertSetAtRow(ByVal PathNumber As Integer, ByVal DatabaseName As String, ByVal TaskIndex As String, ByVal LineNumber As Integer, ByVal ReferenceOfSet As String, ByVal QuantityOfSet As Double)
+    Public Sub InsertSetAtRow(ByVal PathNumber As Integer, ByVal DatabaseName As String, ByVal TaskIndex As String, ByVal LineNumber As Integer, ByVal ReferenceOfSet As String, ByVal QuantityOfSet As Double) Implements QDAPI.IMacrosFrmEstimate.InsertSetAtRow
         Dim DbInfo As QDVDatabaseInfo = MatchingEstimate.MyAPI.GetDatabaseInfo(PathNumber, DatabaseName)
         ' The set is inserted at exactly one line of the given task.
         Dim Lines As New List(Of Integer) From {LineNumber}
@@ -255,7 +255,7 @@ Partial Public Class frmEstimate
         RepaintCurrentView(False, True, True)
     End Sub
 
-    Public Sub DisplayAnomalyList(Anomalies As Dictionary(Of String, String))
+    Public Sub DisplayAnomalyList(Anomalies As Dictionary(Of String, String)) Implements QDAPI.IMacrosFrmEstimate.DisplayAnomalyList
         'Move through files and add in frmAlert list of files and associated anomalies
         If Not IsNothing(Anomalies) AndAlso Anomalies.Keys.Count > 0 Then
 
@@ -369,7 +369,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub RemoveColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveColumnToolStripMenuItem.Click
         RemoveColumns()
     End Sub
 
@@ -382,7 +382,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub CutColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CutColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CutColumnToolStripMenuItem.Click
         CutColumns()
     End Sub
 
@@ -397,7 +397,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub PasteColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PasteColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PasteColumnsToolStripMenuItem.Click
         PasteColumns()
     End Sub
 
@@ -410,7 +410,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub MoveColumnLeftToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveColumnLeftToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveColumnLeftToolStripMenuItem.Click
         MoveColumnLeft()
     End Sub
 
@@ -428,7 +428,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub MoveColumnRightToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveColumnRightToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveColumnRightToolStripMenuItem.Click
         MoveColumnRight()
     End Sub
 
@@ -443,7 +443,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub ShowColumnWhenColumnsAreCollapsedToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ShowColumnWhenColumnsAreCollapsedToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ShowColumnWhenColumnsAreCollapsedToolStripMenuItem.Click
         Select Case WhereAmI(False, False)
             Case "M" : clMinutes.ShowColumnWhenCollapsed()
             Case "N" : clNomen.ShowColumnWhenCollapsed()
@@ -453,7 +453,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub DefaultColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DefaultColumnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DefaultColumnsToolStripMenuItem.Click
         DefaultColumns()
     End Sub
 
@@ -466,7 +466,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub DefaultColumnTitlesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DefaultColumnTitlesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DefaultColumnTitlesToolStripMenuItem.Click
         DefaultColumnTitles()
     End Sub
 
@@ -479,7 +479,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub SaveColumnLayoutToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SaveColumnLayoutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SaveColumnLayoutToolStripMenuItem.Click
         SaveColumnLayout()
     End Sub
 
@@ -492,7 +492,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub ResetColumnLayoutForUsersToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ResetColumnLayoutForUsersToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ResetColumnLayoutForUsersToolStripMenuItem.Click
         ResetColumnLayout()
     End Sub
 
@@ -510,7 +510,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub LoadColumnLayoutToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub LoadColumnLayoutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LoadColumnLayoutToolStripMenuItem.Click
         LoadColumnLayout()
     End Sub
 
@@ -523,7 +523,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub chkOverview_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkOverview_CheckedChanged(sender As Object, e As EventArgs) Handles chkOverview.CheckedChanged
         ' Checkbox changes made during initialization do not write the setting or refresh the
         ' ribbon.
         If Not Me.Initialized Then Exit Sub
@@ -544,7 +544,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub FindCurrentRowInDatabaseToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub FindCurrentRowInDatabaseToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FindCurrentRowInDatabaseToolStripMenuItem.Click
         Select Case WhereAmI(False, False)
             Case "C2" : clWBSMinutes.DbaseFindCurrentRow(Nothing, False, "", True)
             Case "M" : clMinutes.DbaseFindCurrentRow(Nothing, False, "", True)
@@ -554,18 +554,18 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub ReplaceByTheArticleWhoseReferenceIsMentionedToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ReplaceByTheArticleWhoseReferenceIsMentionedToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReplaceByTheArticleWhoseReferenceIsMentionedToolStripMenuItem.Click
         ' Reference insertion applies only in the minutes view; in other views the menu item does
         ' nothing.
         If WhereAmI(False, False) = "M" Then clMinutes.InsertReferenceUsingPrefix()
     End Sub
 
-    Private Sub InsertReferenceFromEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertReferenceFromEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertReferenceFromEstimateToolStripMenuItem.Click
         If WhereAmI(False, False) = "M" Then clMinutes.InsertReferenceFromEstimate(Nothing)
     End Sub
 
 
-    Private Sub InsertReferenceToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertReferenceToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertReferenceToolStripMenuItem.Click
         If WhereAmI(False, False) = "M" Then clMinutes.InsertReference(0)
     End Sub
 

@@ -4,7 +4,7 @@ Imports MelneRia.CommonQDV
 Imports QDVUserAPI
 Imports CommonResources = My.Resources.Resources
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
     Partial Public Class frmEstimate
         Inherits System.Windows.Forms.Form
         Implements IEstimateOptions
@@ -147,7 +147,7 @@ Namespace LorsaTro.NET
         ''' </summary>
         Public Sub DeleteTheTaskOrBranch(Optional NodeToBeDeleted As TreeNode = Nothing, _
             Optional DoNotAlterUndoRedoStack As Boolean = False, _
-            Optional Operation As String = "DELETE") Implements IEstimateOptions.DeleteTheTaskOrBranch
+            Optional Operation As String = "DELETE")
 
             ' The confirmation, progress and BoQ-reference prompts run only when no node is passed
             ' and undo is recorded. Callers that pass a node skip all of them, but they still hit

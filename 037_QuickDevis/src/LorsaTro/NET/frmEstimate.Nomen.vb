@@ -21,7 +21,7 @@ Imports System.IO
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Excel
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements IEditColumns
 
@@ -29,11 +29,9 @@ Partial Public Class clNomen
     Private ViewType As QDAPI.Estimate.ViewType = QDAPI.Estimate.ViewType.base
     Private TabID As String = "N"
     Private ColMarker As String = "`"
-    Private clShowHide As MelneRia.clShowHide
     Private Const FirstRowToUse As Integer = 2
     Private State As ClassState = ClassState.Init
     Private FirstVisibleColumn As Integer = 1
-    Private StoredSearchData As SearchData
     Private ColumnWidthMode As Boolean = False
     Private Performancetest As Boolean = False
     Private MaxCol As Integer = 0
@@ -50,9 +48,7 @@ Partial Public Class clNomen
     Private Initialized As Boolean = False
     Private Invalidated As Boolean = True
     Private RePaintNeeded As Boolean = False
-    Private GanttTaskIDs As Dictionary(Of String, String)
     Private WBSTaskIDs As Dictionary(Of String, String)
-    Private wbViewBottom As MelneRia.MyWorkbookView
     Private StructuredList As SortedList(Of Integer, MelneRia.MyWorkbookView.StructuredListInfo)
     Private StartPeriods As New Dictionary(Of String, List(Of String))
     Private NeedsRefresh As Boolean = False
@@ -61,13 +57,10 @@ Partial Public Class clNomen
     Private ShowOutline As Boolean = False
     Private LevelsByRow As New Dictionary(Of Integer, GroupByInfo)
     Private TechnicalFields() As String = {"Manufacturer", "Reference", "Family", "UserDefinedField", "Quantity", "DatabasePath", "DatabaseSource", "EmbeddedExcel", "TotalCost", "LineColor"}
-    Private OverviewList As Dictionary(Of String, Integer)
     Private ColReference As Integer = -1
     Private ColLineColor As Integer = -1
     Private ColDesc As Integer = -1
     Private DescColumnID As String = ""
-    Private NeededForCalcul As Dictionary(Of String, Integer)
-    Private NeededForCalculAll As Dictionary(Of String, Integer)
     Private NomenclaturesMode As QDAPI.Estimate.NomenModeIds = QDAPI.Estimate.NomenModeIds.DatabaseAndOrder
     Private ColorTranslation(,) As Integer = New Integer(,) {{0, 0}, {3, 4}, {2, 1}, {5, 5}, {4, 7}, {6, 6}, {7, 3}, {1, 2}}
     Private ColorTranslationList As Dictionary(Of Integer, Integer)

@@ -20,13 +20,13 @@ Imports System.Data.SqlClient
 Imports QDAPI_NET
 Imports QDAPI_NET.DocElements
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 '''  Formulaire représentatif d'un métré
 ''' </summary>
 ''' <remarks></remarks>
 Partial Public Class frmEstimate
-    Implements IEstimateOptions, IMacrosFrmEstimate, IExecutionContextProvider
+    Implements MelneRia.IEstimateOptions, IMacrosFrmEstimate, IExecutionContextProvider
 
 #Region "UI Commands (menus and toolbars)"
     Private Sub Glossary_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
@@ -65,7 +65,7 @@ Partial Public Class frmEstimate
     Friend Sub ComputeCosts_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         ComputeCostsFromWEB()
     End Sub
-    Public Sub ComputeCostsFromWEB() Implements IEstimateOptions.ComputeCostsFromWEB
+    Public Sub ComputeCostsFromWEB()
         ComputeCosts()
         Dim WhatAmI = WhereAmI(False, False)
         ' Reports are not refreshed by the compute itself, so they are refilled when they are the
@@ -120,7 +120,7 @@ Partial Public Class frmEstimate
     Private Sub Refresh_executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         RefreshCurrentView()
     End Sub
-    Public Sub RefreshCurrentView() Implements IEstimateOptions.RefreshCurrentView
+    Public Sub RefreshCurrentView()
         Dim WhatAmI = WhereAmI(True, False)
         Select Case WhatAmI
             Case "C1"
@@ -197,7 +197,7 @@ Partial Public Class frmEstimate
     ''' </param>
     ''' <param name="ForcedSynchroToPM">Si vrai et métré de chantier, et changement sur dates TP ou dates TR alors le chantier ne peut plus être synchronisé sur le PM.</param>
     ''' <remarks></remarks>
-    Friend Function ComputeAll(Forced As Boolean, ForcedSynchroToPM As Boolean, Optional DoNoFireUserEvents As Boolean = False, Optional ByRef ErrorGlobalVars As List(Of String) = Nothing) As Integer
+    Friend Function ComputeAll(Forced As Boolean, ForcedSynchroToPM As Boolean, Optional DoNoFireUserEvents As Boolean = False, Optional ByRef ErrorGlobalVars As List(Of String) = Nothing) As Integer Implements QDAPI.IMacrosFrmEstimate.ComputeAll
 
         Try
             clGuiWrapper.MainWaitingBar.StartProcess(My.Resources.Resources.ComputeAll, 100, True, False)
@@ -292,7 +292,7 @@ Partial Public Class frmEstimate
     Friend Sub ComputeAll_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         ComputeAll()
     End Sub
-    Sub ComputeAll() Implements IEstimateOptions.ComputeAll
+    Sub ComputeAll()
         ComputeAll(Forced:=False, ForcedSynchroToPM:=False)
         Dim WhatAmI = WhereAmI(False, False)
         ' Reports are refilled after a full compute for the same reason as in ComputeCostsFromWEB.
@@ -313,7 +313,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Public Sub SetResetOption(ByVal SetAsOption As Boolean) Implements IEstimateOptions.SetResetOption
+    Public Sub SetResetOption(ByVal SetAsOption As Boolean)
         clBoq.SetResetOption(SetAsOption)
     End Sub
 
@@ -327,7 +327,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Public Sub SetUnitTotal(ByVal ByTotal As Boolean) Implements IEstimateOptions.SetUnitTotal
+    Public Sub SetUnitTotal(ByVal ByTotal As Boolean)
         clBoq.SetUnitTotal(ByTotal)
         ' Unlike SetResetOption and SetResetForced, this change is repainted at once.
         RepaintCurrentView(False, True, True)
@@ -343,7 +343,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Public Sub SetResetForced(ByVal Forced As Boolean) Implements IEstimateOptions.SetResetForced
+    Public Sub SetResetForced(ByVal Forced As Boolean)
         clBoq.SetResetForced(Forced)
     End Sub
 
@@ -351,7 +351,7 @@ Partial Public Class frmEstimate
         RemoveForcedPricesInWBS()
     End Sub
 
-    Public Sub RemoveForcedPricesInWBS() Implements IEstimateOptions.RemoveForcedPricesInWBS
+    Public Sub RemoveForcedPricesInWBS()
         Try
             ' The forced rows are read before RemoveForcedInBoq. This is the only list of rows
             ' that must be rewritten afterwards. When there are none, nothing is changed and no
@@ -396,7 +396,7 @@ Partial Public Class frmEstimate
         RemoveForcedPricesInMinutes()
     End Sub
 
-    Public Sub RemoveForcedPricesInMinutes() Implements IEstimateOptions.RemoveForcedPricesInMinutes
+    Public Sub RemoveForcedPricesInMinutes()
         Try
             ' False only triggers a warning. The repaint and recompute below still run.
             If MatchingEstimate.RemoveForcedInDetails() = False Then
@@ -413,7 +413,7 @@ Partial Public Class frmEstimate
     Private Sub RemoveAllOptions_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         RemoveAllOptions()
     End Sub
-    Public Sub RemoveAllOptions() Implements IEstimateOptions.RemoveAllOptions
+    Public Sub RemoveAllOptions()
         Try
             If MsgBox(String.Format(My.Resources.Resources.AllOptionalTasksWillBecomeNotOptional, vbCrLf), MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Resources.Resources.General_Confirmation, MsgBoxResult.Yes) = MsgBoxResult.No Then
                 Exit Sub
@@ -530,7 +530,7 @@ Partial Public Class frmEstimate
         ForceAllSellingPricesWBS()
     End Sub
 
-    Public Sub ForceAllSellingPricesWBS() Implements IEstimateOptions.ForceAllSellingPricesWBS
+    Public Sub ForceAllSellingPricesWBS()
         Try
             If ForceAllSellingPrices(Estimate.ForceWhat.toparentlevel) Then
                 ' WBS and incidence forcing clear ExtractMinutesIfNotComputedRequired and reindex.
@@ -548,7 +548,7 @@ Partial Public Class frmEstimate
         ForceAllSellingPricesIncidence()
     End Sub
 
-    Public Sub ForceAllSellingPricesIncidence() Implements IEstimateOptions.ForceAllSellingPricesIncidence
+    Public Sub ForceAllSellingPricesIncidence()
         Try
             If ForceAllSellingPrices(Estimate.ForceWhat.toincidence) Then
                 MatchingEstimate.CalculationFlags.SetFlag(clCalculationFlags.FL.ExtractMinutesIfNotComputedRequired, False, False)
@@ -575,7 +575,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Public Sub ForceAllSellingPricesMinutes(ForceAtGroups As Boolean) Implements IEstimateOptions.ForceAllSellingPricesMinutes
+    Public Sub ForceAllSellingPricesMinutes(ForceAtGroups As Boolean)
         Dim ForceWhat As Estimate.ForceWhat
         ' ForceWhat is never tominutes here, so the choice dialog is skipped, but confirmations
         ' still apply.

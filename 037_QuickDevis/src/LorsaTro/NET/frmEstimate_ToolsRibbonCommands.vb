@@ -5,7 +5,7 @@ Imports MelneRia
 Imports System.IO
 Imports SpreadsheetGear.Shapes
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
 
     Private Sub Breakdown_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
@@ -13,14 +13,14 @@ Partial Public Class frmEstimate
         ' The planner contexts summarise the Gantt task. Every other context summarises the
         ' current selection.
         Select Case WhereAmI(True)
-            Case "P1", "P2", "PRC" : source = LorsaTro.NET.frmSummary.type.GanttTask
-            Case Else : source = LorsaTro.NET.frmSummary.type.Selection
+            Case "P1", "P2", "PRC" : source = Quick_Devis.NET.frmSummary.type.GanttTask
+            Case Else : source = Quick_Devis.NET.frmSummary.type.Selection
         End Select
 
         ' Only one summary window exists. Later calls retarget it through Adapt instead of opening
         ' another.
         If frmSum Is Nothing Then
-            frmSum = New LorsaTro.NET.frmSummary(Me, source)
+            frmSum = New Quick_Devis.NET.frmSummary(Me, source)
             frmSum.Show(Me)
         Else
             frmSum.Adapt(source)
@@ -30,10 +30,10 @@ Partial Public Class frmEstimate
 
     Private Sub BreakdownEntireEstimate_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         If frmSum Is Nothing Then
-            frmSum = New LorsaTro.NET.frmSummary(Me, LorsaTro.NET.frmSummary.type.EntireEstimate)
+            frmSum = New Quick_Devis.NET.frmSummary(Me, Quick_Devis.NET.frmSummary.type.EntireEstimate)
             frmSum.Show(Me)
         Else
-            frmSum.Adapt(LorsaTro.NET.frmSummary.type.EntireEstimate)
+            frmSum.Adapt(Quick_Devis.NET.frmSummary.type.EntireEstimate)
         End If
     End Sub
 
@@ -47,8 +47,8 @@ Partial Public Class frmEstimate
             Select Case WhereAmI(True)
                 ' In "C1" the BoQ is saved as a file rather than exported. Contexts not listed do
                 ' nothing.
-                Case "A", "B", "M", "N", "P2", "C2", "R" : ExportToExcel()
-                Case "O" : clOverhead.ExportToExcel()
+                Case "A", "B", "M", "N", "P2", "C2", "R" : ExportToExcel(False)
+                Case "O" : clOverhead.ExportToExcel(False)
                 Case "C1" : clWBS.SaveBoqAs()
                 Case Else
             End Select
@@ -61,7 +61,7 @@ Partial Public Class frmEstimate
         Try
             Select Case WhereAmI(True)
                 ' Report contents only, without formulas.
-                Case "R" : ExportToExcel(goformulas:=False, reportonly:=True)
+                Case "R" : ExportToExcel(False)
                 Case Else
             End Select
         Catch ex As Exception
@@ -81,9 +81,9 @@ Partial Public Class frmEstimate
     Friend Sub ExportToExcelComplete_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Try
             Select Case WhereAmI(True)
-                Case "A", "B", "M", "N", "P2", "C2", "R" : ExportToExcel(goformulas:=True)
-                Case "O" : clOverhead.ExportToExcel(goformulas:=True)
-                Case "C1" : clWBS.SaveBoqAs()
+                Case "A", "B", "M", "N", "P2", "C2", "R" : ExportToExcel(True)
+                Case "O" : clOverhead.ExportToExcel(True)
+                Case "C1" : clWBS.SaveBoqAs(True)
                 ' Only the complete export covers the planner contexts.
                 Case "P1", "PRC", "PR", "PSK" : clPlanner.ExportToExcel()
                 Case Else
@@ -97,8 +97,8 @@ Partial Public Class frmEstimate
         Try
             Select Case WhereAmI(True)
                 Case "A", "B", "M", "N", "P2", "C2", "R" : ExportToExcel(True)
-                Case "O" : clOverhead.ExportToExcel(goformulas:=True)
-                Case "C1" : clWBS.SaveBoqAs()
+                Case "O" : clOverhead.ExportToExcel(True)
+                Case "C1" : clWBS.SaveBoqAs(True)
                 Case Else
             End Select
         Catch ex As Exception
@@ -238,7 +238,7 @@ Partial Public Class frmEstimate
     Private Sub ReImportFromWord_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Try
             ' A and B read two items from e.Argument, while M reads three.
-            Select Case WhereAmI(text:=False)
+            Select Case WhereAmI(False)
                 Case "A", "B" : clBoq.ReImportDocument(e.Argument(0), e.Argument(1))
                 Case "M" : clMinutes.ReImportDocument(e.Argument(0), e.Argument(1), e.Argument(2))
                 Case Else

@@ -2,7 +2,7 @@ Imports System.IO
 Imports PdfLibrary
 Imports Ixdaza.Macro
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmExcelMacrosSettings
     Inherits System.Windows.Forms.Form
 
@@ -42,7 +42,7 @@ Partial Public Class frmExcelMacrosSettings
         If RadioButtonRawBOQ.Checked Then : MacroSettings.BOQSettings.SortOfBOQ = clRunExcelMacros.WhatInBOQ.RawData
         Else : MacroSettings.BOQSettings.SortOfBOQ = clRunExcelMacros.WhatInBOQ.FinalDocument
         End If
-        MacroSettings.BOQSettings.ExportBOQ = SyveVik.Checked
+        MacroSettings.BOQSettings.ExportBOQ = CheckBoxExportBOQ.Checked
 
         MacroSettings.MinuteSettings.ExportWhere = TextBoxExportFileMinutes.Text.Trim
         ' Any state other than "all columns" saves VisibleColumns, the same mapping that
@@ -331,8 +331,8 @@ Partial Public Class frmExcelMacrosSettings
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     '   Enable/Disable the BOQ settings and the test button
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
-    Private Sub CheckBoxExportBOQ_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SyveVik.CheckedChanged
-        If SyveVik.Checked Then
+    Private Sub CheckBoxExportBOQ_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBoxExportBOQ.CheckedChanged
+        If CheckBoxExportBOQ.Checked Then
             PanelBOQWhere.Enabled = True
             If TextBoxBOQExportTo.Text.Trim <> "" Then
                 ButtonTestBOQ.Enabled = True

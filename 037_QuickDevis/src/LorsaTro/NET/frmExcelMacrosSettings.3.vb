@@ -5,7 +5,7 @@ Imports SpreadsheetGear.Advanced.Cells
 Imports LorsaTro.Common
 Imports System.Data.SQLite
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmExcelMacrosSettings
     Inherits System.Windows.Forms.Form
 
@@ -254,7 +254,6 @@ Partial Public Class frmExcelMacrosSettings
 #Region "Variables"
     Dim MacroSettings As clRunExcelMacros.MacroSettings = New clRunExcelMacros.MacroSettings
     Dim _FrmEstimate As frmEstimate
-    Dim _Estimate As clEstimate
     ''' <summary>
     ''' This default matches the value GetTextFromTaskID treats as the full estimate.
     ''' </summary>
@@ -463,7 +462,7 @@ Partial Public Class frmExcelMacrosSettings
                 ' If the content cannot be deserialized, MacroSettings keeps its current instance,
                 ' and no message is shown.
                 Try
-                    Me.MacroSettings = CType(xmlserializer.Deserialize(xmlreader), LorsaTro.NET.clRunExcelMacros.MacroSettings)
+                    Me.MacroSettings = CType(xmlserializer.Deserialize(xmlreader), Quick_Devis.NET.clRunExcelMacros.MacroSettings)
                 Catch
                 End Try
                 xmlreader.Close()

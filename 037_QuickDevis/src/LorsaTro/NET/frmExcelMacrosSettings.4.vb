@@ -1,8 +1,7 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmExcelMacrosSettings
     Inherits System.Windows.Forms.Form
 
-    Dim TextClicked As TextBox
 
     Private Sub FileList()
 

@@ -10,39 +10,10 @@ Imports PrintProperties.clsPrintTemplate
 Imports PrintProperties.clsReportTemplate
 Imports PrintProperties.clsSheetLayOut
 Imports PrintProperties.clsReportSheetLayOut
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmExcelMacrosSettings
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents CheckedListBoxOverheadSheets As System.Windows.Forms.CheckedListBox
-    Friend WithEvents ButtonTestReport As Elegant.Ui.Button
-    Friend WithEvents PanelGlobalVariables As System.Windows.Forms.Panel
-    Friend WithEvents ButtonTestGlobalVariables As Elegant.Ui.Button
-    Friend WithEvents ButtonBrowseGlobalVariables As Elegant.Ui.Button
-    Friend WithEvents TextBoxExportToGlobalVariables As System.Windows.Forms.TextBox
-    Friend WithEvents Label22 As System.Windows.Forms.Label
-    Friend WithEvents CheckBoxExportGlobalVariables As System.Windows.Forms.CheckBox
-    Friend WithEvents Label23 As System.Windows.Forms.Label
-    Friend WithEvents ListBoxReports As System.Windows.Forms.ListBox
-    Friend WithEvents ExportThisReport As System.Windows.Forms.CheckBox
-    Friend WithEvents Panel5 As System.Windows.Forms.Panel
-    Friend WithEvents RadioButtonFinalBOQ As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButtonRawBOQ As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButtonShowProcessAtEnding As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButtonDisplayProcessAtStartup As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButtonHideProcess As System.Windows.Forms.RadioButton
-    Friend WithEvents Label24 As System.Windows.Forms.Label
-    Friend WithEvents ComboBoxNomenclaturesMode As System.Windows.Forms.ComboBox
-    Friend WithEvents RadioButtonReportWithFmla As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButtonReportWithoutFmla As System.Windows.Forms.RadioButton
-    Private WithEvents ShapeContainer1 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
-    Private WithEvents LineShape1 As Microsoft.VisualBasic.PowerPacks.LineShape
-    Private WithEvents LineShape2 As Microsoft.VisualBasic.PowerPacks.LineShape
-    Private WithEvents ShapeContainer2 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
-    Friend WithEvents BtnCancel As System.Windows.Forms.Button
-    Friend WithEvents lblText As Label
-    Friend WithEvents btnInfo As Elegant.Ui.Button
-    Friend WithEvents ListFile As Elegant.Ui.ListBox
 
     ''' <summary>
     ''' Restores the dialog from the saved macro settings at _FullPath. When no file is found, the
@@ -104,7 +75,7 @@ Partial Public Class frmExcelMacrosSettings
                 Case Else
                     RadioButtonFinalBOQ.Checked = True
             End Select
-            SyveVik.Checked = MacroSettings.BOQSettings.ExportBOQ
+            CheckBoxExportBOQ.Checked = MacroSettings.BOQSettings.ExportBOQ
             TextBoxExportFileMinutes.Text = MacroSettings.MinuteSettings.ExportWhere
             ' Anything other than AllColumns selects visible columns only.
             Select Case MacroSettings.MinuteSettings.ExportWhat

@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Controls live in the designer part; Close returns Cancel, Import sets no DialogResult.
 ''' </summary>

@@ -1,7 +1,7 @@
 Imports QDAPI.CommonFunctions
 Imports LorsaTro.Common
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Lists the files attached to the current estimate. Column 0 holds the file name, column 1 the
 ''' storage key without its "FILES" prefix, and column 2 the checksum.

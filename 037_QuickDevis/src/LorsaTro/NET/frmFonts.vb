@@ -5,14 +5,14 @@ Imports MelneRia
 Imports MelneRia.clHelp
 Imports QDVCommon = Qdv.Common
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmFonts
     Inherits Form
     ''' <summary>
     ''' Replaced by FillFontImage when the stored fonts blob is not empty. Rows 1 to 14 of the
     ''' preview are written back through InitWorkbook, indexed by sheet row.
     ''' </summary>
-    Friend FontImage As BoQTaskImage
+    Friend FontImage As New BoQTaskImage
     Friend MinutesMode As Boolean
     ''' <summary>
     ''' Set while the toolbar is being synced from the sheet, so the change handlers skip writing

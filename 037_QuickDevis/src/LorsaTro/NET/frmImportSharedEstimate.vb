@@ -6,7 +6,7 @@ Imports LorsaTro.Common
 Imports System.Data.SQLite
 Imports QDAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmImportSharedEstimate
     Dim currentEstimate As Estimate
     Dim UserList As New Dictionary(Of String, String)

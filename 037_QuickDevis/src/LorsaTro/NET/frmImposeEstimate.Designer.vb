@@ -1,6 +1,6 @@
 Imports Microsoft.VisualBasic.PowerPacks
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmImposeEstimate
     Inherits System.Windows.Forms.Form

@@ -1,6 +1,6 @@
 Imports QDAPI
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmImposeEstimate
 	Public SelectedColdefs As List(Of ColumnDefiner) = New List(Of ColumnDefiner)
 

@@ -2,7 +2,7 @@ Imports LorsaTro.Common
 Imports MelneRia
 Imports Ixdaza.Macro
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Lists the spreadsheet macros of the estimate and of the user's profile. Each row has three
 ''' columns: name, path (or the XLMACRO key for macros stored in the estimate) and root path.

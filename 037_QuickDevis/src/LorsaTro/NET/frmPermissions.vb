@@ -10,7 +10,7 @@ Imports MelneRia
 Imports SpreadsheetGear
 
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 
 ''' <summary>

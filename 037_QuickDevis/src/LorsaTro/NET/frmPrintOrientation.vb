@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Dialog that passes the portrait or landscape choice to the active estimate view.
 ''' </summary>

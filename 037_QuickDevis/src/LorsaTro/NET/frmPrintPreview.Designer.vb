@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmPrintPreview
     Inherits System.Windows.Forms.Form
@@ -24,7 +24,7 @@ Partial Class frmPrintPreview
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmPrintPreview))
-        Me.CtrlPrintPreview1 = New LorsaTro.NET.ctrlPrintPreview()
+        Me.CtrlPrintPreview1 = New Quick_Devis.NET.ctrlPrintPreview()
         Me.SuspendLayout()
         '
         'CtrlPrintPreview1

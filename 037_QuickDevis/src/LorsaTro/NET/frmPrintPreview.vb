@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Window that shows a preview of the report given to its constructor.
 ''' </summary>

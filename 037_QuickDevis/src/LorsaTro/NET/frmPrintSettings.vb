@@ -1,5 +1,5 @@
 Imports System.Drawing.Printing
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmPrintSettings
 
     Sub New(ByVal frmestimate As frmEstimate, ByVal CurrentPage As Integer, ByVal SelectCurrentPage As Boolean, ByVal AllowPages As Boolean)

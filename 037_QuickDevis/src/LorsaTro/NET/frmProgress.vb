@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Layout only; code in this assembly sets the Friend labels and ProgressBar directly.
 ''' </summary>

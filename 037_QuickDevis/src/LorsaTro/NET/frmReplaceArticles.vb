@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmReplaceArticles
 
     Public Enum FormMode

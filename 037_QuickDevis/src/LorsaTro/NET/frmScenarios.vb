@@ -1,6 +1,6 @@
 Imports SpreadsheetGear.Windows.Forms
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmScenarios
     'Constantes liés à la view
     Dim formloaded As Boolean = False

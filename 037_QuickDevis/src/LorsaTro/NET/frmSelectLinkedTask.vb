@@ -1,5 +1,5 @@
 Imports System.Data.SQLite
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmSelectLinkedTask
 
     Dim TaskIndex As String = ""

@@ -1,6 +1,6 @@
 Imports System.IO
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Settings dialog for one partner program. The settings file name is the program key in lower
 ''' case, e.g. "autocad.inf".

@@ -1,7 +1,7 @@
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Windows.Forms
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmShowAllVersions
 
     Private clMinutes As clMinutes

@@ -1,7 +1,7 @@
 Imports System.Data.SQLite
 Imports SpreadsheetGear
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 
 Partial Public Class frmSummary
     Inherits System.Windows.Forms.Form
@@ -23,21 +23,7 @@ Partial Public Class frmSummary
         TotalQuantity
     End Enum
 
-    Friend WithEvents WorkbookView1 As SpreadsheetGear.Windows.Forms.WorkbookView
-    Friend WithEvents btnWhite As Elegant.Ui.ToggleButton
-    Friend WithEvents btnBlue As Elegant.Ui.ToggleButton
-    Friend WithEvents btnRed As Elegant.Ui.ToggleButton
-    Friend WithEvents btnPurple As Elegant.Ui.ToggleButton
-    Friend WithEvents btnPink As Elegant.Ui.ToggleButton
-    Friend WithEvents btnOrange As Elegant.Ui.ToggleButton
-    Friend WithEvents btnYellow As Elegant.Ui.ToggleButton
-    Friend WithEvents btnGreen As Elegant.Ui.ToggleButton
-    Friend WithEvents cmbusers As Elegant.Ui.ComboBox
 
-    Dim estimate As QDAPI.Estimate
-    Dim ColorButton As Elegant.Ui.ToggleButton
-    Dim StoredType As type
-    Private Initialized As Boolean
 
     Private Sub btnClose1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose1.Click
         Me.Close()

@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Imports System.Data.SQLite
 Imports Ixdaza.CommonApi
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmSummary
     Inherits System.Windows.Forms.Form
 

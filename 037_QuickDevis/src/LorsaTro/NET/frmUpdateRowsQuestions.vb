@@ -1,6 +1,6 @@
 Imports QDAPI.Estimate
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Public Class frmUpdateRowsQuestions
 
 
@@ -91,7 +91,7 @@ Public Class frmUpdateRowsQuestions
 
     End Sub
 
-    Public Sub New(ArticleResult As RecordArticleReturn, CurrentRow As Integer, LastRow As Boolean, Optional forUpdate As Boolean = False)
+    Public Sub New(ArticleResult As QDAPI.Estimate.RecordArticleCheckResult, CurrentRow As Integer, LastRow As Boolean, Optional forUpdate As Boolean = False)
 
         ' Cet appel est requis par le concepteur.
         InitializeComponent()

@@ -1,8 +1,11 @@
 Imports Elegant.Ui
 
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
+
+    Private ExecuteHandlers As Dictionary(Of Command, CommandExecutedEventHandler)
+    Private DataChangedHandlers As Dictionary(Of Command, CommandDataEventHandler)
 
     ''' <summary>
     ''' Builds the two lookup tables that link each ribbon command to the routine behind it.

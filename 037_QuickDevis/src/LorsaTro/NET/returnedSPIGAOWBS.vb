@@ -1,4 +1,4 @@
-Namespace LorsaTro.NET
+Namespace Quick_Devis.NET
 ''' <summary>
 ''' Marked Serializable so that instances can be serialized and marshalled by value.
 ''' </summary>

@@ -1166,10 +1166,9 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property Redo() As System.Drawing.Bitmap
+        Friend ReadOnly Property Redo() As String
             Get
-                Dim obj As Object = ResourceManager.GetObject("Redo", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return ResourceManager.GetString("Redo", resourceCulture)
             End Get
         End Property
         

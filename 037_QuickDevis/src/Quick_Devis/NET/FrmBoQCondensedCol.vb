@@ -1,6 +1,5 @@
 Imports System.Windows.Forms
 Imports SpreadsheetGear
-Imports QDAPI = LorsaTro.API
 
 Namespace Quick_Devis.NET
 Partial Public Class frmBoQCondensedCol

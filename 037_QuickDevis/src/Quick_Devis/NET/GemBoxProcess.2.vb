@@ -18,7 +18,7 @@ Partial Friend Class GemBoxProcess
     ''' <returns>Error message is any or empty string</returns>
     Friend Function CreateGemBoxDocument(Myapi As QDAPI.Common, SourceFile As String, TargetFileNoSuffix As String,
                                          ByRef TargetFileIsAvailaible As Boolean, ByRef RenderThroughWordAnyway As Boolean,
-                                         ByRef ExcecuteMacro As String,
+                                         Optional ByRef ExcecuteMacro As String = "",
                                          Optional ForcedOutputFormat As OutputFormat = OutputFormat.None) As String
 
         Dim ErrMessage As String

@@ -2,7 +2,6 @@
 
 Imports Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.ControlChars
-Imports QDAPI = LorsaTroAPI
 Imports QDVCALCAPI = AlroNia
 
 Imports System.Drawing.Printing
@@ -11,7 +10,6 @@ Imports GemBox.Document.Tables
 
 Imports Ixdaza.CommonApi
 Imports Ixdaza.UserApi
-Imports QdvUserApi = Ixdaza.UserApi
 Imports LorsaTro.Data
 Imports MelneRia
 Imports LorsaTro.ManagementBridge

@@ -12,7 +12,6 @@ Partial Class GemBoxProcess
         Private ReadOnly document As DocumentModel
         Private toc As TableOfEntries
 
-        Private ReadOnly headings As List(Of Heading)
 
         ''' <summary>
         ''' Builds one linked entry per heading, in list order. A heading whose Text is null or
@@ -185,6 +184,7 @@ Partial Class GemBoxProcess
         No = 0
         Ascending = 1
         Descending = 2
+        None = No
     End Enum
 
 

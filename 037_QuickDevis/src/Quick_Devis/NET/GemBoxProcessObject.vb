@@ -99,7 +99,7 @@ Partial Friend Class GemBoxProcess
                 Dim DescriptionPara As Paragraph = ClGemBoxInAPI.PlaceTextInCell(RowToClone.Cells(j), Format(TotalsOfEachColumns(j), "0.00"), document)
                 For Each aChildElement As Run In DescriptionPara.GetChildElements(True, ElementType.Run)
                     aChildElement.CharacterFormat.Bold = True
-                    aChildElement.CharacterFormat.FontColor = Color.Black
+                    aChildElement.CharacterFormat.FontColor = GemBox.Document.Color.Black
                     aChildElement.CharacterFormat.UnderlineStyle = UnderlineType.None
                 Next
                 ' The new paragraph goes first and the rest are removed, so each cell is left with
@@ -115,7 +115,7 @@ Partial Friend Class GemBoxProcess
                     Dim DescriptionPara As Paragraph = ClGemBoxInAPI.PlaceTextInCell(RowToClone.Cells(j), StrToEachCell + " " + Trim(StringToSortWith), document)
                     For Each aChildElement As Run In DescriptionPara.GetChildElements(True, ElementType.Run)
                         aChildElement.CharacterFormat.Bold = True
-                        aChildElement.CharacterFormat.FontColor = Color.Black
+                        aChildElement.CharacterFormat.FontColor = GemBox.Document.Color.Black
                         aChildElement.CharacterFormat.UnderlineStyle = UnderlineType.None
                     Next
                     DescriptionPara.ParagraphFormat.Alignment = HorizontalAlignment.Right
@@ -193,7 +193,7 @@ Partial Friend Class GemBoxProcess
                             Next
                             ' The matched earlier row is only marked by this first-cell color. No
                             ' row is removed here.
-                            TableToCheck.Rows(l).Cells(0).CellFormat.BackgroundColor = New Color(10, 20, 30)
+                            TableToCheck.Rows(l).Cells(0).CellFormat.BackgroundColor = New GemBox.Document.Color(10, 20, 30)
                         End If
                     Next
                 Next

@@ -1,4 +1,3 @@
-Imports QDAPI = Ixdaza.CommonApi
 Imports SpreadsheetGear
 Imports Elegant.Ui
 Imports System.Data.OleDb

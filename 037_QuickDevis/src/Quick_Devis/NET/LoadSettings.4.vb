@@ -131,7 +131,7 @@ Partial Public Class LoadSettings
             ' profile. Otherwise, only a transparent source asks for a user profile. Failures here
             ' leave before the attach, so no detach is needed.
             If Not _fromNonTransparentChild Then 'need to check for transparencies
-                If WBSColumnLayout.Checked OrElse MinutesColumnLayout.Checked OrElse AlroNia.Checked OrElse EntireOverheadWorkbook.Checked _
+                If WBSColumnLayout.Checked OrElse MinutesColumnLayout.Checked OrElse NomenclaturesColumnLayout.Checked OrElse EntireOverheadWorkbook.Checked _
                         OrElse PermissionsAdmin.Checked OrElse PermissionsOtherUsers.Checked Then
                     ' need to check transparency
                     If frmestimate.EstimateHandler.EnterAdminProfileID(SourceEstimate) = False Then 'can be in non transparent mode
@@ -519,7 +519,7 @@ Partial Public Class LoadSettings
                     estimate.MustRecalcDetailRows = True
                     estimate.MustRecalcDetailRowsSelling = True
                 End If
-                If AlroNia.Checked Then
+                If NomenclaturesColumnLayout.Checked Then
                     'should not happen, only in version 1
                 End If
                 If NomenclaturesBottomPanel.Checked Then

@@ -15,7 +15,6 @@ Imports System.Threading
 
 Imports System.Data.SQLite
 
-Imports QDAPI = LorsaTro.API
 Imports System.Windows.Forms
 Imports System.Collections.Concurrent
 

@@ -12,7 +12,6 @@ Imports GemBox.Spreadsheet
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Word
 Imports Ixdaza.UserApi
-Imports QDAPI = Ixdaza.CommonApi
 Imports LorsaTro.ManagementBridge
 Imports LorsaTro.WorkbookView
 Imports LorsaTroAPI

@@ -175,7 +175,7 @@ Partial Public Class clBoq
 
     End Function
 
-    Private Sub GetInfoOfDetailedRow(RowInDetailed As Integer, ByRef taskindex As String, ByRef firstrow As Integer, ByRef lastrow As Integer)
+    Private Sub GetInfoOfDetailedRow(RowInDetailed As Integer, ByRef taskindex As String, Optional ByRef firstrow As Integer = 0, Optional ByRef lastrow As Integer = 0)
         Dim ri As RowInfo = GetRowsInfo()
         Dim row As Integer
         ' Walks up to the task key row. If none is found down to FirstRowInExpanded, taskindex and

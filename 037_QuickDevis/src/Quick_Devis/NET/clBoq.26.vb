@@ -2,7 +2,6 @@ Imports System.Data.SQLite
 Imports LorsaTro.Common
 Imports LorsaTro.Data
 Imports MelneRia
-Imports QDAPI = Ixdaza.CommonApi
 Imports SpreadsheetGear
 
 Namespace Quick_Devis.NET
@@ -206,7 +205,7 @@ Namespace Quick_Devis.NET
                             Else
                                 For scrnCols As Integer = 26 To MaxCol
                                     If Not ExpandedWorksheet.Cells(0, scrnCols).EntireColumn.Hidden Then
-                                        Dim ColDef As String = estimate.GetColumndefiner(ExpandedWorksheet, scrnCols)
+                                        Dim ColDef As String = estimate.GetColumndefiner(ExpandedWorksheet, {scrnCols})
                                         cmd.CommandText = "Select WBSValue From VersionWBSInfo " _
                                                         & "Where ProgressStatement = @ProgressLevel AND " _
                                                         & "Guid = @Guid AND ColumnDefiner = @ColDef"
@@ -293,14 +292,6 @@ Namespace Quick_Devis.NET
             Public ColInExpanded As Integer
         End Structure
 
-        Private Enum ValidRangeType
-            All
-            AllExceptFreeArea
-            NormalRowsAndTotals
-            NormalRowsAndSubTotals
-            FreeArea
-            ForMoveColumns
-        End Enum
 
         Private Enum ClassState
             Idle
@@ -315,6 +306,8 @@ Namespace Quick_Devis.NET
             CellInBoQ = 1
             CellInSpacingRow = 2
             MultipleCells = 3
+            SingleCell = 4
+            UnprotectedCellsOnly = 5
             Columns = 6
             Sheet = 7
         End Enum
@@ -378,6 +371,7 @@ Namespace Quick_Devis.NET
             Description
             Basic
             Totals
+            Levels
         End Enum
 
     End Class

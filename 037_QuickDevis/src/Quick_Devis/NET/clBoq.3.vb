@@ -74,7 +74,7 @@ Partial Public Class clBoq
                             ' when AllInParentEnabled is set. Earlier rows are passed over because
                             ' TaskName stays empty.
                             If TaskName = "" AndAlso DetailedValues(i, 0) IsNot Nothing AndAlso Not ExpandedWorksheet.Cells(i, ColumnDesc).Locked Then
-                                Select Case GetContext2(ExpandedWorksheet.Cells(i, ColumnDesc), ApplyFormatting:=False)
+                                Select Case GetContext2(ExpandedWorksheet.Cells(i, ColumnDesc))
                                     Case QDAPI.Common.Context.FreeRecap, QDAPI.Common.Context.SystemRecap
                                         TaskName = DetailedValues(i, 0).Text
                                         FirstRowExp = i
@@ -134,7 +134,7 @@ Partial Public Class clBoq
                 End With
 
             Case Else
-                Select Case GetContext2(ApplyFormatting:=False)
+                Select Case GetContext2()
                     Case QDAPI.Common.Context.CondensedBoundingBox
                         'only condensed
                         FontNameChangedUser(Fontname, True)
@@ -209,7 +209,7 @@ Partial Public Class clBoq
                         ' on selected rows.
                         For i = FirstRowExp To LastRowExp
                             If TaskName = "" AndAlso DetailedValues(i, 0) IsNot Nothing AndAlso Not ExpandedWorksheet.Cells(i, ColumnDesc).Locked Then
-                                Select Case GetContext2(ExpandedWorksheet.Cells(i, ColumnDesc), ApplyFormatting:=False)
+                                Select Case GetContext2(ExpandedWorksheet.Cells(i, ColumnDesc))
                                     Case QDAPI.Common.Context.FreeRecap, QDAPI.Common.Context.SystemRecap
                                         TaskName = DetailedValues(i, 0).Text
                                         FirstRowExp = i
@@ -253,7 +253,7 @@ Partial Public Class clBoq
 
                 End With
             Case Else
-                Select Case GetContext2(ApplyFormatting:=False)
+                Select Case GetContext2()
                     Case QDAPI.Common.Context.CondensedBoundingBox
                         'only condensed
                         FontSizeChangedUser(Fontsize, True)
@@ -334,7 +334,7 @@ Partial Public Class clBoq
                         ' only on selected rows.
                         For i = FirstRowExp To LastRowExp
                             If TaskName = "" AndAlso DetailedValues(i, 0) IsNot Nothing AndAlso Not ExpandedWorksheet.Cells(i, ColumnDesc).Locked Then
-                                Select Case GetContext2(ExpandedWorksheet.Cells(i, ColumnDesc), ApplyFormatting:=False)
+                                Select Case GetContext2(ExpandedWorksheet.Cells(i, ColumnDesc))
                                     Case QDAPI.Common.Context.FreeRecap, QDAPI.Common.Context.SystemRecap
                                         TaskName = DetailedValues(i, 0).Text
                                         FirstRowExp = i
@@ -378,7 +378,7 @@ Partial Public Class clBoq
 
                 End With
             Case Else
-                Select Case GetContext2(ApplyFormatting:=False)
+                Select Case GetContext2()
                     Case QDAPI.Common.Context.CondensedBoundingBox
                         'only condensed
                         ColorChangedUser(color, True)
@@ -527,7 +527,7 @@ Partial Public Class clBoq
                                     ' which may lie above the block. Rows skipped here with
                                     ' Continue For stay unformatted, since i has already moved
                                     ' past them.
-                                    Select Case GetContext2(ExpandedWorksheet.Cells(rowWithValue, ColumnDesc), ApplyFormatting:=False)
+                                    Select Case GetContext2(ExpandedWorksheet.Cells(rowWithValue, ColumnDesc))
                                         Case QDAPI.Common.Context.FreeRecap, QDAPI.Common.Context.SystemRecap
                                         Case QDAPI.Common.Context.FreeNormal, QDAPI.Common.Context.SystemNormal, QDAPI.Common.Context.SumTaskWithUnitPrice, QDAPI.Common.Context.SumTaskWithUnitPriceDisabledTT, QDAPI.Common.Context.SumTaskWithoutUnitPrice
                                             If frmEstimate.AllInParentEnabled Then

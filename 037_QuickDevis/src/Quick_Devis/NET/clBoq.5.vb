@@ -400,7 +400,7 @@ Namespace Quick_Devis.NET
         ''' The parameter shadows the field of the same name, hence Me. Added rows and other rows
         ''' keep separate settings and separate persisted keys.
         ''' </summary>
-        Friend Sub SetFontImage(ByVal FontImage As Ixdaza.CommonApi.BlobManagement.BoQTaskImage, ByVal ForAddedRows As Boolean)
+        Friend Sub SetFontImage(ByVal FontImage As Ixdaza.CommonApi.BlobManagement.BoQTaskImage, Optional ByVal ForAddedRows As Boolean = False)
             Dim Fonts As String = ByteArrayToStr(GetBytesImage(FontImage))
             If ForAddedRows Then
                 Me.FontImageRows = FontImage

@@ -38,7 +38,7 @@ Partial Public Class clBoq
     ''' Ensures there is a condensed column and expanded column for every ref number that has more than one number
     ''' </summary>
     ''' <remarks></remarks>
-    Protected Sub FillColumnTables()
+    Protected Sub FillColumnTables() Implements ISpecialCommands.FillColumnTables
 
         Dim rn As Integer
         Dim UserField As Integer

@@ -168,14 +168,14 @@ Partial Public Class clBoq
         If wbView.ActiveTabIndex = 0 Then
             Dim data As New DataObject
             Dim format As DataFormats.Format
-            format = DataFormats.GetFormat(DragDrop.DragBranches)
+            format = DataFormats.GetFormat(MelneRia.DragDrop.DragBranches)
             data.SetData(format.Name, wbView)
             Return data
         End If
 
         Dim data2 As New DataObject
         Dim format2 As DataFormats.Format
-        format2 = DataFormats.GetFormat(DragDrop.DragWBVCell)
+        format2 = DataFormats.GetFormat(MelneRia.DragDrop.DragWBVCell)
         data2.SetData(format2.Name, wbView)
         Return data2
     End Function
@@ -191,8 +191,8 @@ Partial Public Class clBoq
                                            ByVal selection As SpreadsheetGear.IRange,
                                            ByRef PositionToDrop As MyWorkbookView.DropPosition) As Boolean
 
-        If data.GetDataPresent(DragDrop.DragArticleRefs) OrElse _
-           data.GetDataPresent(DragDrop.DragMinutes) Then
+        If data.GetDataPresent(MelneRia.DragDrop.DragArticleRefs) OrElse _
+           data.GetDataPresent(MelneRia.DragDrop.DragMinutes) Then
             ' PositionToDrop is set before the checks, so it holds a position even when False is
             ' returned.
             PositionToDrop = MyWorkbookView.DropPosition.InCell
@@ -227,14 +227,14 @@ Partial Public Class clBoq
                     End If
             End Select
         Else
-            If data.GetDataPresent(DragDrop.DragBranches) Then
+            If data.GetDataPresent(MelneRia.DragDrop.DragBranches) Then
                 PositionToDrop = MyWorkbookView.DropPosition.BeforeRow
                 ' Branches can only be dropped on tab 0, and never on the first two rows.
                 If wbView.ActiveTabIndex = 0 AndAlso selection.Row > 1 Then
                     Return Me.frmEstimate.clUserProfile.GetTabProfile("A").RowsAllowed
                 End If
             Else
-                If data.GetDataPresent(DragDrop.DragWordFromBuilder) Then
+                If data.GetDataPresent(MelneRia.DragDrop.DragWordFromBuilder) Then
                     PositionToDrop = MyWorkbookView.DropPosition.InCell
                     ' Words from the builder are accepted only on tab 1, again below the first two
                     ' rows.
@@ -244,7 +244,7 @@ Partial Public Class clBoq
                 Else
                     ' Buffer drops check no profile rights, only that the target row has a
                     ' 24-character key text.
-                    If data.GetDataPresent(DragDrop.DragBufferID) Then
+                    If data.GetDataPresent(MelneRia.DragDrop.DragBufferID) Then
                         PositionToDrop = MyWorkbookView.DropPosition.BeforeRow
                         If wbView.ActiveTabIndex = 1 Then
                             If ExpandedWorksheet.Cells(selection.Row, 0).Text.Length = 24 Then

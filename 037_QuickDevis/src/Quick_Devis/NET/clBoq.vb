@@ -110,12 +110,6 @@ Partial Public Class clBoq
     Dim commandLauncher As clCommandLauncherSpecial
 #End Region
 
-    Structure SearchData
-        Dim SearchString As String
-        Dim StartCell As SpreadsheetGear.IRange
-        Dim WhereStartString As String
-        Dim WhatStartString As String
-    End Structure
 
     Dim StoredSearchData As SearchData
 

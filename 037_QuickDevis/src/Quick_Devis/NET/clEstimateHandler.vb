@@ -8,7 +8,7 @@ Imports LorsaTroGroupManager
 Imports System.ComponentModel
 
 Namespace Quick_Devis.NET
-Public Class clEstimateHandler
+Partial Public Class clEstimateHandler
 
 
     Dim MyAPI As QDAPI.Common
@@ -1391,7 +1391,7 @@ Public Class clEstimateHandler
 
             If fullList.Count > 0 Then
                 Try
-                    Dim fastAccess As frmFastAccess = New frmFastAccess(MyAPI, fullList, frmFastAccess.DatabaseType.Both)
+                    Dim fastAccess As frmFastAccess = New frmFastAccess(MyAPI, fullList)
                     ' With exactly one favourite the choice dialog is skipped.
                     If fullList.Count > 1 Then
                         If fastAccess.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
@@ -1407,7 +1407,7 @@ Public Class clEstimateHandler
                             clArticleManagement.OpenNewArticleManager(fastAccess.SelectedDatabaseInfo, MyAPI)
 
                         ElseIf fastAccess.TypeOfSelectedDatabase = QDAPI.Common.DatabaseType.GroupDb Then
-                            clSetManagement.OpenNewGroupManager(fastAccess.SelectedDatabaseInfo, MyAPI)
+                            clSetManagement.OpenNewGroupManager(fastAccess.SelectedDatabaseInfo, MyAPI, True)
                         End If
                     End If
                 Catch ex As Exception
@@ -1457,12 +1457,12 @@ Public Class clEstimateHandler
 
             dialog.TabToShow = Tab
             If (dialog.ShowDialog = System.Windows.Forms.DialogResult.OK) Then
-                If dialog.DatabaseCanBeOpened(dialog.SelectedDatabase) Then
+                If dialog.DatabaseCanBeOpened(dialog.SelectedDatabase, "") Then
                     _waitBar.StartProcess(My.Resources.OpenDatabase, 100, True)
                     If dialog.TypeOfSelectedDatabase = QDAPI.Common.DatabaseType.ArticleDb Then
                         clArticleManagement.OpenNewArticleManager(dialog.SelectedDatabaseInfo, MyAPI)
                     ElseIf dialog.TypeOfSelectedDatabase = QDAPI.Common.DatabaseType.GroupDb Then
-                        clSetManagement.OpenNewGroupManager(dialog.SelectedDatabaseInfo, MyAPI)
+                        clSetManagement.OpenNewGroupManager(dialog.SelectedDatabaseInfo, MyAPI, True)
                     End If
                 End If
             End If
@@ -1517,7 +1517,7 @@ Public Class clEstimateHandler
 
                     If ChildForm IsNot Nothing Then
 
-                        ChildForm.EstimateCalc.ReadProjectData(AlroNia.EstimateCalculation.CodePoint.OpenAQDVEstimate)
+                        ChildForm.EstimateCalc.ReadProjectData(AlroNia.EstimateCalculation.CodePoint.OpenAQDVEstimate, False)
                         ' Loading legends if any
                         ChildForm.MatchingEstimate.ShowHideInUserColumns(ChildForm.MatchingEstimate.GetOverheadWorkbook)
 

@@ -362,7 +362,7 @@ Partial Public Class clMinutes
 
     End Sub
 
-    Private Sub AdaptChangedRow(Taskindex As String, Linenumber As Integer, row As Integer, InsertIfMultipleRows As Boolean)
+    Private Sub AdaptChangedRow(Taskindex As String, Linenumber As Integer, row As Integer, Optional InsertIfMultipleRows As Boolean = False)
         ' sterf ends as the row's offset below the header of the nearest loaded task at or above
         ' it, or 100000 if none; a task at row 20 with 2 header rows and row 25 gives 3.
         Dim sterf As Integer = 100000

@@ -107,7 +107,7 @@ Partial Public Class clMinutes
 
     End Sub
 
-    Friend Sub RemoveRows(TransactionName As String, Cut As Boolean)
+    Friend Sub RemoveRows(TransactionName As String, Optional Cut As Boolean = False)
 
         Dim TabCode As String = ""
         Dim Row1 As Integer

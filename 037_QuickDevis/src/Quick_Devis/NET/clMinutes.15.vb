@@ -29,7 +29,7 @@ Partial Public Class clMinutes
     ''' empties MinutesSearch, so a second call without a new search finds no rows and changes
     ''' nothing.
     ''' </summary>
-    Public Sub ReplaceAll(ByVal oldtext As Object, ByVal newtext As Object) Implements IEditColumns.ReplaceAll
+    Public Sub ReplaceAll(ByVal oldtext As Object, ByVal newtext As Object)
         ' StoredSearchColumn is 0 when no search is stored, so SearchInit runs with
         ' StoredSearchData before its ColumnID is used.
         If StoredSearchColumn = 0 Then

@@ -19,7 +19,7 @@ Partial Public Class clMinutes
     ''' NrLines and Position for the paste or insert. Wrong always wins, and FromBasePartial is
     ''' never downgraded to FromBase.
     ''' </summary>
-    Friend Function CheckSelection(ByRef taskindex As String, ByRef firstline As Integer, ByRef NrLines As Integer, ByVal AllowPasteOnBottom As Boolean, ByRef Position As Integer) As TypeOfSelection
+    Friend Function CheckSelection(ByRef taskindex As String, ByRef firstline As Integer, ByRef NrLines As Integer, Optional ByVal AllowPasteOnBottom As Boolean = False, Optional ByRef Position As Integer = 0) As TypeOfSelection
         Dim Row1 As Integer
         Dim Row2 As Integer
         Dim i As Integer

@@ -36,7 +36,7 @@ Partial Public Class clMinutes
                 frmEstimate.CondensedToolStripMenuItem.Visible = False
             Case Else
                 frmEstimate.WBSToolStripMenuItem.Visible = estimate.WBSFeature
-                frmEstimate.GanttToolStripMenuItem.Visible = estimate.GanttFeature <> clSummary.GanttOptions.None
+                frmEstimate.GanttToolStripMenuItem.Visible = estimate.GanttFeature <> QDAPI.Estimate.EGantt.None
                 frmEstimate.CondensedToolStripMenuItem.Visible = True
         End Select
         ' Document items start hidden and disabled each time. Only the document-field branches

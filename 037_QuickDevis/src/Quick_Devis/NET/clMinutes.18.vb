@@ -200,7 +200,7 @@ Partial Public Class clMinutes
 
             Dim frm As New frmSelectDatabase(estimate.MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Dbase, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
             frm.AdaptToRecordArticlesOrSets()
-            If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 If frm.MyFileName <> "" Then
                     ' The undo transaction opens only after a database file was chosen. Cancelling
                     ' the dialog leaves no transaction behind.
@@ -225,7 +225,7 @@ Partial Public Class clMinutes
         Try
             Dim frm As New frmSelectDatabase(estimate.MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Dbase, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
 
-            If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 Dim frmSelectColumns = New frmImposeEstimate(estimate, frm.SelectedDatabase)
                 If frmSelectColumns.ShowDialog() = DialogResult.OK Then
                     ' The confirmation defaults to OK. The scheme is imposed within its own undo
@@ -272,7 +272,16 @@ Partial Public Class clMinutes
             frmEstimate.UnprotectBOQ()
 
             clUndo.BeginTransaction()
-            DbaseRecordarticles(True, TaskindexMinutes, FirstLine, NrLines, wbView.RangeSelection.Row)
+            ' An update writes back into the database the first selected row comes from.
+            Dim SourceOfRows = estimate.GetRowInfo(TaskindexMinutes, New List(Of String) From {"DatabasePath", "DatabaseSource"})
+            Dim SourcePath As Integer = 0
+            Dim SourceName As String = ""
+            If SourceOfRows IsNot Nothing AndAlso SourceOfRows.ContainsKey(TaskindexMinutes) AndAlso SourceOfRows(TaskindexMinutes).ContainsKey(FirstLine) Then
+                Dim SourceOfRow = SourceOfRows(TaskindexMinutes)(FirstLine)
+                If IsNumeric(SourceOfRow("DatabasePath")) Then SourcePath = CInt(SourceOfRow("DatabasePath"))
+                If SourceOfRow("DatabaseSource") IsNot Nothing AndAlso SourceOfRow("DatabaseSource") IsNot DBNull.Value Then SourceName = CStr(SourceOfRow("DatabaseSource"))
+            End If
+            DbaseRecordarticles(True, TaskindexMinutes, FirstLine, NrLines, wbView.RangeSelection.Row, SourcePath, SourceName)
             clUndo.CommitTransaction()
         Catch ex As Exception
             clUndo.RollBackTransaction()
@@ -345,7 +354,7 @@ Partial Public Class clMinutes
             update.btnWholeEstimate.Checked = Whole
             Dim result As DialogResult = update.ShowDialog()
             update.Dispose()
-            If result = Windows.Forms.DialogResult.OK Then
+            If result = System.Windows.Forms.DialogResult.OK Then
                 RepaintView()
                 frmEstimate.ComputeAllIfNeeded()
             End If

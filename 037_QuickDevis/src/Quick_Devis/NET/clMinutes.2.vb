@@ -143,7 +143,7 @@ Partial Public Class clMinutes
 
 #Region "EVENTS DE ESTIMATE"
 
-    Public Sub QuantityChangedInSet(ByVal taskindex As String, ByVal linenumber As Integer) Implements IEditColumns.QuantityChangedInSet
+    Public Sub QuantityChangedInSet(ByVal taskindex As String, ByVal linenumber As Integer)
         ' Only the instance currently held by frmEstimate.clMinutes reacts; any other instance
         ' still subscribed ignores the event.
         If Me Is frmEstimate.clMinutes Then
@@ -158,7 +158,7 @@ Partial Public Class clMinutes
         End If
     End Sub
 
-    Public Sub RowsDeletedInMinutes(ByVal taskindex As Object, ByVal linenumber As Object, ByVal NrOfRows As Object) Implements IEditColumns.RowsDeletedInMinutes
+    Public Sub RowsDeletedInMinutes(ByVal taskindex As Object, ByVal linenumber As Object, ByVal NrOfRows As Object)
         If Me Is frmEstimate.clMinutes Then
             'à ne prendre en compte que pour les nomenclatures, ET que si la quantité modifiée est entrée directement dans les minutes, et que "appliquer sur toute les lignes des nomenclatures" n'est pas coché
             If taskindex <> "YYYYYYYYYYYYYYYYYYYYYYYY" OrElse Not estimate.EditingOptions.GetFlag(clEditingOptions.FL.forceALL) Then

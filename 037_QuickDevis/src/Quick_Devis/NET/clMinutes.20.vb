@@ -215,7 +215,7 @@ Partial Public Class clMinutes
                                     SpecialFieldsUsed.ContainsKey(ColDefName) AndAlso
                                     SpecialFieldsUsed(ColDefName) <> "" Then Continue For
                                 Select Case colDef.FieldFormat
-                                    Case clVarCols.FieldFormat.Text
+                                    Case Ixdaza.CommonApi.FieldFormat.Text
                                         If OldFields(ColDefName)(0).ToString = colDef.DefaultValueTextField Then Continue For
                                         If OldFields(ColDefName)(0).ToString = "" Then
                                             If colDef.HardColumnName = "MaterialKindID" OrElse
@@ -224,9 +224,9 @@ Partial Public Class clMinutes
                                                 Continue For
                                             End If
                                         End If
-                                    Case clVarCols.FieldFormat.Number, clVarCols.FieldFormat.PercentageBetween0And1
+                                    Case Ixdaza.CommonApi.FieldFormat.Number, Ixdaza.CommonApi.FieldFormat.PercentageBetween0And1
                                         If OldFields(ColDefName)(0) = colDef.DefaultValueNumericField Then Continue For
-                                    Case clVarCols.FieldFormat.Date
+                                    Case Ixdaza.CommonApi.FieldFormat.Date
                                         If CDate(OldFields(ColDefName)(0)).Year <= 1900 Then Continue For
                                 End Select
                             End If
@@ -293,7 +293,7 @@ Partial Public Class clMinutes
         If MinutesImage.Minutes.Count > 0 Then
             Try
                 clUndo.BeginTransaction(My.Resources.Resources.Undo_InsertArticles, GetPositionInfo, True)
-                clUndo.InsertRowsIntoDetail(ParentTaskId, Nr, MinutesImage.Minutes.Count, InsertRowMode.Insert)
+                clUndo.InsertRowsIntoDetail(ParentTaskId, Nr, MinutesImage.Minutes.Count, QDAPI.Estimate.InsertRowMode.Insert)
                 For i As Integer = 0 To MinutesImage.Minutes.Count - 1
                     With MinutesImage.Minutes(i)
                         clUndo.WriteRowInfo(.Fields, ParentTaskId, Nr + i + 1, False, False, False, False)

@@ -24,7 +24,7 @@ Partial Public Class clMinutes
     ''' With DragDrop.DragArticleRefs  the datavalue should contain an ArticleDatabase.ArticlesImage
     ''' With DragDrop.DragMinutes  the datavalue should contain an Estimate.ImportMinutesImage
     ''' </param>
-    Friend Function DragDrop(ByVal sender As MelneRia.MyWorkbookView, ByVal data As System.Windows.Forms.IDataObject, ByVal range As SpreadsheetGear.IRange) As Boolean Implements IEditColumns.DragDrop
+    Friend Function DragDrop(ByVal sender As MelneRia.MyWorkbookView, ByVal data As System.Windows.Forms.IDataObject, ByVal range As SpreadsheetGear.IRange) As Boolean
         Dim i As Integer
 
         If range Is Nothing Then

@@ -22,7 +22,7 @@ Partial Public Class clMinutes
 #End Region
 #Region "InsertArticles"
 
-    Friend Function CopyArticles(ArticlesImage As ArticlesImage, Optional Taskindex As String = "", Optional ByVal linenr As Integer = 0, Optional ByVal Overwrite As Boolean = False) As Boolean
+    Friend Function CopyArticles(ArticlesImage As QDAPI.ArticleDatabase.ArticlesImage, Optional Taskindex As String = "", Optional ByVal linenr As Integer = 0, Optional ByVal Overwrite As Boolean = False) As Boolean
         Dim LastAffectedLine As Integer
         If Taskindex = "" Then
             CheckSelection(Taskindex, linenr, LastAffectedLine)
@@ -82,7 +82,7 @@ Partial Public Class clMinutes
             End If
             ' Passing linenr - 1 puts the first article at linenr, in the place of the deleted
             ' rows.
-            clUndo.InsertArticles(ArticlesImage, Taskindex, linenr - 1, estimate.GetAllArticleFields, , , RowMultiplier, CurrentData)
+            clUndo.InsertArticles(ArticlesImage, Taskindex, linenr - 1, estimate.GetAllArticleFields, "", False, RowMultiplier, CurrentData)
 
             If DatabaseOfData.Count > 0 Then
 
@@ -339,7 +339,7 @@ Partial Public Class clMinutes
                 Dim Diff As Integer
                 ' Diff is the net number of rows the paste added. RowList lists the buffer rows
                 ' that could not be placed.
-                RowList = clUndo.PasteFromBufferToDetail(taskIndex, linenr, BufferId, , , Diff, estimate.DatabaseOfEstimate)
+                RowList = clUndo.PasteFromBufferToDetail(taskIndex, linenr, BufferId, False, False, Diff, estimate.DatabaseOfEstimate)
                 NrOfRowsSpan += Diff
                 AdaptStoredLastLineNr(NrOfRowsSpan)
 
@@ -443,7 +443,7 @@ Partial Public Class clMinutes
 
     End Function
 
-    Friend Sub SetPositionUndo(Pos_Info As PositionInfo)
+    Friend Sub SetPositionUndo(Pos_Info As MelneRia.clUndoBase2.PositionInfo)
         Dim PosInfo As PositionInfoMinutes = CType(Pos_Info, PositionInfoMinutes)
         frmEstimate.TabControl1.SelectedIndex = PosInfo.SelectedTab
         StoredArticleName = PosInfo.StoredArticleName
@@ -454,7 +454,7 @@ Partial Public Class clMinutes
 
     End Sub
 
-    Friend Sub SetPositionRedo(Pos_Info As PositionInfo)
+    Friend Sub SetPositionRedo(Pos_Info As MelneRia.clUndoBase2.PositionInfo)
         Dim PosInfo As PositionInfoMinutes = CType(Pos_Info, PositionInfoMinutes)
 
         frmEstimate.TabControl1.SelectedIndex = PosInfo.SelectedTab
@@ -472,7 +472,7 @@ Partial Public Class clMinutes
 
 
 
-    Friend Sub SetPosition(Pos_Info As PositionInfo)
+    Friend Sub SetPosition(Pos_Info As MelneRia.clUndoBase2.PositionInfo)
         Dim PosInfo As PositionInfoMinutes = CType(Pos_Info, PositionInfoMinutes)
         MinutesGrouped = PosInfo.MinutesAreGrouped
         estimate.SetInformation("MinutesGrouped", CInt(MinutesGrouped))

@@ -24,7 +24,7 @@ Namespace Quick_Devis.NET
         ' ** tasks are loaded entirely in cache
 
 
-        Public Sub EditSelection() Implements MelneRia.IEditColumns.EditSelection
+        Public Sub EditSelection()
             Dim SingleTaskIndex As String = ""
             Dim SingleLineNr As Integer, DragNrOfLines As Integer
 
@@ -94,7 +94,7 @@ Namespace Quick_Devis.NET
                 Dim dlgres As System.Windows.Forms.DialogResult = frmEditSel.ShowDialog()
                 frmEditSel.Dispose()
 
-                If dlgres = Windows.Forms.DialogResult.OK Then
+                If dlgres = System.Windows.Forms.DialogResult.OK Then
                     Try
                         ' read all columns to be written in a dictionary of values
                         SingleTaskIndex = GetParentTaskId(wsheet.WindowInfo.RangeSelection.Row)

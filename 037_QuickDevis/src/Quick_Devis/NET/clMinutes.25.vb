@@ -65,12 +65,17 @@ Partial Public Class clMinutes
         RowInEndOfSheet = 9
         CellInTotal = 10
         CellInEndOfSheet = 11
+        CellInTOPData = 12
     End Enum
     Enum TypeOfSelection
         FromBase
         FromBasePartial
         Wrong
         OK
+        PartialMinutes
+        OnlyMinutes
+        [Partial]
+        All
     End Enum
     Private Enum CheckMode
         Increase

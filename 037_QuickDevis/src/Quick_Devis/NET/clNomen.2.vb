@@ -11,7 +11,7 @@ Imports QDAPI
 Imports LorsaTro.Common.Univ
 Imports System.Windows.Forms
 Imports System.Drawing
-Imports LorsaTro.NET
+Imports Quick_Devis.NET
 Imports LorsaTro.Common.JobTasks
 Imports LorsaTro.Common.Constants
 Imports Microsoft.VisualBasic.FileIO
@@ -19,15 +19,10 @@ Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements MelneRia.IEditColumns
 
-    Private MaxCol As Integer
-
-    Private taskreferences As SortedList(Of Integer, SortedList(Of Integer, QDAPI.Estimate.TaskReference)) 'Row / levl/ Task Reference
 
 
-    Private AlreadySelected As Boolean
 
-    Private ShowOutline As Boolean
-    Private LevelsByRow As Dictionary(Of Integer, GroupByInfo)
+
     Private ParenttaskList As Dictionary(Of String, String)
 
     ''' <summary>
@@ -375,7 +370,6 @@ Partial Public Class clNomen
         End Select
     End Sub
 
-    Private ReturnFields As Dictionary(Of Long, List(Of String))
     ''' <summary>
     ''' Maps each Minutes RowID to the distinct column IDs whose values are returned by
     ''' calculations, for Type 2 usages in the current progress statement. Duplicate column IDs per

@@ -20,7 +20,6 @@ Partial Public Class clNomen
 
     Private VarInfoOnPosition As SortedList(Of Integer, MelneRia.VarInfo)
 
-    Private RePaintNeeded As Boolean
 
     Private GanttTaskIDs As Dictionary(Of String, String)
 

@@ -10,14 +10,6 @@ Namespace Quick_Devis.NET
 Partial Public Class clNomen
     Implements IEditColumns
 
-    Private ViewForColumnDefs As QDAPI.Estimate.View
-    Private FirstVisibleColumn As Integer
-    Private ColumnWidthMode As Boolean
-    Private TechnicalFields() As String
-    Private ColReference As Integer
-    Private ColLineColor As Integer
-    Private ColDesc As Integer
-    Private DescColumnID As String
     Private FormulasAll As Dictionary(Of String, String)
 
 

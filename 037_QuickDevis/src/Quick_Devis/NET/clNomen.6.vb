@@ -11,7 +11,6 @@ Namespace Quick_Devis.NET
         Private CollapsedCols As List(Of WbkViewUtility.CollapsedColInfo)
         Private StoredSearchData As SearchData
         Private LastMajorChange As Date
-        Private Initialized As Boolean
 
         Private Sub ColumnsWidthStore(rangeChanged As IRange, Optional forced As Boolean = False)
             If ColumnWidthMode Or forced Then

@@ -12,7 +12,6 @@ Namespace Quick_Devis.NET
 
 #Region "Variables"
 
-        Private TabID As String
 #End Region
 
 #Region "Ribbon (implementation of IEditColumns)"
@@ -470,14 +469,14 @@ Namespace Quick_Devis.NET
 
         Friend Function OnDropableDestination(data As IDataObject,
                                   selection As SpreadsheetGear.IRange,
-                                  ByRef PositionToDrop As MyWorkbookView.DropPosition) As Boolean _
-                              Implements IEditColumns.OnDropableDestination
+                                  ByRef PositionToDrop As MyWorkbookView.DropPosition) As Boolean
+
             ' Only a single-article drag onto a group row is accepted. Column 1003 holds the row
             ' type compared against RowType.GroupRow.
-            If Not data.GetDataPresent(DragDrop.DragArticleRefs) OrElse selection Is Nothing OrElse Not (wsheet.Cells(selection.Row, 1003).Value = RowType.GroupRow) Then Return False
+            If Not data.GetDataPresent(MelneRia.DragDrop.DragArticleRefs) OrElse selection Is Nothing OrElse Not (wsheet.Cells(selection.Row, 1003).Value = RowType.GroupRow) Then Return False
             ' Rows must be allowed on tab "N", since a drop adds a row.
             If Not frmEstimate.clUserProfile.GetTabProfile("N", False).RowsAllowed Then Return False 'Do not accept new rows if not allowed
-            Dim ArticlesImage As QDAPI.ArticleDatabase.ArticlesImage = CType(data.GetData(DragDrop.DragArticleRefs), QDAPI.ArticleDatabase.ArticlesImage)
+            Dim ArticlesImage As QDAPI.ArticleDatabase.ArticlesImage = CType(data.GetData(MelneRia.DragDrop.DragArticleRefs), QDAPI.ArticleDatabase.ArticlesImage)
             If ArticlesImage.Articles.Count <> 1 Then Return False
             Dim Article As QDAPI.ArticleDatabase.ArticlesImage.ArticlesImg = ArticlesImage.Articles.Item(0)
             ' The extension check ignores case.
@@ -487,14 +486,14 @@ Namespace Quick_Devis.NET
             PositionToDrop = MyWorkbookView.DropPosition.SelectedCell
             Return True
         End Function
-        Friend Function OnDragableObject(SelectedRange As IRange, MouseDown As Boolean) As Boolean _
-                              Implements IEditColumns.OnDragableObject
+        Friend Function OnDragableObject(SelectedRange As IRange, MouseDown As Boolean) As Boolean
+
             ' Nothing in this sheet can start a drag.
             Return False
         End Function
-        Friend Function GetDragObject() As DataObject Implements IEditColumns.GetDragObject
+        Friend Function GetDragObject() As DataObject
             Dim dtObj As New DataObject
-            Dim frmt As System.Windows.Forms.DataFormats.Format = DataFormats.GetFormat(DragDrop.DragNomenclaturesCell)
+            Dim frmt As System.Windows.Forms.DataFormats.Format = DataFormats.GetFormat(MelneRia.DragDrop.DragNomenclaturesCell)
             ' The drag data carries the view object itself under the nomenclatures-cell format,
             ' not cell values.
             dtObj.SetData(frmt.Name, wbView)

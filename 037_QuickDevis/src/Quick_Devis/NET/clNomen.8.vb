@@ -891,7 +891,7 @@ Namespace Quick_Devis.NET
         ''' <summary>
         ''' Does nothing unless the column profile allows formatting.
         ''' </summary>
-        Public Sub FormatCells(category As MelneRia.FormatCells.CategoryFlags) Implements IEditColumns.FormatCells
+        Public Sub FormatCells(category As MelneRia.FormatCells.CategoryFlags)
 
             If GetColumnProfile.Formatting Then
 

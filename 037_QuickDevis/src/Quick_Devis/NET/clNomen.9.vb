@@ -66,6 +66,7 @@ Partial Class clNomen
         Idle = 0
         Busy = 1
         Init = 2
+        Normal = Idle
     End Enum
 
     Private Enum TypeOfRange

@@ -8,8 +8,8 @@ Imports SpreadsheetGear.Windows.Forms
 Imports SpreadsheetGear.Windows
 Imports SpreadsheetGear.Advanced.Cells
 Imports LorsaTro_Curve
-Imports KS.Gantt.KsDateTime
-Imports KS.Gantt
+Imports Ixdaza.Gantt.KsDateTime
+Imports Ixdaza.Gantt
 Imports Ixdaza.CommonApi
 
 Namespace Quick_Devis.NET
@@ -20,18 +20,11 @@ Partial Public Class clNomen
     Dim wsheet As IWorksheet
     Dim Cells As IValues
     Dim wbView As MyWorkbookView
-    Dim ViewType As QDAPI.Estimate.ViewType
     Public VarColsNomen As Dictionary(Of String, ColumnDefiner)
     Dim ReferenceColumnID As String 'Job-index for Quantity, MaterialType for Main materials
     Friend ActualTaskIndex As String
     Dim LastRow As Integer
-    Dim State As ClassState
-    Dim ReinitFlag As Boolean
-    Dim BoQQuantity As Boolean
-    Dim Invalidated As Boolean
     Dim wbViewBottom As MelneRia.MyWorkbookView
-    Dim NeedsRefresh As Boolean
-    Dim UseOverheadOrder As Boolean
     Dim GroupByList As Dictionary(Of String, Integer)
     Dim SumList As Dictionary(Of String, String)
     Dim OverviewList As Dictionary(Of String, Integer)
@@ -39,7 +32,6 @@ Partial Public Class clNomen
     Dim NeededForCalcul As Dictionary(Of String, Integer)
     Dim NeededForCalculAll As Dictionary(Of String, Integer)
     Dim Formulas As Dictionary(Of String, String)
-    Dim NomenclaturesMode As QDAPI.Estimate.NomenModeIds
 
     Friend Sub FillOverviewWithNames()
         Dim SourceNames As INames = wbViewBottom.ActiveWorkbook.Names

@@ -196,7 +196,7 @@ Namespace Quick_Devis.NET
         Friend Sub PasteName()
             Dim PasteNameForm = New frmPasteName(wbView.ActiveCell, GetNames, Me.clGuiConnector.commandLauncher, True)
             Dim Result = PasteNameForm.ShowDialog
-            If Result = Windows.Forms.DialogResult.OK Then
+            If Result = System.Windows.Forms.DialogResult.OK Then
                 Me.OverHeadChanged()
             End If
             PasteNameForm.Dispose()
@@ -227,7 +227,7 @@ Namespace Quick_Devis.NET
             If FormulaNames.Count > 0 Then
                 Dim PasteNameForm = New frmWriteVariable(wbView.ActiveCell, FormulaNames, True)
                 Dim Result = PasteNameForm.ShowDialog
-                If Result = Windows.Forms.DialogResult.OK Then
+                If Result = System.Windows.Forms.DialogResult.OK Then
                     Me.OverHeadChanged()
                 End If
                 PasteNameForm.Dispose()

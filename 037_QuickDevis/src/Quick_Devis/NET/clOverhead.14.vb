@@ -4,7 +4,6 @@ Option Explicit On
 Imports System
 Imports System.Math
 Imports VB = Microsoft.VisualBasic
-Imports QDAPI = LorsaTroAPI.DataLayer
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Advanced.Cells
 Namespace Quick_Devis.NET

@@ -1,6 +1,5 @@
 Imports System.Drawing.Point
 Imports System.Runtime.InteropServices
-Imports QDAPI = AlroNia
 Imports CommonRes = My.Resources.Resources
 Imports AlroNia
 Imports Quick_Devis.NET
@@ -81,7 +80,7 @@ Partial Public Class clOverhead
 
         Dim NbRows As Integer = 0
 
-        QDAPI.EstimateCalculation.GetRowMnemonics(CashData, NbRows)
+        AlroNia.EstimateCalculation.GetRowMnemonics(CashData, NbRows)
 
         Dim ShapeCashFlow As Shapes.IShape = Nothing
         Dim NbMonth As Integer = 0
@@ -204,7 +203,7 @@ Partial Public Class clOverhead
 
         ' The series above are added without values or categories. Filling them from CashData is
         ' left to RefreshThatCurve, which also receives the planner row count.
-        QDAPI.EstimateCalculation.RefreshThatCurve(ShapeCashFlow, wbView.ActiveWorksheet, CashData, Me.frmEstimate.EstimateCalc.GetNbRowsInPlannerDataSheet)
+        AlroNia.EstimateCalculation.RefreshThatCurve(ShapeCashFlow, wbView.ActiveWorksheet, CashData, Me.frmEstimate.EstimateCalc.GetNbRowsInPlannerDataSheet)
 
     End Sub
 
@@ -304,9 +303,9 @@ Partial Public Class clOverhead
         Dim FullyDrawnCurve As Boolean = 0
 
 
-        Dim RowsMnemo As QDAPI.EstimateCalculation.CashMnemonics
+        Dim RowsMnemo As AlroNia.EstimateCalculation.CashMnemonics
 
-        RowsMnemo = QDAPI.EstimateCalculation.GetRowMnemonics(wsCashData, NbColsInCashSheet)
+        RowsMnemo = AlroNia.EstimateCalculation.GetRowMnemonics(wsCashData, NbColsInCashSheet)
 
         If NbColsInCashSheet <> 19 Then Exit Sub
 

@@ -26,7 +26,7 @@ Partial Public Class clOverhead
         ListOfSpinnerAndScrollControls = MelneRia.Utility.GetListOfSpinnerAndScrollControls(wbView.ActiveWorkbook)
     End Sub
 
-    Friend Sub AdaptTimePerUnit(ByVal Cell As SpreadsheetGear.IRange, ByVal oldUnit As String, ByVal newUnit As String, ByRef Cancel As Boolean)
+    Friend Sub AdaptTimePerUnit(ByVal Cell As SpreadsheetGear.IRange, ByVal oldUnit As String, ByVal newUnit As String, Optional ByRef Cancel As Boolean = False)
         Dim SheetWorkforceUnit As String = ""
         ' IV2 holds the sheet type tag; workforce sheets keep their unit in I3, other sheets in
         ' H3.

@@ -9,7 +9,6 @@ Imports SpreadsheetGear.Advanced.Cells
 Imports SpreadsheetGear.Commands
 Imports SpreadsheetGear.Shapes
 Imports SpreadsheetGear.Drawing
-Imports QDAPI = LorsaTroAPI
 Imports LorsaTro.Common
 Imports Ixdaza.CommonApi
 Imports Ixdaza.UserApi

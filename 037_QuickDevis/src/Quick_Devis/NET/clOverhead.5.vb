@@ -188,7 +188,7 @@ Partial Public Class clOverhead
             frmEstimate.CondensedToolStripMenuItem4.Visible = False
         Else
             frmEstimate.WBSToolStripMenuItem4.Visible = estimate.WBSFeature
-            frmEstimate.GanttToolStripMenuItem4.Visible = estimate.GanttFeature <> qdvPlanningType.NoPlanning
+            frmEstimate.GanttToolStripMenuItem4.Visible = estimate.GanttFeature <> QDAPI.Estimate.EGantt.None
             frmEstimate.CondensedToolStripMenuItem4.Visible = True
         End If
     End Sub

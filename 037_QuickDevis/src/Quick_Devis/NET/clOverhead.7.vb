@@ -1,6 +1,5 @@
 #Region " Imports "
 
-Imports QDAPI = Ixdaza.CommonApi
 Imports WSGEAR = SpreadsheetGear
 
 #End Region

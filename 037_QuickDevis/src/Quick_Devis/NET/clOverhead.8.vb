@@ -60,7 +60,7 @@ Partial Public Class clOverhead
                     If errcode = 0 Then
                         frmEstimate.AdaptPrintables()
                         StoreTabIndices()
-                        If Not LockOnExport(False) Then
+                        If Not LockOnExport(False, True) Then
                             errcode = 2
                             estimate.RollbackTransaction()
                         Else

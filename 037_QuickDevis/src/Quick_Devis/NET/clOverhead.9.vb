@@ -1,6 +1,5 @@
 Imports MelneRia
-Imports LorsaTro.NET.Common
-Imports QDAPI = LorsaTroAPI
+Imports Quick_Devis.NET.Common
 Imports QDAPIC = AlroNia
 Imports QDV = Quick_Devis.NET
 Imports SpreadsheetGear

@@ -1,6 +1,5 @@
 Imports LorsaTro.Common.Resources
 Imports MelneRia
-Imports QDAPI = LorsaTro.ApiRoot
 Imports LorsaTro.Common
 Imports Microsoft.Office.Interop
 Imports System.Windows.Forms

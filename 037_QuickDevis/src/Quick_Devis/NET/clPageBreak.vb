@@ -1928,6 +1928,8 @@ changeRow:
         NormalRows
         OptionRows
         FreeArea
+        OptionBottom
+        WbsBottom
     End Enum
 
 End Class

@@ -76,7 +76,7 @@ Module clPartnerAppInOtherAppDomain
         Dim type As Type = assemblyIULM.[GetType]("InterfaceSPIGAO.InterfaceSPIGAO")
         Dim MMe As Object = type.GetMethod("ListAllProjects")
 
-        Dim projecArg As InfoProject = Nothing
+        Dim projecArg As Object = Nothing
         ' MethodInfo.Invoke writes ByRef outputs back into the arguments array, so the selected
         ' project is taken from arguments(0) after the call.
         Dim arguments() As Object = New Object() {projecArg}

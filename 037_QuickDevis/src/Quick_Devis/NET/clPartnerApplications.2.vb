@@ -4,7 +4,7 @@ Imports System.IO
 Imports LorsaTro.Common
 Imports QDAPI
 Imports Ixdaza.CommonApi
-Imports QDAPICalc
+Imports AlroNia
 Imports QDVConnector
 
 

@@ -1,4 +1,3 @@
-Imports QDAPI = LorsaTro.API
 Imports MelneRia
 Imports MelneRia.UIM_Parameters
 Imports System.IO

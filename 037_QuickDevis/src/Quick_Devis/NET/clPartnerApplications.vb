@@ -14,15 +14,9 @@ Partial Public Class clPartnerApplications
     Private Myestimate As QDAPI.Estimate
     Private clMinutes As clMinutes
     Private theAPI As QDAPI.Common
-    Private TruePlanningFileBeingEdited As String
-    Private TruePlanningFileBeingEdited_length As Long
     Private TruePlanningFileBeingEdited_Date As DateTime
-    Private childDomain As AppDomain
 
 #Region "SPIGAO"
-    Private _dealGot As Long
-    Private _projectGot As String
-    Private _SpigaoInitialized As Boolean
     Private _GUIDsVsSPIGAOIDs As Dictionary(Of String, String)
 
     Friend Sub ImportFromSpigao()

@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Data.SQLite
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports Elegant.Ui
 Imports Microsoft.Win32
 Imports MelneRia

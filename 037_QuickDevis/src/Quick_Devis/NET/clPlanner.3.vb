@@ -1,4 +1,4 @@
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports Ixdaza.CommonApi
 Imports System.Net.Mail
 Imports System.Text.RegularExpressions

@@ -1,8 +1,8 @@
 Imports System.Globalization
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Data
-Imports KS.Gantt
-Imports KS.Gantt.Dialogs
+Imports Ixdaza.Gantt
+Imports Ixdaza.Gantt.Dialogs
 Imports Ixdaza.UserApi
 Imports Ixdaza.CommonApi
 Imports Qdv.MacroApi
@@ -12,7 +12,6 @@ Imports LorsaTro.Data
 Imports LorsaTro.ManagementBridge
 Imports LorsaTro.WorkbookView
 Imports MelneRia
-Imports QDAPI = Ixdaza.CommonApi
 Imports MacroAPI = Qdv.MacroApi
 
 Namespace Quick_Devis.NET
@@ -65,7 +64,7 @@ Partial Public Class clPlanner
             vb.OwnEdit = True
             frmestimate.wbViewResources.SetBehavior(vb)
 
-            Dim SheetProfile As clProfiles.SheetProfile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
+            Dim SheetProfile As QDAPI.UserProfile.Profile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
             ' This is the same rights test as in AddResource and AddSkill. Without edit rights, or
             ' when UserPath is set with Transparency, every cell is locked. Otherwise only the
             ' header row is locked.
@@ -107,7 +106,7 @@ Partial Public Class clPlanner
                 LastRow += 1
             Next
 
-            Dim SheetProfile As clProfiles.SheetProfile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
+            Dim SheetProfile As QDAPI.UserProfile.Profile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
             If Not SheetProfile.Editable OrElse (estimate.UserPath <> "" AndAlso estimate.Transparency) Then
                 ws.Cells.Locked = True
             Else
@@ -149,8 +148,8 @@ Partial Public Class clPlanner
         Try
             ws.Unprotect("")
             ws.Unprotect("")
-            Dim SortKeys(0) As SortKey
-            SortKeys(0) = New SortKey(SortCol, If(SortAscending, SpreadsheetGear.SortOrder.Ascending, SpreadsheetGear.SortOrder.Descending), SortDataOption.TextAsNumber)
+            Dim SortKeys(0) As SpreadsheetGear.SortKey
+            SortKeys(0) = New SpreadsheetGear.SortKey(SortCol, If(SortAscending, SpreadsheetGear.SortOrder.Ascending, SpreadsheetGear.SortOrder.Descending), SortDataOption.TextAsNumber)
             ' Whole rows are sorted so that the key in column 5 stays with its row. Row 0 is the
             ' header and is left out. With no items LastRow is 1, so nothing is sorted.
             If LastRow > 1 Then ws.Cells(1, 0, LastRow - 1, 0).EntireRow.Sort(SortOrientation.Rows, False, SortKeys)
@@ -256,7 +255,7 @@ Partial Public Class clPlanner
     End Function
 
     Friend Sub AddResource()
-        Dim SheetProfile As clProfiles.SheetProfile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
+        Dim SheetProfile As QDAPI.UserProfile.Profile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
         If Not SheetProfile.Editable Then Return
         If estimate.UserPath <> "" AndAlso estimate.Transparency Then Return
         Dim SelectResourceItem As ResourceItem = Nothing
@@ -290,7 +289,7 @@ Partial Public Class clPlanner
     End Sub
 
     Friend Sub AddSkill()
-        Dim SheetProfile As clProfiles.SheetProfile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
+        Dim SheetProfile As QDAPI.UserProfile.Profile = frmestimate.clUserProfile.GetSheetProfile("P", "P", "", "", False)
         If Not SheetProfile.Editable Then Return
         If estimate.UserPath <> "" AndAlso estimate.Transparency Then Return
         Dim SelectSkillItem As SkillItem = Nothing

@@ -1,7 +1,7 @@
-Imports CSAddOn
-Imports KS.Gantt
-Imports KS.Gantt.Dialogs
-Imports KS.Gantt.Dialogs.EditControls
+Imports LorsaTro.Ui
+Imports Ixdaza.Gantt
+Imports Ixdaza.Gantt.Dialogs
+Imports Ixdaza.Gantt.Dialogs.EditControls
 Imports QDAPI
 Imports QDAPI.Common
 Imports LorsaTroAPI
@@ -205,7 +205,7 @@ Partial Public Class clPlanner
         ' hides that column and offers plain paste.
         If estimate.DisplayOptions.GetFlag(clDisplayOptions.FL.GanttShownAsWBS) Then
             Gantt1.LayoutLogic = New MyLayoutLogic(Gantt1, frmestimate.MatchingEstimate, True)
-            Dim MyGanttItemComparer1 As New MyGanttItemComparerAsWBS
+            Dim MyGanttItemComparer1 As New CSAddOn.MyGanttItemComparerAsWBS
             Gantt1.LayoutLogic.ItemComparer = MyGanttItemComparer1
             GanttDataGrid1.TaskColumns.Item("PositionOnScreen").Visible = True
             Gantt1.Project.SetProperty("Behavior", "WBS")
@@ -215,7 +215,7 @@ Partial Public Class clPlanner
             PlannerIsShownAsAWBS = True
         Else
             Gantt1.LayoutLogic = New MyLayoutLogic(Gantt1, frmestimate.MatchingEstimate, False)
-            Dim MyGanttItemComparer2 As New MyGanttItemComparer
+            Dim MyGanttItemComparer2 As New CSAddOn.MyGanttItemComparer
             Gantt1.LayoutLogic.ItemComparer = MyGanttItemComparer2
             GanttDataGrid1.TaskColumns.Item("PositionOnScreen").Visible = False
             Gantt1.Project.SetProperty("Behavior", "Waterfall Diagram")

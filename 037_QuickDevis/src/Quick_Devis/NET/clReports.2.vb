@@ -924,7 +924,7 @@ Namespace Quick_Devis.NET
                 .AllowShapeExplorer = False
                 .AllowWorkbookDesigner = False
                 .AllowWorkbookExplorer = False
-                .ExtraColor = Color.LightSteelBlue
+                .ExtraColor = System.Drawing.Color.LightSteelBlue
 
                 .FormulaBar = frmEstimate.FormulaBar2
                 ' Background calculation is off, so the report is recalculated only when asked.

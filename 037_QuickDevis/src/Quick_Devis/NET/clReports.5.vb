@@ -15,7 +15,7 @@ Imports MelneRia
 Imports QDAPI
 Imports LorsaTro.Common.Resources
 Imports LorsaTro.Common
-Imports QDAPICalc
+Imports AlroNia
 Imports LorsaTro.Common.FileController
 Imports Ixdaza.CommonApi
 Imports Ixdaza.UserApi
@@ -480,7 +480,7 @@ Namespace Quick_Devis.NET
 
             ' The dialog opens with the sheet's current standard width.
             Dim f As New frmEnterNumber(My.Resources.Formatting_DefaultWidth, standardWidth, 0, 409)
-            If f.ShowDialog = Windows.Forms.DialogResult.OK Then DefaultWidth(f.NewValue)
+            If f.ShowDialog = System.Windows.Forms.DialogResult.OK Then DefaultWidth(f.NewValue)
             f.Dispose()
 
         End Sub
@@ -590,7 +590,7 @@ Namespace Quick_Devis.NET
                 If HiddenColumns.Count > 0 Then
 
                     Dim unhideColumn As New frmUnhideColumns(HiddenColumns)
-                    If unhideColumn.ShowDialog(frmEstimate) = Windows.Forms.DialogResult.OK Then
+                    If unhideColumn.ShowDialog(frmEstimate) = System.Windows.Forms.DialogResult.OK Then
                         For Each col As Integer In unhideColumn.ColumnInfo.Keys
                             ' Applies both hiding and showing, mirrored with the same 26-column
                             ' offset on the other sheets.
@@ -725,7 +725,7 @@ Namespace Quick_Devis.NET
 
         End Sub
 
-        Friend Overrides Sub ColorChanged(color As Color)
+        Friend Overrides Sub ColorChanged(color As System.Drawing.Color)
 
             Try
                 Unprotect()

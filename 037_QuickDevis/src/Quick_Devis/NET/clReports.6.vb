@@ -183,7 +183,7 @@ Partial Public MustInherit Class clReports
                     'Niets gaat veranderen aan de binnenkolommen, dus een eenvoudige repaginate volstaat
                     RepaginateAll()
                 Else
-                    NativeColumnTitles()
+                    NativeColumnTitles(False, False, False)
                     SaveProfile()
                     ReFill()
                 End If
@@ -549,7 +549,7 @@ Partial Public MustInherit Class clReports
         ' they run.
         clPageBreak = Nothing
 
-        AdaptPagingLabelText()
+        AdaptPagingLabelText("")
 
     End Sub
 

@@ -554,7 +554,7 @@ Partial Public MustInherit Class clReports
         End If
     End Sub
 
-    Private Sub ShowPager(displaytext As String, TextOnly As Boolean)
+    Private Sub ShowPager(Optional displaytext As String = "", Optional TextOnly As Boolean = False)
         If frmEstimate IsNot Nothing AndAlso frmEstimate.clReports Is Me Then
             ' Only one pager is created; later calls leave an existing pager and its text as they
             ' are.

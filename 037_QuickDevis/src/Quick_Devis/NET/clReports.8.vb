@@ -190,7 +190,7 @@ Namespace Quick_Devis.NET
                             reportws.PageSetup.FitToPagesTall = 0
                             reportws.PageSetup.FitToPagesWide = 1
                         Else
-                            reportws.PageSetup.PrintArea = expandedpagebreak.GetMultiplePrintArea(0)
+                            reportws.PageSetup.PrintArea = expandedpagebreak.GetMultiplePrintArea(0, 10000)
                             reportws.PageSetup.Zoom = 100
                             reportws.PageSetup.FitToPages = True
                             reportws.PageSetup.FitToPagesTall = 1

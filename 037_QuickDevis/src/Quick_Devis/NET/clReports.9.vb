@@ -17,6 +17,8 @@ Partial Public MustInherit Class clReports
         CellInBoQ = 1
         CellInSpacingRow = 2
         MultipleCells = 3
+        CellInAFormulaCellTitleSheet = 4
+        CellPosTitleSheet = 5
         Columns = 6
         Sheet = 7
         HeaderSheet = 8
@@ -78,6 +80,15 @@ Partial Public MustInherit Class clReports
         CocCoeffRow
         CoCFamilyHeader
         BranchFirstRowCollapsed
+        BranchTotalRow
+        BranchTotalFirstRowCollapsed
+        BranchMinuteTotalFirstRowCollapsed
+        MinuteTotalFirstRowCollapsed
+        GroupTotalFirstRowCollapsed
+        AddonGroupTotalFirstRowCollapsed
+        FooterMinuteTotalRowCollapsed
+        LastRow
+        GroupLastRow
     End Enum
 
 #End Region

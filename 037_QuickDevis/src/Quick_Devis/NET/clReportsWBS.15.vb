@@ -296,7 +296,7 @@ Partial Public Class clReportsWBS
         If Space = -1 Then
             ' Activating dialog with the right number of spaces, to run the procedure with Space
             Dim F As New frmBoQSpacing(ReportSettings.Spacing)
-            If F.ShowDialog(Nothing) = Windows.Forms.DialogResult.OK Then
+            If F.ShowDialog(Nothing) = System.Windows.Forms.DialogResult.OK Then
                 Space = F.Spacing
             End If
             ' The dialog is disposed whether it returned OK or not.

@@ -7,7 +7,7 @@ Imports KSGantt
 Imports QDAPI
 Imports QDAPI.Common
 Imports QDAPI.Estimate
-Imports QDAPICalc
+Imports AlroNia
 Imports QDV
 Imports QdvArticleDataManager
 Imports QdvCommonApi

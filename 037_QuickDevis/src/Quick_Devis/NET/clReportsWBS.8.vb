@@ -29,7 +29,7 @@ Partial Public Class clReportsWBS
         End If
 
         Dim formField As New frmEnterWBSField(Estimate, frmEnterWBSField._Usage.ForReport, ExpandedWorksheet)
-        If formField.ShowDialog <> Windows.Forms.DialogResult.OK Then
+        If formField.ShowDialog <> System.Windows.Forms.DialogResult.OK Then
             Exit Sub
         End If
 
@@ -73,7 +73,7 @@ Partial Public Class clReportsWBS
             wbView.EndUpdate()
         End Try
     End Sub
-    Public Overrides Sub InsertColumnsWithBreakdown() Implements IEditColumns.InsertColumnsWithBreakdown
+    Public Overrides Sub InsertColumnsWithBreakdown()
         Dim ListOfInsertedCols As Dictionary(Of Integer, Boolean) = New Dictionary(Of Integer, Boolean)
         ListOfInsertedCols.Add(wbView.RangeSelection.Column, True)
 
@@ -98,7 +98,7 @@ Partial Public Class clReportsWBS
         Dim FromWBS As Boolean = ReportSettings.MustReportDetailedrows
         Dim formField As New frmEnterMultipleField(Estimate, Nothing, False, FromWBS, FromWBS, _
                                                    False, True, False, False, True, AllowedFieldsInWBS)
-        If formField.ShowDialog = Windows.Forms.DialogResult.OK Then
+        If formField.ShowDialog = System.Windows.Forms.DialogResult.OK Then
 
             Try
                 wbView.BeginUpdate()

@@ -23,6 +23,7 @@ Public Class clRunExcelMacros
     Public Enum WhatInBOQ
         RawData = 0
         FinalDocument = 1
+        RawBOQ = RawData
     End Enum
 
     <Serializable()> Public Structure BOQInMacroSettings

@@ -170,7 +170,7 @@ Public Class clUndo
     End Class
     Private Class SetBackGroundColorWBSData
         Public Range As IRange
-        Public Color As Color
+        Public Color As System.Drawing.Color
     End Class
     Private Class AdaptNegotiationData
         Public SetOfField As String
@@ -653,7 +653,7 @@ Public Class clUndo
     ''' </summary>
     Friend Sub InsertRowsIntoDetail(ByVal taskindex As String, ByVal rowtoinsertafter As Integer, ByVal numberofrows As Integer,
                                 ByVal InsertRowMode As QDAPI.Estimate.InsertRowMode,
-                                ByVal RowType As QDAPI.Common.RowType)
+                                Optional ByVal RowType As QDAPI.Common.RowType = QDAPI.Common.RowType.MinutesN)
         ' During a global undo/redo nothing is recorded, but the insert still runs.
         If Busy AndAlso Not CurrentTransaction.GlobalUndoRedo Then
             Dim address As New InsertRowsIntoDetailData
@@ -1321,7 +1321,7 @@ Public Class clUndo
     ''' <summary>
     ''' Only records; the caller paints the colour. Both records share the same range object.
     ''' </summary>
-    Public Sub SetBackGroundColorWBS(ByVal Range As IRange, ByVal OldColor As Color, ByVal NewColor As Color)
+    Public Sub SetBackGroundColorWBS(ByVal Range As IRange, ByVal OldColor As System.Drawing.Color, ByVal NewColor As System.Drawing.Color)
         Dim address As New SetBackGroundColorWBSData
         address.Range = Range
         address.Color = NewColor
@@ -1761,14 +1761,14 @@ Public Class clUndo
             estimate.BeginTransaction("clUndo1", False)
             estimate.RenumberBoq(info.NumberingRulesArray, info.StartingText, info.StartingTaskindex)
             estimate.CommitTransaction() '080512
-            frmEstimate.RepaintTreeViewAndSelectTask(info.StartingTaskindex) '080512
+            frmEstimate.RepaintTreeViewAndSelectTask(info.StartingTaskindex, frmEstimate.MatchingEstimate.AutoNumbering) '080512
             Return True
         ElseIf (TypeOf obj Is clUndo.RestoreOldNumbersData) Then
             Dim info As RestoreOldNumbersData = obj
             estimate.BeginTransaction("clUndo2", False)
             estimate.RenumberBoqWithData(info.ArrayWithLabels, info.StartingTaskindex)
             estimate.CommitTransaction() '080512
-            frmEstimate.RepaintTreeViewAndSelectTask(info.StartingTaskindex) '080512
+            frmEstimate.RepaintTreeViewAndSelectTask(info.StartingTaskindex, frmEstimate.MatchingEstimate.AutoNumbering) '080512
             Return True
         ElseIf (TypeOf obj Is clUndo.EditOwnerData) Then
             Dim info As EditOwnerData = obj

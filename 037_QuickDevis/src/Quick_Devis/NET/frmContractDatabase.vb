@@ -203,7 +203,7 @@ Public Class frmContractDatabase
     ''' </summary>
     Private Function selectDatabase(ByRef newDb As Boolean, ByVal dbType As MelneRia.frmSelectDatabase.EAllowedDatabaseTypes) As QDVDatabaseInfo
         Dim frmSelectDb As New MelneRia.frmSelectDatabase(Me.estimate.MyAPI, dbType, True, Me._waitBar, MdlCommonQDV.Mainform)
-        If frmSelectDb.ShowDialog = Windows.Forms.DialogResult.OK Then
+        If frmSelectDb.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             newDb = frmSelectDb.JustAddedDatabases.Contains(frmSelectDb.SelectedDatabase)
             Return frmSelectDb.SelectedDatabaseInfo
         Else
@@ -228,7 +228,7 @@ Public Class frmContractDatabase
             Dim col As QDAPI.Common.ColumnsWBS = (From itm In Me.estimate.GetColumnDefinitionWBS.Values Where itm.ColumnID = treeStructureBoundOn.ToString Or itm.ColumnID = "WBS_" & treeStructureBoundOn.ToString).FirstOrDefault
             If col.ColumnID IsNot Nothing Then
                 If MessageBox.Show(String.Format(My.Resources.Resources.COF_WBSFieldForAutoStructuredField, col.ShownName, treeStructureBoundOn.ToString), My.Application.Info.ProductName, _
-                                   MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then Exit Sub
+                                   MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.No Then Exit Sub
             End If
             Dim contractArtDbImage As QDAPI.ArticleDatabase.ArticlesImage = Nothing
             If Me.ckbCreateContract.Checked Then
@@ -237,7 +237,7 @@ Public Class frmContractDatabase
                     Exit Sub
                 End If
                 If MessageBox.Show(String.Format(My.Resources.Resources.COF_BuildWarningClearDatabaseSets, Me.sellingPricesArtDbInfo.QdvDbPath.FriendlyName, ControlChars.NewLine), My.Application.Info.ProductName, _
-                                   MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
+                                   MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
                     Me._waitBar.StartProcess(My.Resources.Resources.COF_CreateArticleDatabase, 100, True, False, 5000)
                     Me.frmContractBuild = New frmContractBuild
                     contractArtDbImage = Me.CreateContractArtDbWithSellPrices(Me.sellingPricesArtDbInfo.QdvDbPath.FullPath, treeStructureBoundOn)
@@ -877,9 +877,9 @@ Public Class frmContractDatabase
             Me.frmContractBuild.ProcessRow(fields)
             Dim r As DialogResult = Me.frmContractBuild.ShowDialog
             Select Case r
-                Case Windows.Forms.DialogResult.OK
+                Case System.Windows.Forms.DialogResult.OK
                     processRowInfo.Process = True
-                Case Windows.Forms.DialogResult.Cancel
+                Case System.Windows.Forms.DialogResult.Cancel
                     processRowInfo.Cancel = True
                 Case Else
                     processRowInfo.Skip = True

@@ -1,4 +1,4 @@
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 
 Namespace Quick_Devis.NET
 Public Class frmEditMultipleGanttTasks

@@ -22,7 +22,7 @@ Partial Public Class frmEstimate
     Friend ReadOnly Property MacroOwner As QDVUserAPI.IMacroOwner
         Get
             ' The macro owner is fetched once and then cached.
-            If _MacroOwner Is Nothing Then _MacroOwner = EstimateInUserAPIFormat.GetMacroOwner
+            If _MacroOwner Is Nothing Then _MacroOwner = QDVUserAPI.MacroOwnerExtensionMethods.GetMacroOwner(EstimateInUserAPIFormat)
             Return _MacroOwner
         End Get
     End Property
@@ -32,7 +32,7 @@ Partial Public Class frmEstimate
     ''' on the estimate. We do not want to overwrite the bookmarklist with temporary changes,
     ''' nor do we want the W column and Y column to flash</summary>
     '''<remarks> Expand is an one-off operation; is not therefore a fair indicator of the state of the estimate, We should not use it to configure the bottom of the user form </remarks>
-    Public ReadOnly Property ShowAlwaysExpanded As Boolean Implements MelneRia.IEstimateOptions.ShowAlwaysExpanded
+    Public ReadOnly Property ShowAlwaysExpanded As Boolean
         Get
             ShowAlwaysExpanded = False
             ' DoNotShowExpanded overrides every panel, so the property stays False even while a
@@ -76,7 +76,7 @@ Partial Public Class frmEstimate
         Return MyAPI
     End Function
 
-    Public Property EditEnabled As Boolean Implements MelneRia.IEstimateOptions.EditEnabled
+    Public Property EditEnabled As Boolean
         Get
             Return _EditEnabled
         End Get
@@ -95,18 +95,18 @@ Partial Public Class frmEstimate
 
 #Region ":::Form Level Variables: FROM THE DIFFERENT FORMS"
 
-    Friend WithEvents frmAnomalies As QDV_GUI.frmDisplayAnomalies
-    Friend WithEvents frmBookmarks As QDV_GUI.frmBookMarklist
-    Friend WithEvents frmMissingList As QDV_GUI.frmMissinglist
-    Friend WithEvents frmAllVersions As QDV_GUI.frmShowAllVersions
-    Friend WithEvents frmAllVersionsWBS As QDV_GUI.frmShowAllVersionsWBS
+    Friend WithEvents frmAnomalies As frmDisplayAnomalies
+    Friend WithEvents frmBookmarks As frmBookMarklist
+    Friend WithEvents frmMissingList As frmMissinglist
+    Friend WithEvents frmAllVersions As frmShowAllVersions
+    Friend WithEvents frmAllVersionsWBS As frmShowAllVersionsWBS
 
 #End Region
 
 #Region ":::Begin Search Engine"
 
 #Region "SEARCH IN MINUTE, MINUTES and all MINUTES - Does not discriminate between table, text, numeric or formula"
-    Friend WithEvents MinutesSearch As QDV_GUI.frmSearch
+    Friend WithEvents MinutesSearch As frmSearch
 #End Region
 
 #Region "Search in Workbooks - Searches into the Minute, DBWBS, Articles, Tables/Lists"

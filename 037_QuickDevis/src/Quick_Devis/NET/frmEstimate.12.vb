@@ -5,7 +5,6 @@ Imports LorsaTro.Common
 Imports LorsaTro.WorkbookView
 
 Namespace Quick_Devis.NET
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Public Class frmEstimate
         Inherits System.Windows.Forms.Form
         Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider

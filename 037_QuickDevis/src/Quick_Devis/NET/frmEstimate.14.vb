@@ -465,7 +465,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub FormEstimate_Load(sender As Object, e As EventArgs)
+    Private Sub FormEstimate_Load(sender As Object, e As EventArgs) Handles Me.Load
     End Sub
 End Class
 End Namespace

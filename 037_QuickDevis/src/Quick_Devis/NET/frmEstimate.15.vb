@@ -2,7 +2,6 @@ Imports QDAPI
 Imports MelneRia
 
 Namespace Quick_Devis.NET
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class frmEstimate
     Inherits System.Windows.Forms.Form
     Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
@@ -174,14 +173,14 @@ Partial Class frmEstimate
 
 #Region "gestion saisie overhead dans spreadsheetview"
 
-    Private Sub wbViewOverhead_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewOverhead_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewOverhead.CellBeginEdit
         ' Overhead cells can be edited only on sheets the overhead class accepts.
         If Not Me.clOverhead.IsEditableSheet(Me.wbViewOverhead.ActiveWorksheet) Then
             e.Cancel = True
         End If
     End Sub
 
-    Private Sub wbViewOverhead_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs)
+    Private Sub wbViewOverhead_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs) Handles wbViewOverhead.CellEndEdit
         Me.clOverhead.EndEdit(e.ActiveCell, e.Entry, e.Cancel)
     End Sub
 
@@ -189,7 +188,7 @@ Partial Class frmEstimate
 
 #Region "gestion saisie BoQ dans spreadsheetview"
 
-    Private Sub wbViewBoQ_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewBoQ_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewBoQ.CellBeginEdit
         ' Editability comes from the BoQ column profile. A profile that isn't editable cancels
         ' every edit in the view.
         If Not Me.clBoq.GetColumnProfile(Nothing).Editable Then
@@ -197,7 +196,7 @@ Partial Class frmEstimate
         End If
     End Sub
 
-    Private Sub wbViewBoQ_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs)
+    Private Sub wbViewBoQ_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs) Handles wbViewBoQ.CellEndEdit
         Me.clBoq.EndEditBOQ(Me.wbViewBoQ.ActiveCell.Row,
                             Me.wbViewBoQ.ActiveCell.Column,
                             e.Entry,
@@ -221,7 +220,7 @@ Partial Class frmEstimate
 
 #Region "gestion saisie Minutes dans spreadsheetview"
 
-    Private Sub wbViewMinutes_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewMinutes_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewMinutes.CellBeginEdit
         If Not Me.clMinutes.IsActiveTaskEditable Then
             e.Cancel = True
         End If
@@ -357,7 +356,7 @@ Partial Class frmEstimate
         End If
     End Function
 
-    Private Sub wbViewMinutes_MyBeginEditWithTextBox(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams)
+    Private Sub wbViewMinutes_MyBeginEditWithTextBox(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewMinutes.MyBeginEditWithTextBox
         ' Checked before the marker is stripped, so a task that can't be edited never opens a
         ' dialog.
         If Not Me.clMinutes.IsActiveTaskEditable Then
@@ -377,7 +376,7 @@ Partial Class frmEstimate
         e.handled = True
     End Sub
 
-    Private Sub wbViewNomen_MyBeginEditWithTextBox(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams)
+    Private Sub wbViewNomen_MyBeginEditWithTextBox(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewNomen.MyBeginEditWithTextBox
         Select Case whereDoesF2ComesFrom(e.entry)
             Case f2ComesFromWhere.formulaForQuantity
                 Me.HandleEditFormulaForQuantity(sender, e)
@@ -608,7 +607,7 @@ Partial Class frmEstimate
     End Function
 
 
-    Private Sub wbViewMinutes_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs)
+    Private Sub wbViewMinutes_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs) Handles wbViewMinutes.CellEndEdit
         ' Plain edits go through without the WBS variables that the formula dialog supplies.
         Me.clMinutes.EndEdit(e.Entry, False, , , False)
     End Sub
@@ -619,7 +618,7 @@ Partial Class frmEstimate
     ''' <summary>
     ''' Editability follows the profile of tab "N" as a whole, not a single sheet.
     ''' </summary>
-    Private Sub wbViewNomen_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewNomen_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewNomen.CellBeginEdit
         'modif 12.0RC5
         If Not clUserProfile.GetTabProfile("N").Editable Then
             e.Cancel = True
@@ -627,7 +626,7 @@ Partial Class frmEstimate
         End If
     End Sub
 
-    Private Sub wbViewNomen_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs)
+    Private Sub wbViewNomen_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs) Handles wbViewNomen.CellEndEdit
         Me.clNomen.EndEdit(e.Entry, False)
     End Sub
 
@@ -638,7 +637,7 @@ Partial Class frmEstimate
     ''' <summary>
     ''' Gantt edits follow the sheet profile of tab "P".
     ''' </summary>
-    Private Sub wbViewGantt_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewGantt_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewGantt.CellBeginEdit
         'modif 12.0RC5
         If Not clUserProfile.GetSheetProfile("P", "", "", "", False).Editable Then
             e.Cancel = True
@@ -653,7 +652,7 @@ Partial Class frmEstimate
     ''' <summary>
     ''' WBS minutes edits follow the sheet profile of tab "C".
     ''' </summary>
-    Private Sub wbViewWBSMinutes_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewWBSMinutes_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewWBSMinutes.CellBeginEdit
         'modif 12.0RC5
         If Not clUserProfile.GetSheetProfile("C", "", "", "", False).Editable Then
             e.Cancel = True
@@ -669,7 +668,7 @@ Partial Class frmEstimate
     ''' <summary>
     ''' The WBS view is read-only: every edit is cancelled.
     ''' </summary>
-    Private Sub wbViewWBS_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs)
+    Private Sub wbViewWBS_CellBeginEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellBeginEditEventArgs) Handles wbViewWBS.CellBeginEdit
         e.Cancel = True
     End Sub
 
@@ -677,7 +676,7 @@ Partial Class frmEstimate
 
 
 #Region "gestion LE ZOOM"
-    Private Sub wbViewBoQ_ZoomChanged(ByVal sender As MelneRia.MyWorkbookView)
+    Private Sub wbViewBoQ_ZoomChanged(ByVal sender As MelneRia.MyWorkbookView) Handles wbViewBoQ.MyZoomChanged, wbViewEmbedded.MyZoomChanged, wbViewGantt.MyZoomChanged, wbViewMinutes.MyZoomChanged, wbViewNomen.MyZoomChanged, wbViewOverhead.MyZoomChanged, wbViewWBS.MyZoomChanged, wbViewWBSMinutes.MyZoomChanged
         ' The slider and the zoom factor both take the active worksheet's zoom.
         SetSliderValue(sender.ActiveWorksheet.WindowInfo.Zoom, True)
         SetZoomFactor(sender.ActiveWorksheet.WindowInfo.Zoom, "")
@@ -688,7 +687,7 @@ Partial Class frmEstimate
 
 #Region "gestion de l'onglet overhead"
 
-    Private Sub wbViewOverhead_MyShowLevelChanged(ByVal sender As MyWorkbookView, ByVal level As Integer)
+    Private Sub wbViewOverhead_MyShowLevelChanged(ByVal sender As MyWorkbookView, ByVal level As Integer) Handles wbViewOverhead.MyShowLevelChanged
         Me.clOverhead.ShowLevelChangedForRow(level)
     End Sub
 

@@ -19,7 +19,7 @@ Partial Public Class frmEstimate
     ''' not showing an embedded workbook. ConformToSelectedtag is passed True here, so an open
     ''' minutes view is kept unless its task index starts with "001".
     ''' </summary>
-    Private Sub wbViewBoQ_GotFocus(sender As Object, e As EventArgs)
+    Private Sub wbViewBoQ_GotFocus(sender As Object, e As EventArgs) Handles wbViewBoQ.GotFocus, wbViewGantt.GotFocus, wbViewMinutes.GotFocus, wbViewNomen.GotFocus, wbViewOverhead.GotFocus, wbViewWBS.GotFocus, wbViewWBSMinutes.GotFocus
         If Me.Disposing OrElse MyDisposing Then
             Exit Sub
         End If
@@ -107,7 +107,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub wbViewMinutes_SizeChanged(sender As Object, e As EventArgs)
+    Private Sub wbViewMinutes_SizeChanged(sender As Object, e As EventArgs) Handles wbViewMinutes.SizeChanged
         If Me.clMinutes Is Nothing Then Exit Sub
         Me.clMinutes.SizeChanged()
     End Sub
@@ -115,7 +115,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Nothing is cancelled before clMinutes exists.
     ''' </summary>
-    Private Sub wbViewMinutes_RangeSelectionChanging(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangingEventArgs)
+    Private Sub wbViewMinutes_RangeSelectionChanging(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangingEventArgs) Handles wbViewMinutes.RangeSelectionChanging
         ' It prevents from changing the selection in the embedded workbook
         If Me.clMinutes Is Nothing Then
             Exit Sub
@@ -126,7 +126,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub wbViewBoQ_RangeSelectionChanging(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangingEventArgs)
+    Private Sub wbViewBoQ_RangeSelectionChanging(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangingEventArgs) Handles wbViewBoQ.RangeSelectionChanging
         ' It prevents from changing the selection in the embedded workbook
         If Me.clBoq Is Nothing Then
             Exit Sub
@@ -143,7 +143,7 @@ Partial Public Class frmEstimate
     ''' set before the Try so the Finally clears it on every path, including the early exit when
     ''' FromTaskManagement is set.
     ''' </summary>
-    Private Sub WorkbookView1_RangeSelectionChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangedEventArgs)
+    Private Sub WorkbookView1_RangeSelectionChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.RangeSelectionChangedEventArgs) Handles wbViewBoQ.RangeSelectionChanged, wbViewGantt.RangeSelectionChanged, wbViewMinutes.RangeSelectionChanged, wbViewNomen.RangeSelectionChanged, wbViewOverhead.RangeSelectionChanged, wbViewWBSMinutes.RangeSelectionChanged
         If WorkbookViewEventBusy Then
             Exit Sub
         End If
@@ -521,7 +521,7 @@ Partial Public Class frmEstimate
     ''' existing row, otherwise the environment is left as is. On other tabs selections made during
     ''' a tree drag are ignored.
     ''' </summary>
-    Private Sub TreeView1_AfterSelect(sender As Object, e As TreeViewEventArgs)
+    Private Sub TreeView1_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles TreeView1.AfterSelect
 
         If Me.Disposing OrElse MyDisposing Then Exit Sub
 

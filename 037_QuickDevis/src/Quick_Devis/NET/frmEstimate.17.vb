@@ -13,7 +13,7 @@ Namespace Quick_Devis.NET
         Implements QDVUserAPI.IExecutionContextProvider
 
 
-        Private Sub WorkbookView1_ScrollPositionChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ScrollPositionChangedEventArgs)
+        Private Sub WorkbookView1_ScrollPositionChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ScrollPositionChangedEventArgs) Handles wbViewBoQ.ScrollPositionChanged, wbViewGantt.ScrollPositionChanged, wbViewMinutes.ScrollPositionChanged, wbViewNomen.ScrollPositionChanged, wbViewWBSMinutes.ScrollPositionChanged
 
             With CType(sender, MyWorkbookView)
                 ' no problem with suspend
@@ -149,7 +149,7 @@ Namespace Quick_Devis.NET
         ''' One-shot timer. It disables itself first so it runs once. The previous SetSplitterBusy
         ''' value is restored even if a step throws.
         ''' </summary>
-        Private Sub DisplayFormTimer_Tick(sender As Object, e As EventArgs)
+        Private Sub DisplayFormTimer_Tick(sender As Object, e As EventArgs) Handles DisplayFormTimer.Tick
             Dim Old As Boolean = SetSplitterBusy
             Try
                 SetSplitterBusy = True
@@ -179,7 +179,7 @@ Namespace Quick_Devis.NET
         ''' case-sensitive; the middle two are not. Any error left unhandled is shown by
         ''' SpreadsheetGear's default display.
         ''' </summary>
-        Private Sub WorkbookView1_ShowError(sender As Object, e As SpreadsheetGear.Windows.Forms.ShowErrorEventArgs)
+        Private Sub WorkbookView1_ShowError(sender As Object, e As SpreadsheetGear.Windows.Forms.ShowErrorEventArgs) Handles wbViewBoQ.ShowError, wbViewGantt.ShowError, wbViewMinutes.ShowError, wbViewNomen.ShowError, wbViewOverhead.ShowError, wbViewResources.ShowError, wbViewWBSMinutes.ShowError
             Dim WorkbookView As SpreadsheetGear.Windows.Forms.WorkbookView = CType(sender, SpreadsheetGear.Windows.Forms.WorkbookView)
             If e.Handled = False Then
                 If InStr(e.Message, "Locked cells cannot be modified") Then
@@ -246,7 +246,7 @@ Namespace Quick_Devis.NET
         End Sub
 
 
-        Private Sub TreeView1_AfterCollapse(sender As Object, e As TreeViewEventArgs)
+        Private Sub TreeView1_AfterCollapse(sender As Object, e As TreeViewEventArgs) Handles TreeView1.AfterCollapse
             If MyDisposing Then Return
 
             Dim pNode = e.Node
@@ -274,7 +274,7 @@ Namespace Quick_Devis.NET
             End If
         End Sub
 
-        Private Sub TreeView1_AfterExpand(sender As Object, e As TreeViewEventArgs)
+        Private Sub TreeView1_AfterExpand(sender As Object, e As TreeViewEventArgs) Handles TreeView1.AfterExpand
 
             If MyDisposing Then Return
 
@@ -306,7 +306,7 @@ Namespace Quick_Devis.NET
             End If
         End Sub
 
-        Private Sub TreeView3_AfterCollapse(sender As Object, e As TreeViewEventArgs)
+        Private Sub TreeView3_AfterCollapse(sender As Object, e As TreeViewEventArgs) Handles TreeView3.AfterCollapse
             If MyDisposing Then Return
 
             Dim pNode As TreeNode
@@ -318,7 +318,7 @@ Namespace Quick_Devis.NET
             If pNode.SelectedImageIndex = 27 Then pNode.SelectedImageIndex = 29
 
         End Sub
-        Private Sub TreeView3_AfterExpand(sender As Object, e As TreeViewEventArgs)
+        Private Sub TreeView3_AfterExpand(sender As Object, e As TreeViewEventArgs) Handles TreeView3.AfterExpand
             If MyDisposing Then Return
 
             Dim pNode As TreeNode
@@ -349,7 +349,7 @@ Namespace Quick_Devis.NET
 
         End Sub
 
-        Private Sub TreeView1_DragDrop(sender As Object, e As DragEventArgs)
+        Private Sub TreeView1_DragDrop(sender As Object, e As DragEventArgs) Handles TreeView1.DragDrop
 
             ' should be already false. Bug 10592
             DragTreeBusy = False
@@ -401,7 +401,7 @@ Namespace Quick_Devis.NET
             End Try
         End Sub
 
-        Private Sub TreeView1_DragEnter(sender As Object, e As DragEventArgs)
+        Private Sub TreeView1_DragEnter(sender As Object, e As DragEventArgs) Handles TreeView1.DragEnter
             If e.Data.GetDataPresent("System.Windows.Forms.TreeNode", True) Then
 
                 e.Effect = DragDropEffects.Move
@@ -413,11 +413,11 @@ Namespace Quick_Devis.NET
             End If
         End Sub
 
-        Private Sub TreeView1_DragLeave(sender As Object, e As EventArgs)
+        Private Sub TreeView1_DragLeave(sender As Object, e As EventArgs) Handles TreeView1.DragLeave
             DragTreeBusy = False
         End Sub
 
-        Private Sub TreeView1_DragOver(sender As Object, e As DragEventArgs)
+        Private Sub TreeView1_DragOver(sender As Object, e As DragEventArgs) Handles TreeView1.DragOver
             Try
                 ' Check that there is a TreeNode being dragged
                 If (e.Data.GetDataPresent("System.Windows.Forms.TreeNode", True) = False) Then Exit Sub

@@ -270,7 +270,7 @@ Partial Public Class frmEstimate
         End If
     End Function
 
-    Private Sub TreeView1_ItemDrag(sender As Object, e As ItemDragEventArgs)
+    Private Sub TreeView1_ItemDrag(sender As Object, e As ItemDragEventArgs) Handles TreeView1.ItemDrag
         'Initiate the DragDrop
         Try
             DoDragDrop(e.Item, DragDropEffects.Move)
@@ -284,7 +284,7 @@ Partial Public Class frmEstimate
     ''' re-enter it.
     ''' </summary>
     Private WorkbookViewEventBusy As Boolean
-    Private Sub wbViewOverhead_ActiveTabChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ActiveTabChangedEventArgs)
+    Private Sub wbViewOverhead_ActiveTabChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ActiveTabChangedEventArgs) Handles wbViewOverhead.ActiveTabChanged
         If clOverhead Is Nothing OrElse WorkbookViewEventBusy Then Exit Sub
         WorkbookViewEventBusy = True
         clOverhead.ActiveTabChanged()
@@ -314,7 +314,7 @@ Partial Public Class frmEstimate
         clReports.HandleMouseDownForOutlines(sender, e)
     End Sub
 
-    Private Sub wbViewWBS_ActiveTabChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ActiveTabChangedEventArgs)
+    Private Sub wbViewWBS_ActiveTabChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ActiveTabChangedEventArgs) Handles wbViewWBS.ActiveTabChanged
         If WorkbookViewEventBusy Then Exit Sub
         WorkbookViewEventBusy = True
         Try

@@ -1,7 +1,6 @@
 Imports Dispatcher 
 Imports MelneRia
 Imports Ixdaza.EditorConnector
-Imports QDAPI = LorsaTroAPI
 Imports QDAPICalc = AlroNia
 Imports QdvBrowser = QDVUserAPI
 Imports SpreadSheet = SpreadsheetGear
@@ -12,7 +11,7 @@ Imports Ixdaza.UserApi
 Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
-    Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QdvBrowser.IExecutionContextProvider
+    Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QdvBrowser.IExecutionContextProvider
 
     Public Sub SetReportAsActiveReport(clreport As clReportsBase)
         ' Reselecting the report that is already active does nothing, so its handlers are never
@@ -287,64 +286,64 @@ Partial Public Class frmEstimate
 #Region "ContextMenu click handlers"
 
 
-    Private Sub cmCutRows_Click(sender As Object, e As EventArgs)
+    Private Sub cmCutRows_Click(sender As Object, e As EventArgs) Handles cmCutRows.Click
         clMinutes.CutRows()
     End Sub
 
-    Private Sub cmCopyRows_Click(sender As Object, e As EventArgs)
+    Private Sub cmCopyRows_Click(sender As Object, e As EventArgs) Handles cmCopyRows.Click
         ' False is passed through to CopyRows on every copy from this menu.
         clMinutes.CopyRows(False)
     End Sub
 
-    Private Sub cmPasteRows_Click(sender As Object, e As EventArgs)
+    Private Sub cmPasteRows_Click(sender As Object, e As EventArgs) Handles cmPasteRows.Click
         ' The form-level MoveRowsOnPaste flag is passed through. The constructor starts it as
         ' False.
         clMinutes.PasteRows(MoveRowsOnPaste)
     End Sub
 
-    Private Sub cmInsertRows_Click(sender As Object, e As EventArgs)
+    Private Sub cmInsertRows_Click(sender As Object, e As EventArgs) Handles cmInsertRows.Click
         clMinutes.InsertRows()
     End Sub
 
-    Private Sub cmRemoveRows_Click(sender As Object, e As EventArgs)
+    Private Sub cmRemoveRows_Click(sender As Object, e As EventArgs) Handles cmRemoveRows.Click
         clMinutes.RemoveRows(My.Resources.Resources.ContextMenu_RemoveRows, False)
     End Sub
 
-    Private Sub cmInsertBefore_Click(sender As Object, e As EventArgs)
+    Private Sub cmInsertBefore_Click(sender As Object, e As EventArgs) Handles cmInsertBefore.Click
         clMinutes.InsertBefore()
     End Sub
-    Private Sub cmCopyCell_Click(sender As Object, e As EventArgs)
+    Private Sub cmCopyCell_Click(sender As Object, e As EventArgs) Handles cmCopyCell.Click
         clMinutes.CopyCell()
     End Sub
-    Private Sub cmPasteCell_Click(sender As Object, e As EventArgs)
+    Private Sub cmPasteCell_Click(sender As Object, e As EventArgs) Handles cmPasteCell.Click
         clMinutes.PasteCell(Nothing, My.Resources.Resources.ContextMenu_PasteCell, False)
     End Sub
 
-    Private Sub cmCopyDown_Click(sender As Object, e As EventArgs)
+    Private Sub cmCopyDown_Click(sender As Object, e As EventArgs) Handles cmCopyDown.Click
         clMinutes.CopyDown()
     End Sub
-    Private Sub InsertCommentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertCommentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertCommentToolStripMenuItem.Click
         clMinutes.InsertComment()
     End Sub
-    Private Sub EditCommentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub EditCommentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EditCommentToolStripMenuItem.Click
         clMinutes.EditComment()
     End Sub
-    Private Sub DeleteCommentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DeleteCommentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteCommentToolStripMenuItem.Click
         clMinutes.DeleteComment()
     End Sub
-    Private Sub cmCopyFirstRow_Click(sender As Object, e As EventArgs)
+    Private Sub cmCopyFirstRow_Click(sender As Object, e As EventArgs) Handles cmCopyFirstRow.Click
         clMinutes.CopyFirstRow()
     End Sub
 
-    Private Sub CopyToWholeEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CopyToWholeEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CopyToWholeEstimateToolStripMenuItem.Click
         clMinutes.CopyToWholeEstimate()
     End Sub
 
 
-    Private Sub GoToColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub GoToColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GoToColumnToolStripMenuItem.Click
         clMinutes.GoToColumn()
     End Sub
-    Private Sub GoToColumnToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub GoToColumnToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles GoToColumnToolStripMenuItem1.Click
         ' Only the C2, N and P2 sheets are handled here. Any other sheet code does nothing.
         Dim sheet As String = WhereAmI(False, False)
         Select Case sheet
@@ -356,10 +355,10 @@ Partial Public Class frmEstimate
                 clGantt.GoToColumn()
         End Select
     End Sub
-    Private Sub cmSelectAll_Click(sender As Object, e As EventArgs)
+    Private Sub cmSelectAll_Click(sender As Object, e As EventArgs) Handles cmSelectAll.Click
         clMinutes.SelectAll()
     End Sub
-    Private Sub cmSearch_Click(sender As Object, e As EventArgs)
+    Private Sub cmSearch_Click(sender As Object, e As EventArgs) Handles cmSearch.Click
         Search(False)
     End Sub
     Friend Sub VScrollInit(max As Int32, min As Int32, largeChange As Int32, smallChange As Int32, position As Int32)
@@ -382,7 +381,7 @@ Partial Public Class frmEstimate
     End Sub
     
     'when clicking on the vertical scrollbar we scroll
-    Private Sub VScrollBar1_Scroll(sender As Object, e As ScrollEventArgs)
+    Private Sub VScrollBar1_Scroll(sender As Object, e As ScrollEventArgs) Handles VScrollBar1.Scroll
         ' Errors are passed to MyError rather than escaping the Scroll event handler.
         Try
             Select Case WhereAmI(False, False)
@@ -404,7 +403,7 @@ Partial Public Class frmEstimate
         End Try
     End Sub
 #End Region
-    Private Sub ColumnWidthToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ColumnWidthToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ColumnWidthToolStripMenuItem.Click, ColumnWidthToolStripMenuItem1.Click
         ColumnWidth()
     End Sub
     Private Sub ColumnWidth()
@@ -430,10 +429,10 @@ Partial Public Class frmEstimate
         End Select
 
     End Sub
-    Private Sub FormatCellsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub FormatCellsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FormatCellsToolStripMenuItem.Click, FormatCellsToolStripMenuItem1.Click
         FormatCells_Executed(Nothing, Nothing)
     End Sub
-    Private Sub PropertiesToolStripMenuItem2_Click(sender As Object, e As EventArgs)
+    Private Sub PropertiesToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles PropertiesToolStripMenuItem2.Click
         ' Column properties are offered only for the C2, M and N sheets.
         Select Case WhereAmI(False, False)
             Case "C2"
@@ -444,7 +443,7 @@ Partial Public Class frmEstimate
                 Me.clNomen.PropertiesColumn()
         End Select
     End Sub
-    Private Sub InsertColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertColumnToolStripMenuItem.Click
         InsertColumnsInternal()
     End Sub
     Private Sub InsertColumnsInternal()
@@ -482,7 +481,7 @@ Partial Public Class frmEstimate
             End If
         End Using
     End Sub
-    Private Sub InsertSetOfFieldsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertSetOfFieldsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertSetOfFieldsToolStripMenuItem.Click
         InsertSetOfFields()
     End Sub
 End Class

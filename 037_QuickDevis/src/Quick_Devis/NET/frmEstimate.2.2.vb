@@ -8,7 +8,7 @@ Imports LorsaTro.WorkbookView
 Namespace Quick_Devis.NET
 Public Class frmEstimate
 
-    Private Sub ShowAllVersionsToolStripMenuItem1_Click_1(sender As Object, e As EventArgs)
+    Private Sub ShowAllVersionsToolStripMenuItem1_Click_1(sender As Object, e As EventArgs) Handles ShowAllVersionsToolStripMenuItem1.Click
         Dim currentLocation As String = WhereAmI(False, False)
         ' Opens only from location "A" or "B", and only when no all-versions window exists yet.
         If currentLocation = "A" OrElse currentLocation = "B" Then
@@ -16,7 +16,7 @@ Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub SaveGanttTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub SaveGanttTimer_Tick(sender As Object, e As EventArgs) Handles SaveGanttTimer.Tick
         ' Switched off before saving, so each tick saves once and the timer must be enabled again
         ' for another save.
         Me.SaveGanttTimer.Enabled = False
@@ -70,35 +70,35 @@ Public Class frmEstimate
         pbxLevel8.Image = My.Resources._8_LightGrey_16x16
     End Sub
 
-    Private Sub Level0ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level0ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level0ToolStripMenuItem.Click, pbxLevel1.Click
         RefreshLevel(0)
     End Sub
 
-    Private Sub Level1ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level1ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level1ToolStripMenuItem.Click, pbxLevel2.Click
         RefreshLevel(1)
     End Sub
 
-    Private Sub Level2ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level2ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level2ToolStripMenuItem.Click, pbxLevel3.Click
         RefreshLevel(2)
     End Sub
 
-    Private Sub Level3ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level3ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level3ToolStripMenuItem.Click, pbxLevel4.Click
         RefreshLevel(3)
     End Sub
 
-    Private Sub Level4ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level4ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level4ToolStripMenuItem.Click, pbxLevel5.Click
         RefreshLevel(4)
     End Sub
 
-    Private Sub Level5ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level5ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level5ToolStripMenuItem.Click, pbxLevel6.Click
         RefreshLevel(5)
     End Sub
 
-    Private Sub Level6ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level6ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level6ToolStripMenuItem.Click, pbxLevel7.Click
         RefreshLevel(6)
     End Sub
 
-    Private Sub Level7ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub Level7ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Level7ToolStripMenuItem.Click, pbxLevel8.Click
         RefreshLevel(7)
     End Sub
 #End Region

@@ -3,7 +3,7 @@ Imports Elegant.Ui
 Imports QdvCommonApi
 Imports LorsaTro.Common
 Imports LorsaTro.Data
-Imports LorsaTro.NET.My
+Imports My
 Imports MelneRia
 Imports LorsaTroGroupManager.clSetManagement
 Imports SyveVik.clArticleManagement
@@ -201,7 +201,7 @@ Partial Public Class frmEstimate
             Case "A" : MsgBox(String.Format(My.Resources.Resources.MDI_Msg_CannotInsertRowsInCondensed, vbCrLf & vbCrLf), MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
             Case "B" : clBoq.InsertRow(Nothing, False, Nothing)
             Case "M" : clMinutes.InsertBefore()
-            Case "O" : clOverhead.InsertRows()
+            Case "O" : clOverhead.InsertRows(True)
         End Select
     End Sub
 
@@ -231,7 +231,7 @@ Partial Public Class frmEstimate
             Case "A" : MsgBox(String.Format(My.Resources.Resources.MDI_Msg_CannotDeleteRowsInCondensed, vbCrLf & vbCrLf), MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
             Case "B" : clBoq.DeleteRows(Nothing, Nothing, False)
             Case "M" : clMinutes.RemoveRows(My.Resources.Resources.ContextMenu_RemoveRows)
-            Case "O" : clOverhead.DeleteRows()
+            Case "O" : clOverhead.DeleteRows(True)
         End Select
     End Sub
 
@@ -240,7 +240,7 @@ Partial Public Class frmEstimate
         ' clBoq.InsertCells does not receive it.
         InsertCells(frmInsertDeleteCells.InsertDeleteType.SHIFT_RIGHT)
     End Sub
-    Public Sub InsertCells(Direction As frmInsertDeleteCells.InsertDeleteType) Implements IMacrosFrmEstimate.InsertCells
+    Public Sub InsertCells(Direction As frmInsertDeleteCells.InsertDeleteType)
         If Not CurrentConnector Is Nothing Then
             CurrentConnector.InsertCells(Direction)
             Exit Sub
@@ -259,7 +259,7 @@ Partial Public Class frmEstimate
         ' receives Direction.
         Deletecells(frmInsertDeleteCells.InsertDeleteType.SHIFT_LEFT)
     End Sub
-    Public Sub Deletecells(Direction As frmInsertDeleteCells.InsertDeleteType) Implements IMacrosFrmEstimate.Deletecells
+    Public Sub Deletecells(Direction As frmInsertDeleteCells.InsertDeleteType)
 
         If Not CurrentConnector Is Nothing Then
             CurrentConnector.DeleteCells(Direction)
@@ -314,7 +314,7 @@ Partial Public Class frmEstimate
         ' ClearAll and the connector is never called.
         Select Case WhereAmI()
             Case "O"
-                clOverhead.Delete()
+                clOverhead.Delete(True)
                 Exit Sub
             Case Else
                 If Not CurrentConnector Is Nothing Then
@@ -325,7 +325,7 @@ Partial Public Class frmEstimate
         ' WhereAmI is evaluated again. Only the bill of quantities views clear everything, while
         ' ClearCellsContent also covers C2, M, N and P2.
         Select Case WhereAmI()
-            Case "A", "B" : clBoq.Delete()
+            Case "A", "B" : clBoq.Delete(True)
         End Select
     End Sub
 
@@ -371,8 +371,8 @@ Partial Public Class frmEstimate
                     Dim CP As DropDownColorPicker = e.Invoker
                     Dim ColorData As ColorPickerCommandData = e.Command.Data
                     Dim pOldColor As ColorPickerCommandData = e.OldData
-                    Dim MyColor As Color = ColorData.SelectedColor
-                    Dim MyCustomColors As New List(Of Color)
+                    Dim MyColor As System.Drawing.Color = ColorData.SelectedColor
+                    Dim MyCustomColors As New List(Of System.Drawing.Color)
                     ' The recent colours are stored every time, even when the selected colour has
                     ' not changed.
                     For Each item As ColorItem In CP.Items
@@ -394,7 +394,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Background colour is applied in every view except overheads.
     ''' </summary>
-    Public Sub SetBackgroundColor(color As Color) Implements IMacrosFrmEstimate.SetBackgroundColor
+    Public Sub SetBackgroundColor(color As System.Drawing.Color) Implements IMacrosFrmEstimate.SetBackgroundColor
         If Not CurrentConnector Is Nothing Then
             CurrentConnector.SetBackgroundColor(color)
             Exit Sub
@@ -419,8 +419,8 @@ Partial Public Class frmEstimate
                     Dim CP As DropDownColorPicker = e.Invoker
                     Dim ColorData As ColorPickerCommandData = e.Command.Data
                     Dim pOldColor As ColorPickerCommandData = e.OldData
-                    Dim MyColor As Color = ColorData.SelectedColor
-                    Dim MyCustomColors As New List(Of Color)
+                    Dim MyColor As System.Drawing.Color = ColorData.SelectedColor
+                    Dim MyCustomColors As New List(Of System.Drawing.Color)
                     For Each item As ColorItem In CP.Items
                         If item.CategoryName = "RecentColors" Then MyCustomColors.Add(item.Color)
                     Next
@@ -438,7 +438,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Font colour is supported only in the bill of quantities and in reports.
     ''' </summary>
-    Public Sub SetForegroundColor(color As Color) Implements IMacrosFrmEstimate.SetForegroundColor
+    Public Sub SetForegroundColor(color As System.Drawing.Color) Implements IMacrosFrmEstimate.SetForegroundColor
         If Not CurrentConnector Is Nothing Then
             CurrentConnector.SetForegroundColor(color)
             Exit Sub

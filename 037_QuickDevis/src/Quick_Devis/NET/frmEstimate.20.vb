@@ -3,7 +3,7 @@ Imports LorsaTro.Common
 Imports Microsoft.VisualBasic.PowerPacks
 Imports KSGantt
 Imports GemBox.Spreadsheet
-Imports CSAddOn
+Imports LorsaTro.Ui
 Imports Ixdaza.CommonApi
 Imports DarrenLibrary
 Imports MelneRia
@@ -17,16 +17,16 @@ Imports SpreadsheetGear
 
 Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
-    Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, IExecutionContextProvider
+    Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
 
-    Private Sub RecordAriclesInDatabaseToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RecordAriclesInDatabaseToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RecordAriclesInDatabaseToolStripMenuItem.Click
         ' Nothing happens unless the cursor is in the Minutes section.
         Dim Where As String = WhereAmI(False, False)
         If Where = "M" Then  'Minutes
             clMinutes.DbaseRecordarticles()
         End If
     End Sub
-    Private Sub UpdateArticlesInDatataToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub UpdateArticlesInDatataToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UpdateArticlesInDatataToolStripMenuItem.Click
         ' Nothing happens unless the cursor is in the Minutes section.
         Dim Where As String = WhereAmI(False, False)
         If Where = "M" Then  'Minutes
@@ -34,14 +34,14 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub UpdateRowsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub UpdateRowsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UpdateRowsToolStripMenuItem.Click
         Dim Where As String = WhereAmI(False, False)
         If Where = "M" Then  'Minutes
             clMinutes.UpdateRows(False)
         ElseIf Where = "N" Then 'nomenclature
         End If
     End Sub
-    Private Sub RecordAGroupToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RecordAGroupToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RecordAGroupToolStripMenuItem.Click
         ' Nothing happens unless the cursor is in the Minutes section.
         Dim Where As String = WhereAmI(False, False)
         If Where = "M" Then  'Minutes
@@ -49,7 +49,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub MoveEntireMinuteToDatabaseOfEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveEntireMinuteToDatabaseOfEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveWholeMinuteToDatabaseOfTheEstimateToolStripMenuItem.Click
         Dim Where As String = WhereAmI(False, False)
         If Where = "M" Then
             ' The move is abandoned without a message when DatabaseOfEstimate is False.
@@ -84,7 +84,7 @@ Partial Public Class frmEstimate
 
         End If
     End Sub
-    Private Sub MoveSelectedRowsToDatabaseOfTheEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveSelectedRowsToDatabaseOfTheEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveSelectedRowsToDatabaseOfTheEstimateToolStripMenuItem.Click
         Dim Where As String = WhereAmI(False, False)
         If Where = "M" Then
             ' The move is abandoned without a message when DatabaseOfEstimate is False.
@@ -111,7 +111,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub TabControl1_DrawItem(sender As Object, e As DrawItemEventArgs)
+    Private Sub TabControl1_DrawItem(sender As Object, e As DrawItemEventArgs) Handles TabControl1.DrawItem
     End Sub
 
     ''' <summary>

@@ -1,7 +1,6 @@
 Imports MelneRia
 
 Namespace Quick_Devis.NET
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Public Class frmEstimate
         Inherits System.Windows.Forms.Form
         Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
@@ -10,7 +9,7 @@ Namespace Quick_Devis.NET
         ''' Runs on every tab change. It does nothing while the form is disposing or a reindex is
         ''' running, and it clears the status-bar sum, count and average before any view is opened.
         ''' </summary>
-        Private Sub TabControl1_SelectedIndexChanged(sender As Object, e As EventArgs)
+        Private Sub TabControl1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TabControl1.SelectedIndexChanged
             If Not MyDisposing Then
                 If FormulaEditor IsNot Nothing Then FormulaEditor.Dispose()
                 If Not ReindexBusy Then

@@ -2,7 +2,6 @@ Imports SpreadsheetGear
 
 Namespace Quick_Devis.NET
 
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Public Class frmEstimate
         Inherits Form
         Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
@@ -154,7 +153,7 @@ Namespace Quick_Devis.NET
             End If
         End Sub
 
-        Public Sub RefreshCash()
+        Public Sub RefreshCash() Implements QDAPI.IMacrosFrmEstimate.RefreshCash
             If MatchingEstimate.MustRefreshCash Then
                 EstimateCalc.RefreshCash()
             End If
@@ -164,7 +163,7 @@ Namespace Quick_Devis.NET
         ''' Selling prices are recomputed first, only when they may be stale. The cash refresh then
         ''' runs whenever MustRefreshCash is set.
         ''' </summary>
-        Public Sub EnsureCorrectOverhead()
+        Public Sub EnsureCorrectOverhead() Implements QDAPI.IMacrosFrmEstimate.EnsureCorrectOverhead
             If MatchingEstimate.GetMightNeedRecalcSellingPrices() Then
                 ComputeAll(False, False, True, Nothing)
             End If

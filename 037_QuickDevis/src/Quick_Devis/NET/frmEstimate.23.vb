@@ -19,7 +19,7 @@ Partial Public Class frmEstimate
     ''' Routes a range change to the sheet handler chosen by the view's Name. The reports view is
     ''' matched by reference in Case Else, so its Name is never relied on.
     ''' </summary>
-    Private Sub WorkbookView1_RangeChanged(sender As Object, e As RangeChangedEventArgs)
+    Private Sub WorkbookView1_RangeChanged(sender As Object, e As RangeChangedEventArgs) Handles wbViewBoQ.RangeChanged, wbViewGantt.RangeChanged, wbViewMinutes.RangeChanged, wbViewNomen.RangeChanged, wbViewOverhead.RangeChanged, wbViewWBSMinutes.RangeChanged
 
         Select Case CType(sender, MyWorkbookView).Name
             Case "wbViewBoQ"
@@ -46,7 +46,7 @@ Partial Public Class frmEstimate
     ''' completed is only assigned for BoQ, Minutes, Nomen and Reports. For Gantt, WBS minutes,
     ''' Overhead and any other view it keeps the caller's value.
     ''' </summary>
-    Private Sub WorkbookView1_MyDragDrop(sender As MyWorkbookView, data As System.Windows.Forms.IDataObject, range As IRange, ByRef completed As Boolean)
+    Private Sub WorkbookView1_MyDragDrop(sender As MyWorkbookView, data As System.Windows.Forms.IDataObject, range As IRange, ByRef completed As Boolean) Handles wbViewBoQ.MyDragDrop, wbViewMinutes.MyDragDrop, wbViewNomen.MyDragDrop
 
 
         Select Case CType(sender, MyWorkbookView).Name
@@ -91,7 +91,7 @@ Partial Public Class frmEstimate
     ''' e.handled is set only for the five views that scroll themselves. Overhead and any other view
     ''' leave the wheel event unclaimed.
     ''' </summary>
-    Private Sub WorkbookView1_MyMouseWheel(sender As MyWorkbookView, e As MyWorkbookView.myEventParams)
+    Private Sub WorkbookView1_MyMouseWheel(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewBoQ.MyMouseWheel, wbViewGantt.MyMouseWheel, wbViewMinutes.MyMouseWheel, wbViewNomen.MyMouseWheel, wbViewWBSMinutes.MyMouseWheel
 
         Select Case CType(sender, MyWorkbookView).Name
             Case "wbViewBoQ"
@@ -119,7 +119,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Only the minutes view consumes Delete, and only when DeleteButton returns True.
     ''' </summary>
-    Private Sub WorkbookView1_MyDelete(sender As MyWorkbookView, e As MyWorkbookView.myEventParams)
+    Private Sub WorkbookView1_MyDelete(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewGantt.MyDelete, wbViewMinutes.MyDelete, wbViewNomen.MyDelete, wbViewWBSMinutes.MyDelete
 
 
         Select Case CType(sender, MyWorkbookView).Name
@@ -139,7 +139,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub WorkbookView1_MyEndEdit(sender As MyWorkbookView, e As MyWorkbookView.myEventParams)
+    Private Sub WorkbookView1_MyEndEdit(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewBoQ.MyEndEdit, wbViewGantt.MyEndEdit, wbViewMinutes.MyEndEdit, wbViewNomen.MyEndEdit, wbViewOverhead.MyEndEdit, wbViewWBSMinutes.MyEndEdit
 
         ' The shared stopwatch restarts on every end of edit, before any sheet handler runs.
         MdlCommonQDV.stopWatch = Stopwatch.StartNew()
@@ -149,30 +149,30 @@ Partial Public Class frmEstimate
             Case "wbViewBoQ"
                 ' BeginUpdate is paired with EndUpdate in Finally, so the BoQ view is released
                 ' even if EndEditBOQ throws.
-                clBoq.wbViewBoQ.BeginUpdate()
+                clBoq.wbView.BeginUpdate()
 
                 Try
-                    clBoq.EndEditBOQ(clBoq.wbViewBoQ.ActiveCell.Row, _
-                                     clBoq.wbViewBoQ.ActiveCell.Column, _
+                    clBoq.EndEditBOQ(clBoq.wbView.ActiveCell.Row, _
+                                     clBoq.wbView.ActiveCell.Column, _
                                      e.entry, e.cancel, False, "", Nothing, False, False)
 
                     ' The entry is written back only if EndEditBOQ left e.cancel False and the
                     ' active cell is not locked.
-                    If Not e.cancel AndAlso Not clBoq.wbViewBoQ.ActiveCell.Locked Then
+                    If Not e.cancel AndAlso Not clBoq.wbView.ActiveCell.Locked Then
                         ' An entry starting with "=" is stored as a formula and anything else as a
                         ' value. The formula is only reassigned when it differs from the current
                         ' one.
                         If e.entry.StartsWith("=") Then
-                            If clBoq.wbViewBoQ.ActiveCell.Formula <> e.entry Then
-                                clBoq.wbViewBoQ.ActiveCell.Formula = e.entry
+                            If clBoq.wbView.ActiveCell.Formula <> e.entry Then
+                                clBoq.wbView.ActiveCell.Formula = e.entry
                             End If
                         Else
-                            clBoq.wbViewBoQ.ActiveCell.Value = e.entry
+                            clBoq.wbView.ActiveCell.Value = e.entry
                         End If
                     End If
 
                 Finally
-                    clBoq.wbViewBoQ.EndUpdate()
+                    clBoq.wbView.EndUpdate()
                 End Try
 
 
@@ -189,17 +189,17 @@ Partial Public Class frmEstimate
             Case "wbViewOverhead"
                 ' Unlike the sheets above, the overhead handler receives the cell and reports
                 ' rejection through e.cancel. The write-back below depends on it.
-                clOverhead.EndEdit(clOverhead.wbViewOverhead.ActiveCell, e.entry, e.cancel)
+                clOverhead.EndEdit(wbViewOverhead.ActiveCell, e.entry, e.cancel)
 
                 If Not e.cancel Then
                     If e.entry.StartsWith("=") Then
-                        If clOverhead.wbViewOverhead.ActiveCell.Formula <> e.entry Then
-                            clOverhead.wbViewOverhead.ActiveCell.Formula = e.entry
+                        If wbViewOverhead.ActiveCell.Formula <> e.entry Then
+                            wbViewOverhead.ActiveCell.Formula = e.entry
                         End If
                     Else
                         ' The value is compared as text and only written when it changed.
-                        If clOverhead.wbViewOverhead.ActiveCell.Value.ToString <> e.entry Then
-                            clOverhead.wbViewOverhead.ActiveCell.Value = e.entry
+                        If wbViewOverhead.ActiveCell.Value.ToString <> e.entry Then
+                            wbViewOverhead.ActiveCell.Value = e.entry
                         End If
                     End If
                 End If
@@ -209,15 +209,15 @@ Partial Public Class frmEstimate
                 ' Reports are matched by reference, as in RangeChanged. A formula or value is
                 ' written whenever the entry is not cancelled.
                 If sender Is wbViewReports Then
-                    clReports.EndEditBOQ(clReports.wbViewReports.ActiveCell.Row, _
-                                         clReports.wbViewReports.ActiveCell.Column, _
+                    clReports.EndEditBOQ(clReports.wbView.ActiveCell.Row, _
+                                         clReports.wbView.ActiveCell.Column, _
                                          e.entry, e.cancel)
 
                     If Not e.cancel Then
                         If e.entry.StartsWith("=") Then
-                            clReports.wbViewReports.ActiveCell.Formula = e.entry
+                            clReports.wbView.ActiveCell.Formula = e.entry
                         Else
-                            clReports.wbViewReports.ActiveCell.Value = e.entry
+                            clReports.wbView.ActiveCell.Value = e.entry
                         End If
                     End If
                 End If
@@ -229,7 +229,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Overhead and unlisted views ignore search-next.
     ''' </summary>
-    Private Sub WorkbookView1_MySearchNext(sender As MyWorkbookView, e As MyWorkbookView.myEventParams)
+    Private Sub WorkbookView1_MySearchNext(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewBoQ.MySearchNext, wbViewGantt.MySearchNext, wbViewMinutes.MySearchNext, wbViewNomen.MySearchNext, wbViewWBSMinutes.MySearchNext
 
         Select Case CType(sender, MyWorkbookView).Name
 
@@ -255,7 +255,7 @@ Partial Public Class frmEstimate
     ''' MyError instead of escaping the key event. BoQ has no handling here, and for keys other than
     ''' the eight listed e.handled keeps its incoming value.
     ''' </summary>
-    Private Sub WorkbookView1_MyArrowHandling(sender As MyWorkbookView, e As MyWorkbookView.myEventParams)
+    Private Sub WorkbookView1_MyArrowHandling(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewGantt.MyArrowHandling, wbViewMinutes.MyArrowHandling, wbViewNomen.MyArrowHandling, wbViewWBSMinutes.MyArrowHandling
 
         Try
             Select Case CType(sender, MyWorkbookView).Name

@@ -23,7 +23,7 @@ Partial Public Class frmEstimate
     Implements IMacrosFrmEstimate
     Implements QDVUserAPI.IExecutionContextProvider
 
-    Public Sub RenumberTools() Implements IEstimateOptions.RenumberTools
+    Public Sub RenumberTools()
         Dim frm As New frmAutoNumbering(Me)
         frm.chkAutoNumbering.Checked = MatchingEstimate.AutoNumbering
         Dim TaskIndex As String = ""
@@ -96,7 +96,7 @@ Partial Public Class frmEstimate
         frm.Dispose()
     End Sub
 
-    Public Sub RenumberCurrentBranch() Implements IEstimateOptions.RenumberCurrentBranch
+    Public Sub RenumberCurrentBranch()
         If TreeView1.SelectedNode Is Nothing Then
             MsgBox(CommonLibResources.Estimate_Msg_SelectATaskFirst, MsgBoxStyle.Exclamation, CommonLibResources.General_Warning)
             Exit Sub
@@ -104,7 +104,7 @@ Partial Public Class frmEstimate
         RenumberBOQ(TreeView1.SelectedNode)
     End Sub
 
-    Public Sub RenumberEntireEstimate() Implements IEstimateOptions.RenumberEntireEstimate
+    Public Sub RenumberEntireEstimate()
         RenumberBOQ()
     End Sub
 
@@ -177,6 +177,8 @@ Partial Public Class frmEstimate
     ''' </summary>
     Private Function GetPositionInfo() As PositionInfoTree
         Dim Output As New PositionInfoTree
+        If TreeView1.SelectedNode IsNot Nothing Then Output.TaskIndexUndo = GetSelectedTask()
+        Output.TaskIndexRedo = Output.TaskIndexUndo
         Output.UndoFunction = AddressOf SetPositionUndo
         Output.RedoFunction = AddressOf SetPositionRedo
         Return Output
@@ -203,7 +205,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Public Sub CopyBranch() Implements IEstimateOptions.CopyBranch
+    Public Sub CopyBranch()
         If TreeView1.SelectedNode IsNot Nothing Then
             Dim TaskIndex As String = Strings.Left(TreeView1.SelectedNode.Tag, 24)
             ' The tree is disabled during the copy. AdaptTreeView in Finally runs even when the
@@ -223,7 +225,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Public Sub DeleteWhereQuantityIsNull() Implements IEstimateOptions.DeleteWhereQuantityIsNull
+    Public Sub DeleteWhereQuantityIsNull()
         Dim Where As String = WhereAmI(False, False)
 
         ' Only views A and B handle this command. Elsewhere it does nothing.
@@ -334,7 +336,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Public Sub SetZoomFactor(RealFactor As Integer, Optional Where As String = "") Implements IEstimateOptions.SetZoomFactor
+    Public Sub SetZoomFactor(RealFactor As Integer, Optional Where As String = "")
         Try
             ' A connector takes over zoom entirely: nothing below is applied, saved or followed by
             ' AdaptOverview.
@@ -442,7 +444,7 @@ Partial Public Class frmEstimate
         End Try
     End Sub
 
-    Private Sub CutToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CutToolStripMenuItem1.Click
         Dim Where As String = WhereAmI(False, False)
         ' Views other than A, B and O ignore the clipboard commands.
         Select Case Where
@@ -451,7 +453,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub CopyToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CopyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CopyToolStripMenuItem2.Click
         Dim Where As String = WhereAmI(False, False)
         Select Case Where
             Case "A", "B" : clBoq.Copy(Global.Quick_Devis.NET.clBoq.CopyType.normal)
@@ -459,7 +461,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub PasteToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PasteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PasteToolStripMenuItem2.Click
         Dim Where As String = WhereAmI(False, False)
         Select Case Where
             Case "A", "B" : clBoq.Paste(SpreadsheetGear.PasteType.All, SpreadsheetGear.PasteOperation.None, False, False)
@@ -467,7 +469,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub PasteSpecialToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PasteSpecialToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PasteSpecialToolStripMenuItem.Click
         Dim Where As String = WhereAmI(False, False)
         Select Case Where
             Case "A", "B" : clBoq.PasteSpecial()
@@ -475,7 +477,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub EraseToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub EraseToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EraseToolStripMenuItem1.Click
         Dim Where As String = WhereAmI(False, False)
         Select Case Where
             Case "A", "B" : clBoq.Delete(False)

@@ -18,7 +18,7 @@ Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
     Implements MelneRia.IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionContextProvider
 
-    Private Sub InsertRowsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertRowsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertRowsToolStripMenuItem.Click
         Dim Tab As String = WhereAmI(False, False)
         Select Case Tab
             ' Rows can only be inserted on the A and B tabs.
@@ -29,7 +29,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub RemoveRowsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveRowsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveRowsToolStripMenuItem.Click
         Dim Tab As String = WhereAmI(False, False)
         Select Case Tab
             ' Rows can only be removed on the A and B tabs.
@@ -64,7 +64,7 @@ Partial Public Class frmEstimate
         wbViewBoQ.RangeSelection = rngSel
     End Sub
 
-    Friend Function StoreBlobs(ByVal FinalClosing As Boolean) As Boolean
+    Friend Function StoreBlobs(Optional ByVal FinalClosing As Boolean = False) As Boolean
         ' Returns False, and saves nothing else, when the overhead view refuses to close. The
         ' caller can then abort. The planner and collapsed branches are stored only after this
         ' check passes.
@@ -107,20 +107,20 @@ Partial Public Class frmEstimate
         MatchingEstimate.SetInformation("CollapsedTreeview3Branches", 0, bstring, False, False)
     End Sub
 
-    Friend Function GetCustomColorBackground() As Color()
+    Friend Function GetCustomColorBackground() As System.Drawing.Color()
         ' An empty setting splits into one empty entry, which gives a one-element array. Entries
         ' that are not numeric stay the default Color.
         Dim List As String() = CustomColorBackground.Split(","c)
-        Dim Codes(UBound(List)) As Color
+        Dim Codes(UBound(List)) As System.Drawing.Color
         For i As Integer = 0 To UBound(List)
             ' Each entry is a signed ARGB integer, for example -16777216 is opaque black and -1 is
             ' opaque white.
-            If IsNumeric(List(i)) Then Codes(i) = Color.FromArgb(CInt(List(i)))
+            If IsNumeric(List(i)) Then Codes(i) = System.Drawing.Color.FromArgb(CInt(List(i)))
         Next
         Return Codes
     End Function
 
-    Friend Sub SetCustomColorBackground(ByVal customcolor() As Color)
+    Friend Sub SetCustomColorBackground(ByVal customcolor() As System.Drawing.Color)
         Dim Codes As String = ""
         For i As Integer = 0 To UBound(customcolor)
             Codes &= customcolor(i).ToArgb.ToString & ","
@@ -131,16 +131,16 @@ Partial Public Class frmEstimate
         MatchingEstimate.SetInformation("CustomColorBackground", 0, Codes, True, True)
     End Sub
 
-    Friend Function GetCustomColorForeground() As Color()
+    Friend Function GetCustomColorForeground() As System.Drawing.Color()
         Dim List As String() = CustomColorForeground.Split(","c)
-        Dim Codes(UBound(List)) As Color
+        Dim Codes(UBound(List)) As System.Drawing.Color
         For i As Integer = 0 To UBound(List)
-            If IsNumeric(List(i)) Then Codes(i) = Color.FromArgb(CInt(List(i)))
+            If IsNumeric(List(i)) Then Codes(i) = System.Drawing.Color.FromArgb(CInt(List(i)))
         Next
         Return Codes
     End Function
 
-    Friend Sub SetCustomColorForeground(ByVal customcolor() As Color)
+    Friend Sub SetCustomColorForeground(ByVal customcolor() As System.Drawing.Color)
         Dim Codes As String = ""
         For i As Integer = 0 To UBound(customcolor)
             Codes &= customcolor(i).ToArgb.ToString & ","
@@ -193,7 +193,7 @@ Partial Public Class frmEstimate
 
             ' The Gantt is saved and flagged for refresh only when the estimate uses a Gantt
             ' feature.
-            If MatchingEstimate.GanttFeature <> Estimate.EGantt.NONE Then
+            If MatchingEstimate.GanttFeature <> QDAPI.Estimate.EGantt.NONE Then
                 MatchingEstimate.SaveGantt(True)
                 MatchingEstimate.MustReFreshGantt = True
             End If
@@ -541,9 +541,9 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub WorkbookView1_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams)
+    Private Sub WorkbookView1_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewBoQ.MyDoubleClick, wbViewGantt.MyDoubleClick, wbViewNomen.MyDoubleClick, wbViewWBSMinutes.MyDoubleClick
         ' Only the BoQ view reacts to a double click.
-        Select Case CType(sender, Control).Name
+        Select Case CType(sender, System.Windows.Forms.Control).Name
             Case "wbViewBoQ"
                 clBoq.DoubleClick()
             Case "wbViewMinutes"
@@ -552,15 +552,15 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub CutATaskOrABranchToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CutATaskOrABranchToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CutATaskOrABranchToolStripMenuItem.Click, CutATaskOrABranchToolStripMenuItem1.Click
         DeleteTheTaskOrBranch(Nothing, False, "CUT")
     End Sub
 
-    Private Sub CopyATaskOrABranchToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CopyATaskOrABranchToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CopyATaskOrABranchToolStripMenuItem.Click, CopyATaskOrABranchToolStripMenuItem1.Click
         CopyBranch()
     End Sub
 
-    Private Sub PasteATaskOrABranchToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PasteATaskOrABranchToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PasteATaskOrABranchToolStripMenuItem.Click, PasteATaskOrABranchToolStripMenuItem1.Click
         If clBoq.PasteOnSameLevelAllowed() Then
             ' Cancel is the default button and does nothing.
             Select Case MsgBox(My.Resources.Resources.Estimate_Msg_SameLevel, MsgBoxStyle.YesNoCancel + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton3, My.Resources.Resources.General_Question, MsgBoxResult.Yes)
@@ -577,23 +577,23 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub NewTaskToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub NewTaskToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NewTaskToolStripMenuItem.Click, NewTaskToolStripMenuItem1.Click
         CreateNewTask(Nothing, False)
     End Sub
 
-    Private Sub NewSubTaskToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub NewSubTaskToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NewSubTaskToolStripMenuItem.Click, NewSubTaskToolStripMenuItem1.Click
         CreateNewSubTask(Nothing, False)
     End Sub
 
-    Private Sub RemoveTaskOrBranchToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveTaskOrBranchToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveTaskOrBranchToolStripMenuItem.Click, RemoveTaskOrBranchToolStripMenuItem1.Click
         DeleteTheTaskOrBranch(Nothing, False, "DELETE")
     End Sub
 
-    Private Sub RenumberAllTasksToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RenumberAllTasksToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RenumberAllTasksToolStripMenuItem.Click, RenumberAllTasksToolStripMenuItem1.Click
         RenumberBOQ(Nothing)
     End Sub
 
-    Private Sub SummaryToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SummaryToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SummaryToolStripMenuItem.Click, SummaryToolStripMenuItem2.Click
         ' Only one summary window exists. Later clicks adapt it, and Reindex disposes it.
         If frmSum Is Nothing Then
             frmSum = New frmSummary(Me, frmSummary.type.Selection)

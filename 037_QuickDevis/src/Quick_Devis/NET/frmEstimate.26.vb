@@ -3,7 +3,7 @@ Imports Elegant.Ui
 Imports SpreadsheetGear
 Imports QDAPI
 Imports MelneRia
-Imports QDAPICalc
+Imports AlroNia
 
 Namespace Quick_Devis.NET
 Partial Public Class frmEstimate
@@ -13,7 +13,7 @@ Partial Public Class frmEstimate
     Implements IEstimateOptions
     Implements QDVUserAPI.IExecutionContextProvider
 
-    Private Sub GanttTaskToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub GanttTaskToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles GanttTaskToolStripMenuItem.Click
         If frmGantt Is Nothing Then
             ' The Gantt form opens only if no instance exists and either UserPath is empty or
             ' Transparency is False. Otherwise the click does nothing.
@@ -24,7 +24,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub RemoveAllDerogationsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RemoveAllDerogationsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RemoveAllDerogationsToolStripMenuItem.Click
         Dim tmp As String = WhereAmI(False, False)
         If tmp = "B" Then
             clBoq.RemoveAllDerogations()
@@ -32,7 +32,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub ContextMenuOverheadCut_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ContextMenuOverheadCut_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadCut.Click
         Dim tmp As String = WhereAmI(False, False)
         ' Each overhead context command acts only when WhereAmI reports the overhead sheet "O".
         ' Anywhere else it does nothing.
@@ -41,26 +41,26 @@ Partial Public Class frmEstimate
 
         End If
     End Sub
-    Private Sub ContextMenuOverheadCopy_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ContextMenuOverheadCopy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadCopy.Click
         Dim tmp As String = WhereAmI(False, False)
         If tmp = "O" Then
             clOverhead.Copy()
 
         End If
     End Sub
-    Private Sub ContextMenuOverheadPaste_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ContextMenuOverheadPaste_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadPaste.Click
         Dim tmp As String = WhereAmI(False, False)
         If tmp = "O" Then
             clOverhead.Paste(SpreadsheetGear.PasteType.All, SpreadsheetGear.PasteOperation.None, False, False)
         End If
     End Sub
-    Private Sub ContextMenuOverheadPasteSpecial_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ContextMenuOverheadPasteSpecial_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadPasteSpecial.Click
         Dim tmp As String = WhereAmI(False, False)
         If tmp = "O" Then
             clOverhead.PasteSpecial()
         End If
     End Sub
-    Private Sub ContextMenuOverheadErase_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ContextMenuOverheadErase_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadErase.Click
         Dim tmp As String = WhereAmI(False, False)
         If tmp = "O" Then
             clOverhead.Delete(False)
@@ -96,7 +96,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub SearchToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SearchToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SearchToolStripMenuItem1.Click
         Search(False)
     End Sub
 
@@ -170,7 +170,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub TaskSelectionForNomenclatureMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TaskSelectionForNomenclatureMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles TaskSelectionForNomenclatureMenuItem.Click
         ' GetSelectedTask must run first: it sets SelectedText, which GetSelectedText only
         ' returns.
         SelectedTask = GetSelectedTask()
@@ -202,7 +202,7 @@ Partial Public Class frmEstimate
         Return SelectedText
     End Function
 
-    Private Sub ExpandAllBranchesToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ExpandAllBranchesToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExpandAllBranchesToolStripMenuItem.Click, ExpandAllBranchesToolStripMenuItem1.Click
         TreeView1.ExpandAll()
         wbViewBoQ.BeginUpdate()
         ' The outline cannot change while the BoQ sheet is protected. Protection is restored after
@@ -215,7 +215,7 @@ Partial Public Class frmEstimate
         ProtectBOQ()
     End Sub
 
-    Private Sub CollapseAllBranchesToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub CollapseAllBranchesToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CollapseAllBranchesToolStripMenuItem.Click, CollapseAllBranchesToolStripMenuItem1.Click
         TreeView1.CollapseAll()
         wbViewBoQ.BeginUpdate()
         UnprotectBOQ()
@@ -225,7 +225,7 @@ Partial Public Class frmEstimate
         ProtectBOQ()
     End Sub
 
-    Private Sub BoQF4ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub BoQF4ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BoQF4ToolStripMenuItem.Click, BoQF4ToolStripMenuItem2.Click, BoQF4ToolStripMenuItem3.Click, BoQF4ToolStripMenuItem4.Click, BoQF4ToolStripMenuItem6.Click, BoQToolStripMenuItem.Click, ExpandedBoQToolStripMenuItem.Click
         ' This uses WhereAmI(False, False). SwitchToBoQ uses WhereAmI(True, False) and may see a
         ' different location. In C1 or C2, only the main tab changes here, not the secondary pane.
         Dim Tmp As String = WhereAmI(False, False)
@@ -238,7 +238,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub DetailedViewToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DetailedViewToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DetailedViewToolStripMenuItem.Click, DetailedViewToolStripMenuItem2.Click, DetailedViewToolStripMenuItem3.Click, DetailedViewToolStripMenuItem6.Click, MinutesToolStripMenuItem.Click, MinutesToolStripMenuItem1.Click, MinutesToolStripMenuItem2.Click
         Dim Tmp As String = WhereAmI(False, False)
         If Tmp = "C1" OrElse Tmp = "C2" Then
             If Tabs.ContainsKey("M") Then
@@ -249,7 +249,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub NomenclaturesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub NomenclaturesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NomenclaturesToolStripMenuItem.Click, NomenclaturesToolStripMenuItem2.Click, NomenclaturesToolStripMenuItem3.Click, NomenclaturesToolStripMenuItem4.Click, NomenclaturesToolStripMenuItem5.Click, NomenclaturesToolStripMenuItem6.Click, NomenclaturesToolStripMenuItem7.Click
         Dim Tmp As String = WhereAmI(False, False)
         If Tmp = "C1" OrElse Tmp = "C2" Then
             If Tabs.ContainsKey("N") Then
@@ -260,7 +260,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub OverheadSheetToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub OverheadSheetToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OverheadSheetToolStripMenuItem.Click, OverheadSheetToolStripMenuItem2.Click, OverheadSheetToolStripMenuItem3.Click, OverheadSheetToolStripMenuItem4.Click, OverheadSheetToolStripMenuItem6.Click, OverheadToolStripMenuItem.Click, OverheadToolStripMenuItem1.Click
         Dim Tmp As String = WhereAmI(False, False)
         If Tmp = "C1" OrElse Tmp = "C2" Then
             If Tabs.ContainsKey("O") Then
@@ -271,7 +271,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub CondensedToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CondensedToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CondensedToolStripMenuItem.Click, CondensedToolStripMenuItem2.Click, CondensedToolStripMenuItem3.Click, CondensedToolStripMenuItem4.Click, CondensedToolStripMenuItem5.Click, CondensedToolStripMenuItem6.Click, CondensedToolStripMenuItem7.Click
         ' A missing key means the tab is not present. Without the check, indexing Tabs would throw
         ' KeyNotFoundException.
         If Tabs.ContainsKey("A") Then
@@ -279,7 +279,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub WBSToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub WBSToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WBSToolStripMenuItem.Click, WBSToolStripMenuItem2.Click, WBSToolStripMenuItem3.Click, WBSToolStripMenuItem4.Click, WBSToolStripMenuItem5.Click, WBSToolStripMenuItem6.Click, WBSToolStripMenuItem7.Click
         Dim Tmp As String = WhereAmI(True, False)
         If Tmp = "C2" Then
             Try
@@ -297,7 +297,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub GanttToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub GanttToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GanttToolStripMenuItem.Click, GanttToolStripMenuItem2.Click, GanttToolStripMenuItem3.Click, GanttToolStripMenuItem4.Click, GanttToolStripMenuItem5.Click, GanttToolStripMenuItem6.Click, GanttToolStripMenuItem7.Click
         Dim Tmp As String = WhereAmI(True, False)
         If Tmp = "P2" Then
             SwitchPlannerView(TabRightPlanner)
@@ -306,13 +306,13 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub ReportToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ReportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReportsToolStripMenuItem.Click, ReportsToolStripMenuItem1.Click, ReportsToolStripMenuItem2.Click, ReportsToolStripMenuItem3.Click, ReportsToolStripMenuItem4.Click, ReportsToolStripMenuItem5.Click, ReportsToolStripMenuItem6.Click
         If Tabs.ContainsKey("R") Then
             TabControl1.SelectedIndex = Tabs("R")
         End If
     End Sub
 
-    Private Sub GroupRowsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub GroupRowsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GroupRowsToolStripMenuItem.Click
         Select Case WhereAmI(False, False)
             Case "M"
                 clMinutes.GroupRows()
@@ -321,7 +321,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub UngroupRowsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub UngroupRowsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UngroupRowsToolStripMenuItem.Click
         Select Case WhereAmI(False, False)
             Case "M"
                 clMinutes.UngroupRows()

@@ -3,7 +3,7 @@ Imports SpreadsheetGear.Selection
 Imports System.Windows.Forms
 Imports System.Data.SQLite
 Imports System.Drawing.Drawing2D
-Imports KS.Gantt
+Imports Ixdaza.Gantt
 Imports Elegant.Ui
 Imports LorsaTro.Data
 Imports LorsaTro.Common
@@ -17,7 +17,7 @@ Imports LorsaTro.Commons
 Imports LorsaTro2Project
 Imports Microsoft.Office.Interop
 Imports System.Runtime.InteropServices
-Imports LorsaTro.NET.PrintProperties
+Imports Quick_Devis.NET.PrintProperties
 Imports Dispatcher
 Imports Qdv.MacroLanguage
 
@@ -187,7 +187,7 @@ Partial Public Class frmEstimate
     ''' Re-entrancy guard: a switch started while another is running is ignored. The Finally resets
     ''' the flag on every path, including the early Exit Sub when no planner key is selected.
     ''' </summary>
-    Friend Sub SwitchPlannerView(ByVal SelectedTab As TabPage)
+    Friend Sub SwitchPlannerView(ByVal SelectedTab As System.Windows.Forms.TabPage)
         If SwitchViewBusy Then Exit Sub
         Try
             SwitchViewBusy = True
@@ -317,14 +317,14 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub HideShowGroupDetailsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub HideShowGroupDetailsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HideShowGroupDetailsToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "M"
                 Me.clMinutes.ToggleGroupedOrUngrouped()
         End Select
     End Sub
 
-    Private Sub CreateASetOrIncreaseLevelToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CreateASetOrIncreaseLevelToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CreateASetOrIncreaseLevelToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "M"
                 Me.clMinutes.IncreaseDepth()
@@ -333,7 +333,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub RemoveASetOrDecreaseLevelToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveASetOrDecreaseLevelToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveASetOrDecreaseLevelToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "M"
                 Me.clMinutes.DecreaseDepth()
@@ -341,7 +341,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub ShowAllVersionsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ShowAllVersionsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ShowAllVersionsToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "M"
                 ' Only one all-versions window is opened at a time.
@@ -349,7 +349,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub ImportDocumentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ImportDocumentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ImportDocumentToolStripMenuItem.Click
         Dim WhatView As String = Me.WhereAmI(False, False)
         Select Case WhatView
             Case "M"
@@ -357,7 +357,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub ExportDocumentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ExportDocumentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportDocumentToolStripMenuItem.Click
         Dim WhatView As String = Me.WhereAmI(False, False)
         Select Case WhatView
             Case "M"
@@ -365,7 +365,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub OpenDocumentToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub OpenDocumentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenDocumentToolStripMenuItem.Click
         Dim WhatView As String = Me.WhereAmI(False, False)
         Select Case WhatView
             Case "M"
@@ -373,7 +373,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub DeleteDocumentsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DeleteDocumentsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteDocumentsToolStripMenuItem.Click
         Dim WhatView As String = Me.WhereAmI(False, False)
         Select Case WhatView
             Case "M"
@@ -381,7 +381,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub SelectedRowsOnlyToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SelectedRowsOnlyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SelectedRowsOnlyToolStripMenuItem.Click
         Dim WhatView As String = Me.WhereAmI(False, False)
         Select Case WhatView
             Case "M"
@@ -391,7 +391,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub CompleteEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CompleteEstimateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CompleteEstimateToolStripMenuItem.Click
         Dim WhatView As String = Me.WhereAmI(False, False)
         Select Case WhatView
             Case "M"
@@ -401,7 +401,7 @@ Partial Public Class frmEstimate
 
 
 
-    Private Sub FieldManagerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub FieldManagerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FieldManagerToolStripMenuItem.Click
         FieldManager("Minutes")
     End Sub
 
@@ -412,7 +412,7 @@ Partial Public Class frmEstimate
     Private Sub FieldManager(Optional ByVal WhatManager As String = "Minutes")
         If WhatManager = "WBS" Then
             Dim Form As New MelneRia.WbsFieldManager(MyAPI, Me.MatchingEstimate.WbsFieldsRepository, MatchingEstimate)
-            Form.ShowDialog()
+            Form.ShowDialog(Not MatchingEstimate.EditEnabled, -1)
             MatchingEstimate.CheckmustHandleWorkbookWrittingToWBSVariables()
             RepaintCurrentView(False, False, False)
         Else
@@ -447,7 +447,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Public Sub RefreshValidationListsInWBS()
+    Public Sub RefreshValidationListsInWBS() Implements QDAPI.IMacrosFrmEstimate.RefreshValidationListsInWBS
         Me.clBoq.CreateValidationList()
     End Sub
 
@@ -456,7 +456,7 @@ Partial Public Class frmEstimate
     ''' ignores ReinitCols and InvalidateData, and AllowPostPone is passed only to the clNomen-based
     ''' views.
     ''' </summary>
-    Public Sub RepaintCurrentView(ReinitCols As Boolean, InvalidateData As Boolean, Optional ByVal AllowPostPone As Boolean = True)
+    Public Sub RepaintCurrentView(ReinitCols As Boolean, InvalidateData As Boolean, Optional ByVal AllowPostPone As Boolean = True) Implements QDAPI.IMacrosFrmEstimate.RepaintCurrentView
         Select Case Me.WhereAmI2(False)
             Case "B"
                 Me.clBoq.ActiveTabChanged()
@@ -482,14 +482,14 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Each overhead command below runs only when the current view is O and does nothing elsewhere.
     ''' </summary>
-    Private Sub StartEditEndEditToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub StartEditEndEditToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StartEditEndEditToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.StartEditEndEdit()
         End Select
     End Sub
 
-    Private Sub InsertSingleColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertSingleColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertSingleColumnToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertColumnsWithBreakdown()
@@ -497,13 +497,13 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub InsertSetOfFieldsToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub InsertSetOfFieldsToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles InsertSetOfFieldsToolStripMenuItem1.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertSetOfFields()
         End Select
     End Sub
-    Private Sub InsertSingleColumnWithFactorsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertSingleColumnWithFactorsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertSingleColumnWithFactorsToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertSingleColumnWithFactors()
@@ -511,35 +511,35 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub InsertFreeColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertFreeColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertFreeColumnToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertFreeColumn()
         End Select
     End Sub
 
-    Private Sub InsertSlaveListToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertSlaveListToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertSlaveListToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertSlaveList()
         End Select
     End Sub
 
-    Private Sub DeleteSelectedFieldsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DeleteSelectedFieldsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteSelectedFieldsToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.DeleteSelectedFields(-1)
         End Select
     End Sub
 
-    Private Sub InsertColumnsToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub InsertColumnsToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles InsertColumnsToolStripMenuItem1.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.clGuiConnector.InsertColumns()
         End Select
     End Sub
 
-    Private Sub InsertUserSheetToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertUserSheetToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertUserSheetToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.clGuiConnector.InsertSheet()
@@ -547,28 +547,28 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub InsertCashDataSheetToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertCashDataSheetToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertCashDataSheetToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertCashDataSheet()
         End Select
     End Sub
 
-    Private Sub InsertCashCurveToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub InsertCashCurveToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InsertCashCurveToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.InsertCashCurve()
         End Select
     End Sub
 
-    Private Sub SetDistributionCurveToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SetDistributionCurveToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetDistributionCurveToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.RepartitionCurve()
         End Select
     End Sub
 
-    Private Sub RemoveDistributionCurveToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveDistributionCurveToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveDistributionCurveToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.RemoveRepartitionCurve()
@@ -579,28 +579,28 @@ Partial Public Class frmEstimate
     ''' The spreading modes are passed as the strings MANUAL, AIDED, AUTOMATIC and FORMULA;
     ''' propagating a formula uses the FORMULA mode.
     ''' </summary>
-    Private Sub FullyManualToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub FullyManualToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FullyManualToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.AutoManualSpreading("MANUAL")
         End Select
     End Sub
 
-    Private Sub ManualWithInstructionToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ManualWithInstructionToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ManualWithInstructionToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.AutoManualSpreading("AIDED")
         End Select
     End Sub
 
-    Private Sub AutomaticWithCurveToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AutomaticWithCurveToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutomaticWithCurveToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.AutoManualSpreading("AUTOMATIC")
         End Select
     End Sub
 
-    Private Sub PropagateFormulaToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PropagateFormulaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PropagateFormulaToolStripMenuItem.Click
         Select Case Me.WhereAmI(False, False)
             Case "O"
                 Me.clOverhead.AutoManualSpreading("FORMULA")

@@ -26,7 +26,7 @@ Partial Public Class frmEstimate
 #Region "Overhead Context Menu"
 
     'PROCEDURE	: DeleteRowsOVHToolStripMenuItem_Click
-    Private Sub DeleteRowsOVHToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub DeleteRowsOVHToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DeleteRowsOVHToolStripMenuItem.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is an overheadview
@@ -38,7 +38,7 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: InsertRowsOVHToolStripMenuItem_Click
-    Private Sub InsertRowsOVHToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub InsertRowsOVHToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InsertRowsOVHToolStripMenuItem.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is an overheadview
@@ -48,7 +48,7 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: DeleteUserSheetToolStripMenuItem_Click
-    Private Sub DeleteUserSheetToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub DeleteUserSheetToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DeleteUserSheetToolStripMenuItem.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is an overheadview
@@ -58,7 +58,7 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: RenameUserSheetToolStripMenuItem_Click
-    Private Sub RenameUserSheetToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub RenameUserSheetToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles RenameUserSheetToolStripMenuItem.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is an overheadview
@@ -68,18 +68,18 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: PropertiesToolStripMenuItem1_Click
-    Private Sub PropertiesToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PropertiesToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles PropertiesToolStripMenuItem1.Click
         ' This handler acts without checking the area.
         clOverhead.EditProperties()
     End Sub
 
     'PROCEDURE	: wbViewOverhead_MyDoubleClick
     'double click handler for overhead workbook
-    Private Sub wbViewOverhead_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams)
+    Private Sub wbViewOverhead_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewOverhead.MyDoubleClick
         clOverhead.DoubleClick()
     End Sub
 
-    Private Sub wbViewOverhead_MyDelete(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams)
+    Private Sub wbViewOverhead_MyDelete(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewOverhead.MyDelete
 
     End Sub
 
@@ -95,7 +95,7 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: ImposeEstimateColumnsToArticleDatabaseToolStripMenuItem_Click
-    Private Sub ImposeEstimateColumnsToArticleDatabaseToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ImposeEstimateColumnsToArticleDatabaseToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ImposeEstimateColumnsToArticleDatabaseToolStripMenuItem.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is an minutes view
@@ -104,12 +104,12 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub ContextMenuMinutes_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub ContextMenuMinutes_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles ContextMenuMinutes.Opening
 
     End Sub
 
     'PROCEDURE	: CopyToolStripMenuItem1_Click
-    Private Sub CopyToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CopyToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles CopyToolStripMenuItem1.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is a minutes view
@@ -125,7 +125,7 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: PasteToolStripMenuItem1_Click
-    Private Sub PasteToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PasteToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles PasteToolStripMenuItem1.Click
         'Get Cursor position
         Dim AreaWbView As String = Me.WhereAmI(False)
         'If the view area clicked is a minutes view
@@ -142,7 +142,7 @@ Partial Public Class frmEstimate
     End Sub
 
     'PROCEDURE	: CopyDownToolStripMenuItem_Click
-    Private Sub CopyDownToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CopyDownToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyDownToolStripMenuItem.Click
     End Sub
 #End Region
 
@@ -247,7 +247,7 @@ Partial Public Class frmEstimate
         Return Res
     End Function
 
-    Private Sub frmEstimate_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmEstimate_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         ' Floating windows are disposed and cleared here so that the next activation creates them
         ' again for this estimate.
         If frmGantt IsNot Nothing Then
@@ -339,7 +339,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub Treeview3Timer_Tick(sender As Object, e As System.EventArgs)
+    Private Sub Treeview3Timer_Tick(sender As Object, e As System.EventArgs) Handles Treeview3Timer.Tick
         ' Disabled first so the fill runs once per Start rather than on every tick.
         Treeview3Timer.Enabled = False
         FillTreeView3AndSelectNode(WantedArticleInDatabaseView)
@@ -637,7 +637,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub wbViewMinutes_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams)
+    Private Sub wbViewMinutes_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewMinutes.MyDoubleClick
         Dim AreaWbView As String = Me.WhereAmI(False)
         Select Case AreaWbView
             ' A double click is sent to the class that owns the active area. The other areas
@@ -677,10 +677,10 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Public Sub SetUseTargetValue(UseTargetValue As Boolean) Implements IEstimateOptions.SetUseTargetValue
+    Public Sub SetUseTargetValue(UseTargetValue As Boolean) Implements QDAPI.IMacrosFrmEstimate.SetUseTargetValue
         EstimateCalc.SetMustHandleTargetValue(UseTargetValue)
     End Sub
-    Public Function GetTheTargetValueFlag() As Boolean Implements IEstimateOptions.GetTheTargetValueFlag
+    Public Function GetTheTargetValueFlag() As Boolean Implements QDAPI.IMacrosFrmEstimate.GetTheTargetValueFlag
         Return EstimateCalc.GetMustHandleTargetValueFromOverhead
     End Function
     Friend Sub RemoveCallOffContract()
@@ -723,52 +723,52 @@ Partial Public Class frmEstimate
     End Sub
 
 #Region "gantt task context menu"
-    Private Sub EditTaskToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub EditTaskToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles EditTaskToolStripMenuItem.Click
         clPlanner.EditItem()
     End Sub
-    Private Sub CutTasksToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CutTasksToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CutTasksToolStripMenuItem.Click
         clPlanner.Cut()
     End Sub
-    Private Sub CopyTaskssToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CopyTaskssToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyTaskssToolStripMenuItem.Click
         clPlanner.Copy()
     End Sub
-    Private Sub PasteTaskssToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PasteTaskssToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PasteTaskssToolStripMenuItem.Click
         ' Pasting with False is shared by this handler and the "paste above" item. Only "paste
         ' below" passes True.
         clPlanner.Paste(False)
     End Sub
-    Private Sub PasteTasksBelowsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PasteTasksBelowsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PasteTasksBelowsToolStripMenuItem.Click
         clPlanner.Paste(True)
     End Sub
-    Private Sub PasteTasksAbovesToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PasteTasksAbovesToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PasteTasksAbovesToolStripMenuItem.Click
         clPlanner.Paste(False)
     End Sub
-    Private Sub InsertTaskToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub InsertTaskToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InsertTaskToolStripMenuItem.Click
         clPlanner.InsertTaskInGantt()
     End Sub
-    Private Sub InsertGroupToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub InsertGroupToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InsertGroupToolStripMenuItem.Click
         clPlanner.InsertGroupInGantt()
     End Sub
-    Private Sub DeleteTaskOrGroupToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub DeleteTaskOrGroupToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DeleteTaskOrGroupToolStripMenuItem.Click
         clPlanner.DeleteInGantt()
     End Sub
-    Private Sub FindToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FindToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles FindToolStripMenuItem1.Click
         clPlanner.Search()
     End Sub
-    Private Sub FindNextToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FindNextToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FindNextToolStripMenuItem.Click
         clPlanner.SearchNext()
     End Sub
-    Private Sub SelectAllToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub SelectAllToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SelectAllToolStripMenuItem.Click
         clPlanner.SelectAll()
     End Sub
-    Private Sub InverseSelectionToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub InverseSelectionToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InverseSelectionToolStripMenuItem.Click
         clPlanner.InverseSelection()
     End Sub
-    Private Sub ShowMinutesOfToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ShowMinutesOfToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ShowMinutesOfToolStripMenuItem.Click
         ' edit the minutes of the current line of gantt
         SwitchPlannerView(TabRightPlannerMinutes)
     End Sub
-    Private Sub SummaryToolStripMenuItem1_Click_1(sender As System.Object, e As System.EventArgs)
+    Private Sub SummaryToolStripMenuItem1_Click_1(sender As System.Object, e As System.EventArgs) Handles SummaryToolStripMenuItem1.Click
         ' One summary window is kept and reused. It is shown with this form as owner and disposed
         ' when the form is deactivated.
         If frmSum Is Nothing Then
@@ -781,18 +781,18 @@ Partial Public Class frmEstimate
 #End Region
 
 #Region "WBS context menu"
-    Private Sub ImportBoQToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ImportBoQToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ImportBoQToolStripMenuItem.Click
         clWBS.ImportFromExcel("")
     End Sub
 
-    Private Sub SaveBoQAsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub SaveBoQAsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SaveBoQAsToolStripMenuItem.Click
         clWBS.SaveBoqAs(False, "")
     End Sub
 
-    Private Sub FormulaEditorToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FormulaEditorToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FormulaEditorToolStripMenuItem.Click
         FormulaEditorClicked(False)
     End Sub
-    Private Sub FormulaEditorFromWBSToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FormulaEditorFromWBSToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FormulaEditorFromWBSToolStripMenuItem.Click
         FormulaEditorClicked(True)
     End Sub
 

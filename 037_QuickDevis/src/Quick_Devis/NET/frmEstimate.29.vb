@@ -187,11 +187,11 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub BottomWorkbookClosed(ByVal Bottom As clConfigureBottom)
+    Private Sub BottomWorkbookClosed(ByVal Bottom As clConfigureBottom) Handles clBottom.WorkbookClosed
         BottomDeactivate()
     End Sub
 
-    Private Sub BottomWorkbookSavedAndClosed(ByVal Bottom As clConfigureBottom)
+    Private Sub BottomWorkbookSavedAndClosed(ByVal Bottom As clConfigureBottom) Handles clBottom.WorkbookSavedAndClosed
         Dim blobComp As Byte()
         Dim blob As Byte()
         ' Excelblob must be read here, before BottomDeactivate disposes clBottom and sets it to
@@ -368,21 +368,21 @@ Partial Public Class frmEstimate
     End Property
 
 
-    Public ReadOnly Property AllowDbaseSettings As Boolean
+    Public ReadOnly Property AllowDbaseSettings As Boolean Implements MelneRia.IEstimateOptions.AllowDbaseSettings
         Get
             Return clUserProfile.DbaseSettings
         End Get
     End Property
 
-    Private Sub ContextMenuOverview_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub ContextMenuOverview_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ContextMenuOverview.Opening
 
     End Sub
 
-    Private Sub TabPage1_BackColorChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub TabPage1_BackColorChanged(sender As System.Object, e As System.EventArgs) Handles TabPage1.BackColorChanged, TabPage10.BackColorChanged, TabPage2.BackColorChanged, TabPage3.BackColorChanged, TabPage4.BackColorChanged, TabPage5.BackColorChanged, TabPage6.BackColorChanged, TabPage7.BackColorChanged, TabPage8.BackColorChanged, TabPage9.BackColorChanged
         TabControl1.Invalidate()
     End Sub
 
-    Private Sub LeftTabControl_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub LeftTabControl_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LeftTabControl.SelectedIndexChanged
         If Not MyDisposing Then
             ' Ignored while a view switch or reindex is running, because both change the selected
             ' tab themselves.
@@ -402,7 +402,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub RightTabControl_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub RightTabControl_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles RightTabControl.SelectedIndexChanged
         If Not MyDisposing Then
             If RightTabControl.SelectedTab Is TabRightWBS Then
                 SwitchToBoQ(False)
@@ -425,7 +425,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub TabControlPlanner_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub TabControlPlanner_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TabControlPlanner.SelectedIndexChanged
 
         If Not MyDisposing Then
             If Not SwitchViewBusy AndAlso Not ReindexBusy Then
@@ -442,16 +442,16 @@ Partial Public Class frmEstimate
 
 
 
-    Private Sub TabLeftMinutes_BackColorChanged(sender As Object, e As System.EventArgs)
+    Private Sub TabLeftMinutes_BackColorChanged(sender As Object, e As System.EventArgs) Handles TabLeftMinutes.BackColorChanged
         LeftTabControl.Invalidate()
     End Sub
 
-    Private Sub TabRightPlannerMinutes_BackColorChanged(sender As Object, e As System.EventArgs)
+    Private Sub TabRightPlannerMinutes_BackColorChanged(sender As Object, e As System.EventArgs) Handles TabRightPlannerMinutes.BackColorChanged
         TabControlPlanner.Invalidate()
 
     End Sub
 
-    Private Sub CostMaterialToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CostMaterialToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CostMaterialToolStripMenuItem.Click
 
 
         ' Top-down columns can be inserted only in the reports context R. Every other context, B
@@ -469,7 +469,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub TimeLaborToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub TimeLaborToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TimeLaborToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             Case "B"
@@ -483,7 +483,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub CostLaborToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CostLaborToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CostLaborToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             Case "B"
@@ -499,7 +499,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Private Sub TotalCostTopDownToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub TotalCostTopDownToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TotalCostTopDownToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             Case "B"
@@ -513,7 +513,7 @@ Partial Public Class frmEstimate
                 Exit Sub
         End Select
     End Sub
-    Private Sub MinutesSearch_Disposed(sender As Object, e As System.EventArgs)
+    Private Sub MinutesSearch_Disposed(sender As Object, e As System.EventArgs) Handles MinutesSearch.Disposed
         ' The field is cleared so the next request builds a new window. The minutes view is
         ' repainted only when it is not always shown expanded.
         MinutesSearch = Nothing
@@ -526,7 +526,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub frmBookmarks_VisibleChanged(sender As Object, e As EventArgs)
+    Private Sub frmBookmarks_VisibleChanged(sender As Object, e As EventArgs) Handles frmBookmarks.VisibleChanged
         If Not ShowAlwaysExpanded Then
             Select Case WhereAmI(False, False)
                 Case "M"
@@ -534,7 +534,7 @@ Partial Public Class frmEstimate
             End Select
         End If
     End Sub
-    Private Sub frmBookmarks_Disposed(sender As Object, e As System.EventArgs)
+    Private Sub frmBookmarks_Disposed(sender As Object, e As System.EventArgs) Handles frmBookmarks.Disposed
         frmBookmarks = Nothing
         If Not ShowAlwaysExpanded Then
             Select Case WhereAmI(False, False)
@@ -543,7 +543,7 @@ Partial Public Class frmEstimate
             End Select
         End If
     End Sub
-    Private Sub frmMissingList_Disposed(sender As Object, e As System.EventArgs)
+    Private Sub frmMissingList_Disposed(sender As Object, e As System.EventArgs) Handles frmMissingList.Disposed
         frmMissingList = Nothing
         If Not ShowAlwaysExpanded Then
             Select Case WhereAmI(False, False)
@@ -552,7 +552,7 @@ Partial Public Class frmEstimate
             End Select
         End If
     End Sub
-    Private Sub frmAnomalies_Disposed(sender As Object, e As System.EventArgs)
+    Private Sub frmAnomalies_Disposed(sender As Object, e As System.EventArgs) Handles frmAnomalies.Disposed
 
         frmAnomalies = Nothing
         If Not ShowAlwaysExpanded Then
@@ -563,11 +563,11 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub frmAllVersions_Disposed(sender As Object, e As System.EventArgs)
+    Private Sub frmAllVersions_Disposed(sender As Object, e As System.EventArgs) Handles frmAllVersions.Disposed
         frmAllVersions = Nothing
 
     End Sub
-    Private Sub frmAllVersionsWBS_Disposed(sender As Object, e As System.EventArgs)
+    Private Sub frmAllVersionsWBS_Disposed(sender As Object, e As System.EventArgs) Handles frmAllVersionsWBS.Disposed
         ' Closing the WBS versions window also frees the version resources held by clBoq.
         frmAllVersionsWBS = Nothing
 
@@ -577,27 +577,27 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub GeneralSearch_Disposed(sender As Object, e As EventArgs)
+    Private Sub GeneralSearch_Disposed(sender As Object, e As EventArgs) Handles GeneralSearch.Disposed
         GeneralSearch = Nothing
     End Sub
-    Private Sub Glossary_Disposed(sender As Object, e As EventArgs)
+    Private Sub Glossary_Disposed(sender As Object, e As EventArgs) Handles Glossary.Disposed
         Glossary = Nothing
     End Sub
-    Private Sub FormulaEditor_Disposed(sender As Object, e As EventArgs)
+    Private Sub FormulaEditor_Disposed(sender As Object, e As EventArgs) Handles FormulaEditor.Disposed
         FormulaEditor = Nothing
     End Sub
 
-    Private Sub wbViewOverhead_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub wbViewOverhead_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles wbViewOverhead.MouseDown
         clOverhead.HandleMouseDownForOutlines(sender, e)
 
     End Sub
 
-    Private Sub wbViewNomen_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub wbViewNomen_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles wbViewNomen.MouseDown
         clNomen.HandleMouseDownForOutlines(sender, e)
 
     End Sub
 
-    Private Sub CreateABranchToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CreateABranchToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CreateABranchToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             ' Overhead commands act only in context O. The same holds for the branch and group
@@ -611,7 +611,7 @@ Partial Public Class frmEstimate
         End Select
 
     End Sub
-    Private Sub RemoveBranchToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveBranchToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveBranchToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             Case "O"
@@ -624,7 +624,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub AppendToAboveGroupToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AppendToAboveGroupToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AppendToAboveGroupToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             Case "O"
@@ -636,7 +636,7 @@ Partial Public Class frmEstimate
         End Select
 
     End Sub
-    Private Sub RemoveFromGroupToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveFromGroupToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveFromGroupToolStripMenuItem.Click
 
 
         Select Case WhereAmI(False, False)
@@ -650,7 +650,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub ArrangeItemsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ArrangeItemsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ArrangeItemsToolStripMenuItem.Click
 
         Select Case WhereAmI(False, False)
             Case "O"
@@ -663,16 +663,16 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub wbViewBoQ_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub wbViewBoQ_MouseDown(sender As Object, e As MouseEventArgs) Handles wbViewBoQ.MouseDown
         ' A right click leaves link mode in the BoQ grid.
-        If e.Button = Windows.Forms.MouseButtons.Right Then clBoq.LeaveLinkMode()
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then clBoq.LeaveLinkMode()
     End Sub
 
-    Private Sub frmEstimate_GotFocus(sender As Object, e As EventArgs)
+    Private Sub frmEstimate_GotFocus(sender As Object, e As EventArgs) Handles Me.GotFocus
 
     End Sub
 
-    Private Sub CreateLinkTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub CreateLinkTimer_Tick(sender As Object, e As EventArgs) Handles CreateLinkTimer.Tick
         ' One-shot timer: it disables itself first, and Createlinkbusy is raised only while the
         ' link is created.
         Createlinkbusy = True
@@ -687,7 +687,7 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub wbViewBoQ_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub wbViewBoQ_Click(sender As System.Object, e As System.EventArgs) Handles wbViewBoQ.Click
 
         Dim p As Point = wbViewBoQ.PointToClient(Cursor.Position)
         Dim r As IRange = wbViewBoQ.LocationToRange(p)
@@ -696,7 +696,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub wbView_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub wbView_Click(sender As System.Object, e As System.EventArgs) Handles wbViewEmbedded.Click, wbViewOverhead.Click
 
         Dim wbView As WorkbookView = sender
 
@@ -728,7 +728,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub TimeUsedTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub TimeUsedTimer_Tick(sender As Object, e As EventArgs) Handles TimeUsedTimer.Tick
         If MainForm IsNot Nothing Then
             MyAPI.MainSettings.TimeUsed += 1
             Dim secs As Integer = MyAPI.MainSettings.TimeUsed
@@ -774,7 +774,7 @@ Partial Public Class frmEstimate
     ''' Finds the named Excel macro in the user profile list or in the macros stored in the
     ''' estimate, then runs it. Names are compared case-insensitively.
     ''' </summary>
-    Public Sub RunExcelInternalMacroFromUserAPI(MacroName As String, IsStoredToEstimate As Boolean, ByRef MessageStack() As String) Implements IExecutionContextProvider.RunExcelInternalMacroFromUserAPI
+    Public Sub RunExcelInternalMacroFromUserAPI(MacroName As String, IsStoredToEstimate As Boolean, ByRef MessageStack() As String) Implements QDAPI.IMacrosFrmEstimate.RunExcelInternalMacroFromUserAPI
 
         Dim MacroFile As String = ""
         Dim RootPath As String = ""

@@ -31,7 +31,7 @@ Partial Public Class frmEstimate
     ''' Returns "" on success, or a message to show the user. Version selects the
     ''' ProgressStatementItBelongs rows that are searched.
     ''' </summary>
-    Public Function ExtractWordTemplate(NameOfWordTemplate As String, FullPathToOutputFile As String, Optional Version As Integer = 0) As String
+    Public Function ExtractWordTemplate(NameOfWordTemplate As String, FullPathToOutputFile As String, Optional Version As Integer = 0) As String Implements QDAPI.IMacrosFrmEstimate.ExtractWordTemplate
 
         'We have to extract the file of interest from the estimate
         Dim MyCmd As New SQLite.SQLiteCommand("Select ID, FileName from Environ Where ProgressStatementItBelongs = " & Version.ToString, MatchingEstimate.EstimateConnection)
@@ -108,7 +108,7 @@ Partial Public Class frmEstimate
 #Region "Ribbon Timer"
 
 
-    Private Sub RibbonTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub RibbonTimer_Tick(sender As Object, e As EventArgs) Handles RibbonTimer.Tick
         ' Stopped first so AdaptRibbon runs once per start.
         RibbonTimer.Stop()
         Me.AdaptRibbon()
@@ -154,7 +154,7 @@ Partial Public Class frmEstimate
     ''' Returns True if the Form is called from macros
     ''' </summary>
     Public Property _CalledFromMacros() As Boolean _
-        Implements MelneRia.IEstimateOptions._CalledFromMacros
+        Implements QDAPI.IMacrosFrmEstimate._CalledFromMacros
         Get
             Return CalledFromMacros
         End Get
@@ -176,7 +176,7 @@ Partial Public Class frmEstimate
 
 #Region "Shapes"
 
-    Private Sub wbViewMinutes_ShapeAction(sender As Object, e As SpreadsheetGear.Windows.Forms.ShapeActionEventArgs)
+    Private Sub wbViewMinutes_ShapeAction(sender As Object, e As SpreadsheetGear.Windows.Forms.ShapeActionEventArgs) Handles wbViewBoQ.ShapeAction, wbViewGantt.ShapeAction, wbViewMinutes.ShapeAction, wbViewNomen.ShapeAction, wbViewWBSMinutes.ShapeAction
 
         If e.Shape.Name = "Outline" Then
             Dim myCell As SpreadsheetGear.IRange = e.Shape.TopLeftCell
@@ -190,7 +190,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub ShapeTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub ShapeTimer_Tick(sender As Object, e As EventArgs) Handles ShapeTimer.Tick
         ' Stopped first so each start gives exactly one dispatch. Locations not listed below do
         ' nothing.
         ShapeTimer.Stop()
@@ -275,7 +275,7 @@ Partial Public Class frmEstimate
 
 #Region "Print Options Table"
 
-    Private Sub FormulaEditorToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub FormulaEditorToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles FormulaEditorToolStripMenuItem1.Click
         If wbViewOverhead.RangeSelection.CellCount > 1 Then
             Exit Sub
         End If
@@ -290,15 +290,15 @@ Partial Public Class frmEstimate
         FormulaEditor.Show(Me)
     End Sub
 
-    Private Sub SetPrintAreaToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SetPrintAreaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetPrintAreaToolStripMenuItem.Click
         Me.clOverhead.SetPrintArea()
     End Sub
 
-    Private Sub ClearPrintAreaToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ClearPrintAreaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ClearPrintAreaToolStripMenuItem.Click
         Me.clOverhead.ClearPrintArea()
     End Sub
 
-    Private Sub ActivateSheetToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ActivateSheetToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ActivateSheetToolStripMenuItem.Click
         Dim frmsheet As MelneRia.frmActivateSheet = New MelneRia.frmActivateSheet(wbViewOverhead)
         frmsheet.ShowDialog()
         ' Forms shown with ShowDialog are not disposed when they close, so this is done here.
@@ -387,7 +387,7 @@ Partial Public Class frmEstimate
                 Dim i As Integer = 0
 
                 For Each pth As String In _FastOpenDbases
-                    Dim Dbinfo As LorsaTroAPI.QDAPI.QDVDatabaseInfo = FavoritesUtility.GetDatabaseInfo(MyAPI, pth)
+                    Dim Dbinfo As QDAPI.QDVDatabaseInfo = FavoritesUtility.GetDatabaseInfo(MyAPI, pth)
                     CurrentOrderInFast.Add(Dbinfo)
                     PositionsOfDbases.Add(i, Dbinfo.FullName)
                     i += 1
@@ -554,7 +554,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Disabled first so the close runs once per countdown.
     ''' </summary>
-    Private Sub AutoFillTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub AutoFillTimer_Tick(sender As Object, e As EventArgs) Handles AutoFillTimer.Tick
         AutoFillTimer.Enabled = False
         Me.CloseAutoFillDatabase()
     End Sub

@@ -8,7 +8,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' The manager is given this form as its owner, so the cancellation state belongs to the form.
     ''' </summary>
-    Private ReadOnly cancellationManager As CancellationManager = New CancellationManager(Me)
+    Private ReadOnly cancellationManager As QDVUserAPI.ExecutionCancellationManager = New QDVUserAPI.ExecutionCancellationManager()
 
     Public ReadOnly Property CancellationToken As System.Threading.CancellationToken Implements QDVUserAPI.IExecutionContextProvider.CancellationToken
         Get
@@ -25,7 +25,7 @@ Partial Public Class frmEstimate
             Return _QdvProxy
         End Get
     End Property
-    Public Sub MakeExecutionCancelable(Optional debugMode As Boolean = False) Implements QDVUserAPI.IExecutionContextProvider.MakeExecutionCancelable
+    Public Sub MakeExecutionCancelable(debugMode As Boolean) Implements QDVUserAPI.IExecutionContextProvider.MakeExecutionCancelable
         Me.cancellationManager.MakeExecutionCancelable(debugMode)
     End Sub
     Public Sub CancelExecution() Implements QDVUserAPI.IExecutionContextProvider.CancelExecution

@@ -408,7 +408,7 @@ Partial Public Class frmEstimate
 #Region "   INTERFACE MENU/TOOLBAR BUTTONS:: QdvCommon "
 
     '      Macro Button info on Start Estimate Screen
-    Public Sub UpdateMacroButton(ByVal macroButtonNumber As Integer, ByVal macroButtonNewData As QDAPI.Estimate.ButtonMacros) Implements QDAPI.IMacrosFrmEstimate.UpdateMacroButton
+    Public Sub UpdateMacroButton(ByVal macroButtonNumber As Integer, ByVal macroButtonNewData As QDAPI.Estimate.ButtonMacros) Implements QDAPI.IMacrosFrmEstimate.UpdateMacroButton, QDVUserAPI.IExecutionContextProvider.UpdateMacroButton
         AdaptMacroButton(macroButtonNumber, macroButtonNewData)
     End Sub
 
@@ -423,7 +423,7 @@ Partial Public Class frmEstimate
     ''' tree in code does not open views. The selected node's Tag must be non-null, because ToString
     ''' is called on it.
     ''' </summary>
-    Private Sub TreeView3_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeView3_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView3.AfterSelect
 
         If Not Treeview3FillingBusy AndAlso Not DoNotHandleTreeView3and4Events Then
 
@@ -441,7 +441,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub TreeView4_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeView4_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView4.AfterSelect
         If (Not Treeview4FillingBusy) AndAlso Not DoNotHandleTreeView3and4Events Then
 
             If Not (TreeView4.SelectedNode Is Nothing) Then
@@ -462,7 +462,7 @@ Partial Public Class frmEstimate
     ''' Opens the variables editor for the task selected in the minutes view, then refreshes the
     ''' estimate.
     ''' </summary>
-    Private Sub EditWBSVariablesMinutesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub EditWBSVariablesMinutesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EditWBSVariablesMinutesToolStripMenuItem.Click
 
         Dim actualTaskIndex As String = ""
 

@@ -66,7 +66,7 @@ Partial Public Class frmEstimate
 
         Public HeaderSelected As Boolean = False
 
-        Public HardColumn As Integer
+        Public HardColumn As String
 
 
         Public RowIdSelectedInBase As Long = 0
@@ -239,12 +239,12 @@ Partial Public Class frmEstimate
     End Sub
 
 
-    Private Sub WBSVariablesToolStripMenuItem3_Click(sender As Object, e As EventArgs)
+    Private Sub WBSVariablesToolStripMenuItem3_Click(sender As Object, e As EventArgs) Handles WBSVariablesToolStripMenuItem3.Click
         EditWBSVariablesFromWBS()
     End Sub
 
 
-    Private Sub ImportAllColumnValuesFromColumnToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ImportAllColumnValuesFromColumnToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ImportAllColumnValuesFromColumnToolStripMenuItem.Click
         Dim where As String
         where = WhereAmI(False, False)
         ' The import only runs when the current location is the bill of quantities; anywhere else
@@ -254,7 +254,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub wbViewOverhead_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub wbViewOverhead_KeyDown(sender As Object, e As KeyEventArgs) Handles wbViewEmbedded.KeyDown, wbViewOverhead.KeyDown
         ' A frozen version or any progress statement above zero blocks editing of the overhead
         ' sheet.
         If MatchingEstimate.VersionFrozen OrElse MatchingEstimate.ProgressStatement > 0 Then
@@ -267,14 +267,14 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub wbViewMinutes_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub wbViewMinutes_KeyDown(sender As Object, e As KeyEventArgs) Handles wbViewMinutes.KeyDown
         ' uniquement pour laisser l'internal control se gérer lui tout seul. 
         If e.Control = True AndAlso Not IsNothing(Me.clMinutes) Then
             Me.clMinutes.controlPressedForControlClickInMinutes = True
         End If
     End Sub
 
-    Private Sub wbViewMinutes_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub wbViewMinutes_KeyUp(sender As Object, e As KeyEventArgs) Handles wbViewMinutes.KeyUp
         ' à mettre le flag en false. 
         If Not IsNothing(Me.clMinutes) Then
             Me.clMinutes.controlPressedForControlClickInMinutes = False

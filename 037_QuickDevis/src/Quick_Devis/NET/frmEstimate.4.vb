@@ -62,7 +62,7 @@ Imports LorsaTro.Printing
 Imports LorsaTroGroupManager
 Imports LorsaTro.Common.Controls
 Imports MelneRia.OtherObjects.Notes
-Imports LorsaTro.NET.MDIChildHandler
+Imports Quick_Devis.NET.MDIChildHandler
 Imports MelneRia.VolumeJoin
 Imports System.Linq.Dynamic.Core
 Imports System.Security
@@ -74,8 +74,8 @@ Imports QDV.QDVCraftManagers.QDVCraftAnalyzer.QDVProjectStructure
 Imports LorsaTro.Data.DataQDVPage
 Imports MelneRia.Sustainability
 Imports LorsaTro.Extensions
-Imports LorsaTro.NET
-Imports LorsaTro.NET.Globals
+Imports Quick_Devis.NET
+Imports Quick_Devis.NET.Globals
 
 Namespace Quick_Devis.NET
 Partial Public Class frmEstimate

@@ -85,7 +85,7 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
         frmTd.Dispose()
     End Sub
     Private Sub MergeFields_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
-        LimitAmountOfVariablesTo256(MatchingEstimate)
+        LimitAmountOfVariablesTo256(MatchingEstimate, False, "", 0, False, True)
     End Sub
     Private Sub ShowTechnicalDocument_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
     End Sub
@@ -233,7 +233,7 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
                 MatchingEstimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.Vt_Integer, 0, Estimate.EGlobalVarAccess.Vc_Invisible, False, True)
                 MatchingEstimate.WriteGlobalVariable("SYS_Date_Of_Current_Version", Estimate.EGlobalVarType.Vt_Date, Date.FromOADate(1), Estimate.EGlobalVarAccess.Vc_Invisible, False, True)
                 MatchingEstimate.RemoveAllOtherProgressStatements()
-                If MainForm IsNot Nothing Then MainForm.UpdateBtnVersion("A")
+                If MainForm IsNot Nothing Then MainForm.UpdateBtnVersion("A", 0)
                 ' The profile is rebuilt against the detached estimate and assigned back to it, so
                 ' rights follow the new state.
                 clUserProfile = New QDAPI.UserProfile(clUserProfile.ProfileID, MatchingEstimate, True,
@@ -339,7 +339,7 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
                 Dim LastUserInputFlag As Boolean = PreventUserEventsFromBeingFired
                 Try
                     PreventUserEventsFromBeingFired = True
-                    Dim MacroContainer As IMacroContainerMinimal = MacroOwner
+                    Dim MacroContainer As Ixdaza.Macro.IMacroContainerMinimal = MacroOwner
                     ' Converts the file already saved in the current format at StrResult. On
                     ' success it saves again and closes the window, so the management and repaint
                     ' steps below never run for older formats.

@@ -8,7 +8,6 @@ Imports System.Drawing
 Imports SpreadsheetGear
 Imports LorsaTro.Common
 Imports Dispatcher
-Imports QDAPI = LorsaTroAPI
 Imports MelneRia
 
 

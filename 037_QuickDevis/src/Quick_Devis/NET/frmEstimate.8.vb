@@ -8,7 +8,6 @@ Imports SpreadsheetGear
 
 
 Namespace Quick_Devis.NET
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class frmEstimate
     Inherits System.Windows.Forms.Form
     Implements IEstimateOptions
@@ -112,8 +111,8 @@ Partial Public Class frmEstimate
     Private Sub ChangeUserProfile_Executed(sender As Object, e As Elegant.Ui.CommandExecutedEventArgs)
         ' The settings are saved under the current profile before the dialog opens, because
         ' CurrentSettings is replaced once a new profile is chosen.
-        CurrentSettings.Save_settings(Me)
-        Dim NewProfile As QDAPI.UserProfile = clEstimateHandler.SelectUserProfile(MatchingEstimate)
+        Me.UserSettings.Save_settings(Me)
+        Dim NewProfile As QDAPI.UserProfile = clEstimateHandler.SelectUserProfile(MatchingEstimate, True, False)
         ' Nothing means no profile was chosen, and the estimate, settings and ribbon stay as they
         ' were.
         If NewProfile IsNot Nothing Then
@@ -136,8 +135,8 @@ Partial Public Class frmEstimate
 
             ' New settings are built for the new profile. MyUserSettings must be taken from them
             ' before HideOrShowTabPages, which runs next.
-            CurrentSettings = New UserSettings(MatchingEstimate, NewProfile.ProfileID)
-            MyUserSettings = CurrentSettings.hu
+            Me.UserSettings = New UserSettings(MatchingEstimate, NewProfile.ProfileID)
+            MyUserSettings = Me.UserSettings.hu
             HideOrShowTabPages()
             MatchingEstimate.FillWorkBookWithGlobalVariables(MatchingEstimate.GetOverheadWorkbook())
             MatchingEstimate.ShowHideInUserColumns(MatchingEstimate.GetOverheadWorkbook())
@@ -179,7 +178,7 @@ Partial Public Class frmEstimate
     End Function
 
     'Copy articles to nomenclature or minutes view as replacement for default operation
-    Public Sub DetailCopyArticles(sender As Object, data As QDAPI.ArticleDatabase.ArticlesImage, Overwrite As Boolean, ByRef completed As Boolean) Implements IEstimateOptions.DetailCopyArticles
+    Public Sub DetailCopyArticles(sender As Object, data As QDAPI.ArticleDatabase.ArticlesImage, Overwrite As Boolean, ByRef completed As Boolean)
         ' Completed starts as False, so a view that cannot receive articles reports failure as
         ' well as showing the warning.
         completed = False
@@ -194,7 +193,7 @@ Partial Public Class frmEstimate
         End Select
     End Sub
 
-    Public Sub DetailInsertGroups(sender As LorsaTroGroupManager.frmSetManager, Groupimage As QDAPI.ArticleDatabase.ArticlesImage, Overwrite As Boolean, ByRef completed As Boolean) Implements IEstimateOptions.DetailInsertGroups
+    Public Sub DetailInsertGroups(sender As LorsaTroGroupManager.frmSetManager, Groupimage As QDAPI.ArticleDatabase.ArticlesImage, Overwrite As Boolean, ByRef completed As Boolean)
         ' Groups can be inserted only in the M view. Every other view, including N, shows the
         ' warning and leaves completed False.
         completed = False
@@ -253,7 +252,7 @@ Partial Public Class frmEstimate
     End Sub
     Friend Sub EnableRenumber(enable As Boolean, Optional checked As Boolean = False)
     End Sub
-    Friend Sub SetSliderValue(ZoomFactor As Integer, enabled As Boolean)
+    Friend Sub SetSliderValue(ZoomFactor As Integer, Optional enabled As Boolean = True)
         Dim tmpBusy As Boolean = MelneRia.MDIChildHandler.AdaptRibbonBusy
         MelneRia.MDIChildHandler.AdaptRibbonBusy = True
         Try

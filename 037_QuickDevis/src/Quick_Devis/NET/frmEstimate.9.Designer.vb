@@ -1,5 +1,4 @@
 Namespace Quick_Devis.NET
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmEstimate
     Inherits System.Windows.Forms.Form
 

@@ -1,8 +1,6 @@
 #Region "Imports"
 
-Imports QDAPI = Ixdaza.CommonApi
 Imports BSES = Ixdaza.CommonApi.BackupService
-Imports QDVUserAPI = Ixdaza.UserApi
 Imports LorsaTro.Common
 #End Region
 
@@ -36,7 +34,7 @@ Namespace Quick_Devis.NET
         '*** Macro execution management
         Friend ReadOnly Property SetDbMacroOwner As QDVUserAPI.IMacroOwner
             Get
-                Return Me.SetDbInUserApiFormat?.GetMacroOwner()
+                Return QDVUserAPI.MacroOwnerExtensionMethods.GetMacroOwner(Me.SetDbInUserApiFormat)
             End Get
         End Property
 
@@ -61,7 +59,7 @@ Namespace Quick_Devis.NET
                 ' does not carry into this run.
                 localCallingContext.MustCancel = False
                 localCallingContext.UserDefinedObject = Nothing
-                Dim asCallingContext = TryCast(localCallingContext, QDVUserAPI.ICallingContext)
+                Dim asCallingContext = TryCast(localCallingContext, Ixdaza.UserApi.ICallingContext)
                 ' Only full calling contexts carry set info. Other context types run the macro
                 ' without set reference, id or workbook.
                 If asCallingContext IsNot Nothing Then
@@ -111,14 +109,14 @@ Namespace Quick_Devis.NET
         End Function
 
         '*** Calling context and macro call tracking
-        Public Function GetCallingContextForUserMacros(callingEventName As String, isFromEventMacro As Boolean, isForeignMacro As Boolean) As Ixdaza.UserApi.ICommonCallingContext
-            Dim result As QDVUserAPI.ICommonCallingContext
+        Public Function GetCallingContextForUserMacros(callingEventName As String, isFromEventMacro As Boolean, isForeignMacro As Boolean) As Ixdaza.UserApi.ICommonCallingContext Implements QDVUserAPI.IExecutionContextProvider.GetCallingContextForUserMacros
+            Dim result As Ixdaza.UserApi.ICommonCallingContext
             result = Me.parentFrmEstimate.GetCallingContextForUserMacros(callingEventName, isFromEventMacro, isForeignMacro)
             ' Cleared here as well because the parent form may hand back a context still holding
             ' flags from a previous macro.
             result.MustCancel = False
             result.UserDefinedObject = Nothing
-            Dim asCallingContext = TryCast(result, QDVUserAPI.ICallingContext)
+            Dim asCallingContext = TryCast(result, Ixdaza.UserApi.ICallingContext)
             If asCallingContext IsNot Nothing Then
                 asCallingContext.CallingContextSetInfo.Workbook = originalSetWorkbook
                 asCallingContext.CallingContextSetInfo.Reference = originalSetReference
@@ -127,16 +125,16 @@ Namespace Quick_Devis.NET
             Return result
         End Function
 
-        Public Sub OnBeforeMacroExecute(context As Ixdaza.UserApi.ICommonCallingContext)
+        Public Sub OnBeforeMacroExecute(context As Ixdaza.UserApi.ICommonCallingContext) Implements QDVUserAPI.IExecutionContextProvider.OnBeforeMacroExecute
             Me.parentFrmEstimate.OnBeforeMacroExecute(context)
         End Sub
 
-        Public Sub OnAfterMacroExecute(context As Ixdaza.UserApi.ICommonCallingContext)
+        Public Sub OnAfterMacroExecute(context As Ixdaza.UserApi.ICommonCallingContext) Implements QDVUserAPI.IExecutionContextProvider.OnAfterMacroExecute
             Me.parentFrmEstimate.OnAfterMacroExecute(context)
         End Sub
 
         '*** Macro options synchronization
-        Public Sub UpdateMacroButton(macroButtonNumber As Integer, macroButtonNewData As QDAPI.Estimate.ButtonMacros)
+        Public Sub UpdateMacroButton(macroButtonNumber As Integer, macroButtonNewData As QDAPI.Estimate.ButtonMacros) Implements QDVUserAPI.IExecutionContextProvider.UpdateMacroButton
         End Sub
     End Class
 

@@ -17,7 +17,7 @@ Partial Public Class frmEstimate
 	''' The connector is stored only for command-line and microservice usage; other usages leave
 	''' CurrentConnector as it was.
 	''' </summary>
-	Public Sub SetCurrentConnector(CurrentConnector As MelneRia.clGuiConnector) Implements MelneRia.IEstimateOptions.SetCurrentConnector
+	Public Sub SetCurrentConnector(CurrentConnector As MelneRia.clGuiConnector)
 		Dim method As Common.Usage = UsageOfAPI()
 		If method = Common.Usage.APICommandLine OrElse method = Common.Usage.APIMicroservice Then
 			Me.CurrentConnector = CurrentConnector
@@ -146,9 +146,9 @@ Partial Public Class frmEstimate
 				Return Common.QDVView.ParametersUsedTheContext
 			Case "R"
 				Select Case clReports.Header
-					Case MelneRia.clReportsBase.EHeader.MainReport
+					Case clReportsBase.EHeader.MainReport
 						Select Case clReports.ReportSettings.ReportType
-							Case QDAPI.clReportSettings.ReportTypes.WBS
+							Case clReportSettings.ReportTypes.WBS
 								' A WBS report counts as the WBS report only with detailed rows;
 								' otherwise it is the BoQ report.
 								If clReports.ReportSettings.ReportDetailedRows Then
@@ -156,29 +156,29 @@ Partial Public Class frmEstimate
 								Else
 									Return Common.QDVView.BoQReport
 								End If
-							Case QDAPI.clReportSettings.ReportTypes.Minutes
+							Case clReportSettings.ReportTypes.Minutes
 								Return Common.QDVView.MinutesReport
-							Case QDAPI.clReportSettings.ReportTypes.Nomenclatures
+							Case clReportSettings.ReportTypes.Nomenclatures
 								Return Common.QDVView.NomenclaturesReport
-							Case QDAPI.clReportSettings.ReportTypes.Overhead
+							Case clReportSettings.ReportTypes.Overhead
 								Return Common.QDVView.OverheadReport
-							Case QDAPI.clReportSettings.ReportTypes.Pivot
+							Case clReportSettings.ReportTypes.Pivot
 								Return Common.QDVView.PivotTableView
-							Case QDAPI.clReportSettings.ReportTypes.CallOffContract
+							Case clReportSettings.ReportTypes.CallOffContract
 								Return Common.QDVView.CallOffContractView
 							' Report types not listed here are reported as the BoQ report.
 							Case Else
 								Return Common.QDVView.BoQReport
 						End Select
-					Case MelneRia.clReportsBase.EHeader.FirstHeader
+					Case clReportsBase.EHeader.FirstHeader
 						Return Common.QDVView.TitleReport
-					Case MelneRia.clReportsBase.EHeader.NextHeader
+					Case clReportsBase.EHeader.NextHeader
 						Return Common.QDVView.FollowingHeaderTableReport
-					Case MelneRia.clReportsBase.EHeader.BottomHeader
+					Case clReportsBase.EHeader.BottomHeader
 						Return Common.QDVView.BottomTableReport
-					Case MelneRia.clReportsBase.EHeader.OptionHeader
+					Case clReportsBase.EHeader.OptionHeader
 						Return Common.QDVView.OptionReport
-					Case MelneRia.clReportsBase.EHeader.WBSBottomHeader
+					Case clReportsBase.EHeader.WBSBottomHeader
 						Return Common.QDVView.WBSBottomTableReport
 				End Select
 			Case Else

@@ -12,7 +12,7 @@ Partial Public Class frmEstimate
     Implements QDVUserAPI.IExecutionContextProvider
 
     Private Sub FieldsManager_Executed(ByVal sender As Object,
-                                       ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles ribMain.FieldsManager.Executed
+                                       ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         ' The field manager cannot open while the overhead view is being edited. The WBS and
         ' Minutes variants below use the same guard.
         If Me.clOverhead IsNot Nothing AndAlso Me.clOverhead.IsCurrentlyEditing() Then
@@ -31,7 +31,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub WBSFieldsManager_Executed(ByVal sender As Object,
-                                       ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles ribMain.WBSFieldsManager.Executed
+                                       ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         If Me.clOverhead IsNot Nothing AndAlso Me.clOverhead.IsCurrentlyEditing() Then
             MsgBox(My.Resources.CannotUseFieldManager, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly,
                    My.Resources.General_Warning)
@@ -41,7 +41,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub MinutesFieldsManager_Executed(ByVal sender As Object,
-                                       ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles ribMain.MinutesFieldsManager.Executed
+                                       ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         If Me.clOverhead IsNot Nothing AndAlso Me.clOverhead.IsCurrentlyEditing() Then
             MsgBox(My.Resources.CannotUseFieldManager, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly,
                    My.Resources.General_Warning)
@@ -51,19 +51,11 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub Permissions_Executed(ByVal sender As Object,
-                                          ByVal e As CommandExecutedEventArgs) Handles ribMain.Permissions.Executed
+                                          ByVal e As CommandExecutedEventArgs)
         PermissionsManager()
     End Sub
 
-    Private Sub EditMode_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs) Handles _
-        ribMain.WBSCreate.DataChanged, ribMain.WBSInsertOneRow.DataChanged, ribMain.WBSInsertTwoRows.DataChanged,
-        ribMain.WBSEditItem.DataChanged, ribMain.WBSstartSubActions.DataChanged, ribMain.WBSAutoOutline.DataChanged,
-        ribMain.WBSIncrease.DataChanged, ribMain.WBSDecrease.DataChanged, ribMain.WBSUnGroup.DataChanged,
-        ribMain.ProjectsManage.DataChanged, ribMain.ProjectsBooksManage.DataChanged, ribMain.ProjectsErase.DataChanged,
-        ribMain.GlobalVariableManage.DataChanged, ribMain.GlobalVariableDelete.DataChanged,
-        ribMain.StaffAttributesManage.DataChanged, ribMain.StaffAttributesMoveUp.DataChanged,
-        ribMain.StaffAttributesMoveDown.DataChanged, ribMain.StaffAttributesDelete.DataChanged,
-        ribMain.OverheadCreate.DataChanged, ribMain.OverheadEditConstant.DataChanged
+    Private Sub EditMode_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         ' DataChanged is ignored while MDIChildHandler.AdaptRibbonBusy is True, so only changes
         ' made outside ribbon adaptation start or end edit mode. The same guard is used on the
         ' other DataChanged handlers here.
@@ -116,8 +108,7 @@ Partial Public Class frmEstimate
 
     End Sub
 
-    Private Sub ViewGlobalVariables_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.ViewGlobalVariables.Executed
+    Private Sub ViewGlobalVariables_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         ' This differs from EditGlobalVariables only in its second constructor argument and in
         ' skipping the repaint and recalculation afterward.
         Using GVForm As New frmGlobalVars(MatchingEstimate, True, False, "", False, "", Nothing, Nothing, Nothing)
@@ -125,8 +116,7 @@ Partial Public Class frmEstimate
         End Using
     End Sub
 
-    Private Sub EditGlobalVariables_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.EditGlobalVariables.Executed
+    Private Sub EditGlobalVariables_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Using GVForm As New frmGlobalVars(MatchingEstimate, False, False, "", False, "", Nothing, Nothing, Nothing)
             GVForm.ShowDialog()
         End Using
@@ -135,8 +125,7 @@ Partial Public Class frmEstimate
         ComputeAllIfNeeded()
     End Sub
 
-    Private Sub RemovePMPVariables_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.RemovePMPVariables.Executed
+    Private Sub RemovePMPVariables_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         RemovePMPVariables()
     End Sub
 
@@ -175,8 +164,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub PasteName_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles _
-        ribMain.PasteNameBoq.Executed, ribMain.PasteNameReports.Executed
+    Private Sub PasteName_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         ' Pasting names applies only to the BoQ ("B") and reports ("R") views. ManageNames below
         ' uses the same two views.
@@ -188,7 +176,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub ManageNames_Executed(ByVal sender As Object,
-                                     ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles ribMain.ManageNamesBoq.Executed, ribMain.ManageNamesReports.Executed
+                                     ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm = "B" Then
             Me.clBoq.ManageNames()
@@ -197,8 +185,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub WriteVariable_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.WriteVariable.Executed
+    Private Sub WriteVariable_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         ' Only the overhead view ("O") can write a variable; elsewhere the command does nothing.
         If WhereIAm = "O" Then Me.clOverhead.WriteVariable()
@@ -208,8 +195,7 @@ Partial Public Class frmEstimate
     ''' Set the compensation row
     ''' </summary>
     ''' <remarks>Calls <code>clMinutes.SetResetTargetValue</code></remarks>
-    Private Sub SetCompensationRow_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.SetCompensationRow.Executed
+    Private Sub SetCompensationRow_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         SetCompensationRow()
     End Sub
 
@@ -230,7 +216,7 @@ Partial Public Class frmEstimate
     ''' </summary>
     ''' <remarks>Calls <code>clMinutes.ReachTargetValue</code></remarks>
     Private Sub ReachCompensationRow_Executed(ByVal sender As Object,
-                                              ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles ribMain.ReachCompensationRow.Executed
+                                              ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         ReachCompensationRow()
     End Sub
 
@@ -241,8 +227,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub UpdateWholeEstimate_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UpdateWholeEstimate.Executed
+    Private Sub UpdateWholeEstimate_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         UpdateWholeEstimate()
     End Sub
 
@@ -253,8 +238,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub AutoCreateLinks_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles _
-        ribMain.AutoCreateLinksBoQ.Executed
+    Private Sub AutoCreateLinks_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm = "A" OrElse WhereIAm = "B" Then
             ' The link generator opens only from views "A" and "B". It receives this form and is
@@ -265,8 +249,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub AssignParent_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs) _
-        Handles ribMain.AssignParentBoQ.DataChanged
+    Private Sub AssignParent_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         If MDIChildHandler.AdaptRibbonBusy = False Then
             Dim WhereIAm As String = WhereAmI(False, False)
             If WhereIAm = "A" OrElse WhereIAm = "B" Then
@@ -278,7 +261,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub CreateStandardLink_DataChanged(ByVal sender As Object,
-                                               ByVal e As Elegant.Ui.CommandDataEventArgs) Handles ribMain.LinkBoq.DataChanged
+                                               ByVal e As Elegant.Ui.CommandDataEventArgs)
         If MDIChildHandler.AdaptRibbonBusy = False Then
             Dim WhereIAm As String = WhereAmI(False, False)
             If WhereIAm = "A" OrElse WhereIAm = "B" Then
@@ -287,8 +270,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub DeleteLink_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.LinkDeleteBoq.Executed
+    Private Sub DeleteLink_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         DeleteLink()
     End Sub
 
@@ -301,8 +283,7 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub RemoveAllLinks_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.RemoveAllLinks.Executed
+    Private Sub RemoveAllLinks_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         RemoveAllLinks()
     End Sub
 
@@ -313,18 +294,14 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub DisplayLinks_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.DisplayLinksBoq.Executed
+    Private Sub DisplayLinks_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm = "A" OrElse WhereIAm = "B" Then
             Me.clBoq.DisplayLinks()
         End If
     End Sub
 
-    Private Sub RequestEditor_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) Handles _
-        ribMain.RequestEditorBoq.Executed, ribMain.RequestEditorReports.Executed, ribMain.RequestEditorProgress.Executed,
-        ribMain.RequestEditorMinutes.Executed, ribMain.RequestEditorNomen.Executed,
-        ribMain.RequestEditorOverhead.Executed
+    Private Sub RequestEditor_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         ' Editor requests are allowed in views "A", "B", "M", "N", "P1" and "O". The two flags
         ' select a new request, replaying the last one (first True), or smart formulas (second
@@ -339,7 +316,7 @@ Partial Public Class frmEstimate
     ''' Execute again the last request done to the editor
     ''' </summary>
     ''' <remarks>Calls <code>RequestEditor</code>. Do nothing in the current view is none of the usual views related to a default formula</remarks>
-    Private Sub ExecuteRequest_Executed() Handles ribMain.ExecuteRequestCurrent.Executed
+    Private Sub ExecuteRequest_Executed()
         'Executes again the current request
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm = "A" OrElse WhereIAm = "B" OrElse WhereIAm = "M" OrElse WhereIAm = "N" OrElse WhereIAm = "P1" _
@@ -350,29 +327,25 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub OpenQDVMacro_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.OpenQDVMacro.Executed
+    Private Sub OpenQDVMacro_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         ' Macros are available in every view except "X". The flag passed to OpenListMacro selects
         ' running a macro (True) rather than only opening the list (False).
         If WhereIAm <> "X" Then OpenListMacro(False)
     End Sub
 
-    Private Sub EditMacro_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.EditExcelMacro.Executed
+    Private Sub EditMacro_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm <> "X" Then EditExcelMacros()
     End Sub
 
-    Private Sub RunMacro_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.ExecuteVBAMacro.Executed
+    Private Sub RunMacro_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm <> "X" Then OpenListMacro(True)
     End Sub
 
 
-    Private Sub EventsManagement_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.SmartFormulas.Executed
+    Private Sub EventsManagement_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         Dim WhereIAm As String = WhereAmI(False, False)
         If WhereIAm = "A" OrElse WhereIAm = "B" OrElse WhereIAm = "M" OrElse WhereIAm = "N" OrElse WhereIAm = "P1" _
             OrElse WhereIAm = "O" Then
@@ -380,60 +353,49 @@ Partial Public Class frmEstimate
         End If
     End Sub
 
-    Private Sub UserMacro1_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro1.Executed
+    Private Sub UserMacro1_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         ' Each user button fires the event named after its number, 1 to 10. The result of
         ' FireUserEvent is not used by these handlers.
         FireUserEvent("On_Macro_Button_1")
     End Sub
 
-    Private Sub UserMacro2_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro2.Executed
+    Private Sub UserMacro2_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_2")
     End Sub
 
-    Private Sub UserMacro3_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro3.Executed
+    Private Sub UserMacro3_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_3")
     End Sub
 
-    Private Sub UserMacro4_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro4.Executed
+    Private Sub UserMacro4_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_4")
     End Sub
 
-    Private Sub UserMacro5_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro5.Executed
+    Private Sub UserMacro5_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_5")
     End Sub
 
-    Private Sub UserMacro6_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro6.Executed
+    Private Sub UserMacro6_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_6")
     End Sub
 
-    Private Sub UserMacro7_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro7.Executed
+    Private Sub UserMacro7_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_7")
     End Sub
 
-    Private Sub UserMacro8_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro8.Executed
+    Private Sub UserMacro8_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_8")
     End Sub
 
-    Private Sub UserMacro9_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro9.Executed
+    Private Sub UserMacro9_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_9")
     End Sub
 
-    Private Sub UserMacro10_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserMacro10.Executed
+    Private Sub UserMacro10_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         FireUserEvent("On_Macro_Button_10")
     End Sub
 
-    Private Sub UserManagement_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs) _
-        Handles ribMain.UserManagement.Executed
+    Private Sub UserManagement_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         'Manage ID Owner
         Dim IDOwner As Boolean
         Dim MergeId As Boolean
@@ -497,7 +459,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub ShowSharingColumns_DataChanged(
-        ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs) Handles ribMain.ShowSharing.DataChanged
+        ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
 
         If MDIChildHandler.AdaptRibbonBusy = False Then
             Dim WhereIAm As String = WhereAmI(False, False)
@@ -511,7 +473,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub CreateFileFor_Executed(
-        ByVal sender As Object, ByVal e As CommandExecutedEventArgs) Handles ribMain.CreateFileFor.Executed
+        ByVal sender As Object, ByVal e As CommandExecutedEventArgs)
 
         'THE EVENT WE LAUNCH ALLOWS THE USER TO SPLIT OR MERGE THE ESTIMATE
         'WITHOUT CONSIDERING THE SHARING OR MERGING INFORMATION
@@ -524,7 +486,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub UnlockFile_DataChanged(
-        ByVal sender As Object, ByVal e As CommandDataEventArgs) Handles ribMain.UnlockFile.DataChanged
+        ByVal sender As Object, ByVal e As CommandDataEventArgs)
 
         If MDIChildHandler.AdaptRibbonBusy = False Then
             LockChildEstimate(CBool(e.Command.Data))

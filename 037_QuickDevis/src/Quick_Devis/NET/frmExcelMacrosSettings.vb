@@ -131,19 +131,12 @@ Partial Public Class frmExcelMacrosSettings
     ''' </summary>
     Friend WithEvents ListFile As Elegant.Ui.ListBox
 
-    Private MacroSettings As clRunExcelMacros.MacroSettings
     Private TempMacroSettings As clRunExcelMacros.ReportsInMacroSettings
     ''' <summary>
     ''' This field stays Nothing until assigned, so members used before then must not dereference
     ''' it.
     ''' </summary>
     Private _Estimate As QDAPI.Estimate
-    ''' <summary>
-    ''' All five fields declared together are String and start as Nothing, not as an empty string.
-    ''' VB's = operator treats Nothing like "", but calling a member such as Length on an unset one
-    ''' throws.
-    ''' </summary>
-    Private _NomenclatureTask, _MacroName, _FullPath, _RootPath, _GUID As String
     ''' <summary>
     ''' This field holds a reference to one of the form's text boxes, not a copy. It is Nothing
     ''' until first set.

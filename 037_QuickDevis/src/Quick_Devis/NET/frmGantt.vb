@@ -6,7 +6,7 @@ Imports System.Data.SQLite
 Imports System.Data
 Imports System.ComponentModel
 Imports Utils
-Imports LorsaTro.NET.ResultItem
+Imports Quick_Devis.NET.ResultItem
 Imports System.Drawing.Imaging
 Imports MelneRia
 Imports QDV
@@ -214,7 +214,7 @@ Public Class frmGantt
             ' Updates the field, which the parameter of the same name hides.
             Me.OldKeyInGantt = KeyInGantt
         Else
-            clundo.EditFreeField(KeyInGantt, "KeyInGantt", TaskIndex)
+            clundo.EditFreeField(KeyInGantt, "KeyInGantt", TaskIndex, Estimate.ChildOptions.Link, True)
             frmestimate.EstimateCalc.AdaptAllGanttInfoInWBS()
             Me.OldKeyInGantt = KeyInGantt
         End If

@@ -287,7 +287,7 @@ Public Class frmGenerateLinks
         Dim FirstKeyLink As New Dictionary(Of String, List(Of String))
         Dim OneKeyLink As New List(Of String)
         Dim DoubleDefinedTask As Boolean = False
-        MainWaitingBar.StartProcess(My.Resources.Resources.CreatingLinks, 100, True, False)
+        clGuiWrapper.MainWaitingBar.StartProcess(My.Resources.Resources.CreatingLinks, 100, True, False)
         For i As Integer = 13 To ExpandedSheet.UsedRange.RowCount - 1
             ' Only rows whose first cell holds a 24-character key are tasks or breakdown rows; all
             ' others, blank ones included, are passed over.
@@ -434,7 +434,7 @@ Public Class frmGenerateLinks
                 DoUpdate = True
             End If
         Next
-        MainWaitingBar.StopAllProcesses()
+        clGuiWrapper.MainWaitingBar.StopAllProcesses()
         ' Reindex and undo reset run only when at least one group was linked.
         If DoUpdate Then
             Me.frmEstimate.Reindex(True)

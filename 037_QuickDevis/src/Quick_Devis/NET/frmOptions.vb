@@ -469,7 +469,7 @@ Partial Public Class frmOptions
                 frmEstimate.SetCustomColorBackground(Custom)
             End If
         Catch ex As Exception
-            MelneRia.MdlCommonQDV.MyError(ex, True)
+            MdlCommonQDV.MyError(ex, True)
         End Try
     End Sub
 
@@ -502,7 +502,7 @@ Partial Public Class frmOptions
                 frmEstimate.SetCustomColorBackground(Custom)
             End If
         Catch ex As Exception
-            MelneRia.MdlCommonQDV.MyError(ex, True)
+            MdlCommonQDV.MyError(ex, True)
         End Try
     End Sub
 
@@ -1129,7 +1129,7 @@ Partial Public Class frmOptions
             AdaptSamples()
 
         Catch ex As Exception
-            MelneRia.MdlCommonQDV.MyError(ex, True)
+            MdlCommonQDV.MyError(ex, True)
         Finally
             AdaptControlsBusy = False
         End Try
@@ -1296,7 +1296,7 @@ Partial Public Class frmOptions
                 End If
                 AdaptControls()
             Catch ex As Exception
-                MelneRia.MdlCommonQDV.MyError(ex, True)
+                MdlCommonQDV.MyError(ex, True)
             End Try
         End If
     End Sub
@@ -1324,7 +1324,7 @@ Partial Public Class frmOptions
 
                 End If
             Catch ex As Exception
-                MelneRia.MdlCommonQDV.MyError(ex, True)
+                MdlCommonQDV.MyError(ex, True)
             End Try
         End If
     End Sub
@@ -1344,7 +1344,7 @@ Partial Public Class frmOptions
                 End If
                 AdaptControls()
             Catch ex As Exception
-                MelneRia.MdlCommonQDV.MyError(ex, True)
+                MdlCommonQDV.MyError(ex, True)
             End Try
         End If
     End Sub
@@ -1367,7 +1367,7 @@ Partial Public Class frmOptions
                 AdaptControls()
 
             Catch ex As Exception
-                MelneRia.MdlCommonQDV.MyError(ex, True)
+                MdlCommonQDV.MyError(ex, True)
             End Try
         End If
 

@@ -1,4 +1,3 @@
-Imports QDAPI = LorsaTroAPI
 
 Namespace Quick_Devis.NET
 Public Class frmSlaveListCombinations

@@ -4,7 +4,7 @@ Imports Ixdaza.UserApi
 Imports QDAPI
 Imports QDAPIApp
 Imports QDAPIApp.Compilation
-Imports QDAPICalc
+Imports AlroNia
 Imports QDAPIColTagDef
 Imports LorsaTro.ManagementBridge
 Imports MelneRia

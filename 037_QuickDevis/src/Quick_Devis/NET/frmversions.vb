@@ -286,7 +286,7 @@ Public Class frmVersions
                 CopyBoQ = EnterTextVersion.CopyBoQ
                 CopyTechDoc = EnterTextVersion.CopyTechDoc
                 EnterTextVersion.Dispose()
-                If Result = Windows.Forms.DialogResult.Cancel Then Return False
+                If Result = System.Windows.Forms.DialogResult.Cancel Then Return False
             End If
             If FireEvents Then
                 If Type = 0 Then
@@ -331,7 +331,7 @@ Public Class frmVersions
                 CopyBoQ = EnterTextVersion.CopyBoQ
                 CopyTechDoc = EnterTextVersion.CopyTechDoc
                 EnterTextVersion.Dispose()
-                If Result = Windows.Forms.DialogResult.Cancel Then Return False
+                If Result = System.Windows.Forms.DialogResult.Cancel Then Return False
                 If FireEvents Then
                     If Type = 0 Then
                         If frmestimate.FireUserEvent("On_Before_Push_Version") Then Return False
@@ -366,7 +366,7 @@ Public Class frmVersions
             frmestimate.ValidUser = Environment.UserName
             estimate.WriteGlobalVariable("SYS_Date_Of_Current_Version", Estimate.EGlobalVarType.type_date, FreezeDate, Estimate.EGlobalVarAccess.Writing, False)
             frmestimate.ComputeAll()
-            frmestimate.EstimateCalc.WriteProjectData(AlroNia.EstimateCalculation.CodePoint.FillEstDataFromPM)
+            frmestimate.EstimateCalc.WriteProjectData(AlroNia.EstimateCalculation.CodePoint.FillEstDataFromPM, False)
             ' LoadGrid recomputes LatestVersion, so LatestVersion + 1 now labels the newly opened
             ' version.
             LoadGrid()
@@ -709,7 +709,7 @@ Public Class frmVersions
             Result = EnterTextVersion.ShowDialog()
             CloseComment = EnterTextVersion.CloseComment
             EnterTextVersion.Dispose()
-            If Result = Windows.Forms.DialogResult.Cancel Then Return False
+            If Result = System.Windows.Forms.DialogResult.Cancel Then Return False
         End If
         If FireEvents Then If frmestimate.FireUserEvent("On_Before_Freeze") Then Return False
         ' The frozen flag is written before ReIndexAll so the recalculation runs with it set. Each

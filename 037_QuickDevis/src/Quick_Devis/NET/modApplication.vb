@@ -8,6 +8,7 @@ Public Interface ISpecialCommands
     Sub InsertColumnsSpecial(ByVal InsertedRange As SpreadsheetGear.IRange, ByVal ColumnID As String)
     Sub UnMergeHeader()
     Sub FillColumnHeaders()
+    Sub FillColumnTables()
 
 End Interface
 

@@ -1,19 +1,8 @@
 Imports GemBox.Document
 Imports GemBox.Document.Tables
 
-Namespace Quick_Obvarix.NET
+Namespace Quick_Devis.NET
 Partial Friend Class GemBoxProcess
-    Dim SomeWBSs As Boolean     'One estimate is based on WBS
-    Dim SettingsFound As Boolean
-    Dim estimate As QDAPI.Estimate
-    Dim VarcolsMinutes As Generic.Dictionary(Of String, QDAPI.ColumnDefiner)
-    Dim MinutesSheet As SpreadsheetGear.IWorksheet
-    Dim MinutesOfWBSSheet As SpreadsheetGear.IWorksheet
-    Dim MinutesValues As SpreadsheetGear.Advanced.Cells.IValues
-    Dim MinutesofWBSValues As SpreadsheetGear.Advanced.Cells.IValues
-    Dim DescriptionField As String
-    Dim UnitField As String
-    Dim ClGemBoxInAPI As QDAPI.clGemBoxForSets
 	
     'Get the whole text in a table cell
     Private Function GetWholeTextInCell(ByVal TheCell As TableCell) As String

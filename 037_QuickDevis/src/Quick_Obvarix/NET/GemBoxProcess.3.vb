@@ -1,6 +1,6 @@
 Imports GemBox.Document.Tables
 
-Namespace Quick_Obvarix.NET
+Namespace Quick_Devis.NET
 Partial Class GemBoxProcess
 	''' <summary>
 	''' Reads one special template table, chosen by its title text. Returns "" on success, or the

@@ -6,7 +6,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 Imports Word = Microsoft.Office.Interop.Word
 Imports PrintProperties
 Imports MelneRia
-Imports LorsaTro.NET.ManagementOfTime
+Imports Quick_Devis.NET.ManagementOfTime
 Imports System.Windows.Forms
 Imports DM = LorsaTro.ManagementBridge
 Imports LorsaTro.Common
@@ -19,10 +19,8 @@ Imports uni = LorsaTro.Data.Classes.Universal
 Imports GemBox.Document
 Imports GemBox.Document.Tables
 
-Namespace Quick_Obvarix.NET
+Namespace Quick_Devis.NET
 Partial Friend Class GemBoxProcess
-    Dim document As GemBox.Document.DocumentModel
-    Dim ds As DocumentSettings
 
 #Region "Sub functions that are called from the preceding"
 

@@ -4,20 +4,13 @@ Imports MelneRia
 Imports Dispatcher
 Imports SpreadsheetGear
 
-Namespace Quick_Obvarix.NET
+Namespace Quick_Devis.NET
 
     Partial Public Class clBoq
         Implements ISpecialCommands
-        Private ColumnDesc As Integer
-        Private MaxCol As Integer
 #Region "ReadBoqCategory"
 
 
-        Private estimate As QDAPI.Estimate
-        Private CondensedWorksheet As IWorksheet
-        Private ExpandedWorksheet As IWorksheet
-        Friend wbView As MyWorkbookView
-        Private commandLauncher As clCommandLauncherSpecial
 #End Region 'Reading BOQ
         Friend Sub InsertGeneral()
             If wbView.RangeSelection.IsEntireColumns Then Exit Sub
@@ -305,7 +298,6 @@ Namespace Quick_Obvarix.NET
 #Region "Links"
 
 
-        Private ChildTaskIndex As String
         Friend Sub CreateStandardLink(ByVal LinkModeOn As Boolean)
             If LinkModeOn Then
                 'Create Standard Link
@@ -427,9 +419,6 @@ Namespace Quick_Obvarix.NET
             frmMyForm.ShowDialog()
             frmMyForm.Dispose()
         End Sub
-        Private CreateLinkBusy As Boolean
-        Private AssignLinkBusy As Boolean
-        Private CreateLinkCell As IRange
 
         Friend Sub Clicked(Cell As IRange)
             ' Clicks matter only while a link mode is active. A click on a non-linkable cell

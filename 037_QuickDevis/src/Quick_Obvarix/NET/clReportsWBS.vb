@@ -14,7 +14,7 @@ Imports LorsaTro.Data
 Imports LorsaTro.ManagementBridge
 Imports SyveVik
 
-Namespace Quick_Obvarix.NET
+Namespace Quick_Devis.NET
 Partial Public Class clReportsWBS
     Inherits clReports
 
@@ -22,44 +22,15 @@ Partial Public Class clReportsWBS
 
 #Region "Class specific variabled"
 
-    Dim CondensedWorksheet As IWorksheet
 
-    ''' <summary>
-    ''' Nothing means no level restriction.
-    ''' </summary>
-    Dim AllowedPosOnScreens As List(Of Int32)
 
-    Dim FirstMinuteRow As Int32
 
-    Dim SimulatedRowInCondensed As Int32
 
-    ''' <summary>
-    ''' Key is the report column, value the condensed column.
-    ''' </summary>
-    Dim CondensedRefs As SortedList(Of Int32, Int32)
-    Dim ExpandedRefs As List(Of ExpandedRefInfo)
 
-    ''' <summary>
-    ''' Keyed by language.
-    ''' </summary>
-    Dim ExpandedProgressStatements As Dictionary(Of Int32, IWorkbook)
 
-    Dim CondensedGrandTotalCols() As Int32
-    Dim CondensedKeepColsOnBranch() As Int32  'Build accordingly to CondensedGrandTotalCols()
 
-    Dim NotAllowedCols As Dictionary(Of Int32, String)
 
-    ''' <summary>
-    ''' Values are report column numbers.
-    ''' </summary>
-    Dim ColumnItems As Dictionary(Of Int32, Int32)
-    Dim ColumnDescs As Dictionary(Of Int32, Int32)
-    ''' <summary>
-    ''' Language, then report column, then text.
-    ''' </summary>
-    Dim ColumnDescLanguagesProgress As Dictionary(Of Int32, Dictionary(Of Int32, String))
 
-    Private FillVars As FillVariables
 
 #End Region
 

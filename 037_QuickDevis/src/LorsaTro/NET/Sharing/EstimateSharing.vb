@@ -4,7 +4,7 @@ Imports System.Data.SQLite
 Imports System.Globalization
 Imports System.IO
 Imports System.Math
-Imports LorsaTro.NET.LorsaTroTypes
+Imports Quick_Devis.NET.LorsaTroTypes
 Imports Ixdaza.CommonApi.Sharing
 Imports Ixdaza.UserApi
 Imports AlroNia
@@ -17,7 +17,7 @@ Imports ColumnDefiner = QDAPI.ColumnDefiner
 Imports QDAPIException = QDAPI.QDAPIException
 Imports CreateChildEstimateResult = QDAPI.Sharing.CreateChildEstimateResult
 
-Namespace LorsaTro.NET.Sharing
+Namespace Quick_Devis.NET.Sharing
     Public Class EstimateSharing
         Implements QDAPI.Sharing.IEstimateSharing
 
@@ -1055,7 +1055,7 @@ Namespace LorsaTro.NET.Sharing
                     End If
                 End If
 
-                If Not frmEstimate.StoreBlobs(forceOdhWriting:=False) Then
+                If Not frmEstimate.StoreBlobs(False) Then
                     Throw New QdvApiException("Cannot save the estimate with consistency errors in the overhead.", ErrorIDs.OdhHasErrors)
                 End If
                 If Not frmEstimate.SaveEstimate("") Then
