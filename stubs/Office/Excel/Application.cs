@@ -10,7 +10,7 @@ namespace Microsoft.Office.Interop.Excel
 {
     /// <summary>The Excel application: its window settings and its workbooks.</summary>
     [ProgId("Excel.Application")]
-    public class Application
+    public partial class Application
     {
         public Application() { Workbooks = new Workbooks(this); }
 
@@ -107,6 +107,7 @@ namespace Microsoft.Office.Interop.Excel
             var wb = Workbook.Load(_app, Filename);
             Items.Add(wb);
             Active = wb;
+            _app.OnWorkbookActivate(wb);
             return wb;
         }
 
@@ -116,6 +117,7 @@ namespace Microsoft.Office.Interop.Excel
             var wb = Template is string path && System.IO.File.Exists(path) ? Workbook.Load(_app, path, asTemplate: true) : Workbook.CreateNew(_app, Items.Count + 1);
             Items.Add(wb);
             Active = wb;
+            _app.OnWorkbookActivate(wb);
             return wb;
         }
 

@@ -12,7 +12,7 @@ using NPOI.HSSF.UserModel;
 namespace Microsoft.Office.Interop.Excel
 {
     /// <summary>A workbook: an NPOI workbook, its file name and its sheets.</summary>
-    public class Workbook
+    public partial class Workbook
     {
         internal IWorkbook Book;
         private readonly Application _app;
@@ -64,7 +64,7 @@ namespace Microsoft.Office.Interop.Excel
         public Windows Windows => _app.Windows;
         public XlFileFormat FileFormat => Book is HSSFWorkbook ? XlFileFormat.xlExcel8 : XlFileFormat.xlOpenXMLWorkbook;
 
-        public void Activate() { _app.Workbooks.Active = this; }
+        public void Activate() { if (_app.Workbooks.Active == this) return; _app.Workbooks.Active = this; _app.OnWorkbookActivate(this); }
 
         /// <summary>Recomputes every formula through NPOI's evaluator.</summary>
         public void Calculate()

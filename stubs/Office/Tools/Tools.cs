@@ -15,6 +15,12 @@ namespace Microsoft.Office.Tools
         public void OnStartup() => Startup?.Invoke(this, EventArgs.Empty);
         /// <summary>Raises Shutdown, as the host does when it unloads the add-in.</summary>
         public void OnShutdown() => Shutdown?.Invoke(this, EventArgs.Empty);
+
+        private Microsoft.Office.Tools.Ribbon.RibbonBase[] _ribbons;
+        /// <summary>The add-in's ribbons (none unless the add-in gives some).</summary>
+        protected virtual Microsoft.Office.Tools.Ribbon.RibbonBase[] CreateRibbonObjects() => new Microsoft.Office.Tools.Ribbon.RibbonBase[0];
+        /// <summary>Asks the add-in for its ribbons, as the host does once after loading it; the host then raises each one's Load (RibbonBase.OnLoad) when it shows it.</summary>
+        public Microsoft.Office.Tools.Ribbon.RibbonBase[] GetRibbons() => _ribbons ?? (_ribbons = CreateRibbonObjects());
     }
 }
 
@@ -25,5 +31,6 @@ namespace Microsoft.Office.Tools.Excel
     {
         private readonly Microsoft.Office.Tools.Ribbon.RibbonFactory _ribbonFactory = new Microsoft.Office.Tools.Ribbon.RibbonFactory();
         public Microsoft.Office.Tools.Ribbon.RibbonFactory GetRibbonFactory() => _ribbonFactory;
+        public Microsoft.Office.Tools.CustomTaskPaneCollection CreateCustomTaskPaneCollection() => new Microsoft.Office.Tools.CustomTaskPaneCollection();
     }
 }

@@ -57,7 +57,7 @@ Namespace Ixdaza.CommonApi
         TypeNonValidatedString = 12
         TypeDate = FldDate
         TypeNumeric = FldDouble
-        yUnformatted = FldString
+        yUnformatted = 15
         yLongText = FldLongText
         yValue = FldDouble
         yInteger = FldInteger
@@ -179,15 +179,15 @@ Namespace Ixdaza.CommonApi
         NUM = 127
         TXT = 128
         DT = FldDate
-        LOGICAL = 130
+        LOGICAL = FldBoolean
         FieldFormatBool = 131
         FieldFormatCombo = 132
         FieldFormatText = 133
         Dimensions = 134
-        YNBox = 135
+        YNBox = FldBoolean
         Cutable = 136
         ReferenceNumber = 137
-        Natural = 138
+        Natural = FldInteger
         multilog = 139
         jcFF_Image = 140
         jcFF_Number = 141
@@ -210,7 +210,7 @@ Namespace Ixdaza.CommonApi
         EPrice = FldDouble
         PercentageBetween0And1 = FldDouble
         [Char] = 153
-        Clob = FldLongText
+        Clob = 154
         Denary = FldDouble
         File_ = FldLongBinary
     End Enum
