@@ -2,6 +2,7 @@
 # Builds, tests and starts the program under Debian's mono.
 #   ./run.sh test    build the solution and run all tests
 #   ./run.sh start [file]   build and start the program under Xvfb (or on $DISPLAY when one is set)
+#   ./run.sh addin [step ...]   build and load the Excel add-in (035) in the Excel stand-in's host
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
@@ -17,6 +18,23 @@ fi
   SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
   DEBIAN_FRONTEND=noninteractive $SUDO apt-get install -y libsqlite3-0
 }
+
+# The backstage print page lists the installed printers (CUPS): a PDF printer "PDF" when none is there
+if [ ! -x /usr/sbin/cupsd ] || [ ! -e /usr/lib/cups/backend/cups-pdf ]; then
+  SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
+  $SUDO apt-get update
+  DEBIAN_FRONTEND=noninteractive $SUDO apt-get install -y cups printer-driver-cups-pdf
+fi
+if ! lpstat -r 2>/dev/null | grep -q "is running"; then
+  SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
+  $SUDO /usr/sbin/cupsd
+  for _ in $(seq 50); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 0.2; done
+fi
+if [ -z "$(lpstat -e 2>/dev/null)" ]; then
+  SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
+  $SUDO lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd
+  $SUDO lpadmin -d PDF
+fi
 
 build() { dotnet build Estimating.sln -nologo -v:q -clp:NoSummary; }
 
@@ -38,6 +56,11 @@ case "${1:-}" in
       exec xvfb-run -a -s "-screen 0 1600x1000x24" mono "$EXE" "$@"
     fi
     ;;
+  addin)
+    build
+    shift
+    exec xvfb-run -a mono stubs/Office/Host/bin/Debug/ExcelHost.exe 035_ZenreNex/src/bin/Debug/ZenreNex.dll "$@"
+    ;;
   *)
-    echo "usage: $0 test|start" >&2; exit 2 ;;
+    echo "usage: $0 test|start|addin" >&2; exit 2 ;;
 esac

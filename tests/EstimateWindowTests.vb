@@ -66,19 +66,296 @@ Public Class EstimateWindowTests
         Return True
     End Function
 
+    ''' <summary>
+    ''' A new estimate in its own window, as the ribbon's New command creates it (clEstimateHandler.CreateNewEstimate):
+    ''' the save dialog is given a fresh file name in the program's folder; other dialogs shown on the way are closed.
+    ''' </summary>
+    Friend Shared Function OpenNewEstimateWindow(Optional shown As List(Of String) = Nothing) As frmEstimate
+        Dim p = TheProgram()
+        If shown Is Nothing Then shown = New List(Of String)
+        Dim file = Path.Combine(p.Folder, "estimate_" & Guid.NewGuid().ToString("N") & ".qdv")
+        Dim t = AnswerDialogsSoon(shown, Function(f) TypeFileName(f, file))
+        Try
+            Return p.Handler.CreateNewEstimate(False)
+        Finally
+            t.Stop()
+        End Try
+    End Function
+
+    ''' <summary>The user leaves the window (it gives the ribbon's commands back) and closes it; a question on the way is closed.</summary>
+    Friend Shared Sub CloseWindow(w As frmEstimate)
+        If w Is Nothing OrElse w.IsDisposed Then Return
+        GetType(frmEstimate).GetMethod("frmEstimate_Deactivate", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {Nothing, EventArgs.Empty})
+        Dim t = AnswerDialogsSoon(New List(Of String))
+        w.CloseAndRelease()
+        t.Stop()
+    End Sub
+
+    ''' <summary>A new estimate in its window, brought to the front by the user: the window takes the ribbon's commands.</summary>
+    Private Shared Function NewEstimateInFront(Optional shown As List(Of String) = Nothing) As frmEstimate
+        Dim w = OpenNewEstimateWindow(shown)
+        ' a shown main window activates its new child itself (Activated); an unshown one does not
+        If TheProgram().MainWindow.Visible Then Application.DoEvents() Else w.Form_Activate(Nothing, Nothing)
+        Return w
+    End Function
+
+    ''' <summary>Runs a ribbon command as a click does, the dialogs it shows answered by answer (else closed).</summary>
+    Private Shared Sub Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing, Optional shown As List(Of String) = Nothing)
+        Dim t = AnswerDialogsSoon(If(shown, New List(Of String)), answer)
+        Try
+            command.Execute()
+        Finally
+            t.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>Writes to the test output what went wrong silently (messages, error file), to tell a failure's cause.</summary>
+    Private Shared Sub Tell(what As String)
+        Console.WriteLine("== " & what & " silent: " & String.Join(" | ", If(Common.GetSilentMessageStack(), {})))
+        Common.EmptySilentMessageStack()
+        If IO.File.Exists(Common.ErrorFileName) Then
+            Console.WriteLine(IO.File.ReadAllText(Common.ErrorFileName))
+            IO.File.Delete(Common.ErrorFileName)
+        End If
+    End Sub
+
     <Fact>
     Public Sub ANewEstimateOpensInItsWindow()
         Dim p = TheProgram()
-        Dim shown As New List(Of String)
         Dim file = Path.Combine(p.Folder, "new.qdv")
-        Dim t = AnswerDialogsSoon(shown, Function(f) TypeFileName(f, file))
-        Elegant.Ui.ApplicationCommands.NewEstimate.Execute()
-        t.Stop()
-        Dim windows = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().ToList()
-        Console.WriteLine("shown: " & String.Join(" | ", shown))
-        Console.WriteLine("silent: " & String.Join(" | ", If(Common.GetSilentMessageStack(), {})))
-        If IO.File.Exists(Common.ErrorFileName) Then Console.WriteLine(IO.File.ReadAllText(Common.ErrorFileName))
+        Dim before = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().ToList()
+        Click(Elegant.Ui.ApplicationCommands.NewEstimate, Function(f) TypeFileName(f, file))
+        Dim windows = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Except(before).ToList()
+        Tell("new")
         Assert.Single(windows)
+        Assert.Equal(file, windows(0).MatchingEstimate.FullPathOnDisk)
+        CloseWindow(windows(0))
+    End Sub
+
+    <Fact>
+    Public Sub TasksAndSubtasksGrowTheWbsTree()
+        Dim w = NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            ' a sub-task of the root, a task beside it (the new task is the selected one), a sub-task of that one
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Click(Elegant.Ui.ApplicationCommands.InsertTask)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Tell("tasks")
+            Dim root = w.TreeView1.Nodes(0)
+            Assert.Equal({"1.1", "1.2"}, root.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal({"1.2.1"}, root.Nodes(1).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal(4, w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnEstimateSavedClosedAndOpenedAgainHasItsTasks()
+        Dim p = TheProgram()
+        Dim w = NewEstimateInFront()
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        ' the first save of a new estimate asks where to save it
+        Dim saved = Path.Combine(p.Folder, "saved_" & Guid.NewGuid().ToString("N") & ".qdv")
+        Click(Elegant.Ui.ApplicationCommands.Save, Function(f) TypeFileName(f, saved))
+        CloseWindow(w)
+        Click(Elegant.Ui.ApplicationCommands.Open, Function(f) TypeFileName(f, saved))
+        Tell("reopen")
+        Dim again = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Single(Function(x) x.MatchingEstimate.FullPathOnDisk = saved)
+        Try
+            Assert.Equal({"1.1"}, again.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal(2, again.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+        Finally
+            CloseWindow(again)
+        End Try
+    End Sub
+
+    Private Shared Function Member(obj As Object, name As String) As Object
+        Dim t = obj.GetType()
+        While t IsNot Nothing
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.DeclaredOnly
+            Dim p = t.GetProperty(name, flags)
+            If p IsNot Nothing Then Return p.GetValue(obj)
+            Dim f = t.GetField(name, flags)
+            If f IsNot Nothing Then Return f.GetValue(obj)
+            t = t.BaseType
+        End While
+        Throw New MissingMemberException(obj.GetType().Name, name)
+    End Function
+
+    <Fact>
+    Public Sub AnArticleOfADatabaseBecomesAMinuteRowOfTheTask()
+        Dim p = TheProgram()
+        ' an article database in a database folder of the program
+        Dim folder = Path.Combine(p.Folder, "articles")
+        Directory.CreateDirectory(folder)
+        p.Api.WriteDatabasePath(1, folder)
+        Dim file = Path.Combine(folder, "articles_" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".qdb")
+        Common.CreateArticleDatabase(file, True)
+        p.Api.OpenArticleDatabase(file, False).CreateArticle("C325", "Cable 3x2.5", "Cables")
+        Dim w = NewEstimateInFront()
+        Dim manager As SyveVik.frmArticleManager = Nothing
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Dim task = Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+            ' the user goes to the minutes of the task
+            w.SelectMainView("M")
+            ' the user clicks the first minute row, below the task's header row
+            Dim minutes = CType(Member(w, "wbViewMinutes"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            minutes.ActiveWorksheet.Cells(3, 1).Select()
+            ' the database opened as the estimate handler opens a .qdb of a database folder (OpenFile, whose folder test joins a "\")
+            manager = SyveVik.clArticleManagement.OpenNewArticleManager(1, Path.GetFileName(file), file, p.Api)
+            ' the user inserts the article of the current row
+            CType(Member(manager, "btnIns"), Object).PerformClick()
+            Tell("insert")
+            Dim row As New Dictionary(Of String, Object)
+            w.MatchingEstimate.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row)
+            Assert.Equal("C325", row("Reference"))
+            Assert.Equal("Cable 3x2.5", row("Description"))
+        Finally
+            If manager IsNot Nothing Then manager.Close()
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnInsertedTaskIsUndoneAndRedone()
+        Dim w = NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Click(Elegant.Ui.ApplicationCommands.InsertTask)
+            Assert.Equal(3, w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+            Click(Elegant.Ui.ApplicationCommands.Undo)
+            Tell("undo")
+            Assert.Equal(2, w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+            Assert.Equal({"1.1"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Click(Elegant.Ui.ApplicationCommands.Redo)
+            Tell("redo")
+            Assert.Equal(3, w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+            Assert.Equal({"1.1", "1.2"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWordIsReplacedInTheMinutes()
+        Dim w = NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Dim task = Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}}, task, 1)
+            w.SelectMainView("M")
+            ' Replace opens the search window of the minutes: the user picks the field, types the word and its replacement
+            Click(Elegant.Ui.ApplicationCommands.Replace)
+            Dim search = CType(Member(w, "MinutesSearch"), Form)
+            Try
+                Dim field As Elegant.Ui.ComboBox = Member(search, "cmbField")
+                field.SelectedItem = "Description"
+                CType(Member(search, "cmbText2"), ComboBox).Text = "Cable"
+                CType(Member(search, "cmbReplace"), ComboBox).Text = "Wire"
+                CType(Member(search, "BtnReplaceAll"), Button).PerformClick()
+            Finally
+                search.Close()
+            End Try
+            Tell("replace")
+            Dim row As New Dictionary(Of String, Object)
+            w.MatchingEstimate.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row)
+            Assert.Equal("Wire 3x2.5", row("Description"))
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AColumnLayoutSavedIsLoadedBackAfterAColumnIsRemoved()
+        Dim p = TheProgram()
+        Dim w = NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            w.SelectMainView("M")
+            Dim position = Function() w.MatchingEstimate.GetColumnDefinitionMap(Estimate.View.Minute)("Reference").PositionOfField
+            Dim layout = Path.Combine(p.Folder, "layout_" & Guid.NewGuid().ToString("N") & ".cla")
+            Click(Elegant.Ui.ApplicationCommands.SaveColumnLayout, Function(f) TypeFileName(f, layout))
+            Assert.True(IO.File.Exists(layout))
+            ' the user takes the column Reference out of the minutes
+            Dim minutes = CType(Member(w, "wbViewMinutes"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            minutes.ActiveWorksheet.Cells(3, 2).EntireColumn.Select()
+            Click(Elegant.Ui.ApplicationCommands.DeleteSelectedColumns)
+            Tell("remove")
+            Assert.Equal(0, position())
+            Click(Elegant.Ui.ApplicationCommands.LoadColumnLayout, Function(f) TypeFileName(f, layout))
+            Tell("load")
+            Assert.Equal(2, position())
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ATaskBesideTheRootAndTheUndoOfTheLastBranchAreRefused()
+        Dim w = NewEstimateInFront()
+        Try
+            ' a task beside the root: refused, a sub-task of the root is the first task
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertTask)
+            Assert.Equal(1, w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Common.EmptySilentMessageStack()
+            ' undoing it would leave the estimate without a branch: refused
+            Click(Elegant.Ui.ApplicationCommands.Undo)
+            Assert.Contains(If(Common.GetSilentMessageStack(), {}), Function(m) m.Contains("last branch"))
+            Assert.Equal(2, w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Count)
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AUserMacroRunsInTheEstimateWindowAndCountsItsTasks()
+        Dim p = TheProgram()
+        Dim w = NewEstimateInFront()
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        Dim saved = Path.Combine(p.Folder, "macro_" & Guid.NewGuid().ToString("N") & ".qdv")
+        ' an estimate saved and opened again: its window's user-API estimate is made from the WBS workbook the file holds
+        Click(Elegant.Ui.ApplicationCommands.Save, Function(f) TypeFileName(f, saved))
+        CloseWindow(w)
+        Click(Elegant.Ui.ApplicationCommands.Open, Function(f) TypeFileName(f, saved))
+        Dim again = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Single(Function(x) x.MatchingEstimate.FullPathOnDisk = saved)
+        Try
+            ' the window's macro owner compiles and runs the user's macro (the no-licence notice on the way is closed)
+            Dim owner = DirectCast(GetType(frmEstimate).GetProperty("MacroOwner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(again), QDVUserAPI.IMacroOwner)
+            Dim folder = Path.Combine(p.Folder, "macros", "Describe")
+            Directory.CreateDirectory(folder)
+            Dim file = Path.Combine(folder, "Describe.vb")
+            IO.File.WriteAllText(file,
+"Namespace QDV_Macro
+Public Class Startup
+    Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)
+        Es.CurrentVersion.GlobalVariables.SetVariableValue(""GLV_Tasks"", Es.CurrentVersion.Wbs.Root.SubTasks.Count, Ixdaza.UserApi.GlobalVariableType.TypeNumeric)
+    End Sub
+End Class
+End Namespace
+")
+            Dim messages As String() = Nothing, errors As CodeDom.Compiler.CompilerErrorCollection = Nothing, errorMet As Boolean
+            Dim t = AnswerDialogsSoon(New List(Of String))
+            Application.DoEvents()
+            owner.CompileAndRunNormalMacro("Describe", folder, {file}, "M_Describe", "VB.NET", messages, False, Path.Combine(p.Folder, "Describe_" & Guid.NewGuid().ToString("N") & ".dll"),
+                                           False, Nothing, Ixdaza.DynamicCompilation.CompileOptions.Normal, errors, errorMet)
+            t.Stop()
+            Tell("macro " & String.Join(" | ", If(messages, {})))
+            Assert.False(errorMet)
+            Assert.Equal(1.0, CDbl(again.MatchingEstimate.GetGlobalVariables()("GLV_Tasks").Value))
+        Finally
+            CloseWindow(again)
+        End Try
     End Sub
 
 End Class

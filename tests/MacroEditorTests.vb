@@ -38,6 +38,8 @@ Public Class MacroEditorTests
         Dim file = Path.Combine(folder, "est.qdv")
         api.CreateEstimate(file, True)
         Dim es = api.OpenEstimate(file, 1, True)
+        ' a new estimate holds no WBS workbook until its window builds it from the program's template
+        es.SetWBSWorkbook(SpreadsheetGear.Factory.GetWorkbook(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "defaultboq.xlsx")))
         es._InterfaceFrmEstimate = CType(New NullWindow().GetTransparentProxy(), QDAPI.IMacrosFrmEstimate)
         Dim owner = QDVUserAPI.MacroOwnerExtensionMethods.GetMacroOwner(QDVUserAPI.UserApiObjectFactory.CreateQdvEstimate(es, Nothing))
         ' the user names the new macro in the editor's dialog

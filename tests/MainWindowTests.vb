@@ -11,6 +11,8 @@ Public Class MainWindowTests
         Dim folder As String = Nothing
         Dim api = QdapiTests.NewApi(folder)
         Dim licenceManagerShown As Boolean = False, homeTabEnabled As Boolean = True
+        ' a main window keeps the program's recent documents and waiting bar in shared fields: this second one gives them back
+        Dim recent = Elegant.Ui.MainForm.RecentDocuments, waitingBar = Elegant.Ui.MainForm.MainWaitingBar, apiWaitingBar = QDAPI.clGuiWrapper.MainWaitingBar
         Using main As New Elegant.Ui.MainForm(QDAPI.CommonFunctions.EQDVModule.LorsaTro, api)
             Dim watch As New Timer With {.Interval = 200}
             AddHandler watch.Tick, Sub()
@@ -38,6 +40,9 @@ Public Class MainWindowTests
         End Using
         ' without a licence the main window asks the application to quit: let that pass here
         Application.DoEvents()
+        Elegant.Ui.MainForm.RecentDocuments = recent
+        Elegant.Ui.MainForm.MainWaitingBar = waitingBar
+        QDAPI.clGuiWrapper.MainWaitingBar = apiWaitingBar
     End Sub
 
 End Class

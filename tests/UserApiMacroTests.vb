@@ -43,13 +43,19 @@ Public Class UserApiMacroTests
         End Function
 
         Private Sub Paint()
+            If es.GetWBSWorkbook(0) Is Nothing Then
+                ' a new estimate holds no WBS workbook until its window builds one: the condensed and the expanded sheet
+                Dim blank = SpreadsheetGear.Factory.GetWorkbook()
+                If blank.Worksheets.Count < 2 Then blank.Worksheets.Add()
+                es.SetWBSWorkbook(blank)
+            End If
             Dim wb = es.GetWBSWorkbook(0)
             Dim condensed = wb.Worksheets(0), expanded = wb.Worksheets(1)
             For Each field In es.WbsFieldsRepository.GetAllFields()
                 fieldOfColumn(field.Formatting.ColumnPosition) = field.Mnemonic
             Next
             Dim tasks As New List(Of Estimate.TaskInfo)
-            For Each hexIndex As String In es.GetWBSGUIDsAndHexIndexes().Values
+            For Each hexIndex As String In es.GetWBSGUIDsAndHexIndexes().Keys
                 Dim info As New Estimate.TaskInfo
                 es.GetTaskInfo(hexIndex, info)
                 info.HexIndex = hexIndex

@@ -5,6 +5,10 @@ Public Enum GlobalVariableType
     TypeString
     TypeNumeric
     TypeDate
+    ' Names the outside interface (026) uses for these values.
+    Text = TypeString
+    Numeric = TypeNumeric
+    [Date] = TypeDate
 End Enum
 
 ''' <summary>

@@ -17,4 +17,7 @@ Public Enum TypeOfField
     ' Management database columns (014 ManagementDatabaseTableColumn): a number column, and a column computed by a formula.
     NumericValue = TypeNumeric
     Formula = 5
+    ' Names the outside interface (026) uses for these values.
+    NumericType = TypeNumeric
+    DateTimeType = TypeDateTime
 End Enum

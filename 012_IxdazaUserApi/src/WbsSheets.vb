@@ -11,4 +11,8 @@ Public Enum WbsSheets
     SheetCondensed = CondensedWbs
     SheetExpanded = ExpandedWbs
     MinutesView = CondensedAndExpandedWbs
+    ' Names the outside interface (026) uses for these values.
+    Condensed = CondensedWbs
+    Expanded = ExpandedWbs
+    All = CondensedAndExpandedWbs
 End Enum

@@ -8,4 +8,6 @@ Public Enum WorkbookFileFormat
     Xls = Excel8
     Xlsx = OpenXML
     ExcelOOXML_XLSX = OpenXML
+    ' Names the outside interface (026) uses for these values.
+    Biff8 = Excel8
 End Enum

@@ -436,7 +436,6 @@ Partial Public Class QDVEstimate
         'The estimate could be null when mode Admin with an estimate not specified
         If estimate IsNot Nothing Then
             _CurrentEstimate = estimate
-            _CurrentWBS = GetWBSForVersion(0)
             _EstimateVersions = estimate.GetCollectionOfVersions()
             estimate.InitForProxy()
 
@@ -446,6 +445,7 @@ Partial Public Class QDVEstimate
 
             RemoveHandler estimate.EstimateChanged, AddressOf EstimateChanged
             AddHandler estimate.EstimateChanged, AddressOf EstimateChanged
+            _CurrentWBS = GetWBSForVersion(0)
         End If
     End Sub
 

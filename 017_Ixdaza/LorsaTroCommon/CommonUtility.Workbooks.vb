@@ -65,9 +65,11 @@ Partial Public NotInheritable Class CommonUtility
     End Sub
 
     ''' <summary>
-    ''' Opens the workbook file in a workbook set of its own, with the current culture.
+    ''' Opens the workbook file in a workbook set of its own, with the current culture; an empty name
+    ''' gives a new empty workbook.
     ''' </summary>
     Public Shared Function OpenWorkbook(fileName As String) As IWorkbook
+        If String.IsNullOrEmpty(fileName) Then Return Factory.GetWorkbook(Globalization.CultureInfo.CurrentCulture)
         Return Factory.GetWorkbook(fileName, Globalization.CultureInfo.CurrentCulture)
     End Function
 

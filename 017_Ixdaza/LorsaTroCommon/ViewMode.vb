@@ -17,7 +17,7 @@ Public Enum ViewMode
     Edit = 2
     EditCells = 2
     EditMode = 2
-    SetManagement = 3
+    SetManagement = 2
     InlineEmbedded = 4
     DatabaseView = 5
     GroupsOfArticles = 6

@@ -76,7 +76,7 @@ Public Class QDVInterface
 
         Private OriginalFullPathToEstimate As String = ""
 
-        Private ReadOnly Property QdvUserApiManager As Qdv.UserApi.QdvManager
+        Private ReadOnly Property QdvUserApiManager As Qdv.UserApi.IxdazaManager
             Get
                 Return QDVInterface.Qdv.QdvUserApiManager
             End Get
@@ -91,7 +91,7 @@ Public Class QDVInterface
                 ' Unless WorkOnOriginalEstimate is set, the estimate is opened from a copy in
                 ' the temp folder. The original changes only when SaveEstimate copies the temp
                 ' file back.
-                Dim TempFilename As String = QdvUserApiManager.Environment.GetQdvTempFileName(".tmp.qdv",
+                Dim TempFilename As String = QdvUserApiManager.Environment.GetIxdazaTempFileName(".tmp.qdv",
                                                                                               "QDVtemp_", False)
                 Try
                     ' A stale file with the same name is removed on a best-effort basis.

@@ -47,12 +47,12 @@ Public Class SaveCurveAs
         FullName = NewFullName
         LineToSaveOn = FreeLine
         FormValidated = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub ButtonCancel_Click(sender As Object, e As EventArgs) Handles ButtonCancel.Click
         FormValidated = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
 End Class

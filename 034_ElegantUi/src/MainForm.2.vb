@@ -102,7 +102,7 @@ Partial Public Class MainForm
         End If
         ' Nothing compares equal to "" here, so an unset name skips selection. Setting
         ' SelectedItem raises SelectedValueChanged, which rebuilds the preview.
-        If Not CurrentPrintObject = "" And ComboBoxPrintWhat.Items.Contains(CurrentPrintObject) Then
+        If Not CurrentPrintObject = "" AndAlso ComboBoxPrintWhat.Items.Contains(CurrentPrintObject) Then
             ComboBoxPrintWhat.SelectedItem = CurrentPrintObject
             If PrintObjects.ContainsKey(CurrentPrintObject) Then
                 If PrintObjects(CurrentPrintObject).Gantt IsNot Nothing Then

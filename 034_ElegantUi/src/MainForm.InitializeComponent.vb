@@ -1184,10 +1184,10 @@ Partial Public Class MainForm
         Me.ToggleButtonLockInEstimates = New ToggleButton With {.Name = "ToggleButtonLockInEstimates", .Text = "Lock In Estimates", .CommandName = "LockInEstimates"}
         Me.ToggleButtonUnlockInEstimates = New ToggleButton With {.Name = "ToggleButtonUnlockInEstimates", .Text = "Unlock In Estimates", .CommandName = "UnLockInEstimates"}
         Me.Separator74 = New Separator With {.Name = "Separator74"}
-        Me.ToggleButtonTreeFieldReference = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldReference", .Text = "Tree Field Reference", .CommandName = "TreeFieldIdentificationReference", .Tag = "cReference"}
-        Me.ToggleButtonTreeFieldFamily = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldFamily", .Text = "Tree Field Family", .CommandName = "TreeFieldIdentificationFamily", .Tag = "cFamily"}
-        Me.ToggleButtonTreeFieldUserDefinedField = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldUserDefinedField", .Text = "Tree Field User Defined Field", .CommandName = "TreeFieldIdentificationUserDefinedField", .Tag = "cUserDefinedField"}
-        Me.ToggleButtonTreeFieldManufacturer = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldManufacturer", .Text = "Tree Field Manufacturer", .CommandName = "TreeFieldIdentificationManufacturer", .Tag = "cManufacturer"}
+        Me.ToggleButtonTreeFieldReference = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldReference", .Text = "Tree Field Reference", .CommandName = "TreeFieldIdentificationReference", .Tag = "Reference"}
+        Me.ToggleButtonTreeFieldFamily = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldFamily", .Text = "Tree Field Family", .CommandName = "TreeFieldIdentificationFamily", .Tag = "Family"}
+        Me.ToggleButtonTreeFieldUserDefinedField = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldUserDefinedField", .Text = "Tree Field User Defined Field", .CommandName = "TreeFieldIdentificationUserDefinedField", .Tag = "UserDefinedField"}
+        Me.ToggleButtonTreeFieldManufacturer = New Elegant.Ui.ToggleButton With {.Name = "ToggleButtonTreeFieldManufacturer", .Text = "Tree Field Manufacturer", .CommandName = "TreeFieldIdentificationManufacturer", .Tag = "Manufacturer"}
         Me.Separator75 = New Separator With {.Name = "Separator75"}
         Me.ToggleButtonMapNegotiation = New ToggleButton With {.Name = "ToggleButtonMapNegotiation", .Text = "Map Negotiation On Material", .CommandName = "MapNegotiationOnMaterial"}
         Me.ToggleButtonMapEfficiency = New ToggleButton With {.Name = "ToggleButtonMapEfficiency", .Text = "Map Efficiency On Workforce", .CommandName = "MapEfficiencyOnWorkforce"}

@@ -80,7 +80,7 @@ namespace ZenreNex
             {
             get
             {
-                var ParamValue = ParameterGetAsString(Global.QDVXLS_ParamIXDAZAImportStartingPosition);
+                var ParamValue = ParameterGetAsString(Global.QDVXLS_ParamQDVImportStartingPosition);
                 try
                 {
                     return ParamValue.Split('!')[0];
@@ -91,12 +91,12 @@ namespace ZenreNex
                 {
                 if (value != "")
                     {
-                    var ParamValue = ParameterGetAsString(Global.QDVXLS_ParamIXDAZAImportStartingPosition);
-                    if (string.IsNullOrEmpty(ParamValue)) { ParameterSet(Global.QDVXLS_ParamIXDAZAImportStartingPosition, value + "!A1"); return; }
+                    var ParamValue = ParameterGetAsString(Global.QDVXLS_ParamQDVImportStartingPosition);
+                    if (string.IsNullOrEmpty(ParamValue)) { ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, value + "!A1"); return; }
                     if (ParamValue.IndexOf("!") != -1)
                         {
                         var SheetName = value + "!" + ParamValue.Split('!')[1];
-                        ParameterSet(Global.QDVXLS_ParamIXDAZAImportStartingPosition, SheetName);
+                        ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, SheetName);
                         }
                     }
                 }
@@ -251,8 +251,8 @@ namespace ZenreNex
         /// </summary>
         public void CheckAndRenameWorksheetParameters(string oldName , string newName)
         {
-            var Param = Global.goExcelCommonFeatures.ParameterGetAsString(Global.QDVXLS_ParamIXDAZAImportStartingPosition);
-            if (!string.IsNullOrEmpty(Param) && Param.StartsWith(oldName + "!")) Global.goExcelCommonFeatures.ParameterSet(Global.QDVXLS_ParamIXDAZAImportStartingPosition, newName + Param.Substring(oldName.Length));
+            var Param = Global.goExcelCommonFeatures.ParameterGetAsString(Global.QDVXLS_ParamQDVImportStartingPosition);
+            if (!string.IsNullOrEmpty(Param) && Param.StartsWith(oldName + "!")) Global.goExcelCommonFeatures.ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, newName + Param.Substring(oldName.Length));
 
             Param = Global.goExcelCommonFeatures.ParameterGetAsString(Global.QDVXLS_ParamCustomerStartingPosition);
             if (!string.IsNullOrEmpty(Param) && Param.StartsWith(oldName + "!")) Global.goExcelCommonFeatures.ParameterSet(Global.QDVXLS_ParamCustomerStartingPosition, newName + Param.Substring(oldName.Length));
@@ -505,7 +505,7 @@ namespace ZenreNex
         }
 #pragma warning restore CS0618 // Type or member is obsolete
 
-        public List<int> GetRowsWithTotal(Excel.Range rng, int colIndexLevel)
+        public List<int> GetRowsWithTotal(Excel.Range rng, int colIndexLevel = 0)
         {
             List<int> rowsWithTotal = new List<int>();
             var shg = rng.Worksheet;
@@ -720,7 +720,7 @@ namespace ZenreNex
                 Excel.Worksheet wsh = workbook.Sheets[sheetIndex];
 
                 var paramName =  ParamName + (Index != -1 ? "_"+Index.ToString() : "");
-                var foundCell = wsh.Range["A1:A9999"].FindTextInRange(paramName, Excel.XlFindLookIn.xlValues);
+                var foundCell = ((Excel.Range)wsh.Range["A1:A9999"]).FindTextInRange(paramName, Excel.XlFindLookIn.xlValues);
                 if (foundCell != null)
                 {
                     int rowstart = foundCell.Row;
@@ -765,7 +765,7 @@ namespace ZenreNex
                     wsh.Visible = Excel.XlSheetVisibility.xlSheetVeryHidden;
                 }
                 var fullParamName = paramName + (Index != -1 ? "_" + Index.ToString() : "");
-                var foundCell = wsh.Range["A1:A9999"].FindTextInRange(fullParamName, Excel.XlFindLookIn.xlValues);
+                var foundCell = ((Excel.Range)wsh.Range["A1:A9999"]).FindTextInRange(fullParamName, Excel.XlFindLookIn.xlValues);
                 if (foundCell == null)
                 {
                     var lr = wsh.Range["A1:A9999"].SpecialCells(Excel.XlCellType.xlCellTypeLastCell).Row;
@@ -837,7 +837,7 @@ namespace ZenreNex
         /// only unlocked cells can be selected; the ribbon button label follows the active sheet's
         /// state.
         /// </summary>
-        public void ProtectSheet(Excel.Worksheet sh, bool Protection, bool NoChangeInProtectedObjects = false)
+        public void ProtectSheet(Excel.Worksheet sh, bool Protection = true, bool NoChangeInProtectedObjects = false)
         {
             if (Protection)
             {
@@ -867,10 +867,10 @@ namespace ZenreNex
         /// </summary>
         public bool SaveIxdazaFileNameToWorkbook(string ixdazaFileName)
         {
-            ParameterSet(Global.QDVXLS_ParamIXDAZAFileName, ixdazaFileName);
+            ParameterSet(Global.QDVXLS_ParamQDVFileName, ixdazaFileName);
             FileInfo nFile = new FileInfo(ixdazaFileName);
-            ParameterSet(Global.QDVXLS_ParamIXDAZAFileSize, nFile.Length.ToString());
-            ParameterSet(Global.QDVXLS_ParamIXDAZAFileDateTime, nFile.LastWriteTimeUtc.Ticks.ToString());
+            ParameterSet(Global.QDVXLS_ParamQDVFileSize, nFile.Length.ToString());
+            ParameterSet(Global.QDVXLS_ParamQDVFileDateTime, nFile.LastWriteTimeUtc.Ticks.ToString());
             return true;
         }
 

@@ -1,4 +1,4 @@
-using Qdv.QdvInterface;
+using Ixdaza.QdvInterface;
 using Ixdaza.UserApi;
 using System;
 using System.Collections.Generic;

@@ -9,7 +9,7 @@ using Xl = Microsoft.Office.Interop.Excel;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using QDV_VersionInfo;
+using IXDAZA_VersionInfo;
 using SpreadsheetGear;
 using static ZenreNex.Global;
 
@@ -126,7 +126,7 @@ namespace ZenreNex
         /// columnIndex is a 0-based offset from the range's first column. With withoutControl true,
         /// there is no check that it stays inside the range.
         /// </summary>
-        public static Xl.Range RangeToSingleColumnRange(Xl.Range whereToSearch, int columnIndex, bool withoutControl = true)
+        public static Xl.Range RangeToSingleColumnRange(this Xl.Range whereToSearch, int columnIndex, bool withoutControl = true)
         {
             int _topRow = whereToSearch.Row;
             int _BottomRow = _topRow + whereToSearch.Rows.Count - 1;
@@ -140,7 +140,7 @@ namespace ZenreNex
             return whereToSearch.Worksheet.Range[whereToSearch.Worksheet.Cells[_topRow, _StartCol], whereToSearch.Worksheet.Cells[_BottomRow, _StartCol]];
         }
 
-        public static Xl.Range FindTextInRange(Xl.Range whereToSearch, string textToSearch, Microsoft.Office.Interop.Excel.XlFindLookIn LookIn = XlFindLookIn.xlValues)
+        public static Xl.Range FindTextInRange(this Xl.Range whereToSearch, string textToSearch, Microsoft.Office.Interop.Excel.XlFindLookIn LookIn = XlFindLookIn.xlValues)
         {
             // Matches whole cell contents only and is case-sensitive. Returns null when nothing is
             // found.
@@ -155,7 +155,7 @@ namespace ZenreNex
         /// Returns the 1-based worksheet index, or -1 when no name matches. The comparison is
         /// ordinal and case-sensitive.
         /// </summary>
-        public static int SheetExists(Xl.Workbook wbk, string sheetName, bool selectIfFound=false)
+        public static int SheetExists(this Xl.Workbook wbk, string sheetName, bool selectIfFound=false)
         {
             for (int i = 1; i <= wbk.Worksheets.Count; i++)
             {
@@ -183,7 +183,7 @@ namespace ZenreNex
             return _expectedSheets.IsSubsetOf(foundSheets);
         }
 
-        public static int SheetCheckAndCreate(Xl.Workbook wbk, string sheetName)
+        public static int SheetCheckAndCreate(this Xl.Workbook wbk, string sheetName)
         {
             Xl.Worksheet oldSelectedWorkSheet = null;
             int returnIndex = ExcelFeatures.SheetExists(wbk, sheetName);
@@ -233,7 +233,7 @@ namespace ZenreNex
             return false;
         }
 
-        public static Xl.Worksheet GetWorksheet(Xl.Workbook Wb, string SheetName)
+        public static Xl.Worksheet GetWorksheet(this Xl.Workbook Wb, string SheetName)
         {
             int r = ExcelFeatures.SheetExists(Wb, SheetName);
 
@@ -348,7 +348,7 @@ namespace ZenreNex
             return true;
         }
 
-        public static (int topRow, int startCol, int bottomRow, int endCol) GetCornersOfRange(Xl.Range range)
+        public static (int topRow, int startCol, int bottomRow, int endCol) GetCornersOfRange(this Xl.Range range)
         {
             int topRow = range.Row;
             int startCol = range.Column;
@@ -363,7 +363,7 @@ namespace ZenreNex
         /// is laid out down a column and a column is laid out across a row. For example, B2:D2 into
         /// F5 with SpaceFactor 1 fills F5, F7 and F9.
         /// </summary>
-        public static bool CopyRangeWithTranslation(Xl.Range From, Xl.Range To, List<int> IndexToCopy = null, int SpaceFactor = 0)
+        public static bool CopyRangeWithTranslation(this Xl.Range From, Xl.Range To, List<int> IndexToCopy = null, int SpaceFactor = 0)
         {
             bool colSameSize;
             bool rowDisjunctive;
@@ -642,7 +642,7 @@ namespace ZenreNex
         /// Cell A1 is used as scratch: the formula is written there, read back in the user's
         /// locale, and A1's previous formula is restored. Any error returns an empty string.
         /// </summary>
-        public static string GetLocalizedFormula(Xl.Worksheet sh, string formula)
+        public static string GetLocalizedFormula(this Xl.Worksheet sh, string formula)
         {
             string tempFormula = "";
             string tempFormulaLocal = "";
@@ -756,7 +756,7 @@ namespace ZenreNex
         /// columns and 3 rows are frozen; with RangeIsIncluded, 1 column and 2 rows are frozen, so
         /// B3 is the first scrolling cell.
         /// </summary>
-        public static void FreezePane(Xl.Range Range, bool RangeIsIncluded = false)
+        public static void FreezePane(this Xl.Range Range, bool RangeIsIncluded = false)
         {
             bool originalScreenUpdatingStat = Globals.ThisAddIn.Application.ScreenUpdating;
             Xl.Worksheet shfrom = Range.Worksheet;

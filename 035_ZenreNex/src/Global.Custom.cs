@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace ZenreNex
 {
-    public static class Global
+    public static partial class Global
     {
 
         #region Public variables

@@ -476,7 +476,7 @@ namespace ZenreNex
                 if (clStringEx.IsAllDigits(sumifCriteria))
                 {
                     // on met a jour le mapping
-                    UpdateMapping(ref sh, operation, sumifTargetRange, sumifCriteria, temp02, switchedValue);
+                    recursivecomputation(ref sh, operation, sumifTargetRange, sumifCriteria, temp02, switchedValue);
                 }
             }
         }

@@ -148,7 +148,7 @@ namespace ZenreNex
         {
             Microsoft.Office.Interop.Excel.Range rangeComparator = sh.Range[comparator], rangeCompared, rangeCell;
             var (firstRowComparator, firstColComparator, lastRowComparator, lastColComparator) = ExcelFeatures.GetCornersOfRange(rangeComparator);
-            var (firstRowRegion, firstColRegion, _, _) = ExcelFeatures.GetCornersOfRange(sh.Range[region]);
+            var (firstRowRegion, firstColRegion, _, _) = ExcelFeatures.GetCornersOfRange((Range)sh.Range[region]);
             var ilistTarget = new List<Microsoft.Office.Interop.Excel.Range>();
             for (int i = firstRowComparator; i <= lastRowComparator; i++)
             {

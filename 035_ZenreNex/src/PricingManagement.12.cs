@@ -3,32 +3,24 @@ using System.Linq;
 using Excel = Microsoft.Office.Interop.Excel;
 
 using Ixdaza;
-using Qdv.QVTools;
 using Microsoft.Office.Interop.Excel;
-using RibbonManagement;
 using ZenreNex;
 using System.Reflection;
 using Newtonsoft.Json;
 using DevExpress.XtraEditors;
 using System.Windows.Forms;
-using Microsoft.VisualStudio.Tools.Applications.Runtime;
 using SpreadsheetGear;
 using Microsoft.Office.Core;
 
-using Qdv.Globals;
-using Qdv.Common;
-using Qdv.Common.Excel;
 using DevExpress.Utils;
 using DevExpress.XtraEditors.Popup;
 using DevExpress.XtraSplashScreen;
 using DevExpress.Data.Linq;
 using System.Security.Cryptography;
-using SpreadsheetGear.Calculation;
 using Color = System.Drawing.Color;
 using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraEditors.DXErrorProvider;
 using System.Data.Common;
-using static ZenreNex.Tp_Common.DataStorages.TemplatesDefinitions;
 
 namespace ZenreNex {
 	public static partial class PricingManagement {

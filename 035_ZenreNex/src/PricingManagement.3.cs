@@ -1,7 +1,6 @@
 using Microsoft.Office.Interop.Excel;
 using Newtonsoft.Json;
 using IXDAZA_VersionInfo;
-using IXDAZA_VersionInfo.Interfaces;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -117,7 +117,7 @@ namespace ZenreNex
             ReturnValue oReturnValue = new ReturnValue() { ResultOK = true };
             // Each sheet name is wrapped in brackets before the match, so a name that is only part
             // of a reserved sheet name does not count as reserved.
-            if ($"[{Global.QDVXLS_ParamSheetName}][{Global.goExcelCommonFeatures.QDVMappingSheetName}][{Global.goExcelCommonFeatures.CustomerMappingSheetName}]".Contains($"[{sh.Name}]"))
+            if ($"[{Global.QDVXLS_ParamSheetName}][{Global.goExcelCommonFeatures.IXDAZAMappingSheetName}][{Global.goExcelCommonFeatures.CustomerMappingSheetName}]".Contains($"[{sh.Name}]"))
             {
                 oReturnValue.ResultOK = false;
                 oReturnValue.MessageType = Global.MessageType.Critical;

@@ -575,8 +575,8 @@ namespace ZenreNex
             // All link formulas are written back in one call instead of cell by cell.
             rgCustomer.RangeToSingleColumnRange(colTgt - 1).FormulaR1C1 = valuesTgtMapping;
 
-            rowsWithTotal = Global.goExcelCommonFeatures.GetRowsWithTotal(rgCustomer, column0: 2);
-            Global.goExcelCommonFeatures.ApplyContentStyles(type: CommonFeatures.TypeOfMapping.Target, typeStyle: CommonFeatures.TypeOfStyle.Column, customerRange: rgCustomer, columnWhereToPutStyle0: colTgt - 1, header: 2, rowsWithTotalToExclude: ref rowsWithTotal);
+            rowsWithTotal = Global.goExcelCommonFeatures.GetRowsWithTotal(rgCustomer, colIndexLevel: 2);
+            Global.goExcelCommonFeatures.ApplyContentStyles(target: CommonFeatures.TypeOfMapping.Target, common: CommonFeatures.TypeOfStyle.Column, rng: rgCustomer, colIndex: colTgt - 1, colIndexLevel: 2, rowsWithTotal: ref rowsWithTotal);
 
             for (var row = startRow; row <= endRow; row++)
             {

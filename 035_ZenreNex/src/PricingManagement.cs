@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Windows.Forms;
-using QDV_ToolsForExcel;
+using ZenreNex;
 using ZenreNex.Properties;
 using AxTypes = Microsoft.Office.Interop.Excel;
 
@@ -25,7 +25,7 @@ namespace ZenreNex
 
             if (!string.IsNullOrEmpty(JSON_Mapping))
             {
-                oMapping = QDV_ToolsForExcel.JSONTools.FromJSONString<Dictionary<string, List<string>>>(JSON_Mapping);
+                oMapping = ZenreNex.JSONTools.FromJSONString<Dictionary<string, List<string>>>(JSON_Mapping);
             }
             foreach (var Key in oMapping.Keys)
             {

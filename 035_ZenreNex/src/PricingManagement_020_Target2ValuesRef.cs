@@ -1,23 +1,10 @@
 using DevExpress.XtraEditors;
 using Microsoft.Office.Interop.Excel;
-using ZenreNex.Migrated10;
-using QV.ExcelLibrary.Qdv.excel.customer.management;
-using QV.ExcelLibrary.Qdv.excel.portal.agent;
-using QV.ExcelLibrary.Qdv.excel.portal.agent.model;
-using QV.ExcelLibrary.Qdv.excel.portal.agent.util;
-using Qdv.user;
-using Qdv.util;
-using Qdv.util.type;
-using Qdv.util.usertype;
-using Qdv.w2016;
-using Qdv2019.excel.template;
 using SpreadsheetGear;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net.NetworkInformation;
-using ZenreNex.QDVExcelAddinFormsMigrated;
-using ZenreNex.QDVExcelAddinForms;
 using System.Windows.Forms;
 
 namespace ZenreNex

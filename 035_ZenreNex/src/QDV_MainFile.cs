@@ -24,6 +24,8 @@ using System.Resources;
 using Newtonsoft.Json.Linq;
 using System.Data;
 using Ixdaza.UserApi;
+using IColumnMapping = Ixdaza.UserApi.IColumnMapping;
+using Color = System.Drawing.Color;
 using SpreadsheetGear;
 using DevExpress.XtraEditors;
 using System.Text;
@@ -749,7 +751,7 @@ namespace ZenreNex
         /// the properties and not the parameters themselves. The get-only members can be set only
         /// here.
         /// </summary>
-        public RWColumnMapping(bool IncludeForReading = false, string DisplayName = "", string Mnemonic = "", TypeOfField FieldType = TypeOfField.String, int PositionInExpanded = 0, ColumnCategory Category = ColumnCategory.Wbs, bool IsSelected=false)
+        public RWColumnMapping(bool IncludeForReading = false, string DisplayName = "", string Mnemonic = "", TypeOfField FieldType = TypeOfField.TypeString, int PositionInExpanded = 0, ColumnCategory Category = ColumnCategory.Wbs, bool IsSelected=false)
         {
             this.IncludedForReading = IncludeForReading;
             this.DisplayName = DisplayName;

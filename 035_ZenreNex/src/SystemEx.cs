@@ -98,7 +98,8 @@ namespace ZenreNex
         public string GetExecutableFromExtension(string doctype)
         {
             uint length = 0;
-            AssocQueryString(AssocF.Verify, AssocStr.Executable, doctype, null, null, ref length);
+            // Without the Windows shell (another system than Windows) no program is associated with any extension.
+            try { AssocQueryString(AssocF.Verify, AssocStr.Executable, doctype, null, null, ref length); } catch (DllNotFoundException) { return ""; }
             StringBuilder sb = new StringBuilder((int)length);
             AssocQueryString(AssocF.Verify, AssocStr.Executable, doctype, null, sb, ref length);
             return sb.ToString();

@@ -1,6 +1,6 @@
 using Microsoft.Office.Interop.Excel;
 using System;
-using QDV_VersionInfo;
+using IXDAZA_VersionInfo;
 
 using static ZenreNex.Global;
 

@@ -65,7 +65,7 @@ namespace ZenreNex
                 {
                     if (Global.settings.LastAppUsed == "PRICING")
                     {
-                        Global.goExcelCommonFeatures.SaveQdvFileNameToWorkbook(openFileDialog.FileName);
+                        Global.goExcelCommonFeatures.SaveIxdazaFileNameToWorkbook(openFileDialog.FileName);
                         Global.goExcelCommonFeatures.SetApplicationTitle(openFileDialog.FileName);
 
                         btnUNLINK.Enabled = true;
@@ -85,7 +85,7 @@ namespace ZenreNex
 
                     if (Global.settings.LastAppUsed == "REPARTITION")
                     {
-                        Global.goExcelCommonFeatures.SaveQdvFileNameToWorkbook(openFileDialog.FileName);
+                        Global.goExcelCommonFeatures.SaveIxdazaFileNameToWorkbook(openFileDialog.FileName);
                         Global.goExcelCommonFeatures.SetApplicationTitle(openFileDialog.FileName);
 
                         btnUNLINK.Enabled = true;
@@ -199,7 +199,7 @@ namespace ZenreNex
                 {
                     mustBeChecked = columnsToImport.ContainsKey(keyname) && columnsToImport[keyname].Contains(item.Mnemonic);
                     var ocm = new RWColumnMapping(true, item.DisplayName, item.Mnemonic, TypeOfField.Unknown,
-                        0, ColumnCategory.WBS, mustBeChecked);
+                        0, ColumnCategory.Wbs, mustBeChecked);
                     loMappings.Add(ocm);
                 }
             }
@@ -218,7 +218,7 @@ namespace ZenreNex
                     var sSplit = item2.Split(new string[] { "/|\\" }, System.StringSplitOptions.RemoveEmptyEntries);
                     mustBeChecked = columnsToImport.ContainsKey(item.Key) && columnsToImport[item.Key].Contains(sSplit[0]);
 
-                    var ocm = new RWColumnMapping(true, sSplit[1], sSplit[0], TypeOfField.Unknown, 0, ColumnCategory.WBS, mustBeChecked);
+                    var ocm = new RWColumnMapping(true, sSplit[1], sSplit[0], TypeOfField.Unknown, 0, ColumnCategory.Wbs, mustBeChecked);
                     loColumns.Add(ocm);
                 }
                 mappings.Add(item.Key, loColumns);

@@ -1,7 +1,5 @@
-using ExcelFormulaToolsLib;
 using Microsoft.Office.Interop.Excel;
 using ZenreNex;
-using ZenreNex.Dialogs;
 using System;
 using System.ComponentModel;
 using System.Linq;

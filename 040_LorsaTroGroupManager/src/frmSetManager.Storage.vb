@@ -181,7 +181,7 @@ Partial Public Class frmSetManager
     Friend Sub InitializeGlobalOptions()
         DefaultGlobalOptionValues.Clear()
         DefaultGlobalOptionText.Clear()
-        DefaultGlobalOptionValues.Add(("TreeStructureBound").ToUpper, QDAPI.QDVDatabase.IndexFields.cFamily)
+        DefaultGlobalOptionValues.Add(("TreeStructureBound").ToUpper, QDAPI.QDVDatabase.IndexFields.Family)
     End Sub
 
     ''' <summary>
@@ -201,11 +201,11 @@ Partial Public Class frmSetManager
     Private Function SetSortColumnToTree(ByVal TreeBound As Integer) As String
         Dim columnId As String = ""
         Select Case CType(TreeBound, QDAPI.QDVDatabase.IndexFields)
-            Case QDAPI.QDVDatabase.IndexFields.cReference : columnId = "Reference"
-            Case QDAPI.QDVDatabase.IndexFields.cDescription : columnId = "Description"
-            Case QDAPI.QDVDatabase.IndexFields.cFamily : columnId = "Family"
-            Case QDAPI.QDVDatabase.IndexFields.cManufacturer : columnId = "Manufacturer"
-            Case QDAPI.QDVDatabase.IndexFields.cUserDefinedField : columnId = "UserDefinedField"
+            Case QDAPI.QDVDatabase.IndexFields.Reference : columnId = "Reference"
+            Case QDAPI.QDVDatabase.IndexFields.Description : columnId = "Description"
+            Case QDAPI.QDVDatabase.IndexFields.Family : columnId = "Family"
+            Case QDAPI.QDVDatabase.IndexFields.Manufacturer : columnId = "Manufacturer"
+            Case QDAPI.QDVDatabase.IndexFields.UserDefinedField : columnId = "UserDefinedField"
         End Select
         If columnId <> "" AndAlso VarCols IsNot Nothing AndAlso VarCols.ContainsKey(columnId) Then
             SortColumnID = columnId

@@ -69,7 +69,8 @@ namespace SpreadsheetGear.Internal
             }
             string formula = FormulaText.FromCulture((refersTo ?? "").TrimStart('='), wb.Set.Culture);
             if (referenceStyle == ReferenceStyle.R1C1) formula = FormulaText.FromR1C1(formula, 0, 0);
-            n.RefersToFormula = formula;
+            // a name added with nothing to refer to holds the empty text until it is given a value
+            n.RefersToFormula = formula == "" ? "\"\"" : formula;
             wb.Changed();
             return new Name(wb, n);
         }

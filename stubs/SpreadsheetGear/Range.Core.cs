@@ -160,7 +160,9 @@ namespace SpreadsheetGear.Internal
             var other = range as Range;
             if (other == null) return this;
             if (other.Ws != Ws) throw new ArgumentException("Ranges on different worksheets cannot be joined.");
-            return new Range(Ws, AreaList.Concat(other.AreaList).ToArray());
+            // An area already inside the range adds no cells, so it adds no area (a column joined to itself stays one area).
+            var added = other.AreaList.Where(b => !AreaList.Any(a => a.Row1 <= b.Row1 && b.Row2 <= a.Row2 && a.Col1 <= b.Col1 && b.Col2 <= a.Col2));
+            return new Range(Ws, AreaList.Concat(added).ToArray());
         }
 
         public IRange Subtract(IRange range)

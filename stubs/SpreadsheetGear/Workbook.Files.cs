@@ -44,6 +44,8 @@ namespace SpreadsheetGear.Internal
                 format = FileFormat.CSV;
             }
             var wb = new Workbook(set, book, fileName != null ? Path.GetFileName(fileName) : "Book");
+            // the grid of a workbook has the columns of the new format whatever file it came from (an .xls is saved back as one)
+            if (book is HSSFWorkbook) wb = new Workbook(set, wb.CopyTo(new XSSFWorkbook()), wb.Name);
             if (book == null) wb.ReadText(bytes, fileName);
             wb.SetFile(fileName, format);
             wb.Saved = true;

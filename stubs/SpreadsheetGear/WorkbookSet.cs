@@ -97,6 +97,8 @@ namespace SpreadsheetGear.Internal
         internal event EventHandler Updated;
 
         internal readonly SetFunctions Functions;
+        /// <summary>The command manager the program made for this set (Nothing: each view has its own).</summary>
+        internal Commands.CommandManager CommandManager;
         public void Add(CustomFunctions.Function function)
         {
             Functions.Add(function);

@@ -8,6 +8,7 @@ Namespace QDAPI
         ' Position > 0 = shown in the default view, in that order. The set fields are named SET_short name.
         Private Shared ReadOnly NativeFields As String() = {
             "RowID|RowID|0|Integer|8|0|1|1|Row ID{FR}N° de ligne",
+            "TaskIndex|TaskIndex|0|String|24|0|0|1|Task{FR}Tâche",
             "LineNumber|LineNumber|0|Integer|6|0|0|1|Line{FR}Ligne",
             "Guid|Guid|0|Guid|10|0|0|1|Guid{FR}Guid",
             "Description|Description|0|String|45|1|1|0|Description{FR}Désignation",
@@ -92,7 +93,7 @@ Namespace QDAPI
                     Dim f = line.Split("|"c)
                     Dim cd As New ColumnDefiner With {
                         .ColumnId = f(0), .HardColumnName = f(1), .FromWhichTable = CType(CInt(f(2)), FromWhichTableEnum),
-                        .Width = CDbl(f(4)), .PositionOfField = CInt(f(5)), .SystemPositionOfField = CInt(f(5)),
+                        .Width = CDbl(f(4)), .PositionOfField = CInt(f(5)),
                         .ForArticles = CInt(f(6)), .ReservedForSystem = f(7) = "1", .ShownFieldName = f(8)}
                     Select Case f(3)
                         Case "Integer" : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldInteger : cd.NumberFormat = "0" : cd.HAlign = SpreadsheetGear.HAlign.Right
@@ -121,7 +122,7 @@ Namespace QDAPI
                     End If
                     Select Case cd.HardColumnName
                         Case "Quantity", "TotalCost", "LineSellingTotalPrice", "TotalMaterial", "TotalTime", "TotalCostForTime"
-                            cd.NeedsSum = True
+                            cd.NeedsSum = cd.HardColumnName <> "Quantity"
                             cd.SumType = ColumnDefiner.ESumType.cumulativeSum
                             cd.AllowEntry = If(cd.HardColumnName = "Quantity", 1, 0)
                         Case "CostPerUnit", "LineSellingPricePerUnit", "EVALUATED_QUANTITY"

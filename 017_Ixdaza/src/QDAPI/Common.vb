@@ -48,8 +48,8 @@ Namespace QDAPI
         Public Property ApplicationName As String = "Ixdaza"
         Public Property ApplicationVersion As String = "1.0.0.0"
 
-        ''' <summary>The main window (set by the main window when it is created; one per process).</summary>
-        Public Shared Property Mainform As clGuiWrapper
+        ''' <summary>The main window (set by the main window when it is created; one per process; without it, a wrapper of no window).</summary>
+        Public Shared Property Mainform As clGuiWrapper = New clGuiWrapper(Nothing, Nothing)
         ''' <summary>The waiting bar of the main window.</summary>
         Public Property MainWaitingBar As INotifyProgress
         ''' <summary>The main window itself, for the menus the API lists to macros.</summary>

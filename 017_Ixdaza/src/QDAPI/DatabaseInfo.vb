@@ -254,7 +254,7 @@ Namespace QDAPI
 
         Public ReadOnly Property ArticleDatabaseList As New List(Of QDVDatabaseInfo)
         Public ReadOnly Property SetDatabaseList As New List(Of QDVDatabaseInfo)
-        ''' <summary>Descriptor files (".qdd") of remote databases.</summary>
+        ''' <summary>Description builder files (".qdvdes", workbooks of description texts), listed by their name.</summary>
         Public ReadOnly Property DescriptorList As New List(Of QDVDatabaseInfo)
 
         ''' <summary>Lists the databases of a folder (with the manufacturer of their rebates when a rebates file is given).</summary>
@@ -268,7 +268,10 @@ Namespace QDAPI
                 Select Case Path.GetExtension(f).ToLowerInvariant()
                     Case ".qdb" : ArticleDatabaseList.Add(info)
                     Case ".grp" : SetDatabaseList.Add(info)
-                    Case ".qdd" : DescriptorList.Add(info)
+                    Case ".qdvdes"
+                        info.Description = info.QdvDbPath.FriendlyName
+                        DescriptorList.Add(info)
+                        Continue For
                     Case Else : Continue For
                 End Select
                 Try

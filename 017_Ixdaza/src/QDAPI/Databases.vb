@@ -11,18 +11,24 @@ Namespace QDAPI
     ''' </summary>
     Public MustInherit Class QDVDatabase
 
+        ''' <summary>
+        ''' The field a classification tree is bound to, named as its column (the article manager takes the
+        ''' name as the column id) and numbered as the tree editor lists them (Reference 0 ... internal article 5).
+        ''' </summary>
         Public Enum IndexFields
-            ID
-            cReference
-            cDescription
-            cFamily
-            cManufacturer
-            cUserDefinedField
-            Text2
-            Text3
-            Text4
-            sTransport0_None
+            Reference = 0
+            Description = 1
+            Family = 2
+            Manufacturer = 3
+            UserDefinedField = 4
+            InternalArticleName = 5
+            Text2 = 6
+            Text3 = 7
+            Text4 = 8
+            sTransport0_None = 9
             sTransport = sTransport0_None
+            ''' <summary>No field (the row id).</summary>
+            ID = 10
             ''' <summary>The keys of an item of the classification tree: its value (code), its text, a prefix or a mask of codes.</summary>
             FamilyValue = 20
             FamilyText = 21
@@ -611,7 +617,7 @@ Namespace QDAPI
 
         ''' <summary>The settings of an article database.</summary>
         Public Class TechnicalInfoArticlesDB
-            Public TreeStructureBoundOn As IndexFields = IndexFields.cFamily
+            Public TreeStructureBoundOn As IndexFields = IndexFields.Family
             Public ReferenceRecognitionFlag As Boolean = True
             Public SearchPrefix As String = ""
             Public QueryForeignProgram As Boolean
@@ -807,7 +813,7 @@ Namespace QDAPI
 
         Public Function GetTechnicalInformation() As TechnicalInfoArticlesDB
             Return New TechnicalInfoArticlesDB With {
-                .TreeStructureBoundOn = CType(CInt(GetInformationValue("TreeStructureBoundOn", IndexFields.cFamily)), IndexFields),
+                .TreeStructureBoundOn = CType(CInt(GetInformationValue("TreeStructureBoundOn", IndexFields.Family)), IndexFields),
                 .ReferenceRecognitionFlag = GetInformationValue("ReferenceRecognitionFlag", -1) <> 0,
                 .SearchPrefix = GetInformationText("SearchPrefix"),
                 .QueryForeignProgram = GetFlag("QueryForeignProgram"),

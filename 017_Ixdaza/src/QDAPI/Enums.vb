@@ -37,7 +37,7 @@ Namespace QDAPI
         EstimateRowTable = 0
         Minutes = 0
         ArticleText = 0
-        ClMinutes = 0
+        ClMinutes = FromXsection_FullNameArraysectionYear
         Minutes_View = 0
         Articles = 0
         Minutes_Quantities = 0

@@ -174,11 +174,14 @@ Namespace QDAPI
         End Enum
 
         Public Enum NomenModeIds
+            ' 0: one row per line of the minutes (no grouping); 3: the rows grouped by the chosen field, their amounts summed
+            ' (the mode 037 frmEstimate gives a new estimate, grouped by Manufacturer)
+            IdsDetailNotActiveFirstCols
             Both
             Dynamic
+            IdsDetailNotActiveSumVarCols
             P_O_L_T
             Linear
-            IdsDetailNotActiveFirstCols
             IdsDetailActiveFirstCols
             ByLevelPricingExpanded
             AllFlat
@@ -188,12 +191,11 @@ Namespace QDAPI
             Progress_Order
             ByLevel
             ByLevelPricing
-            ByArticle
-            Priced
+            ByArticle = IdsDetailNotActiveSumVarCols
+            Priced = ByLevelPricing + 1
             Others
             IdsDetailNotActiveVarCols
             IdsDetailActiveVarCols
-            IdsDetailNotActiveSumVarCols
             IdsDetailActiveSumVarCols
             Filtered_Minutes_Only
             Filtered_Minutes_Dates_Only
@@ -205,7 +207,7 @@ Namespace QDAPI
             DatabaseAndOrder
             Database
             DatabaseAndCalculation
-            NoGrouping
+            NoGrouping = IdsDetailNotActiveFirstCols
         End Enum
 
         Public Enum KindAndNames
@@ -338,7 +340,7 @@ Namespace QDAPI
 
         Public Enum EGantt
             [None]
-            Nogantt
+            Nogantt = [None]
             CentralPRCSummary
             ByMinutesNoHost
             ByMinutes
@@ -439,19 +441,21 @@ Namespace QDAPI
         End Enum
 
         Public Enum ViewType
-            Gantt
+            ' 0: the nomenclatures of the estimate (the view clNomen calls base, Estimate and Nomenclatures); Nomenclature is
+            ' its view of the minutes of a WBS item (the reference column of the item's formula)
             Nomenclatures
+            Gantt
             WBS
             WBSMinutes
             TaskReferences
             WorkBreakdownMinute
-            Estimate
-            base
-            Planner
+            Estimate = Nomenclatures
+            base = Nomenclatures
+            Planner = WorkBreakdownMinute + 1
             WBSMinutesTab
             BoQ
-            Nomenclature
-            Versions
+            Nomenclature = WBSMinutes
+            Versions = BoQ + 1
             Simplified
             DetailView
             Normal

@@ -8,8 +8,8 @@ Namespace QDAPI
     ''' </summary>
     Public Class clGuiWrapper
 
-        ''' <summary>The waiting bar of the main window (Nothing when the API runs without one).</summary>
-        Public Shared Property MainWaitingBar As APIWaitingBar
+        ''' <summary>The waiting bar of the main window (one that shows nothing while the API runs without it).</summary>
+        Public Shared Property MainWaitingBar As APIWaitingBar = New APIWaitingBar(Nothing)
         ''' <summary>The view and context of the last selection the main window was told of.</summary>
         Public Shared Property ContextInfo As New Common.ContextInfo
 

@@ -12,18 +12,18 @@ Namespace QDAPI
     Public Class UserProfile
 
         ''' <summary>The rights on a tab, a sheet or a column.</summary>
-        Public Class Profile
-            Public TabID As String = ""
-            Public SheetID1 As String = ""
-            Public SheetID2 As String = ""
-            Public SheetID3 As String = ""
-            Public ColumnID1 As String = ""
-            Public ColumnID2 As String = ""
-            Public ColumnID3 As String = ""
-            Public Property Visible As Boolean = True
-            Public Property Editable As Boolean = True
-            Public Property Formatting As Boolean = True
-            Public Property RowHandling As Boolean = True
+        Public Structure Profile
+            Public TabID As String
+            Public SheetID1 As String
+            Public SheetID2 As String
+            Public SheetID3 As String
+            Public ColumnID1 As String
+            Public ColumnID2 As String
+            Public ColumnID3 As String
+            Public Property Visible As Boolean
+            Public Property Editable As Boolean
+            Public Property Formatting As Boolean
+            Public Property RowHandling As Boolean
 
             ''' <summary>Every right granted (the profile of the administrator, or of what no profile restricts).</summary>
             Public Sub SetDefault()
@@ -83,9 +83,15 @@ Namespace QDAPI
             End Sub
 
             Public Function Clone() As Profile
-                Return CType(MemberwiseClone(), Profile)
+                Return Me
             End Function
-        End Class
+
+            ''' <summary>A profile of the given level with every right granted.</summary>
+            Friend Shared Function Granted(p As Profile) As Profile
+                p.SetDefault()
+                Return p
+            End Function
+        End Structure
 
         Public Property ProfileID As String = "Admin"
         Public Property FullName As String = ""
@@ -261,7 +267,7 @@ Namespace QDAPI
         Private Function Lookup(levelKey As String) As Profile
             Dim p As Profile = Nothing
             If _Rights.TryGetValue(levelKey & "|||", p) Then Return p.Clone()
-            Return New Profile With {.TabID = levelKey}
+            Return Profile.Granted(New Profile With {.TabID = levelKey})
         End Function
 
         Private Sub Keep(levelKey As String, p As Profile)
@@ -273,7 +279,7 @@ Namespace QDAPI
 
         ''' <summary>The rights on a tab ("M" minutes, "B" WBS, "O" overheads, "N" nomenclatures, "R" reports...).</summary>
         Public Function GetTabProfile(ByVal TabID As String, Optional ByVal ForEditing As Boolean = False) As Profile
-            If Admin Then Return New Profile With {.TabID = TabID}
+            If Admin Then Return Profile.Granted(New Profile With {.TabID = TabID})
             Return Lookup(Key("T", TabID))
         End Function
 
@@ -284,7 +290,7 @@ Namespace QDAPI
 
         ''' <summary>The rights on a sheet of a tab, by its identifiers.</summary>
         Public Function GetSheetProfile(ByVal TabID As String, ByVal SheetID1 As String, ByVal SheetID2 As String, ByVal SheetID3 As String, ByVal ForEditing As Boolean) As Profile
-            If Admin Then Return New Profile With {.TabID = TabID, .SheetID1 = SheetID1, .SheetID2 = SheetID2, .SheetID3 = SheetID3}
+            If Admin Then Return Profile.Granted(New Profile With {.TabID = TabID, .SheetID1 = SheetID1, .SheetID2 = SheetID2, .SheetID3 = SheetID3})
             Return Lookup(Key("S", TabID, SheetID1, SheetID2, SheetID3))
         End Function
 
@@ -297,7 +303,7 @@ Namespace QDAPI
         ''' <summary>The rights on a column: the tab, then the identifiers of the sheet and of the column.</summary>
         Public Function GetColumnProfile(ByVal TabID As String, ByVal ID1 As String, Optional ByVal ID2 As String = "", Optional ByVal ID3 As String = "",
                                          Optional ByVal ColumnID1 As String = "", Optional ByVal ColumnID2 As String = "", Optional ByVal ColumnID3 As String = "") As Profile
-            If Admin Then Return New Profile With {.TabID = TabID, .ColumnID1 = ID1}
+            If Admin Then Return Profile.Granted(New Profile With {.TabID = TabID, .ColumnID1 = ID1})
             Return Lookup(Key("C", TabID, ID1, ID2, ID3, ColumnID1, ColumnID2, ColumnID3))
         End Function
 

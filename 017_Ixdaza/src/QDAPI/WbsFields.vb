@@ -656,7 +656,7 @@ Namespace QDAPI
 
         ''' <summary>The rights of the profile of the estimate on the column of a field.</summary>
         Public Function GetColumnProfileInExpandedWbs(ByVal Field As WbsField) As UserProfile.Profile
-            If _Estimate.UserProfile Is Nothing Then Return New UserProfile.Profile With {.TabID = "B", .ColumnID1 = Field.Mnemonic}
+            If _Estimate.UserProfile Is Nothing Then Return UserProfile.Profile.Granted(New UserProfile.Profile With {.TabID = "B", .ColumnID1 = Field.Mnemonic})
             Return _Estimate.UserProfile.GetColumnProfile("B", Field.Mnemonic, "", "")
         End Function
 

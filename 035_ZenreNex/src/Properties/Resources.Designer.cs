@@ -464,7 +464,7 @@ namespace ZenreNex.Properties {
         }
         
         /// <summary>
-        ///   Recherche une chaîne localisée semblable à &quot;List files by:&quot;.
+        ///   Recherche une chaîne localisée semblable à Estimates (*.qdv)|*.qdv.
         /// </summary>
         internal static string FilterEstimates {
             get {

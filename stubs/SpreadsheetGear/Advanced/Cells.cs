@@ -62,6 +62,8 @@ namespace SpreadsheetGear.Internal
             {
                 var cell = CellAccess.GetCell(this, row, column);
                 var v = CellAccess.GetValue(Owner, cell);
+                // an empty text set through SetText is a value (an empty cell is none)
+                if (v == null && cell != null && cell.CellType == NPOI.SS.UserModel.CellType.String) v = "";
                 return v == null ? null : new CellValue(v, CellAccess.GetFormula(cell, Owner));
             }
         }
@@ -70,7 +72,7 @@ namespace SpreadsheetGear.Internal
 
         void IValues.SetText(int row, int column, string text)
         {
-            if (string.IsNullOrEmpty(text)) { CellAccess.SetValue(this, row, column, null); return; }
+            if (text == null) { CellAccess.SetValue(this, row, column, null); return; }
             CellAccess.GetOrCreate(this, row, column).SetCellValue(text);
             Owner.Changed();
         }

@@ -149,7 +149,15 @@ namespace SpreadsheetGear.Commands
         readonly LinkedList<Command> undo = new LinkedList<Command>();
         readonly Stack<Command> redo = new Stack<Command>();
 
-        public CommandManager(IWorkbookSet workbookSet) { WorkbookSet = workbookSet; }
+        /// <summary>The command manager of the workbook set: the views of the set run their commands through it.</summary>
+        public CommandManager(IWorkbookSet workbookSet) : this(workbookSet, true) { }
+
+        /// <summary>A view's own command manager (ofTheSet False) while the program gave its set none.</summary>
+        internal CommandManager(IWorkbookSet workbookSet, bool ofTheSet)
+        {
+            WorkbookSet = workbookSet;
+            if (ofTheSet && workbookSet is Internal.WorkbookSet set) set.CommandManager = this;
+        }
 
         public IWorkbookSet WorkbookSet { get; }
         public int UndoLimit { get; set; } = 100;

@@ -709,11 +709,11 @@ Namespace QDAPI
         ''' <summary>The field of the internal articles the tree of the database is bound to ("" when none).</summary>
         Private Shared Function BoundColumnOf(BoundField As QDVDatabase.IndexFields) As String
             Select Case BoundField
-                Case QDVDatabase.IndexFields.cReference : Return "Reference"
-                Case QDVDatabase.IndexFields.cDescription : Return "Description"
-                Case QDVDatabase.IndexFields.cFamily : Return "Family"
-                Case QDVDatabase.IndexFields.cManufacturer : Return "Manufacturer"
-                Case QDVDatabase.IndexFields.cUserDefinedField : Return "UserDefinedField"
+                Case QDVDatabase.IndexFields.Reference : Return "Reference"
+                Case QDVDatabase.IndexFields.Description : Return "Description"
+                Case QDVDatabase.IndexFields.Family : Return "Family"
+                Case QDVDatabase.IndexFields.Manufacturer : Return "Manufacturer"
+                Case QDVDatabase.IndexFields.UserDefinedField : Return "UserDefinedField"
                 Case Else : Return ""
             End Select
         End Function

@@ -65,10 +65,23 @@ Namespace QDAPI
             Return result
         End Function
 
+        ''' <summary>The name of a field format value: several names share a value (TXT = FldString...), the Fld name tells what is stored.</summary>
+        Private Shared Function FieldFormatName(fieldFormat As Integer) As String
+            SyncLock FieldFormatNames
+                Dim name As String = Nothing
+                If FieldFormatNames.TryGetValue(fieldFormat, name) Then Return name
+                Dim names = [Enum].GetNames(GetType(Ixdaza.CommonApi.FieldFormat)).Where(Function(n) CInt([Enum].Parse(GetType(Ixdaza.CommonApi.FieldFormat), n)) = fieldFormat).ToList()
+                name = If(names.FirstOrDefault(Function(n) n.StartsWith("Fld")), names.FirstOrDefault())
+                FieldFormatNames(fieldFormat) = name
+                Return name
+            End SyncLock
+        End Function
+        Private Shared ReadOnly FieldFormatNames As New Dictionary(Of Integer, String)
+
         ''' <summary>True when a field format keeps texts (rather than numbers or dates).</summary>
         Friend Shared Function IsTextFieldFormat(fieldFormat As Integer) As Boolean
             If fieldFormat = 0 Then Return False
-            Dim name As String = [Enum].GetName(GetType(Ixdaza.CommonApi.FieldFormat), fieldFormat)
+            Dim name As String = FieldFormatName(fieldFormat)
             If name Is Nothing Then Return False
             name = name.ToUpperInvariant()
             Return name.Contains("STRING") OrElse name.Contains("TEXT") OrElse name.Contains("LIST") OrElse name.Contains("GUID") OrElse
@@ -77,7 +90,7 @@ Namespace QDAPI
 
         Friend Shared Function IsDateFieldFormat(fieldFormat As Integer) As Boolean
             If fieldFormat = 0 Then Return False
-            Dim name As String = [Enum].GetName(GetType(Ixdaza.CommonApi.FieldFormat), fieldFormat)
+            Dim name As String = FieldFormatName(fieldFormat)
             Return name IsNot Nothing AndAlso name.ToUpperInvariant().Contains("DATE") AndAlso Not name.ToUpperInvariant().Contains("TEXT")
         End Function
 
@@ -520,10 +533,13 @@ Namespace QDAPI
                         Fields("QuantityPerUnit") = Nothing
                     End If
             End Select
+            ' The sum modes read the sums (clMinutes keeps them as its SumFields).
+            If Fields.Count = 0 AndAlso (Mode = GetRowInfoMode.FirstNonNullValPlusSum OrElse Mode = GetRowInfoMode.MultipleGBLinesStartingAt__OR___Specific) Then AddSumFields(Fields)
             If Fields.Count = 0 OrElse Mode = GetRowInfoMode.AllFields OrElse Mode = GetRowInfoMode.LoadAllFields OrElse
                Mode = GetRowInfoMode.CompleteWithSubCarac AndAlso Fields.Count = 0 Then
-                ' Every field the row holds.
+                ' Every field the row holds (columns that are no field of the estimate are left out).
                 For Each column As DataColumn In image.Row.Table.Columns
+                    If definitions.Count > 0 AndAlso Not definitions.ContainsKey(column.ColumnName) Then Continue For
                     If Not Fields.ContainsKey(column.ColumnName) Then Fields.Add(column.ColumnName, Nothing)
                 Next
                 For Each id In definitions.Keys
@@ -537,6 +553,7 @@ Namespace QDAPI
                     For Each column As DataColumn In setRow.Table.Columns
                         If {"RowID", "IDInMinutes", "SetOfFields"}.Contains(column.ColumnName, StringComparer.OrdinalIgnoreCase) Then Continue For
                         Dim id As String = CStr(setRow("SetOfFields")) & "_" & column.ColumnName
+                        If definitions.Count > 0 AndAlso Not definitions.ContainsKey(id) Then Continue For
                         If Not Fields.ContainsKey(id) Then Fields.Add(id, Nothing)
                     Next
                 Next

@@ -62,13 +62,10 @@ Namespace QDAPI
             If Selling Then result.AddRange({"LineSellingPricePerUnit", "LineSellingTotalPrice"})
             Dim costColumns As String() = {"TotalMaterial", "RealCostPerUnitMT", "TotalTime", "TotalCostForTime", "CostForTimePerUnit", "TotalCostPL", "TotalTimePL"}
             Dim sellingColumns As String() = {"RealSellingPricePerUnitMT", "RealSellingPricePerUnitWF"}
-            For Each row As DataRow In GetDataTable("SELECT DISTINCT SetOfFields, 'DataMinutesMT' AS T FROM DataMinutesMT UNION SELECT DISTINCT SetOfFields, 'DataMinutesWF' FROM DataMinutesWF " &
-                                                    "UNION SELECT DISTINCT SetOfFields, 'DataMinutesPL' FROM DataMinutesPL").Rows
-                Dim setOfFields As String = CStr(row("SetOfFields"))
-                Dim columns = TableColumnTypes(CStr(row("T")))
-                For Each column In costColumns.Concat(If(Selling, sellingColumns, New String() {}))
-                    If columns.ContainsKey(column) AndAlso Not result.Contains(setOfFields & "_" & column) Then result.Add(setOfFields & "_" & column)
-                Next
+            ' the fields of the sets (MATERIAL_TotalCost...) by the column they stand for
+            Dim setColumns = costColumns.Concat(If(Selling, sellingColumns, New String() {})).ToList()
+            For Each kvp In LoadMinuteFieldDefinitions()
+                If CStr(kvp.Value("SetOfFields")) <> "" AndAlso setColumns.Contains(CStr(kvp.Value("HardColumnName"))) AndAlso Not result.Contains(kvp.Key) Then result.Add(kvp.Key)
             Next
             For Each kvp In LoadMinuteFieldDefinitions()
                 If CInt(kvp.Value("IsPartOfCostPerUnit")) <> 0 OrElse (Selling AndAlso CInt(kvp.Value("IsPartOfSellingPricePerUnit")) <> 0) Then

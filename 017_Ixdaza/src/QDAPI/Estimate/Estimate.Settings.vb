@@ -149,8 +149,21 @@ Namespace QDAPI
             End Get
         End Property
 
-        ''' <summary>The profile the estimate is worked with.</summary>
+        Private _UserProfile As UserProfile
+
+        ''' <summary>
+        ''' The profile the estimate is worked with: the one the window selected or, for an estimate opened without it
+        ''' (user API, outside programs), the profile chosen without a prompt (DefaultProfileID, else Admin).
+        ''' </summary>
         Public Property UserProfile As UserProfile
+            Get
+                If _UserProfile Is Nothing Then _UserProfile = New UserProfile(If(DefaultProfileID <> "", DefaultProfileID, "Admin"), Me, True)
+                Return _UserProfile
+            End Get
+            Set(value As UserProfile)
+                _UserProfile = value
+            End Set
+        End Property
 
         ''' <summary>The profile chosen without a prompt when the estimate is opened ("" = none).</summary>
         Public Property DefaultProfileID As String
@@ -175,9 +188,10 @@ Namespace QDAPI
             End Set
         End Property
 
-        ''' <summary>True when a child estimate shows the full content of its parent.</summary>
+        ''' <summary>True when a child estimate shows the full content of its parent (and in an estimate that never set it: no child).</summary>
         Public Property Transparency As Boolean
             Get
+                If Not InformationExists("Transparency") Then Return True
                 Return InformationFlag("Transparency")
             End Get
             Set(value As Boolean)

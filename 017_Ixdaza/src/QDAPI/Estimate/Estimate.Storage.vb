@@ -309,7 +309,8 @@ Namespace QDAPI
         End Function
 
         ''' <summary>
-        ''' Writes the working copy to the estimate file. An empty file name saves to FullPathOnDisk.
+        ''' Writes the working copy to the estimate file. An empty file name saves to FullPathOnDisk;
+        ''' another name becomes the estimate's file (CopyEstimate writes a copy and keeps it).
         ''' With ReturnRealPath the path written is returned (Nothing when the save failed), otherwise
         ''' True or False.
         ''' </summary>
@@ -322,11 +323,9 @@ Namespace QDAPI
                 End If
                 If IsTransactionPending() Then Throw New InvalidOperationException("The estimate cannot be saved while a transaction is pending.")
                 WriteFileTo(target)
-                If String.Equals(target, FullPathOnDisk, StringComparison.OrdinalIgnoreCase) OrElse FullPathOnDisk = "" Then
-                    FullPathOnDisk = target
-                    MustBeSaved = False
-                    mustrecord = False
-                End If
+                FullPathOnDisk = target
+                MustBeSaved = False
+                mustrecord = False
                 If ReturnRealPath Then Return target
                 Return True
             Catch ex As Exception

@@ -14,7 +14,8 @@ Namespace QDAPI
         ' the SQL given by the callers (conditions, joins), the aliases are: mn = Minutes, bq = BoQ
         ' (the items using the minute), Gantt1 = DataMinutesGantt, ba = Base (the views of the
         ' database of the estimate). QtyPart1s and QtyPart2s are the factors of the amounts of a row
-        ' in the estimate: its quantity times the quantity of its item, and the quantity of its item.
+        ' in the estimate: its quantity times the quantity of its item, and the quantity of its item;
+        ' QTYPart1 and QTYPart1o the quantity of its item when the item is no option, and when it is one.
         ' A field of a set or of DataMinutesExtended needs a join: a view holds at most MaxJoins of
         ' them; more fields give more views (name, name$1, name$2...).
 
@@ -168,7 +169,11 @@ Namespace QDAPI
                     Dim ganttShare As String = If(ViewKind = CType(1, ViewType), " * COALESCE(Gantt1.Percent, 100) / 100", "")
                     statement.Append(", ").Append(quantity).Append(" * ").Append(itemQuantity).Append(ganttShare).Append(" AS QtyPart1s")
                     statement.Append(", ").Append(itemQuantity).Append(ganttShare).Append(" AS QtyPart2s")
-                    statement.Append(", bq.BoQHexIndex AS BoQHexIndex")
+                    ' the nomenclatures multiply the amounts of a row by the quantity of its item, apart for the items that are options
+                    statement.Append(", CASE WHEN bq.BoQIsAnOption <> 0 THEN 0 ELSE ").Append(itemQuantity).Append(ganttShare).Append(" END AS QTYPart1")
+                    statement.Append(", CASE WHEN bq.BoQIsAnOption <> 0 THEN ").Append(itemQuantity).Append(ganttShare).Append(" ELSE 0 END AS QTYPart1o")
+                    statement.Append(", bq.BoQHexIndex AS BoQHexIndex, bq.BoQPosOnScreen AS PosOnScreen")
+                    statement.Append(If(IsBase, ", ba.IDInMinutes AS IDInMinutes, ba.LineNumber AS BaseLineNumber", ", mn.RowID AS IDInMinutes, mn.LineNumber AS BaseLineNumber"))
                 End If
                 statement.Append(" FROM Minutes mn")
                 If withItems Then
@@ -182,8 +187,14 @@ Namespace QDAPI
                 For Each joinSql In joins.Values
                     statement.Append(" ").Append(joinSql)
                 Next
-                If Not String.IsNullOrWhiteSpace(JoinClause) Then statement.Append(" ").Append(JoinClause.Trim())
+                Dim joinText As String = If(JoinClause, "").Trim()
                 Dim condition As String = If(WhereClause, "").Trim()
+                ' a second condition given in the place of the joins (the nomenclatures' filters) narrows the first
+                If joinText.StartsWith("WHERE ", StringComparison.OrdinalIgnoreCase) Then
+                    condition = AddCondition(condition, "(" & joinText.Substring(6).Trim() & ")")
+                    joinText = ""
+                End If
+                If joinText <> "" Then statement.Append(" ").Append(joinText)
                 If OnlyTaskHeaders Then condition = AddCondition(condition, "mn.LineNumber = 0")
                 If WithoutTaskHeaders Then condition = AddCondition(condition, "mn.LineNumber > 0")
                 If condition <> "" Then

@@ -568,12 +568,12 @@ Namespace QDAPI
             Return If(found Is Nothing, "", CStr(found))
         End Function
 
-        ''' <summary>Every item of a version: guid (key) and hex index.</summary>
+        ''' <summary>Every item of a version: hex index (key) and guid.</summary>
         Public Function GetWBSGUIDsAndHexIndexes(Optional Version As Integer = -1) As Dictionary(Of String, String)
             Dim result As New Dictionary(Of String, String)
             Using dt = GetDataTable("SELECT BoQGuid, BoQHexIndex FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQGuid <> ''", P("@Version", VersionOf(Version)))
                 For Each row As DataRow In dt.Rows
-                    result(CStr(row(0))) = CStr(row(1))
+                    result(CStr(row(1))) = CStr(row(0))
                 Next
             End Using
             Return result

@@ -10,16 +10,7 @@ Namespace QDAPI
         Private Const WbsWorkbookBlob As String = "#WBSBOQ#"
         Private ReadOnly _WbsWorkbooks As New Dictionary(Of Integer, IWorkbook)
 
-        ''' <summary>A new WBS workbook: the sheets condensed_boq and expanded_boq.</summary>
-        Private Shared Function NewWbsWorkbook() As IWorkbook
-            Dim wb = Factory.GetWorkbook(Globalization.CultureInfo.CurrentCulture)
-            wb.Worksheets(0).Name = "condensed_boq"
-            If wb.Worksheets.Count < 2 Then wb.Worksheets.Add()
-            wb.Worksheets(1).Name = "expanded_boq"
-            Return wb
-        End Function
-
-        ''' <summary>The WBS workbook of a version (-1 or 0 = the version now loaded): read from the estimate, or a new one.</summary>
+        ''' <summary>The WBS workbook of a version (-1 or 0 = the version now loaded) read from the estimate; Nothing while it holds none (the window then builds it from its template).</summary>
         Public Function GetWBSWorkbook(Optional Version As Integer = -1) As IWorkbook
             Dim v = If(Version <= 0, ProgressStatement, Version)
             Dim wb As IWorkbook = Nothing
@@ -32,7 +23,7 @@ Namespace QDAPI
                     wb = Nothing
                 End Try
             End If
-            If wb Is Nothing Then wb = NewWbsWorkbook()
+            If wb Is Nothing Then Return Nothing
             _WbsWorkbooks(v) = wb
             Return wb
         End Function

@@ -294,15 +294,15 @@ Partial Public Class clReportsWBS
     ''' </summary>
     Private Function GetColumnIDAccordingToTreeStructureBound(ByVal TreeStructureBound As QDAPI.QDVDatabase.IndexFields) As String
         Select Case TreeStructureBound
-            Case QDAPI.QDVDatabase.IndexFields.cDescription
+            Case QDAPI.QDVDatabase.IndexFields.Description
                 Return "Description"
-            Case QDAPI.QDVDatabase.IndexFields.cFamily
+            Case QDAPI.QDVDatabase.IndexFields.Family
                 Return "Family"
-            Case QDAPI.QDVDatabase.IndexFields.cManufacturer
+            Case QDAPI.QDVDatabase.IndexFields.Manufacturer
                 Return "Manufacturer"
-            Case QDAPI.QDVDatabase.IndexFields.cReference
+            Case QDAPI.QDVDatabase.IndexFields.Reference
                 Return "Reference"
-            Case QDAPI.QDVDatabase.IndexFields.cUserDefinedField
+            Case QDAPI.QDVDatabase.IndexFields.UserDefinedField
                 Return "UserDefinedField"
             Case Else
                 Return "Family"

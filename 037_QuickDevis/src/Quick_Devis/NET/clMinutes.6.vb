@@ -534,7 +534,7 @@ Partial Public Class clMinutes
 
                                 End If
 
-                            Case FieldFormat.TypeCurrency, FieldFormat.TypeNumeric
+                            Case FieldFormat.TypeCurrency, FieldFormat.TypeNumeric, FieldFormat.FldInteger
                                 If LineNumber = 0 AndAlso ActualViewType = ViewType.Database AndAlso ColDefiner.AllowedInHeadersAndWBS Then
                                     Cells.SetNumber(ActualRow, Columns, 0.0)
                                 Else

@@ -12,7 +12,7 @@ Partial Public Class frmEstimate
 
 #Region "Estimate, API and main window"
     ''' <summary>The estimate shown in this window.</summary>
-    Friend MatchingEstimate As QDAPI.Estimate
+    Public MatchingEstimate As QDAPI.Estimate
     Friend MyAPI As QDAPI.Common
     Friend MainForm As Elegant.Ui.MainForm
     Friend EstimateHandler As clEstimateHandler
@@ -47,7 +47,7 @@ Partial Public Class frmEstimate
     Friend clPlanner As clPlanner
     Friend clReports As clReportsBase
     Friend clMultiReports As clMultiReports
-    Friend clUndo As clUndo
+    Public clUndo As clUndo
     Friend clPartnerApplications As clPartnerApplications
     Friend clControls As MelneRia.clControls
     Friend clGemBox As GemBoxProcess

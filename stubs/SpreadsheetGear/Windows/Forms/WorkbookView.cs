@@ -16,7 +16,7 @@ namespace SpreadsheetGear.Windows.Forms
     {
         IWorkbook workbook;
         IWorkbookSet workbookSet;
-        CommandManager commandManager;
+        CommandManager commandManager, ownCommandManager;
         readonly VScrollBar vScroll = new VScrollBar();
         readonly HScrollBar hScroll = new HScrollBar();
         readonly Timer refresh = new Timer { Interval = 200 };
@@ -76,6 +76,7 @@ namespace SpreadsheetGear.Windows.Forms
             workbook = value;
             if (workbook is Internal.Workbook wb) wb.SelectionChanged += WorkbookSelectionChanged;
             commandManager = null;
+            ownCommandManager = null;
             shapeSelection = null;
             UpdateScrollBars();
             Invalidate();
@@ -144,7 +145,7 @@ namespace SpreadsheetGear.Windows.Forms
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public CommandManager ActiveCommandManager
         {
-            get => commandManager ?? (commandManager = ActiveWorkbookSet == null ? null : new CommandManager(ActiveWorkbookSet));
+            get => commandManager ?? (ActiveWorkbookSet as Internal.WorkbookSet)?.CommandManager ?? ownCommandManager ?? (ownCommandManager = ActiveWorkbookSet == null ? null : new CommandManager(ActiveWorkbookSet, false));
             set => commandManager = value;
         }
 
@@ -505,6 +506,8 @@ namespace SpreadsheetGear.Windows.Forms
 
         void UpdateScrollBars()
         {
+            // Off screen (an unshown window) the bars wait: mono's scroll bar then waits forever for the X server to scroll it.
+            if (!Visible) return;
             var ws = ActiveWorksheet as Internal.Worksheet;
             if (ws == null) return;
             var info = ActiveWorksheetWindowInfo;
@@ -521,6 +524,12 @@ namespace SpreadsheetGear.Windows.Forms
             hScroll.Dock = DockStyle.None;
             int tabsWidth = ShowTabs ? Math.Max(0, ClientSize.Width / 2) : 0;
             hScroll.SetBounds(tabsWidth, ClientSize.Height - hScroll.Height, Math.Max(0, ClientSize.Width - tabsWidth - (vScroll.Visible ? vScroll.Width : 0)), hScroll.Height);
+        }
+
+        protected override void OnVisibleChanged(EventArgs e)
+        {
+            base.OnVisibleChanged(e);
+            UpdateScrollBars();
         }
 
         protected override void OnResize(EventArgs e)

@@ -1,0 +1,364 @@
+Imports System.IO
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' The jobs of the main window (034 Elegant.Ui.MainForm) as the program joins them (037 My.MyApplication), run from behind
+''' the licence check on the program of EstimateWindowTests.TheProgram(): through the ribbon buttons and commands, the
+''' backstage and the status bar. Where a job needs the window on screen (the backstage), it is shown without its delayed
+''' start, which holds the licence check (MainWindowTests shows that check refusing), and hidden again afterwards.
+''' </summary>
+Public Class MainWindowJobsTests
+
+    Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+
+    ''' <summary>A control or member of a window that is Friend or Private to its part.</summary>
+    Private Shared Function Member(o As Object, name As String) As Object
+        Dim t = o.GetType()
+        While t IsNot Nothing
+            Dim p = t.GetProperty(name, Flags Or Reflection.BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return p.GetValue(o)
+            Dim f = t.GetField(name, Flags Or Reflection.BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return f.GetValue(o)
+            t = t.BaseType
+        End While
+        Throw New MissingMemberException(o.GetType().Name, name)
+    End Function
+
+    ''' <summary>A new estimate in its window (EstimateWindowTests.OpenNewEstimateWindow), made the active one.</summary>
+    Private Shared Function OpenNewEstimate() As frmEstimate
+        Dim window = EstimateWindowTests.OpenNewEstimateWindow()
+        ' it becomes the active window: the one active before is deactivated
+        For Each other In MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Where(Function(w) w IsNot window AndAlso Not w.IsDisposed).ToList()
+            Deactivate(other)
+        Next
+        Watch(window)
+        window.Form_Activate(Nothing, Nothing)
+        Count(window, 1)
+        Return window
+    End Function
+
+    ''' <summary>
+    ''' How often each window took the ribbon's commands (each activation subscribes them: by hand here, and by the window
+    ''' manager while the main window is on screen) without giving them back (each deactivation unsubscribes them once).
+    ''' </summary>
+    Private Shared ReadOnly Activations As New Dictionary(Of frmEstimate, Integer)
+
+    Private Shared Sub Count(window As frmEstimate, change As Integer)
+        Dim n As Integer
+        Activations.TryGetValue(window, n)
+        Activations(window) = n + change
+    End Sub
+
+    Private Shared Sub Watch(window As frmEstimate)
+        If window Is Nothing OrElse Activations.ContainsKey(window) Then Return
+        Activations(window) = 0
+        AddHandler window.Activated, Sub() Count(window, 1)
+        AddHandler window.Deactivate, Sub() Count(window, -1)
+    End Sub
+
+    ''' <summary>
+    ''' Closes a window as EstimateWindowTests does (which deactivates it once more), after it gave back the commands of every
+    ''' activation counted (one more deactivation takes nothing away: for an activation before it was watched).
+    ''' </summary>
+    Private Shared Sub CloseWindow(window As frmEstimate)
+        Dim n As Integer
+        If window IsNot Nothing AndAlso Activations.TryGetValue(window, n) Then
+            For i = 1 To n
+                Deactivate(window)
+            Next
+            Activations.Remove(window)
+        End If
+        EstimateWindowTests.CloseWindow(window)
+    End Sub
+
+    Private Shared Function EstimateOf(file As String) As frmEstimate
+        Return MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().FirstOrDefault(Function(w) Not w.IsDisposed AndAlso String.Equals(w.MatchingEstimate.FullPathOnDisk, file, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>What an estimate window does when it loses activation (its handlers leave the ribbon commands).</summary>
+    Private Shared Sub Deactivate(window As frmEstimate)
+        window.GetType().GetMethod("frmEstimate_Deactivate", Flags).Invoke(window, {window, EventArgs.Empty})
+        Count(window, -1)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the main window as the program does once its licence is checked: the delayed start (TimerDelayLoad, the
+    ''' licence check) is stopped before it runs.
+    ''' </summary>
+    Private Shared Sub ShowMainWindow(main As Elegant.Ui.MainForm)
+        ' on screen the windows are activated by the window manager: the one made active unshown gives its activation back
+        For Each window In MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Where(Function(w) Not w.IsDisposed).ToList()
+            Deactivate(window)
+        Next
+        main.Show()
+        CType(Member(main, "TimerDelayLoad"), Timer).Enabled = False
+    End Sub
+
+    ''' <summary>Hides the main window again without closing it: the other tests use it unshown (its window handle destroyed).</summary>
+    Private Shared Sub HideMainWindow(main As Elegant.Ui.MainForm)
+        main.Hide()
+        GetType(Control).GetMethod("DestroyHandle", Flags).Invoke(main, Nothing)
+    End Sub
+
+    Private Shared Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 30) As Boolean
+        Dim until = Date.Now.AddSeconds(seconds)
+        While Not condition() AndAlso Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return condition()
+    End Function
+
+    <Fact>
+    Public Sub TheZoomSliderZoomsTheActiveEstimate()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim window = OpenNewEstimate()
+        Try
+            Dim view = CType(Member(window, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            ' 0..200 with 100 in the middle: 150 is 100% + 150%
+            CType(Member(p.MainWindow, "ZoomSlider"), Elegant.Ui.Slider).Value = 150
+            Assert.Equal(250, view.ActiveWorksheet.WindowInfo.Zoom)
+        Finally
+            CloseWindow(window)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheWindowButtonsArrangeTheEstimates()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim first = OpenNewEstimate()
+        Dim second = OpenNewEstimate()
+        Try
+            ShowMainWindow(p.MainWindow)
+            CType(Member(p.MainWindow, "ButtonWindowVertical"), Elegant.Ui.Button).PerformClick()
+            Assert.Equal(first.Top, second.Top)
+            Assert.NotEqual(first.Left, second.Left)
+            CType(Member(p.MainWindow, "ButtonWindowHorizontal"), Elegant.Ui.Button).PerformClick()
+            Assert.Equal(first.Left, second.Left)
+            Assert.NotEqual(first.Top, second.Top)
+        Finally
+            HideMainWindow(p.MainWindow)
+            CloseWindow(first)
+            CloseWindow(second)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnOpenedEstimateIsARecentDocumentThatReopens()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim window = OpenNewEstimate()
+        Dim file = window.MatchingEstimate.FullPathOnDisk
+        CloseWindow(window)
+        Assert.Null(EstimateOf(file))
+        Try
+            ShowMainWindow(p.MainWindow)
+            CType(Member(p.MainWindow, "MainRibbon"), Elegant.Ui.Ribbon).BackstageViewVisible = True
+            Dim pins = CType(Member(p.MainWindow, "PinListRecentDocuments"), Elegant.Ui.PinList)
+            Dim index = pins.Items.ToList().FindIndex(Function(i) i.ButtonTooltipText = file)
+            Assert.True(index >= 0)
+            ' a click on the entry
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+            GetType(Control).GetMethod("OnMouseClick", Flags).Invoke(pins, {New MouseEventArgs(MouseButtons.Left, 1, 10, index * 36 + 10, 0)})
+            t.Stop()
+            window = EstimateOf(file)
+            Assert.NotNull(window)
+            Watch(window)
+        Finally
+            HideMainWindow(p.MainWindow)
+            CloseWindow(window)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ARecentDocumentThatNoLongerExistsIsDropped()
+        Dim window = OpenNewEstimate()
+        Dim file = window.MatchingEstimate.FullPathOnDisk
+        CloseWindow(window)
+        IO.File.Delete(file)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+        With Elegant.Ui.ApplicationCommands.PinListRecentDocuments
+            .Data = file
+            .Execute()
+        End With
+        t.Stop()
+        Assert.Null(EstimateOf(file))
+        Assert.DoesNotContain(file, Elegant.Ui.MainForm.RecentDocuments.RecentDocumentsList)
+    End Sub
+
+    <Fact>
+    Public Sub TheOptionsSetTheVatOfTheActiveEstimate()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim window = OpenNewEstimate()
+        Try
+            ShowMainWindow(p.MainWindow)
+            window.Activate()
+            Dim options As Form = Nothing
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                                  If TypeOf f IsNot frmOptions OrElse options IsNot Nothing Then Return False
+                                                                                  options = f
+                                                                                  CType(Member(f, "chkVAT"), CheckBox).Checked = True
+                                                                                  CType(Member(f, "txtVATRate"), TextBox).Text = "20"
+                                                                                  Dim ok = CType(Member(f, "btnOK"), Button)
+                                                                                  f.BeginInvoke(New Action(AddressOf ok.PerformClick))
+                                                                                  Return True
+                                                                              End Function)
+            Elegant.Ui.ApplicationCommands.Options.Execute()
+            t.Stop()
+            Assert.NotNull(options)
+            Assert.Equal(20.0, CDbl(Member(window, "VATRate")))
+            Assert.True(CBool(Member(window, "VATEnabled")))
+        Finally
+            HideMainWindow(p.MainWindow)
+            CloseWindow(window)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheAnalyticsWindowOpensOnTheActiveEstimate()
+        ' the installed sample reports (none here)
+        For Each folder In {"Reports", "GenericReports", "DataSource"}
+            Directory.CreateDirectory(Path.Combine(LorsaTro.Common.CommonUtility.ApplicationStartupPath(), "Samples", "Reports", "Analytics", folder))
+        Next
+        Dim window = OpenNewEstimate()
+        Try
+            Dim analytics As New List(Of Form)
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                                  If TypeOf f IsNot QDVAnalytics.frmAnalyticsReports OrElse analytics.Contains(f) Then Return False
+                                                                                  analytics.Add(f)
+                                                                                  Dim close = CType(Member(f, "ButtonClose"), Button)
+                                                                                  f.BeginInvoke(New Action(AddressOf close.PerformClick))
+                                                                                  Return True
+                                                                              End Function)
+            Elegant.Ui.ApplicationCommands.ButtonReportingEngine.Execute()
+            t.Stop()
+            Assert.Single(analytics)
+            Assert.Same(window.MatchingEstimate, Member(analytics(0), "_Estimate"))
+        Finally
+            CloseWindow(window)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ThemesSwitchAndAreKept()
+        Dim p = EstimateWindowTests.TheProgram()
+        Try
+            ShowMainWindow(p.MainWindow)
+            Dim themes = CType(Member(p.MainWindow, "ComboBoxThemes"), Elegant.Ui.ComboBox)
+            themes.SelectedItem = Elegant.Ui.MainForm.Office2010BlackTheme.Name
+            Assert.Equal(Drawing.Color.FromArgb(115, 115, 115).ToArgb(), p.MainWindow.BackColor.ToArgb())
+            Assert.Equal(Elegant.Ui.MainForm.Office2010BlackTheme.Name, p.Api.CommonSettings.Theme)
+            ' the settings are written when the backstage closes
+            Dim ribbon = CType(Member(p.MainWindow, "MainRibbon"), Elegant.Ui.Ribbon)
+            ribbon.BackstageViewVisible = True
+            ribbon.BackstageViewVisible = False
+            Assert.Contains(Elegant.Ui.MainForm.Office2010BlackTheme.Name, File.ReadAllText(p.Api.CommonSettings.FileName))
+        Finally
+            HideMainWindow(p.MainWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ThePrintPageListsThePrintersAndPreviewsTheEstimate()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim window = OpenNewEstimate()
+        Try
+            ShowMainWindow(p.MainWindow)
+            Dim printers = CType(Member(p.MainWindow, "ComboPrinter"), Elegant.Ui.ComboBox)
+            Assert.True(WaitFor(Function() printers.Items.Count > 0), "no printer listed")
+            Dim backstage = CType(Member(p.MainWindow, "SampleBackstageView"), Elegant.Ui.BackstageView)
+            CType(Member(p.MainWindow, "MainRibbon"), Elegant.Ui.Ribbon).BackstageViewVisible = True
+            backstage.CurrentPage = CType(Member(p.MainWindow, "BackstageViewPage2"), Elegant.Ui.BackstageViewPage)
+            Dim what = CType(Member(p.MainWindow, "ComboBoxPrintWhat"), Elegant.Ui.ComboBox)
+            If what.SelectedItem Is Nothing Then what.SelectedIndex = 0
+            Dim preview = Member(Member(p.MainWindow, "PrintPreviewControl"), "PrintPreviewControl")
+            Assert.True(WaitFor(Function() CInt(Member(preview, "PageCount")) > 0), "no page previewed")
+        Finally
+            HideMainWindow(p.MainWindow)
+            CloseWindow(window)
+        End Try
+    End Sub
+
+    ''' <summary>Ticks (or unticks) a ribbon tab in the customisation dialog and saves it for the current user.</summary>
+    Private Shared Function CustomiseRibbon(main As Elegant.Ui.MainForm, tab As String, hidden As Boolean) As Boolean
+        Dim listed As Boolean = False
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                 If TypeOf f IsNot Elegant.Ui.frmCustomizeRibbon Then Return False
+                                                                 Dim tree = CType(Member(f, "TreeListSettings"), DevExpress.XtraTreeList.TreeList)
+                                                                 Dim node = tree.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode).FirstOrDefault(Function(n) CStr(n.GetValue(1)) = tab)
+                                                                 If node Is Nothing Then Return False
+                                                                 listed = node.Nodes.Count > 0
+                                                                 node.Item(2) = hidden
+                                                                 ' clicked after this answer, so that the messages it shows are answered too
+                                                                 Dim save = CType(Member(f, "ButtonSaveSettingsUserOnly"), Button)
+                                                                 f.BeginInvoke(New Action(AddressOf save.PerformClick))
+                                                                 Return True
+                                                             End Function)
+        CType(Member(main, "ButtonCustomizeRibbon"), Elegant.Ui.Button).PerformClick()
+        t.Stop()
+        Return listed
+    End Function
+
+    <Fact>
+    Public Sub TheRibbonIsNotCustomisedWhileAnEstimateIsOpen()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim window = OpenNewEstimate()
+        Try
+            Dim shown As New List(Of String)
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+            CType(Member(p.MainWindow, "ButtonCustomizeRibbon"), Elegant.Ui.Button).PerformClick()
+            t.Stop()
+            Assert.DoesNotContain(shown, Function(s) s.StartsWith("Elegant.Ui.frmCustomizeRibbon"))
+        Finally
+            CloseWindow(window)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheToolsThatCustomiseTheRibbonCannotBeHidden()
+        Dim p = EstimateWindowTests.TheProgram()
+        For Each w In p.MainWindow.MdiChildren.OfType(Of frmEstimate)().ToList()
+            CloseWindow(w)
+        Next
+        Directory.CreateDirectory(p.Api.GetUserProfilePath())
+        Dim userFile = Path.Combine(p.Api.GetUserProfilePath(), "DerogationMenus_Main.xml")
+        Dim refused As Boolean = False
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                              If TypeOf f IsNot Elegant.Ui.frmCustomizeRibbon OrElse refused Then Return False
+                                                                              Dim tree = CType(Member(f, "TreeListSettings"), DevExpress.XtraTreeList.TreeList)
+                                                                              Dim tools = tree.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode).SelectMany(Function(n) n.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode)).First(Function(n) CStr(n.GetValue(1)) = "BackstageViewPageTools")
+                                                                              tools.Item(2) = True
+                                                                              CType(Member(f, "ButtonSaveSettingsUserOnly"), Button).PerformClick()
+                                                                              ' refused: the dialog stays open and nothing is written
+                                                                              refused = Not f.IsDisposed AndAlso Not IO.File.Exists(userFile)
+                                                                              Return False
+                                                                          End Function)
+        CType(Member(p.MainWindow, "ButtonCustomizeRibbon"), Elegant.Ui.Button).PerformClick()
+        t.Stop()
+        Assert.True(refused)
+    End Sub
+
+    <Fact>
+    Public Sub TheRibbonCustomisationHidesATickedTab()
+        Dim p = EstimateWindowTests.TheProgram()
+        ' the ribbon can only be customised while no window is open
+        For Each w In p.MainWindow.MdiChildren.OfType(Of frmEstimate)().ToList()
+            CloseWindow(w)
+        Next
+        ' the user's profile folder, where the customisation is kept (the API makes it when it chooses it itself)
+        Directory.CreateDirectory(p.Api.GetUserProfilePath())
+        Dim hiddenTabs = CType(Member(p.MainWindow, "HiddenMenuTabsByDerogation"), List(Of String))
+        Try
+            ShowMainWindow(p.MainWindow)
+            Assert.True(CustomiseRibbon(p.MainWindow, "TabPageCash", True), "the Cash tab and its groups are listed")
+            Assert.Contains("TabPageCash", hiddenTabs)
+            Assert.False(CType(Member(p.MainWindow, "TabPageCash"), Control).Visible)
+            ' shown again (nothing hidden: the user's file is removed)
+            CustomiseRibbon(p.MainWindow, "TabPageCash", False)
+            Assert.DoesNotContain("TabPageCash", hiddenTabs)
+        Finally
+            HideMainWindow(p.MainWindow)
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,388 @@
+Imports System.IO
+Imports System.Reflection
+Imports QDAPI
+Imports LorsaTroGroupManager
+
+''' <summary>
+''' The set manager (040) and the article manager (021) as the program reaches them from behind the licence check:
+''' a .grp or .qdb file opened through the estimate handler, the managers' own buttons and lists.
+''' </summary>
+Public Class SetManagerTests
+
+    Private Shared Function Member(obj As Object, name As String) As Object
+        Dim t = obj.GetType()
+        While t IsNot Nothing
+            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return p.GetValue(obj)
+            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return f.GetValue(obj)
+            t = t.BaseType
+        End While
+        Throw New MissingMemberException(obj.GetType().Name, name)
+    End Function
+
+    Private Shared Sub Pump(ms As Integer)
+        Dim until = Date.Now.AddMilliseconds(ms)
+        While Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+    End Sub
+
+    Private Shared Sub Report(shown As List(Of String))
+        Console.WriteLine("shown: " & String.Join(" | ", shown))
+        Console.WriteLine("silent: " & String.Join(" | ", If(Common.GetSilentMessageStack(), {})))
+        Common.EmptySilentMessageStack()
+        If File.Exists(Common.ErrorFileName) Then
+            Console.WriteLine(File.ReadAllText(Common.ErrorFileName))
+            File.Delete(Common.ErrorFileName)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The program with what its main window reads in its Load (shown by the program once the licence check is passed; not shown here):
+    ''' the table of its ribbon controls, which every window's ribbon update reads.
+    ''' </summary>
+    Private Shared Function TheProgram() As EstimateWindowTests.Program
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim controlInfo = GetType(Elegant.Ui.MainForm).GetField("ControlInfoMain", BindingFlags.Instance Or BindingFlags.NonPublic)
+        If controlInfo.GetValue(p.MainWindow) Is Nothing Then
+            controlInfo.SetValue(p.MainWindow, p.Api.LoadControlInfo("GUI_Controls_" & p.MainWindow.CurrentQDVModule.ToString & ".xlsx"))
+        End If
+        Return p
+    End Function
+
+    ''' <summary>A set database with the sets REF1..REF3, each holding the default set workbook.</summary>
+    Private Shared Function NewSetDatabase(api As Common, folder As String) As String
+        Dim file = Path.Combine(folder, "sets_" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".grp")
+        Common.CreateGroupDataBase(file, True)
+        Dim db = api.OpenGroupDatabase(file, False)
+        For i = 1 To 3
+            Dim id = db.CreateGroup("REF" & i, "Set number " & i, "FAM" & i)
+            Dim image = MelneRia.clGroupSupport.CreateDefaultWbook(Nothing, 0, False, False, False)
+            db.WriteGroupInfo(New Dictionary(Of String, Object) From {{"RowID", id}, {"SetImage", api.CompressByteArray(image, "MyName")}})
+        Next
+        db.Close()
+        Return file
+    End Function
+
+    Private Shared Function RowOf(manager As frmSetManager, reference As String) As Integer
+        Dim sheet As SpreadsheetGear.IWorksheet = Member(manager, "GroupSheet")
+        Dim column As Integer = Member(manager, "ColReference")
+        For row = 1 To CInt(Member(manager, "MaxRow"))
+            If sheet.Cells(row, column).Text = reference Then Return row
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>Opens the set database as the program does for a .grp file (the ribbon's Open, the command line): an editing set manager.</summary>
+    Private Shared Function OpenSetManager(p As EstimateWindowTests.Program, file As String) As frmSetManager
+        p.Handler.CallOpenFileForQDBAndGRPCommandLine(file)
+        Pump(300)
+        Return clSetManagement.GroupManagers.SingleOrDefault(Function(m) m.GetdatabaseName.ToLower = file.ToLower)
+    End Function
+
+    Private Shared Sub SelectSet(manager As frmSetManager, reference As String)
+        Dim list As MelneRia.MyWorkbookView = Member(manager, "wbView1")
+        Dim sheet As SpreadsheetGear.IWorksheet = Member(manager, "GroupSheet")
+        list.RangeSelection = sheet.Cells(RowOf(manager, reference), CInt(Member(manager, "ColReference"))).EntireRow
+        Pump(300)
+    End Sub
+
+    <Fact>
+    Public Sub ASetDatabaseOpensAndItsSetsAreBrowsedAndFiltered()
+        Dim p = TheProgram()
+        Dim file = NewSetDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As frmSetManager = Nothing
+        Try
+            manager = OpenSetManager(p, file)
+            Assert.NotNull(manager)
+            Assert.Same(p.MainWindow, manager.MdiParent)
+            Assert.Equal(4, CInt(Member(manager, "MaxRow")))
+            Dim row2 = RowOf(manager, "REF2")
+            Assert.True(row2 > 1)
+
+            ' browse: selecting a set in the list loads its workbook
+            SelectSet(manager, "REF2")
+            Dim db = p.Api.OpenGroupDatabase(file, True)
+            Assert.Equal(db.GetGroupRowID("REF2"), CLng(Member(manager, "CurrentGroupID")))
+            db.Close()
+
+            ' filter: a filter picked in the filter list keeps the sets whose sort column (the description) matches
+            Dim filter As Elegant.Ui.ComboBox = Member(manager, "cmbFilter")
+            filter.Items.Add("*2")
+            filter.SelectedIndex = filter.Items.Count - 1
+            Pump(200)
+            Report(shown)
+            Assert.Equal(2, CInt(Member(manager, "MaxRow")))
+            Assert.Equal(2, RowOf(manager, "REF2"))
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheWorkbookOfASetIsEditedAndStored()
+        Dim p = TheProgram()
+        Dim file = NewSetDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As frmSetManager = Nothing
+        Try
+            manager = OpenSetManager(p, file)
+            SelectSet(manager, "REF3")
+            Dim editedId As Long = CLng(Member(manager, "CurrentGroupID"))
+            ' the set's articles are typed into the first sheet of its workbook (row 2: quantity, description, reference)
+            Dim content As MelneRia.MyWorkbookView = Member(manager, "wbView2")
+            ' the user clicks into the workbook of the set (the main window is not shown, so focus is raised by hand)
+            GetType(Control).GetMethod("OnGotFocus", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(content, {EventArgs.Empty})
+            Dim connector As MelneRia.clGuiConnector = Member(manager, "clMyGuiConnector2")
+            Dim articles = content.ActiveWorkbook.Worksheets(0)
+            Assert.True(connector.EndEdit(articles.Cells(2, 2), "ART-1"))
+            Assert.True(connector.EndEdit(articles.Cells(2, 1), "Edited article"))
+            Assert.True(connector.EndEdit(articles.Cells(2, 0), "3"))
+            ' going to another set stores the workbook
+            SelectSet(manager, "REF1")
+            Report(shown)
+            Dim db = p.Api.OpenGroupDatabase(file, True)
+            Dim stored = db.GetSetContent(editedId)
+            db.Close()
+            Assert.Equal("ART-1", stored.Articles.Single().Reference)
+            Assert.Equal(3.0, stored.Articles.Single().Quantity)
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheSetManagerSwitchesBetweenReducedStandardAndEditingViews()
+        Dim p = TheProgram()
+        Dim file = NewSetDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As frmSetManager = Nothing
+        Try
+            ' as an estimate opens the set database of one of its rows (037 clMinutes): a window of the main window
+            manager = clSetManagement.OpenGroupManager(0, file, file, p.Api)
+            Assert.Equal(LorsaTro.Common.ViewMode.Standard, manager.CurrentViewMode)
+            Assert.Same(p.MainWindow, manager.Owner)
+            CType(Member(manager, "btnReducedView"), Elegant.Ui.Button).PerformClick()
+            Assert.Equal(LorsaTro.Common.ViewMode.Reduced, manager.CurrentViewMode)
+            Assert.Equal(New Drawing.Size(242, 70), manager.Size)
+            CType(Member(manager, "btnStandardView"), Elegant.Ui.Button).PerformClick()
+            Assert.Equal(LorsaTro.Common.ViewMode.Standard, manager.CurrentViewMode)
+            ' the editing view is a new manager, a child window of the main window
+            CType(Member(manager, "btnEditingView"), Elegant.Ui.Button).PerformClick()
+            Pump(300)
+            Report(shown)
+            manager = clSetManagement.GroupManagers.Single(Function(m) m.GetdatabaseName.ToLower = file.ToLower)
+            Assert.Equal(LorsaTro.Common.ViewMode.Editing, manager.CurrentViewMode)
+            Assert.Same(p.MainWindow, manager.MdiParent)
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ASetIsInsertedIntoTheMinutesAndANewSetIsCreatedFromThem()
+        Dim p = TheProgram()
+        ' a set database in the first database folder of the program (as set in its options), where the selection dialog lists it
+        If p.Api.GetDatabasePath(1) = "" Then p.Api.WriteDatabasePath(1, Path.Combine(p.Folder, "databases"))
+        Directory.CreateDirectory(p.Api.GetDatabasePath(1))
+        Dim file = NewSetDatabase(p.Api, p.Api.GetDatabasePath(1))
+        Dim shown As New List(Of String)
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow(shown)
+        Report(shown)
+        Assert.NotNull(w)
+        Dim t As Timer = Nothing
+        Try
+            ' a task (the ribbon's Insert sub-task) with one new minute row (the ribbon's Insert row after its header), in the minutes view
+            w.Form_Activate(Nothing, Nothing)
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Elegant.Ui.ApplicationCommands.InsertSubTask.Execute()
+            w.SelectMainView("M")
+            Pump(200)
+            Dim minutes = w.wbViewMinutes.ActiveWorkbook.Worksheets(0)
+            ' rows 2 and 3: the headers of the estimate and of the task
+            w.wbViewMinutes.RangeSelection = minutes.Cells(3, 1)
+            Elegant.Ui.ApplicationCommands.InsertRowAfter.Execute()
+            Pump(200)
+            w.wbViewMinutes.RangeSelection = minutes.Cells(4, 1)
+            Pump(200)
+            ' the set manager of the database, as the estimate opens it: REF2 is inserted at the selected row
+            ' (the window that follows the insertion closes itself when done)
+            t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 If TypeOf f IsNot Quick_Devis.NET.frmInsertSetFollowUp Then Return False
+                                                                 ' an error of the insertion (shown in the window) waits for Continue or Stop: stopped
+                                                                 If CType(Member(f, "txtError"), TextBox).Visible AndAlso CType(Member(f, "txtError"), TextBox).Text <> "" Then CType(Member(f, "btnStop"), Button).PerformClick()
+                                                                 Return True
+                                                             End Function)
+            Dim manager = clSetManagement.OpenGroupManager(0, file, file, p.Api)
+            SelectSet(manager, "REF2")
+            CType(Member(manager, "btnIns"), Elegant.Ui.Button).PerformClick()
+            Pump(500)
+            manager.Close()
+            t.Stop()
+            Assert.Equal({"Set number 2", "REF2"}, {minutes.Cells(4, 1).Text, minutes.Cells(4, 2).Text})
+            Assert.Equal("", minutes.Cells(5, 1).Text)
+
+            ' that row recorded as a new set of the database
+            w.wbViewMinutes.RangeSelection = minutes.Cells(4, 1)
+            Pump(200)
+            ' Record set: the set database is picked in the selection dialog, the new set gets its reference in the creation dialog
+            t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 If TypeOf f Is MelneRia.frmSelectDatabase Then
+                                                                     Dim list As ListView = Member(f, "lwDatabases")
+                                                                     Dim item = list.Items.Cast(Of ListViewItem).FirstOrDefault(Function(it) CStr(it.Tag).EndsWith(Path.GetFileName(file)))
+                                                                     If item Is Nothing Then Return False
+                                                                     item.Selected = True
+                                                                     CType(Member(f, "btnOpen"), Button).PerformClick()
+                                                                     Return True
+                                                                 ElseIf TypeOf f Is frmCreateSet Then
+                                                                     Dim sheet As SpreadsheetGear.IWorksheet = Member(f, "GroupSheet")
+                                                                     Dim editRow As Integer = Member(f, "EditRow")
+                                                                     sheet.Cells(editRow, CInt(Member(f, "ColReference"))).Value = "NEWSET"
+                                                                     ' "keep depths" unticked: the row is content, not the set's own row
+                                                                     sheet.Cells(editRow, CInt(Member(f, "ColKeepDepth"))).Value = False
+                                                                     CType(Member(f, "btnOK"), Button).PerformClick()
+                                                                     Return True
+                                                                 End If
+                                                                 Return False
+                                                             End Function)
+            Elegant.Ui.ApplicationCommands.RecordSet.Execute()
+            Pump(300)
+            Report(shown)
+            Dim db = p.Api.OpenGroupDatabase(file, True)
+            Dim id = db.GetGroupRowID("NEWSET")
+            Dim content = db.GetSetContent(id)
+            db.Close()
+            Assert.Equal({"REF2"}, content.Articles.Select(Function(a) a.Reference).ToArray())
+        Finally
+            If t IsNot Nothing Then t.Stop()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>An article database with the articles CAB-1, CAB-2 and BOX-1.</summary>
+    Private Shared Function NewArticleDatabase(api As Common, folder As String) As String
+        Dim file = Path.Combine(folder, "articles_" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".qdb")
+        Common.CreateArticleDatabase(file, True)
+        Dim db = api.OpenArticleDatabase(file, False)
+        db.CreateArticle("CAB-1", "Cable 3x1.5", "Cables")
+        db.CreateArticle("CAB-2", "Cable 3x2.5", "Cables")
+        db.CreateArticle("BOX-1", "Junction box", "Boxes")
+        db.Close()
+        Return file
+    End Function
+
+    ''' <summary>Opens the article database as the program does for a .qdb file (the ribbon's Open, the command line).</summary>
+    Private Shared Function OpenArticleManager(p As EstimateWindowTests.Program, file As String) As SyveVik.frmArticleManager
+        p.Handler.CallOpenFileForQDBAndGRPCommandLine(file)
+        Pump(300)
+        Return SyveVik.clArticleManagement.ArticleManagers.SingleOrDefault(Function(m) m.FullPathToDb.ToLower = file.ToLower)
+    End Function
+
+    <Fact>
+    Public Sub AnArticleDatabaseOpensAndAnArticleIsFound()
+        Dim p = TheProgram()
+        Dim file = NewArticleDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As SyveVik.frmArticleManager = Nothing
+        Try
+            manager = OpenArticleManager(p, file)
+            Assert.NotNull(manager)
+            Dim ww As Object = Member(manager, "ww")
+            ' find: typing in the search box goes to the first article whose sort column (the reference) starts so
+            Dim search As Elegant.Ui.TextBox = Member(manager, "txtField")
+            search.Text = "CAB-2"
+            Pump(1000)
+            Assert.Equal("Cable 3x2.5", CStr(ww.GetCurrentFieldValue("Description")))
+            ' filter: a filter picked in the filter list keeps the matching articles only
+            Dim filter As Elegant.Ui.ComboBox = Member(manager, "cmbFilter")
+            filter.Items.Add("CAB*")
+            filter.SelectedIndex = filter.Items.Count - 1
+            Pump(300)
+            Dim sheet As SpreadsheetGear.IWorksheet = ww.ActiveWorksheet
+            Dim first As Integer = ww.FirstDataRow
+            Assert.Equal({"CAB-1", "CAB-2", ""}, Enumerable.Range(first, 3).Select(Function(r) sheet.Cells(r, 1).Text))
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnArticleIsEditedInTheEditingViewAndStored()
+        Dim p = TheProgram()
+        Dim file = NewArticleDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As SyveVik.frmArticleManager = Nothing
+        Try
+            manager = OpenArticleManager(p, file)
+            Dim ww As Object = Member(manager, "ww")
+            CType(Member(manager, "btnEditingView"), Elegant.Ui.Button).PerformClick()
+            Pump(200)
+            Report(shown)
+            Assert.True(CBool(ww.EditMode))
+            Dim search As Elegant.Ui.TextBox = Member(manager, "txtField")
+            search.Text = "CAB-2"
+            Pump(1000)
+            ' the user gives CAB-2 a new description
+            Dim sheet As SpreadsheetGear.IWorksheet = ww.ActiveWorksheet
+            Dim header As Integer = CInt(ww.FirstDataRow) - 1
+            Dim column = Enumerable.Range(0, 20).First(Function(c) sheet.Cells(header, c).Text = "Description")
+            Dim view As SpreadsheetGear.Windows.Forms.WorkbookView = ww
+            view.RangeSelection = sheet.Cells(CInt(ww.ActiveCell.Row), column)
+            ' the grid enters the text and reports the changed cell, as after the user's entry (in-cell editing needs a shown window)
+            view.ActiveCell.Value = "Cable 3x4"
+            GetType(SpreadsheetGear.Windows.Forms.WorkbookView).GetMethod("OnRangeChanged", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(view, {New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(view.ActiveCell)})
+            Report(shown)
+            Dim db = p.Api.OpenArticleDatabase(file, True)
+            Dim info As Dictionary(Of String, Object) = Nothing
+            db.GetArticleInfo(db.FindArticle("CAB-2").Value, info, True)
+            db.Close()
+            Assert.Equal("Cable 3x4", CStr(info("Description")))
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheArticlesAreExportedToAWorkbook()
+        Dim p = TheProgram()
+        Dim file = NewArticleDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim manager As SyveVik.frmArticleManager = Nothing
+        Dim before = Directory.GetFiles(p.Api.GeneralTempDirectory, "*.xlsx")
+        ' the export dialog is answered with its OK button (the whole database)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 If TypeOf f IsNot SyveVik.frmArticleExport Then Return False
+                                                                 CType(Member(f, "btnOk"), Button).PerformClick()
+                                                                 Return True
+                                                             End Function)
+        Try
+            manager = OpenArticleManager(p, file)
+            CType(Member(manager, "btnExport"), Elegant.Ui.Button).PerformClick()
+            Report(shown)
+            Dim exported = Directory.GetFiles(p.Api.GeneralTempDirectory, "*.xlsx").Except(before).Single()
+            Dim book = SpreadsheetGear.Factory.GetWorkbook(exported)
+            Dim sheet = book.Worksheets(0)
+            Dim references = Enumerable.Range(0, 10).Select(Function(r) sheet.Cells(r, 0).Text).Where(Function(x) x <> "").ToList()
+            book.Close()
+            Console.WriteLine(String.Join("|", references))
+            Assert.Equal({"Reference", "BOX-1", "CAB-1", "CAB-2"}, references)
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+End Class
