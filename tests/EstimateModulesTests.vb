@@ -248,4 +248,22 @@ Public Class EstimateModulesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheBoqShowsTheWbsWithItsFieldColumns()
+        Dim before = ErrorLength()
+        Dim w = OpenNewEstimate("boqcolumns")
+        Try
+            w.SelectMainView("A")
+            Assert.Equal("", ErrorsSince(before))
+            Dim expanded As SpreadsheetGear.IWorksheet = CType(Friendly(w, "wbViewBoQ"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets(1)
+            ' the native fields of the WBS, each the image of its condensed column (0 = item, 1 = description...)
+            Assert.Equal({"Item", "Description", "Unit", "Quantity", "Cost per unit", "Total cost"}, Enumerable.Range(26, 6).Select(Function(c) expanded.Cells(10, c).Text))
+            Assert.Equal("Condensed", expanded.Cells(0, 27).Text)
+            Assert.Equal(27, Friendly(Friendly(w, "clBoq"), "ColumnDesc"))
+            Assert.Equal(29, Friendly(Friendly(w, "clBoq"), "ColumnQty"))
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -358,4 +358,48 @@ End Namespace
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ANewVersionIsCreatedFromTheVersionsWindow()
+        Dim p = TheProgram()
+        Dim w = NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Dim before = w.MatchingEstimate.GetCollectionOfVersions().Count
+            ' the waiting bar of the long work below shows no window (under mono the message loop of its own window thread takes the X
+            ' events the main thread's tree waits for when it scrolls, which then waits forever): the bar is given no main window
+            Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+            ' the versions window: the user clicks New version, accepts the comments of the versions, then closes the window
+            Dim clicked = False, created = False
+            Click(Elegant.Ui.ApplicationCommands.SelectProgressVersion,
+                  Function(f)
+                      If TypeOf f Is MelneRia.frmEnterTextVersion Then
+                          CType(Member(f, "btnOK"), Button).PerformClick()
+                          Return True
+                      End If
+                      If TypeOf f Is frmVersions AndAlso Not clicked Then
+                          clicked = True
+                          f.BeginInvoke(Sub()
+                                            Try
+                                                CType(Member(f, "btnNew"), Button).PerformClick()
+                                            Catch ex As Exception
+                                                Console.WriteLine("btnNew: " & ex.ToString())
+                                            Finally
+                                                created = True
+                                            End Try
+                                        End Sub)
+                          Return True
+                      End If
+                      Return TypeOf f Is frmVersions AndAlso Not created
+                  End Function)
+            Tell("version")
+            Assert.True(created)
+            Assert.Equal(before + 1, w.MatchingEstimate.GetCollectionOfVersions().Count)
+        Finally
+            GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(Elegant.Ui.MainForm.MainWaitingBar, p.MainWindow)
+            CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -42,21 +42,24 @@ Public Class MacroEditorTests
         es.SetWBSWorkbook(SpreadsheetGear.Factory.GetWorkbook(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "defaultboq.xlsx")))
         es._InterfaceFrmEstimate = CType(New NullWindow().GetTransparentProxy(), QDAPI.IMacrosFrmEstimate)
         Dim owner = QDVUserAPI.MacroOwnerExtensionMethods.GetMacroOwner(QDVUserAPI.UserApiObjectFactory.CreateQdvEstimate(es, Nothing))
-        ' the user names the new macro in the editor's dialog
-        Dim answer As New Timer With {.Interval = 150}
-        AddHandler answer.Tick, Sub()
-                                    For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "CreateMacro" AndAlso x.Tag Is Nothing).ToList()
-                                        f.Tag = "done"
-                                        CType(Member(f, "txtMacroName"), TextBox).Text = "Job1"
-                                        CType(Member(f, "btnSave"), Button).PerformClick()
-                                    Next
-                                End Sub
-        answer.Start()
+        ' the user names the new macro in the editor's dialog (any other question on the way is closed)
+        Dim answer = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                                  If f.GetType().Name <> "CreateMacro" Then Return False
+                                                                                  If f.Tag Is Nothing Then
+                                                                                      f.Tag = "done"
+                                                                                      CType(Member(f, "txtMacroName"), TextBox).Text = "Job1"
+                                                                                      CType(Member(f, "btnSave"), Button).PerformClick()
+                                                                                  End If
+                                                                                  Return True
+                                                                              End Function)
         Dim provider As New QDV_Editor.LocalEditorProvider(New Ixdaza.EditorConnector.RemotingQdvEnvironment(api))
         Dim client = provider.CreateEditor()
-        Assert.True(provider.WaitUntilEditorIsConnected(5))
-        client.OpenNewMacro(owner)
-        answer.Stop()
+        Try
+            Assert.True(provider.WaitUntilEditorIsConnected(5))
+            client.OpenNewMacro(owner)
+        Finally
+            answer.Stop()
+        End Try
         Dim editor = CType(Member(client, "editorForm"), Form)
         Assert.Contains(owner.GetAllMacros().Values, Function(name) name = "Job1")
         Dim edit = CType(Member(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)

@@ -9,6 +9,23 @@ Imports Quick_Devis.NET
 ''' start, which holds the licence check (MainWindowTests shows that check refusing), and hidden again afterwards.
 ''' </summary>
 Public Class MainWindowJobsTests
+    Implements IDisposable
+
+    ''' <summary>The dialog answers of the test now running (EstimateWindowTests.AnswerDialogsSoon): stopped after it, also when it failed.</summary>
+    Private Shared ReadOnly Answers As New List(Of Timer)
+
+    Private Shared Function Answering(shown As List(Of String), Optional answer As Func(Of Form, Boolean) = Nothing) As Timer
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, answer)
+        Answers.Add(t)
+        Return t
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each t In Answers
+            t.Stop()
+        Next
+        Answers.Clear()
+    End Sub
 
     Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
 
@@ -158,7 +175,7 @@ Public Class MainWindowJobsTests
             Dim index = pins.Items.ToList().FindIndex(Function(i) i.ButtonTooltipText = file)
             Assert.True(index >= 0)
             ' a click on the entry
-            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+            Dim t = Answering(New List(Of String))
             GetType(Control).GetMethod("OnMouseClick", Flags).Invoke(pins, {New MouseEventArgs(MouseButtons.Left, 1, 10, index * 36 + 10, 0)})
             t.Stop()
             window = EstimateOf(file)
@@ -176,7 +193,7 @@ Public Class MainWindowJobsTests
         Dim file = window.MatchingEstimate.FullPathOnDisk
         CloseWindow(window)
         IO.File.Delete(file)
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+        Dim t = Answering(New List(Of String))
         With Elegant.Ui.ApplicationCommands.PinListRecentDocuments
             .Data = file
             .Execute()
@@ -194,7 +211,7 @@ Public Class MainWindowJobsTests
             ShowMainWindow(p.MainWindow)
             window.Activate()
             Dim options As Form = Nothing
-            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+            Dim t = Answering(New List(Of String), Function(f)
                                                                                   If TypeOf f IsNot frmOptions OrElse options IsNot Nothing Then Return False
                                                                                   options = f
                                                                                   CType(Member(f, "chkVAT"), CheckBox).Checked = True
@@ -223,7 +240,7 @@ Public Class MainWindowJobsTests
         Dim window = OpenNewEstimate()
         Try
             Dim analytics As New List(Of Form)
-            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+            Dim t = Answering(New List(Of String), Function(f)
                                                                                   If TypeOf f IsNot QDVAnalytics.frmAnalyticsReports OrElse analytics.Contains(f) Then Return False
                                                                                   analytics.Add(f)
                                                                                   Dim close = CType(Member(f, "ButtonClose"), Button)
@@ -282,7 +299,7 @@ Public Class MainWindowJobsTests
     ''' <summary>Ticks (or unticks) a ribbon tab in the customisation dialog and saves it for the current user.</summary>
     Private Shared Function CustomiseRibbon(main As Elegant.Ui.MainForm, tab As String, hidden As Boolean) As Boolean
         Dim listed As Boolean = False
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+        Dim t = Answering(New List(Of String), Function(f)
                                                                  If TypeOf f IsNot Elegant.Ui.frmCustomizeRibbon Then Return False
                                                                  Dim tree = CType(Member(f, "TreeListSettings"), DevExpress.XtraTreeList.TreeList)
                                                                  Dim node = tree.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode).FirstOrDefault(Function(n) CStr(n.GetValue(1)) = tab)
@@ -305,7 +322,7 @@ Public Class MainWindowJobsTests
         Dim window = OpenNewEstimate()
         Try
             Dim shown As New List(Of String)
-            Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+            Dim t = Answering(shown)
             CType(Member(p.MainWindow, "ButtonCustomizeRibbon"), Elegant.Ui.Button).PerformClick()
             t.Stop()
             Assert.DoesNotContain(shown, Function(s) s.StartsWith("Elegant.Ui.frmCustomizeRibbon"))
@@ -323,7 +340,7 @@ Public Class MainWindowJobsTests
         Directory.CreateDirectory(p.Api.GetUserProfilePath())
         Dim userFile = Path.Combine(p.Api.GetUserProfilePath(), "DerogationMenus_Main.xml")
         Dim refused As Boolean = False
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+        Dim t = Answering(New List(Of String), Function(f)
                                                                               If TypeOf f IsNot Elegant.Ui.frmCustomizeRibbon OrElse refused Then Return False
                                                                               Dim tree = CType(Member(f, "TreeListSettings"), DevExpress.XtraTreeList.TreeList)
                                                                               Dim tools = tree.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode).SelectMany(Function(n) n.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode)).First(Function(n) CStr(n.GetValue(1)) = "BackstageViewPageTools")

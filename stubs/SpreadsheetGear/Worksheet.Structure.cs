@@ -189,6 +189,29 @@ namespace SpreadsheetGear.Internal
             Sheet.RemoveRow(src);
         }
 
+        /// <summary>
+        /// Removes the rows from..to. NPOI's RemoveRow counts the sheet's rows each time (a block of 65,000 inserted rows took
+        /// 40 s), so the rows of an .xlsx sheet that hold no value, formula or comment leave NPOI's row lists in one pass.
+        /// </summary>
+        void RemoveRows(int from, int to)
+        {
+            var xs = Sheet as NPOI.XSSF.UserModel.XSSFSheet;
+            var plain = new HashSet<int>();
+            for (int r = from; r <= to; r++)
+            {
+                var row = Sheet.GetRow(r);
+                if (row == null) continue;
+                if (xs != null && row.Cells.All(c => c.CellType == CellType.Blank && c.CellComment == null && c.Hyperlink == null)) plain.Add(r);
+                else Sheet.RemoveRow(row);
+            }
+            if (plain.Count == 0) return;
+            var rows = (SortedList<int, NPOI.XSSF.UserModel.XSSFRow>)typeof(NPOI.XSSF.UserModel.XSSFSheet).GetField("_rows", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(xs);
+            var kept = rows.Where(kv => !plain.Contains(kv.Key)).ToList();
+            rows.Clear();
+            foreach (var kv in kept) rows.Add(kv.Key, kv.Value);
+            xs.GetCTWorksheet().sheetData.row.RemoveAll(ct => plain.Contains((int)ct.r - 1));
+        }
+
         /// <summary>Inserts (count &gt; 0) or deletes (count &lt; 0) whole rows at a row.</summary>
         internal void MoveRows(int at, int count)
         {
@@ -211,7 +234,7 @@ namespace SpreadsheetGear.Internal
             else
             {
                 int end = at - count - 1;
-                for (int r = at; r <= Math.Min(end, last); r++) { var row = Sheet.GetRow(r); if (row != null) Sheet.RemoveRow(row); }
+                RemoveRows(at, Math.Min(end, last));
                 for (int r = end + 1; r <= last; r++) MoveRow(r, r + count);
             }
             MapMerged(m => { var s = MoveSpan(m.Row1, m.Row2, at, count, Ref.MaxRow); return s.HasValue ? new Area(s.Value.Item1, m.Col1, s.Value.Item2, m.Col2) : (Area?)null; });

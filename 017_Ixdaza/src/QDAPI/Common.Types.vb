@@ -104,10 +104,6 @@ Namespace QDAPI
             WorkBookEmbeddedEditing
             WorkBookEmbeddedViewing
             Cell
-            Boq_Condensed
-            ExtensionsInBoq
-            Extension_B
-            Extension_A
             BqInsertedRow
             Minute
             TextRow
@@ -433,6 +429,10 @@ Namespace QDAPI
             BoQTaskStart
             BoQTaskStartAccountView
             BoQHeader
+            Boq_Condensed = ColumnInCondensed
+            ExtensionsInBoq = ColumnInExpanded
+            Extension_B = ColumnInUser
+            Extension_A = ColumnInFreeArea
         End Enum
 
         Public Enum QDVView

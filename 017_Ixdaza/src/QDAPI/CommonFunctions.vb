@@ -186,6 +186,11 @@ Namespace QDAPI
             Return SwapFormatSeparators(NumberFormat, CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator, ".", ",")
         End Function
 
+        ''' <summary>A number format of a field's formatting ("#,##0.00", "General"...) in the current culture.</summary>
+        Public Shared Function FormatNumberToGlobal(ByVal NumberFormat As String) As String
+            Return FormatNumberToGlobalByReplacing(NumberFormat)
+        End Function
+
         ''' <summary>The number format of a field in the current culture; texts and dates keep theirs.</summary>
         Public Shared Function FormatNumberToGlobal(ByVal FieldFormat As Ixdaza.CommonApi.FieldFormat, Optional ByVal NumberFormat As String = "") As String
             If NumberFormat = "" Then

@@ -526,12 +526,12 @@ Namespace QDAPI
 
         ''' <summary>The native fields of the WBS.</summary>
         Public Function GetDefaultFields() As List(Of WbsField)
-            Dim n As Integer = 0
+            Dim n As Integer = -1
             Dim make = Function(mnemonic As String, title As String, type As WbsFieldDataType, editable As Boolean)
                            n += 1
                            Return New WbsField With {.NumericID = n, .Kind = WbsFieldKind.NativeField, .Mnemonic = mnemonic, .FieldName = title, .DataType = type,
                                                      .EditContext = If(editable, WbsFieldAllowedContext.Branches Or WbsFieldAllowedContext.Minutes, WbsFieldAllowedContext.None),
-                                                     .Formatting = New WbsFieldFormatting With {.ColumnPosition = n - 1}}
+                                                     .Formatting = New WbsFieldFormatting With {.ColumnPosition = n}}
                        End Function
             Return New List(Of WbsField) From {
                 make("WBS_Item", "Item", WbsFieldDataType.Text, True),
@@ -539,9 +539,10 @@ Namespace QDAPI
                 make("WBS_Unit", "Unit", WbsFieldDataType.Text, True),
                 make("WBS_Quantity", "Quantity", WbsFieldDataType.Numeric, True),
                 make("WBS_CostPerUnit", "Cost per unit", WbsFieldDataType.Numeric, False),
-                make("WBS_TotalCost", "Total cost", WbsFieldDataType.Numeric, False),
-                make("WBS_SellingPricePerUnit", "Selling price per unit", WbsFieldDataType.Numeric, False),
-                make("WBS_TotalSellingPrice", "Total selling price", WbsFieldDataType.Numeric, False)}
+                make("WBS_CostTotal", "Total cost", WbsFieldDataType.Numeric, False),
+                make("WBS_Incidence", "Incidence", WbsFieldDataType.Numeric, False),
+                make("WBS_SellingPriceBeforeCoeffPerUnit", "Selling price per unit", WbsFieldDataType.Numeric, False),
+                make("WBS_SellingPriceBeforeCoeffTotal", "Total selling price", WbsFieldDataType.Numeric, False)}
         End Function
 
         Public Function GetAllFields() As IEnumerable(Of WbsField)
@@ -808,10 +809,13 @@ Namespace QDAPI
 #Region "Expanded WBS sheet"
 
         ' The expanded WBS sheet keeps, for each column, the kind (row 0), the numeric id (row 1), the
-        ' mnemonic (row 7), the title (row 10) and the sub header (row 11); custom data go to row 2.
+        ' mnemonic (row 7), the title (row 10) and the sub header (row 11); row 2 marks a column with a
+        ' formula ("x"). Custom data of a column are kept in a name of the sheet: section_column.
 
         Public Shared Sub SetExpandedWbsSheetCustomData(ByVal Worksheet As IWorksheet, ByVal ColumnIndex As Integer, ByVal Section As String, ByVal ConditionalFormat As String)
-            Worksheet.Cells(2, ColumnIndex).Value = Section & If(String.IsNullOrEmpty(ConditionalFormat), "", "|" & ConditionalFormat)
+            Dim name As String = Section & "_" & ColumnIndex
+            If Worksheet.Names(name) IsNot Nothing Then Worksheet.Names(name).Delete()
+            If Not String.IsNullOrEmpty(ConditionalFormat) Then Worksheet.Names.Add(name, "=""" & ConditionalFormat.Replace("""", """""") & """")
         End Sub
 
         ''' <summary>The number of columns a breakdown field takes from a column: the columns that follow with the same numeric id.</summary>
@@ -842,7 +846,7 @@ Namespace QDAPI
         ''' <summary>The kind written in row 0 of the expanded sheet for a field.</summary>
         Public Shared Function GetFieldAlternateKind(ByVal Field As WbsField) As String
             Select Case Field.Kind
-                Case WbsFieldKind.NativeField, WbsFieldKind.Builtin : Return "Native"
+                Case WbsFieldKind.NativeField, WbsFieldKind.Builtin : Return "Condensed"
                 Case WbsFieldKind.BreakdownField, WbsFieldKind.BreakdownKind : Return "Breakdown"
                 Case WbsFieldKind.ProgressFieldReference, WbsFieldKind.ProgressField : Return "Progress"
                 Case Else : Return "User"

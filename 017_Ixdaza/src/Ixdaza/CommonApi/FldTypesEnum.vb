@@ -475,7 +475,7 @@ Namespace Ixdaza.CommonApi
         wfkBreakdown = BreakdownField
         wfkSpecial = SpecialField
         UserField = FreeField
-        NativeBreakdownField = 22
+        NativeBreakdownField = NativeField
         ProgressField = ProgressFieldReference
         Breakdown = BreakdownField
         BreakdownKind = BreakdownField

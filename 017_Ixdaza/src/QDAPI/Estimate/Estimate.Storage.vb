@@ -101,9 +101,7 @@ Namespace QDAPI
                    New SQLiteParameter("@Index", RootTaskIndex), New SQLiteParameter("@Guid", NewGuid()))
             RunSql(cmd, "INSERT INTO Minutes (ProgressStatementItBelongs, TaskIndex, LineNumber, Guid, Quantity) VALUES (0, @Index, 1, @Guid, 0)",
                    New SQLiteParameter("@Index", RootTaskIndex), New SQLiteParameter("@Guid", NewGuid()))
-            ' The estimate itself is version 0 (letter A).
-            RunSql(cmd, "INSERT INTO Versions (ProgressStatement, VersionID, Type, CreationDate, Comment, Comment2) VALUES (0, 'A', 1, @Date, '', '')",
-                   New SQLiteParameter("@Date", today))
+            ' The estimate itself is version 0 (letter A); the table Versions holds only the versions kept.
             ' The system variables of a new file.
             Dim textVars As String(,) = {{"SYS_ProfileID", "Admin"}, {"SYS_ProfileType", "ADMIN"}, {"SYS_UserName", Environment.UserName},
                                          {"SYS_Version_Letter", "A"}, {"SYS_Status_Bar_Custom_Label", ""}, {"SYS_Currency_Of_Estimate", ""}}

@@ -7,8 +7,8 @@ Namespace QDAPI
 
         ' Every version of the estimate stays in the same file: the rows of each table carry the
         ' version they belong to (ProgressStatementItBelongs). Version 0 is the estimate being worked
-        ' on; pushing a version copies it to a new number (1, 2, ...) and gives the estimate the next
-        ' letter. The table Versions holds one row per version.
+        ' on; pushing a version copies it to the number after its letter (A = 1, B = 2, ...) and gives
+        ' the estimate the next letter. The table Versions holds one row per version kept.
 
         ''' <summary>The tables whose rows belong to a version.</summary>
         Private Shared ReadOnly VersionedTables As String() = {"GlobalVars", "Environ", "Gantt", "WBS"}
@@ -50,8 +50,15 @@ Namespace QDAPI
 
         ''' <summary>The letter of the version now loaded (A, B, ...).</summary>
         Public Function GetVersionID() As String
-            Dim found = Scalar("SELECT VersionID FROM Versions WHERE ProgressStatement = @Version", P("@Version", ProgressStatement))
-            Return If(found Is Nothing OrElse CStr(found) = "", "A", CStr(found))
+            Dim found = Scalar("SELECT VersionID FROM Versions WHERE ProgressStatement = @Version AND @Version > 0", P("@Version", ProgressStatement))
+            Return If(found Is Nothing OrElse CStr(found) = "", VersionLetter(CurrentVersionNumber()), CStr(found))
+        End Function
+
+        ''' <summary>The number of the estimate being worked on: the one after the latest version kept, or that one while it is frozen.</summary>
+        Private Function CurrentVersionNumber() As Integer
+            Dim latest = Scalar("SELECT MAX(ProgressStatement) FROM Versions WHERE ProgressStatement > 0")
+            If latest Is Nothing Then Return 0
+            Return If(VersionFrozen, CInt(latest) - 1, CInt(latest))
         End Function
 
         ''' <summary>The number of the version now loaded (A = 0, B = 1, ...).</summary>
@@ -93,7 +100,7 @@ Namespace QDAPI
         ''' <summary>The version (ProgressStatement) holding the version number i (0 = A); 0 for the version being worked on, -1 when unknown.</summary>
         Public Function GetProgressStatementOfVersion(VersionNr As Integer) As Integer
             Dim found = Scalar("SELECT ProgressStatement FROM Versions WHERE VersionID = @Letter ORDER BY ProgressStatement DESC", P("@Letter", VersionLetter(VersionNr)))
-            If found Is Nothing Then Return -1
+            If found Is Nothing Then Return If(VersionNr = CurrentVersionNumber(), 0, -1)
             Return CInt(found)
         End Function
 
@@ -105,6 +112,7 @@ Namespace QDAPI
                     result(CStr(row(0))) = CInt(row(1))
                 Next
             End Using
+            If Not result.ContainsKey(VersionLetter(CurrentVersionNumber())) Then result(VersionLetter(CurrentVersionNumber())) = 0
             Return result
         End Function
 
@@ -124,6 +132,7 @@ Namespace QDAPI
                     result(info.ID) = info
                 Next
             End Using
+            If Not result.ContainsKey(0) Then result(0) = New VersionInfo With {.ID = 0, .Letter = VersionLetter(CurrentVersionNumber()), .OpeningComment = "", .ClosingComment = "", .VersionType = TypeOfVersion.Estimate}
             Return result
         End Function
 
@@ -186,23 +195,20 @@ Namespace QDAPI
                                               Optional CopyBoQ As Boolean = True, Optional CopyTechDoc As Boolean = True)
             Dim owned = BeginOwnTransaction()
             Try
-                Dim newNumber = CInt(Scalar("SELECT COALESCE(MAX(ProgressStatement), 0) + 1 FROM Versions"))
-                Dim maxData = Scalar("SELECT MAX(ProgressStatementItBelongs) FROM BoQ")
-                If maxData IsNot Nothing AndAlso CInt(maxData) >= newNumber Then newNumber = CInt(maxData) + 1
-                Dim letter = GetVersionID()
-                CopyVersionData(0, newNumber, CopyBoQ, True)
-                If Not CopyTechDoc Then ExecSql("DELETE FROM Environ WHERE ProgressStatementItBelongs = @To AND ID LIKE 'TechDoc_%'", P("@To", newNumber))
-                ' The kept version is frozen.
-                ExecSql("INSERT OR REPLACE INTO GlobalVars (ProgressStatementItBelongs, VarName, Type, Access, StringValue, DoubleValue) VALUES (@To, 'SYS_Version_Frozen', @Type, @Access, '', 1)",
-                        P("@To", newNumber), P("@Type", CInt(EGlobalVarType.Double)), P("@Access", CInt(EGlobalVarAccess.ReadOnly)))
-                ExecSql("INSERT INTO Versions (ProgressStatement, VersionID, Type, CreationDate, ValidationDate, Comment, Comment2, ValidationName) " &
-                        "SELECT @To, @Letter, @Type, CreationDate, @Validation, @Close, Comment2, @User FROM Versions WHERE ProgressStatement = 0",
-                        P("@To", newNumber), P("@Letter", letter), P("@Type", Type), P("@Validation", Common.JulianDayFromDateTime(FreezeDate)),
-                        P("@Close", If(CloseComment, "")), P("@User", If(UserName, "")))
-                ' The estimate goes on with the next letter.
-                ExecSql("UPDATE Versions SET VersionID = @Letter, Type = @Type, CreationDate = @Date, Comment = '', Comment2 = @Open, ValidationName = @User WHERE ProgressStatement = 0",
-                        P("@Letter", VersionLetter(VersionNumber(letter) + 1)), P("@Type", Type), P("@Date", Common.JulianDayFromDateTime(FreezeDate)),
-                        P("@Open", If(CreationComment, "")), P("@User", If(UserName, "")))
+                If VersionFrozen Then
+                    ' A frozen estimate is kept already: it goes on, no longer frozen, with the next letter.
+                    ExecSql("UPDATE GlobalVars SET DoubleValue = 0 WHERE ProgressStatementItBelongs = 0 AND VarName = 'SYS_Version_Frozen'")
+                Else
+                    Dim letter = VersionLetter(CurrentVersionNumber())
+                    Dim newNumber = CurrentVersionNumber() + 1
+                    CopyVersionData(0, newNumber, CopyBoQ, True)
+                    If Not CopyTechDoc Then ExecSql("DELETE FROM Environ WHERE ProgressStatementItBelongs = @To AND ID LIKE 'TechDoc_%'", P("@To", newNumber))
+                    ' The version kept takes the creation details of the estimate as it was opened.
+                    ExecSql("INSERT INTO Versions (ProgressStatement, VersionID, Type, CreationDate, ValidationDate, Comment, Comment2, ValidationName) " &
+                            "VALUES (@To, @Letter, @Type, @Date, @Validation, @Close, @Open, @User)",
+                            P("@To", newNumber), P("@Letter", letter), P("@Type", Type), P("@Date", Common.JulianDayFromDateTime(CreationDate)), P("@Validation", Common.JulianDayFromDateTime(FreezeDate)),
+                            P("@Close", If(CloseComment, "")), P("@Open", If(CreationComment, "")), P("@User", If(UserName, "")))
+                End If
                 EndOwnTransaction(owned, True)
             Catch
                 EndOwnTransaction(owned, False)

@@ -1,0 +1,125 @@
+Imports System.IO
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' Excel workbooks imported into an estimate window (037 frmEstimate) by its ribbon commands, as the program joins
+''' them (EstimateWindowTests.TheProgram): the planner takes the rows of a workbook as its tasks; the nomenclatures take
+''' values through the update-from-Excel dialog; the WBS and the minutes hand the workbook to the converter program,
+''' which this machine has not. The program runs silent behind the licence check: its messages go to the silent stack.
+''' </summary>
+Public Class ExcelImportTests
+
+    ''' <summary>A workbook of the given rows (row 0 names the columns, row 1 gives their titles, then the data).</summary>
+    Private Shared Function WriteWorkbook(rows As String()()) As String
+        Dim file = Path.Combine(EstimateWindowTests.TheProgram().Folder, "import_" & Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim book = SpreadsheetGear.Factory.GetWorkbook()
+        Dim sheet = book.Worksheets(0)
+        For r = 0 To rows.Length - 1
+            For c = 0 To rows(r).Length - 1
+                sheet.Cells(r, c).Value = rows(r)(c)
+            Next
+        Next
+        book.SaveAs(file, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+        book.Close()
+        Return file
+    End Function
+
+    ''' <summary>Runs the command; the file dialog is given the file, the other dialogs go to answer (else closed).</summary>
+    Private Shared Function Import(command As Elegant.Ui.Command, file As String, Optional answer As Func(Of Form, Boolean) = Nothing) As List(Of String)
+        Dim shown As New List(Of String)
+        Common.EmptySilentMessageStack()
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f) EstimateWindowTests.TypeFileName(f, file) OrElse (answer IsNot Nothing AndAlso answer(f)))
+        Try
+            command.Execute()
+        Finally
+            t.Stop()
+        End Try
+        Return shown
+    End Function
+
+    Private Shared Function Messages() As String()
+        Return If(Common.GetSilentMessageStack(), New String() {})
+    End Function
+
+    <Fact>
+    Public Sub TheRowsOfAWorkbookBecomeTasksOfThePlanner()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            ' the options turn the planner on (frmOptions calls the window's CreateGanttFeature)
+            GetType(frmEstimate).GetMethod("CreateGanttFeature", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {Estimate.EGantt.ByMinutes})
+            w.SelectMainView("P")
+            w.Form_Activate(Nothing, Nothing)
+            ' as the planner exports itself: the keys in row 0, their captions in row 1, the items from row 2
+            Dim file = WriteWorkbook({
+                New String() {"Text", "StartDate", "Duration"},
+                New String() {"Name", "Start", "Duration"},
+                New String() {"Digging", "46000", "3"},
+                New String() {"Concrete", "46003", "5"}})
+            Dim shown = Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, file)
+            Assert.Equal({"System.Windows.Forms.CommonDialog+DialogForm: Open an excel file containing planner data"}, shown)
+            Dim tasks = w.MatchingEstimate.Gantt1.Tasks.Cast(Of Ixdaza.Gantt.TaskItem).ToList()
+            Assert.Equal({"Digging", "Concrete"}, tasks.Select(Function(task) task.Text))
+            Assert.Equal(Date.FromOADate(46003), tasks(1).StartDate)
+            Assert.Equal(3.0, tasks(0).Duration.TotalDays)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImportingIntoTheMinutesWithoutTheConverterTellsTheUser()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            w.SelectMainView("M")
+            w.Form_Activate(Nothing, Nothing)
+            Dim file = WriteWorkbook({New String() {"Description", "Quantity"}, New String() {"Socket", "2"}})
+            Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, file)
+            Assert.Contains(Messages(), Function(m) m.Contains("The converter is not installed"))
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WithoutALicenceTheUpdateFromExcelLeavesTheLockedNomenclatures()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim es = w.MatchingEstimate
+            Dim task = EstimateModulesTests.AddWallsWithCables(w)
+            es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Reference", "CAB-1"}}, task, 1)
+            w.ComputeAll()
+            w.SelectMainView("N")
+            w.Form_Activate(Nothing, Nothing)
+            ' as the nomenclatures export themselves: the column IDs in row 0, their titles in row 1, then the rows
+            Dim file = WriteWorkbook({
+                New String() {"Reference", "Description", "Manufacturer"},
+                New String() {"Reference", "Description", "Manufacturer"},
+                New String() {"CAB-1", "Cable 3x4", "Acme"}})
+            Dim listed As New List(Of String)
+            ' the dialog's columns are all ticked and it is confirmed
+            Import(Elegant.Ui.ApplicationCommands.UpdateFromExcel, file,
+                   Function(f)
+                       Dim list = f.Controls.OfType(Of CheckedListBox)().FirstOrDefault()
+                       If list Is Nothing Then Return False
+                       listed.AddRange(list.Items.Cast(Of String))
+                       For i = 0 To list.Items.Count - 1
+                           list.SetItemChecked(i, True)
+                       Next
+                       CType(f.AcceptButton, Button).PerformClick()
+                       Return True
+                   End Function)
+            Assert.Equal({"Description", "Manufacturer"}, listed)
+            ' the columns of the nomenclatures take entries from the Enterprise edition on: with no licence all are locked
+            Assert.Contains("0 cells have been updated.", Messages())
+            Dim row As New Dictionary(Of String, Object)
+            es.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row)
+            Assert.Equal("Cable 3x2.5", row("Description"))
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
