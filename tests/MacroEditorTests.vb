@@ -84,6 +84,18 @@ Public Class MacroEditorTests
         walk(CType(Member(Member(editor, "codeExplorer"), "tvSyntax"), TreeView).Nodes)
         Assert.Contains("Startup", symbols)
         Assert.Contains(symbols, Function(s) s.StartsWith("Twice"))
+        ' mended, the macro runs from the editor against its estimate (the no-licence notice it shows first is closed)
+        edit.Source.Text = edit.Source.Text.Replace("Dim total As Integer = Twice(3) + undefinedValue",
+            "Es.CurrentVersion.GlobalVariables.SetVariableValue(""GLV_Run"", Twice(3), Ixdaza.UserApi.GlobalVariableType.TypeNumeric)")
+        edit.Modified = True
+        Dim shown As New List(Of String)
+        Dim closer = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Try
+            CType(Member(editor, "mnuRun"), ToolStripMenuItem).PerformClick()
+        Finally
+            closer.Stop()
+        End Try
+        Assert.Equal(6.0, CDbl(es.GetGlobalVariables()("GLV_Run").Value))
         editor.Close()
         es.CloseEstimate()
     End Sub

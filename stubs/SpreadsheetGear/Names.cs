@@ -70,7 +70,19 @@ namespace SpreadsheetGear.Internal
             string formula = FormulaText.FromCulture((refersTo ?? "").TrimStart('='), wb.Set.Culture);
             if (referenceStyle == ReferenceStyle.R1C1) formula = FormulaText.FromR1C1(formula, 0, 0);
             // a name added with nothing to refer to holds the empty text until it is given a value
-            n.RefersToFormula = formula == "" ? "\"\"" : formula;
+            for (var defined = new HashSet<string>(StringComparer.OrdinalIgnoreCase); ;)
+            {
+                try { n.RefersToFormula = formula == "" ? "\"\"" : formula; break; }
+                catch (NPOI.SS.Formula.FormulaParseException e) when (e.Message.Contains("named range '"))
+                {
+                    // a formula may name a name not defined yet: that name is defined first, giving #NAME? until it is given a value
+                    string missing = e.Message.Split('\'')[1];
+                    if (!defined.Add(missing)) throw;
+                    var m = wb.Book.CreateName();
+                    m.NameName = missing;
+                    m.RefersToFormula = "#NAME?";
+                }
+            }
             wb.Changed();
             return new Name(wb, n);
         }
