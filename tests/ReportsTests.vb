@@ -6,10 +6,10 @@ Imports Quick_Devis.NET
 ''' </summary>
 Public Class ReportsTests
 
-    ''' <summary>Lets the window's timers run (the report's sheet fills through its engine timer) until the report is idle.</summary>
+    ''' <summary>Lets the window's timers run (the report's sheet fills through its engine timer) until the report is ready.</summary>
     Private Shared Sub WaitForReport(w As frmEstimate)
         Dim sw = Diagnostics.Stopwatch.StartNew()
-        While sw.ElapsedMilliseconds < 20000 AndAlso EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "EngineVars"), "State").ToString() <> "Idle"
+        While sw.ElapsedMilliseconds < 20000 AndAlso EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "EngineVars"), "State").ToString() <> "Ready"
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         End While
@@ -24,30 +24,51 @@ Public Class ReportsTests
         Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
         barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
         Try
+            ' a task of the WBS, inserted from the tree as the user does
+            w.Form_Activate(Nothing, Nothing)
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Dim insert = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+            Elegant.Ui.ApplicationCommands.InsertSubTask.Execute()
+            insert.Stop()
+            ' its minute row: 3 cables at 10 per unit
+            Dim task = w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Keys.Max()
+            w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}, {"MATERIAL_CostPerUnit", 10.0}}, task, 1)
             w.ComputeAll()
+            Dim before = EstimateModulesTests.ErrorLength()
             w.SelectMainView("R")
             WaitForReport(w)
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(before))
             Dim report = EstimateModulesTests.Friendly(w, "clReports")
             Assert.IsType(Of clReportsWBS)(report)
-            ' the report's sheet is built from its default template: header, report and total areas
+            ' the report's sheet is built from its default template: header, report and total areas, the WBS's rows between them
             Dim sheet = CType(EstimateModulesTests.Friendly(report, "wbView"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets(0)
             Dim marks = Enumerable.Range(0, 30).Select(Function(r) sheet.Cells(r, 10).Text).ToList()
-            Assert.True(marks.IndexOf("<START_REPORT>") < marks.IndexOf("<START_TOTAL_AREA>"), String.Join("|", marks))
+            Dim first = marks.IndexOf("<START_REPORT>"), total = marks.IndexOf("<START_TOTAL_AREA>")
+            Assert.True(first < total, String.Join("|", marks))
+            ' the template's WBS columns (row 7 names them) show each task's item, quantity and cost
+            Dim columnOf = Function(id As String) Enumerable.Range(26, 20).First(Function(c) sheet.Cells(7, c).Text = id)
+            Dim rows = Enumerable.Range(first, total - first).Where(Function(r) sheet.Cells(r, columnOf("WBS_Item")).Text <> "").ToList()
+            Assert.Equal({"1", "1.1"}, rows.Select(Function(r) sheet.Cells(r, columnOf("WBS_Item")).Text))
+            Assert.Equal(1.0, sheet.Cells(rows(1), columnOf("WBS_Quantity")).Value)
+            Assert.Equal(30.0, sheet.Cells(rows(1), columnOf("WBS_CostTotal")).Value)
             ' the ribbon's Print preview shows the report's pages; the preview is closed once it has rendered them
             Dim shown As New List(Of String)
-            Dim pages As Integer = -1
+            Dim pages As Integer = -1, tries As Integer = 0
             Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
                                                                       Dim preview = f.Controls.Find("PrintPreviewControl", True).FirstOrDefault()
                                                                       If preview IsNot Nothing Then pages = CInt(EstimateModulesTests.Friendly(preview, "PageCount"))
-                                                                      Return False
+                                                                      ' left open until it has rendered its pages (for 6 s at most)
+                                                                      tries += 1
+                                                                      Return pages = 0 AndAlso tries < 20
                                                                   End Function)
             Try
                 GetType(frmEstimate).GetMethod("PrintPreview_Executed", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {Nothing, Nothing})
             Finally
                 t.Stop()
             End Try
-            Assert.Equal({"Quick_Devis.NET.frmPrintPreview"}, shown.Select(Function(s) s.Split(":"c)(0)))
-            Assert.True(pages >= 1, "pages " & pages)
+            Assert.Equal({"Quick_Devis.NET.frmPrintPreview"}, shown.Select(Function(s) s.Split(":"c)(0)).Distinct())
+            Assert.True(pages >= 1, "pages " & pages & EstimateModulesTests.ErrorsSince(before))
         Finally
             barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
             EstimateModulesTests.CloseWindow(w)

@@ -81,12 +81,15 @@ namespace SpreadsheetGear.Internal
                 return;
             }
             var cell = GetOrCreate(ws, row, col);
+            // a value takes the place of the cell's formula (NPOI would keep the formula and cache the value)
+            if (cell.CellType == CellType.Formula) cell.SetBlank();
             switch (value)
             {
                 case string s:
                     // A cell formatted as text ("@") keeps an entry starting with "=" as text.
                     if (s.Length > 1 && s[0] == '=' && FormatModel.Read(ws.Owner, cell).NumberFormat != "@") SetFormula(ws.Owner, cell, s.Substring(1));
-                    else cell.SetCellValue(s);
+                    // a leading apostrophe marks the rest as text and is not part of the value
+                    else cell.SetCellValue(s[0] == '\'' ? s.Substring(1) : s);
                     break;
                 case bool b: cell.SetCellValue(b); break;
                 case DateTime d:

@@ -399,9 +399,9 @@ Namespace Quick_Devis.NET
             For col = 0 To 1000
 
                 colContext = GetContextOfCol(ExpandedWorksheet, col, False)
-                If colContext = QDAPI.Common.Context.Manual OrElse colContext = QDAPI.Common.Context.User OrElse colContext = QDAPI.Common.Context.UserByInterval Then
+                If colContext = QDAPI.Common.Context.ColumnsCondensed OrElse colContext = QDAPI.Common.Context.ColumnsExpanded OrElse colContext = QDAPI.Common.Context.ColumnsExpandedField Then
                     maxcol = col
-                ElseIf colContext = QDAPI.Common.Context.VariableColumnByInterval OrElse colContext = QDAPI.Common.Context.VariableColumn Then
+                ElseIf colContext = QDAPI.Common.Context.ColumnsField OrElse colContext = QDAPI.Common.Context.ColumnsUser Then
                     maxcol = col
                 ElseIf col >= 26 Then
                     Exit For

@@ -85,7 +85,7 @@ Partial Public Class clReportsWBS
         For TestCancelation As Integer = 26 To 1000
             Dim ColCtx As Common.Context = GetContextOfCol(ws, TestCancelation, False)
             Select Case ColCtx
-                Case Common.Context.Condensed, Common.Context.Expanded, Common.Context.ExpandedField
+                Case Common.Context.ColumnsCondensed, Common.Context.ColumnsExpanded, Common.Context.ColumnsExpandedField
                     ' Row 6 flags: "H" always skips the column, "P" skips it in a progress
                     ' statement, "E" skips it outside one.
                     If ws.Cells(6, TestCancelation).Text.Contains("H") Then
@@ -97,7 +97,7 @@ Partial Public Class clReportsWBS
                     Else
                         ' Condensed columns whose row-1 number exceeds MaxCount (8, or 16 in the
                         ' other IDIQ modes) never make a field allowed.
-                        If ColCtx = Common.Context.Condensed AndAlso IsNumeric(ws.Cells(1, TestCancelation).Value) AndAlso ws.Cells(1, TestCancelation).Value > MaxCount Then
+                        If ColCtx = Common.Context.ColumnsCondensed AndAlso IsNumeric(ws.Cells(1, TestCancelation).Value) AndAlso ws.Cells(1, TestCancelation).Value > MaxCount Then
                             rem do nothing
                         Else
                             Dim PsProtect = ws.Cells(7, TestCancelation).Text
@@ -198,7 +198,7 @@ ShouldBeDone:
             End If
             Dim ColContext As Common.Context = GetContextOfCol(ExpandedWorksheet, colIndex, False)
             Select Case ColContext
-                Case Common.Context.Condensed
+                Case Common.Context.ColumnsCondensed
                     CondensedRefs.Add(colIndex, Currentline)
                     ' The row-1 number gives the role: 0 item, 1 description, 2 unit, 3 quantity,
                     ' 7 selling unit, 8 selling total. A later column with the same number
@@ -375,9 +375,9 @@ ShouldBeDone:
                     End If
                     MaxCol = colIndex
 
-                Case Common.Context.Expanded
+                Case Common.Context.ColumnsExpanded
                     MaxCol = colIndex
-                Case Common.Context.ExpandedField
+                Case Common.Context.ColumnsExpandedField
                     ' Reserved row-7 names set single columns. Any other name may be a translation
                     ' column, recorded both for the primary report and under the current progress
                     ' statement.
@@ -469,7 +469,7 @@ ShouldBeDone:
         'find for given ranges the cols with formulas. We must build formulas in the report for these cols
         For ColIndx As Integer = 26 To Me.MaxCol
             Select Case GetContextOfCol(ExpandedWorksheet, ColIndx, False)
-                Case Common.Context.ExpandedField
+                Case Common.Context.ColumnsExpandedField
                     Dim ColName As String = ExpandedWorksheet.Cells(3, ColIndx).Text
                     ' A "Sum" name or a "W" flag makes the column summed, which wins over
                     ' "Formula". "Formatting" is checked independently.

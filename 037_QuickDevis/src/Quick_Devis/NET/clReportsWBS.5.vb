@@ -111,7 +111,7 @@ Partial Class clReportsWBS
                             Else
 
                                 Select Case GetContextOfCol(ExpandedWorksheet, CondensedCol, False)
-                                    Case QDAPI.Common.Context.KeyField
+                                    Case QDAPI.Common.Context.ColumnsCondensed
 
                                         If CondensedRefs.ContainsKey(CondensedCol) Then
                                             ' Where the value comes from ?
@@ -226,7 +226,7 @@ Partial Class clReportsWBS
 
                                         End If
 
-                                    Case QDAPI.Common.Context.UserField
+                                    Case QDAPI.Common.Context.ColumnsUser
                                         ' Row 4 holds the template formula. A column marked "x" in
                                         ' row 2 gets that formula copied into minute rows only.
                                         If ExpandedWorksheet.Cells(2, CondensedCol).Text = "x" _
