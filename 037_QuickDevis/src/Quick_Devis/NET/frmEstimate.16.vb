@@ -19,7 +19,7 @@ Partial Public Class frmEstimate
     ''' not showing an embedded workbook. ConformToSelectedtag is passed True here, so an open
     ''' minutes view is kept unless its task index starts with "001".
     ''' </summary>
-    Private Sub wbViewBoQ_GotFocus(sender As Object, e As EventArgs) Handles wbViewBoQ.GotFocus, wbViewGantt.GotFocus, wbViewMinutes.GotFocus, wbViewNomen.GotFocus, wbViewOverhead.GotFocus, wbViewWBS.GotFocus, wbViewWBSMinutes.GotFocus
+    Private Sub wbViewBoQ_GotFocus(sender As Object, e As EventArgs) Handles wbViewBoQ.GotFocus, wbViewEmbedded.GotFocus, wbViewGantt.GotFocus, wbViewMinutes.GotFocus, wbViewNomen.GotFocus, wbViewOverhead.GotFocus, wbViewWBS.GotFocus, wbViewWBSMinutes.GotFocus
         If Me.Disposing OrElse MyDisposing Then
             Exit Sub
         End If
