@@ -4,9 +4,9 @@ Imports Quick_Devis.NET
 
 ''' <summary>
 ''' Excel workbooks imported into an estimate window (037 frmEstimate) by its ribbon commands, as the program joins
-''' them (EstimateWindowTests.TheProgram): the planner takes the rows of a workbook as its tasks; the nomenclatures take
-''' values through the update-from-Excel dialog; the WBS and the minutes hand the workbook to the converter program,
-''' which this machine has not. The program runs silent behind the licence check: its messages go to the silent stack.
+''' them (EstimateWindowTests.TheProgram): the planner takes the rows of a workbook as its tasks; the WBS tab takes a workbook
+''' as the customer BoQ; the nomenclatures take values through the update-from-Excel dialog; the BoQ and the minutes hand
+''' the workbook to the converter program, which this machine has not. The program runs silent behind the licence check: its messages go to the silent stack.
 ''' </summary>
 Public Class ExcelImportTests
 
@@ -63,6 +63,25 @@ Public Class ExcelImportTests
             Assert.Equal({"Digging", "Concrete"}, tasks.Select(Function(task) task.Text))
             Assert.Equal(Date.FromOADate(46003), tasks(1).StartDate)
             Assert.Equal(3.0, tasks(0).Duration.TotalDays)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWorkbookImportedInTheWbsTabBecomesTheCustomerBoq()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            ' the options turn the customer BoQ on (frmOptions calls the window's CreateWBSFeature)
+            GetType(frmEstimate).GetMethod("CreateWBSFeature", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, Nothing)
+            w.SelectMainView("C")
+            w.Form_Activate(Nothing, Nothing)
+            Dim file = WriteWorkbook({New String() {"Item", "Description"}, New String() {"1", "Walls"}})
+            Dim shown = Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, file)
+            Assert.Equal({"System.Windows.Forms.CommonDialog+DialogForm: Open"}, shown)
+            ' the WBS tab shows the workbook, kept in the estimate
+            Dim sheet = CType(EstimateModulesTests.Friendly(w, "wbViewWBS"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets(0)
+            Assert.Equal("Walls", sheet.Cells(1, 1).Text)
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try
