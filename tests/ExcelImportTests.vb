@@ -4,9 +4,10 @@ Imports Quick_Devis.NET
 
 ''' <summary>
 ''' Excel workbooks imported into an estimate window (037 frmEstimate) by its ribbon commands, as the program joins
-''' them (EstimateWindowTests.TheProgram): the planner takes the rows of a workbook as its tasks; the WBS tab takes a workbook
-''' as the customer BoQ; the nomenclatures take values through the update-from-Excel dialog; the BoQ and the minutes hand
-''' the workbook to the converter program, which this machine has not. The program runs silent behind the licence check: its messages go to the silent stack.
+''' them (EstimateWindowTests.TheProgram): the planner takes the rows of a workbook as its tasks; the WBS tab takes a
+''' workbook as the customer BoQ; the overhead sheets take back their exported workbook; the nomenclatures take values
+''' through the update-from-Excel dialog; the BoQ and the minutes hand the workbook to the converter program, which this
+''' machine has not. The program runs silent behind the licence check: its messages go to the silent stack.
 ''' </summary>
 Public Class ExcelImportTests
 
@@ -82,6 +83,37 @@ Public Class ExcelImportTests
             ' the WBS tab shows the workbook, kept in the estimate
             Dim sheet = CType(EstimateModulesTests.Friendly(w, "wbViewWBS"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets(0)
             Assert.Equal("Walls", sheet.Cells(1, 1).Text)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheOverheadSheetsExportedChangedAndImportedAgainComputeTheCosts()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            w.ComputeAll()
+            w.SelectMainView("O")
+            w.Form_Activate(Nothing, Nothing)
+            ' the complete export (its native sheets locked with the program's password), then opened in Excel, which this machine has not
+            Dim existing = Directory.GetFiles(Path.GetTempPath(), "XLHead_*.xls").ToList()
+            Import(Elegant.Ui.ApplicationCommands.ExportToExcelComplete, "")
+            Dim exported = Directory.GetFiles(Path.GetTempPath(), "XLHead_*.xls").Except(existing).Single()
+            ' an overhead of 6 typed in Excel (an open cell of the locked sheet), saved as a workbook
+            Dim book = SpreadsheetGear.Factory.GetWorkbook(exported)
+            book.Worksheets("Summary").Cells("C17").Value = 6
+            Dim changed = exported & "x"
+            book.SaveAs(changed, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+            book.Close()
+            Dim shown = Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, changed)
+            Assert.Equal({"System.Windows.Forms.CommonDialog+DialogForm: Open overhead workbook"}, shown)
+            Assert.Equal(New String() {}, Messages())
+            Dim summary = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets("Summary")
+            ' the materials of the minutes, then the overhead of 6 on top of them
+            Assert.Equal(66.0, summary.Cells("C19").Value)
+            File.Delete(exported)
+            File.Delete(changed)
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

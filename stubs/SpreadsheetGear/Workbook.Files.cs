@@ -120,6 +120,7 @@ namespace SpreadsheetGear.Internal
         public byte[] SaveToMemory(FileFormat fileFormat = FileFormat.OpenXMLWorkbook)
         {
             if (AutomaticCalculation) CalculateAll();
+            foreach (var ws in SheetList) ws.WriteProtection();
             switch (fileFormat)
             {
                 case FileFormat.CSV: return Encoding.UTF8.GetBytes(ToText(','));
@@ -213,6 +214,10 @@ namespace SpreadsheetGear.Internal
                 foreach (var m in ws.MergedAreas())
                     if (m.Row2 <= limits.LastRowIndex && m.Col2 <= limits.LastColumnIndex) dst.AddMerged(m);
                 int index = target.GetSheetIndex(sheet);
+                if (ws.ProtectContents && ws.Password != null) sheet.ProtectSheet(ws.Password);
+                // a protection read from an .xls keeps its password's hash (the same 16-bit hash in both formats)
+                else if (ws.ProtectContents && ws.Sheet is HSSFSheet protectedSheet && sheet is XSSFSheet openXmlSheet)
+                    openXmlSheet.GetCTWorksheet().sheetProtection = new NPOI.OpenXmlFormats.Spreadsheet.CT_SheetProtection { sheet = true, password = protectedSheet.Password.ToString("X4") };
                 if (ws.Visible != SheetVisibility.Visible) target.SetSheetHidden(index, ws.Visible == SheetVisibility.Hidden ? SheetState.Hidden : SheetState.VeryHidden);
                 string area = Book.GetPrintArea(ws.Index);
                 if (!string.IsNullOrEmpty(area)) { try { Ref.SplitSheet(area, out string rest); target.SetPrintArea(index, rest); } catch (Exception) { } }

@@ -74,7 +74,7 @@ namespace SpreadsheetGear.Internal
         Names names;
         ShapeList shapes;
 
-        internal Worksheet(Workbook owner, NPOI.SS.UserModel.ISheet sheet) { Owner = owner; Sheet = sheet; }
+        internal Worksheet(Workbook owner, NPOI.SS.UserModel.ISheet sheet) { Owner = owner; Sheet = sheet; ProtectContents = sheet.Protect; }
 
         internal Range Whole => new Range(this, new Area(0, 0, Ref.MaxRow, Ref.MaxColumn));
 
@@ -160,7 +160,15 @@ namespace SpreadsheetGear.Internal
         }
         public bool ProtectDrawingObjects { get; private set; }
         public bool ProtectScenarios { get; private set; }
+        /// <summary>The protection's password; Nothing for a sheet that came protected from a file (its hash is checked then).</summary>
         internal string Password;
+
+        /// <summary>Writes the protection into the sheet, so that a saved workbook keeps it.</summary>
+        internal void WriteProtection()
+        {
+            if (ProtectContents) { if (Password != null) Sheet.ProtectSheet(Password); }
+            else if (Sheet.Protect) Sheet.ProtectSheet(null);
+        }
 
         public void Protect(string password = null)
         {
@@ -186,7 +194,8 @@ namespace SpreadsheetGear.Internal
 
         public void Unprotect(string password = null)
         {
-            if (ProtectContents && !string.IsNullOrEmpty(Password) && Password != (password ?? ""))
+            if (ProtectContents && (Password == null ? Sheet is NPOI.XSSF.UserModel.XSSFSheet x && !x.ValidateSheetPassword(password ?? "")
+                                                     : Password != "" && Password != (password ?? "")))
                 throw new InvalidOperationException("The password is not correct.");
             ProtectContents = ProtectDrawingObjects = ProtectScenarios = false;
         }

@@ -33,6 +33,20 @@ Namespace QDAPI
             BuildCurrenciesSheet(workbook.Worksheets.Add())
             BuildKindSheet(workbook.Worksheets.Add(), "MATERIAL", "MATERIAL", "Material")
             BuildKindSheet(workbook.Worksheets.Add(), "WORKFORCE", "WORKFORCE", "Workforce")
+            ' the other native sheets (their items are the user's) and the hidden templates of the sheets the program adds
+            For Each name In {"Families", "Planner", "Manufacturers", "Suppliers", "User defined fields", "Custom columns"}
+                Dim sheet As IWorksheet = workbook.Worksheets.Add()
+                sheet.Name = name
+                MarkNativeSheet(sheet, name.ToUpperInvariant(), "")
+                sheet.Cells("A1").Value = name.ToUpperInvariant()
+            Next
+            For Each kind In {"MATERIAL", "WORKFORCE", "TIMEFRAMEM", "TIMEFRAMEW", "LIST BOX"}
+                Dim sheet As IWorksheet = workbook.Worksheets.Add()
+                sheet.Name = kind.Replace(" ", "") & "_Template"
+                sheet.Cells(1, MarkerColumn).Value = kind
+                sheet.Cells(2, MarkerColumn).Value = "TEMPLATE"
+                sheet.Visible = SheetVisibility.VeryHidden
+            Next
             workbook.Worksheets(0).Select()
             Return workbook
         End Function
