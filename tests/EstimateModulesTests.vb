@@ -29,7 +29,8 @@ Public Class EstimateModulesTests
     Friend Shared Sub CloseWindow(w As frmEstimate)
         GetType(Form).GetMethod("OnDeactivate", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {EventArgs.Empty})
         Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
-        w.Close()
+        ' as the program closes a window (an unshown form's Close would dispose it without its closing)
+        w.CloseAndRelease()
         t.Stop()
     End Sub
 

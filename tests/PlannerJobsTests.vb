@@ -45,7 +45,8 @@ Public Class PlannerJobsTests
         GetType(frmEstimate).GetMethod("frmEstimate_Deactivate", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w, {Nothing, EventArgs.Empty})
         Dim shown As New List(Of String)
         Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
-        w.Close()
+        ' as the program closes a window (an unshown form's Close would dispose it without its closing)
+        w.CloseAndRelease()
         t.Stop()
     End Sub
 

@@ -322,6 +322,8 @@ Public Class SetManagerTests
         Dim p = TheProgram()
         Dim file = NewArticleDatabase(p.Api, p.Folder)
         Dim shown As New List(Of String)
+        ' an estimate is open: the editing view joins its window among the main window's children
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
         Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
         Dim manager As SyveVik.frmArticleManager = Nothing
         Try
@@ -331,6 +333,7 @@ Public Class SetManagerTests
             Pump(200)
             Report(shown)
             Assert.True(CBool(ww.EditMode))
+            Assert.Same(p.MainWindow, manager.MdiParent)
             Dim search As Elegant.Ui.TextBox = Member(manager, "txtField")
             search.Text = "CAB-2"
             Pump(1000)
@@ -352,6 +355,7 @@ Public Class SetManagerTests
         Finally
             t.Stop()
             If manager IsNot Nothing Then manager.Close()
+            EstimateWindowTests.CloseWindow(w)
         End Try
     End Sub
 

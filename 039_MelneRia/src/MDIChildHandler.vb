@@ -185,7 +185,7 @@ Public Class MDIChildHandler
             Dim IndexList As New SortedList(Of Integer, Form)
             Dim LocationList As New Dictionary(Of Form, Point)
             For Each MDIChild In MDIChildForms
-                IndexList.Add(CType(MainFormInstance, System.Windows.Forms.Control).Controls(5).Controls.GetChildIndex(MDIChild), MDIChild)
+                IndexList.Add(CType(MainFormInstance, System.Windows.Forms.Control).Controls.OfType(Of MdiClient)().Single().Controls.GetChildIndex(MDIChild), MDIChild)
                 LocationList.Add(MDIChild, MDIChild.Location)
             Next
 

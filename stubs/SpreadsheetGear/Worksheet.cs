@@ -160,7 +160,7 @@ namespace SpreadsheetGear.Internal
         }
         public bool ProtectDrawingObjects { get; private set; }
         public bool ProtectScenarios { get; private set; }
-        /// <summary>The protection's password; Nothing for a sheet that came protected from a file (its hash is checked then).</summary>
+        /// <summary>The protection's password; null for a sheet that came protected from a file (its hash is checked then).</summary>
         internal string Password;
 
         /// <summary>Writes the protection into the sheet, so that a saved workbook keeps it.</summary>
