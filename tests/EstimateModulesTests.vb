@@ -36,7 +36,7 @@ Public Class EstimateModulesTests
 
     ''' <summary>Reads a field or property the window keeps for itself.</summary>
     Friend Shared Function Friendly(o As Object, name As String) As Object
-        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
+        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly
         Dim t = o.GetType()
         While t IsNot Nothing
             Dim f = t.GetField(name, flags)

@@ -19,18 +19,6 @@ Public Class MacroEditorTests
         End Function
     End Class
 
-    Private Shared Function Member(obj As Object, name As String) As Object
-        Dim t = obj.GetType()
-        While t IsNot Nothing
-            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If p IsNot Nothing Then Return p.GetValue(obj)
-            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If f IsNot Nothing Then Return f.GetValue(obj)
-            t = t.BaseType
-        End While
-        Return Nothing
-    End Function
-
     <Fact>
     Public Sub TheEditorCreatesAMacroListsItsCompileErrorsAndItsSymbols()
         Dim folder As String = Nothing
@@ -47,8 +35,8 @@ Public Class MacroEditorTests
                                                                                   If f.GetType().Name <> "CreateMacro" Then Return False
                                                                                   If f.Tag Is Nothing Then
                                                                                       f.Tag = "done"
-                                                                                      CType(Member(f, "txtMacroName"), TextBox).Text = "Job1"
-                                                                                      CType(Member(f, "btnSave"), Button).PerformClick()
+                                                                                      CType(EstimateModulesTests.Friendly(f, "txtMacroName"), TextBox).Text = "Job1"
+                                                                                      CType(EstimateModulesTests.Friendly(f, "btnSave"), Button).PerformClick()
                                                                                   End If
                                                                                   Return True
                                                                               End Function)
@@ -60,17 +48,17 @@ Public Class MacroEditorTests
         Finally
             answer.Stop()
         End Try
-        Dim editor = CType(Member(client, "editorForm"), Form)
+        Dim editor = CType(EstimateModulesTests.Friendly(client, "editorForm"), Form)
         Assert.Contains(owner.GetAllMacros().Values, Function(name) name = "Job1")
-        Dim edit = CType(Member(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)
+        Dim edit = CType(EstimateModulesTests.Friendly(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)
         edit.Source.Text = String.Join(vbCrLf, {"Imports Ixdaza.UserApi", "Namespace QDV_Macro", "    Public Class Startup",
             "        Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)",
             "            Dim total As Integer = Twice(3) + undefinedValue", "        End Sub",
             "        Public Shared Function Twice(x As Integer) As Integer", "            Return x * 2", "        End Function",
             "    End Class", "End Namespace", ""})
         edit.Modified = True
-        CType(Member(editor, "mnuCompile"), ToolStripMenuItem).PerformClick()
-        Dim errors = CType(Member(editor, "lvErrors"), ListView).Items.Cast(Of ListViewItem)().
+        CType(EstimateModulesTests.Friendly(editor, "mnuCompile"), ToolStripMenuItem).PerformClick()
+        Dim errors = CType(EstimateModulesTests.Friendly(editor, "lvErrors"), ListView).Items.Cast(Of ListViewItem)().
             Select(Function(item) String.Join(";", item.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))
         Assert.Contains(errors, Function(line) line.ToLower().Contains("undefinedvalue"))
         editor.GetType().GetMethod("UpdateCodeViews", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, Type.EmptyTypes, Nothing).Invoke(editor, Nothing)
@@ -81,7 +69,7 @@ Public Class MacroEditorTests
                                                             walk(n.Nodes)
                                                         Next
                                                     End Sub
-        walk(CType(Member(Member(editor, "codeExplorer"), "tvSyntax"), TreeView).Nodes)
+        walk(CType(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(editor, "codeExplorer"), "tvSyntax"), TreeView).Nodes)
         Assert.Contains("Startup", symbols)
         Assert.Contains(symbols, Function(s) s.StartsWith("Twice"))
         ' mended, the macro runs from the editor against its estimate (the no-licence notice it shows first is closed)
@@ -91,7 +79,7 @@ Public Class MacroEditorTests
         Dim shown As New List(Of String)
         Dim closer = EstimateWindowTests.AnswerDialogsSoon(shown)
         Try
-            CType(Member(editor, "mnuRun"), ToolStripMenuItem).PerformClick()
+            CType(EstimateModulesTests.Friendly(editor, "mnuRun"), ToolStripMenuItem).PerformClick()
         Finally
             closer.Stop()
         End Try

@@ -10,18 +10,6 @@ Imports SpreadsheetGear
 ''' </summary>
 Public Class PlannerJobsTests
 
-    Private Shared Function Member(obj As Object, name As String) As Object
-        Dim t = obj.GetType()
-        While t IsNot Nothing
-            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If p IsNot Nothing Then Return p.GetValue(obj)
-            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If f IsNot Nothing Then Return f.GetValue(obj)
-            t = t.BaseType
-        End While
-        Return Nothing
-    End Function
-
     ''' <summary>A new estimate in its window, as the New command of the program opens it.</summary>
     Private Shared Function NewEstimateWindow(name As String) As frmEstimate
         Dim p = EstimateWindowTests.TheProgram()
@@ -60,7 +48,7 @@ Public Class PlannerJobsTests
         Dim w = NewEstimateWindow("curves")
         Try
         w.SelectMainView("O")
-        Dim view = CType(Member(Member(w, "clOverhead"), "wbView"), SpreadsheetGear.Windows.Forms.WorkbookView)
+        Dim view = CType(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clOverhead"), "wbView"), SpreadsheetGear.Windows.Forms.WorkbookView)
         view.ActiveWorksheet.Cells("C5").Select()
         Dim done As New List(Of String)
         Dim busy As Boolean = False
@@ -75,22 +63,22 @@ Public Class PlannerJobsTests
                         done.Add(nextButton)
                         busy = True
                         f.BeginInvoke(New Action(Sub()
-                                                     CType(Member(f, nextButton), Button).PerformClick()
+                                                     CType(EstimateModulesTests.Friendly(f, nextButton), Button).PerformClick()
                                                      busy = False
                                                  End Sub))
                     Case "TypeOfCurve"
-                        CType(Member(f, "ListBox1"), ListBox).SelectedIndex = 0
-                        CType(Member(f, "ButtonOK"), Button).PerformClick()
+                        CType(EstimateModulesTests.Friendly(f, "ListBox1"), ListBox).SelectedIndex = 0
+                        CType(EstimateModulesTests.Friendly(f, "ButtonOK"), Button).PerformClick()
                     Case "frmEditPoints"
-                        Dim ws = CType(Member(f, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+                        Dim ws = CType(EstimateModulesTests.Friendly(f, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
                         ws.Cells(1, 0).Value = 0 : ws.Cells(1, 1).Value = 0
                         ws.Cells(2, 0).Value = 50 : ws.Cells(2, 1).Value = 80
                         ws.Cells(3, 0).Value = 100 : ws.Cells(3, 1).Value = 100
-                        CType(Member(f, "ButtonOK"), Button).PerformClick()
+                        CType(EstimateModulesTests.Friendly(f, "ButtonOK"), Button).PerformClick()
                     Case "SaveCurveAs"
-                        CType(Member(f, "TextBoxMnemonic"), TextBox).Text = "fast"
-                        CType(Member(f, "TextBoxFullName"), TextBox).Text = "Fast start"
-                        CType(Member(f, "ButtonOK"), Button).PerformClick()
+                        CType(EstimateModulesTests.Friendly(f, "TextBoxMnemonic"), TextBox).Text = "fast"
+                        CType(EstimateModulesTests.Friendly(f, "TextBoxFullName"), TextBox).Text = "Fast start"
+                        CType(EstimateModulesTests.Friendly(f, "ButtonOK"), Button).PerformClick()
                     Case Else
                         Return False
                 End Select
@@ -140,8 +128,8 @@ Public Class PlannerJobsTests
                 Function(f)
                     Select Case f.GetType().Name
                         Case "frmScenarios"
-                            If busy OrElse Not CBool(Member(f, "formloaded")) Then Return True
-                            Dim view = CType(Member(f, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView)
+                            If busy OrElse Not CBool(EstimateModulesTests.Friendly(f, "formloaded")) Then Return True
+                            Dim view = CType(EstimateModulesTests.Friendly(f, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView)
                             ' the free columns start at AF (31): row 2 the heading, row 3 the name, then one row per item
                             Dim nextStep = {"type", "save", "close"}.FirstOrDefault(Function(s) Not steps.Contains(s))
                             If nextStep Is Nothing Then Return True
@@ -153,15 +141,15 @@ Public Class PlannerJobsTests
                                                                  TypeInto(view, 1, 31, "Variants")
                                                                  TypeInto(view, 2, 31, "Big")
                                                                  TypeInto(view, 3, 31, "5")
-                                                             Case "save" : CType(Member(f, "Button1"), Button).PerformClick()
-                                                             Case "close" : CType(Member(f, "Button2"), Button).PerformClick()
+                                                             Case "save" : CType(EstimateModulesTests.Friendly(f, "Button1"), Button).PerformClick()
+                                                             Case "close" : CType(EstimateModulesTests.Friendly(f, "Button2"), Button).PerformClick()
                                                          End Select
                                                          busy = False
                                                      End Sub))
                         Case "frmListOfScenarios"
-                            Dim list = CType(Member(f, "lstScenarios"), ListBox)
+                            Dim list = CType(EstimateModulesTests.Friendly(f, "lstScenarios"), ListBox)
                             list.SelectedIndex = list.Items.IndexOf("Variants - Big")
-                            CType(Member(f, "btnOK"), Button).PerformClick()
+                            CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
                         Case Else
                             Return False
                     End Select
@@ -206,12 +194,12 @@ Public Class PlannerJobsTests
         Dim t = EstimateWindowTests.AnswerDialogsSoon(shown,
             Function(f)
                 If f.GetType().Name <> "CreateMacro" Then Return False
-                CType(Member(f, "txtMacroName"), TextBox).Text = "Rename"
-                CType(Member(f, "btnSave"), Button).PerformClick()
+                CType(EstimateModulesTests.Friendly(f, "txtMacroName"), TextBox).Text = "Rename"
+                CType(EstimateModulesTests.Friendly(f, "btnSave"), Button).PerformClick()
                 Return True
             End Function)
         Try
-            Dim owner = CType(Member(w, "MacroOwner"), QDVUserAPI.IMacroOwner)
+            Dim owner = CType(EstimateModulesTests.Friendly(w, "MacroOwner"), QDVUserAPI.IMacroOwner)
             ' the macro is made with the editor, which stores it into the estimate
             Dim first = OpenEditor(w.MatchingEstimate.MyAPI)
             first.OpenNewMacro(owner)
@@ -220,17 +208,17 @@ Public Class PlannerJobsTests
 
             Dim client = OpenEditor(w.MatchingEstimate.MyAPI)
             client.OpenMacro(owner, "Rename", id)
-            Dim editor = CType(Member(client, "editorForm"), Form)
-            Dim edit = CType(Member(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)
+            Dim editor = CType(EstimateModulesTests.Friendly(client, "editorForm"), Form)
+            Dim edit = CType(EstimateModulesTests.Friendly(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)
             Assert.Contains("Public Shared Sub EntryMethod", edit.Source.Text)
             edit.Source.Text = edit.Source.Text.Replace("MessageBox.Show(""Hello World!"")", "Es.CurrentVersion.Wbs.Root.SubTasks(0).SetFieldValue(""WBS_Description"", ""Renamed"")")
             edit.Modified = True
-            CType(Member(editor, "mnuSave"), ToolStripMenuItem).PerformClick()
+            CType(EstimateModulesTests.Friendly(editor, "mnuSave"), ToolStripMenuItem).PerformClick()
             client.Close()
 
             Dim again = OpenEditor(w.MatchingEstimate.MyAPI)
             again.OpenMacro(owner, "Rename", id)
-            Dim code = CType(Member(CType(Member(again, "editorForm"), Form), "ActiveEdit"), Veldevik.Editor.SyntaxEdit).Source.Text
+            Dim code = CType(EstimateModulesTests.Friendly(CType(EstimateModulesTests.Friendly(again, "editorForm"), Form), "ActiveEdit"), Veldevik.Editor.SyntaxEdit).Source.Text
             again.Close()
             Assert.Contains("SetFieldValue(""WBS_Description"", ""Renamed"")", code)
             Assert.DoesNotContain("Hello World!", code)
@@ -277,7 +265,7 @@ Public Class PlannerJobsTests
                               End While
                               Return condition()
                           End Function
-            Dim tree = CType(Member(watches, "watchesTreeView"), TreeView)
+            Dim tree = CType(EstimateModulesTests.Friendly(watches, "watchesTreeView"), TreeView)
             Dim shown = Function() String.Join(" | ", tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
             dbg.Breakpoints.AddBreakpoint(file, 8)
             dbg.StartDebugging(New Veldevik.Scripter.Debugger.StartDebuggingOptions With {.BreakOnStart = False})

@@ -9,18 +9,6 @@ Imports LorsaTroGroupManager
 ''' </summary>
 Public Class SetManagerTests
 
-    Private Shared Function Member(obj As Object, name As String) As Object
-        Dim t = obj.GetType()
-        While t IsNot Nothing
-            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If p IsNot Nothing Then Return p.GetValue(obj)
-            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If f IsNot Nothing Then Return f.GetValue(obj)
-            t = t.BaseType
-        End While
-        Throw New MissingMemberException(obj.GetType().Name, name)
-    End Function
-
     Private Shared Sub Pump(ms As Integer)
         Dim until = Date.Now.AddMilliseconds(ms)
         While Date.Now < until
@@ -67,9 +55,9 @@ Public Class SetManagerTests
     End Function
 
     Private Shared Function RowOf(manager As frmSetManager, reference As String) As Integer
-        Dim sheet As SpreadsheetGear.IWorksheet = Member(manager, "GroupSheet")
-        Dim column As Integer = Member(manager, "ColReference")
-        For row = 1 To CInt(Member(manager, "MaxRow"))
+        Dim sheet As SpreadsheetGear.IWorksheet = EstimateModulesTests.Friendly(manager, "GroupSheet")
+        Dim column As Integer = EstimateModulesTests.Friendly(manager, "ColReference")
+        For row = 1 To CInt(EstimateModulesTests.Friendly(manager, "MaxRow"))
             If sheet.Cells(row, column).Text = reference Then Return row
         Next
         Return -1
@@ -83,9 +71,9 @@ Public Class SetManagerTests
     End Function
 
     Private Shared Sub SelectSet(manager As frmSetManager, reference As String)
-        Dim list As MelneRia.MyWorkbookView = Member(manager, "wbView1")
-        Dim sheet As SpreadsheetGear.IWorksheet = Member(manager, "GroupSheet")
-        list.RangeSelection = sheet.Cells(RowOf(manager, reference), CInt(Member(manager, "ColReference"))).EntireRow
+        Dim list As MelneRia.MyWorkbookView = EstimateModulesTests.Friendly(manager, "wbView1")
+        Dim sheet As SpreadsheetGear.IWorksheet = EstimateModulesTests.Friendly(manager, "GroupSheet")
+        list.RangeSelection = sheet.Cells(RowOf(manager, reference), CInt(EstimateModulesTests.Friendly(manager, "ColReference"))).EntireRow
         Pump(300)
     End Sub
 
@@ -100,23 +88,23 @@ Public Class SetManagerTests
             manager = OpenSetManager(p, file)
             Assert.NotNull(manager)
             Assert.Same(p.MainWindow, manager.MdiParent)
-            Assert.Equal(4, CInt(Member(manager, "MaxRow")))
+            Assert.Equal(4, CInt(EstimateModulesTests.Friendly(manager, "MaxRow")))
             Dim row2 = RowOf(manager, "REF2")
             Assert.True(row2 > 1)
 
             ' browse: selecting a set in the list loads its workbook
             SelectSet(manager, "REF2")
             Dim db = p.Api.OpenGroupDatabase(file, True)
-            Assert.Equal(db.GetGroupRowID("REF2"), CLng(Member(manager, "CurrentGroupID")))
+            Assert.Equal(db.GetGroupRowID("REF2"), CLng(EstimateModulesTests.Friendly(manager, "CurrentGroupID")))
             db.Close()
 
             ' filter: a filter picked in the filter list keeps the sets whose sort column (the description) matches
-            Dim filter As Elegant.Ui.ComboBox = Member(manager, "cmbFilter")
+            Dim filter As Elegant.Ui.ComboBox = EstimateModulesTests.Friendly(manager, "cmbFilter")
             filter.Items.Add("*2")
             filter.SelectedIndex = filter.Items.Count - 1
             Pump(200)
             Report(shown)
-            Assert.Equal(2, CInt(Member(manager, "MaxRow")))
+            Assert.Equal(2, CInt(EstimateModulesTests.Friendly(manager, "MaxRow")))
             Assert.Equal(2, RowOf(manager, "REF2"))
         Finally
             t.Stop()
@@ -134,12 +122,12 @@ Public Class SetManagerTests
         Try
             manager = OpenSetManager(p, file)
             SelectSet(manager, "REF3")
-            Dim editedId As Long = CLng(Member(manager, "CurrentGroupID"))
+            Dim editedId As Long = CLng(EstimateModulesTests.Friendly(manager, "CurrentGroupID"))
             ' the set's articles are typed into the first sheet of its workbook (row 2: quantity, description, reference)
-            Dim content As MelneRia.MyWorkbookView = Member(manager, "wbView2")
+            Dim content As MelneRia.MyWorkbookView = EstimateModulesTests.Friendly(manager, "wbView2")
             ' the user clicks into the workbook of the set (the main window is not shown, so focus is raised by hand)
             GetType(Control).GetMethod("OnGotFocus", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(content, {EventArgs.Empty})
-            Dim connector As MelneRia.clGuiConnector = Member(manager, "clMyGuiConnector2")
+            Dim connector As MelneRia.clGuiConnector = EstimateModulesTests.Friendly(manager, "clMyGuiConnector2")
             Dim articles = content.ActiveWorkbook.Worksheets(0)
             Assert.True(connector.EndEdit(articles.Cells(2, 2), "ART-1"))
             Assert.True(connector.EndEdit(articles.Cells(2, 1), "Edited article"))
@@ -170,13 +158,13 @@ Public Class SetManagerTests
             manager = clSetManagement.OpenGroupManager(0, file, file, p.Api)
             Assert.Equal(LorsaTro.Common.ViewMode.Standard, manager.CurrentViewMode)
             Assert.Same(p.MainWindow, manager.Owner)
-            CType(Member(manager, "btnReducedView"), Elegant.Ui.Button).PerformClick()
+            CType(EstimateModulesTests.Friendly(manager, "btnReducedView"), Elegant.Ui.Button).PerformClick()
             Assert.Equal(LorsaTro.Common.ViewMode.Reduced, manager.CurrentViewMode)
             Assert.Equal(New Drawing.Size(242, 70), manager.Size)
-            CType(Member(manager, "btnStandardView"), Elegant.Ui.Button).PerformClick()
+            CType(EstimateModulesTests.Friendly(manager, "btnStandardView"), Elegant.Ui.Button).PerformClick()
             Assert.Equal(LorsaTro.Common.ViewMode.Standard, manager.CurrentViewMode)
             ' the editing view is a new manager, a child window of the main window
-            CType(Member(manager, "btnEditingView"), Elegant.Ui.Button).PerformClick()
+            CType(EstimateModulesTests.Friendly(manager, "btnEditingView"), Elegant.Ui.Button).PerformClick()
             Pump(300)
             Report(shown)
             manager = clSetManagement.GroupManagers.Single(Function(m) m.GetdatabaseName.ToLower = file.ToLower)
@@ -219,12 +207,12 @@ Public Class SetManagerTests
             t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
                                                                  If TypeOf f IsNot Quick_Devis.NET.frmInsertSetFollowUp Then Return False
                                                                  ' an error of the insertion (shown in the window) waits for Continue or Stop: stopped
-                                                                 If CType(Member(f, "txtError"), TextBox).Visible AndAlso CType(Member(f, "txtError"), TextBox).Text <> "" Then CType(Member(f, "btnStop"), Button).PerformClick()
+                                                                 If CType(EstimateModulesTests.Friendly(f, "txtError"), TextBox).Visible AndAlso CType(EstimateModulesTests.Friendly(f, "txtError"), TextBox).Text <> "" Then CType(EstimateModulesTests.Friendly(f, "btnStop"), Button).PerformClick()
                                                                  Return True
                                                              End Function)
             Dim manager = clSetManagement.OpenGroupManager(0, file, file, p.Api)
             SelectSet(manager, "REF2")
-            CType(Member(manager, "btnIns"), Elegant.Ui.Button).PerformClick()
+            CType(EstimateModulesTests.Friendly(manager, "btnIns"), Elegant.Ui.Button).PerformClick()
             Pump(500)
             manager.Close()
             t.Stop()
@@ -237,19 +225,19 @@ Public Class SetManagerTests
             ' Record set: the set database is picked in the selection dialog, the new set gets its reference in the creation dialog
             t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
                                                                  If TypeOf f Is MelneRia.frmSelectDatabase Then
-                                                                     Dim list As ListView = Member(f, "lwDatabases")
+                                                                     Dim list As ListView = EstimateModulesTests.Friendly(f, "lwDatabases")
                                                                      Dim item = list.Items.Cast(Of ListViewItem).FirstOrDefault(Function(it) CStr(it.Tag).EndsWith(Path.GetFileName(file)))
                                                                      If item Is Nothing Then Return False
                                                                      item.Selected = True
-                                                                     CType(Member(f, "btnOpen"), Button).PerformClick()
+                                                                     CType(EstimateModulesTests.Friendly(f, "btnOpen"), Button).PerformClick()
                                                                      Return True
                                                                  ElseIf TypeOf f Is frmCreateSet Then
-                                                                     Dim sheet As SpreadsheetGear.IWorksheet = Member(f, "GroupSheet")
-                                                                     Dim editRow As Integer = Member(f, "EditRow")
-                                                                     sheet.Cells(editRow, CInt(Member(f, "ColReference"))).Value = "NEWSET"
+                                                                     Dim sheet As SpreadsheetGear.IWorksheet = EstimateModulesTests.Friendly(f, "GroupSheet")
+                                                                     Dim editRow As Integer = EstimateModulesTests.Friendly(f, "EditRow")
+                                                                     sheet.Cells(editRow, CInt(EstimateModulesTests.Friendly(f, "ColReference"))).Value = "NEWSET"
                                                                      ' "keep depths" unticked: the row is content, not the set's own row
-                                                                     sheet.Cells(editRow, CInt(Member(f, "ColKeepDepth"))).Value = False
-                                                                     CType(Member(f, "btnOK"), Button).PerformClick()
+                                                                     sheet.Cells(editRow, CInt(EstimateModulesTests.Friendly(f, "ColKeepDepth"))).Value = False
+                                                                     CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
                                                                      Return True
                                                                  End If
                                                                  Return False
@@ -297,14 +285,14 @@ Public Class SetManagerTests
         Try
             manager = OpenArticleManager(p, file)
             Assert.NotNull(manager)
-            Dim ww As Object = Member(manager, "ww")
+            Dim ww As Object = EstimateModulesTests.Friendly(manager, "ww")
             ' find: typing in the search box goes to the first article whose sort column (the reference) starts so
-            Dim search As Elegant.Ui.TextBox = Member(manager, "txtField")
+            Dim search As Elegant.Ui.TextBox = EstimateModulesTests.Friendly(manager, "txtField")
             search.Text = "CAB-2"
             Pump(1000)
             Assert.Equal("Cable 3x2.5", CStr(ww.GetCurrentFieldValue("Description")))
             ' filter: a filter picked in the filter list keeps the matching articles only
-            Dim filter As Elegant.Ui.ComboBox = Member(manager, "cmbFilter")
+            Dim filter As Elegant.Ui.ComboBox = EstimateModulesTests.Friendly(manager, "cmbFilter")
             filter.Items.Add("CAB*")
             filter.SelectedIndex = filter.Items.Count - 1
             Pump(300)
@@ -328,13 +316,13 @@ Public Class SetManagerTests
         Dim manager As SyveVik.frmArticleManager = Nothing
         Try
             manager = OpenArticleManager(p, file)
-            Dim ww As Object = Member(manager, "ww")
-            CType(Member(manager, "btnEditingView"), Elegant.Ui.Button).PerformClick()
+            Dim ww As Object = EstimateModulesTests.Friendly(manager, "ww")
+            CType(EstimateModulesTests.Friendly(manager, "btnEditingView"), Elegant.Ui.Button).PerformClick()
             Pump(200)
             Report(shown)
             Assert.True(CBool(ww.EditMode))
             Assert.Same(p.MainWindow, manager.MdiParent)
-            Dim search As Elegant.Ui.TextBox = Member(manager, "txtField")
+            Dim search As Elegant.Ui.TextBox = EstimateModulesTests.Friendly(manager, "txtField")
             search.Text = "CAB-2"
             Pump(1000)
             ' the user gives CAB-2 a new description
@@ -369,12 +357,12 @@ Public Class SetManagerTests
         ' the export dialog is answered with its OK button (the whole database)
         Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
                                                                  If TypeOf f IsNot SyveVik.frmArticleExport Then Return False
-                                                                 CType(Member(f, "btnOk"), Button).PerformClick()
+                                                                 CType(EstimateModulesTests.Friendly(f, "btnOk"), Button).PerformClick()
                                                                  Return True
                                                              End Function)
         Try
             manager = OpenArticleManager(p, file)
-            CType(Member(manager, "btnExport"), Elegant.Ui.Button).PerformClick()
+            CType(EstimateModulesTests.Friendly(manager, "btnExport"), Elegant.Ui.Button).PerformClick()
             Report(shown)
             Dim exported = Directory.GetFiles(p.Api.GeneralTempDirectory, "*.xlsx").Except(before).Single()
             Dim book = SpreadsheetGear.Factory.GetWorkbook(exported)
