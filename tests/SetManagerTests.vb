@@ -329,12 +329,10 @@ Public Class SetManagerTests
             Dim sheet As SpreadsheetGear.IWorksheet = ww.ActiveWorksheet
             Dim header As Integer = CInt(ww.FirstDataRow) - 1
             Dim column = Enumerable.Range(0, 20).First(Function(c) sheet.Cells(header, c).Text = "Description")
-            Dim view As SpreadsheetGear.Windows.Forms.WorkbookView = ww
-            view.RangeSelection = sheet.Cells(CInt(ww.ActiveCell.Row), column)
-            ' the grid enters the text and reports the changed cell, as after the user's entry (in-cell editing needs a shown window)
-            view.ActiveCell.Value = "Cable 3x4"
-            GetType(SpreadsheetGear.Windows.Forms.WorkbookView).GetMethod("OnRangeChanged", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(view, {New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(view.ActiveCell)})
+            Dim row As Integer = ww.ActiveCell.Row
+            Assert.True(TypeIntoCell(ww, row, column, "Cable 3x4"))
             Report(shown)
+            Assert.Equal("Cable 3x4", sheet.Cells(row, column).Text)
             Dim db = p.Api.OpenArticleDatabase(file, True)
             Dim info As Dictionary(Of String, Object) = Nothing
             db.GetArticleInfo(db.FindArticle("CAB-2").Value, info, True)

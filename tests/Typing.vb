@@ -13,10 +13,10 @@ Friend Module Typing
         view.ActiveWorksheet.Cells(row, column).Select()
         viewType.GetMethod("OnKeyPress", flags).Invoke(view, {New KeyPressEventArgs(text(0))})
         Dim editor = CType(viewType.GetField("editor", flags).GetValue(view), TextBox)
-        If Not editor.Visible Then Return False
+        If Not view.IsEditing Then Return False
         editor.Text = text
         viewType.GetMethod("EditorKeyDown", flags).Invoke(view, {editor, New KeyEventArgs(Keys.Enter)})
-        Return Not editor.Visible
+        Return Not view.IsEditing
     End Function
 
 End Module

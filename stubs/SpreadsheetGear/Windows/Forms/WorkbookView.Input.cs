@@ -13,6 +13,7 @@ namespace SpreadsheetGear.Windows.Forms
     {
         TextBox editor;
         bool committing;
+        bool editing;                     // the editor is open (also while the view is not on screen)
         (int Row, int Col)? anchor;       // where a mouse drag or shift-selection started
         bool dragging;
 
@@ -24,7 +25,7 @@ namespace SpreadsheetGear.Windows.Forms
         }
 
         [System.ComponentModel.Browsable(false)]
-        public bool IsEditing => editor.Visible;
+        public bool IsEditing => editing;
 
         /// <summary>Starts editing the active cell with the given text (the cell's formula when Nothing).</summary>
         internal bool BeginEdit(string text)
@@ -45,7 +46,7 @@ namespace SpreadsheetGear.Windows.Forms
             var f = ((Internal.Range)cell).FirstFormat;
             editor.Font = GridPainter.FontFor(f, Scale);
             editor.Text = text ?? cell.Formula;
-            editor.Visible = true;
+            editor.Visible = editing = true;
             editor.Focus();
             editor.SelectionStart = editor.Text.Length;
             return true;
@@ -62,7 +63,7 @@ namespace SpreadsheetGear.Windows.Forms
                 var e = new CellEndEditEventArgs(cell, RangeSelection, editor.Text);
                 OnCellEndEdit(e);
                 if (e.Cancel) { editor.Text = e.Entry; editor.SelectionStart = editor.Text.Length; return false; }
-                editor.Visible = false;
+                editor.Visible = editing = false;
                 Focus();
                 var target = cell.MergeArea.Cells[0, 0];
                 if (ActiveCommandManager != null && ActiveCommandManager.Execute(new CommandRange.Entry(target, e.Entry)))
@@ -81,7 +82,7 @@ namespace SpreadsheetGear.Windows.Forms
             var e = new CellCancelEditEventArgs(editor.Text);
             OnCellCancelEdit(e);
             if (e.Cancel) { editor.Text = e.Entry; return false; }
-            editor.Visible = false;
+            editor.Visible = editing = false;
             Focus();
             formulaBar?.ShowCell();
             return true;
