@@ -74,6 +74,9 @@ Namespace QDAPI
             sheet.Cells("B17").Value = "Overhead"
             sheet.Cells("C17").Value = 0
             sheet.Cells("F17").Value = 0
+            ' the overhead is typed by the user
+            sheet.Cells("C17").Locked = False
+            sheet.Cells("F17").Locked = False
             sheet.Cells("B19").Value = "Total"
             SetSummaryTotalFormulas(sheet)
             ' O3 the mode of calculation (1 overhead only, 2 overhead factors, 3 fixed factors,
@@ -163,6 +166,7 @@ Namespace QDAPI
                         sheet.Cells(row, 10).Formula = "=G" & r & "*(1+I" & r & ")+J" & r
                         sheet.Cells(row, 11).Formula = "=IF(K" & total & "=0,0,K" & r & "/K" & total & ")"
                     Next
+                    UnlockInputColumns(sheet, count, 0, 1, 3, 5, 8, 9)
                     sheet.Cells(totalRow, 1).Value = "Total"
                     For Each column In New String() {"C", "E", "G", "K"}
                         sheet.Range(column & total).Formula = "=SUM(" & column & first & ":" & column & last & ")"
@@ -188,6 +192,7 @@ Namespace QDAPI
                         sheet.Cells(row, 18).Formula = "=N" & r & "*(1+P" & r & ")+Q" & r
                         sheet.Cells(row, 19).Formula = "=IF(S" & total & "=0,0,S" & r & "/S" & total & ")"
                     Next
+                    UnlockInputColumns(sheet, count, 0, 1, 2, 3, 4, 5, 9, 15, 16)
                     sheet.Cells(totalRow, 1).Value = "Total"
                     For Each column In New String() {"H", "I", "K", "L", "N", "S"}
                         sheet.Range(column & total).Formula = "=SUM(" & column & first & ":" & column & last & ")"
@@ -201,11 +206,19 @@ Namespace QDAPI
                         sheet.Cells(row, 5).Formula = "=E" & r & "*C" & r
                         sheet.Cells(row, 6).Formula = "=IF(F" & total & "=0,0,F" & r & "/F" & total & ")"
                     Next
+                    UnlockInputColumns(sheet, count, 0, 1, 2)
                     sheet.Cells(totalRow, 1).Value = "Total"
                     sheet.Range("F" & total).Formula = "=SUM(F" & first & ":F" & last & ")"
             End Select
             ImplementFormulasForNestedOutlines(sheet)
             If wasProtected Then sheet.Protect("")
+        End Sub
+
+        ''' <summary>Opens to the user the cells of the given columns in the item rows of a native sheet (the rows the program inserts take their format).</summary>
+        Private Shared Sub UnlockInputColumns(sheet As IWorksheet, count As Integer, ParamArray columns As Integer())
+            For Each column In columns
+                sheet.Range(FirstItemRow, column, FirstItemRow + count - 1, column).Locked = False
+            Next
         End Sub
 
         Private Shared Sub DefaultNumber(sheet As IWorksheet, row As Integer, column As Integer, value As Double)
