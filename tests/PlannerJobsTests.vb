@@ -39,9 +39,9 @@ Public Class PlannerJobsTests
     End Sub
 
     ''' <summary>
-    ''' The user sets a distribution curve on the overhead sheet: in the curves dialog he makes a new curve defined
-    ''' by points, types its points, saves it under a name and selects it. The cell gets the curve, and the
-    ''' estimate reads the curve with its points back.
+    ''' The user sets a distribution curve on the overhead sheet: in the curves dialog he makes two new curves defined
+    ''' by points, types their points, saves each under a name and selects the second. The cell gets the curve, and the
+    ''' estimate reads both curves with their points back.
     ''' </summary>
     <Fact>
     Public Sub ACurveEditedOnTheOverheadSheetGivesBackItsPoints()
@@ -50,7 +50,9 @@ Public Class PlannerJobsTests
         w.SelectMainView("O")
         Dim view = CType(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clOverhead"), "wbView"), SpreadsheetGear.Windows.Forms.WorkbookView)
         view.ActiveWorksheet.Cells("C5").Select()
-        Dim done As New List(Of String)
+        Dim steps = {"NewCurve", "SaveCurveAs", "NewCurve", "SaveCurveAs", "SelectCurve"}
+        Dim done As Integer = 0
+        Dim names As New Queue(Of String)({"fast", "Fast start", "slow", "Slow start"})
         Dim busy As Boolean = False
         Dim shown As New List(Of String)
         Dim t = EstimateWindowTests.AnswerDialogsSoon(shown,
@@ -58,9 +60,10 @@ Public Class PlannerJobsTests
                 Select Case f.GetType().Name
                     Case "RepartitionCurves"
                         If busy Then Return True
-                        Dim nextButton = {"NewCurve", "SaveCurveAs", "SelectCurve"}.FirstOrDefault(Function(b) Not done.Contains(b))
-                        If nextButton Is Nothing Then Return True
-                        done.Add(nextButton)
+                        ' left open after the last step (a step refused), it is closed
+                        If done = steps.Length Then Return False
+                        Dim nextButton = steps(done)
+                        done += 1
                         busy = True
                         f.BeginInvoke(New Action(Sub()
                                                      CType(EstimateModulesTests.Friendly(f, nextButton), Button).PerformClick()
@@ -76,8 +79,8 @@ Public Class PlannerJobsTests
                         ws.Cells(3, 0).Value = 100 : ws.Cells(3, 1).Value = 100
                         CType(EstimateModulesTests.Friendly(f, "ButtonOK"), Button).PerformClick()
                     Case "SaveCurveAs"
-                        CType(EstimateModulesTests.Friendly(f, "TextBoxMnemonic"), TextBox).Text = "fast"
-                        CType(EstimateModulesTests.Friendly(f, "TextBoxFullName"), TextBox).Text = "Fast start"
+                        CType(EstimateModulesTests.Friendly(f, "TextBoxMnemonic"), TextBox).Text = names.Dequeue()
+                        CType(EstimateModulesTests.Friendly(f, "TextBoxFullName"), TextBox).Text = names.Dequeue()
                         CType(EstimateModulesTests.Friendly(f, "ButtonOK"), Button).PerformClick()
                     Case Else
                         Return False
@@ -90,11 +93,14 @@ Public Class PlannerJobsTests
             t.Stop()
         End Try
         Console.WriteLine("shown: " & String.Join(" | ", shown.Distinct()))
-        Assert.Equal("FAST", view.ActiveWorksheet.Cells("C5").Comment?.ToString())
-        Dim curve = New clReadCurves().GetListOfRepartitionCurves(w.MatchingEstimate).Single(Function(c) c.CurveMnemonic = "FAST")
-        Assert.Equal("Fast start", curve.CurveFullName)
-        Assert.Equal(clReadCurves.TypeOfRepartitionCurve.PointsCurve, curve.CurveMode)
-        Assert.Equal({0.0, 0, 50, 80, 100, 100}, curve.CurveAsPoints.Cast(Of Double)().ToArray())
+        Assert.Equal("SLOW", view.ActiveWorksheet.Cells("C5").Comment?.ToString())
+        Dim curves = New clReadCurves().GetListOfRepartitionCurves(w.MatchingEstimate)
+        For Each saved In {"FAST|Fast start", "SLOW|Slow start"}
+            Dim curve = curves.Single(Function(c) c.CurveMnemonic = saved.Split("|"c)(0))
+            Assert.Equal(saved.Split("|"c)(1), curve.CurveFullName)
+            Assert.Equal(clReadCurves.TypeOfRepartitionCurve.PointsCurve, curve.CurveMode)
+            Assert.Equal({0.0, 0, 50, 80, 100, 100}, curve.CurveAsPoints.Cast(Of Double)().ToArray())
+        Next
         Finally
             CloseWindow(w)
         End Try

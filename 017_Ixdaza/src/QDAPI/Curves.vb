@@ -10,8 +10,9 @@ Namespace QDAPI
 
         ''' <summary>
         ''' The distribution curves of the system: the first sheet of SystemCurves.xlsx in the folder
-        ''' of the program (without that file, a workbook holding the linear curve only). From row 4
-        ''' one curve per row: A mnemonic, B name, C "CURVE"/"LINE", D owner, E type
+        ''' of the program (without that file, a workbook holding the linear curve only). A1 the title,
+        ''' row 3 the headings (the rows are used from the top: the editor takes the count of the used
+        ''' rows for the first free one); from row 4 one curve per row: A mnemonic, B name, C "CURVE"/"LINE", D owner, E type
         ''' (TypeOfRepartitionCurve name), from column AK (36) the x/y pairs of its points, -1 after the last.
         ''' </summary>
         Public Shared Property WorkbookForSystemCurves As IWorkbook
@@ -43,6 +44,7 @@ Namespace QDAPI
             End Try
             Dim wb = Factory.GetWorkbook()
             Dim ws = wb.Worksheets(0)
+            ws.Cells(0, 0).Value = "Distribution curves"
             ws.Cells(2, 0).Value = "Mnemonic"
             ws.Cells(2, 1).Value = "Name"
             ws.Cells(2, 2).Value = "Line"
