@@ -5,7 +5,7 @@ Imports LorsaTro.ManagementBridge
 Public Class ManagementTests
 
     ''' <summary>A new management database holding one estimate (project) "E-001" with the extended field Budget = 1234.5.</summary>
-    Private Shared Function NewManagementDatabase(folder As String, ByRef projectGuid As String) As String
+    Friend Shared Function NewManagementDatabase(folder As String, ByRef projectGuid As String) As String
         Dim file = Path.Combine(folder, "management.db")
         Dim db As New DB_API(file)
         db.CreateDatabase(file)

@@ -35,16 +35,8 @@ Namespace QDAPI
         ''' <summary>Debugging output of the calculation is wanted (with DebugNr).</summary>
         Public Property Debugging As Boolean
 
-        ''' <summary>True when the computer is not in a Windows domain (a local account).</summary>
-        Public ReadOnly Property NotInDomain As Boolean
-            Get
-                Try
-                    Return String.Equals(Environment.UserDomainName, Environment.MachineName, StringComparison.OrdinalIgnoreCase)
-                Catch
-                    Return True
-                End Try
-            End Get
-        End Property
+        ''' <summary>Set when the user works outside the domain: estimates linked to a project are then not synchronised with it.</summary>
+        Public Property NotInDomain As Boolean
 
         ''' <summary>A number written for SQL (invariant culture, full precision).</summary>
         Public Shared Function Float2SQLString(ByVal Value As Double) As String
