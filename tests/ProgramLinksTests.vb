@@ -4,7 +4,7 @@ Imports Quick_Devis.NET
 
 ''' <summary>
 ''' What the program hands on to others, run from behind the licence check on the program of
-''' EstimateWindowTests.TheProgram(): the management database an estimate is linked to.
+''' EstimateWindowTests.TheProgram(): the management database an estimate is linked to, a web-services database.
 ''' </summary>
 Public Class ProgramLinksTests
 
@@ -31,6 +31,29 @@ Public Class ProgramLinksTests
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWebServicesDatabaseConnectsThroughTheProviderBesideTheProgram()
+        ' OK tests the connection through the provider (003) the program's config registers, found beside the program (037 brings it)
+        Using server As New LorsaTroServerApi.ApiServer(Path.Combine(EstimateWindowTests.TheProgram().Folder, "api"))
+            server.Start()
+            Dim dialog As New MelneRia.AddConnectWebServices(Common.RemoteDatabaseServiceProviderName, Nothing, EstimateWindowTests.TheProgram().Api) With {.ServerName = server.Address, .DatabaseName = "Articles"}
+            Dim clicked = False, shown As New List(Of String)
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                      If f IsNot dialog OrElse clicked Then Return False
+                                                                      clicked = True
+                                                                      CType(f.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                                                      Return True
+                                                                  End Function)
+            Try
+                Assert.Equal(DialogResult.OK, dialog.ShowDialog())
+            Finally
+                t.Stop()
+            End Try
+            ' no message on the way (a failed test shows one, and the dialog stays open)
+            Assert.Equal({"MelneRia.AddConnectWebServices: " & dialog.Text}, shown)
+        End Using
     End Sub
 
 End Class

@@ -35,6 +35,12 @@ namespace LorsaTroServerApi
             using (var connection = Open(databaseName))
             using (var command = connection.CreateCommand())
             {
+                // the program's connection test (039 AddConnectWebServices) sends "TEST": the database is reached, nothing runs
+                if (string.Equals(query, "TEST", StringComparison.OrdinalIgnoreCase))
+                {
+                    return "0";
+                }
+
                 command.CommandText = query;
                 if (parameters != null)
                 {
