@@ -9,10 +9,11 @@ export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
 export no_proxy="127.0.0.1,localhost${no_proxy:+,$no_proxy}" NO_PROXY="127.0.0.1,localhost${NO_PROXY:+,$NO_PROXY}"
 
 need() { command -v "$1" >/dev/null 2>&1; }
-if ! need mono || ! need xvfb-run; then
+# xdg-open: mono hands web addresses and files the program opens (Process.Start) to the desktop through it
+if ! need mono || ! need xvfb-run || ! need xdg-open; then
   SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
   $SUDO apt-get update
-  DEBIAN_FRONTEND=noninteractive $SUDO apt-get install -y mono-complete xvfb
+  DEBIAN_FRONTEND=noninteractive $SUDO apt-get install -y mono-complete xvfb xdg-utils
 fi
 [ -e /usr/lib/x86_64-linux-gnu/libsqlite3.so.0 ] || [ -e /usr/lib/aarch64-linux-gnu/libsqlite3.so.0 ] || ls /usr/lib/*/libsqlite3.so.0 >/dev/null 2>&1 || {
   SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
