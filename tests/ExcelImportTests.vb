@@ -6,13 +6,13 @@ Imports Quick_Devis.NET
 ''' Excel workbooks imported into an estimate window (037 frmEstimate) by its ribbon commands, as the program joins
 ''' them (EstimateWindowTests.TheProgram): the planner takes the rows of a workbook as its tasks; the WBS tab takes a
 ''' workbook as the customer BoQ; the overhead sheets take back their exported workbook; the nomenclatures take values
-''' through the update-from-Excel dialog; the BoQ and the minutes hand the workbook to the converter program, which this
-''' machine has not. The program runs silent behind the licence check: its messages go to the silent stack.
+''' through the update-from-Excel dialog (the BoQ and the minutes hand the workbook to the converter program:
+''' ProgramLinksTests). The program runs silent behind the licence check: its messages go to the silent stack.
 ''' </summary>
 Public Class ExcelImportTests
 
     ''' <summary>A workbook of the given rows (row 0 names the columns, row 1 gives their titles, then the data).</summary>
-    Private Shared Function WriteWorkbook(rows As String()()) As String
+    Friend Shared Function WriteWorkbook(rows As String()()) As String
         Dim file = Path.Combine(EstimateWindowTests.TheProgram().Folder, "import_" & Guid.NewGuid().ToString("N") & ".xlsx")
         Dim book = SpreadsheetGear.Factory.GetWorkbook()
         Dim sheet = book.Worksheets(0)
@@ -27,7 +27,7 @@ Public Class ExcelImportTests
     End Function
 
     ''' <summary>Runs the command; the file dialog is given the file, the other dialogs go to answer (else closed).</summary>
-    Private Shared Function Import(command As Elegant.Ui.Command, file As String, Optional answer As Func(Of Form, Boolean) = Nothing) As List(Of String)
+    Friend Shared Function Import(command As Elegant.Ui.Command, file As String, Optional answer As Func(Of Form, Boolean) = Nothing) As List(Of String)
         Dim shown As New List(Of String)
         Common.EmptySilentMessageStack()
         Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f) EstimateWindowTests.TypeFileName(f, file) OrElse (answer IsNot Nothing AndAlso answer(f)))
@@ -114,21 +114,6 @@ Public Class ExcelImportTests
             Assert.Equal(66.0, summary.Cells("C19").Value)
             File.Delete(exported)
             File.Delete(changed)
-        Finally
-            EstimateWindowTests.CloseWindow(w)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ImportingIntoTheMinutesWithoutTheConverterTellsTheUser()
-        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
-        Try
-            EstimateModulesTests.AddWallsWithCables(w)
-            w.SelectMainView("M")
-            w.Form_Activate(Nothing, Nothing)
-            Dim file = WriteWorkbook({New String() {"Description", "Quantity"}, New String() {"Socket", "2"}})
-            Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, file)
-            Assert.Contains(Messages(), Function(m) m.Contains("The converter is not installed"))
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

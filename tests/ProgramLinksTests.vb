@@ -4,7 +4,7 @@ Imports Quick_Devis.NET
 
 ''' <summary>
 ''' What the program hands on to others, run from behind the licence check on the program of
-''' EstimateWindowTests.TheProgram(): the management database an estimate is linked to, a web-services database.
+''' EstimateWindowTests.TheProgram(): the management database an estimate is linked to, a web-services database, the converter program.
 ''' </summary>
 Public Class ProgramLinksTests
 
@@ -54,6 +54,50 @@ Public Class ProgramLinksTests
             ' no message on the way (a failed test shows one, and the dialog stays open)
             Assert.Equal({"MelneRia.AddConnectWebServices: " & dialog.Text}, shown)
         End Using
+    End Sub
+
+    ''' <summary>The arguments of the processes running the given program (from /proc: mono runs an .exe as "mono file.exe args").</summary>
+    Private Shared Function RunningProgramArguments(exe As String) As Dictionary(Of Integer, String())
+        Dim result As New Dictionary(Of Integer, String())
+        For Each folder In Directory.GetDirectories("/proc")
+            Dim id As Integer
+            If Not Integer.TryParse(Path.GetFileName(folder), id) Then Continue For
+            Try
+                Dim words = File.ReadAllText(Path.Combine(folder, "cmdline")).Split(ChrW(0))
+                Dim i = Array.FindIndex(words, Function(word) Path.GetFileName(word) = exe)
+                If i >= 0 Then result(id) = words.Skip(i + 1).Take(words.Length - i - 2).ToArray()
+            Catch ex As IOException
+            End Try
+        Next
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub ImportingIntoTheMinutesHandsTheWorkbookToTheConverter()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            w.SelectMainView("M")
+            w.Form_Activate(Nothing, Nothing)
+            Dim workbook = ExcelImportTests.WriteWorkbook({New String() {"Description", "Quantity"}, New String() {"Socket", "2"}})
+            Dim before = RunningProgramArguments("LorsaTroConverter.exe")
+            ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, workbook)
+            Dim started = RunningProgramArguments("LorsaTroConverter.exe").Where(Function(c) Not before.ContainsKey(c.Key)).ToList()
+            Dim converter = Process.GetProcessById(Assert.Single(started).Key)
+            Try
+                Dim arguments = started(0).Value
+                Assert.Equal({"ImportToMinutes", w.MatchingEstimate.FullPathOnDisk, workbook}, arguments.Take(3))
+                ' the snapshot of the estimate it is handed: the BoQ's root and its task
+                Dim dto = CType(New Xml.Serialization.XmlSerializer(GetType(EstimateDTO)).Deserialize(New StringReader(File.ReadAllText(arguments(3)))), EstimateDTO)
+                Assert.Equal({"", "Walls"}, dto.Tasks.Select(Function(task) task.Description))
+                ' it shows what it was handed until the user closes it
+                Assert.False(converter.WaitForExit(2000))
+            Finally
+                If Not converter.HasExited Then converter.Kill()
+            End Try
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
     End Sub
 
 End Class
