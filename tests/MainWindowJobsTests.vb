@@ -290,6 +290,13 @@ Public Class MainWindowJobsTests
             If what.SelectedItem Is Nothing Then what.SelectedIndex = 0
             Dim preview = Member(Member(p.MainWindow, "PrintPreviewControl"), "PrintPreviewControl")
             Assert.True(WaitFor(Function() CInt(Member(preview, "PageCount")) > 0), "no page previewed")
+            ' the pane draws it: a white page over much of the preview (a preview left at its first size shows nothing)
+            Dim pane = CType(preview, Control)
+            Dim shot As New Drawing.Bitmap(Math.Max(1, pane.Width), Math.Max(1, pane.Height))
+            pane.DrawToBitmap(shot, New Drawing.Rectangle(Drawing.Point.Empty, shot.Size))
+            Dim white = Aggregate x In Enumerable.Range(0, shot.Width \ 8), y In Enumerable.Range(0, shot.Height \ 8)
+                        Where shot.GetPixel(x * 8, y * 8).ToArgb() = Drawing.Color.White.ToArgb() Into Count()
+            Assert.True(white * 64 > shot.Width * shot.Height \ 4, "the preview pane shows no page")
         Finally
             HideMainWindow(p.MainWindow)
             CloseWindow(window)

@@ -92,6 +92,11 @@ Partial Public Class MainForm
         End If
     End Sub
 
+    Private Sub PanelPrintPage_Resize(sender As Object, e As EventArgs) Handles PanelPrintPage.Resize
+        ' The print page gets its size when it is shown, after the window was sized: the preview follows it.
+        If PrintPreviewControlWasAdded Then ResizePreviewWindow()
+    End Sub
+
     Private Sub resizePinLists()
         Dim ResListdoc As Integer
         Dim ResListPl As Integer
