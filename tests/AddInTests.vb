@@ -8,7 +8,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 ''' </summary>
 Public Class AddInTests
 
-    Private Shared Function RibbonControl(ribbon As RibbonBase, name As String) As RibbonControl
+    Friend Shared Function RibbonControl(ribbon As RibbonBase, name As String) As RibbonControl
         Return ribbon.Tabs.SelectMany(Function(t) t.Groups).SelectMany(Function(g) g.Items).First(Function(c) c.Name = name)
     End Function
 

@@ -1,10 +1,13 @@
 Imports System.IO
 Imports QDAPI
 Imports Quick_Devis.NET
+Imports Microsoft.Office.Tools.Ribbon
+Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>
 ''' What the program hands on to others, run from behind the licence check on the program of
-''' EstimateWindowTests.TheProgram(): the management database an estimate is linked to, a web-services database, the converter program.
+''' EstimateWindowTests.TheProgram(): the management database an estimate is linked to, a web-services database, the converter program; the
+''' Excel add-in's commands on the Excel stand-in (as AddInTests loads it).
 ''' </summary>
 Public Class ProgramLinksTests
 
@@ -97,6 +100,40 @@ Public Class ProgramLinksTests
             End Try
         Finally
             EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IncreaseDepthRaisesTheLevelOfTheSelectedRow()
+        Dim excel As New Excel.Application()
+        Dim book = excel.Workbooks.Add()
+        Dim addIn As New ZenreNex.ThisAddIn(excel)
+        Dim ribbon = addIn.GetRibbons().Single()
+        addIn.OnStartup()
+        ribbon.OnLoad()
+        Try
+            CType(AddInTests.RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+            Dim sheet As Excel.Worksheet = book.Worksheets(1)
+            sheet.Range("C5").Value = 1
+            ' "Define target > manually": the selected rows become a target zone (level in the third column), confirmed
+            sheet.Range("B3:E12").Select()
+            Dim menu = CType(AddInTests.RibbonControl(ribbon, "mnuTARGETDEFINE"), RibbonMenu)
+            menu.PerformItemsLoading()
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                                  f.DialogResult = DialogResult.OK
+                                                                                  Return True
+                                                                              End Function)
+            Try
+                CType(menu.Items(2), RibbonButton).PerformClick()
+            Finally
+                t.Stop()
+            End Try
+            sheet.Range("C5").Select()
+            CType(AddInTests.RibbonControl(ribbon, "btnDEPTHINCREASE"), RibbonButton).PerformClick()
+            Assert.Equal(2.0, CDbl(sheet.Range("C5").Value))
+        Finally
+            addIn.OnShutdown()
+            addIn.Dispose()
         End Try
     End Sub
 
