@@ -12,32 +12,39 @@ Public Class AddInTests
         Return ribbon.Tabs.SelectMany(Function(t) t.Groups).SelectMany(Function(g) g.Items).First(Function(c) c.Name = name)
     End Function
 
+    Private Shared _excel As Excel.Application, _ribbon As RibbonBase
+
+    ''' <summary>The ribbon of the add-in loaded into Excel: once, as Excel loads it (its Globals take one add-in).</summary>
+    Friend Shared Function LoadedRibbon(ByRef excel As Excel.Application) As RibbonBase
+        If _ribbon Is Nothing Then
+            _excel = New Excel.Application()
+            Dim addIn As New ZenreNex.ThisAddIn(_excel)
+            _ribbon = addIn.GetRibbons().Single()
+            addIn.OnStartup()
+            _ribbon.OnLoad()
+        End If
+        excel = _excel
+        Return _ribbon
+    End Function
+
     <Fact>
     Public Sub TheRibbonMakesTheSelectedSheetThePricingTarget()
-        Dim excel As New Excel.Application()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
         Dim book = excel.Workbooks.Add()
-        Dim addIn As New ZenreNex.ThisAddIn(excel)
-        Dim ribbon = addIn.GetRibbons().Single()
-        addIn.OnStartup()
-        ribbon.OnLoad()
-        Try
-            CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
-            CType(RibbonControl(ribbon, "btnTASKPANE"), RibbonButton).PerformClick()
-            Assert.Contains(Application.OpenForms.Cast(Of Form)(), Function(f) f.Visible AndAlso f.Text = "Pricing tool")
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        CType(RibbonControl(ribbon, "btnTASKPANE"), RibbonButton).PerformClick()
+        Assert.Contains(Application.OpenForms.Cast(Of Form)(), Function(f) f.Visible AndAlso f.Text = "Pricing tool")
 
-            Dim sheet As Excel.Worksheet = book.Worksheets(1)
-            sheet.Range("B3:E12").Select()
-            ' "Define target": its first item makes the sheet of the selection the customer mapping (target) sheet
-            Dim menu = CType(RibbonControl(ribbon, "mnuTARGETDEFINE"), RibbonMenu)
-            menu.PerformItemsLoading()
-            CType(menu.Items(0), RibbonButton).PerformClick()
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Range("B3:E12").Select()
+        ' "Define target": its first item makes the sheet of the selection the customer mapping (target) sheet
+        Dim menu = CType(RibbonControl(ribbon, "mnuTARGETDEFINE"), RibbonMenu)
+        menu.PerformItemsLoading()
+        CType(menu.Items(0), RibbonButton).PerformClick()
 
-            Assert.Equal(ZenreNex.Global.gvCUSTOMER_MAPPING, sheet.Name)
-            Assert.Equal(sheet.Name & "!$A$1", ZenreNex.Global.ParameterGetAsString(ZenreNex.Global.QDVXLS_ParamCustomerStartingPosition))
-        Finally
-            addIn.OnShutdown()
-            addIn.Dispose()
-        End Try
+        Assert.Equal(ZenreNex.Global.gvCUSTOMER_MAPPING, sheet.Name)
+        Assert.Equal(sheet.Name & "!$A$1", ZenreNex.Global.ParameterGetAsString(ZenreNex.Global.QDVXLS_ParamCustomerStartingPosition))
     End Sub
 
 End Class

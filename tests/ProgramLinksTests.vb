@@ -105,36 +105,28 @@ Public Class ProgramLinksTests
 
     <Fact>
     Public Sub IncreaseDepthRaisesTheLevelOfTheSelectedRow()
-        Dim excel As New Excel.Application()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = AddInTests.LoadedRibbon(excel)
         Dim book = excel.Workbooks.Add()
-        Dim addIn As New ZenreNex.ThisAddIn(excel)
-        Dim ribbon = addIn.GetRibbons().Single()
-        addIn.OnStartup()
-        ribbon.OnLoad()
+        CType(AddInTests.RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Range("C5").Value = 1
+        ' "Define target > manually": the selected rows become a target zone (level in the third column), confirmed
+        sheet.Range("B3:E12").Select()
+        Dim menu = CType(AddInTests.RibbonControl(ribbon, "mnuTARGETDEFINE"), RibbonMenu)
+        menu.PerformItemsLoading()
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                              f.DialogResult = DialogResult.OK
+                                                                              Return True
+                                                                          End Function)
         Try
-            CType(AddInTests.RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
-            Dim sheet As Excel.Worksheet = book.Worksheets(1)
-            sheet.Range("C5").Value = 1
-            ' "Define target > manually": the selected rows become a target zone (level in the third column), confirmed
-            sheet.Range("B3:E12").Select()
-            Dim menu = CType(AddInTests.RibbonControl(ribbon, "mnuTARGETDEFINE"), RibbonMenu)
-            menu.PerformItemsLoading()
-            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
-                                                                                  f.DialogResult = DialogResult.OK
-                                                                                  Return True
-                                                                              End Function)
-            Try
-                CType(menu.Items(2), RibbonButton).PerformClick()
-            Finally
-                t.Stop()
-            End Try
-            sheet.Range("C5").Select()
-            CType(AddInTests.RibbonControl(ribbon, "btnDEPTHINCREASE"), RibbonButton).PerformClick()
-            Assert.Equal(2.0, CDbl(sheet.Range("C5").Value))
+            CType(menu.Items(2), RibbonButton).PerformClick()
         Finally
-            addIn.OnShutdown()
-            addIn.Dispose()
+            t.Stop()
         End Try
+        sheet.Range("C5").Select()
+        CType(AddInTests.RibbonControl(ribbon, "btnDEPTHINCREASE"), RibbonButton).PerformClick()
+        Assert.Equal(2.0, CDbl(sheet.Range("C5").Value))
     End Sub
 
 End Class
