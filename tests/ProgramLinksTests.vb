@@ -85,7 +85,11 @@ Public Class ProgramLinksTests
             Dim workbook = ExcelImportTests.WriteWorkbook({New String() {"Description", "Quantity"}, New String() {"Socket", "2"}})
             Dim before = RunningProgramArguments("LorsaTroConverter.exe")
             ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, workbook)
-            Dim started = RunningProgramArguments("LorsaTroConverter.exe").Where(Function(c) Not before.ContainsKey(c.Key)).ToList()
+            ' started: its process runs the converter once mono has exec'd it
+            Dim started As List(Of KeyValuePair(Of Integer, String())) = Nothing, waited = Stopwatch.StartNew()
+            Do
+                started = RunningProgramArguments("LorsaTroConverter.exe").Where(Function(c) Not before.ContainsKey(c.Key)).ToList()
+            Loop While started.Count = 0 AndAlso waited.Elapsed.TotalSeconds < 10
             Dim converter = Process.GetProcessById(Assert.Single(started).Key)
             Try
                 Dim arguments = started(0).Value
