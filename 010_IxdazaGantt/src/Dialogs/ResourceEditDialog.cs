@@ -177,7 +177,7 @@ namespace Ixdaza.Gantt.Dialogs
     }
 
     /// <summary>
-    /// Edits a group: its name and description; shows its span and number of children.
+    /// Edits a group (given none, makes a new one): its name and description; shows its span and number of children.
     /// </summary>
     public class GroupEditDialog : EditFormBase
     {
@@ -221,6 +221,8 @@ namespace Ixdaza.Gantt.Dialogs
 
         protected override void GetValues()
         {
+            // A new group joins the chart when the values are saved.
+            if (m_Item == null && m_GanttControl != null) m_Item = new GroupItem(m_GanttControl.Granularity);
             base.GetValues();
             GroupItem g = m_Item as GroupItem;
             if (g == null) return;
@@ -231,6 +233,8 @@ namespace Ixdaza.Gantt.Dialogs
 
         protected override bool SaveValues(bool FinalSave)
         {
+            GroupItem g = m_Item as GroupItem;
+            if (g != null && m_GanttControl != null && !m_GanttControl.Groups.Contains(g)) m_GanttControl.AddGroup(g);
             base.SaveValues(FinalSave);
             if (m_Item != null) m_Item.Description = txtDescription.Text;
             return true;
