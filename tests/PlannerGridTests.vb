@@ -31,6 +31,43 @@ Public Class PlannerGridTests
         Return shown
     End Function
 
+    ''' <summary>Types into a cell of the planner grid as a user does: a double click on the cell, the text, Enter.</summary>
+    Private Shared Sub TypeIntoGrid(grid As GanttDataGrid, row As Integer, column As String, text As String)
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim cell = CType(GetType(GanttDataGrid).GetMethod("CellBounds", flags).Invoke(grid, {row, grid.TaskColumns(column)}), Drawing.Rectangle)
+        GetType(GanttDataGrid).GetMethod("OnMouseDoubleClick", flags).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 2, cell.X + 2, cell.Y + 2, 0)})
+        Dim editor = Assert.IsAssignableFrom(Of TextBox)(grid.EditControl)
+        editor.Text = text
+        GetType(Control).GetMethod("OnKeyDown", flags).Invoke(editor, {New KeyEventArgs(Keys.Enter)})
+        Assert.False(grid.IsEditing)
+    End Sub
+
+    <Fact>
+    Public Sub ADurationAndAStartDateTypedIntoThePlannerGridAreKept()
+        Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
+        Try
+            Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, Function(f)
+                                                                      If f.AcceptButton Is Nothing Then Return False
+                                                                      CType(f.AcceptButton, Button).PerformClick()
+                                                                      Return True
+                                                                  End Function)
+            Dim task = Assert.Single(w.MatchingEstimate.Gantt1.Tasks.Cast(Of TaskItem))
+            ' the next Monday, typed before the duration (a task moved from the left keeps its end)
+            Dim start = task.StartDate.Date.AddDays(8 - CInt(task.StartDate.DayOfWeek))
+            Dim grid = CType(EstimateModulesTests.Friendly(w, "GanttDataGrid1"), GanttDataGrid)
+            Dim shown As New List(Of String)
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+            TypeIntoGrid(grid, task.RowIndex, "StartDate", start.ToString("d"))
+            TypeIntoGrid(grid, task.RowIndex, "Duration", "8")
+            t.Stop()
+            Assert.Empty(shown)
+            Assert.Equal(start, task.StartDate.Date)
+            Assert.Equal(8.0, task.DurationDays)
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AGroupInsertedFromTheRibbonJoinsThePlanner()
         Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)

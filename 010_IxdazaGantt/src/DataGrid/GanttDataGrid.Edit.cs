@@ -317,14 +317,15 @@ namespace Ixdaza.Gantt
 
         /// <summary>
         /// Writes a text typed into a cell to the item; false when the text is not valid for the
-        /// column. A user property column (or any unknown key) stores the text (or the chosen
-        /// list value) as the property.
+        /// column. A user property column (any key of no item field) stores the text (or the
+        /// chosen list value) as the property; a field's column writes the field, even where the
+        /// item mirrors it in a property of that name.
         /// </summary>
         public bool SetItemValue(GanttItem item, GanttDataColumn column, string text, object listValue)
         {
             string key = column.Key;
             text = text ?? "";
-            if (item.HasProperty(key) || !IsKnownField(key))
+            if (!IsKnownField(key))
             {
                 item.SetProperty(key, listValue ?? text);
                 return true;

@@ -123,8 +123,8 @@ Namespace QDAPI
 
 #Region "Gantt"
 
-        ' The data of a Gantt task are mirrored in its properties (shown and edited as columns of the
-        ' Gantt grid, kept with the Gantt): StartDate, EndDate, Duration (days), PercentDone.
+        ' The data of a Gantt task are mirrored in its properties (shown as columns of the Gantt grid,
+        ' kept with the Gantt): StartDate, EndDate, Duration (days), PercentDone. The grid edits the task.
 
         ''' <summary>Writes the dates, the duration and the progress of a task into its properties.</summary>
         Public Shared Sub GanttToProperties(ByVal Task As Ixdaza.Gantt.TaskItem)
@@ -137,7 +137,8 @@ Namespace QDAPI
 
         ''' <summary>
         ''' After an edit in the Gantt grid: the properties of the edited row go to the task (in the
-        ''' classic view the row edited may be another item than the task), and the estimate must be saved.
+        ''' classic view the row edited may be another item than the task), its mirror follows its
+        ''' edited data, and the estimate must be saved.
         ''' </summary>
         Public Shared Sub GanttFromProperties(ByVal EditedItem As Ixdaza.Gantt.GanttItem, ByVal Task As Ixdaza.Gantt.TaskItem, ByVal Estimate As Estimate)
             If Task Is Nothing Then Return
@@ -146,8 +147,6 @@ Namespace QDAPI
                     Task.SetProperty(kvp.Key, kvp.Value)
                 Next
             End If
-            Dim value As Object = Task.GetProperty("PercentDone")
-            If value IsNot Nothing AndAlso IsNumeric(value) AndAlso CDbl(value) <> Task.PercentDone Then Task.PercentDone = Math.Max(0, Math.Min(100, CDbl(value)))
             GanttToProperties(Task)
             If Estimate IsNot Nothing Then Estimate.MustBeSaved = True
         End Sub
