@@ -31,6 +31,24 @@ Public Class PlannerGridTests
         Return shown
     End Function
 
+    ''' <summary>
+    ''' The planner by WBS plans the WBS items by their links to its tasks (BoQKeyInGantt): the WBS, its reports and the
+    ''' planner follow GanttInWBS. A task is made from an item by the WBS menu item "Gantt task" (frmGantt), which the
+    ''' window hides below the Small edition: refused here, with no licence.
+    ''' </summary>
+    <Fact>
+    Public Sub ThePlannerByWbsLinksTheWbsItemsThroughAMenuOfALicensedEdition()
+        Dim w = PlannerWindow(Estimate.EGantt.ByWBS)
+        Try
+            Assert.True(w.MatchingEstimate.GanttInWBS)
+            Assert.False(CType(EstimateModulesTests.Friendly(w, "GanttTaskToolStripMenuItem"), ToolStripItem).Available)
+            GetType(frmEstimate).GetMethod("RemoveGanttFeature", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w, Nothing)
+            Assert.False(w.MatchingEstimate.GanttInWBS)
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
     ''' <summary>Types into a cell of the planner grid as a user does: a double click on the cell, the text, Enter.</summary>
     Private Shared Sub TypeIntoGrid(grid As GanttDataGrid, row As Integer, column As String, text As String)
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic

@@ -28,10 +28,10 @@ Namespace QDAPI
             End Set
         End Property
 
-        ''' <summary>True when the items of the WBS are assigned to tasks of the planner (BoQKeyInGantt).</summary>
+        ''' <summary>True when the items of the WBS are assigned to tasks of the planner (BoQKeyInGantt): the planner by WBS.</summary>
         Public Property GanttInWBS As Boolean
             Get
-                Return GetInformationValue("GanttInWBS") <> 0
+                Return GanttFeature = EGantt.ByWBS OrElse GanttFeature = EGantt.ByWBSAndMinutes OrElse GetInformationValue("GanttInWBS") <> 0
             End Get
             Set(value As Boolean)
                 SetInformation("GanttInWBS", If(value, 1, 0), "")
