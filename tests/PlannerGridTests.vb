@@ -1,0 +1,110 @@
+Imports System.Reflection
+Imports Ixdaza.Gantt
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' The planner of the estimate window (037 clPlanner over the Gantt component 010) as the user works it: the planner
+''' switched on as the options dialog does (the window's CreateGanttFeature), its ribbon commands, its grid typed into.
+''' </summary>
+Public Class PlannerGridTests
+
+    ''' <summary>A new estimate with the task "Walls", its planner switched on in the mode given and shown in front.</summary>
+    Private Shared Function PlannerWindow(mode As Estimate.EGantt) As frmEstimate
+        Dim w = EstimateModulesTests.OpenNewEstimate("planner_" & Guid.NewGuid().ToString("N"))
+        EstimateModulesTests.AddWallsWithCables(w)
+        GetType(frmEstimate).GetMethod("CreateGanttFeature", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w, {mode})
+        w.SelectMainView("P")
+        w.Form_Activate(Nothing, Nothing)
+        Return w
+    End Function
+
+    ''' <summary>Runs a ribbon command, its dialogs answered by answer.</summary>
+    Private Shared Function Click(command As Elegant.Ui.Command, answer As Func(Of Form, Boolean)) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, answer)
+        Try
+            command.Execute()
+        Finally
+            t.Stop()
+        End Try
+        Return shown
+    End Function
+
+    ''' <summary>
+    ''' The planner by WBS plans the WBS items by their links to its tasks (BoQKeyInGantt): the WBS, its reports and the
+    ''' planner follow GanttInWBS. A task is made from an item by the WBS menu item "Gantt task" (frmGantt), which the
+    ''' window hides below the Small edition: refused here, with no licence.
+    ''' </summary>
+    <Fact>
+    Public Sub ThePlannerByWbsLinksTheWbsItemsThroughAMenuOfALicensedEdition()
+        Dim w = PlannerWindow(Estimate.EGantt.ByWBS)
+        Try
+            Assert.True(w.MatchingEstimate.GanttInWBS)
+            Assert.False(CType(EstimateModulesTests.Friendly(w, "GanttTaskToolStripMenuItem"), ToolStripItem).Available)
+            GetType(frmEstimate).GetMethod("RemoveGanttFeature", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w, Nothing)
+            Assert.False(w.MatchingEstimate.GanttInWBS)
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>Types into a cell of the planner grid as a user does: a double click on the cell, the text, Enter.</summary>
+    Private Shared Sub TypeIntoGrid(grid As GanttDataGrid, row As Integer, column As String, text As String)
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim cell = CType(GetType(GanttDataGrid).GetMethod("CellBounds", flags).Invoke(grid, {row, grid.TaskColumns(column)}), Drawing.Rectangle)
+        GetType(GanttDataGrid).GetMethod("OnMouseDoubleClick", flags).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 2, cell.X + 2, cell.Y + 2, 0)})
+        Dim editor = Assert.IsAssignableFrom(Of TextBox)(grid.EditControl)
+        editor.Text = text
+        GetType(Control).GetMethod("OnKeyDown", flags).Invoke(editor, {New KeyEventArgs(Keys.Enter)})
+        Assert.False(grid.IsEditing)
+    End Sub
+
+    <Fact>
+    Public Sub ADurationAndAStartDateTypedIntoThePlannerGridAreKept()
+        Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
+        Try
+            Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, Function(f)
+                                                                      If f.AcceptButton Is Nothing Then Return False
+                                                                      CType(f.AcceptButton, Button).PerformClick()
+                                                                      Return True
+                                                                  End Function)
+            Dim task = Assert.Single(w.MatchingEstimate.Gantt1.Tasks.Cast(Of TaskItem))
+            ' the next Monday, typed before the duration (a task moved from the left keeps its end)
+            Dim start = task.StartDate.Date.AddDays(8 - CInt(task.StartDate.DayOfWeek))
+            Dim grid = CType(EstimateModulesTests.Friendly(w, "GanttDataGrid1"), GanttDataGrid)
+            Dim shown As New List(Of String)
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+            TypeIntoGrid(grid, task.RowIndex, "StartDate", start.ToString("d"))
+            TypeIntoGrid(grid, task.RowIndex, "Duration", "8")
+            t.Stop()
+            Assert.Empty(shown)
+            Assert.Equal(start, task.StartDate.Date)
+            Assert.Equal(8.0, task.DurationDays)
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AGroupInsertedFromTheRibbonJoinsThePlanner()
+        Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
+        Try
+            Dim before = EstimateModulesTests.ErrorLength()
+            Dim shown = Click(Elegant.Ui.ApplicationCommands.InsertGroupInGantt, Function(f)
+                                                                                    Dim dialog = TryCast(f, Dialogs.GroupEditDialog)
+                                                                                    If dialog Is Nothing Then Return False
+                                                                                    dialog.txtTitle.Text = "Phase 1"
+                                                                                    dialog.cmdOK.PerformClick()
+                                                                                    Return True
+                                                                                End Function)
+            Assert.Single(shown)
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(before))
+            Dim group = Assert.Single(w.MatchingEstimate.Gantt1.Groups.Cast(Of GroupItem))
+            Assert.Equal("Phase 1", group.Text)
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
