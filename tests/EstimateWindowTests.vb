@@ -92,7 +92,7 @@ Public Class EstimateWindowTests
     End Sub
 
     ''' <summary>A new estimate in its window, brought to the front by the user: the window takes the ribbon's commands.</summary>
-    Private Shared Function NewEstimateInFront(Optional shown As List(Of String) = Nothing) As frmEstimate
+    Friend Shared Function NewEstimateInFront(Optional shown As List(Of String) = Nothing) As frmEstimate
         Dim w = OpenNewEstimateWindow(shown)
         ' a shown main window activates its new child itself (Activated); an unshown one does not
         If TheProgram().MainWindow.Visible Then Application.DoEvents() Else w.Form_Activate(Nothing, Nothing)
@@ -100,7 +100,7 @@ Public Class EstimateWindowTests
     End Function
 
     ''' <summary>Runs a ribbon command as a click does, the dialogs it shows answered by answer (else closed).</summary>
-    Private Shared Sub Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing, Optional shown As List(Of String) = Nothing)
+    Friend Shared Sub Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing, Optional shown As List(Of String) = Nothing)
         Dim t = AnswerDialogsSoon(If(shown, New List(Of String)), answer)
         Try
             command.Execute()

@@ -11,18 +11,9 @@ Namespace QDAPI
 
         Public Enum Context
             RowsExpanded
-            KbSn
-            ItTk
             ecClass
             Nomenclatures
-            KbS4
-            BoRw
-            ITtb
-            SbTl
-            SbFw
             FreeArea
-            CTVw
-            SbVw
             UserColumn
             ColumnsExpandedField
             ColumnsField
@@ -64,8 +55,6 @@ Namespace QDAPI
             DataTable
             ArticleEdition
             CommentsXX
-            SnFw
-            QtFw
             ColumnsCondensed
             PriceColumns
             WBSMinutes
@@ -433,6 +422,17 @@ Namespace QDAPI
             ExtensionsInBoq = ColumnInExpanded
             Extension_B = ColumnInUser
             Extension_A = ColumnInFreeArea
+            KbSn = OpenTasksEditable
+            ItTk = TotalAsATaskUnEditable
+            KbS4 = OwnedOpenTasksEditable
+            BoRw = ForcTasksNSubTasksEditable
+            ITtb = ForcTasksEditable
+            SbTl = SubTasksEditable
+            SbFw = TasksEditable
+            CTVw = OptTasksEditable
+            SbVw = OwnedOpenTasksEditableOrNew
+            SnFw = TotalAsATaskNoTasksEditable
+            QtFw = TotalAsATaskTasksEditable
         End Enum
 
         Public Enum QDVView

@@ -475,7 +475,7 @@ Partial Public Class clBoq
                 For i As Integer = 0 To MaxCol
 
                     Select Case GetContextOfCol(i, False)
-                        Case 31
+                        Case Context.ColumnInCondensed
                             If CondensedRefs.ContainsKey(i) Then
 
                                 Select Case CondensedRefs(i)

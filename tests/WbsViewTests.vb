@@ -1,0 +1,41 @@
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' The estimate window's WBS view (037 clBoq, tab "A": the condensed and expanded sheets) as a user works in it: tasks
+''' made with the ribbon's commands, values typed into their rows, a task copied and pasted, the estimate saved; and the
+''' WBS an outside program reads through 026.
+''' </summary>
+Public Class WbsViewTests
+
+    ''' <summary>A new estimate in front with one task made by the ribbon's Insert sub-task; its hex index.</summary>
+    Private Shared Function NewEstimateWithATask(ByRef w As frmEstimate) As String
+        w = EstimateWindowTests.NewEstimateInFront()
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        Return Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+    End Function
+
+    <Fact>
+    Public Sub ADescriptionQuantityAndUnitAreTypedIntoATaskRow()
+        Dim w As frmEstimate = Nothing
+        Dim task = NewEstimateWithATask(w)
+        Try
+            w.SelectMainView("A")
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            ' the task's row of the condensed sheet, below the root's: description, unit, quantity
+            Assert.True(Typing.TypeIntoCell(view, 3, 1, "Walls"))
+            Assert.True(Typing.TypeIntoCell(view, 3, 2, "m2"))
+            Assert.True(Typing.TypeIntoCell(view, 3, 3, "2"))
+            Dim info As New Estimate.TaskInfo
+            w.MatchingEstimate.GetTaskInfo(task, info)
+            Assert.Equal("m2", info.Unit)
+            Assert.Equal(2.0, info.Quantity)
+            ' the window keeps a description in the task's memo (the image of its rows)
+            Assert.Equal("Walls", BlobManager.GetBoqTaskImage(info.DataMemo).BoQTaskBuffer(0).Description)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
