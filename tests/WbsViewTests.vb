@@ -38,4 +38,27 @@ Public Class WbsViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ATaskCopiedAndPastedBringsItsMinutes()
+        Dim w As frmEstimate = Nothing
+        Dim task = NewEstimateWithATask(w)
+        Try
+            Dim es = w.MatchingEstimate
+            es.InsertRowsIntoDetail(task, 1, 1)
+            es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}, {"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.CopyTaskOrBranch)
+            ' pasted under the root, beside the task
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.PasteTaskOrBranch)
+            Assert.Equal({"1.1", "1.2"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            w.ComputeAll()
+            Dim root As New Estimate.TaskInfo
+            es.GetTaskInfo(Estimate.RootTaskIndex, root)
+            ' 3 cables at 10 in each of the two tasks
+            Assert.Equal(60.0, root.TotalPrice)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -110,8 +110,8 @@ Namespace QDAPI
         End Sub
 
         ''' <summary>
-        ''' Pastes a branch kept in a buffer after a task (or as its first sub-branch with PasteAsSubTask).
-        ''' With Full the minutes and free columns come too. MovedTaskOrBranch names a branch that is
+        ''' Pastes a branch kept in a buffer after a task (or as its first sub-branch with PasteAsSubTask),
+        ''' with its minutes and free columns (Full: the paste ends a cut). MovedTaskOrBranch names a branch that is
         ''' moved: it is deleted once pasted, and its items keep their guids. IDofFirstNodePasted
         ''' receives the index of the pasted branch. Returns "" (the tasks that could not be pasted: none).
         ''' </summary>
@@ -147,13 +147,11 @@ Namespace QDAPI
                 Dim version = ProgressStatement.ToString(Globalization.CultureInfo.InvariantCulture)
                 CopyRowsWithKey(BufferAlias & ".BoQ", "BoQ", "BoQ", "BoQHexIndex", keyOf, version, "BoQHexIndex LIKE @Branch", P("@Root", rootPart), P("@Branch", branch))
                 Dim mapBoQ = "SELECT o.RowID AS OldID, n.RowID AS NewID FROM " & BufferAlias & ".BoQ o INNER JOIN BoQ n ON n.ProgressStatementItBelongs = @Version AND n.BoQHexIndex = " & keyOf.Replace("BoQHexIndex", "o.BoQHexIndex") & " WHERE o.BoQHexIndex LIKE @Branch"
-                If Full Then
-                    CopyRowsWithKey(BufferAlias & ".Minutes", "Minutes", "Minutes", "TaskIndex", keyOf.Replace("BoQHexIndex", "TaskIndex"), version, "TaskIndex LIKE @Branch", P("@Root", rootPart), P("@Branch", branch))
-                    Dim mapMinutes = "SELECT o.RowID AS OldID, n.RowID AS NewID FROM " & BufferAlias & ".Minutes o INNER JOIN Minutes n ON n.ProgressStatementItBelongs = @Version AND n.TaskIndex = " & keyOf.Replace("BoQHexIndex", "o.TaskIndex") & " AND n.LineNumber = o.LineNumber WHERE o.TaskIndex LIKE @Branch"
-                    CopyChildRowsBetween(BufferAlias & ".", "", mapMinutes, P("@Root", rootPart), P("@Branch", branch), P("@Version", ProgressStatement))
-                    CopyFreeColumnsBetween(BufferAlias & ".", "", mapBoQ, P("@Root", rootPart), P("@Branch", branch), P("@Version", ProgressStatement))
-                End If
-                ' Tasks without their minute (structure only, or a link that is not kept) get an empty one.
+                CopyRowsWithKey(BufferAlias & ".Minutes", "Minutes", "Minutes", "TaskIndex", keyOf.Replace("BoQHexIndex", "TaskIndex"), version, "TaskIndex LIKE @Branch", P("@Root", rootPart), P("@Branch", branch))
+                Dim mapMinutes = "SELECT o.RowID AS OldID, n.RowID AS NewID FROM " & BufferAlias & ".Minutes o INNER JOIN Minutes n ON n.ProgressStatementItBelongs = @Version AND n.TaskIndex = " & keyOf.Replace("BoQHexIndex", "o.TaskIndex") & " AND n.LineNumber = o.LineNumber WHERE o.TaskIndex LIKE @Branch"
+                CopyChildRowsBetween(BufferAlias & ".", "", mapMinutes, P("@Root", rootPart), P("@Branch", branch), P("@Version", ProgressStatement))
+                CopyFreeColumnsBetween(BufferAlias & ".", "", mapBoQ, P("@Root", rootPart), P("@Branch", branch), P("@Version", ProgressStatement))
+                ' Tasks without their minute (a link that is not kept) get an empty one.
                 Using dt = GetDataTable("SELECT BoQHexIndex, BoQLinkedToParent, BoQIsAMinute FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex LIKE @Branch",
                                         P("@Version", ProgressStatement), P("@Branch", rootPart & "%"))
                     For Each row As DataRow In dt.Rows
