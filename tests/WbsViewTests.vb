@@ -61,4 +61,18 @@ Public Class WbsViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AfterSaveClosingAsksNothing()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim w As frmEstimate = Nothing
+        NewEstimateWithATask(w)
+        Dim saved = IO.Path.Combine(p.Folder, "saved_" & Guid.NewGuid().ToString("N") & ".qdv")
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+        Assert.True(IO.File.Exists(saved))
+        ' the program's questions are kept silent here: the close's "Record changes?" would be on the silent stack
+        Common.EmptySilentMessageStack()
+        EstimateWindowTests.CloseWindow(w)
+        Assert.Null(Common.GetSilentMessageStack())
+    End Sub
+
 End Class

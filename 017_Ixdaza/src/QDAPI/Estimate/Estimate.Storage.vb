@@ -44,8 +44,15 @@ Namespace QDAPI
 
         ''' <summary>True when something was changed since the last save.</summary>
         Public Property MustBeSaved As Boolean
-        ''' <summary>Set by the code when the estimate must be written at the next save.</summary>
+        ''' <summary>The other name of MustBeSaved.</summary>
         Public Property mustrecord As Boolean
+            Get
+                Return MustBeSaved
+            End Get
+            Set(value As Boolean)
+                MustBeSaved = value
+            End Set
+        End Property
 
         Public Sub New()
         End Sub

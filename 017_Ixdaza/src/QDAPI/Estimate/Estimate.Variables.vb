@@ -128,6 +128,7 @@ Namespace QDAPI
                 hasError = True
                 Return False
             End Try
+            Dim changed = MustBeSaved
             Dim owned = BeginOwnTransaction()
             Try
                 ExecSql("INSERT OR REPLACE INTO GlobalVars (ProgressStatementItBelongs, VarName, Type, Access, StringValue, DoubleValue, Comment) " &
@@ -155,7 +156,9 @@ Namespace QDAPI
             row("StringValue") = text
             row("DoubleValue") = number
             table.AcceptChanges()
-            If Not dontRecord Then mustrecord = True
+            ' A system variable (SYS_: the program's image of the estimate and its file, written again at each opening, save and
+            ' calculation) records no change, nor does a write told not to record.
+            mustrecord = If(dontRecord OrElse varName.StartsWith("SYS_", StringComparison.OrdinalIgnoreCase), changed, True)
             Return True
         End Function
 
@@ -167,7 +170,7 @@ Namespace QDAPI
                 GlobalVars.Rows.Remove(row)
                 GlobalVars.AcceptChanges()
             End If
-            mustrecord = True
+            If Not VarName.StartsWith("SYS_", StringComparison.OrdinalIgnoreCase) Then mustrecord = True
         End Sub
 
         ''' <summary>Writes every global variable of the current version again (after the table in memory was changed).</summary>
