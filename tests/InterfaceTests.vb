@@ -9,7 +9,7 @@ Imports QDAPI
 Public Class InterfaceTests
 
     ''' <summary>An estimate with one task "Walls" (its hex index: task), made with the program's API.</summary>
-    Private Shared Function NewEstimateFile(Optional ByRef task As String = "") As String
+    Friend Shared Function NewEstimateFile(Optional ByRef task As String = "") As String
         Dim folder As String = Nothing
         Dim api = QdapiTests.NewApi(folder)
         Dim file = Path.Combine(folder, "walls.qdv")

@@ -686,9 +686,9 @@ Namespace QDAPI
             Return candidates.FirstOrDefault(Function(f) f.Mnemonic.Equals(Field.ProgressField, StringComparison.OrdinalIgnoreCase))
         End Function
 
-        ''' <summary>Renumbers the column positions in the order of the fields (a width below 0 keeps the widths).</summary>
+        ''' <summary>Renumbers the column positions (those of the expanded sheet, from 26 on) in the order of the fields (a width below 0 keeps the widths).</summary>
         Public Sub AdaptFieldsPositions(ByVal DefaultWidth As Integer)
-            Dim position As Integer = 0
+            Dim position As Integer = 26
             For Each f In GetAllFields()
                 f.Formatting.ColumnPosition = position
                 If DefaultWidth > 0 Then f.Formatting.ColumnWidth = DefaultWidth

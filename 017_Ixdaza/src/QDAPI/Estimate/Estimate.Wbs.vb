@@ -142,9 +142,17 @@ Namespace QDAPI
             Dim mask = If(Info.UseTaskMask, Info.TaskMaskObject, Nothing)
             Dim sets As New List(Of String)
             Dim params As New List(Of SQLiteParameter)
+            ' The window shows the description of an item from its memo (the image of its rows): a description written goes to the memo's first row.
+            Dim describe = (mask Is Nothing OrElse mask.Description) AndAlso Not String.IsNullOrEmpty(Info.Description)
+            If describe Then
+                Dim image = BlobManager.GetBoqTaskImage(If(mask Is Nothing OrElse mask.DataMemo, Info.DataMemo, TryCast(Scalar("SELECT BoQDataMemo FROM BoQ WHERE RowID = @RowID", P("@RowID", rowID)), Byte())))
+                image.BoQTaskBuffer(0).Description = Info.Description
+                sets.Add("BoQDataMemo = @BoQDataMemo")
+                params.Add(P("@BoQDataMemo", image.ToBytes()))
+            End If
             For Each pair In TaskColumns
                 Dim names = pair.Split(":"c)
-                If names(0) = "HexIndex" Then Continue For ' the index is changed by moving the item, not here
+                If names(0) = "HexIndex" OrElse (describe AndAlso names(0) = "DataMemo") Then Continue For ' the index is changed by moving the item, not here
                 If mask Is Nothing AndAlso names(0) = "Guid" AndAlso String.IsNullOrEmpty(Info.Guid) Then Continue For
                 If mask IsNot Nothing AndAlso Not CBool(GetType(TaskMask).GetField(names(0)).GetValue(mask)) Then Continue For
                 Dim value = GetType(TaskInfo).GetField(names(0)).GetValue(Info)
