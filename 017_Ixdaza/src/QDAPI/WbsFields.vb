@@ -524,14 +524,14 @@ Namespace QDAPI
             _Estimate.MustBeSaved = True
         End Sub
 
-        ''' <summary>The native fields of the WBS.</summary>
+        ''' <summary>The native fields of the WBS, in the columns of the expanded sheet from 26 on.</summary>
         Public Function GetDefaultFields() As List(Of WbsField)
             Dim n As Integer = -1
             Dim make = Function(mnemonic As String, title As String, type As WbsFieldDataType, editable As Boolean)
                            n += 1
                            Return New WbsField With {.NumericID = n, .Kind = WbsFieldKind.NativeField, .Mnemonic = mnemonic, .FieldName = title, .DataType = type,
                                                      .EditContext = If(editable, WbsFieldAllowedContext.Branches Or WbsFieldAllowedContext.Minutes, WbsFieldAllowedContext.None),
-                                                     .Formatting = New WbsFieldFormatting With {.ColumnPosition = n}}
+                                                     .Formatting = New WbsFieldFormatting With {.ColumnPosition = 26 + n}}
                        End Function
             Return New List(Of WbsField) From {
                 make("WBS_Item", "Item", WbsFieldDataType.Text, True),
