@@ -1,0 +1,102 @@
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' The estimate window's WBS view (037 clBoq, tab "A": the condensed and expanded sheets) as a user works in it: tasks
+''' made with the ribbon's commands, values typed into their rows, a task copied and pasted, the estimate saved; and the
+''' WBS an outside program reads through 026.
+''' </summary>
+Public Class WbsViewTests
+
+    ''' <summary>A new estimate in front with one task made by the ribbon's Insert sub-task; its hex index.</summary>
+    Private Shared Function NewEstimateWithATask(ByRef w As frmEstimate) As String
+        w = EstimateWindowTests.NewEstimateInFront()
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        Return Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+    End Function
+
+    <Fact>
+    Public Sub ADescriptionQuantityAndUnitAreTypedIntoATaskRow()
+        Dim w As frmEstimate = Nothing
+        Dim task = NewEstimateWithATask(w)
+        Try
+            w.SelectMainView("A")
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            ' the task's row of the condensed sheet, below the root's: description, unit, quantity
+            Assert.True(Typing.TypeIntoCell(view, 3, 1, "Walls"))
+            Assert.True(Typing.TypeIntoCell(view, 3, 2, "m2"))
+            Assert.True(Typing.TypeIntoCell(view, 3, 3, "2"))
+            Dim info As New Estimate.TaskInfo
+            w.MatchingEstimate.GetTaskInfo(task, info)
+            Assert.Equal("m2", info.Unit)
+            Assert.Equal(2.0, info.Quantity)
+            ' the window keeps a description in the task's memo (the image of its rows)
+            Assert.Equal("Walls", BlobManager.GetBoqTaskImage(info.DataMemo).BoQTaskBuffer(0).Description)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ATaskCopiedAndPastedBringsItsMinutes()
+        Dim w As frmEstimate = Nothing
+        Dim task = NewEstimateWithATask(w)
+        Try
+            Dim es = w.MatchingEstimate
+            es.InsertRowsIntoDetail(task, 1, 1)
+            es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}, {"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.CopyTaskOrBranch)
+            ' pasted under the root, beside the task
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.PasteTaskOrBranch)
+            Assert.Equal({"1.1", "1.2"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            w.ComputeAll()
+            Dim root As New Estimate.TaskInfo
+            es.GetTaskInfo(Estimate.RootTaskIndex, root)
+            ' 3 cables at 10 in each of the two tasks
+            Assert.Equal(60.0, root.TotalPrice)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AfterSaveClosingAsksNothing()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim w As frmEstimate = Nothing
+        NewEstimateWithATask(w)
+        Dim saved = IO.Path.Combine(p.Folder, "saved_" & Guid.NewGuid().ToString("N") & ".qdv")
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+        Assert.True(IO.File.Exists(saved))
+        ' the program's questions are kept silent here: the close's "Record changes?" would be on the silent stack
+        Common.EmptySilentMessageStack()
+        EstimateWindowTests.CloseWindow(w)
+        Assert.Null(Common.GetSilentMessageStack())
+    End Sub
+
+    <Fact>
+    Public Sub TheWbsReadThroughTheInterfaceGivesATasksTexts()
+        Dim task As String = ""
+        Dim file = InterfaceTests.NewEstimateFile(task)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+        Dim usage = Common.UsageOfAPI
+        Try
+            Dim qdvInterface As New InterfaceQDV.InterfaceQDV.QDVInterface()
+            qdvInterface.Initialize(True)
+            Dim errors As String = ""
+            Dim es = qdvInterface.GetEstimate(file, errors, True)
+            Dim wbs = es.GetDataForWBS(es.GetMappingForWBS(errors), errors, InterfaceQDV.InterfaceQDV.QDVInterface.LocationOfTotals.TotalsBelowChapters)
+            Assert.Equal("", errors)
+            Dim row = wbs.Rows.Cast(Of DataRow)().Single(Function(r) r("WBS_HexIndex").ToString() = task)
+            ' the task as NewEstimateFile wrote it through WriteTaskInfo
+            Assert.Equal({"1.1", "Walls", "m2", "5"}, {"WBS_Item", "WBS_Description", "WBS_Unit", "WBS_Quantity"}.Select(Function(c) row(c).ToString()))
+            Assert.Equal("", es.CloseEstimate())
+        Finally
+            t.Stop()
+            ' the interface starts the API as an outside program; the other tests run as the program
+            Common.UsageOfAPI = usage
+        End Try
+    End Sub
+
+End Class
