@@ -7,7 +7,7 @@ Friend Module Typing
     ''' Selects the cell (0-based row, column), presses the text's first key, completes the text and presses Enter.
     ''' False when the view refused the edit (it did not open, or Enter left it open).
     ''' </summary>
-    Friend Function TypeIntoCell(view As SpreadsheetGear.Windows.Forms.WorkbookView, row As Integer, column As Integer, text As String)
+    Friend Function TypeIntoCell(view As SpreadsheetGear.Windows.Forms.WorkbookView, row As Integer, column As Integer, text As String) As Boolean
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
         Dim viewType = GetType(SpreadsheetGear.Windows.Forms.WorkbookView)
         view.ActiveWorksheet.Cells(row, column).Select()
