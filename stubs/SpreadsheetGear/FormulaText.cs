@@ -189,6 +189,14 @@ namespace SpreadsheetGear.Internal
             });
         }
 
+        /// <summary>Whether a reference of the formula names its sheet.</summary>
+        public static bool NamesSheet(string formula)
+        {
+            bool named = false;
+            Map(formula, m => { named |= m.Groups["sheet"].Success; return m.Value; });
+            return named;
+        }
+
         /// <summary>Renames a sheet inside references.</summary>
         public static string RenameSheet(string formula, string oldName, string newName) =>
             Map(formula, m => string.Equals(SheetOf(m), oldName, StringComparison.OrdinalIgnoreCase)

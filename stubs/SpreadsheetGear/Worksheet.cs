@@ -213,15 +213,44 @@ namespace SpreadsheetGear.Internal
         }
 
         public ISheet Copy() => CopyAt(Owner.Book.NumberOfSheets);
-        public ISheet CopyAfter(ISheet sheet) => CopyAt(sheet.Index + 1);
-        public ISheet CopyBefore(ISheet sheet) => CopyAt(sheet.Index);
+        public ISheet CopyAfter(ISheet sheet) => CopyAt(sheet.Index + 1, sheet);
+        public ISheet CopyBefore(ISheet sheet) => CopyAt(sheet.Index, sheet);
 
-        ISheet CopyAt(int position)
+        /// <summary>Copies the sheet into the workbook of the given sheet (this one's when none is given), at position.</summary>
+        ISheet CopyAt(int position, ISheet at = null)
         {
+            var into = (at as Worksheet)?.Owner ?? Owner;
+            if (into != Owner) return CopyInto(into, position);
             var clone = Owner.Book.CloneSheet(Index);
             Owner.Book.SetSheetOrder(clone.SheetName, Math.Min(position, Owner.Book.NumberOfSheets - 1));
             Owner.Changed();
             var ws = Owner.Wrap(clone);
+            ws.Tab = Tab;
+            return ws;
+        }
+
+        /// <summary>A copy in another workbook: a new sheet there given this one's name, cells, sizes, hidden rows and columns.</summary>
+        ISheet CopyInto(Workbook into, int position)
+        {
+            var ws = (Worksheet)((WorksheetList)into.Worksheets).AddAt(position);
+            if (into.Book.GetSheet(Name) == null) ws.Name = Name;
+            for (int c = 0; c <= LastUsedColumn(); c++)
+            {
+                ws.Sheet.SetColumnWidth(c, Sheet.GetColumnWidth(c));
+                ws.Sheet.SetColumnHidden(c, Sheet.IsColumnHidden(c));
+            }
+            foreach (IRow row in Sheet)
+            {
+                var copy = ws.Sheet.GetRow(row.RowNum) ?? ws.Sheet.CreateRow(row.RowNum);
+                if (HasOwnHeight(row)) copy.Height = row.Height;
+                copy.ZeroHeight = row.ZeroHeight;
+            }
+            Whole.Copy(ws.Whole, PasteType.All);
+            // formulas naming a sheet link back to this workbook: the copy keeps their values
+            foreach (IRow row in Sheet)
+                foreach (var cell in row.Cells)
+                    if (cell.CellType == CellType.Formula && FormulaText.NamesSheet(cell.CellFormula))
+                        CellAccess.SetValue(ws, cell.RowIndex, cell.ColumnIndex, CellAccess.GetValue(Owner, cell));
             ws.Tab = Tab;
             return ws;
         }
