@@ -53,4 +53,57 @@ Public Class EstimateJobsTests
         End Try
     End Sub
 
+    ''' <summary>Three tasks made with the ribbon, each with one minute row "Cable 3x2.5"; the minutes of the first one shown.</summary>
+    Private Shared Function ThreeTasksWithCables(w As frmEstimate) As List(Of String)
+        w.Form_Activate(Nothing, Nothing)
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        Dim tasks = w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) Strings.Left(CStr(n.Tag), 24)).ToList()
+        For Each task In tasks
+            w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}}, task, 1)
+        Next
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0).Nodes(0)
+        w.SelectMainView("M")
+        w.Form_Activate(Nothing, Nothing)
+        Return tasks
+    End Function
+
+    <Fact>
+    Public Sub FindGoesFromTaskToTaskInTheMinutes()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim tasks = ThreeTasksWithCables(w)
+            ' the window has shown itself (its display timer, a second after it loaded, sets up the current tab)
+            Dim shownTimer = CType(EstimateModulesTests.Friendly(w, "DisplayFormTimer"), Timer)
+            Dim until = Date.Now.AddSeconds(10)
+            While shownTimer.Enabled AndAlso Date.Now < until
+                Application.DoEvents()
+            End While
+            Click(Elegant.Ui.ApplicationCommands.Find)
+            Dim search = CType(EstimateModulesTests.Friendly(w, "MinutesSearch"), Form)
+            Dim before = EstimateModulesTests.ErrorLength()
+            Dim found As New List(Of String)
+            Try
+                CType(EstimateModulesTests.Friendly(search, "cmbText"), ComboBox).Text = "Cable"
+                ' in the whole estimate
+                CType(EstimateModulesTests.Friendly(search, "chkInEstimate"), RadioButton).Checked = True
+                For i = 1 To 4
+                    CType(EstimateModulesTests.Friendly(search, "btnSearch"), Button).PerformClick()
+                    Application.DoEvents()
+                    found.Add(CStr(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clMinutes"), "ActualTaskIndex")))
+                Next
+            Finally
+                search.Close()
+            End Try
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(before))
+            ' the cable of each task in turn, then the first one again
+            Assert.Equal(tasks.Concat({tasks(0)}), found)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -350,7 +350,7 @@ Partial Public Class clMinutes
     End Sub
 
 
-    Friend Sub OpenView(ByVal taskindex As String, ByVal UseNomenclaturesPos As Boolean)
+    Friend Sub OpenView(ByVal taskindex As String, Optional ByVal UseNomenclaturesPos As Boolean = False)
         If State = ClassState.Busy Then Exit Sub
         If ActualViewType <> ViewType.Normal Then
             If ActualViewType = ViewType.Database Then
