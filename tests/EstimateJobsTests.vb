@@ -106,4 +106,26 @@ Public Class EstimateJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ARowInAnUnknownCurrencyIsListedAsAMissingPrice()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim task = EstimateModulesTests.AddWallsWithCables(w)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_Currency", "XYZ"}}, task, 1)
+            w.Form_Activate(Nothing, Nothing)
+            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            ' the list window in place of a message naming the currency
+            Assert.Equal(New String() {}, Messages())
+            Dim list = CType(EstimateModulesTests.Friendly(w, "frmMissingList"), Form)
+            Assert.NotNull(list)
+            Dim items = CType(EstimateModulesTests.Friendly(list, "ListView1"), ListView).Items.Cast(Of ListViewItem).ToList()
+            ' the field, the currency, the row and its line in the task
+            Dim item = Assert.Single(items)
+            Assert.Equal({"MATERIAL_Currency", "'XYZ'", "1", task}, {item.SubItems(1).Text, item.SubItems(2).Text, item.SubItems(4).Text, item.SubItems(5).Text})
+            list.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -285,7 +285,7 @@ Namespace QDAPI
         ''' Calculates the estimate: the rows of the minutes that need it (every row when Forced or
         ''' AlsoMinutes asks for all), then the items of the BoQ (costs; with Selling, the selling
         ''' prices too). Returns the kinds, currencies and internal articles the rows name and the
-        ''' estimate lacks (by field).
+        ''' estimate lacks (by field); MissingPrices takes the rows naming them.
         ''' </summary>
         Public Function ComputeBoQ(Selling As Boolean, Forced As Boolean, AlsoMinutes As Boolean, Optional AlsoOverhead As Boolean = False,
                                    Optional ByRef ErrorData As OverheadErrorData = Nothing, Optional MissingPrices As DataTable = Nothing) As Dictionary(Of String, List(Of String))
@@ -318,6 +318,7 @@ Namespace QDAPI
             MustReloadOverheadCosts = True
             MustReloadOverheadSelling = True
             mustrecord = True
+            If MissingPrices IsNot Nothing AndAlso context.Missing.Count > 0 Then FillMissingPrices(MissingPrices, context.Definitions)
             If ErrorData IsNot Nothing AndAlso CLng(Scalar("SELECT COUNT(*) FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQPosOnScreen >= 0", P("@Version", ProgressStatement))) = 0 Then
                 ErrorData.ErrNumber = OverheadErrorNumber.WBSIsEmpty
             End If
@@ -599,6 +600,32 @@ Namespace QDAPI
             Next
             Return result
         End Function
+
+        ''' <summary>
+        ''' The rows of the minutes naming a kind or a currency the estimate lacks (the checks of
+        ''' CheckKindIDsAndCurrencies), one row each, grouped by field and value: field (ColumnID),
+        ''' value, RowID, line number, task. The missing-list window lists them.
+        ''' </summary>
+        Private Sub FillMissingPrices(table As DataTable, definitions As Dictionary(Of String, DataRow))
+            If table.Columns.Count = 0 Then
+                table.Columns.Add("FieldID") : table.Columns.Add("Value") : table.Columns.Add("RowID", GetType(Long))
+                table.Columns.Add("LineNumber", GetType(Integer)) : table.Columns.Add("TaskIndex")
+            End If
+            Dim currencies = LoadCurrencyRates()
+            Dim checks As String(,) = {{"DataMinutesMT", "MaterialKindID", "Material"}, {"DataMinutesWF", "TimeKindID", "Workforce"}, {"DataMinutesMT", "CurrencyMT", ""}, {"DataMinutesPL", "CurrencyPL", ""}}
+            For i As Integer = 0 To checks.GetLength(0) - 1
+                Dim column = checks(i, 1)
+                Dim unknownKind = If(checks(i, 2) = "", "", " AND NOT EXISTS (SELECT 1 FROM " & checks(i, 2) & " k WHERE k.SetOfFields = d.SetOfFields AND k." & column & " = d." & column & ")")
+                For Each row As DataRow In GetDataTable("SELECT d.SetOfFields, d." & column & " AS Value, m.RowID, m.LineNumber, m.TaskIndex FROM " & checks(i, 0) & " d INNER JOIN Minutes m ON m.RowID = d.IDInMinutes " &
+                                                        "WHERE m.ProgressStatementItBelongs = @Version AND d." & column & " <> ''" & unknownKind & " ORDER BY d.SetOfFields, Value, m.TaskIndex, m.LineNumber",
+                                                        P("@Version", ProgressStatement)).Rows
+                    If unknownKind = "" AndAlso currencies.ContainsKey(CStr(row("Value"))) Then Continue For
+                    Dim setOfFields = CStr(row("SetOfFields"))
+                    Dim field = definitions.Values.FirstOrDefault(Function(d) CStr(d("SetOfFields")).Equals(setOfFields, StringComparison.OrdinalIgnoreCase) AndAlso CStr(d("HardColumnName")) = column)
+                    table.Rows.Add(If(field Is Nothing, setOfFields & "_" & column, CStr(field("ColumnID"))), row("Value"), row("RowID"), row("LineNumber"), row("TaskIndex"))
+                Next
+            Next
+        End Sub
 
 #End Region
 
