@@ -67,7 +67,6 @@ Public Class EstimateJobsTests
         Next
         w.TreeView1.SelectedNode = w.TreeView1.Nodes(0).Nodes(0)
         w.SelectMainView("M")
-        w.Form_Activate(Nothing, Nothing)
         Return tasks
     End Function
 
@@ -123,6 +122,26 @@ Public Class EstimateJobsTests
             Dim item = Assert.Single(items)
             Assert.Equal({"MATERIAL_Currency", "'XYZ'", "1", task}, {item.SubItems(1).Text, item.SubItems(2).Text, item.SubItems(4).Text, item.SubItems(5).Text})
             list.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheUnhideColumnsListOfTheBoqNamesItsColumns()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            w.SelectMainView("A")
+            w.Form_Activate(Nothing, Nothing)
+            Dim listed As New List(Of String)
+            Click(Elegant.Ui.ApplicationCommands.UnhideColumns,
+                  Function(f)
+                      If TypeOf f Is frmUnhideColumns Then listed.AddRange(CType(EstimateModulesTests.Friendly(f, "ListView1"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                      Return False
+                  End Function)
+            Console.WriteLine(String.Join(" | ", listed))
+            Assert.NotEmpty(listed)
+            Assert.DoesNotContain("", listed)
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

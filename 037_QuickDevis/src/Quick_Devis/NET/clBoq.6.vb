@@ -184,6 +184,8 @@ Partial Public Class clBoq
 
         RowProperties = GetRowsInfo()
 
+        ConformCondensedHeaderToExpandedHeader()
+
         For Each Key As Integer In Me.CondensedRefs.Keys
 
             ' Key is the column in this worksheet and the value is its ref number, although the
