@@ -1,0 +1,150 @@
+Imports System.IO
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' Jobs of the estimate window (037 frmEstimate) run from the program's start (EstimateWindowTests.TheProgram): the BoQ
+''' exported to Excel, the search of the minutes, the missing prices, the hidden columns of the BoQ, the overhead sheets
+''' imported again.
+''' </summary>
+Public Class EstimateJobsTests
+
+    ''' <summary>Runs a ribbon command as a click does; the modal dialogs shown on the way are noted and closed.</summary>
+    Private Shared Function Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing) As List(Of String)
+        Dim shown As New List(Of String)
+        Common.EmptySilentMessageStack()
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, answer)
+        Try
+            command.Execute()
+        Finally
+            t.Stop()
+        End Try
+        Return shown
+    End Function
+
+    Private Shared Function Messages() As String()
+        Return If(Common.GetSilentMessageStack(), New String() {})
+    End Function
+
+    <Fact>
+    Public Sub TheBoqIsExportedToAnExcelWorkbook()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            w.ComputeAll()
+            w.SelectMainView("A")
+            w.Form_Activate(Nothing, Nothing)
+            Dim boq = CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), MelneRia.MyWorkbookView).ActiveWorkbook
+            Dim sheets = boq.Worksheets.Count
+            Dim texts = Function(sheet As SpreadsheetGear.IWorksheet, columns As IEnumerable(Of Integer)) Enumerable.Range(0, 5).Select(Function(r) String.Join("|", columns.Select(Function(c) sheet.Cells(r, c).Text))).ToList()
+            ' the export keeps the visible columns of the condensed sheet
+            Dim visible = Enumerable.Range(0, 28).Where(Function(c) Not boq.Worksheets(0).Cells(0, c).EntireColumn.Hidden).ToList()
+            Dim shown = texts(boq.Worksheets(0), visible)
+            Dim existing = Directory.GetFiles(Path.GetTempPath(), "QDVtemp_*.xlsx").ToList()
+            ' the workbook is then opened in its program (Excel), which this machine has not: that step fails apart
+            Click(Elegant.Ui.ApplicationCommands.ExportToExcel)
+            Dim exported = Directory.GetFiles(Path.GetTempPath(), "QDVtemp_*.xlsx").Except(existing).Single()
+            ' the condensed BoQ as the view shows it (the description read from the expanded sheet kept as its value)
+            Assert.Equal(shown, texts(SpreadsheetGear.Factory.GetWorkbook(exported).Worksheets(0), Enumerable.Range(0, visible.Count)))
+            Assert.Equal(sheets, boq.Worksheets.Count)
+            File.Delete(exported)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>Three tasks made with the ribbon, each with one minute row "Cable 3x2.5"; the minutes of the first one shown.</summary>
+    Private Shared Function ThreeTasksWithCables(w As frmEstimate) As List(Of String)
+        w.Form_Activate(Nothing, Nothing)
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        Dim tasks = w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) Strings.Left(CStr(n.Tag), 24)).ToList()
+        For Each task In tasks
+            w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}}, task, 1)
+        Next
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0).Nodes(0)
+        w.SelectMainView("M")
+        Return tasks
+    End Function
+
+    <Fact>
+    Public Sub FindGoesFromTaskToTaskInTheMinutes()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim tasks = ThreeTasksWithCables(w)
+            ' the window has shown itself (its display timer, a second after it loaded, sets up the current tab)
+            Dim shownTimer = CType(EstimateModulesTests.Friendly(w, "DisplayFormTimer"), Timer)
+            Dim until = Date.Now.AddSeconds(10)
+            While shownTimer.Enabled AndAlso Date.Now < until
+                Application.DoEvents()
+            End While
+            Click(Elegant.Ui.ApplicationCommands.Find)
+            Dim search = CType(EstimateModulesTests.Friendly(w, "MinutesSearch"), Form)
+            Dim before = EstimateModulesTests.ErrorLength()
+            Dim found As New List(Of String)
+            Try
+                CType(EstimateModulesTests.Friendly(search, "cmbText"), ComboBox).Text = "Cable"
+                ' in the whole estimate
+                CType(EstimateModulesTests.Friendly(search, "chkInEstimate"), RadioButton).Checked = True
+                For i = 1 To 4
+                    CType(EstimateModulesTests.Friendly(search, "btnSearch"), Button).PerformClick()
+                    Application.DoEvents()
+                    found.Add(CStr(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clMinutes"), "ActualTaskIndex")))
+                Next
+            Finally
+                search.Close()
+            End Try
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(before))
+            ' the cable of each task in turn, then the first one again
+            Assert.Equal(tasks.Concat({tasks(0)}), found)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ARowInAnUnknownCurrencyIsListedAsAMissingPrice()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim task = EstimateModulesTests.AddWallsWithCables(w)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_Currency", "XYZ"}}, task, 1)
+            w.Form_Activate(Nothing, Nothing)
+            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            ' the list window in place of a message naming the currency
+            Assert.Equal(New String() {}, Messages())
+            Dim list = CType(EstimateModulesTests.Friendly(w, "frmMissingList"), Form)
+            Assert.NotNull(list)
+            Dim items = CType(EstimateModulesTests.Friendly(list, "ListView1"), ListView).Items.Cast(Of ListViewItem).ToList()
+            ' the field, the currency, the row and its line in the task
+            Dim item = Assert.Single(items)
+            Assert.Equal({"MATERIAL_Currency", "'XYZ'", "1", task}, {item.SubItems(1).Text, item.SubItems(2).Text, item.SubItems(4).Text, item.SubItems(5).Text})
+            list.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheUnhideColumnsListOfTheBoqNamesItsColumns()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            w.SelectMainView("A")
+            w.Form_Activate(Nothing, Nothing)
+            Dim listed As New List(Of String)
+            Click(Elegant.Ui.ApplicationCommands.UnhideColumns,
+                  Function(f)
+                      If TypeOf f Is frmUnhideColumns Then listed.AddRange(CType(EstimateModulesTests.Friendly(f, "ListView1"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                      Return False
+                  End Function)
+            Console.WriteLine(String.Join(" | ", listed))
+            Assert.NotEmpty(listed)
+            Assert.DoesNotContain("", listed)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
