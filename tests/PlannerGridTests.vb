@@ -49,6 +49,18 @@ Public Class PlannerGridTests
         End Try
     End Sub
 
+    ''' <summary>The user API reads the planner's mode by the numbers the estimate keeps it under (014 GetGanttMode): the planner by WBS is controlled by the WBS.</summary>
+    <Fact>
+    Public Sub TheUserApiReadsThePlannerByWbsAsControlledByTheWbs()
+        Dim w = PlannerWindow(Estimate.EGantt.ByWBS)
+        Try
+            Dim api = CType(EstimateModulesTests.Friendly(w, "EstimateInUserAPIFormat"), Ixdaza.UserApi.IEstimate)
+            Assert.Equal(Ixdaza.UserApi.GanttMode.GanttControlledByWBS, api.GetGanttMode())
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
     ''' <summary>Types into a cell of the planner grid as a user does: a double click on the cell, the text, Enter.</summary>
     Private Shared Sub TypeIntoGrid(grid As GanttDataGrid, row As Integer, column As String, text As String)
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic

@@ -342,10 +342,10 @@ Namespace QDAPI
             [None]
             Nogantt = [None]
             CentralPRCSummary
-            ByMinutesNoHost
-            ByMinutes
-            ByWBS
-            ByWBSAndMinutes
+            ByMinutesNoHost = 3
+            ByMinutes = -1
+            ByWBS = 2
+            ByWBSAndMinutes = 4
             CentralStrictSummaryinBoQ
             NotDefined
             [Off]
