@@ -12,6 +12,14 @@ Friend Module Typing
         Dim viewType = GetType(SpreadsheetGear.Windows.Forms.WorkbookView)
         view.ActiveWorksheet.Cells(row, column).Select()
         viewType.GetMethod("OnKeyPress", flags).Invoke(view, {New KeyPressEventArgs(text(0))})
+        ' MelneRia's view (its Behavior.OwnEdit) edits in a box of its own, kept while its EditMode holds
+        Dim ownType = GetType(MelneRia.MyWorkbookView)
+        If TypeOf view Is MelneRia.MyWorkbookView AndAlso CBool(ownType.GetField("EditMode", flags).GetValue(view)) Then
+            Dim box = CType(ownType.GetField("myText", flags).GetValue(view), TextBox)
+            box.Text = text
+            ownType.GetMethod("EditKeyDown", flags).Invoke(view, {box, New KeyEventArgs(Keys.Enter)})
+            Return Not CBool(ownType.GetField("EditMode", flags).GetValue(view))
+        End If
         Dim editor = CType(viewType.GetField("editor", flags).GetValue(view), TextBox)
         If Not editor.Visible Then Return False
         editor.Text = text

@@ -411,7 +411,16 @@ Namespace QDAPI
                 Dim firstDepth As Integer = CInt(rows(0).Row("SetDepth"))
                 rows = rows.Where(Function(r, i) i = 0 OrElse CInt(r.Row("SetDepth")) <= firstDepth).ToList()
             End If
-            If OnlyVisibleRows Then rows.RemoveAll(Function(r) CInt(r.Row("SetVisibility")) = 0)
+            If OnlyVisibleRows AndAlso Not ShowAlwaysExpanded Then
+                ' The rows inside a collapsed set (its header's SetVisibility is 1) are hidden.
+                Dim collapsedAt As Integer = Integer.MaxValue
+                rows = rows.Where(Function(r)
+                                      Dim depth As Integer = CInt(r.Row("SetDepth"))
+                                      If depth > collapsedAt Then Return False
+                                      collapsedAt = If(CInt(r.Row("SetVisibility")) = 1, depth, Integer.MaxValue)
+                                      Return True
+                                  End Function).ToList()
+            End If
             Dim groupMembers As Dictionary(Of Integer, List(Of MinuteRowImage)) = Nothing
             If CollapsedSets Then
                 ' Collapsed: the rows of a set go under their header (whose totals hold them) and

@@ -142,7 +142,7 @@ Namespace QDAPI
             Dim owned = BeginOwnTransaction()
             Try
                 If Not PreserveSets Then
-                    ExecSql("UPDATE Minutes SET SetDepth = 0, QuantityPerUnit = 1, SetVisibility = 1, DataIsWrong = 1, SellingDataIsWrong = 1 " &
+                    ExecSql("UPDATE Minutes SET SetDepth = 0, QuantityPerUnit = 1, SetVisibility = 0, DataIsWrong = 1, SellingDataIsWrong = 1 " &
                             "WHERE ProgressStatementItBelongs = @Version AND LineNumber > 0 AND SetDepth <> 0", P("@Version", ProgressStatement))
                 End If
                 Dim tasks = GetDataTable("SELECT DISTINCT TaskIndex FROM Minutes WHERE ProgressStatementItBelongs = @Version AND LineNumber > 0 AND IsGroupHeader = 1",

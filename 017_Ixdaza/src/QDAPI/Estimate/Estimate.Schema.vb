@@ -36,7 +36,7 @@ Namespace QDAPI
                 "LineNumber INTEGER NOT NULL DEFAULT 0, Guid TEXT NOT NULL DEFAULT '', Description TEXT NOT NULL DEFAULT '', Reference TEXT NOT NULL DEFAULT '', Manufacturer TEXT NOT NULL DEFAULT '', " &
                 "Family TEXT NOT NULL DEFAULT '', UserDefinedField TEXT NOT NULL DEFAULT '', Supplier TEXT NOT NULL DEFAULT '', Unit TEXT NOT NULL DEFAULT '', " &
                 "ArticleDate REAL NOT NULL DEFAULT 2415020.5, AlterDate REAL NOT NULL DEFAULT 2415020.5, DatabasePath INTEGER NOT NULL DEFAULT 0, DatabaseSource TEXT NOT NULL DEFAULT '', " &
-                "Quantity REAL NOT NULL DEFAULT 0, QuantityPerUnit REAL NOT NULL DEFAULT 1, SetDepth INTEGER NOT NULL DEFAULT 0, SetVisibility INTEGER NOT NULL DEFAULT 1, IsGroupHeader INTEGER NOT NULL DEFAULT 0, " &
+                "Quantity REAL NOT NULL DEFAULT 0, QuantityPerUnit REAL NOT NULL DEFAULT 1, SetDepth INTEGER NOT NULL DEFAULT 0, SetVisibility INTEGER NOT NULL DEFAULT 0, IsGroupHeader INTEGER NOT NULL DEFAULT 0, " &
                 "InternalArticleName TEXT NOT NULL DEFAULT '', ReferenceToInternalArticle TEXT NOT NULL DEFAULT '', FreeField TEXT NOT NULL DEFAULT '', NewFreeTextField TEXT NOT NULL DEFAULT '', " &
                 "EmbeddedExcel BLOB, EmbeddedWord BLOB, SetImage BLOB, EmbeddedExcelNeedsCalc INTEGER NOT NULL DEFAULT 0, WorkbookID TEXT NOT NULL DEFAULT '', " &
                 "DataIsWrong INTEGER NOT NULL DEFAULT 1, SellingDataIsWrong INTEGER NOT NULL DEFAULT 1, SumForced INTEGER NOT NULL DEFAULT 0, TakeForcedSellingPrice INTEGER NOT NULL DEFAULT 0, " &

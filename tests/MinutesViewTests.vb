@@ -1,0 +1,51 @@
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' The estimate window's minutes view (037 clMinutes) as a user works in it: a new estimate (EstimateWindowTests.OpenNewEstimateWindow),
+''' a task made with the ribbon's Insert sub-task, rows typed into the minutes.
+''' </summary>
+Public Class MinutesViewTests
+
+    ''' <summary>A new estimate in front with one task, shown in the minutes view with one new row (row 3, below the headers): the task's index.</summary>
+    Private Shared Function NewTaskInMinutes(ByRef w As frmEstimate, Optional shown As List(Of String) = Nothing) As String
+        w = EstimateWindowTests.OpenNewEstimateWindow(shown)
+        w.Form_Activate(Nothing, Nothing)
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        Elegant.Ui.ApplicationCommands.InsertSubTask.Execute()
+        Dim task = Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+        w.SelectMainView("M")
+        w.wbViewMinutes.ActiveWorksheet.Cells(2, 1).Select()
+        Elegant.Ui.ApplicationCommands.InsertRowAfter.Execute()
+        Return task
+    End Function
+
+    Private Shared Function Column(w As frmEstimate, field As String) As Integer
+        Return w.MatchingEstimate.GetColumnDefinitionMap(Estimate.View.Minute)(field).PositionOfField
+    End Function
+
+    Private Shared Function RowInfo(w As frmEstimate, task As String, line As Integer) As Dictionary(Of String, Object)
+        Dim row As New Dictionary(Of String, Object)
+        w.MatchingEstimate.GetRowInfo(task, line, Estimate.GetRowInfoMode.Normal, row)
+        Return row
+    End Function
+
+    <Fact>
+    Public Sub ADescriptionAndACostAreTypedIntoAPlainRow()
+        Dim w As frmEstimate = Nothing
+        Try
+            Dim task = NewTaskInMinutes(w)
+            Dim view = w.wbViewMinutes
+            Assert.True(TypeIntoCell(view, 3, Column(w, "Description"), "Cable 3x2.5"))
+            Assert.True(TypeIntoCell(view, 3, Column(w, "MATERIAL_CostPerUnit"), "2.5"))
+            Dim row = RowInfo(w, task, 1)
+            Assert.Equal("Cable 3x2.5", row("Description"))
+            Assert.Equal(2.5, CDbl(row("MATERIAL_CostPerUnit")))
+            ' a plain row shows no set symbol
+            Assert.Equal("", view.ActiveWorksheet.Cells(3, 0).Text)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
