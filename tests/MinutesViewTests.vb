@@ -7,17 +7,26 @@ Imports Quick_Devis.NET
 ''' </summary>
 Public Class MinutesViewTests
 
-    ''' <summary>A new estimate in front with one task, shown in the minutes view with one new row (row 3, below the headers): the task's index.</summary>
+    ''' <summary>
+    ''' A new estimate in front with one task, shown in the minutes view (its first row is row 3, below the headers): the
+    ''' task's index. The dialogs shown once the window is open are noted in shown and closed, and so are the messages
+    ''' the program keeps silent in the minutes view.
+    ''' </summary>
     Private Shared Function NewTaskInMinutes(ByRef w As frmEstimate, Optional shown As List(Of String) = Nothing) As String
-        w = EstimateWindowTests.OpenNewEstimateWindow(shown)
-        w.Form_Activate(Nothing, Nothing)
-        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
-        Elegant.Ui.ApplicationCommands.InsertSubTask.Execute()
-        Dim task = Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
-        w.SelectMainView("M")
-        w.wbViewMinutes.ActiveWorksheet.Cells(2, 1).Select()
-        Elegant.Ui.ApplicationCommands.InsertRowAfter.Execute()
-        Return task
+        w = EstimateWindowTests.OpenNewEstimateWindow()
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(If(shown, New List(Of String)))
+        Try
+            w.Form_Activate(Nothing, Nothing)
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Elegant.Ui.ApplicationCommands.InsertSubTask.Execute()
+            Dim task = Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+            Common.EmptySilentMessageStack()
+            w.SelectMainView("M")
+            Return task
+        Finally
+            t.Stop()
+            If shown IsNot Nothing Then shown.AddRange(If(Common.GetSilentMessageStack(), {}))
+        End Try
     End Function
 
     Private Shared Function Column(w As frmEstimate, field As String) As Integer
@@ -43,6 +52,18 @@ Public Class MinutesViewTests
             Assert.Equal(2.5, CDbl(row("MATERIAL_CostPerUnit")))
             ' a plain row shows no set symbol
             Assert.Equal("", view.ActiveWorksheet.Cells(3, 0).Text)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SwitchingToTheMinutesShowsNoMessage()
+        Dim w As frmEstimate = Nothing
+        Dim shown As New List(Of String)
+        Try
+            NewTaskInMinutes(w, shown)
+            Assert.Empty(shown)
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

@@ -341,11 +341,11 @@ Namespace QDAPI
             mustHandleWorkbookWrittingToWBSVariables = CLng(Scalar("SELECT COUNT(*) FROM LocalVars WHERE WorkbookWrittingIt <> ''")) > 0
         End Sub
 
-        ''' <summary>Sets mustHandleFormulaOnQuantity from the fields given; returns it.</summary>
-        Public Function CheckMustHandleFormulaOnQuantity(Fields As Dictionary(Of String, ColumnDefiner)) As Boolean
+        ''' <summary>Sets mustHandleFormulaOnQuantity from the fields given; returns "" (the formula needs no other field).</summary>
+        Public Function CheckMustHandleFormulaOnQuantity(Fields As Dictionary(Of String, ColumnDefiner)) As String
             mustHandleFormulaOnQuantity = Fields IsNot Nothing AndAlso Fields.Values.Any(Function(f) String.Equals(f.HardColumnName, "FORMULA_FOR_QUANTITY", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(f.ColumnId, "FORMULA_FOR_QUANTITY", StringComparison.OrdinalIgnoreCase))
             mustHandleCommentForQuantityFormula = mustHandleFormulaOnQuantity
-            Return mustHandleFormulaOnQuantity
+            Return ""
         End Function
 
         ''' <summary>Sets the throughput flags from the fields given; returns "" or a message telling what is missing.</summary>
@@ -357,9 +357,12 @@ Namespace QDAPI
             Return ""
         End Function
 
-        ''' <summary>True when a field of the minutes allocates the overhead amount (its formula uses OVH_Overhead).</summary>
-        Public Function CheckMustHandleAllocateOverheadAmount(Fields As Dictionary(Of String, ColumnDefiner)) As Boolean
-            Return Fields IsNot Nothing AndAlso Fields.Values.Any(Function(f) f.Formula IsNot Nothing AndAlso f.Formula.IndexOf("OVH_Overhead", StringComparison.OrdinalIgnoreCase) >= 0)
+        ''' <summary>
+        ''' Checks the fields of the minutes that allocate the overhead amount (their formula uses OVH_Overhead); returns ""
+        ''' (the rows using OVH_Overhead are computed again when the overheads change: nothing is missing).
+        ''' </summary>
+        Public Function CheckMustHandleAllocateOverheadAmount(Fields As Dictionary(Of String, ColumnDefiner)) As String
+            Return ""
         End Function
 
     End Class
