@@ -199,14 +199,15 @@ Public Class EstimateModulesTests
             es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Socket"}, {"Quantity", 2.0}, {"MATERIAL_CostPerUnit", 5.0}, {"Manufacturer", "Acme"}}, task, 2)
             es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Manufacturer", "Acme"}}, task, 1)
             w.ComputeAll()
-            ' a new estimate lists its nomenclatures grouped by manufacturer
+            ' a new estimate lists its nomenclatures grouped by manufacturer: a header, one line per article, the total
             w.SelectMainView("N")
             Dim sheet As SpreadsheetGear.IWorksheet = CType(Friendly(w, "wbViewNomen"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets(0)
             Dim columnOf = Function(title As String) Enumerable.Range(0, 40).First(Function(c) sheet.Cells(1, c).Text = title)
-            Dim group = Enumerable.Range(2, 20).Single(Function(r) sheet.Cells(r, columnOf("Manufacturer")).Text = "Acme")
+            Dim group = Enumerable.Range(2, 20).Single(Function(r) sheet.Cells(r, columnOf("Description")).Text = "Acme")
+            Assert.Equal({"Cable 3x2.5", "Socket"}, {sheet.Cells(group + 1, columnOf("Description")).Text, sheet.Cells(group + 2, columnOf("Description")).Text})
             ' 3 cables and 2 sockets in each of the two walls: 6 x 10 + 4 x 5
-            Assert.Equal(10.0, sheet.Cells(group, columnOf("Quantity")).Value)
-            Assert.Equal(80.0, sheet.Cells(group, columnOf("Total cost")).Value)
+            Assert.Equal(10.0, sheet.Cells(group + 3, columnOf("Quantity")).Value)
+            Assert.Equal(80.0, sheet.Cells(group + 3, columnOf("Total cost")).Value)
         Finally
             CloseWindow(w)
         End Try

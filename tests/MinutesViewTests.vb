@@ -69,4 +69,28 @@ Public Class MinutesViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub EachArticleOfTheMinutesIsALineOfTheNomenclatures()
+        Dim w As frmEstimate = Nothing
+        Try
+            Dim task = NewTaskInMinutes(w)
+            Dim es = w.MatchingEstimate
+            es.InsertRowsIntoDetail(task, 1, 2)
+            ' three articles, lines 1 to 3: BR1, MO1, TI1 (quantities 1, 2, 3)
+            For line = 1 To 3
+                Dim reference = {"BR1", "MO1", "TI1"}(line - 1)
+                es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Reference", reference}, {"Quantity", line}, {"MATERIAL_CostPerUnit", 10.0}}, task, line)
+            Next
+            w.ComputeAll()
+            w.SelectMainView("N")
+            Dim sheet As SpreadsheetGear.IWorksheet = w.wbViewNomen.ActiveWorkbook.Worksheets(0)
+            Dim columnOf = Function(title As String) Enumerable.Range(0, 40).First(Function(c) sheet.Cells(1, c).Text = title)
+            ' the three articles (no manufacturer) under one header
+            Assert.Equal({"BR1", "MO1", "TI1"}, Enumerable.Range(3, 3).Select(Function(r) sheet.Cells(r, columnOf("Reference")).Text))
+            Assert.Equal({1.0, 2.0, 3.0}, Enumerable.Range(3, 3).Select(Function(r) CDbl(sheet.Cells(r, columnOf("Quantity")).Value)))
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

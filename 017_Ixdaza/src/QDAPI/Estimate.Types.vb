@@ -174,12 +174,12 @@ Namespace QDAPI
         End Enum
 
         Public Enum NomenModeIds
-            ' 0: one row per line of the minutes (no grouping); 3: the rows grouped by the chosen field, their amounts summed
-            ' (the mode 037 frmEstimate gives a new estimate, grouped by Manufacturer)
-            IdsDetailNotActiveFirstCols
+            ' 3: one row per line of the minutes (NoGrouping, the mode 037 frmEstimate gives a new estimate); 0: the rows grouped
+            ' by the chosen field, their amounts summed
+            IdsDetailNotActiveSumVarCols
             Both
             Dynamic
-            IdsDetailNotActiveSumVarCols
+            IdsDetailNotActiveFirstCols
             P_O_L_T
             Linear
             IdsDetailActiveFirstCols
