@@ -93,4 +93,37 @@ Public Class MinutesViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ARowIsReplacedByASetOfTheSetManager()
+        Dim p = SetManagerTests.TheProgram()
+        Dim file = SetManagerTests.NewSetDatabase(p.Api, p.Folder)
+        Dim w As frmEstimate = Nothing
+        Dim manager As LorsaTroGroupManager.frmSetManager = Nothing
+        Dim shown As New List(Of String)
+        Dim t As Timer = Nothing
+        Try
+            Dim task = NewTaskInMinutes(w)
+            Assert.True(TypeIntoCell(w.wbViewMinutes, 3, Column(w, "Description"), "Cable 3x2.5"))
+            w.wbViewMinutes.RangeSelection = w.wbViewMinutes.ActiveWorksheet.Cells(3, 1)
+            ' the set manager of the database, as the estimate opens it: the row is replaced by REF2, its fields too (the window
+            ' that follows the insertion closes itself when done)
+            t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 If TypeOf f Is frmKeepFields Then CType(EstimateModulesTests.Friendly(f, "btnReplaceAll"), Button).PerformClick()
+                                                                 Return TypeOf f Is frmInsertSetFollowUp OrElse TypeOf f Is frmKeepFields
+                                                             End Function)
+            manager = LorsaTroGroupManager.clSetManagement.OpenGroupManager(0, file, file, p.Api)
+            SetManagerTests.SelectSet(manager, "REF2")
+            CType(EstimateModulesTests.Friendly(manager, "btnInsWithReplace"), Elegant.Ui.Button).PerformClick()
+            SetManagerTests.Pump(500)
+            Dim row = RowInfo(w, task, 1)
+            Assert.Equal({"REF2", "Set number 2"}, {CStr(row("Reference")), CStr(row("Description"))})
+            ' the row was replaced, none added
+            Assert.False(w.MatchingEstimate.GetRowInfo(task, 2, Estimate.GetRowInfoMode.Normal, New Dictionary(Of String, Object)))
+        Finally
+            If t IsNot Nothing Then t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -9,7 +9,7 @@ Imports LorsaTroGroupManager
 ''' </summary>
 Public Class SetManagerTests
 
-    Private Shared Sub Pump(ms As Integer)
+    Friend Shared Sub Pump(ms As Integer)
         Dim until = Date.Now.AddMilliseconds(ms)
         While Date.Now < until
             Application.DoEvents()
@@ -31,7 +31,7 @@ Public Class SetManagerTests
     ''' The program with what its main window reads in its Load (shown by the program once the licence check is passed; not shown here):
     ''' the table of its ribbon controls, which every window's ribbon update reads.
     ''' </summary>
-    Private Shared Function TheProgram() As EstimateWindowTests.Program
+    Friend Shared Function TheProgram() As EstimateWindowTests.Program
         Dim p = EstimateWindowTests.TheProgram()
         Dim controlInfo = GetType(Elegant.Ui.MainForm).GetField("ControlInfoMain", BindingFlags.Instance Or BindingFlags.NonPublic)
         If controlInfo.GetValue(p.MainWindow) Is Nothing Then
@@ -41,7 +41,7 @@ Public Class SetManagerTests
     End Function
 
     ''' <summary>A set database with the sets REF1..REF3, each holding the default set workbook.</summary>
-    Private Shared Function NewSetDatabase(api As Common, folder As String) As String
+    Friend Shared Function NewSetDatabase(api As Common, folder As String) As String
         Dim file = Path.Combine(folder, "sets_" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".grp")
         Common.CreateGroupDataBase(file, True)
         Dim db = api.OpenGroupDatabase(file, False)
@@ -70,7 +70,7 @@ Public Class SetManagerTests
         Return clSetManagement.GroupManagers.SingleOrDefault(Function(m) m.GetdatabaseName.ToLower = file.ToLower)
     End Function
 
-    Private Shared Sub SelectSet(manager As frmSetManager, reference As String)
+    Friend Shared Sub SelectSet(manager As frmSetManager, reference As String)
         Dim list As MelneRia.MyWorkbookView = EstimateModulesTests.Friendly(manager, "wbView1")
         Dim sheet As SpreadsheetGear.IWorksheet = EstimateModulesTests.Friendly(manager, "GroupSheet")
         list.RangeSelection = sheet.Cells(RowOf(manager, reference), CInt(EstimateModulesTests.Friendly(manager, "ColReference"))).EntireRow

@@ -39,6 +39,7 @@ Namespace QDAPI
             "DataIsWrong|DataIsWrong|0|Integer|4|0|0|1|To compute{FR}À calculer",
             "SellingDataIsWrong|SellingDataIsWrong|0|Integer|4|0|0|1|Selling price to compute{FR}Prix de vente à calculer",
             "SumForced|SumForced|0|Integer|4|0|0|1|Forced sum{FR}Somme forcée",
+            "SumGroupQuantities|SumGroupQuantities|0|Integer|4|0|0|1|Sum of group quantities{FR}Somme des quantités du groupe",
             "TakeForcedSellingPrice|TakeForcedSellingPrice|0|Boolean|6|0|0|0|Take forced selling price{FR}Prendre le prix de vente forcé",
             "CostPerUnit|CostPerUnit|0|Double|12|6|0|0|Cost per unit{FR}Coût unitaire",
             "TotalCost|TotalCost|0|Double|12|7|0|0|Total cost{FR}Coût total",

@@ -395,6 +395,8 @@ Namespace QDAPI
         ''' IsDatabaseOfEstimate reads the rows of the database of the estimate as they are stored.
         ''' With CollapsedSets the rows inside sets and groups are left out and the header of a group
         ''' receives the sums of its rows (see InitializeCalcForCollapsedGroups).
+        ''' The values are read whatever WithValues says: its callers pass False for rows they read back as
+        ''' stored (rows about to be replaced, rows of another version) and use their values.
         ''' </summary>
         Public Function GetRowInfo(TaskIndex As String, Optional FromRow As Integer = -1, Optional ToRow As Integer = -1,
                                    Optional ByRef ColumnValues As Dictionary(Of String, Dictionary(Of Integer, Object)) = Nothing,
@@ -455,9 +457,9 @@ Namespace QDAPI
                 Dim values As New Dictionary(Of Integer, Object)
                 Dim summed As Boolean = groupMembers IsNot Nothing AndAlso groupMembers.Count > 0 AndAlso IsCollapsedGroupSumField(key, definitions)
                 For i As Integer = 0 To rows.Count - 1
-                    values(i) = If(WithValues, MinuteRowValue(rows(i), key, definitions, places), Nothing)
+                    values(i) = MinuteRowValue(rows(i), key, definitions, places)
                     Dim members As List(Of MinuteRowImage) = Nothing
-                    If summed AndAlso WithValues AndAlso groupMembers.TryGetValue(i, members) Then
+                    If summed AndAlso groupMembers.TryGetValue(i, members) Then
                         Dim total As Double = ToDoubleOrZero(values(i))
                         For Each member In members
                             total += ToDoubleOrZero(MinuteRowValue(member, key, definitions, places))

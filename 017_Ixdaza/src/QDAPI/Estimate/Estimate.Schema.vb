@@ -39,7 +39,7 @@ Namespace QDAPI
                 "Quantity REAL NOT NULL DEFAULT 0, QuantityPerUnit REAL NOT NULL DEFAULT 1, SetDepth INTEGER NOT NULL DEFAULT 0, SetVisibility INTEGER NOT NULL DEFAULT 0, IsGroupHeader INTEGER NOT NULL DEFAULT 0, " &
                 "InternalArticleName TEXT NOT NULL DEFAULT '', ReferenceToInternalArticle TEXT NOT NULL DEFAULT '', FreeField TEXT NOT NULL DEFAULT '', NewFreeTextField TEXT NOT NULL DEFAULT '', " &
                 "EmbeddedExcel BLOB, EmbeddedWord BLOB, SetImage BLOB, EmbeddedExcelNeedsCalc INTEGER NOT NULL DEFAULT 0, WorkbookID TEXT NOT NULL DEFAULT '', " &
-                "DataIsWrong INTEGER NOT NULL DEFAULT 1, SellingDataIsWrong INTEGER NOT NULL DEFAULT 1, SumForced INTEGER NOT NULL DEFAULT 0, TakeForcedSellingPrice INTEGER NOT NULL DEFAULT 0, " &
+                "DataIsWrong INTEGER NOT NULL DEFAULT 1, SellingDataIsWrong INTEGER NOT NULL DEFAULT 1, SumForced INTEGER NOT NULL DEFAULT 0, SumGroupQuantities INTEGER NOT NULL DEFAULT 0, TakeForcedSellingPrice INTEGER NOT NULL DEFAULT 0, " &
                 "CalculatedSellingPricePerUnit REAL NOT NULL DEFAULT 0, LineSellingPricePerUnit REAL NOT NULL DEFAULT 0, LineSellingTotalPrice REAL NOT NULL DEFAULT 0, " &
                 "ForcedSellingPricePerUnit REAL NOT NULL DEFAULT 0, CostPerUnit REAL NOT NULL DEFAULT 0, TotalCost REAL NOT NULL DEFAULT 0, CurrencyOfForcedPrice TEXT NOT NULL DEFAULT '', " &
                 "TaskInGantt TEXT NOT NULL DEFAULT '', QuantityInBase REAL NOT NULL DEFAULT 0, QuantityInBaseFromHat REAL NOT NULL DEFAULT 0, " &
