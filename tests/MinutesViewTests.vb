@@ -126,4 +126,40 @@ Public Class MinutesViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AFieldAddedInTheFieldManagerBecomesAColumnOfTheMinutes()
+        Dim w As frmEstimate = Nothing
+        Dim shown As New List(Of String)
+        Dim t As Timer = Nothing
+        Try
+            NewTaskInMinutes(w)
+            ' the field manager of the minutes (its menu item): Add, the mnemonic typed, OK in the manager
+            ' (a manager that OK does not close is closed)
+            Dim stage = 0
+            t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 If TypeOf f Is MelneRia.frmEnterText Then
+                                                                     CType(EstimateModulesTests.Friendly(f, "TextBox1"), TextBox).Text = "MYFIELD"
+                                                                     CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
+                                                                     stage = 2
+                                                                 ElseIf TypeOf f IsNot MelneRia.frmFieldManager OrElse stage = 3 Then
+                                                                     Return False
+                                                                 ElseIf stage = 0 Then
+                                                                     stage = 1
+                                                                     f.BeginInvoke(Sub() CType(EstimateModulesTests.Friendly(f, "btnAdd"), Button).PerformClick())
+                                                                 ElseIf stage = 2 Then
+                                                                     stage = 3
+                                                                     CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
+                                                                 End If
+                                                                 Return True
+                                                             End Function)
+            CType(EstimateModulesTests.Friendly(w, "FieldManagerToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            t.Stop()
+            ' the field is one of the minutes (shown through the minutes' column commands, as its other fields)
+            Assert.True(w.MatchingEstimate.GetColumnDefinitionMap(Estimate.View.Minute).ContainsKey("MYFIELD"))
+        Finally
+            If t IsNot Nothing Then t.Stop()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -11,9 +11,10 @@ Partial Public Class frmFieldManager
     Private Shared ReadOnly Keywords As String() = {"AND", "OR", "NOT", "XOR", "IF", "TRUE", "FALSE", "MOD"}
 
     ''' <summary>
-    ''' "" for a mnemonic a new field can take, otherwise the reason.
+    ''' "" for a mnemonic a new field can take, otherwise the reason. With inSheets the field's row is in the
+    ''' sheets already (its mnemonic is found there; the caller checks the doubles).
     ''' </summary>
-    Private Function MnemonicError(mnemonic As String, originalMnemonic As String) As String
+    Private Function MnemonicError(mnemonic As String, originalMnemonic As String, Optional inSheets As Boolean = False) As String
         If mnemonic = "" Then Return My.Resources.Fieldmanager_Msg_MnemonicBlanc
         If mnemonic.Length > 50 Then Return My.Resources.Fieldmanager_Msg_MnemonicLength
         If Char.IsDigit(mnemonic(0)) Then Return My.Resources.Fieldmanager_Msg_MnemonicStartsWithNumber
@@ -22,7 +23,7 @@ Partial Public Class frmFieldManager
         If String.IsNullOrEmpty(originalMnemonic) Then
             If mnemonic.StartsWith("_") Then Return My.Resources.Fieldmanager_Msg_MnemonicReserved
             Dim sheet As IWorksheet = Nothing
-            If FindRow(mnemonic, sheet) >= 0 Then Return My.Resources.Fieldmanager_Msg_MnemonicDouble
+            If Not inSheets AndAlso FindRow(mnemonic, sheet) >= 0 Then Return My.Resources.Fieldmanager_Msg_MnemonicDouble
         End If
         Return ""
     End Function
@@ -169,7 +170,7 @@ Partial Public Class frmFieldManager
             For row As Integer = 1 To NextFreeRow(sheet) - 1
                 Dim mnemonic As String = sheet.Cells(row, Cols.Mnemonic).Text.Trim
                 Dim original As String = sheet.Cells(row, Cols.OriginalMnemonic).Text
-                Dim message As String = If(original <> "", If(mnemonic = "", My.Resources.Fieldmanager_Msg_MnemonicBlanc, ""), MnemonicError(mnemonic, original))
+                Dim message As String = If(original <> "", If(mnemonic = "", My.Resources.Fieldmanager_Msg_MnemonicBlanc, ""), MnemonicError(mnemonic, original, True))
                 If message = "" AndAlso original = "" AndAlso Not mnemonic.StartsWith("_") AndAlso definitions.ContainsKey(mnemonic) AndAlso Not deletedFields.Contains(mnemonic) Then
                     message = My.Resources.Fieldmanager_Msg_MnemonicDouble
                 End If
