@@ -227,17 +227,20 @@ Public Class MelneRiaJobsTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub TheDescriptionBuilderBuildsADescription()
+    ''' <summary>
+    ''' The description builder opened from the data page (the ribbon's Open all databases) on a description file of the
+    ''' database folder: a cable (level 1) and its section (level 2, after a space); the user double-clicks the cable,
+    ''' then its section (the description "Cable " and the section, in its tab EN).
+    ''' </summary>
+    Friend Shared Function BuildCableDescription(section As String) As Description_Builder.frmDescriptionBuilder
         Dim p = EstimateWindowTests.TheProgram()
         If p.Api.GetDatabasePath(1, False, False) = "" Then p.Api.WriteDatabasePath(1, Directory.CreateDirectory(Path.Combine(p.Folder, "databases")).FullName)
-        ' a description file in the database folder: a cable (level 1) and its section (level 2, after a space)
         Dim file = Path.Combine(p.Api.GetDatabasePath(1, False, False), "cables_" & Guid.NewGuid().ToString("N") & ".qdvdes")
         Dim book = Factory.GetWorkbook()
         Dim cells = book.Worksheets(0).Cells
         Dim rows = {New Object() {"#", "#Parent", "Sorting Order", "Character to insert first", "LANG:EN"},
                     New Object() {1, 0, 1, "", "Cable"},
-                    New Object() {2, 1, 1, "[SP]", "3x2.5 mm2"}}
+                    New Object() {2, 1, 1, "[SP]", section}}
         For r = 0 To rows.Length - 1
             For c = 0 To rows(r).Length - 1
                 cells(r, c).Value = rows(r)(c)
@@ -257,19 +260,24 @@ Public Class MelneRiaJobsTests
                         End Function)
         Dim builder = Application.OpenForms.OfType(Of Description_Builder.frmDescriptionBuilder)().SingleOrDefault()
         Assert.True(builder IsNot Nothing, "shown: " & String.Join(" | ", shown))
+        Dim level1 = CType(Find(builder, "ListBox1"), Elegant.Ui.ListBox)
+        Dim until = Date.Now.AddSeconds(10)
+        While level1.Items.Count = 0 AndAlso Date.Now < until
+            Application.DoEvents()
+        End While
+        Dim doubleClick = GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        level1.SelectedIndex = 0
+        doubleClick.Invoke(level1, {EventArgs.Empty})
+        Dim level2 = CType(Find(builder, "ListBox2"), Elegant.Ui.ListBox)
+        level2.SelectedIndex = 0
+        doubleClick.Invoke(level2, {EventArgs.Empty})
+        Return builder
+    End Function
+
+    <Fact>
+    Public Sub TheDescriptionBuilderBuildsADescription()
+        Dim builder = BuildCableDescription("3x2.5 mm2")
         Try
-            Dim level1 = CType(Find(builder, "ListBox1"), Elegant.Ui.ListBox)
-            Dim until = Date.Now.AddSeconds(10)
-            While level1.Items.Count = 0 AndAlso Date.Now < until
-                Application.DoEvents()
-            End While
-            ' the user double-clicks the cable, then its section in the next level
-            Dim doubleClick = GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-            level1.SelectedIndex = 0
-            doubleClick.Invoke(level1, {EventArgs.Empty})
-            Dim level2 = CType(Find(builder, "ListBox2"), Elegant.Ui.ListBox)
-            level2.SelectedIndex = 0
-            doubleClick.Invoke(level2, {EventArgs.Empty})
             Assert.Equal("Cable 3x2.5 mm2", Find(builder, "EN").Text)
         Finally
             builder.Dispose()

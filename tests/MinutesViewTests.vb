@@ -162,4 +162,34 @@ Public Class MinutesViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ADescriptionOfTheBuilderIsInsertedAsALineOfTheMinutes()
+        Dim w As frmEstimate = Nothing
+        Dim builder As Description_Builder.frmDescriptionBuilder = Nothing
+        Try
+            Dim task = NewTaskInMinutes(w)
+            builder = MelneRiaJobsTests.BuildCableDescription("5x6 mm2")
+            ' the user drags "Insert as line" onto the first minute row: the builder offers the texts of its tabs
+            ' (QDV_LineFromBuilder), the view takes the drop at the mouse
+            Dim tabs = CType(EstimateModulesTests.Friendly(builder, "TabControl1"), TabControl)
+            Dim boxes = CType(EstimateModulesTests.Friendly(builder, "RichTextBoxes"), RichTextBox())
+            Dim data As New DataObject("QDV_LineFromBuilder", Enumerable.Range(0, tabs.TabCount).ToDictionary(Function(i) tabs.TabPages(i).Text, Function(i) boxes(i).Text))
+            Dim view = w.wbViewMinutes
+            Dim x1, y1, x2, y2 As Double
+            view.RangeToLocation(3, 1, x1, y1)
+            view.RangeToLocation(4, 2, x2, y2)
+            Cursor.Position = view.PointToScreen(New Drawing.Point(CInt((x1 + x2) / 2), CInt((y1 + y2) / 2)))
+            For Each handler In {"OnDragEnter", "OnDragOver", "OnDragDrop"}
+                Dim e As New DragEventArgs(data, 1, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy, DragDropEffects.None)
+                GetType(MelneRia.MyWorkbookView).GetMethod(handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(view, {e})
+            Next
+            ' the new row (before the row dropped on) holds the description
+            Assert.Equal("Cable 5x6 mm2", CStr(RowInfo(w, task, 1)("Description")))
+            Assert.Equal("", CStr(RowInfo(w, task, 2)("Description")))
+        Finally
+            If builder IsNot Nothing Then builder.Dispose()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class
