@@ -395,6 +395,8 @@ Namespace QDAPI
         ''' IsDatabaseOfEstimate reads the rows of the database of the estimate as they are stored.
         ''' With CollapsedSets the rows inside sets and groups are left out and the header of a group
         ''' receives the sums of its rows (see InitializeCalcForCollapsedGroups).
+        ''' The values are read whatever WithValues says: its callers pass False for rows they read back as
+        ''' stored (rows about to be replaced, rows of another version) and use their values.
         ''' </summary>
         Public Function GetRowInfo(TaskIndex As String, Optional FromRow As Integer = -1, Optional ToRow As Integer = -1,
                                    Optional ByRef ColumnValues As Dictionary(Of String, Dictionary(Of Integer, Object)) = Nothing,
@@ -411,7 +413,16 @@ Namespace QDAPI
                 Dim firstDepth As Integer = CInt(rows(0).Row("SetDepth"))
                 rows = rows.Where(Function(r, i) i = 0 OrElse CInt(r.Row("SetDepth")) <= firstDepth).ToList()
             End If
-            If OnlyVisibleRows Then rows.RemoveAll(Function(r) CInt(r.Row("SetVisibility")) = 0)
+            If OnlyVisibleRows AndAlso Not ShowAlwaysExpanded Then
+                ' The rows inside a collapsed set (its header's SetVisibility is 1) are hidden.
+                Dim collapsedAt As Integer = Integer.MaxValue
+                rows = rows.Where(Function(r)
+                                      Dim depth As Integer = CInt(r.Row("SetDepth"))
+                                      If depth > collapsedAt Then Return False
+                                      collapsedAt = If(CInt(r.Row("SetVisibility")) = 1, depth, Integer.MaxValue)
+                                      Return True
+                                  End Function).ToList()
+            End If
             Dim groupMembers As Dictionary(Of Integer, List(Of MinuteRowImage)) = Nothing
             If CollapsedSets Then
                 ' Collapsed: the rows of a set go under their header (whose totals hold them) and
@@ -446,9 +457,9 @@ Namespace QDAPI
                 Dim values As New Dictionary(Of Integer, Object)
                 Dim summed As Boolean = groupMembers IsNot Nothing AndAlso groupMembers.Count > 0 AndAlso IsCollapsedGroupSumField(key, definitions)
                 For i As Integer = 0 To rows.Count - 1
-                    values(i) = If(WithValues, MinuteRowValue(rows(i), key, definitions, places), Nothing)
+                    values(i) = MinuteRowValue(rows(i), key, definitions, places)
                     Dim members As List(Of MinuteRowImage) = Nothing
-                    If summed AndAlso WithValues AndAlso groupMembers.TryGetValue(i, members) Then
+                    If summed AndAlso groupMembers.TryGetValue(i, members) Then
                         Dim total As Double = ToDoubleOrZero(values(i))
                         For Each member In members
                             total += ToDoubleOrZero(MinuteRowValue(member, key, definitions, places))
