@@ -11,11 +11,8 @@ Namespace QDAPI
 
         Public Enum Context
             RowsExpanded
-            KbSn
-            ItTk
             ecClass
             Nomenclatures
-            KbS4
             BoRw
             ITtb
             SbTl
@@ -433,6 +430,9 @@ Namespace QDAPI
             ExtensionsInBoq = ColumnInExpanded
             Extension_B = ColumnInUser
             Extension_A = ColumnInFreeArea
+            KbSn = OpenTasksEditable
+            ItTk = TotalAsATaskUnEditable
+            KbS4 = OwnedOpenTasksEditable
         End Enum
 
         Public Enum QDVView

@@ -27,6 +27,8 @@ Namespace QDAPI
         Sub ComputeCosts()
         Sub CopyCells()
         Sub CopyRows()
+        Function CreateNewSubTask(ByVal HexIndex As String) As String
+        Function CreateNewTask(ByVal HexIndex As String) As String
         Function CreateWordDocument(SourceFile As String, TargetFile As String, Optional RenderThroughWordAnyway As Boolean = False, Optional MacroToBeExecuted As String = "", Optional Version As Integer = 0) As String
         Sub CutCells()
         Sub CutRows()

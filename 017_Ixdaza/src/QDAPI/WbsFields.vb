@@ -524,14 +524,14 @@ Namespace QDAPI
             _Estimate.MustBeSaved = True
         End Sub
 
-        ''' <summary>The native fields of the WBS.</summary>
+        ''' <summary>The native fields of the WBS, in the field columns of the expanded WBS sheet (from column 26).</summary>
         Public Function GetDefaultFields() As List(Of WbsField)
             Dim n As Integer = -1
             Dim make = Function(mnemonic As String, title As String, type As WbsFieldDataType, editable As Boolean)
                            n += 1
                            Return New WbsField With {.NumericID = n, .Kind = WbsFieldKind.NativeField, .Mnemonic = mnemonic, .FieldName = title, .DataType = type,
                                                      .EditContext = If(editable, WbsFieldAllowedContext.Branches Or WbsFieldAllowedContext.Minutes, WbsFieldAllowedContext.None),
-                                                     .Formatting = New WbsFieldFormatting With {.ColumnPosition = n}}
+                                                     .Formatting = New WbsFieldFormatting With {.ColumnPosition = 26 + n}}
                        End Function
             Return New List(Of WbsField) From {
                 make("WBS_Item", "Item", WbsFieldDataType.Text, True),
@@ -686,9 +686,9 @@ Namespace QDAPI
             Return candidates.FirstOrDefault(Function(f) f.Mnemonic.Equals(Field.ProgressField, StringComparison.OrdinalIgnoreCase))
         End Function
 
-        ''' <summary>Renumbers the column positions in the order of the fields (a width below 0 keeps the widths).</summary>
+        ''' <summary>Renumbers the column positions in the order of the fields, from the first field column of the expanded WBS sheet (26; a width below 0 keeps the widths).</summary>
         Public Sub AdaptFieldsPositions(ByVal DefaultWidth As Integer)
-            Dim position As Integer = 0
+            Dim position As Integer = 26
             For Each f In GetAllFields()
                 f.Formatting.ColumnPosition = position
                 If DefaultWidth > 0 Then f.Formatting.ColumnWidth = DefaultWidth

@@ -256,8 +256,12 @@ Namespace QDAPI
             Return If(owner Is Nothing, "", CStr(owner))
         End Function
 
-        ''' <summary>Creates a blank task just after the given item, at its level. Returns the index of the new task.</summary>
-        Public Function CreateNewTask(HexID As String, Optional MarkAsChanged As Boolean = True) As String
+        ''' <summary>
+        ''' Creates a blank task just after the given item, at its level; from a macro, through the
+        ''' window of the estimate when it is open (it shows the task in its WBS). Returns the index of the new task.
+        ''' </summary>
+        Public Function CreateNewTask(HexID As String, Optional FromMacro As Boolean = False) As String
+            If FromMacro AndAlso _InterfaceFrmEstimate IsNot Nothing Then Return _InterfaceFrmEstimate.CreateNewTask(ResolveTaskKey(HexID))
             Dim fromIndex = ResolveTaskKey(HexID)
             Dim level = SignificantLevelOf(fromIndex)
             If level <= 1 Then Throw New InvalidOperationException("No task can be created beside the root of the WBS.")
@@ -274,16 +278,18 @@ Namespace QDAPI
                 EndOwnTransaction(owned, False)
                 Throw
             End Try
-            If MarkAsChanged Then mustrecord = True
+            mustrecord = True
             RaiseEstimateChanged(WhatIsChanged.TaskAdded)
             Return newIndex
         End Function
 
         ''' <summary>
         ''' Creates a blank task as the first child of the given item. When the item was a task, it
-        ''' becomes a branch and its minute goes to the new sub-task. Returns the index of the new task.
+        ''' becomes a branch and its minute goes to the new sub-task; from a macro, through the window of
+        ''' the estimate when it is open (it shows the task in its WBS). Returns the index of the new task.
         ''' </summary>
-        Public Function CreateNewSubTask(HexID As String, Optional MarkAsChanged As Boolean = True) As String
+        Public Function CreateNewSubTask(HexID As String, Optional FromMacro As Boolean = False) As String
+            If FromMacro AndAlso _InterfaceFrmEstimate IsNot Nothing Then Return _InterfaceFrmEstimate.CreateNewSubTask(ResolveTaskKey(HexID))
             Dim parentIndex = ResolveTaskKey(HexID)
             Dim level = SignificantLevelOf(parentIndex)
             If level >= 8 Then Throw New InvalidOperationException("The WBS has no deeper level than 8.")
@@ -309,7 +315,7 @@ Namespace QDAPI
                 EndOwnTransaction(owned, False)
                 Throw
             End Try
-            If MarkAsChanged Then mustrecord = True
+            mustrecord = True
             RaiseEstimateChanged(WhatIsChanged.TaskAdded)
             Return newIndex
         End Function

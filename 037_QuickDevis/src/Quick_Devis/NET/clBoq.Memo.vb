@@ -22,11 +22,11 @@ Partial Public Class clBoq
     ''' condensed column 227 counts them), with the texts of its item, quantity, description and
     ''' unit columns and the format of its cell in Column. NewText is the text being entered in
     ''' Column on the first row (NewFormula, when given, the formula of an entered quantity);
-    ''' Description, when given, the full (multi-language) description of the item.
+    ''' Description receives the description of the item: the description texts of its rows.
     ''' </summary>
     Friend Function GetBytes2Write2BoqMemo(FirstRow As Integer, LastRow As Integer, Column As Integer,
                                            Optional NewText As String = "", Optional NewFormula As String = "",
-                                           Optional Description As String = "") As Byte()
+                                           Optional ByRef Description As String = "") As Byte()
         If LastRow < FirstRow Then
             LastRow = FirstRow
             If IsNumeric(ExpandedWorksheet.Cells(FirstRow, 5).Value) Then
@@ -73,7 +73,7 @@ Partial Public Class clBoq
                 FirstMemoRow.Description = NewText
             End If
         End If
-        If Description <> "" Then FirstMemoRow.Description = Description
+        Description = String.Join(vbLf, Image.BoQTaskBuffer.Select(Function(MemoRow) MemoRow.Description).Where(Function(Text) Text <> ""))
 
         Return Image.ToBytes()
     End Function

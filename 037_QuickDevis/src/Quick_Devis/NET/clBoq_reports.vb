@@ -475,7 +475,7 @@ Partial Public Class clBoq
                 For i As Integer = 0 To MaxCol
 
                     Select Case GetContextOfCol(i, False)
-                        Case 31
+                        Case Context.ColumnInCondensed
                             If CondensedRefs.ContainsKey(i) Then
 
                                 Select Case CondensedRefs(i)
@@ -494,7 +494,7 @@ Partial Public Class clBoq
                                         End If
                                 End Select
                             End If
-                        Case 35
+                        Case Context.ColumnInUser
                             ' For minutes, a formula in row 4 of a column marked "x" in row 2 is
                             ' copied to the item row.
                             If ExpandedWorksheet.Cells.Item(2, i).Text = "x" Then

@@ -48,7 +48,7 @@ Partial Public Class frmEstimate
     ''' An empty HexIndex falls back to the selected node. An index not found under the root node
     ''' returns "", meaning no task was created.
     ''' </summary>
-    Public Function CreateNewTask(ByVal HexIndex As String) As String
+    Public Function CreateNewTask(ByVal HexIndex As String) As String Implements QDAPI.IMacrosFrmEstimate.CreateNewTask
         If HexIndex = "" Then
             Return CreateNewTask() ' CurrentNode := nothing
         Else
@@ -190,7 +190,7 @@ Partial Public Class frmEstimate
     ''' <summary>
     ''' Same lookup as CreateNewTask. The node found is passed on as the current node.
     ''' </summary>
-    Public Function CreateNewSubTask(ByVal HexIndex As String) As String
+    Public Function CreateNewSubTask(ByVal HexIndex As String) As String Implements QDAPI.IMacrosFrmEstimate.CreateNewSubTask
         If HexIndex = "" Then
             Return CreateNewSubTask() ' CurrentNode := nothing
         Else

@@ -1,0 +1,89 @@
+Imports System.IO
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' Macro jobs as a user runs them from the program's start: an estimate window, its macros made, compiled and run in
+''' the macro editor (033) or from the macro list (040 frmOpenMacro) the ribbon opens, behind the licence check.
+''' </summary>
+Public Class MacroJobsTests
+
+    ''' <summary>
+    ''' The macro editor (033) on the window's macro owner with a new macro of the language chosen in its dialog, its code
+    ''' typed in; returns the editor's window.
+    ''' </summary>
+    Private Shared Function NewMacroInEditor(w As frmEstimate, name As String, csharp As Boolean, code As String) As Form
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String),
+            Function(f)
+                If f.GetType().Name <> "CreateMacro" Then Return False
+                CType(EstimateModulesTests.Friendly(f, "txtMacroName"), TextBox).Text = name
+                CType(EstimateModulesTests.Friendly(f, If(csharp, "RadioButton2", "RadioButton1")), RadioButton).Checked = True
+                CType(EstimateModulesTests.Friendly(f, "btnSave"), Button).PerformClick()
+                Return True
+            End Function)
+        Dim provider As New QDV_Editor.LocalEditorProvider(New Ixdaza.EditorConnector.RemotingQdvEnvironment(w.MatchingEstimate.MyAPI))
+        Dim client = provider.CreateEditor()
+        Try
+            Assert.True(provider.WaitUntilEditorIsConnected(5))
+            client.OpenNewMacro(CType(EstimateModulesTests.Friendly(w, "MacroOwner"), QDVUserAPI.IMacroOwner))
+        Finally
+            t.Stop()
+        End Try
+        Dim editor = CType(EstimateModulesTests.Friendly(client, "editorForm"), Form)
+        Dim edit = CType(EstimateModulesTests.Friendly(editor, "ActiveEdit"), Veldevik.Editor.SyntaxEdit)
+        edit.Source.Text = code
+        edit.Modified = True
+        Return editor
+    End Function
+
+    ''' <summary>Clicks an item of the editor's menu (the no-licence notice and other questions on the way are closed).</summary>
+    Private Shared Sub ClickMenu(editor As Form, item As String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
+        Try
+            Application.DoEvents()
+            CType(EstimateModulesTests.Friendly(editor, item), ToolStripMenuItem).PerformClick()
+        Finally
+            t.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>The rows of the editor's error list: file;line;column;description.</summary>
+    Private Shared Function ErrorList(editor As Form) As List(Of String)
+        Return CType(EstimateModulesTests.Friendly(editor, "lvErrors"), ListView).Items.Cast(Of ListViewItem)().
+            Select(Function(item) String.Join(";", item.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text))).ToList()
+    End Function
+
+    ''' <summary>A macro run from the editor makes a task and writes its fields: the estimate, the window's tree and another user-API view have it.</summary>
+    <Fact>
+    Public Sub AMacroMakesATaskAndWritesItsFields()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Dim editor = NewMacroInEditor(w, "Tasks", False,
+"Imports Ixdaza.UserApi
+Namespace QDV_Macro
+    Public Class Startup
+        Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)
+            Dim t = Es.CurrentVersion.Wbs.Root.CreateNewSubTask()
+            t.SetFieldValue(""WBS_Description"", ""Excavation"")
+            t.SetFieldValue(""WBS_Quantity"", 12)
+        End Sub
+    End Class
+End Namespace
+")
+        Try
+            ClickMenu(editor, "mnuRun")
+            Assert.Empty(ErrorList(editor))
+            Dim es = w.MatchingEstimate
+            Dim task = es.GetWBSGUIDsAndHexIndexes().Keys.Cast(Of String)().Single(Function(h) h <> Estimate.RootTaskIndex)
+            Dim info As New Estimate.TaskInfo
+            es.GetTaskInfo(task, info)
+            Assert.Equal("Excavation", info.Description)
+            Assert.Equal(12.0, info.Quantity)
+            Assert.Single(w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode))
+            Assert.Single(DirectCast(QDVUserAPI.UserApiObjectFactory.CreateQdvEstimate(es, Nothing), Ixdaza.UserApi.IEstimate).CurrentVersion.Wbs.Root.SubTasks)
+        Finally
+            editor.Close()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
