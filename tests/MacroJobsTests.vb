@@ -47,6 +47,12 @@ Public Class MacroJobsTests
         End Try
     End Sub
 
+    ''' <summary>The user saves the macro and closes the editor.</summary>
+    Private Shared Sub CloseEditor(editor As Form)
+        ClickMenu(editor, "mnuSave")
+        editor.Close()
+    End Sub
+
     ''' <summary>The rows of the editor's error list: file;line;column;description.</summary>
     Private Shared Function ErrorList(editor As Form) As List(Of String)
         Return CType(EstimateModulesTests.Friendly(editor, "lvErrors"), ListView).Items.Cast(Of ListViewItem)().
@@ -81,7 +87,68 @@ End Namespace
             Assert.Single(w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode))
             Assert.Single(DirectCast(QDVUserAPI.UserApiObjectFactory.CreateQdvEstimate(es, Nothing), Ixdaza.UserApi.IEstimate).CurrentVersion.Wbs.Root.SubTasks)
         Finally
-            editor.Close()
+            CloseEditor(editor)
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>Compile errors of a C# and a VB macro reach the editor's error list at the macro's own file and line.</summary>
+    <Fact>
+    Public Sub CompileErrorsAreListedAtTheMacrosLines()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Dim cs = NewMacroInEditor(w, "CsError", True,
+"using Ixdaza.UserApi;
+namespace QDV_Macro {
+public class Startup {
+    public static void EntryMethod(Ixdaza.UserApi.IEstimate es, Ixdaza.UserApi.ICallingContext context)
+    {   int y = 1;
+        int x = ;
+    }
+}
+}
+")
+        Dim vb = NewMacroInEditor(w, "VbError", False,
+"Imports Ixdaza.UserApi
+Namespace QDV_Macro
+    Public Class Startup
+        Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)
+            Dim total As Integer = 0
+            total = undefinedValue
+        End Sub
+    End Class
+End Namespace
+")
+        Try
+            ClickMenu(cs, "mnuCompile")
+            Assert.Equal({"Startup.cs;6"}, ErrorList(cs).Select(Function(e) String.Join(";", e.Split(";"c).Take(2))))
+            ClickMenu(vb, "mnuCompile")
+            Assert.Equal({"Startup.vb;6"}, ErrorList(vb).Select(Function(e) String.Join(";", e.Split(";"c).Take(2))))
+        Finally
+            CloseEditor(cs)
+            CloseEditor(vb)
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>A macro calling Run_Macro is refused, and the user is told why.</summary>
+    <Fact>
+    Public Sub AMacroCallingAnotherMacroIsRefusedWithItsReason()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Dim editor = NewMacroInEditor(w, "Caller", False,
+"Namespace QDV_Macro
+    Public Class Startup
+        Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)
+            Run_Macro(""Other"")
+        End Sub
+    End Class
+End Namespace
+")
+        Try
+            Common.EmptySilentMessageStack()
+            ClickMenu(editor, "mnuCompile")
+            Assert.Contains(If(Common.GetSilentMessageStack(), {}), Function(m) m.Contains("Run_Macro"))
+        Finally
+            CloseEditor(editor)
             EstimateWindowTests.CloseWindow(w)
         End Try
     End Sub

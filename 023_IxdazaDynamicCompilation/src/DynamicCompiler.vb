@@ -95,6 +95,9 @@ Public Class DynamicCompiler
         End If
 
         Dim hasCodeLicense As Boolean = False
+        ' The copy of the entry file that takes the notice, the source line after which the notice
+        ' lines are written and their number: the errors of the copy are given back at the macro's lines.
+        Dim entryPointFile As String = "", noticeCopy As String = "", noticeAfterLine As Integer = 0, noticeLines As Integer = 2
         If EntryPointFileIndex = -1 Then
             Select Case macroLanguage
                 Case "VB.NET"
@@ -124,10 +127,12 @@ Public Class DynamicCompiler
                 ' I make a copy of the source file   
                 Dim sourceStream As New IO.StreamReader(filesToCompile(EntryPointFileIndex))
                 Dim targetStream As New IO.StreamWriter(newTempSourceFile, False)
+                Dim sourceLine As Integer = 0
 
                 Do While sourceStream.EndOfStream = False
                     Dim WriteString2File As String
                     WriteString2File = sourceStream.ReadLine
+                    sourceLine += 1
                     ' Each line is copied first, so injected statements always land after the
                     ' signature line.
                     targetStream.WriteLine(WriteString2File)
@@ -140,6 +145,7 @@ Public Class DynamicCompiler
                                 ' if the prject does not have license, append a nolicense message call at the begining of the main function
                                 targetStream.WriteLine("Dim NoLicenseForm As New QDVUserAPI.NoLicense()")
                                 targetStream.WriteLine("NoLicenseForm.ShowDialog()")
+                                noticeAfterLine = sourceLine
                             End If
 
                         Case Else
@@ -158,6 +164,7 @@ Public Class DynamicCompiler
                                     ' first.
                                     Do While sourceStream.EndOfStream = False
                                         WriteString2File = sourceStream.ReadLine()
+                                        sourceLine += 1
                                         indexOfCurlyBrace = WriteString2File.IndexOf("{"c)
 
                                         If indexOfCurlyBrace < 0 Then
@@ -170,6 +177,8 @@ Public Class DynamicCompiler
                                             targetStream.WriteLine("NoLicenseForm.ShowDialog();")
 
                                             targetStream.WriteLine(WriteString2File.Substring(indexOfCurlyBrace + 1))
+                                            noticeAfterLine = sourceLine
+                                            noticeLines = 3
                                             Exit Do
                                         End If
                                     Loop
@@ -178,6 +187,7 @@ Public Class DynamicCompiler
                                     ' written, so the notice follows it.
                                     targetStream.WriteLine("QDVUserAPI.NoLicense NoLicenseForm = new QDVUserAPI.NoLicense();")
                                     targetStream.WriteLine("NoLicenseForm.ShowDialog();")
+                                    noticeAfterLine = sourceLine
                                 End If
                             End If
                     End Select
@@ -186,6 +196,8 @@ Public Class DynamicCompiler
                 targetStream.Close()
                 sourceStream.Close()
                 'set the code to compile
+                entryPointFile = filesToCompile(EntryPointFileIndex)
+                noticeCopy = newTempSourceFile
                 filesToCompile(EntryPointFileIndex) = newTempSourceFile
                 ' Means the notice was injected, so the IXDAZAUserAPI reference must be added
                 ' below.
@@ -370,6 +382,12 @@ Public Class DynamicCompiler
                     ' Any nonzero count is True. The throw only reaches the catch below to show a
                     ' message; the results with their errors are still returned.
                     If newResults.Errors.Count Then
+                        For Each compileError As CompilerError In newResults.Errors
+                            If hasCodeLicense AndAlso String.Equals(IO.Path.GetFileName(compileError.FileName), IO.Path.GetFileName(noticeCopy), StringComparison.OrdinalIgnoreCase) Then
+                                compileError.FileName = entryPointFile
+                                If compileError.Line > noticeAfterLine Then compileError.Line = Math.Max(noticeAfterLine, compileError.Line - noticeLines)
+                            End If
+                        Next
                         CompilerErrors = newResults.Errors
                         errorMetWhileCompiling = True
                         Throw New Exception($"Compile Errors in {macroName} Macro")

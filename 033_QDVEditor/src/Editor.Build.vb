@@ -46,8 +46,8 @@ Partial Friend Class Editor
         Dim messageStack() As String = Nothing
         Dim compilerErrors As CompilerErrorCollection = Nothing
         Dim errorMetWhileCompiling As Boolean = False
-        Dim compileOptions As Ixdaza.DynamicCompilation.CompileOptions =
-            Ixdaza.DynamicCompilation.CompileOptions.FixReferences Or Ixdaza.DynamicCompilation.CompileOptions.SilentOnCompilerErrors
+        ' Not silent: what the compiler refuses before compiling (a forbidden call, no entry point) is told to the user.
+        Dim compileOptions As Ixdaza.DynamicCompilation.CompileOptions = Ixdaza.DynamicCompilation.CompileOptions.Normal
         If mp.LinkedLibraries Is Nothing Then mp.LinkedLibraries = New Dictionary(Of String, String)
 
         SetStatus(String.Format(If(justCompile, My.Resources.Editor_Compiling, My.Resources.Editor_Running), mp.MacroName))
