@@ -13,13 +13,7 @@ Namespace QDAPI
             RowsExpanded
             ecClass
             Nomenclatures
-            BoRw
-            ITtb
-            SbTl
-            SbFw
             FreeArea
-            CTVw
-            SbVw
             UserColumn
             ColumnsExpandedField
             ColumnsField
@@ -61,8 +55,6 @@ Namespace QDAPI
             DataTable
             ArticleEdition
             CommentsXX
-            SnFw
-            QtFw
             ColumnsCondensed
             PriceColumns
             WBSMinutes
@@ -433,6 +425,14 @@ Namespace QDAPI
             KbSn = OpenTasksEditable
             ItTk = TotalAsATaskUnEditable
             KbS4 = OwnedOpenTasksEditable
+            BoRw = ForcTasksNSubTasksEditable
+            ITtb = ForcTasksEditable
+            SbTl = SubTasksEditable
+            SbFw = TasksEditable
+            CTVw = OptTasksEditable
+            SbVw = OwnedOpenTasksEditableOrNew
+            SnFw = TotalAsATaskNoTasksEditable
+            QtFw = TotalAsATaskTasksEditable
         End Enum
 
         Public Enum QDVView

@@ -524,7 +524,7 @@ Namespace QDAPI
             _Estimate.MustBeSaved = True
         End Sub
 
-        ''' <summary>The native fields of the WBS, in the field columns of the expanded WBS sheet (from column 26).</summary>
+        ''' <summary>The native fields of the WBS, in the columns of the expanded sheet from 26 on.</summary>
         Public Function GetDefaultFields() As List(Of WbsField)
             Dim n As Integer = -1
             Dim make = Function(mnemonic As String, title As String, type As WbsFieldDataType, editable As Boolean)
@@ -686,7 +686,7 @@ Namespace QDAPI
             Return candidates.FirstOrDefault(Function(f) f.Mnemonic.Equals(Field.ProgressField, StringComparison.OrdinalIgnoreCase))
         End Function
 
-        ''' <summary>Renumbers the column positions in the order of the fields, from the first field column of the expanded WBS sheet (26; a width below 0 keeps the widths).</summary>
+        ''' <summary>Renumbers the column positions (those of the expanded sheet, from 26 on) in the order of the fields (a width below 0 keeps the widths).</summary>
         Public Sub AdaptFieldsPositions(ByVal DefaultWidth As Integer)
             Dim position As Integer = 26
             For Each f In GetAllFields()
