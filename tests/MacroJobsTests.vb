@@ -153,4 +153,78 @@ End Namespace
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A mini-macro of the request editor the ribbon opens (033 EditorMini), typed by the user for the task's minutes and
+    ''' run on its scope, multiplies each row's quantity.
+    ''' </summary>
+    <Fact>
+    Public Sub AMiniMacroMultipliesTheQuantitiesOfTheMinutes()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim es = w.MatchingEstimate
+            Dim task = w.CreateNewSubTask(Estimate.RootTaskIndex)
+            es.InsertRowsIntoDetail(task, 1, 2)
+            es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cement"}, {"Quantity", 4}}, task, 1)
+            es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Sand"}, {"Quantity", 9}}, task, 2)
+            w.Form_Activate(Nothing, Nothing)
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0).Nodes(0)
+            w.SelectMainView("M")
+            ' in the request editor: a new request, its code, the root of the WBS as its scope, Proceed; then the editor is closed
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String),
+                Function(f)
+                    Select Case f.GetType().Name
+                        Case "CreateMacro"
+                            CType(EstimateModulesTests.Friendly(f, "txtMacroName"), TextBox).Text = "Times10"
+                            CType(EstimateModulesTests.Friendly(f, "btnSave"), Button).PerformClick()
+                        Case "EditorMini"
+                            If f.Tag Is Nothing Then
+                                f.Tag = "typed"
+                                f.BeginInvoke(Sub()
+                                                  CType(EstimateModulesTests.Friendly(f, "btnNewRequests"), Button).PerformClick()
+                                                  CType(EstimateModulesTests.Friendly(f, "edit"), Veldevik.Editor.SyntaxEdit).Source.Text = "Minutes.[Quantity] = Minutes.[Quantity] * 10"
+                                                  CType(EstimateModulesTests.Friendly(f, "tbTabs"), TabControl).SelectedTab = CType(EstimateModulesTests.Friendly(f, "TabScope"), TabPage)
+                                                  Dim scope = CType(EstimateModulesTests.Friendly(f, "trScope"), TreeView)
+                                                  scope.SelectedNode = scope.Nodes(0)
+                                                  CType(EstimateModulesTests.Friendly(f, "btnProceed"), Button).PerformClick()
+                                                  f.Tag = "run"
+                                              End Sub)
+                            ElseIf CStr(f.Tag) = "run" Then
+                                Return False
+                            End If
+                        Case Else
+                            Return False
+                    End Select
+                    Return True
+                End Function)
+            Try
+                Elegant.Ui.ApplicationCommands.RequestEditor.Execute()
+            Finally
+                t.Stop()
+            End Try
+            Dim row1 As New Dictionary(Of String, Object), row2 As New Dictionary(Of String, Object)
+            es.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row1)
+            es.GetRowInfo(task, 2, Estimate.GetRowInfoMode.Normal, row2)
+            Assert.Equal({40.0, 90.0}, {CDbl(row1("Quantity")), CDbl(row2("Quantity"))})
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>The first row inserted through the user API into a custom table of a management database whose rows were never read.</summary>
+    <Fact>
+    Public Sub ARowIsInsertedIntoACustomTableOfTheManagementDatabase()
+        Dim folder As String = Nothing
+        Dim api = QdapiTests.NewApi(folder)
+        Dim file = IO.Path.Combine(folder, "management.db")
+        Dim db As New Database_Management_API.DB_API(file)
+        db.CreateDatabase(file)
+        db.FillColumns()
+        db.LstWorkBooks = db.FillTables()
+        ' a new database has its custom tables (customers, project managers...), still empty
+        Dim table = QDVUserAPI.UserApiObjectFactory.CreateManagementDatabase(db, api, Nothing).CustomTables.First(Function(t) t.Name = "Customer")
+        Dim row = table.InsertRow(Nothing)
+        Assert.Equal({row.Guid}, table.GetAllRowGuids())
+        db.RemoveAll()
+    End Sub
+
 End Class

@@ -167,7 +167,8 @@ Friend Class ManagementDatabaseCustomTable
             Dim result As IManagementDatabaseTableRow = Nothing
 
             result = New ManagementDatabaseTableRow(Me, dRow, isDirty:=True)
-            allRows.Add(result.Guid, result)
+            ' Set, not added: rows never read before are loaded here from the list that now holds the new row.
+            allRows(result.Guid) = result
 
             Return result
 
