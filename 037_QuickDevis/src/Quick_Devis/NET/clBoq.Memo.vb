@@ -22,7 +22,7 @@ Partial Public Class clBoq
     ''' condensed column 227 counts them), with the texts of its item, quantity, description and
     ''' unit columns and the format of its cell in Column. NewText is the text being entered in
     ''' Column on the first row (NewFormula, when given, the formula of an entered quantity);
-    ''' Description receives the description of the item: the description texts of its rows.
+    ''' Description receives the description of the item: that of its first row, as the condensed sheet shows it.
     ''' </summary>
     Friend Function GetBytes2Write2BoqMemo(FirstRow As Integer, LastRow As Integer, Column As Integer,
                                            Optional NewText As String = "", Optional NewFormula As String = "",
@@ -73,7 +73,7 @@ Partial Public Class clBoq
                 FirstMemoRow.Description = NewText
             End If
         End If
-        Description = String.Join(vbLf, Image.BoQTaskBuffer.Select(Function(MemoRow) MemoRow.Description).Where(Function(Text) Text <> ""))
+        Description = FirstMemoRow.Description
 
         Return Image.ToBytes()
     End Function
