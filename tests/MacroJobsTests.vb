@@ -3,8 +3,9 @@ Imports QDAPI
 Imports Quick_Devis.NET
 
 ''' <summary>
-''' Macro jobs as a user runs them from the program's start: an estimate window, its macros made, compiled and run in
-''' the macro editor (033) or from the macro list (040 frmOpenMacro) the ribbon opens, behind the licence check.
+''' Macro jobs as a user runs them from the program's start, behind the licence check: an estimate window, its macros
+''' made, compiled and run in the macro editor (033, in process), its requests in the request editor the ribbon opens
+''' (033 EditorMini); a custom table of a management database through the user API.
 ''' </summary>
 Public Class MacroJobsTests
 
