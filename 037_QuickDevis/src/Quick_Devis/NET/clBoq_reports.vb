@@ -494,7 +494,7 @@ Partial Public Class clBoq
                                         End If
                                 End Select
                             End If
-                        Case 35
+                        Case Context.ColumnInUser
                             ' For minutes, a formula in row 4 of a column marked "x" in row 2 is
                             ' copied to the item row.
                             If ExpandedWorksheet.Cells.Item(2, i).Text = "x" Then
