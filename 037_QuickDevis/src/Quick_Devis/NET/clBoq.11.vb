@@ -324,12 +324,12 @@ Partial Public Class clBoq
             Me.frmEstimate.UnprotectBOQ()
             For col As Integer = 26 To MaxCol
                 ' Columns whose row-6 text contains "W" get sum fields built with the flag set to
-                ' True. Context-35 columns get them with False, except special column types 1 and
+                ' True. User columns get them with False, except special column types 1 and
                 ' 2.
                 If ExpandedWorksheet.Cells(6, col).Text.Contains("W") Then
                     CreateSumFields(col, True)
                 Else
-                    If GetContextOfCol(col, False) = CType(35, QDAPI.Common.Context) Then
+                    If GetContextOfCol(col, False) = QDAPI.Common.Context.ColumnInUser Then
                         Dim specialParameter As String = ""
                         Dim specialType As frmSpecialColumn.SpecialColumnType = frmSpecialColumn.GetSpecialColumnType(ExpandedWorksheet.Cells(7, col).Text, specialParameter)
                         If specialType <> CType(1, frmSpecialColumn.SpecialColumnType) AndAlso specialType <> CType(2, frmSpecialColumn.SpecialColumnType) Then
@@ -556,7 +556,7 @@ Partial Public Class clBoq
             Dim cellCtx As QDAPI.Common.Context = GetContextOfCol(colCurrent, False)
             ' CondensedRefs maps an expanded column to its condensed context. Only contexts 6, 7
             ' and 8 can hold a forced price.
-            If cellCtx = CType(31, QDAPI.Common.Context) AndAlso CondensedRefs.ContainsKey(colCurrent) Then
+            If cellCtx = QDAPI.Common.Context.ColumnInCondensed AndAlso CondensedRefs.ContainsKey(colCurrent) Then
                 Dim ContextInCondensed As Integer = CondensedRefs(colCurrent)
 
                 If ContextInCondensed = 6 OrElse ContextInCondensed = 7 OrElse ContextInCondensed = 8 Then
