@@ -30,10 +30,12 @@ Public Class ReportsTests
             Dim insert = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
             Elegant.Ui.ApplicationCommands.InsertSubTask.Execute()
             insert.Stop()
-            ' its minute row: 3 cables at 10 per unit
+            ' its minute row: 3 cables at 10 per unit; its description typed into its row of the WBS view
             Dim task = w.MatchingEstimate.GetWBSGUIDsAndHexIndexes().Keys.Max()
             w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
             w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}, {"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+            w.SelectMainView("A")
+            Assert.True(Typing.TypeIntoCell(CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView), 3, 1, "Walls"))
             w.ComputeAll()
             Dim before = EstimateModulesTests.ErrorLength()
             w.SelectMainView("R")
@@ -46,10 +48,11 @@ Public Class ReportsTests
             Dim marks = Enumerable.Range(0, 30).Select(Function(r) sheet.Cells(r, 10).Text).ToList()
             Dim first = marks.IndexOf("<START_REPORT>"), total = marks.IndexOf("<START_TOTAL_AREA>")
             Assert.True(first < total, String.Join("|", marks))
-            ' the template's WBS columns (row 7 names them) show each task's item, quantity and cost
+            ' the template's WBS columns (row 7 names them) show each task's item, description, quantity and cost
             Dim columnOf = Function(id As String) Enumerable.Range(26, 20).First(Function(c) sheet.Cells(7, c).Text = id)
             Dim rows = Enumerable.Range(first, total - first).Where(Function(r) sheet.Cells(r, columnOf("WBS_Item")).Text <> "").ToList()
             Assert.Equal({"1", "1.1"}, rows.Select(Function(r) sheet.Cells(r, columnOf("WBS_Item")).Text))
+            Assert.Equal("Walls", sheet.Cells(rows(1), columnOf("WBS_Description")).Text)
             Assert.Equal(1.0, sheet.Cells(rows(1), columnOf("WBS_Quantity")).Value)
             Assert.Equal(30.0, sheet.Cells(rows(1), columnOf("WBS_CostTotal")).Value)
             ' the ribbon's Print preview shows the report's pages; the preview is closed once it has rendered them
