@@ -154,8 +154,17 @@ Public Class MinutesViewTests
                                                              End Function)
             CType(EstimateModulesTests.Friendly(w, "FieldManagerToolStripMenuItem"), ToolStripMenuItem).PerformClick()
             t.Stop()
-            ' the field is one of the minutes (shown through the minutes' column commands, as its other fields)
-            Assert.True(w.MatchingEstimate.GetColumnDefinitionMap(Estimate.View.Minute).ContainsKey("MYFIELD"))
+            ' a new field is shown as its other fields are: the minutes' Insert column offers it, ticked, OK
+            t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 If TypeOf f IsNot MelneRia.frmInsertColumns Then Return False
+                                                                 Dim list = CType(EstimateModulesTests.Friendly(f, "ListView1"), ListView)
+                                                                 list.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "MYFIELD").Checked = True
+                                                                 CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
+                                                                 Return True
+                                                             End Function)
+            CType(EstimateModulesTests.Friendly(w, "InsertColumnToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            t.Stop()
+            Assert.Equal("MYFIELD", w.wbViewMinutes.ActiveWorksheet.Cells(1, Column(w, "MYFIELD")).Text)
         Finally
             If t IsNot Nothing Then t.Stop()
             EstimateWindowTests.CloseWindow(w)
