@@ -99,4 +99,45 @@ Public Class WbsViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ATestEstimateIsCreatedAsItsDialogAsks()
+        Dim w As frmEstimate = Nothing
+        NewEstimateWithATask(w)
+        Dim filled = False
+        ' the waiting bar of the work shows no window (under mono its window thread takes the X events the tree waits for when it scrolls)
+        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
+        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Try
+            ' the dialog of the ribbon's Create test estimate: 2 tasks of 2 sub-tasks, 2 minute rows each, 2 material and 2 workforce
+            ' sets, one list field of 2 entries; one of each other thing; OK
+            Dim inputs As New Dictionary(Of String, String) From {{"txtTask1", "2"}, {"txtTask2", "2"}, {"txtTask3", "0"}, {"txtTask4", "0"}, {"txtTask5", "0"}, {"txtMinutes", "2"},
+                {"txtMaterialSets", "2"}, {"txtWorkforceSets", "2"}, {"txtNrLists", "1"}, {"txtListKinds", "2"}}
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.CreateTestEstimate,
+                Function(f)
+                    If TypeOf f IsNot frmCreateTestEstimate OrElse filled Then Return False
+                    filled = True
+                    For Each box In {"txtTask1", "txtTask2", "txtTask3", "txtTask4", "txtTask5", "txtMinutes", "txtMaterialSets", "txtWorkforceSets", "txtNrLists", "txtExtendedFields",
+                                     "txtMaterialKinds", "txtWorkforceKinds", "txtListKinds", "txtFamilies", "txtManufacturers", "txtSuplliers", "txtUserDefined"}
+                        CType(EstimateModulesTests.Friendly(f, box), TextBox).Text = If(inputs.ContainsKey(box), inputs(box), "1")
+                    Next
+                    CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
+                    Return True
+                End Function)
+            Dim root = w.TreeView1.Nodes(0)
+            Assert.Equal({"1", "2"}, root.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal({"2.1", "2.2"}, root.Nodes(1).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            ' the last sub-task's two minute rows, the second with the list's second entry; the list's sheet in the overhead (its blank first item, then the entries)
+            Dim es = w.MatchingEstimate
+            Dim row As New Dictionary(Of String, Object)
+            Assert.True(es.GetRowInfo("001002002".PadRight(24, "0"c), 2, Estimate.GetRowInfoMode.Normal, row))
+            Assert.False(es.GetRowInfo("001002002".PadRight(24, "0"c), 3, Estimate.GetRowInfoMode.Normal, New Dictionary(Of String, Object)))
+            Assert.Equal("LST002", CStr(row("LIST001")))
+            Assert.Equal({"", "LST001", "LST002"}, es.GetListBoxKinds("LIST001"))
+        Finally
+            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

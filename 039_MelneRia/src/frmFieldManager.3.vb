@@ -216,7 +216,7 @@ Partial Public Class frmFieldManager
                 For Each newSet In addedSets
                     estimate.SetOfFieldAdd(newSet.Item1.ToUpper, newSet.Item2, newSet.Item2, SetKind(newSet.Item3))
                 Next
-                If added.Count > 0 Then estimate.FieldsAdd(added)
+                If added.Count > 0 Then estimate.FieldsAdd(added.ToDictionary(Function(d) d.ColumnId))
                 For Each definition In changed
                     estimate.SetColumnDefinition(QDAPI.Estimate.View.AllColumns, definition, False, True)
                 Next

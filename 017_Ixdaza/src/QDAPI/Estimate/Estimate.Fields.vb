@@ -78,6 +78,7 @@ Namespace QDAPI
                 Dim setInfo = If(Info, New SetOfFieldInfo With {.IsPartOfCost = True, .StartDate = Date.Today})
                 If Info Is Nothing Then setInfo.NameOfTimeFrameFields = If(ShortName, "")
                 SetSetOfFieldInfo(mnemonicUpper, setInfo, False)
+                AddOverheadSheetForSetOfFields(mnemonicUpper, Name, Kind)
                 EndOwnTransaction(owned, True)
             Catch
                 EndOwnTransaction(owned, False)
@@ -88,10 +89,14 @@ Namespace QDAPI
         End Function
 
         ''' <summary>Adds fields (definitions) to the estimate.</summary>
-        Public Sub FieldsAdd(Fields As IEnumerable(Of ColumnDefiner))
+        Public Sub FieldsAdd(Fields As Dictionary(Of String, ColumnDefiner))
             Dim owned = BeginOwnTransaction()
             Try
-                WriteColumnDefinitions(Fields)
+                WriteColumnDefinitions(Fields.Values)
+                ' a list field (its own list, kinds 2 to 5) gets its LIST BOX sheet in the overhead, under its shown name
+                For Each definition In Fields.Values.Where(Function(d) d.ListBox >= 2 AndAlso d.SharedField = 0)
+                    AddSheetForSet(GetOverheadWorkbook(), definition.ColumnId, definition.ShownFieldName, "LIST BOX")
+                Next
                 EndOwnTransaction(owned, True)
             Catch
                 EndOwnTransaction(owned, False)
