@@ -419,10 +419,11 @@ Partial Public Class frmEstimate
             Dim Form As New MelneRia.frmFieldManager(MyAPI, MatchingEstimate, "", False, False)
             Form.ShowDialog()
             Form.Dispose()
-            ' The minutes read their fields again (a field added is offered by their Insert column);
-            ' an open overhead view is reinitialised so it picks up changed fields. Other views rely
-            ' on the repaint and recompute below.
+            ' The minutes and the nomenclatures read their fields again (a field added is offered by
+            ' their Insert column); an open overhead view is reinitialised so it picks up changed
+            ' fields. Other views rely on the repaint and recompute below.
             Me.clMinutes.MustInitialize()
+            Me.clNomen.MustInitialize()
             Dim WhatView As String = Me.WhereAmI(False, False)
             Select Case WhatView
                 Case "O"
