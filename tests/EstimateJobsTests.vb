@@ -147,4 +147,28 @@ Public Class EstimateJobsTests
         End Try
     End Sub
 
+    ''' <summary>An overhead of 6 typed on the SUMMARY sheet is charged onto the WBS: its total cost is the summary's total (C19).</summary>
+    <Fact>
+    Public Sub AnOverheadTypedOnTheSummaryReachesTheWbsTotals()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            For Each task In ThreeTasksWithCables(w)
+                w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+            Next
+            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            w.SelectMainView("O")
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView)
+            view.ActiveWorksheet = view.ActiveWorkbook.Worksheets("Summary")
+            Assert.True(Typing.TypeIntoCell(view, 16, 2, "6"))
+            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            ' no "costs do not match" question
+            Assert.Equal(New String() {}, Messages())
+            Dim wbs = w.MatchingEstimate.GetWBSWorkbook().Worksheets(0)
+            ' the materials of the minutes (3 x 3 x 10) and the overhead; the selling price stays 90
+            Assert.Equal({96.0, 90.0}, {Math.Round(CDbl(wbs.Cells(2, 5).Value), 2), Math.Round(CDbl(wbs.Cells(2, 8).Value), 2)})
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -10,7 +10,8 @@ Namespace QDAPI
         ' For each set of fields and kind: Material (CostFactorMT = net cost / public cost,
         ' SellingFactorMT = selling price / net cost) and Workforce (RateWF = cost of one hour in the
         ' currency of the estimate, TimePerBasicUnit = hours per unit of the kind, EfficiencyWF,
-        ' SellingFactorWF). They are read from the overhead sheets by OverheadVerifyAndStore.
+        ' SellingFactorWF), the overhead of the summary charged onto the costs and selling prices. They
+        ' are read from the overhead sheets by OverheadVerifyAndStore.
 
         Friend Class KindValues
             Public CostFactor As Double = 1
@@ -485,7 +486,7 @@ Namespace QDAPI
             End Get
         End Property
 
-        ''' <summary>True when the costs of the kinds depend on factors of the overhead (rebates, negotiations, efficiencies differ from 1).</summary>
+        ''' <summary>True when the costs of the kinds depend on factors of the overhead (rebates, negotiations, an overhead charged, efficiencies differ from 1).</summary>
         Public ReadOnly Property HasCostFactors As Boolean
             Get
                 EnsureKindColumns()

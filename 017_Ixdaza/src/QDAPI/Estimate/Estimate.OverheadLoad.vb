@@ -34,6 +34,11 @@ Namespace QDAPI
                 End If
                 EnsureBaseCurrencies()
                 Dim rates = LoadCurrencyRates()
+                ' The overhead of the SUMMARY (row 17) is charged onto the kinds, so the WBS totals reach its
+                ' row 19: the costs by C19 / C15, the selling prices by F19 / F15.
+                Dim summary = NativeSheetsOf(workbook, "SUMMARY").FirstOrDefault()
+                Dim costCharge As Double = If(summary Is Nothing OrElse CellNumber(summary, 14, 2) = 0, 1, CellNumber(summary, 18, 2) / CellNumber(summary, 14, 2))
+                Dim sellingCharge As Double = If(summary Is Nothing OrElse CellNumber(summary, 14, 5) = 0, 1, CellNumber(summary, 18, 5) / CellNumber(summary, 14, 5))
                 ExecSql("DELETE FROM Material")
                 For Each sheet In NativeSheetsOf(workbook, "MATERIAL")
                     Dim setOfFields = SheetSetOfFieldsOf(sheet)
@@ -46,7 +51,7 @@ Namespace QDAPI
                         Dim netCost As Double = CellNumber(sheet, r, 6)
                         If netCost <> 0 Then sellingFactor = CellNumber(sheet, r, 10) / netCost
                         ExecSql("INSERT INTO Material (SetOfFields, MaterialKindID, FullNameMT, CostFactorMT, SellingFactorMT) VALUES (@Set, @Kind, @Name, @Cost, @Selling)",
-                                P("@Set", setOfFields), P("@Kind", kind), P("@Name", sheet.Cells(r, 1).Text), P("@Cost", costFactor), P("@Selling", sellingFactor))
+                                P("@Set", setOfFields), P("@Kind", kind), P("@Name", sheet.Cells(r, 1).Text), P("@Cost", costFactor * costCharge), P("@Selling", sellingFactor * sellingCharge / costCharge))
                     Next
                 Next
                 ExecSql("DELETE FROM Workforce")
@@ -68,8 +73,8 @@ Namespace QDAPI
                         ExecSql("INSERT INTO Workforce (SetOfFields, TimeKindID, FullNameWF, TimeUnit, TimePerBasicUnit, CurrencyWF, RateWF, EfficiencyWF, SellingFactorWF) " &
                                 "VALUES (@Set, @Kind, @Name, @Unit, @Hours, @Currency, @Rate, @Efficiency, @Selling)",
                                 P("@Set", setOfFields), P("@Kind", kind), P("@Name", sheet.Cells(r, 1).Text), P("@Unit", sheet.Cells(r, 2).Text),
-                                P("@Hours", If(hours = 0, 1, hours)), P("@Currency", currency), P("@Rate", rate * currencyRate),
-                                P("@Efficiency", If(efficiency = 0, 1, efficiency)), P("@Selling", sellingFactor))
+                                P("@Hours", If(hours = 0, 1, hours)), P("@Currency", currency), P("@Rate", rate * currencyRate * costCharge),
+                                P("@Efficiency", If(efficiency = 0, 1, efficiency)), P("@Selling", sellingFactor * sellingCharge / costCharge))
                         ' The rate of its currency, for the formulas of the sheet.
                         If CellNumber(sheet, r, CurrencyRateHelperColumn) <> currencyRate Then
                             Dim wasProtected As Boolean = sheet.ProtectContents
