@@ -147,6 +147,53 @@ Public Class EstimateJobsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Three tasks with two minute rows each, computed, saved and opened again, the planner and the WBS tab switched on as the
+    ''' options dialog does; the overhead sheets exported, given an overhead of 6 in Excel and imported again, then computed.
+    ''' </summary>
+    <Fact>
+    Public Sub TheOverheadSheetsOfAReopenedEstimateAreImportedAgainWithoutAnError()
+        Dim saved = Path.Combine(EstimateWindowTests.TheProgram().Folder, "overhead_" & Guid.NewGuid().ToString("N") & ".qdv")
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            For Each task In ThreeTasksWithCables(w)
+                w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+                w.MatchingEstimate.InsertRowsIntoDetail(task, 2, 1)
+                w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Box"}, {"Quantity", 2.0}, {"MATERIAL_CostPerUnit", 5.0}}, task, 2)
+            Next
+            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            EstimateWindowTests.CloseWindow(w)
+            Click(Elegant.Ui.ApplicationCommands.Open, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            w = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Single(Function(x) Not x.IsDisposed AndAlso x.MatchingEstimate.FullPathOnDisk = saved)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            GetType(frmEstimate).GetMethod("CreateGanttFeature", flags).Invoke(w, {Estimate.EGantt.ByWBS})
+            GetType(frmEstimate).GetMethod("CreateWBSFeature", flags).Invoke(w, Nothing)
+            ' the WBS shows the totals computed before it was saved: cost (F3) and selling price (I3) of 3 x (3 x 10 + 2 x 5)
+            Dim wbs = w.MatchingEstimate.GetWBSWorkbook().Worksheets(0)
+            Assert.Equal({120.0, 120.0}, {wbs.Cells(2, 5).Value, wbs.Cells(2, 8).Value})
+            w.SelectMainView("O")
+            w.Form_Activate(Nothing, Nothing)
+            Dim existing = Directory.GetFiles(Path.GetTempPath(), "XLHead_*.xls").ToList()
+            ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ExportToExcelComplete, "")
+            Dim exported = Directory.GetFiles(Path.GetTempPath(), "XLHead_*.xls").Except(existing).Single()
+            Dim book = SpreadsheetGear.Factory.GetWorkbook(exported)
+            book.Worksheets("Summary").Cells("C17").Value = 6
+            book.SaveAs(exported & "x", SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+            book.Close()
+            ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, exported & "x")
+            Dim shown = Messages()
+            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            Assert.Equal(New String() {}, shown.Concat(Messages()))
+            ' the overhead reaches the WBS cost; the selling price stays that of the summary (F19)
+            Assert.Equal({126.0, 120.0}, {Math.Round(CDbl(wbs.Cells(2, 5).Value), 2), Math.Round(CDbl(wbs.Cells(2, 8).Value), 2)})
+            File.Delete(exported)
+            File.Delete(exported & "x")
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
     ''' <summary>An overhead of 6 typed on the SUMMARY sheet is charged onto the WBS: its total cost is the summary's total (C19).</summary>
     <Fact>
     Public Sub AnOverheadTypedOnTheSummaryReachesTheWbsTotals()

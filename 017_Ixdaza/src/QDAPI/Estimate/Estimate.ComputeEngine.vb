@@ -103,6 +103,8 @@ Namespace QDAPI
         End Class
 
         Private Function NewCalculationContext() As CalculationContext
+            ' The kinds are read from the overhead before the rows take their factors (a new estimate has none yet).
+            CalcInit()
             Dim context As New CalculationContext With {.Materials = LoadMaterialKinds(), .Workforces = LoadWorkforceKinds(), .Rates = LoadCurrencyRates(),
                                                         .Definitions = LoadMinuteFieldDefinitions()}
             For Each row As DataRow In GetDataTable("SELECT SetOfFieldsID FROM SetOfFieldInfo WHERE IsPartOfCost = 0").Rows
