@@ -9,19 +9,6 @@ Imports Quick_Devis.NET
 ''' </summary>
 Public Class EstimateJobsTests
 
-    ''' <summary>Runs a ribbon command as a click does; the modal dialogs shown on the way are noted and closed.</summary>
-    Private Shared Function Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing) As List(Of String)
-        Dim shown As New List(Of String)
-        Common.EmptySilentMessageStack()
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, answer)
-        Try
-            command.Execute()
-        Finally
-            t.Stop()
-        End Try
-        Return shown
-    End Function
-
     Private Shared Function Messages() As String()
         Return If(Common.GetSilentMessageStack(), New String() {})
     End Function
@@ -42,7 +29,7 @@ Public Class EstimateJobsTests
             Dim shown = texts(boq.Worksheets(0), visible)
             Dim existing = Directory.GetFiles(Path.GetTempPath(), "QDVtemp_*.xlsx").ToList()
             ' the workbook is then opened in its program (Excel), which this machine has not: that step fails apart
-            Click(Elegant.Ui.ApplicationCommands.ExportToExcel)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ExportToExcel)
             Dim exported = Directory.GetFiles(Path.GetTempPath(), "QDVtemp_*.xlsx").Except(existing).Single()
             ' the condensed BoQ as the view shows it (the description read from the expanded sheet kept as its value)
             Assert.Equal(shown, texts(SpreadsheetGear.Factory.GetWorkbook(exported).Worksheets(0), Enumerable.Range(0, visible.Count)))
@@ -57,9 +44,9 @@ Public Class EstimateJobsTests
     Private Shared Function ThreeTasksWithCables(w As frmEstimate) As List(Of String)
         w.Form_Activate(Nothing, Nothing)
         w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
-        Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
-        Click(Elegant.Ui.ApplicationCommands.InsertTask)
-        Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTask)
         Dim tasks = w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) Strings.Left(CStr(n.Tag), 24)).ToList()
         For Each task In tasks
             w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
@@ -81,7 +68,7 @@ Public Class EstimateJobsTests
             While shownTimer.Enabled AndAlso Date.Now < until
                 Application.DoEvents()
             End While
-            Click(Elegant.Ui.ApplicationCommands.Find)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Find)
             Dim search = CType(EstimateModulesTests.Friendly(w, "MinutesSearch"), Form)
             Dim before = EstimateModulesTests.ErrorLength()
             Dim found As New List(Of String)
@@ -112,7 +99,7 @@ Public Class EstimateJobsTests
             Dim task = EstimateModulesTests.AddWallsWithCables(w)
             w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_Currency", "XYZ"}}, task, 1)
             w.Form_Activate(Nothing, Nothing)
-            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             ' the list window in place of a message naming the currency
             Assert.Equal(New String() {}, Messages())
             Dim list = CType(EstimateModulesTests.Friendly(w, "frmMissingList"), Form)
@@ -134,7 +121,7 @@ Public Class EstimateJobsTests
             w.SelectMainView("A")
             w.Form_Activate(Nothing, Nothing)
             Dim listed As New List(Of String)
-            Click(Elegant.Ui.ApplicationCommands.UnhideColumns,
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.UnhideColumns,
                   Function(f)
                       If TypeOf f Is frmUnhideColumns Then listed.AddRange(CType(EstimateModulesTests.Friendly(f, "ListView1"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                       Return False
@@ -161,10 +148,10 @@ Public Class EstimateJobsTests
                 w.MatchingEstimate.InsertRowsIntoDetail(task, 2, 1)
                 w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Box"}, {"Quantity", 2.0}, {"MATERIAL_CostPerUnit", 5.0}}, task, 2)
             Next
-            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
-            Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
             EstimateWindowTests.CloseWindow(w)
-            Click(Elegant.Ui.ApplicationCommands.Open, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Open, Function(f) EstimateWindowTests.TypeFileName(f, saved))
             w = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Single(Function(x) Not x.IsDisposed AndAlso x.MatchingEstimate.FullPathOnDisk = saved)
             Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
             GetType(frmEstimate).GetMethod("CreateGanttFeature", flags).Invoke(w, {Estimate.EGantt.ByWBS})
@@ -183,7 +170,7 @@ Public Class EstimateJobsTests
             book.Close()
             ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, exported & "x")
             Dim shown = Messages()
-            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             Assert.Equal(New String() {}, shown.Concat(Messages()))
             ' the overhead reaches the WBS cost; the selling price stays that of the summary (F19)
             Assert.Equal({126.0, 120.0}, {Math.Round(CDbl(wbs.Cells(2, 5).Value), 2), Math.Round(CDbl(wbs.Cells(2, 8).Value), 2)})
@@ -202,12 +189,12 @@ Public Class EstimateJobsTests
             For Each task In ThreeTasksWithCables(w)
                 w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_CostPerUnit", 10.0}}, task, 1)
             Next
-            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             w.SelectMainView("O")
             Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView)
             view.ActiveWorksheet = view.ActiveWorkbook.Worksheets("Summary")
             Assert.True(Typing.TypeIntoCell(view, 16, 2, "6"))
-            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             ' no "costs do not match" question
             Assert.Equal(New String() {}, Messages())
             Dim wbs = w.MatchingEstimate.GetWBSWorkbook().Worksheets(0)

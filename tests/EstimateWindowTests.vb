@@ -99,15 +99,21 @@ Public Class EstimateWindowTests
         Return w
     End Function
 
-    ''' <summary>Runs a ribbon command as a click does, the dialogs it shows answered by answer (else closed).</summary>
-    Friend Shared Sub Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing, Optional shown As List(Of String) = Nothing)
-        Dim t = AnswerDialogsSoon(If(shown, New List(Of String)), answer)
+    ''' <summary>
+    ''' Runs a ribbon command as a click does, the dialogs it shows answered by answer (else closed); gives the dialogs
+    ''' shown. The messages the program keeps silent are those of this click.
+    ''' </summary>
+    Friend Shared Function Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing, Optional shown As List(Of String) = Nothing) As List(Of String)
+        If shown Is Nothing Then shown = New List(Of String)
+        Common.EmptySilentMessageStack()
+        Dim t = AnswerDialogsSoon(shown, answer)
         Try
             command.Execute()
         Finally
             t.Stop()
         End Try
-    End Sub
+        Return shown
+    End Function
 
     ''' <summary>Writes to the test output what went wrong silently (messages, error file), to tell a failure's cause.</summary>
     Private Shared Sub Tell(what As String)

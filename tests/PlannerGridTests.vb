@@ -19,18 +19,6 @@ Public Class PlannerGridTests
         Return w
     End Function
 
-    ''' <summary>Runs a ribbon command, its dialogs answered by answer.</summary>
-    Private Shared Function Click(command As Elegant.Ui.Command, answer As Func(Of Form, Boolean)) As List(Of String)
-        Dim shown As New List(Of String)
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, answer)
-        Try
-            command.Execute()
-        Finally
-            t.Stop()
-        End Try
-        Return shown
-    End Function
-
     ''' <summary>
     ''' The planner by WBS plans the WBS items by their links to its tasks (BoQKeyInGantt): the WBS, its reports and the
     ''' planner follow GanttInWBS. A task is made from an item by the WBS menu item "Gantt task" (frmGantt), which the
@@ -76,7 +64,7 @@ Public Class PlannerGridTests
     Public Sub ADurationAndAStartDateTypedIntoThePlannerGridAreKept()
         Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
         Try
-            Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, Function(f)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, Function(f)
                                                                       If f.AcceptButton Is Nothing Then Return False
                                                                       CType(f.AcceptButton, Button).PerformClick()
                                                                       Return True
@@ -103,7 +91,7 @@ Public Class PlannerGridTests
         Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
         Try
             Dim before = EstimateModulesTests.ErrorLength()
-            Dim shown = Click(Elegant.Ui.ApplicationCommands.InsertGroupInGantt, Function(f)
+            Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertGroupInGantt, Function(f)
                                                                                     Dim dialog = TryCast(f, Dialogs.GroupEditDialog)
                                                                                     If dialog Is Nothing Then Return False
                                                                                     dialog.txtTitle.Text = "Phase 1"
