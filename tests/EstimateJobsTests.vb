@@ -9,19 +9,6 @@ Imports Quick_Devis.NET
 ''' </summary>
 Public Class EstimateJobsTests
 
-    ''' <summary>Runs a ribbon command as a click does; the modal dialogs shown on the way are noted and closed.</summary>
-    Private Shared Function Click(command As Elegant.Ui.Command, Optional answer As Func(Of Form, Boolean) = Nothing) As List(Of String)
-        Dim shown As New List(Of String)
-        Common.EmptySilentMessageStack()
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown, answer)
-        Try
-            command.Execute()
-        Finally
-            t.Stop()
-        End Try
-        Return shown
-    End Function
-
     Private Shared Function Messages() As String()
         Return If(Common.GetSilentMessageStack(), New String() {})
     End Function
@@ -42,7 +29,7 @@ Public Class EstimateJobsTests
             Dim shown = texts(boq.Worksheets(0), visible)
             Dim existing = Directory.GetFiles(Path.GetTempPath(), "QDVtemp_*.xlsx").ToList()
             ' the workbook is then opened in its program (Excel), which this machine has not: that step fails apart
-            Click(Elegant.Ui.ApplicationCommands.ExportToExcel)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ExportToExcel)
             Dim exported = Directory.GetFiles(Path.GetTempPath(), "QDVtemp_*.xlsx").Except(existing).Single()
             ' the condensed BoQ as the view shows it (the description read from the expanded sheet kept as its value)
             Assert.Equal(shown, texts(SpreadsheetGear.Factory.GetWorkbook(exported).Worksheets(0), Enumerable.Range(0, visible.Count)))
@@ -57,9 +44,9 @@ Public Class EstimateJobsTests
     Private Shared Function ThreeTasksWithCables(w As frmEstimate) As List(Of String)
         w.Form_Activate(Nothing, Nothing)
         w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
-        Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
-        Click(Elegant.Ui.ApplicationCommands.InsertTask)
-        Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTask)
+        EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTask)
         Dim tasks = w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) Strings.Left(CStr(n.Tag), 24)).ToList()
         For Each task In tasks
             w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
@@ -81,7 +68,7 @@ Public Class EstimateJobsTests
             While shownTimer.Enabled AndAlso Date.Now < until
                 Application.DoEvents()
             End While
-            Click(Elegant.Ui.ApplicationCommands.Find)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Find)
             Dim search = CType(EstimateModulesTests.Friendly(w, "MinutesSearch"), Form)
             Dim before = EstimateModulesTests.ErrorLength()
             Dim found As New List(Of String)
@@ -112,7 +99,7 @@ Public Class EstimateJobsTests
             Dim task = EstimateModulesTests.AddWallsWithCables(w)
             w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_Currency", "XYZ"}}, task, 1)
             w.Form_Activate(Nothing, Nothing)
-            Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             ' the list window in place of a message naming the currency
             Assert.Equal(New String() {}, Messages())
             Dim list = CType(EstimateModulesTests.Friendly(w, "frmMissingList"), Form)
@@ -134,7 +121,7 @@ Public Class EstimateJobsTests
             w.SelectMainView("A")
             w.Form_Activate(Nothing, Nothing)
             Dim listed As New List(Of String)
-            Click(Elegant.Ui.ApplicationCommands.UnhideColumns,
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.UnhideColumns,
                   Function(f)
                       If TypeOf f Is frmUnhideColumns Then listed.AddRange(CType(EstimateModulesTests.Friendly(f, "ListView1"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                       Return False
@@ -142,6 +129,77 @@ Public Class EstimateJobsTests
             Console.WriteLine(String.Join(" | ", listed))
             Assert.NotEmpty(listed)
             Assert.DoesNotContain("", listed)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Three tasks with two minute rows each, computed, saved and opened again, the planner and the WBS tab switched on as the
+    ''' options dialog does; the overhead sheets exported, given an overhead of 6 in Excel and imported again, then computed.
+    ''' </summary>
+    <Fact>
+    Public Sub TheOverheadSheetsOfAReopenedEstimateAreImportedAgainWithoutAnError()
+        Dim saved = Path.Combine(EstimateWindowTests.TheProgram().Folder, "overhead_" & Guid.NewGuid().ToString("N") & ".qdv")
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            For Each task In ThreeTasksWithCables(w)
+                w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+                w.MatchingEstimate.InsertRowsIntoDetail(task, 2, 1)
+                w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Box"}, {"Quantity", 2.0}, {"MATERIAL_CostPerUnit", 5.0}}, task, 2)
+            Next
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            EstimateWindowTests.CloseWindow(w)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Open, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            w = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Single(Function(x) Not x.IsDisposed AndAlso x.MatchingEstimate.FullPathOnDisk = saved)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            GetType(frmEstimate).GetMethod("CreateGanttFeature", flags).Invoke(w, {Estimate.EGantt.ByWBS})
+            GetType(frmEstimate).GetMethod("CreateWBSFeature", flags).Invoke(w, Nothing)
+            ' the WBS shows the totals computed before it was saved: cost (F3) and selling price (I3) of 3 x (3 x 10 + 2 x 5)
+            Dim wbs = w.MatchingEstimate.GetWBSWorkbook().Worksheets(0)
+            Assert.Equal({120.0, 120.0}, {wbs.Cells(2, 5).Value, wbs.Cells(2, 8).Value})
+            w.SelectMainView("O")
+            w.Form_Activate(Nothing, Nothing)
+            Dim existing = Directory.GetFiles(Path.GetTempPath(), "XLHead_*.xls").ToList()
+            ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ExportToExcelComplete, "")
+            Dim exported = Directory.GetFiles(Path.GetTempPath(), "XLHead_*.xls").Except(existing).Single()
+            Dim book = SpreadsheetGear.Factory.GetWorkbook(exported)
+            book.Worksheets("Summary").Cells("C17").Value = 6
+            book.SaveAs(exported & "x", SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+            book.Close()
+            ExcelImportTests.Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, exported & "x")
+            Dim shown = Messages()
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            Assert.Equal(New String() {}, shown.Concat(Messages()))
+            ' the overhead reaches the WBS cost; the selling price stays that of the summary (F19)
+            Assert.Equal({126.0, 120.0}, {Math.Round(CDbl(wbs.Cells(2, 5).Value), 2), Math.Round(CDbl(wbs.Cells(2, 8).Value), 2)})
+            File.Delete(exported)
+            File.Delete(exported & "x")
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>An overhead of 6 typed on the SUMMARY sheet is charged onto the WBS: its total cost is the summary's total (C19).</summary>
+    <Fact>
+    Public Sub AnOverheadTypedOnTheSummaryReachesTheWbsTotals()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            For Each task In ThreeTasksWithCables(w)
+                w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_CostPerUnit", 10.0}}, task, 1)
+            Next
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            w.SelectMainView("O")
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView)
+            view.ActiveWorksheet = view.ActiveWorkbook.Worksheets("Summary")
+            Assert.True(Typing.TypeIntoCell(view, 16, 2, "6"))
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            ' no "costs do not match" question
+            Assert.Equal(New String() {}, Messages())
+            Dim wbs = w.MatchingEstimate.GetWBSWorkbook().Worksheets(0)
+            ' the materials of the minutes (3 x 3 x 10) and the overhead; the selling price stays 90
+            Assert.Equal({96.0, 90.0}, {Math.Round(CDbl(wbs.Cells(2, 5).Value), 2), Math.Round(CDbl(wbs.Cells(2, 8).Value), 2)})
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try
