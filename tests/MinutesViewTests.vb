@@ -201,4 +201,16 @@ Public Class MinutesViewTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheWindowClosesWhileACellIsBeingTyped()
+        Dim w As frmEstimate = Nothing
+        NewTaskInMinutes(w)
+        ' the user starts typing a description (a key press opens the view's edit box) and closes the window without Enter
+        Dim view = w.wbViewMinutes
+        view.ActiveWorksheet.Cells(3, Column(w, "Description")).Select()
+        GetType(SpreadsheetGear.Windows.Forms.WorkbookView).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(view, {New KeyPressEventArgs("C"c)})
+        EstimateWindowTests.CloseWindow(w)
+        Assert.True(w.IsDisposed)
+    End Sub
+
 End Class

@@ -578,6 +578,8 @@ Partial Public Class MyWorkbookView
         '(meaning the user pressed Escape) and LeaveEditMode won't be 
         'called on EditLostFocus since this is being called as part of Dispose.
         LeaveEditMode(EditMode)
+        ' The view itself is being disposed with the box open (its window closed): it removes nothing more.
+        If Disposing Then Return
         Controls.Remove(editBox)
         Me.Select()
     End Sub
