@@ -45,6 +45,8 @@ Public Class InterfaceTests
             Dim rows = wbs.Rows.Cast(Of DataRow)().ToList()
             Assert.Equal({Estimate.RootTaskIndex, task, ""}, rows.Select(Function(r) If(IsDBNull(r("WBS_HexIndex")), "", CStr(r("WBS_HexIndex")))))
             Assert.Equal(1.0, rows(1)("WBS_IsATask"))
+            ' the task as NewEstimateFile wrote it through WriteTaskInfo
+            Assert.Equal({"1.1", "Walls", "m2", "5"}, {"WBS_Item", "WBS_Description", "WBS_Unit", "WBS_Quantity"}.Select(Function(c) rows(1)(c).ToString()))
             Assert.Equal("", es.CloseEstimate())
         Finally
             t.Stop()

@@ -76,30 +76,6 @@ Public Class WbsViewTests
     End Sub
 
     <Fact>
-    Public Sub TheWbsReadThroughTheInterfaceGivesATasksTexts()
-        Dim task As String = ""
-        Dim file = InterfaceTests.NewEstimateFile(task)
-        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String))
-        Dim usage = Common.UsageOfAPI
-        Try
-            Dim qdvInterface As New InterfaceQDV.InterfaceQDV.QDVInterface()
-            qdvInterface.Initialize(True)
-            Dim errors As String = ""
-            Dim es = qdvInterface.GetEstimate(file, errors, True)
-            Dim wbs = es.GetDataForWBS(es.GetMappingForWBS(errors), errors, InterfaceQDV.InterfaceQDV.QDVInterface.LocationOfTotals.TotalsBelowChapters)
-            Assert.Equal("", errors)
-            Dim row = wbs.Rows.Cast(Of DataRow)().Single(Function(r) r("WBS_HexIndex").ToString() = task)
-            ' the task as NewEstimateFile wrote it through WriteTaskInfo
-            Assert.Equal({"1.1", "Walls", "m2", "5"}, {"WBS_Item", "WBS_Description", "WBS_Unit", "WBS_Quantity"}.Select(Function(c) row(c).ToString()))
-            Assert.Equal("", es.CloseEstimate())
-        Finally
-            t.Stop()
-            ' the interface starts the API as an outside program; the other tests run as the program
-            Common.UsageOfAPI = usage
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub ATestEstimateIsCreatedAsItsDialogAsks()
         Dim w As frmEstimate = Nothing
         NewEstimateWithATask(w)
