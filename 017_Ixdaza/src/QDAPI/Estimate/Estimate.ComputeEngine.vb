@@ -578,27 +578,32 @@ Namespace QDAPI
         Public Function CheckKindIDsAndCurrencies(Optional ShowWarning As Boolean = False, Optional TaskIndex As String = "", Optional Kinds As CheckKinds = CheckKinds.All,
                                                   Optional Sheet As SpreadsheetGear.IWorksheet = Nothing, Optional Extra As Object = Nothing) As Dictionary(Of String, List(Of String))
             Dim result As New Dictionary(Of String, List(Of String))
+            For Each row In MinuteRowsNamingMissing(TaskIndex)
+                Dim key As String = row.SetOfFields & "_" & row.Column
+                If Not result.ContainsKey(key) Then result.Add(key, New List(Of String))
+                If Not result(key).Contains(row.Value) Then result(key).Add(row.Value)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The rows of the minutes (of one task, or all) naming a kind or a currency the estimate lacks, by set of fields
+        ''' and value: the set of fields, the column naming it, the value, and the row (RowID, line number, task).
+        ''' </summary>
+        Private Function MinuteRowsNamingMissing(TaskIndex As String) As List(Of (SetOfFields As String, Column As String, Value As String, RowID As Object, LineNumber As Object, TaskIndex As Object))
+            Dim result As New List(Of (SetOfFields As String, Column As String, Value As String, RowID As Object, LineNumber As Object, TaskIndex As Object))
             Dim condition As String = "m.ProgressStatementItBelongs = @Version" & If(String.IsNullOrEmpty(TaskIndex), "", " AND m.TaskIndex = @Task")
             Dim currencies = LoadCurrencyRates()
-            Dim checks As String(,) = {{"DataMinutesMT", "MaterialKindID", "Material", "MaterialKindID"}, {"DataMinutesWF", "TimeKindID", "Workforce", "TimeKindID"}}
+            ' table, column; for a kind, the table of the kinds (a currency is looked for in the rates)
+            Dim checks As String(,) = {{"DataMinutesMT", "MaterialKindID", "Material"}, {"DataMinutesWF", "TimeKindID", "Workforce"}, {"DataMinutesMT", "CurrencyMT", ""}, {"DataMinutesPL", "CurrencyPL", ""}}
             For i As Integer = 0 To checks.GetLength(0) - 1
-                For Each row As DataRow In GetDataTable("SELECT DISTINCT d.SetOfFields, d." & checks(i, 1) & " AS Kind FROM " & checks(i, 0) & " d INNER JOIN Minutes m ON m.RowID = d.IDInMinutes WHERE " & condition &
-                                                        " AND d." & checks(i, 1) & " <> '' AND NOT EXISTS (SELECT 1 FROM " & checks(i, 2) & " k WHERE k.SetOfFields = d.SetOfFields AND k." & checks(i, 3) & " = d." & checks(i, 1) & ")",
+                Dim column = checks(i, 1)
+                Dim unknownKind = If(checks(i, 2) = "", "", " AND NOT EXISTS (SELECT 1 FROM " & checks(i, 2) & " k WHERE k.SetOfFields = d.SetOfFields AND k." & column & " = d." & column & ")")
+                For Each row As DataRow In GetDataTable("SELECT d.SetOfFields, d." & column & " AS Value, m.RowID, m.LineNumber, m.TaskIndex FROM " & checks(i, 0) & " d INNER JOIN Minutes m ON m.RowID = d.IDInMinutes " &
+                                                        "WHERE " & condition & " AND d." & column & " <> ''" & unknownKind & " ORDER BY d.SetOfFields, Value, m.TaskIndex, m.LineNumber",
                                                         P("@Version", ProgressStatement), P("@Task", TaskIndex)).Rows
-                    Dim key As String = CStr(row("SetOfFields")) & "_" & checks(i, 1)
-                    If Not result.ContainsKey(key) Then result.Add(key, New List(Of String))
-                    If Not result(key).Contains(CStr(row("Kind"))) Then result(key).Add(CStr(row("Kind")))
-                Next
-            Next
-            For Each pair In {"DataMinutesMT:CurrencyMT", "DataMinutesPL:CurrencyPL"}
-                Dim table = pair.Split(":"c)(0)
-                Dim column = pair.Split(":"c)(1)
-                For Each row As DataRow In GetDataTable("SELECT DISTINCT d.SetOfFields, d." & column & " AS Currency FROM " & table & " d INNER JOIN Minutes m ON m.RowID = d.IDInMinutes WHERE " & condition & " AND d." & column & " <> ''",
-                                                        P("@Version", ProgressStatement), P("@Task", TaskIndex)).Rows
-                    If currencies.ContainsKey(CStr(row("Currency"))) Then Continue For
-                    Dim key As String = CStr(row("SetOfFields")) & "_" & column
-                    If Not result.ContainsKey(key) Then result.Add(key, New List(Of String))
-                    If Not result(key).Contains(CStr(row("Currency"))) Then result(key).Add(CStr(row("Currency")))
+                    If unknownKind = "" AndAlso currencies.ContainsKey(CStr(row("Value"))) Then Continue For
+                    result.Add((CStr(row("SetOfFields")), column, CStr(row("Value")), row("RowID"), row("LineNumber"), row("TaskIndex")))
                 Next
             Next
             Return result
@@ -614,19 +619,9 @@ Namespace QDAPI
                 table.Columns.Add("FieldID") : table.Columns.Add("Value") : table.Columns.Add("RowID", GetType(Long))
                 table.Columns.Add("LineNumber", GetType(Integer)) : table.Columns.Add("TaskIndex")
             End If
-            Dim currencies = LoadCurrencyRates()
-            Dim checks As String(,) = {{"DataMinutesMT", "MaterialKindID", "Material"}, {"DataMinutesWF", "TimeKindID", "Workforce"}, {"DataMinutesMT", "CurrencyMT", ""}, {"DataMinutesPL", "CurrencyPL", ""}}
-            For i As Integer = 0 To checks.GetLength(0) - 1
-                Dim column = checks(i, 1)
-                Dim unknownKind = If(checks(i, 2) = "", "", " AND NOT EXISTS (SELECT 1 FROM " & checks(i, 2) & " k WHERE k.SetOfFields = d.SetOfFields AND k." & column & " = d." & column & ")")
-                For Each row As DataRow In GetDataTable("SELECT d.SetOfFields, d." & column & " AS Value, m.RowID, m.LineNumber, m.TaskIndex FROM " & checks(i, 0) & " d INNER JOIN Minutes m ON m.RowID = d.IDInMinutes " &
-                                                        "WHERE m.ProgressStatementItBelongs = @Version AND d." & column & " <> ''" & unknownKind & " ORDER BY d.SetOfFields, Value, m.TaskIndex, m.LineNumber",
-                                                        P("@Version", ProgressStatement)).Rows
-                    If unknownKind = "" AndAlso currencies.ContainsKey(CStr(row("Value"))) Then Continue For
-                    Dim setOfFields = CStr(row("SetOfFields"))
-                    Dim field = definitions.Values.FirstOrDefault(Function(d) CStr(d("SetOfFields")).Equals(setOfFields, StringComparison.OrdinalIgnoreCase) AndAlso CStr(d("HardColumnName")) = column)
-                    table.Rows.Add(If(field Is Nothing, setOfFields & "_" & column, CStr(field("ColumnID"))), row("Value"), row("RowID"), row("LineNumber"), row("TaskIndex"))
-                Next
+            For Each row In MinuteRowsNamingMissing("")
+                Dim field = definitions.Values.FirstOrDefault(Function(d) CStr(d("SetOfFields")).Equals(row.SetOfFields, StringComparison.OrdinalIgnoreCase) AndAlso CStr(d("HardColumnName")) = row.Column)
+                table.Rows.Add(If(field Is Nothing, row.SetOfFields & "_" & row.Column, CStr(field("ColumnID"))), row.Value, row.RowID, row.LineNumber, row.TaskIndex)
             Next
         End Sub
 
