@@ -97,17 +97,26 @@ Public Class EstimateJobsTests
         Dim w = EstimateWindowTests.OpenNewEstimateWindow()
         Try
             Dim task = EstimateModulesTests.AddWallsWithCables(w)
-            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"MATERIAL_Currency", "XYZ"}}, task, 1)
+            w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 5x6"}, {"MATERIAL_Currency", "XYZ"}}, task, 2)
             w.Form_Activate(Nothing, Nothing)
+            w.SelectMainView("M")
             EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             ' the list window in place of a message naming the currency
             Assert.Equal(New String() {}, Messages())
             Dim list = CType(EstimateModulesTests.Friendly(w, "frmMissingList"), Form)
             Assert.NotNull(list)
-            Dim items = CType(EstimateModulesTests.Friendly(list, "ListView1"), ListView).Items.Cast(Of ListViewItem).ToList()
+            Dim listView = CType(EstimateModulesTests.Friendly(list, "ListView1"), ListView)
+            Assert.DoesNotContain("", listView.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Text))
             ' the field, the currency, the row and its line in the task
-            Dim item = Assert.Single(items)
-            Assert.Equal({"MATERIAL_Currency", "'XYZ'", "1", task}, {item.SubItems(1).Text, item.SubItems(2).Text, item.SubItems(4).Text, item.SubItems(5).Text})
+            Dim item = Assert.Single(listView.Items.Cast(Of ListViewItem))
+            Assert.Equal({"MATERIAL_Currency", "'XYZ'", "2", task}, {item.SubItems(1).Text, item.SubItems(2).Text, item.SubItems(4).Text, item.SubItems(5).Text})
+            ' Reach selects that row in the minutes
+            item.Selected = True
+            CType(EstimateModulesTests.Friendly(list, "btnReach"), Button).PerformClick()
+            Assert.Equal(New String() {}, Messages())
+            Dim minutes = CType(EstimateModulesTests.Friendly(w, "wbViewMinutes"), MelneRia.MyWorkbookView)
+            Assert.Contains("Cable 5x6", Enumerable.Range(0, 30).Select(Function(c) minutes.ActiveWorksheet.Cells(minutes.ActiveCell.Row, c).Text))
             list.Close()
         Finally
             EstimateWindowTests.CloseWindow(w)

@@ -9,7 +9,7 @@ Namespace QDAPI
         Private Shared ReadOnly NativeFields As String() = {
             "RowID|RowID|0|Integer|8|0|1|1|Row ID{FR}N° de ligne",
             "TaskIndex|TaskIndex|0|String|24|0|0|1|Task{FR}Tâche",
-            "LineNumber|LineNumber|0|Integer|6|0|0|1|Line{FR}Ligne",
+            "LineNumber|LineNumber|0|Numeric|6|0|0|1|Line{FR}Ligne",
             "Guid|Guid|0|Guid|10|0|0|1|Guid{FR}Guid",
             "Description|Description|0|String|45|1|1|0|Description{FR}Désignation",
             "Reference|Reference|0|String|15|2|1|0|Reference{FR}Référence",
@@ -98,6 +98,8 @@ Namespace QDAPI
                         .ForArticles = CInt(f(6)), .ReservedForSystem = f(7) = "1", .ShownFieldName = f(8)}
                     Select Case f(3)
                         Case "Integer" : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldInteger : cd.NumberFormat = "0" : cd.HAlign = SpreadsheetGear.HAlign.Right
+                        ' A whole number of the Numeric format: the minutes' search compares it as a number (the missing and bookmark lists reach a row by its LineNumber).
+                        Case "Numeric" : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.Numeric : cd.NumberFormat = "0" : cd.HAlign = SpreadsheetGear.HAlign.Right
                         Case "Double" : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldDouble : cd.NumberFormat = "#,##0.00" : cd.HAlign = SpreadsheetGear.HAlign.Right
                         Case "Date" : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldDate : cd.NumberFormat = "dd/mm/yyyy"
                         Case "Boolean" : cd.FieldFormat = Ixdaza.CommonApi.FieldFormat.FldBoolean : cd.HAlign = SpreadsheetGear.HAlign.Center
