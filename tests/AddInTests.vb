@@ -47,4 +47,21 @@ Public Class AddInTests
         Assert.Equal(sheet.Name & "!$A$1", ZenreNex.Global.ParameterGetAsString(ZenreNex.Global.QDVXLS_ParamCustomerStartingPosition))
     End Sub
 
+    <Fact>
+    Public Sub TheStylesGalleryDrawsTheWorkbooksStylesAndGivesThePickedOneToTheSelection()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        book.Styles.Add("Total").Interior.Color = &HCCFFFF
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Range("B2:C3").Select()
+        ' the gallery opened (its items drawn from the styles), its second item picked
+        Dim gallery = CType(RibbonControl(ribbon, "galSTYLES"), RibbonGallery)
+        gallery.PerformClick(1)
+
+        Assert.Equal({"Normal", "Total"}, gallery.Items.Select(Function(i) CStr(i.Tag)))
+        Assert.Equal(&HFFFFCC, CType(gallery.Items(1).Image, Drawing.Bitmap).GetPixel(160, 40).ToArgb() And &HFFFFFF)
+        Assert.Equal("Total", excel.Selection.Style.Name)
+    End Sub
+
 End Class

@@ -52,16 +52,16 @@ namespace Microsoft.Office.Interop.Excel
     public class Interior
     {
         private readonly Range _range;
-        private object _color = 16777215, _colorIndex = XlColorIndex.xlColorIndexNone, _pattern = XlPattern.xlPatternNone;
+        private object _color = 16777215.0, _colorIndex = XlColorIndex.xlColorIndexNone, _pattern = XlPattern.xlPatternNone;
         internal Interior(Range range) { _range = range; }
 
-        /// <summary>Colour as an RGB number (red in the low byte); written to the cells as a solid fill.</summary>
+        /// <summary>Colour as an RGB number (red in the low byte), a Double as Excel gives it; written to the cells as a solid fill.</summary>
         public object Color
         {
-            get => _range == null ? _color : (_range.FirstStyle.FillPattern == FillPattern.NoFill ? 16777215 : _color);
+            get => _range == null ? _color : (_range.FirstStyle.FillPattern == FillPattern.NoFill ? 16777215.0 : _color);
             set
             {
-                _color = value;
+                _color = Convert.ToDouble(value);
                 if (_range == null) return;
                 int rgb = Convert.ToInt32(value);
                 var bytes = new[] { (byte)(rgb & 0xFF), (byte)((rgb >> 8) & 0xFF), (byte)((rgb >> 16) & 0xFF) };

@@ -7,7 +7,8 @@
 // sheets, and raises Shutdown.
 //   ExcelHost <add-in.dll> [step ...]
 //   select=Sheet1!A1:E12   selects those cells (their sheet becomes the active one)
-//   btnNAME or "Label"      clicks the ribbon control of that name or label (items of dynamic menus included)
+//   btnNAME or "Label"      clicks the ribbon control of that name or label (items of dynamic menus included;
+//                           a gallery is opened and its first item picked)
 //   btnNAME=<file>          clicks it and types <file> into the file dialog it opens
 using System;
 using System.Collections.Generic;
@@ -135,6 +136,7 @@ namespace ExcelHost
             {
                 case RibbonButton button: button.PerformClick(); break;
                 case RibbonMenu menu: menu.PerformItemsLoading(); break;
+                case RibbonGallery gallery: gallery.PerformClick(0); break;
                 default: Console.WriteLine("  " + control.Name + " is no button"); break;
             }
         }
