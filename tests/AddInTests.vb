@@ -64,4 +64,47 @@ Public Class AddInTests
         Assert.Equal("Total", excel.Selection.Style.Name)
     End Sub
 
+    <Fact>
+    Public Sub AFinalColumnIsChosenOnTheImportOfTheLinkedEstimateThenItIsUnlinked()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "estimate.qdv")
+        IO.File.WriteAllText(file, "")
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f) EstimateWindowTests.TypeFileName(f, file))
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        CType(RibbonControl(ribbon, "btnLINKESTIMATE"), RibbonButton).PerformClick()
+        t.Stop()
+        ' what "Choose import" (behind the licence check) keeps: the columns of each basket and the number of values
+        ZenreNex.Global.ParameterSet(ZenreNex.Global.QDVXLS_ParamQDVImportColumns, "{""WBS"":[""QTY"",""UNIT""]}")
+        ZenreNex.Global.ParameterSet(ZenreNex.Global.QDVXLS_ParamQDVNbValues, 1)
+        Dim sheet As Excel.Worksheet = book.Worksheets(ZenreNex.Global.gvCUSTOMER_MAPPING)
+        sheet.Range("A1").Value = "T" : sheet.Range("E1").Value = "Earthworks" : sheet.Range("F1").Value = "12"
+        sheet.Activate()
+
+        Dim grid As DataGridView = Nothing, question As New List(Of String)
+        t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                           grid = f.Controls.Find("dgMODEL", True).OfType(Of DataGridView).FirstOrDefault()
+                                                                           Return False
+                                                                       End Function)
+        CType(RibbonControl(ribbon, "btnFINALCOLUMN"), RibbonButton).PerformClick()
+        t.Stop()
+        Assert.Equal({"Earthworks", "12"}, {grid.Rows(0).Cells("DESCRIPTION").Value, grid.Rows(0).Cells("VALUE#1").Value})
+
+        ' Unlink asks first; the user agrees
+        t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                           question.AddRange(Texts(f))
+                                                                           f.DialogResult = DialogResult.OK
+                                                                           Return True
+                                                                       End Function)
+        CType(RibbonControl(ribbon, "btnUNLINK"), RibbonButton).PerformClick()
+        t.Stop()
+        Assert.Contains("Are you sure you want to unlink the estimate?", question)
+        Assert.True(RibbonControl(ribbon, "btnLINKESTIMATE").Enabled)
+    End Sub
+
+    Private Shared Function Texts(c As Control) As IEnumerable(Of String)
+        Return {c.Text}.Concat(c.Controls.Cast(Of Control).SelectMany(AddressOf Texts))
+    End Function
+
 End Class

@@ -44,7 +44,6 @@ namespace ZenreNex
             this.dgMODEL.Name = "dgMODEL";
             this.dgMODEL.RowHeadersVisible = false;
             this.dgMODEL.RowTemplate.Height = 31;
-            this.dgMODEL.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.FullColumnSelect;
             // 
             // TYPLIGNE
             // 
@@ -59,6 +58,7 @@ namespace ZenreNex
             this.DESCRIPTION.Name = "DESCRIPTION";
             this.DESCRIPTION.ReadOnly = true;
             this.DESCRIPTION.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable;
+            this.dgMODEL.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.FullColumnSelect;
             // 
             // btnOK
             // 

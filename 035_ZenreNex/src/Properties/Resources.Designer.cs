@@ -773,7 +773,7 @@ namespace ZenreNex.Properties {
         }
         
         /// <summary>
-        ///   Recherche une chaîne localisée semblable à Are you sure you want to unlink {0}?.
+        ///   Recherche une chaîne localisée semblable à Are you sure you want to unlink the estimate?.
         /// </summary>
         internal static string QuestionUnlinkEstimate {
             get {

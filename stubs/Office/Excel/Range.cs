@@ -454,7 +454,9 @@ namespace Microsoft.Office.Interop.Excel
         public Interior Interior => new Interior(this);
         public Borders Borders => new Borders(this);
         public FormatConditions FormatConditions => new FormatConditions(this);
-        public dynamic Style { get; set; } = "Normal";
+        private string _style = "Normal";
+        /// <summary>The range's named style: read as the workbook's Style object, set by a name or a Style.</summary>
+        public dynamic Style { get => Sheet.Workbook.Styles[_style]; set => _style = value is Style s ? s.Name : System.Convert.ToString(value); }
 
         public dynamic ColumnWidth
         {
