@@ -133,8 +133,9 @@ Namespace QDAPI
             Return If(found Is Nothing, "", CStr(found))
         End Function
 
-        ''' <summary>The field holding the flag "forced price taken" of a forced field ("" when the estimate has none).</summary>
+        ''' <summary>The field holding the flag "forced price taken" of the row's forced price field ("" for any other field, or when the estimate has none).</summary>
         Public Function GetTakeForcedField(Definition As ColumnDefiner) As String
+            If Definition Is Nothing OrElse Not String.Equals(Definition.HardColumnName, "ForcedSellingPricePerUnit", StringComparison.OrdinalIgnoreCase) Then Return ""
             Return ColumnIdOfHardColumn("TakeForcedSellingPrice")
         End Function
 
