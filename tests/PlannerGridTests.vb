@@ -60,23 +60,31 @@ Public Class PlannerGridTests
         Assert.False(grid.IsEditing)
     End Sub
 
+    ''' <summary>
+    ''' Two tasks inserted from the ribbon (both "as soon as possible"): a duration and then a start typed into the second
+    ''' one's cells both stay (the start is kept as the task's earliest start, the duration moves the end).
+    ''' </summary>
     <Fact>
     Public Sub ADurationAndAStartDateTypedIntoThePlannerGridAreKept()
         Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
         Try
-            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, Function(f)
-                                                                      If f.AcceptButton Is Nothing Then Return False
-                                                                      CType(f.AcceptButton, Button).PerformClick()
-                                                                      Return True
-                                                                  End Function)
-            Dim task = Assert.Single(w.MatchingEstimate.Gantt1.Tasks.Cast(Of TaskItem))
-            ' the next Monday, typed before the duration (a task moved from the left keeps its end)
-            Dim start = task.StartDate.Date.AddDays(8 - CInt(task.StartDate.DayOfWeek))
+            For i = 1 To 2
+                EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, Function(f)
+                                                                          If f.AcceptButton Is Nothing Then Return False
+                                                                          CType(f.AcceptButton, Button).PerformClick()
+                                                                          Return True
+                                                                      End Function)
+            Next
+            Dim tasks = w.MatchingEstimate.Gantt1.Tasks.Cast(Of TaskItem).OrderBy(Function(x) x.RowIndex).ToList()
+            Assert.Equal(2, tasks.Count)
+            Dim task = tasks(1)
+            ' the next Monday after the first task's start
+            Dim start = tasks(0).StartDate.Date.AddDays(8 - CInt(tasks(0).StartDate.DayOfWeek))
             Dim grid = CType(EstimateModulesTests.Friendly(w, "GanttDataGrid1"), GanttDataGrid)
             Dim shown As New List(Of String)
             Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
-            TypeIntoGrid(grid, task.RowIndex, "StartDate", start.ToString("d"))
             TypeIntoGrid(grid, task.RowIndex, "Duration", "8")
+            TypeIntoGrid(grid, task.RowIndex, "StartDate", start.ToString("d"))
             t.Stop()
             Assert.Empty(shown)
             Assert.Equal(start, task.StartDate.Date)

@@ -348,7 +348,7 @@ namespace Ixdaza.Gantt
                         if (!DateTime.TryParse(text, c, DateTimeStyles.AllowWhiteSpaces, out d) || item.StartDate == DateTime.MaxValue) return false;
                         if (key == "StartDate")
                         {
-                            item.StartDate = d.Date + item.StartDate.TimeOfDay;
+                            SetTypedStart(item, d.Date + item.StartDate.TimeOfDay);
                         }
                         else
                         {
@@ -365,7 +365,7 @@ namespace Ixdaza.Gantt
                     {
                         DateTime d;
                         if (!DateTime.TryParse(text, c, DateTimeStyles.NoCurrentDateDefault | DateTimeStyles.AllowWhiteSpaces, out d)) return false;
-                        if (key == "StartTime") item.StartDate = item.StartDate.Date + d.TimeOfDay;
+                        if (key == "StartTime") SetTypedStart(item, item.StartDate.Date + d.TimeOfDay);
                         else
                         {
                             DateTime end = item.EndDate.Date + d.TimeOfDay;
@@ -422,6 +422,25 @@ namespace Ixdaza.Gantt
                     }
             }
             return false;
+        }
+
+        /// <summary>
+        /// A start typed moves a task with its duration (the end follows). An ASAP task, which
+        /// the scheduling puts at the earliest start its constraints allow, keeps it as its
+        /// "not earlier than" start rule.
+        /// </summary>
+        private static void SetTypedStart(GanttItem item, DateTime start)
+        {
+            TaskItem t = item as TaskItem;
+            if (t == null)
+            {
+                item.StartDate = start;
+                return;
+            }
+            t.BeginEdit();
+            t.StartDate = start;
+            t.EndEdit(true);
+            if (t.ASAP) t.EarliestStartDate = t.StartDate;
         }
 
         private static bool IsKnownField(string key)
