@@ -136,7 +136,8 @@ Public Class EstimateJobsTests
 
     ''' <summary>
     ''' Three tasks with two minute rows each, computed, saved and opened again, the planner and the WBS tab switched on as the
-    ''' options dialog does; the overhead sheets exported, given an overhead of 6 in Excel and imported again, then computed.
+    ''' options dialog does; the overhead sheets exported, given an overhead of 6 in Excel and imported again, then computed;
+    ''' saved and opened again with no message (the imported sheets open with the program's password).
     ''' </summary>
     <Fact>
     Public Sub TheOverheadSheetsOfAReopenedEstimateAreImportedAgainWithoutAnError()
@@ -174,6 +175,19 @@ Public Class EstimateJobsTests
             Assert.Equal(New String() {}, shown.Concat(Messages()))
             ' the overhead reaches the WBS cost; the selling price stays that of the summary (F19)
             Assert.Equal({126.0, 120.0}, {Math.Round(CDbl(wbs.Cells(2, 5).Value), 2), Math.Round(CDbl(wbs.Cells(2, 8).Value), 2)})
+            ' saved (under a new name: the program's folder is a temporary one, so Save asks for it) and opened again; the
+            ' window shows itself (its display timer sets up the overhead view, which opens the sheets with the program's password)
+            saved = saved.Replace(".qdv", "_2.qdv")
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Save, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            EstimateWindowTests.CloseWindow(w)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Open, Function(f) EstimateWindowTests.TypeFileName(f, saved))
+            w = MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Single(Function(x) Not x.IsDisposed AndAlso x.MatchingEstimate.FullPathOnDisk = saved)
+            Dim shownTimer = CType(EstimateModulesTests.Friendly(w, "DisplayFormTimer"), Timer)
+            Dim until = Date.Now.AddSeconds(10)
+            While shownTimer.Enabled AndAlso Date.Now < until
+                Application.DoEvents()
+            End While
+            Assert.Equal(New String() {}, Messages())
             File.Delete(exported)
             File.Delete(exported & "x")
         Finally

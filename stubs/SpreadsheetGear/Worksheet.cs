@@ -194,7 +194,9 @@ namespace SpreadsheetGear.Internal
 
         public void Unprotect(string password = null)
         {
-            if (ProtectContents && (Password == null ? Sheet is NPOI.XSSF.UserModel.XSSFSheet x && !x.ValidateSheetPassword(password ?? "")
+            // a sheet protected with no password (none kept in the file, or the empty one's hash) unprotects with any
+            if (ProtectContents && (Password == null ? Sheet is NPOI.XSSF.UserModel.XSSFSheet x && (x.GetCTWorksheet().sheetProtection?.password ?? x.GetCTWorksheet().sheetProtection?.hashValue) != null
+                                                         && !x.ValidateSheetPassword("") && !x.ValidateSheetPassword(password ?? "")
                                                      : Password != "" && Password != (password ?? "")))
                 throw new InvalidOperationException("The password is not correct.");
             ProtectContents = ProtectDrawingObjects = ProtectScenarios = false;
