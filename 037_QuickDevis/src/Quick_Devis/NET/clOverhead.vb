@@ -483,7 +483,9 @@ Partial Public Class clOverhead
                         UpdateCurrencyRates.Visible = False
                     End If
                 End If
-                fixFormulaIssues()
+                ' An imported workbook of user sheets only has no SUMMARY sheet yet (its native sheets
+                ' are offered after this initialization), so there are no summary formulas to fix.
+                If TabNameSummary <> "" Then fixFormulaIssues()
                 Initialized = True
             Catch ex As Exception
                 ' Set even on failure, so later calls skip this block rather than repeating the
