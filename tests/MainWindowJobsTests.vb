@@ -297,6 +297,17 @@ Public Class MainWindowJobsTests
             Dim white = Aggregate x In Enumerable.Range(0, shot.Width \ 8), y In Enumerable.Range(0, shot.Height \ 8)
                         Where shot.GetPixel(x * 8, y * 8).ToArgb() = Drawing.Color.White.ToArgb() Into Count()
             Assert.True(white * 64 > shot.Width * shot.Height \ 4, "the preview pane shows no page")
+            ' the page of the expanded WBS (the new estimate's item) prints its rows (the print area set for it: column titles,
+            ' items, totals), not only the header and footer above and below them: more than two rows of text (about ten dark
+            ' lines each) between the top and bottom tenth of the page
+            Assert.Equal("Expanded WBS", CStr(what.SelectedItem))
+            Dim document = CType(Member(preview, "Document"), Drawing.Printing.PrintDocument)
+            Dim pages As New Drawing.Printing.PreviewPrintController
+            document.PrintController = pages
+            document.Print()
+            Dim page = CType(pages.GetPreviewPageInfo()(0).Image, Drawing.Bitmap)
+            Dim lines = Enumerable.Range(page.Height \ 10, page.Height * 8 \ 10).Count(Function(y) Enumerable.Range(0, page.Width \ 2).Any(Function(x) page.GetPixel(x * 2, y).GetBrightness() < 0.5))
+            Assert.True(lines > 30, "the page shows no rows")
         Finally
             HideMainWindow(p.MainWindow)
             CloseWindow(window)

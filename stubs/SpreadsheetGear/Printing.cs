@@ -16,16 +16,25 @@ namespace SpreadsheetGear.Drawing.Printing
 {
     using SpreadsheetGear.Printing;
 
-    /// <summary>Prints ranges (one page each) or sheets (their print area or used range, cut into pages).</summary>
+    /// <summary>
+    /// Prints ranges (one page each) or sheets (their print area or used range, cut into pages); the active area is the print
+    /// area the sheet has when the document is made (its caller sets it for the document alone), cut into pages.
+    /// </summary>
     public class WorkbookPrintDocument : PrintDocument
     {
         readonly ISheet sheet;
         readonly PrintWhat printWhat;
         readonly IList<IPrintable> printables;
+        readonly Internal.Range activeArea;
         List<(Internal.Worksheet Sheet, Area Area)> pages;
         int page;
 
-        public WorkbookPrintDocument(ISheet sheet, PrintWhat printWhat) { this.sheet = sheet; this.printWhat = printWhat; }
+        public WorkbookPrintDocument(ISheet sheet, PrintWhat printWhat)
+        {
+            this.sheet = sheet; this.printWhat = printWhat;
+            if (printWhat == PrintWhat.ActiveArea && sheet is Internal.Worksheet ws && ws.PageSetup.PrintArea.Length > 0)
+                activeArea = ws.Range[ws.PageSetup.PrintArea] as Internal.Range;
+        }
         public WorkbookPrintDocument(IList<IPrintable> printables) { this.printables = printables; }
 
         protected override void OnBeginPrint(PrintEventArgs e)
@@ -51,15 +60,14 @@ namespace SpreadsheetGear.Drawing.Printing
                     sheets = book.SheetList.Where(s => s.Visible == SheetVisibility.Visible); break;
                 default: sheets = new[] { (Internal.Worksheet)sheet }; break;
             }
-            if (printWhat == PrintWhat.ActiveArea && sheet is Internal.Worksheet active && active.WindowInfo.RangeSelection is Internal.Range sel)
-                pages.Add((active, sel.A));
+            if (activeArea != null) pages.AddRange(SheetPages(activeArea.Ws, activeArea));
             else foreach (var s in sheets) pages.AddRange(SheetPages(s));
         }
 
-        /// <summary>The print area (or used range) of a sheet, cut into pages at manual row breaks and by page height.</summary>
-        static IEnumerable<(Internal.Worksheet, Area)> SheetPages(Internal.Worksheet ws)
+        /// <summary>The given area, else the print area (or used range) of a sheet, cut into pages at manual row breaks and by page height.</summary>
+        static IEnumerable<(Internal.Worksheet, Area)> SheetPages(Internal.Worksheet ws, Internal.Range area = null)
         {
-            var area = (ws.PageSetup.PrintArea.Length > 0 ? ws.Range[ws.PageSetup.PrintArea] : ws.UsedRange) as Internal.Range;
+            area = area ?? (ws.PageSetup.PrintArea.Length > 0 ? ws.Range[ws.PageSetup.PrintArea] : ws.UsedRange) as Internal.Range;
             if (area == null) yield break;
             var a = area.A;
             double pageHeight = 720;

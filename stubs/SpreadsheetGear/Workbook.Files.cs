@@ -36,6 +36,8 @@ namespace SpreadsheetGear.Internal
             else if (bytes.Length >= 2 && bytes[0] == (byte)'P' && bytes[1] == (byte)'K')
             {
                 book = new XSSFWorkbook(new MemoryStream(bytes));
+                // a sheet whose file gives no default row height has the standard one (NPOI reads 0: rows of no height of their own would not show)
+                foreach (XSSFSheet sheet in book) if (sheet.GetCTWorksheet().sheetFormatPr == null) sheet.DefaultRowHeightInPoints = 15;
                 format = FileFormat.OpenXMLWorkbook;
             }
             else
