@@ -231,7 +231,7 @@ namespace SpreadsheetGear.Internal
             return ws;
         }
 
-        /// <summary>A copy in another workbook: a new sheet there given this one's name, cells, sizes, hidden rows and columns.</summary>
+        /// <summary>A copy in another workbook: a new sheet there given this one's name, cells, sizes, hidden rows and columns, visibility.</summary>
         ISheet CopyInto(Workbook into, int position)
         {
             var ws = (Worksheet)((WorksheetList)into.Worksheets).AddAt(position);
@@ -254,6 +254,8 @@ namespace SpreadsheetGear.Internal
                     if (cell.CellType == CellType.Formula && FormulaText.NamesSheet(cell.CellFormula))
                         CellAccess.SetValue(ws, cell.RowIndex, cell.ColumnIndex, CellAccess.GetValue(Owner, cell));
             ws.Tab = Tab;
+            // a hidden sheet's copy is hidden as well (its caller shows it when it wants it seen)
+            ws.Visible = Visible;
             return ws;
         }
 

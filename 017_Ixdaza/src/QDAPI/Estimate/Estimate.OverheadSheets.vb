@@ -45,7 +45,7 @@ Namespace QDAPI
                 sheet.Name = kind.Replace(" ", "") & "_Template"
                 sheet.Cells(1, MarkerColumn).Value = kind
                 sheet.Cells(2, MarkerColumn).Value = "TEMPLATE"
-                sheet.Visible = SheetVisibility.VeryHidden
+                sheet.Visible = SheetVisibility.Hidden
             Next
             workbook.Worksheets(0).Select()
             Return workbook
