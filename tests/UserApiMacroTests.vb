@@ -66,7 +66,7 @@ Public Class UserApiMacroTests
                 Dim row = info.PosOnScreen + 1, level = CommonFunctions.GetLevel(info.HexIndex)
                 Dim isChapter = tasks.Any(Function(o) CommonFunctions.GetLevel(o.HexIndex) = level + 1 AndAlso o.HexIndex.StartsWith(info.HexIndex.Substring(0, 3 * level)))
                 hexOfRow(row) = info.HexIndex
-                condensed.Cells(row, 220).Value = info.HexIndex
+                CType(condensed, SpreadsheetGear.Advanced.Cells.IValues).SetText(row, 220, info.HexIndex)
                 condensed.Cells(row, 221).Value = If(isChapter, 0, 1)
                 condensed.Cells(row, 222).Value = level
                 condensed.Cells(row, 226).Value = row + 1

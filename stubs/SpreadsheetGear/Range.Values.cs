@@ -74,7 +74,8 @@ namespace SpreadsheetGear.Internal
                     return;
                 }
                 if (value == null || value is DBNull) { ClearContents(); return; }
-                foreach (var (r, c) in Positions()) CellAccess.SetValue(Ws, r, c, value);
+                // A text is taken as typed: a number, logical or error it reads as becomes one (a leading apostrophe keeps it text).
+                foreach (var (r, c) in Positions()) { if (value is string s) CellAccess.SetEntry(Ws, r, c, s, Ws.Owner.Set.Culture); else CellAccess.SetValue(Ws, r, c, value); }
             }
         }
 

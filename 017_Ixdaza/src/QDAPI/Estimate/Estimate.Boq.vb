@@ -65,7 +65,7 @@ Namespace QDAPI
                 sheet.Cells(row, 3).Value = CDbl(item("BoQQuantity"))
                 sheet.Cells(row, 4).Value = CDbl(item("BOQSPPerUnitAfterCoeffs"))
                 sheet.Cells(row, 5).Formula = "=D" & (row + 1) & "*E" & (row + 1)
-                sheet.Cells(row, 255).Value = CStr(item("BoQHexIndex"))
+                sheet.Cells(row, 255).Value = "'" & CStr(item("BoQHexIndex"))
                 row += 1
             Next
             sheet.Cells(row, 1).Value = "Total"

@@ -1,0 +1,47 @@
+Imports QDAPI
+Imports Quick_Devis.NET
+
+''' <summary>
+''' The rows of the WBS view (037 clBoq: the condensed sheet and the expanded one its formulas read) as a new user fills
+''' them: tasks made with the tree's menu, values typed into the task rows and the minutes, the ribbon's Compute all
+''' and Reindex.
+''' </summary>
+Public Class WbsRowsTests
+
+    ''' <summary>A new estimate in front with tasks 1.1 and 1.2 made by the tree's menu (New sub task, New task); its WBS sheets.</summary>
+    Private Shared Function TwoTasks(ByRef w As frmEstimate) As SpreadsheetGear.IWorkbook
+        w = EstimateWindowTests.NewEstimateInFront()
+        w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+        CType(EstimateModulesTests.Friendly(w, "NewSubTaskToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+        CType(EstimateModulesTests.Friendly(w, "NewTaskToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+        w.SelectMainView("A")
+        Return w.MatchingEstimate.GetWBSWorkbook()
+    End Function
+
+    Private Shared Function View(w As frmEstimate) As SpreadsheetGear.Windows.Forms.WorkbookView
+        Return CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView)
+    End Function
+
+    <Fact>
+    Public Sub ATypedEstimateComputesWithoutAQuestion()
+        Dim w As frmEstimate = Nothing
+        Try
+            Dim wbs = TwoTasks(w)
+            ' quantity 10 typed into the row of 1.1; 25 bricks at 12.5 typed into its minute
+            Assert.True(Typing.TypeIntoCell(View(w), 3, 3, "10"))
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0).Nodes(0)
+            w.SelectMainView("M")
+            Dim map = w.MatchingEstimate.GetColumnDefinitionMap(Estimate.View.Minute)
+            Assert.True(Typing.TypeIntoCell(w.wbViewMinutes, 3, map("Description").PositionOfField, "Brick"))
+            Assert.True(Typing.TypeIntoCell(w.wbViewMinutes, 3, map("Quantity").PositionOfField, "25"))
+            Assert.True(Typing.TypeIntoCell(w.wbViewMinutes, 3, map("MATERIAL_CostPerUnit").PositionOfField, "12.5"))
+            Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            ' no "costs do not match" question; the WBS total is 10 x 25 x 12.5
+            Assert.Equal(New String() {}, shown.Concat(If(Common.GetSilentMessageStack(), {})))
+            Assert.Equal(3125.0, wbs.Worksheets(0).Cells(2, 5).Value)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
