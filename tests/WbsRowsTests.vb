@@ -44,4 +44,23 @@ Public Class WbsRowsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AReindexedWbsKeepsNoRowOfBefore()
+        Dim w As frmEstimate = Nothing
+        ' the waiting bar of the work shows no window (under mono its window thread takes the X events the tree waits for when it scrolls)
+        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
+        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Try
+            Dim condensed = TwoTasks(w).Worksheets(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ReindexEstimate)
+            ' the root and its two tasks (column 220: their index), nothing below them
+            Assert.Equal({"001000000000000000000000", "001001000000000000000000", "001002000000000000000000", ""},
+                         Enumerable.Range(2, 4).Select(Function(r) condensed.Cells(r, 220).Text))
+        Finally
+            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

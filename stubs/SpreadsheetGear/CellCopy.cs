@@ -54,7 +54,7 @@ namespace SpreadsheetGear.Internal
         public static void CopyCell(Worksheet src, int sr, int sc, Worksheet dst, int dr, int dc, PasteType type) =>
             Paste(CellSnapshot.Take(src, sr, sc), src, dst, dr, dc, type, PasteOperation.None, false);
 
-        static bool Has(PasteType type, bool contents, bool formats)
+        internal static bool Has(PasteType type, bool contents, bool formats)
         {
             switch (type)
             {

@@ -64,6 +64,9 @@ namespace SpreadsheetGear.Internal
                     dest.Ws.Sheet.SetColumnWidth(d.Col1 + c, Ws.Sheet.GetColumnWidth(A.Col1 + c % cols));
                 return;
             }
+            // The whole destination takes the contents: its cells past the part of the source that holds anything become blank.
+            if (!skipBlanks && pasteOperation == PasteOperation.None && CellCopy.Has(pasteType, true, false))
+                new Range(dest.Ws, new Area(d.Row1, d.Col1, Math.Min(Ref.MaxRow, d.Row1 + rows * repeatRows - 1), Math.Min(Ref.MaxColumn, d.Col1 + cols * repeatCols - 1))).ClearContents();
             for (int rr = 0; rr < repeatRows; rr++)
                 for (int cc = 0; cc < repeatCols; cc++)
                     foreach (var s in cells)
