@@ -63,4 +63,19 @@ Public Class WbsRowsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ADescriptionTypedAfterTheQuantityReachesTheTaskRow()
+        Dim w As frmEstimate = Nothing
+        Try
+            Dim wbs = TwoTasks(w)
+            Assert.True(Typing.TypeIntoCell(View(w), 3, 3, "10"))
+            Assert.True(Typing.TypeIntoCell(View(w), 3, 1, "Walls"))
+            ' the expanded row of 1.1 (column 226 of its condensed row) holds the description its condensed row reads
+            Dim expandedRow = CInt(wbs.Worksheets(0).Cells(3, 226).Value) - 1
+            Assert.Equal("Walls", wbs.Worksheets(1).Cells(expandedRow, 27).Text)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -122,7 +122,8 @@ namespace SpreadsheetGear.Internal
         public static void SetFormula(Workbook wb, ICell cell, string formula)
         {
             formula = FormulaText.FromCulture(formula, wb.Set.Culture);
-            try { cell.SetCellFormula(formula); }
+            // Under manual calculation a formula is still computed as it is entered (the cells it feeds wait for Calculate).
+            try { cell.SetCellFormula(formula); if (!wb.AutomaticCalculation) { wb.Changed(); EvaluateInto(wb, cell); } }
             catch (NPOI.SS.Formula.FormulaParseException ex) when (ex.Message.Contains("does not exist"))
             {
                 cell.SetCellErrorValue((byte)ValueError.Name);
