@@ -59,8 +59,8 @@ Namespace QDAPI
                     Catch ex As Exception
                     End Try
                 End If
-                sheet.Cells(row, 0).Value = CStr(item("BoQLabel"))
-                sheet.Cells(row, 1).Value = description
+                sheet.Cells(row, 0).Value = "'" & CStr(item("BoQLabel"))
+                sheet.Cells(row, 1).Value = "'" & description
                 sheet.Cells(row, 2).Value = CStr(item("BoQUnit"))
                 sheet.Cells(row, 3).Value = CDbl(item("BoQQuantity"))
                 sheet.Cells(row, 4).Value = CDbl(item("BOQSPPerUnitAfterCoeffs"))
@@ -179,7 +179,7 @@ Namespace QDAPI
                     If Not values(hex).TryGetValue(kvp.Key, stored) Then Continue For
                     Select Case CInt(CDbl(stored("UseWhat")))
                         Case 2 : Sheet.Cells(r, kvp.Value).Formula = CStr(stored("TextValue"))
-                        Case 1 : Sheet.Cells(r, kvp.Value).Value = CStr(stored("TextValue"))
+                        Case 1 : Sheet.Cells(r, kvp.Value).Value = "'" & CStr(stored("TextValue"))
                         Case Else : Sheet.Cells(r, kvp.Value).Value = CDbl(stored("NumericValues"))
                     End Select
                 Next

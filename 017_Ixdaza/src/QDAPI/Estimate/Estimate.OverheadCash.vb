@@ -58,8 +58,8 @@ Namespace QDAPI
                 Dim row As Integer = FirstItemRow
                 For Each item As DataRow In items.Rows
                     sheet.Cells(row, 0).Value = "'" & CStr(item("BoQHexIndex"))
-                    sheet.Cells(row, 1).Value = CStr(item("BoQLabel"))
-                    sheet.Cells(row, 2).Value = CStr(item("BoQDescription"))
+                    sheet.Cells(row, 1).Value = "'" & CStr(item("BoQLabel"))
+                    sheet.Cells(row, 2).Value = "'" & CStr(item("BoQDescription"))
                     sheet.Cells(row, 3).Value = CDbl(item("BoQInternalQuantity"))
                     sheet.Cells(row, 4).Value = CDbl(item("BOQTotalPrice"))
                     sheet.Cells(row, 5).Value = CDbl(item("BOQSPTotalAfterCoeffs"))
