@@ -260,6 +260,8 @@ Public Class PlannerJobsTests
             frm.Controls.Add(watches)
             frm.Show()
             watches.Debugger = dbg
+            ' as the macro debugger (033 MacroDebugger) has its events run on the window's thread
+            dbg.EventsSyncAction = Sub(action) frm.BeginInvoke(action)
             Assert.True(run.Compile())
             Dim stops As Integer = 0
             AddHandler dbg.ExecutionStopped, Sub(s, e) Threading.Interlocked.Increment(stops)
@@ -285,6 +287,7 @@ Public Class PlannerJobsTests
             Assert.True(waitFor(Function() shown() = "i * 10 + total = 10"), shown())
             dbg.Breakpoints.Clear()
             dbg.Continue()
+            Assert.True(waitFor(Function() Not dbg.IsStarted))
         End Using
     End Sub
 
