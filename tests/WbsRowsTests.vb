@@ -73,6 +73,28 @@ Public Class WbsRowsTests
             ' the expanded row of 1.1 (column 226 of its condensed row) holds the description its condensed row reads
             Dim expandedRow = CInt(wbs.Worksheets(0).Cells(3, 226).Value) - 1
             Assert.Equal("Walls", wbs.Worksheets(1).Cells(expandedRow, 27).Text)
+            ' and the row of the view shows it at once
+            Assert.Equal("Walls", wbs.Worksheets(0).Cells(3, 1).Text)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ASubTaskInsertedAboveAnotherLeavesTheRowsOfTheTasksTheirIndexAndItem()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            ' the ribbon's Insert sub-task twice on the root: the second task goes above the first
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            w.SelectMainView("A")
+            Dim sheet = w.MatchingEstimate.GetWBSWorkbook().Worksheets(0)
+            ' each row of a task (below the root's) shows the item of its node in the tree and holds its index
+            Dim nodes = w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).ToList()
+            Assert.Equal(nodes.Select(Function(n) n.Text), {3, 4}.Select(Function(r) sheet.Cells(r, 0).Text.Trim()))
+            Assert.Equal(nodes.Select(Function(n) Left(CStr(n.Tag), 24)), {3, 4}.Select(Function(r) sheet.Cells(r, 220).Text))
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

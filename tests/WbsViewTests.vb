@@ -47,10 +47,10 @@ Public Class WbsViewTests
             es.InsertRowsIntoDetail(task, 1, 1)
             es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}, {"Quantity", 3.0}, {"MATERIAL_CostPerUnit", 10.0}}, task, 1)
             EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.CopyTaskOrBranch)
-            ' pasted under the root, beside the task
+            ' pasted under the root, above the task (which keeps its number), as a task of a free number
             w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
             EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.PasteTaskOrBranch)
-            Assert.Equal({"1.1", "1.2"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal({"1.2", "1.1"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
             w.ComputeAll()
             Dim root As New Estimate.TaskInfo
             es.GetTaskInfo(Estimate.RootTaskIndex, root)

@@ -198,38 +198,23 @@ Namespace QDAPI
             Return result
         End Function
 
-        ''' <summary>Gives an item (and every reference to it in the current version) another hex index.</summary>
-        Private Sub RenameItem(oldIndex As String, newIndex As String)
-            Dim version = P("@Version", ProgressStatement)
-            ExecSql("UPDATE BoQ SET BoQHexIndex = @New WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Old", P("@New", newIndex), P("@Old", oldIndex), version)
-            ExecSql("UPDATE BoQ SET BoQLinkedToParent = @New WHERE ProgressStatementItBelongs = @Version AND BoQLinkedToParent = @Old", P("@New", newIndex), P("@Old", oldIndex), P("@Version", ProgressStatement))
-            ExecSql("UPDATE Minutes SET TaskIndex = @New WHERE ProgressStatementItBelongs = @Version AND TaskIndex = @Old", P("@New", newIndex), P("@Old", oldIndex), P("@Version", ProgressStatement))
-            ExecSql("UPDATE WBS SET WBSHexIndex = @New WHERE ProgressStatementItBelongs = @Version AND WBSHexIndex = @Old", P("@New", newIndex), P("@Old", oldIndex), P("@Version", ProgressStatement))
-        End Sub
-
-        ''' <summary>Moves the children of a parent from the child number "fromNumber" on by "shift" places (with their branches).</summary>
-        Private Sub ShiftChildren(parentIndex As String, fromNumber As Integer, shift As Integer)
+        ''' <summary>A free index under a parent: the first number none of its children has (an item keeps its index whatever is inserted or deleted beside it, and a branch an undo puts back takes its own again).</summary>
+        Private Function NewChildIndex(parentIndex As String) As String
             Dim level = SignificantLevelOf(parentIndex) + 1
-            Dim prefix = SignificantPartOf(parentIndex)
-            Dim items = ItemsUnder(prefix)
-            items.RemoveAll(Function(i) i.Length < 24 OrElse SignificantLevelOf(i) < level OrElse GroupOf(i, level) < fromNumber)
-            ' Moving up, the last ones go first; moving down, the first ones go first (the keys stay unique).
-            If shift < 0 Then items.Reverse()
-            For Each item In items
-                Dim renamed = WithGroup(item, level, GroupOf(item, level) + shift)
-                RenameItem(item, renamed)
-                ' An item still numbered by default gets the number of its new place.
-                ExecSql("UPDATE BoQ SET BoQLabel = @Label WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex AND BoQLabel = @OldLabel",
-                        P("@Label", DefaultLabelOf(renamed)), P("@Version", ProgressStatement), P("@Hex", renamed), P("@OldLabel", DefaultLabelOf(item)))
-            Next
-        End Sub
+            Dim taken As New HashSet(Of Integer)(ItemsUnder(SignificantPartOf(parentIndex)).Where(Function(i) i.Length = 24 AndAlso SignificantLevelOf(i) >= level).Select(Function(i) GroupOf(i, level)))
+            Dim number As Integer = 1
+            While taken.Contains(number)
+                number += 1
+            End While
+            Return WithGroup(parentIndex, level, number)
+        End Function
 
-        ''' <summary>Adds the row of a new task (its own minute with a header line and one empty line).</summary>
-        Private Sub InsertTaskRow(hexIndex As String, owner As String)
+        ''' <summary>Adds the row of a new task (its own minute with a header line and one empty line), on screen just after the item at "position".</summary>
+        Private Sub InsertTaskRow(hexIndex As String, owner As String, position As Object)
             Dim quantity As Double = If(MyAPI IsNot Nothing AndAlso MyAPI.CommonSettings IsNot Nothing AndAlso MyAPI.CommonSettings.DefaultQtyIs1, 1, 0)
             ExecSql("INSERT INTO BoQ (ProgressStatementItBelongs, BoQGuid, BoQHexIndex, BoQLinkedToParent, BoQLabel, BoQIsAMinute, BoQPosOnScreen, BoQQuantity, BoQInternalQuantity, BoQInternalQuantityWithOptions, BoQTheTaskOwner) " &
-                    "VALUES (@Version, @Guid, @Hex, @Hex, @Label, 1, 0, 1, 1, 1, @Owner)",
-                    P("@Version", ProgressStatement), P("@Guid", NewGuid()), P("@Hex", hexIndex), P("@Label", DefaultLabelOf(hexIndex)), P("@Owner", If(owner, "")))
+                    "VALUES (@Version, @Guid, @Hex, @Hex, @Label, 1, @Position, 1, 1, 1, @Owner)",
+                    P("@Version", ProgressStatement), P("@Guid", NewGuid()), P("@Hex", hexIndex), P("@Label", DefaultLabelOf(hexIndex)), P("@Position", position), P("@Owner", If(owner, "")))
             If CLng(Scalar("SELECT COUNT(*) FROM Minutes WHERE ProgressStatementItBelongs = @Version AND TaskIndex = @Hex", P("@Version", ProgressStatement), P("@Hex", hexIndex))) = 0 Then
                 ExecSql("INSERT INTO Minutes (ProgressStatementItBelongs, TaskIndex, LineNumber, Guid) VALUES (@Version, @Hex, 0, @Guid)",
                         P("@Version", ProgressStatement), P("@Hex", hexIndex), P("@Guid", NewGuid()))
@@ -241,15 +226,23 @@ Namespace QDAPI
         ''' <summary>
         ''' Numbers the rows of the WBS on screen in the order of the tree, from 1 without gaps (the
         ''' window shows position p on sheet row p + 1); special rows keep their negative position.
+        ''' Each item comes right after its parent, brothers in the order of their positions (then
+        ''' indexes): a new item given the position of the one it follows comes just after it.
         ''' </summary>
         Friend Sub RenumberPositionsOnScreen()
-            Using dt = GetDataTable("SELECT RowID FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQPosOnScreen >= 0 AND BoQHexIndex NOT LIKE 'Y%' AND BoQHexIndex NOT LIKE 'Z%' ORDER BY BoQHexIndex",
+            Using dt = GetDataTable("SELECT RowID, BoQHexIndex FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQPosOnScreen >= 0 AND BoQHexIndex NOT LIKE 'Y%' AND BoQHexIndex NOT LIKE 'Z%' ORDER BY BoQPosOnScreen, BoQHexIndex",
                                     P("@Version", ProgressStatement))
+                Dim rank As New Dictionary(Of String, String)
+                For Each row As DataRow In dt.Rows
+                    rank(CStr(row(1))) = rank.Count.ToString("D6")
+                Next
+                ' The ranks of an item's parents and its own, from the root down, sort it in the tree.
+                Dim treeOrder = Function(hexIndex As String) String.Join(".", Enumerable.Range(1, SignificantLevelOf(hexIndex)).Select(Function(l) rank(PadIndex(hexIndex.Substring(0, l * 3)))))
                 Dim position As Integer = 1
                 Using cmd = NewCommand("UPDATE BoQ SET BoQPosOnScreen = @Position WHERE RowID = @RowID")
                     Dim pPosition = cmd.Parameters.Add("@Position", DbType.Int32)
                     Dim pRowID = cmd.Parameters.Add("@RowID", DbType.Int64)
-                    For Each row As DataRow In dt.Rows
+                    For Each row As DataRow In dt.Rows.Cast(Of DataRow).OrderBy(Function(r) treeOrder(CStr(r(1))), StringComparer.Ordinal).ToList()
                         pPosition.Value = position
                         pRowID.Value = row(0)
                         cmd.ExecuteNonQuery()
@@ -273,13 +266,13 @@ Namespace QDAPI
             Dim fromIndex = ResolveTaskKey(HexID)
             Dim level = SignificantLevelOf(fromIndex)
             If level <= 1 Then Throw New InvalidOperationException("No task can be created beside the root of the WBS.")
-            If GetRowIDOfTask(fromIndex) < 0 Then Throw New ArgumentException("The task " & HexID & " does not exist.")
+            Dim fromRowID = GetRowIDOfTask(fromIndex)
+            If fromRowID < 0 Then Throw New ArgumentException("The task " & HexID & " does not exist.")
             Dim parentIndex = ParentIndexOf(fromIndex)
-            Dim newIndex = WithGroup(fromIndex.Substring(0, level * 3).PadRight(24, "0"c), level, GroupOf(fromIndex, level) + 1)
+            Dim newIndex = NewChildIndex(parentIndex)
             Dim owned = BeginOwnTransaction()
             Try
-                ShiftChildren(parentIndex, GroupOf(fromIndex, level) + 1, 1)
-                InsertTaskRow(newIndex, OwnerOf(parentIndex))
+                InsertTaskRow(newIndex, OwnerOf(parentIndex), Scalar("SELECT BoQPosOnScreen FROM BoQ WHERE RowID = @RowID", P("@RowID", fromRowID)))
                 RenumberPositionsOnScreen()
                 EndOwnTransaction(owned, True)
             Catch
@@ -303,10 +296,9 @@ Namespace QDAPI
             If level >= 8 Then Throw New InvalidOperationException("The WBS has no deeper level than 8.")
             Dim parentInfo As New TaskInfo
             If Not GetTaskInfo(parentIndex, parentInfo) Then Throw New ArgumentException("The task " & HexID & " does not exist.")
-            Dim newIndex = WithGroup(parentIndex, level + 1, 1)
+            Dim newIndex = NewChildIndex(parentIndex)
             Dim owned = BeginOwnTransaction()
             Try
-                ShiftChildren(parentIndex, 1, 1)
                 If parentInfo.IsAMinute Then
                     ' The minute of the task goes down to its first sub-task.
                     ExecSql("UPDATE Minutes SET TaskIndex = @New WHERE ProgressStatementItBelongs = @Version AND TaskIndex = @Old",
@@ -316,7 +308,7 @@ Namespace QDAPI
                     ExecSql("UPDATE BoQ SET BoQIsAMinute = 0, BoQLinkedToParent = BoQHexIndex WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex",
                             P("@Version", ProgressStatement), P("@Hex", parentIndex))
                 End If
-                InsertTaskRow(newIndex, parentInfo.TheTaskOwner)
+                InsertTaskRow(newIndex, parentInfo.TheTaskOwner, parentInfo.PosOnScreen)
                 RenumberPositionsOnScreen()
                 EndOwnTransaction(owned, True)
             Catch
@@ -340,8 +332,8 @@ Namespace QDAPI
 
         ''' <summary>
         ''' Deletes an item of the WBS with its branch, its minutes and its data. The items after it
-        ''' move up one place. When the parent has no child left it becomes a task again; with
-        ''' AllowMoveDataUp the minute of a deleted single child goes up to it.
+        ''' move up one place on screen (they keep their index). When the parent has no child left it
+        ''' becomes a task again; with AllowMoveDataUp the minute of a deleted single child goes up to it.
         ''' </summary>
         Public Sub DeleteTask(HexID As String, Optional AllowMoveDataUp As Boolean = False, Optional MarkAsChanged As Boolean = True, Optional AutoRenumbering As Boolean = True)
             Dim hexIndex = ResolveTaskKey(HexID)
@@ -374,7 +366,6 @@ Namespace QDAPI
                     ExecSql("DELETE FROM WBS WHERE ProgressStatementItBelongs = @Version AND WBSHexIndex = @Hex", P("@Version", ProgressStatement), P("@Hex", item))
                     ExecSql("DELETE FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Version", ProgressStatement), P("@Hex", item))
                 Next
-                ShiftChildren(parentIndex, GroupOf(hexIndex, level) + 1, -1)
                 If siblings <= 1 Then
                     ' The parent has no child left: it is a task again, with a minute of its own.
                     ExecSql("UPDATE BoQ SET BoQIsAMinute = 1, BoQLinkedToParent = BoQHexIndex WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex",

@@ -42,8 +42,8 @@ Namespace Quick_Devis.NET
             Try
                 wbView.BeginUpdate()
 
-                ' Calculation stays automatic while rows are filled and is set to manual in the
-                ' outer Finally, whatever it was on entry.
+                ' Calculation stays automatic while rows are filled and in the outer Finally,
+                ' whatever it was on entry.
                 wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Automatic
 
                 If ParentTaskPassed = "" Then
@@ -790,11 +790,11 @@ Namespace Quick_Devis.NET
                 MyError(ex, True)
             Finally
                 ' EndUpdate and the final calculation run even when an error escaped; calculation
-                ' is then left manual.
+                ' is then automatic again, so the rows show what is typed into them.
                 wbView.EndUpdate()
                 wbView.ActiveWorkbookSet.Calculate()
 
-                wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
+                wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Automatic
             End Try
 
             ' Row heights are fitted only after a full rebuild, once screen updating is back on.
