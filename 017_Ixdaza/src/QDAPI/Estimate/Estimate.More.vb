@@ -299,7 +299,7 @@ Namespace QDAPI
                     ' A blank task after the task of the parent, replaced by the branch of the child.
                     Dim newRoot = CreateNewTask(ParentTaskIndex, False)
                     DeleteMinuteRows(newRoot)
-                    Dim position = Scalar("SELECT BoQPosOnScreen FROM BoQ WHERE RowID = @RowID", P("@RowID", GetRowIDOfTask(newRoot)))
+                    Dim position = PositionOf(newRoot)
                     ExecSql("DELETE FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Version", ProgressStatement), P("@Hex", newRoot))
                     Dim rootPart = SignificantPartOf(newRoot)
                     Dim keyOf = "SUBSTR(@Root || SUBSTR(BoQHexIndex, " & (childRoot.Length + 1).ToString(CultureInfo.InvariantCulture) & ") || '000000000000000000000000', 1, 24)"
@@ -307,7 +307,7 @@ Namespace QDAPI
                     CopyRowsWithKey(Child & "BoQ", "BoQ", "BoQ", "BoQHexIndex", keyOf, version, "ProgressStatementItBelongs = @Version AND BoQHexIndex LIKE @Branch",
                                     P("@Root", rootPart), P("@Version", ProgressStatement), P("@Branch", branch))
                     ' The branch takes the place of the blank task on screen.
-                    ExecSql("UPDATE BoQ SET BoQPosOnScreen = @Position WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Position", position), P("@Version", ProgressStatement), P("@Hex", newRoot))
+                    PlaceAt(newRoot, position)
                     CopyRowsWithKey(Child & "Minutes", "Minutes", "Minutes", "TaskIndex", keyOf.Replace("BoQHexIndex", "TaskIndex"), version, "ProgressStatementItBelongs = @Version AND TaskIndex LIKE @Branch",
                                     P("@Root", rootPart), P("@Version", ProgressStatement), P("@Branch", branch))
                     Dim mapMinutes = "SELECT o.RowID AS OldID, n.RowID AS NewID FROM " & Child & "Minutes o INNER JOIN Minutes n ON n.ProgressStatementItBelongs = @Version AND n.TaskIndex = " &

@@ -209,6 +209,16 @@ Namespace QDAPI
             Return WithGroup(parentIndex, level, number)
         End Function
 
+        ''' <summary>The place on screen of an item (its BoQPosOnScreen).</summary>
+        Private Function PositionOf(hexIndex As String) As Object
+            Return Scalar("SELECT BoQPosOnScreen FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Version", ProgressStatement), P("@Hex", hexIndex))
+        End Function
+
+        ''' <summary>Puts an item at a place on screen (a branch copied in takes the place of the blank task it replaces).</summary>
+        Private Sub PlaceAt(hexIndex As String, position As Object)
+            ExecSql("UPDATE BoQ SET BoQPosOnScreen = @Position WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Position", position), P("@Version", ProgressStatement), P("@Hex", hexIndex))
+        End Sub
+
         ''' <summary>Adds the row of a new task (its own minute with a header line and one empty line), on screen just after the item at "position".</summary>
         Private Sub InsertTaskRow(hexIndex As String, owner As String, position As Object)
             Dim quantity As Double = If(MyAPI IsNot Nothing AndAlso MyAPI.CommonSettings IsNot Nothing AndAlso MyAPI.CommonSettings.DefaultQtyIs1, 1, 0)
@@ -266,13 +276,12 @@ Namespace QDAPI
             Dim fromIndex = ResolveTaskKey(HexID)
             Dim level = SignificantLevelOf(fromIndex)
             If level <= 1 Then Throw New InvalidOperationException("No task can be created beside the root of the WBS.")
-            Dim fromRowID = GetRowIDOfTask(fromIndex)
-            If fromRowID < 0 Then Throw New ArgumentException("The task " & HexID & " does not exist.")
+            If GetRowIDOfTask(fromIndex) < 0 Then Throw New ArgumentException("The task " & HexID & " does not exist.")
             Dim parentIndex = ParentIndexOf(fromIndex)
             Dim newIndex = NewChildIndex(parentIndex)
             Dim owned = BeginOwnTransaction()
             Try
-                InsertTaskRow(newIndex, OwnerOf(parentIndex), Scalar("SELECT BoQPosOnScreen FROM BoQ WHERE RowID = @RowID", P("@RowID", fromRowID)))
+                InsertTaskRow(newIndex, OwnerOf(parentIndex), PositionOf(fromIndex))
                 RenumberPositionsOnScreen()
                 EndOwnTransaction(owned, True)
             Catch

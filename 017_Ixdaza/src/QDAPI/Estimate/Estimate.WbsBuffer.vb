@@ -138,7 +138,7 @@ Namespace QDAPI
                 ' A blank task at the place of the branch, whose rows are then replaced by the branch.
                 Dim newRoot = If(PasteAsSubTask, CreateNewSubTask(HexID, False), CreateNewTask(HexID, False))
                 DeleteMinuteRows(newRoot)
-                Dim position = Scalar("SELECT BoQPosOnScreen FROM BoQ WHERE RowID = @RowID", P("@RowID", GetRowIDOfTask(newRoot)))
+                Dim position = PositionOf(newRoot)
                 ExecSql("DELETE FROM BoQ WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Version", ProgressStatement), P("@Hex", newRoot))
                 Dim level = SignificantLevelOf(newRoot)
                 ' Buffer key -> index in the estimate: the root part, then the 21 characters kept.
@@ -148,7 +148,7 @@ Namespace QDAPI
                 Dim version = ProgressStatement.ToString(Globalization.CultureInfo.InvariantCulture)
                 CopyRowsWithKey(BufferAlias & ".BoQ", "BoQ", "BoQ", "BoQHexIndex", keyOf, version, "BoQHexIndex LIKE @Branch", P("@Root", rootPart), P("@Branch", branch))
                 ' The branch takes the place of the blank task on screen.
-                ExecSql("UPDATE BoQ SET BoQPosOnScreen = @Position WHERE ProgressStatementItBelongs = @Version AND BoQHexIndex = @Hex", P("@Position", position), P("@Version", ProgressStatement), P("@Hex", newRoot))
+                PlaceAt(newRoot, position)
                 Dim mapBoQ = "SELECT o.RowID AS OldID, n.RowID AS NewID FROM " & BufferAlias & ".BoQ o INNER JOIN BoQ n ON n.ProgressStatementItBelongs = @Version AND n.BoQHexIndex = " & keyOf.Replace("BoQHexIndex", "o.BoQHexIndex") & " WHERE o.BoQHexIndex LIKE @Branch"
                 CopyRowsWithKey(BufferAlias & ".Minutes", "Minutes", "Minutes", "TaskIndex", keyOf.Replace("BoQHexIndex", "TaskIndex"), version, "TaskIndex LIKE @Branch", P("@Root", rootPart), P("@Branch", branch))
                 Dim mapMinutes = "SELECT o.RowID AS OldID, n.RowID AS NewID FROM " & BufferAlias & ".Minutes o INNER JOIN Minutes n ON n.ProgressStatementItBelongs = @Version AND n.TaskIndex = " & keyOf.Replace("BoQHexIndex", "o.TaskIndex") & " AND n.LineNumber = o.LineNumber WHERE o.TaskIndex LIKE @Branch"
