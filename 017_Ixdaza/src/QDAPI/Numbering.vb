@@ -4,8 +4,8 @@ Namespace QDAPI
 
     ''' <summary>
     ''' The rules the items of the WBS are numbered with: one rule per level (7 levels), each with
-    ''' its kind of number (digits, letters, Roman figures), its start, its step, its text and its
-    ''' separator. The rules are kept as a text (ToStorageString) in the estimate.
+    ''' its kind of number (digits, letters, Roman figures), its first value, its step and the text
+    ''' written before it (the separator: "1", "1.1"). The rules are kept as a text (ToStorageString) in the estimate.
     ''' </summary>
     <Serializable>
     Public Class NumberingRules
@@ -20,9 +20,9 @@ Namespace QDAPI
         Public Structure Rules
             ''' <summary>The level the rule applies to (1 to 7).</summary>
             Public NB_Level As Integer
-            ''' <summary>The first value ("1", "A", "I"...).</summary>
+            ''' <summary>The text written before the number at this level ("" at level 1, "." below).</summary>
             Public NB_start As String
-            ''' <summary>A text written before the number at this level.</summary>
+            ''' <summary>The first value ("1", "A", "I"...).</summary>
             Public NB_Variable As String
             ''' <summary>A text written after the number at this level.</summary>
             Public NB_End As String
@@ -31,7 +31,7 @@ Namespace QDAPI
             Public NB_Type As Type_NB
             ''' <summary>The step between two brothers.</summary>
             Public NB_Pas As Integer
-            ''' <summary>The separator written before the number at this level.</summary>
+            ''' <summary>The separator of the level in the short form of the rules.</summary>
             Public Separator As String
             ''' <summary>Letters rather than digits (the short form of the rule).</summary>
             Public Alphanumeric As Boolean
@@ -44,7 +44,7 @@ Namespace QDAPI
 
         Public Sub New()
             For i = 0 To Levels - 1
-                NumberingArray(i) = New Rules With {.NB_Level = i + 1, .NB_start = "1", .NB_Variable = "", .NB_Ucase = True, .NB_Type = Type_NB.Numeric, .NB_Pas = 1, .Separator = "."}
+                NumberingArray(i) = New Rules With {.NB_Level = i + 1, .NB_start = If(i = 0, "", "."), .NB_Variable = "1", .NB_Ucase = True, .NB_Type = Type_NB.Numeric, .NB_Pas = 1, .Separator = "."}
             Next
         End Sub
 
@@ -72,9 +72,9 @@ Namespace QDAPI
             Return s
         End Function
 
-        ''' <summary>The value a start text stands for ("3", "C", "III" -> 3).</summary>
+        ''' <summary>The value a first value stands for ("3", "C", "III" -> 3).</summary>
         Private Shared Function StartValue(rule As Rules) As Integer
-            Dim text = If(rule.NB_start, "").Trim().ToUpperInvariant()
+            Dim text = If(rule.NB_Variable, "").Trim().ToUpperInvariant()
             If text = "" Then Return 1
             Dim n As Integer
             If Integer.TryParse(text, n) Then Return n
@@ -103,15 +103,13 @@ Namespace QDAPI
                 Case Else : text = value.ToString(CultureInfo.InvariantCulture)
             End Select
             If kind <> Type_NB.Numeric Then text = If(rule.NB_Ucase AndAlso Not rule.LowerCasing, text.ToUpperInvariant(), text.ToLowerInvariant())
-            Return If(rule.NB_Variable, "") & text & If(rule.NB_End, "")
+            Return If(rule.NB_start, "") & text & If(rule.NB_End, "")
         End Function
 
         ''' <summary>The label of an item from the counters of its levels (counters(1) = its place at level 1...).</summary>
         Public Function GetLabel(ByVal Counters As IList(Of Integer), ByVal Level As Integer, Optional ByVal StartingText As String = "") As String
             Dim label As String = If(StartingText, "")
             For l = 1 To Level
-                Dim separator = If(NumberingArray(Math.Min(Levels - 1, l - 1)).Separator, ".")
-                If l > 1 OrElse label <> "" Then label &= If(separator = "", ".", separator)
                 label &= FormatLevel(l, Counters(l))
             Next
             Return label

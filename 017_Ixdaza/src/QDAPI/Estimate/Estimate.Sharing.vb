@@ -92,12 +92,19 @@ Namespace QDAPI
 
 #Region "Numbering of the WBS"
 
-        ''' <summary>The rules the WBS is numbered with.</summary>
+        ''' <summary>The rules the WBS is numbered with, kept in the estimate (the defaults until they are set).</summary>
         Public Property NumberingArray As NumberingRules
+            Get
+                Return NumberingRules.FromStorageString(GetInformationText("NumberingRules"))
+            End Get
+            Set(value As NumberingRules)
+                SetInformation("NumberingRules", 0, value.ToStorageString())
+            End Set
+        End Property
 
         ''' <summary>
         ''' Numbers the items of the WBS from StartingTaskIndex on (the whole WBS when empty): each item
-        ''' gets StartingText followed by its place among its brothers at each level ("1.2.3").
+        ''' gets StartingText followed by its place among its brothers at each level, as the rules write it ("1.2.3").
         ''' </summary>
         Public Sub RenumberBoq(Rules As NumberingRules, Optional StartingText As String = "", Optional StartingTaskIndex As String = "")
             Dim prefix = If(String.IsNullOrEmpty(StartingTaskIndex), "", SignificantPartOf(ResolveTaskKey(StartingTaskIndex)))
@@ -117,11 +124,7 @@ Namespace QDAPI
                     counters(level) += 1
                     lastLevel = level
                     If prefix <> "" AndAlso Not item.StartsWith(prefix) Then Continue For
-                    Dim parts As New List(Of String)
-                    For l As Integer = 1 To level
-                        parts.Add(counters(l).ToString(Globalization.CultureInfo.InvariantCulture))
-                    Next
-                    ExecSql("UPDATE BoQ SET BoQLabel = @Label WHERE RowID = @RowID", P("@Label", If(StartingText, "") & String.Join(".", parts)), P("@RowID", row(0)))
+                    ExecSql("UPDATE BoQ SET BoQLabel = @Label WHERE RowID = @RowID", P("@Label", Rules.GetLabel(counters, level, StartingText)), P("@RowID", row(0)))
                 Next
             End Using
             mustrecord = True

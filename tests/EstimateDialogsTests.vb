@@ -1,0 +1,46 @@
+Imports Quick_Devis.NET
+
+''' <summary>
+''' Windows of the estimate window (037 frmEstimate) opened as a user opens them: the ribbon command or the context-menu
+''' item, the window shown, its first action. Modal windows are driven from the dialog timer (EstimateWindowTests.Click).
+''' </summary>
+Public Class EstimateDialogsTests
+
+    Private Shared Function Friendly(o As Object, name As String) As Object
+        Return EstimateModulesTests.Friendly(o, name)
+    End Function
+
+    <Fact>
+    Public Sub NumberingRulesAreKeptInTheEstimateAndNumberTheWbs()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTask)
+            ' the rules window opens on the defaults; the user numbers level 2 in letters from A and presses OK
+            Dim level2 As String = Nothing
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.NumberingRulesMain,
+                Function(f)
+                    If f.GetType().Name <> "frmAutoNumbering" Then Return False
+                    If level2 Is Nothing Then
+                        level2 = ""
+                        f.BeginInvoke(Sub()
+                                          CType(Friendly(f, "PlusLevel"), Button).PerformClick()
+                                          level2 = CType(Friendly(f, "TextBoxBegins"), TextBox).Text & CType(Friendly(f, "TextBoxVariable"), TextBox).Text
+                                          CType(Friendly(f, "RadioButtonText"), RadioButton).Checked = True
+                                          CType(Friendly(f, "TextBoxVariable"), TextBox).Text = "A"
+                                          CType(Friendly(f, "BtnOK"), Button).PerformClick()
+                                      End Sub)
+                    End If
+                    Return True
+                End Function)
+            Assert.Equal(".1", level2)
+            ' the whole estimate renumbered from the ribbon follows the rules kept in the estimate
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.NumberEntireEstimate)
+            Assert.Equal({"1.A", "1.B"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
