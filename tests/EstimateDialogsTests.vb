@@ -43,4 +43,23 @@ Public Class EstimateDialogsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheFontsWindowSetsTheFontOfItsPreview()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            Dim family = Drawing.FontFamily.Families.Last().Name, shown As String = Nothing
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ApplyFonts,
+                Function(f)
+                    If f.GetType().Name <> "frmFonts" OrElse shown IsNot Nothing Then Return False
+                    Dim combo = CType(Friendly(f, "cmbFontFamily1"), Elegant.Ui.FontComboBox)
+                    combo.SelectedItem = combo.Items.Cast(Of Drawing.FontFamily).Single(Function(x) x.Name = family)
+                    shown = CType(Friendly(f, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Font.Name
+                    Return False
+                End Function)
+            Assert.Equal(family, shown)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -232,8 +232,11 @@ namespace Elegant.Ui
             SelectedIndexChanged?.Invoke(this, e);
             if (_showingCommandData || _combo.SelectedIndex < 0) return;
             Command command = BoundCommand;
-            if (command != null) command.SetData(_combo.SelectedItem, this);
+            if (command != null) command.SetData(DataOf(_combo.SelectedItem), this);
         }
+
+        /// <summary>The command's Data for a picked item: the item itself.</summary>
+        protected virtual object DataOf(object item) { return item; }
 
         /// <summary>Typed text becomes the command's Data when the user presses Enter or leaves the box.</summary>
         private void CommitEditorText()
@@ -279,13 +282,16 @@ namespace Elegant.Ui
         }
     }
 
-    /// <summary>A combo box listing the installed font families.</summary>
+    /// <summary>A combo box listing the installed font families (FontFamily items shown by name; the command's Data is the name).</summary>
     public class FontComboBox : ComboBox
     {
         public FontComboBox()
         {
-            foreach (FontFamily family in FontFamily.Families) Items.Add(family.Name);
+            DisplayMember = "Name";
+            foreach (FontFamily family in FontFamily.Families) Items.Add(family);
         }
+
+        protected override object DataOf(object item) { return ((FontFamily)item).Name; }
     }
 
     /// <summary>A ribbon text box: a WinForms TextBox with an optional label.</summary>
