@@ -62,4 +62,21 @@ Public Class EstimateDialogsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheGlossaryListsItsSlots()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Glossary)
+            Dim glossary = CType(Friendly(w, "Glossary"), Form)
+            Assert.NotNull(glossary)
+            Application.DoEvents()
+            Dim sheet = CType(Friendly(glossary, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+            Assert.Equal("Description", sheet.Cells(0, 1).Text)
+            Assert.Equal("01", sheet.Cells(1, 0).Text)
+            glossary.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class
