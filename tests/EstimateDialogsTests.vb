@@ -79,4 +79,27 @@ Public Class EstimateDialogsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSummaryOfTheWbsShowsTheTotalsOfTheEstimate()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            w.ComputeAll()
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Dim errors = EstimateModulesTests.ErrorLength()
+            CType(Friendly(w, "SummaryToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            Dim summary = CType(Friendly(w, "frmSum"), Form)
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(errors))
+            Assert.True(summary.Visible)
+            Dim sheet = CType(Friendly(summary, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook.Worksheets(0)
+            ' the estimate's title, the cables under the material header's titles, the grand total
+            Assert.StartsWith("Full estimate", sheet.Cells(0, 0).Text)
+            Assert.Equal("Description", sheet.Cells(3, 0).Text)
+            Assert.Equal("60", sheet.Cells(11, 1).Text)
+            summary.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -97,7 +97,18 @@ namespace SpreadsheetGear.Internal
         public Name(Workbook wb, NPOI.SS.UserModel.IName item) { this.wb = wb; Item = item; }
 
         string IName.Name { get => Item.NameName; set => Item.NameName = value; }
-        public string RefersTo { get => "=" + Item.RefersToFormula; set { Item.RefersToFormula = (value ?? "").TrimStart('='); wb.Changed(); } }
+        /// <summary>A formula after "="; else a constant as typed: a number, or a text ("Description").</summary>
+        public string RefersTo
+        {
+            get => "=" + Item.RefersToFormula;
+            set
+            {
+                string text = value ?? "";
+                bool formula = text.StartsWith("=") || double.TryParse(text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out _);
+                Item.RefersToFormula = formula ? text.TrimStart('=') : "\"" + text.Replace("\"", "\"\"") + "\"";
+                wb.Changed();
+            }
+        }
         public string RefersToR1C1 => "=" + FormulaText.ToR1C1(Item.RefersToFormula ?? "", 0, 0);
         public IRange RefersToRange => RangeResolver.Resolve(wb, Worksheet as Worksheet ?? wb.ActiveWorksheet as Worksheet, Item.RefersToFormula ?? "", false);
         public bool Visible { get; set; } = true;
