@@ -30,6 +30,7 @@ Namespace QDAPI
             "InternalArticleName|InternalArticleName|0|String|15|0|0|1|Internal article{FR}Article interne",
             "ReferenceToInternalArticle|ReferenceToInternalArticle|0|String|15|0|0|1|Reference to internal article{FR}Référence à l'article interne",
             "FreeField|FreeField|0|String|12|0|0|1|Flags{FR}Indicateurs",
+            "LineColor|LineColor|0|Integer|4|0|0|1|Colour marking{FR}Marque de couleur",
             "NewFreeTextField|NewFreeTextField|0|LongText|12|0|0|1|Comments{FR}Commentaires",
             "EmbeddedExcel|EmbeddedExcel|0|LongBinary|6|0|1|0|Workbook{FR}Classeur",
             "EmbeddedWord|EmbeddedWord|0|EmbeddedWord|6|0|1|0|Document{FR}Document",

@@ -111,8 +111,8 @@ Namespace QDAPI
 
         ''' <summary>
         ''' Pastes a branch kept in a buffer after a task (or as its first sub-branch with PasteAsSubTask),
-        ''' with its minutes and free columns (Full: the paste ends a cut). MovedTaskOrBranch names a branch that is
-        ''' moved: it is deleted once pasted, and its items keep their guids. IDofFirstNodePasted
+        ''' with its minutes and free columns (Full: the paste ends a cut). With Full, MovedTaskOrBranch names a branch
+        ''' that is moved: it is deleted once pasted, and its items keep their guids. IDofFirstNodePasted
         ''' receives the index of the pasted branch. Returns "" (the tasks that could not be pasted: none).
         ''' </summary>
         Public Function PasteFromBufferToBoq(HexID As String, PasteAsSubTask As Boolean, BufferID As Integer, UseUndoRedoBuffer As Boolean, ByRef IDofFirstNodePasted As String,
@@ -125,6 +125,8 @@ Namespace QDAPI
             If CLng(Scalar("SELECT COUNT(*) FROM " & BufferAlias & ".BoQ WHERE BoQHexIndex LIKE @Prefix", P("@Prefix", prefix & "%"))) = 0 Then
                 Throw New InvalidOperationException("The buffer holds no branch.")
             End If
+            ' A paste that ends no cut moves nothing (the caller may still hold the index of an earlier cut).
+            If Not Full Then MovedTaskOrBranch = ""
             Dim owned = BeginOwnTransaction()
             Try
                 ' A moved branch is marked first: the paste may change its index.

@@ -30,7 +30,7 @@ Partial Public Class clNomen
         Reference.Linenumber = CInt(Cells(Row, 1002).Number)
         Reference.RowIDInBase = CLng(Cells(Row, 1004).Number)
         Reference.BaseLineNumber = CInt(Cells(Row, 1006).Number)
-        Reference.KeyInGanttOrWBS = Cells(Row, 1007).Text
+        Reference.KeyInGanttOrWBS = wsheet.Cells(Row, 1007).Text
         Reference.BoQHexIndex = Cells(Row, 1008).Text
         Return {Reference}
     End Function
