@@ -103,7 +103,7 @@ Public Class MainWindowJobsTests
     ''' Shows the main window as the program does once its licence is checked: the delayed start (TimerDelayLoad, the
     ''' licence check) is stopped before it runs.
     ''' </summary>
-    Private Shared Sub ShowMainWindow(main As Elegant.Ui.MainForm)
+    Friend Shared Sub ShowMainWindow(main As Elegant.Ui.MainForm)
         ' on screen the windows are activated by the window manager: the one made active unshown gives its activation back
         For Each window In MelneRia.MDIChildHandler.GetChilds.OfType(Of frmEstimate)().Where(Function(w) Not w.IsDisposed).ToList()
             Deactivate(window)
@@ -113,7 +113,7 @@ Public Class MainWindowJobsTests
     End Sub
 
     ''' <summary>Hides the main window again without closing it: the other tests use it unshown (its window handle destroyed).</summary>
-    Private Shared Sub HideMainWindow(main As Elegant.Ui.MainForm)
+    Friend Shared Sub HideMainWindow(main As Elegant.Ui.MainForm)
         main.Hide()
         GetType(Control).GetMethod("DestroyHandle", Flags).Invoke(main, Nothing)
     End Sub

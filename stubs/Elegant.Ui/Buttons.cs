@@ -113,7 +113,8 @@ namespace Elegant.Ui
                 Invalidate();
                 PressedChanged?.Invoke(this, EventArgs.Empty);
                 Command command = BoundCommand;
-                if (command != null && !Equals(command.Data, value)) command.SetData(value, this);
+                // the state the handlers of PressedChanged left (a colour picker's "no fill" presses itself again)
+                if (command != null && !Equals(command.Data, _pressed)) command.SetData(_pressed, this);
             }
         }
 

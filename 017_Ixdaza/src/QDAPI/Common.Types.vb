@@ -461,7 +461,6 @@ Namespace QDAPI
             Quantity
             WBS
             WBSDetails
-            GlobalRatios
             SubLot
             Minutes
             Nomenclature
@@ -499,41 +498,8 @@ Namespace QDAPI
             Articles
             Sets
             Summary
-            BoQCondensed
-            BoQExpanded
-            ReportWBS
-            ReportCallOffContract
-            ReportWBSDetail
-            ReportMinutes
-            ReportNomen
-            ReportOverhead
-            ReportPivot
-            OVHMinutes
-            QDLMinutes
-            Nomenclatures
-            PlannerM
-            Overhead
-            NoEstimate
-            Header1Left
-            Header2Left
-            Header3Left
-            Header4Left
-            Header1Right
-            PlannerG
-            PlannerRC
-            PlannerR
-            PlannerS
-            BoQ1
-            BoQ2
-            GroupLeft
-            GroupRight
-            GroupShapes
-            NativeWorkbook
-            EmbeddedWorkbook
-            BottomWorkbook
             Converter
             Management
-            ArticleManager
             QDVReportHeaderView
             QDVReportPageHeaderView
             QDVReportOptionsView
@@ -546,6 +512,40 @@ Namespace QDAPI
             ArticleGroupView
             GroupItems
             ExternalWorkbook
+            BoQCondensed = BOQ
+            BoQExpanded = Quantity
+            ReportWBS = BoQReport
+            ReportCallOffContract = CallOffContractView
+            ReportWBSDetail = WBSReport
+            ReportMinutes = MinutesReport
+            ReportNomen = NomenclaturesReport
+            ReportOverhead = OverheadReport
+            ReportPivot = PivotTableView
+            OVHMinutes = SubLot
+            QDLMinutes = Minutes
+            Nomenclatures = Nomenclature
+            PlannerM = Gantt
+            Overhead = Chargeout
+            NoEstimate = UIR
+            Header1Left = TitleReport
+            Header2Left = FollowingHeaderTableReport
+            Header3Left = BottomTableReport
+            Header4Left = WBSBottomTableReport
+            Header1Right = OptionReport
+            PlannerG = ChargeoutIndexation
+            PlannerRC = ProjectReconciliation
+            PlannerR = ProfitRiskAnalysis
+            PlannerS = ParametersUsedTheContext
+            BoQ1 = WBS
+            BoQ2 = WBSDetails
+            GroupLeft = ArticleGroupView
+            GroupRight = GroupItems
+            GroupShapes = ExternalWorkbook
+            NativeWorkbook = wVueSS
+            EmbeddedWorkbook = WorkSheetView
+            BottomWorkbook = BottomView
+            ArticleManager = ArticleDatabase
+            GlobalRatios = Database
         End Enum
 
         Public Enum RowType

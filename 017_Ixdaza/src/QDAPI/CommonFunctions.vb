@@ -13,7 +13,7 @@ Namespace QDAPI
             QDV = 0
             Main = 0
             MainModule = 0
-            LorsaTro = 1
+            LorsaTro = 0
             QuickConvert = 2
             Converter = 2
             QDV_Converter = 2

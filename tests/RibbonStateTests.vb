@@ -1,0 +1,55 @@
+Imports System.IO
+
+''' <summary>
+''' The ribbon of the main window in the program's main module (037 My.MyApplication creates it with EQDVModule.LorsaTro),
+''' shown as the program shows it once its licence is checked (MainWindowJobsTests.ShowMainWindow): its Load reads the
+''' table of its controls, which gives them their state in each view.
+''' </summary>
+Public Class RibbonStateTests
+
+    <Fact>
+    Public Sub SelectFunctionOpensTheWindowOfTheExtendedFunctions()
+        Dim p = EstimateWindowTests.TheProgram()
+        ' the folder of the extended functions, as the program is installed (none is installed here)
+        Directory.CreateDirectory(Path.Combine(LorsaTro.Common.CommonUtility.ApplicationStartupPath(), "Extended Functions"))
+        MainWindowJobsTests.ShowMainWindow(p.MainWindow)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Try
+            CType(EstimateModulesTests.Friendly(p.MainWindow, "ButtonSelectFunction"), Elegant.Ui.Button).PerformClick()
+        Finally
+            t.Stop()
+            MainWindowJobsTests.HideMainWindow(p.MainWindow)
+        End Try
+        Assert.Contains(shown, Function(s) s.StartsWith("Elegant.Ui.frmSelectExtendedFunctions:"))
+    End Sub
+
+    <Fact>
+    Public Sub ShowTotalRowsShowsTheSettingOfTheReportAndOneClickTurnsItOff()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim w = EstimateModulesTests.OpenNewEstimate("ribbon")
+        ' the report's waiting bar is given no main window meanwhile (see ReportsTests)
+        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
+        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        ' shown, the main window activates the estimate's window itself
+        MainWindowJobsTests.ShowMainWindow(p.MainWindow)
+        Try
+            w.SelectMainView("R")
+            ReportsTests.WaitForReport(w)
+            ' the report shows its total rows (its setting by default): the View tab's toggle shows them on
+            Dim settings = EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "ReportSettings")
+            Dim toggle = CType(EstimateModulesTests.Friendly(p.MainWindow, "ToggleButtonShowTotalRows"), Elegant.Ui.ToggleButton)
+            Assert.True(settings.ReportShowTotals)
+            Assert.True(toggle.Enabled AndAlso toggle.Pressed)
+            toggle.PerformClick()
+            Assert.False(settings.ReportShowTotals)
+            Assert.False(toggle.Pressed)
+        Finally
+            MainWindowJobsTests.HideMainWindow(p.MainWindow)
+            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
+End Class
