@@ -7,7 +7,7 @@ Imports Quick_Devis.NET
 Public Class ReportsTests
 
     ''' <summary>Lets the window's timers run (the report's sheet fills through its engine timer) until the report is ready.</summary>
-    Private Shared Sub WaitForReport(w As frmEstimate)
+    Friend Shared Sub WaitForReport(w As frmEstimate)
         Dim sw = Diagnostics.Stopwatch.StartNew()
         While sw.ElapsedMilliseconds < 20000 AndAlso EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "EngineVars"), "State").ToString() <> "Ready"
             Application.DoEvents()

@@ -116,14 +116,14 @@ namespace SpreadsheetGear.Internal
             value is byte || value is sbyte || value is uint || value is ulong || value is ushort;
 
         /// <summary>
-        /// Enters a formula. A formula naming a name or sheet that does not exist yet is kept as written
-        /// (in xlsx workbooks) and shows #NAME? until the name exists, as spreadsheet programs do.
+        /// Enters a formula. A name it names that does not exist yet is defined (#NAME? until it is given a value); a formula
+        /// naming a sheet that does not exist is kept as written (in xlsx workbooks) and shows #NAME?.
         /// </summary>
         public static void SetFormula(Workbook wb, ICell cell, string formula)
         {
             formula = FormulaText.FromCulture(formula, wb.Set.Culture);
             // Under manual calculation a formula is still computed as it is entered (the cells it feeds wait for Calculate).
-            try { cell.SetCellFormula(formula); if (!wb.AutomaticCalculation) { wb.Changed(); EvaluateInto(wb, cell); } }
+            try { Names.DefiningMissingNames(wb, () => cell.SetCellFormula(formula)); if (!wb.AutomaticCalculation) { wb.Changed(); EvaluateInto(wb, cell); } }
             catch (NPOI.SS.Formula.FormulaParseException ex) when (ex.Message.Contains("does not exist"))
             {
                 cell.SetCellErrorValue((byte)ValueError.Name);

@@ -70,12 +70,19 @@ namespace SpreadsheetGear.Internal
             string formula = FormulaText.FromCulture((refersTo ?? "").TrimStart('='), wb.Set.Culture);
             if (referenceStyle == ReferenceStyle.R1C1) formula = FormulaText.FromR1C1(formula, 0, 0);
             // a name added with nothing to refer to holds the empty text until it is given a value
+            DefiningMissingNames(wb, () => n.RefersToFormula = formula == "" ? "\"\"" : formula);
+            wb.Changed();
+            return new Name(wb, n);
+        }
+
+        /// <summary>Sets a formula (set); a name it names that is not defined yet is defined first, giving #NAME? until it is given a value.</summary>
+        internal static void DefiningMissingNames(Workbook wb, Action set)
+        {
             for (var defined = new HashSet<string>(StringComparer.OrdinalIgnoreCase); ;)
             {
-                try { n.RefersToFormula = formula == "" ? "\"\"" : formula; break; }
+                try { set(); return; }
                 catch (NPOI.SS.Formula.FormulaParseException e) when (e.Message.Contains("named range '"))
                 {
-                    // a formula may name a name not defined yet: that name is defined first, giving #NAME? until it is given a value
                     string missing = e.Message.Split('\'')[1];
                     if (!defined.Add(missing)) throw;
                     var m = wb.Book.CreateName();
@@ -83,8 +90,6 @@ namespace SpreadsheetGear.Internal
                     m.RefersToFormula = "#NAME?";
                 }
             }
-            wb.Changed();
-            return new Name(wb, n);
         }
 
         public IEnumerator GetEnumerator() => List.Select(n => (IName)new Name(wb, n)).ToList().GetEnumerator();
@@ -97,7 +102,8 @@ namespace SpreadsheetGear.Internal
         public Name(Workbook wb, NPOI.SS.UserModel.IName item) { this.wb = wb; Item = item; }
 
         string IName.Name { get => Item.NameName; set => Item.NameName = value; }
-        public string RefersTo { get => "=" + Item.RefersToFormula; set { Item.RefersToFormula = (value ?? "").TrimStart('='); wb.Changed(); } }
+        // a name a formula names before it is defined refers to nothing (#NAME?) and reads as empty
+        public string RefersTo { get => Item.RefersToFormula == "#NAME?" ? "" : "=" + Item.RefersToFormula; set { Item.RefersToFormula = (value ?? "").TrimStart('='); wb.Changed(); } }
         public string RefersToR1C1 => "=" + FormulaText.ToR1C1(Item.RefersToFormula ?? "", 0, 0);
         public IRange RefersToRange => RangeResolver.Resolve(wb, Worksheet as Worksheet ?? wb.ActiveWorksheet as Worksheet, Item.RefersToFormula ?? "", false);
         public bool Visible { get; set; } = true;

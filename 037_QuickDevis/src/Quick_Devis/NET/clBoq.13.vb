@@ -290,10 +290,11 @@ Partial Public Class clBoq
             DetailedValues.SetText(RowsInfo.TotalHeaderRow, ColumnDesc, String.Format(My.Resources.Resources.BoQ_TotalExcludingVAT, frmEstimate.TaxLabelSmall))
             DetailedValues.SetText(RowsInfo.TotalHeaderRow + 1, ColumnDesc, String.Format(My.Resources.Resources.BoQ_VATRate, frmEstimate.TaxLabelSmall, frmEstimate.VATRate))
             DetailedValues.SetText(RowsInfo.TotalHeaderRow + 2, ColumnDesc, String.Format(My.Resources.Resources.BoQ_TotalIncludingVAT, frmEstimate.TaxLabelSmall))
-            ' The VAT and option rows take the formulas and number formats of the total row across
-            ' the user columns from 26 to MaxCol. They are then locked.
-            ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow, 26, RowsInfo.TotalHeaderRow, MaxCol).Copy(ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow + 1, 26, RowsInfo.TotalHeaderRow + 1, MaxCol), PasteType.FormulasAndNumberFormats, PasteOperation.None, False, False)
-            ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow, 26, RowsInfo.TotalHeaderRow, MaxCol).Copy(ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow + 2, 26, RowsInfo.TotalHeaderRow + 2, MaxCol), PasteType.FormulasAndNumberFormats, PasteOperation.None, False, False)
+            ' The VAT rows take the formats of the total row (their labels and VAT formulas stay) and
+            ' the option row its formulas and number formats, across the user columns from 26 to
+            ' MaxCol. They are then locked.
+            ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow, 26, RowsInfo.TotalHeaderRow, MaxCol).Copy(ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow + 1, 26, RowsInfo.TotalHeaderRow + 1, MaxCol), PasteType.Formats, PasteOperation.None, False, False)
+            ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow, 26, RowsInfo.TotalHeaderRow, MaxCol).Copy(ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow + 2, 26, RowsInfo.TotalHeaderRow + 2, MaxCol), PasteType.Formats, PasteOperation.None, False, False)
             ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow, 26, RowsInfo.TotalHeaderRow, MaxCol).Copy(ExpandedWorksheet.Cells(RowsInfo.OptionHeaderRow, 26, RowsInfo.OptionHeaderRow, MaxCol), PasteType.FormulasAndNumberFormats, PasteOperation.None, False, False)
             ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow + 1, 26, RowsInfo.TotalHeaderRow + 1, MaxCol).Locked = True
             ExpandedWorksheet.Cells(RowsInfo.TotalHeaderRow + 2, 26, RowsInfo.TotalHeaderRow + 2, MaxCol).Locked = True
