@@ -15,6 +15,13 @@ Public Class ReportsTests
         End While
     End Sub
 
+    ''' <summary>The report tab as a new user opens it: no report profile used before (the last one is kept in the user's folder).</summary>
+    Friend Shared Sub OpenReportOfANewUser(w As frmEstimate)
+        IO.File.Delete(EstimateWindowTests.TheProgram().Api.GetUserPath() & "LastUsedReportProfile.pfl")
+        w.SelectMainView("R")
+        WaitForReport(w)
+    End Sub
+
     <Fact>
     Public Sub TheWbsReportIsLaidOutAndPreviewed()
         Dim w = EstimateModulesTests.OpenNewEstimate("reports")
@@ -38,8 +45,7 @@ Public Class ReportsTests
             Assert.True(Typing.TypeIntoCell(CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView), 3, 1, "Walls"))
             w.ComputeAll()
             Dim before = EstimateModulesTests.ErrorLength()
-            w.SelectMainView("R")
-            WaitForReport(w)
+            OpenReportOfANewUser(w)
             Assert.Equal("", EstimateModulesTests.ErrorsSince(before))
             Dim report = EstimateModulesTests.Friendly(w, "clReports")
             Assert.IsType(Of clReportsWBS)(report)

@@ -35,8 +35,7 @@ Public Class RibbonStateTests
         ' shown, the main window activates the estimate's window itself
         MainWindowJobsTests.ShowMainWindow(p.MainWindow)
         Try
-            w.SelectMainView("R")
-            ReportsTests.WaitForReport(w)
+            ReportsTests.OpenReportOfANewUser(w)
             ' the report shows its total rows (its setting by default): the View tab's toggle shows them on
             Dim settings = EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "ReportSettings")
             Dim toggle = CType(EstimateModulesTests.Friendly(p.MainWindow, "ToggleButtonShowTotalRows"), Elegant.Ui.ToggleButton)

@@ -32,7 +32,7 @@ Public Class VatRowsTests
             CType(EstimateModulesTests.Friendly(EstimateWindowTests.TheProgram().MainWindow, "ToggleButtonVAT"), Elegant.Ui.ToggleButton).PerformClick()
             EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             ' the three rows from the total row on, in the BoQ's sheet (columns named in row 10) and the report's (row 7)
-            Dim expected = {"Total excluding VAT VAT: 49,114.00", "VAT rate VAT 21: 10,313.94", "Total including VAT VAT: 59,427.94"}
+            Dim expected = {"Total excluding VAT: 49,114.00", "VAT rate 21 %: 10,313.94", "Total including VAT: 59,427.94"}
             Dim vatRows = Function(sheet As SpreadsheetGear.IWorksheet, namesRow As Integer, description As String, price As String)
                               Dim column = Function(name As String) Enumerable.Range(26, 20).First(Function(c) sheet.Cells(namesRow, c).Text = name)
                               Dim total = Enumerable.Range(12, 30).First(Function(r) sheet.Cells(r, column(description)).Text.StartsWith("Total excluding"))
@@ -40,9 +40,7 @@ Public Class VatRowsTests
                           End Function
             Assert.Equal(expected, vatRows(w.MatchingEstimate.GetWBSWorkbook().Worksheets(1), 10, "Description", "Total selling price"))
             ' the report of a new user (no report used before) follows the estimate's VAT
-            IO.File.Delete(EstimateWindowTests.TheProgram().Api.GetUserPath() & "LastUsedReportProfile.pfl")
-            w.SelectMainView("R")
-            ReportsTests.WaitForReport(w)
+            ReportsTests.OpenReportOfANewUser(w)
             Dim report = CType(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "wbView"), MelneRia.MyWorkbookView).ActiveWorkbook.Worksheets(0)
             Assert.Equal(expected, vatRows(report, 7, "WBS_Description", "WBS_SellingPriceBeforeCoeffTotal"))
         Finally
