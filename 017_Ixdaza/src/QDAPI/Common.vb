@@ -132,6 +132,10 @@ Namespace QDAPI
         Public ReadOnly Property GetCacheDir As String
             Get
                 If _CacheDir = "" Then _CacheDir = EnsureFolder(Path.Combine(GetUserLocalProfilePath(), "Cache"))
+                ' the folders "Unknown" and "lastsaved" are kept beside the cache
+                Dim beside As String = New DirectoryInfo(_CacheDir).Parent.FullName
+                EnsureFolder(Path.Combine(beside, "Unknown"))
+                EnsureFolder(Path.Combine(beside, "lastsaved"))
                 Return EnsureFolder(_CacheDir)
             End Get
         End Property
