@@ -199,6 +199,7 @@ Partial Public Class clOverhead
     Dim LocalizedSheet As SG.IWorksheet = estimate.InsertCashDataSheet(wbView.ActiveWorksheet)
     If LocalizedSheet IsNot Nothing Then
             MelneRia.OverheadUtilities.LocalizeWorksheet(LocalizedSheet, estimate)
+            frmEstimate.EstimateCalc.FillBoxes()
             AfterInsertSheet()
             OverHeadChanged()
             frmEstimate.AdaptPrintables()
