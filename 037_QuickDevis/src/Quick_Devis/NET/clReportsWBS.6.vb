@@ -53,17 +53,19 @@ Namespace Quick_Devis.NET
 				End If
 			Catch ex As Exception : End Try
 			Dim NameVat As IName
+			' The rate is set whether or not the VAT rows show (as the BoQ does), so the hidden rows hold the tax when the
+			' fill replaces their formulas with values, and the VAT rows toggle of a filled report shows them right.
+			NameVat = wbView.ActiveWorkbookSet.Workbooks(1).Names("VATRate")
+			If NameVat IsNot Nothing Then
+				' The rate is stored as a fraction, e.g. 21 becomes 0.21.
+				NameVat.RefersTo = CStr(TauxTVA / 100)
+			End If
 			If ReportSettings.ReportTotalIncludingVAT Then
 				For Each col As Integer In ColumnDescs.Values
 					DetailedValues.SetText(TotalHeaderRow, col, String.Format(My.Resources.Resources.ResourceManager.GetString("BoQ_TotalExcludingVAT", ReportSettings.ReportCulture), TauxTVAText) & If(ReportSettings.ReportCurrenciesOnTotals, " (" & estimate.GetDefaultCurrency() & ")", ""))
 					DetailedValues.SetText(TotalHeaderRow + 1, col, String.Format(My.Resources.Resources.ResourceManager.GetString("BoQ_VATRate", ReportSettings.ReportCulture), TauxTVAText, TauxTVA))
 					DetailedValues.SetText(TotalHeaderRow + 2, col, String.Format(My.Resources.Resources.ResourceManager.GetString("BoQ_TotalIncludingVAT", ReportSettings.ReportCulture), TauxTVAText) & If(ReportSettings.ReportCurrenciesOnTotals, " (" & estimate.GetDefaultCurrency() & ")", ""))
 				Next
-				NameVat = wbView.ActiveWorkbookSet.Workbooks(1).Names("VATRate")
-				If NameVat IsNot Nothing Then
-					' The rate is stored as a fraction, e.g. 21 becomes 0.21.
-					NameVat.RefersTo = CStr(TauxTVA / 100)
-				End If
 				' Give the two new VAT rows the formatting of the total row, from column 26 to
 				' MaxCol.
 				ExpandedWorksheet.Cells(TotalHeaderRow, 26, TotalHeaderRow, MaxCol).Copy(ExpandedWorksheet.Cells(TotalHeaderRow + 1, 26, TotalHeaderRow + 1, MaxCol), PasteType.Formats, PasteOperation.None, False, False)
