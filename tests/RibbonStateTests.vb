@@ -40,6 +40,8 @@ Public Class RibbonStateTests
             Dim settings = EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clReports"), "ReportSettings")
             Dim toggle = CType(EstimateModulesTests.Friendly(p.MainWindow, "ToggleButtonShowTotalRows"), Elegant.Ui.ToggleButton)
             Assert.True(settings.ReportShowTotals)
+            ' the report's own tab (Reporting) shows with it
+            Assert.True(CType(EstimateModulesTests.Friendly(p.MainWindow, "ReportingContextualTab"), Elegant.Ui.RibbonContextualTabGroup).Visible)
             Assert.True(toggle.Enabled AndAlso toggle.Pressed)
             toggle.PerformClick()
             Assert.False(settings.ReportShowTotals)

@@ -446,8 +446,6 @@ Namespace QDAPI
             Minute
             Repartition
             RSetIndis
-            ReportView
-            StandardReport
             TemplateEditor
             CustomReport
             BOQ
@@ -515,6 +513,8 @@ Namespace QDAPI
             BoQCondensed = BOQ
             BoQExpanded = Quantity
             ReportWBS = BoQReport
+            StandardReport = BoQReport
+            ReportView = WBSReport
             ReportCallOffContract = CallOffContractView
             ReportWBSDetail = WBSReport
             ReportMinutes = MinutesReport
