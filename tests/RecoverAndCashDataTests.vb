@@ -32,7 +32,8 @@ Public Class RecoverAndCashDataTests
 
     ''' <summary>
     ''' The overhead tab's context menu "Insert cash data sheet" adds a cash data sheet with its month list and option box,
-    ''' which the overhead window opens for editing (it links them to their cells).
+    ''' which the overhead window opens for editing (it links them to their cells). Clicked, each fills the sheet (one more
+    ''' month chosen gives it one more month); Compute all then shows no error box and the sheet keeps its labels and months.
     ''' </summary>
     <Fact>
     Public Sub AnInsertedCashDataSheetHasItsControlsAndIsEdited()
@@ -48,9 +49,27 @@ Public Class RecoverAndCashDataTests
             Assert.Equal("IV5", controls("AddMonthBox").ControlFormat.LinkedCell)
             Assert.NotNull(controls("AddMonthBox").ControlFormat.List(24))
             Assert.Equal("IV6", controls("OptionCheckBox").ControlFormat.LinkedCell)
+            ' the window is not shown (its layout stays minimal): its view is given a window's size
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            view.Parent.Size = New Drawing.Size(1200, 800)
+            ClickControl(view, controls("AddMonthBox"))
+            Dim lastMonth = sheet.Cells("I2").Value
+            ClickControl(view, controls("AddMonthBox"))
+            ClickControl(view, controls("OptionCheckBox"))
+            Assert.Equal({4, 1}, {controls("AddMonthBox").ControlFormat.ListIndex, controls("OptionCheckBox").ControlFormat.Value})
+            Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            Assert.Equal(New String() {}, shown.Concat(If(Common.GetSilentMessageStack(), {})))
+            Assert.Equal({"Cash flow data", CStr(lastMonth + 1)}, {sheet.Cells("B3").Text, sheet.Cells("I2").Text})
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try
+    End Sub
+
+    ''' <summary>A click near the left edge of a form control of the view (the option box covers the end of the month list).</summary>
+    Private Shared Sub ClickControl(view As SpreadsheetGear.Windows.Forms.WorkbookView, control As SpreadsheetGear.Shapes.IShape)
+        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim p = CType(view.GetType().GetMethod("PointsToPixels", flags).Invoke(view, {control.Left + 5, control.Top + control.Height / 2}), Drawing.PointF)
+        GetType(Control).GetMethod("OnMouseDown", flags).Invoke(view, {New MouseEventArgs(MouseButtons.Left, 1, CInt(p.X), CInt(p.Y), 0)})
     End Sub
 
 End Class

@@ -47,6 +47,11 @@ Namespace QDAPI
                 sheet.Cells(2, MarkerColumn).Value = "TEMPLATE"
                 sheet.Visible = SheetVisibility.Hidden
             Next
+            ' the hidden sheet of the labels the overhead's formulas show (NAMES), filled when the overhead is localized
+            Dim names As IWorksheet = workbook.Worksheets.Add()
+            names.Name = "QDV_Names"
+            names.Cells(1, MarkerColumn).Value = "NAMES"
+            names.Visible = SheetVisibility.Hidden
             workbook.Worksheets(0).Select()
             Return workbook
         End Function

@@ -34,10 +34,10 @@ Namespace QDAPI
         ''' <summary>Where the kind of a column added to a native sheet is written (row 8, zero-based).</summary>
         Friend Const ColumnKindRow As Integer = 8
 
-        ''' <summary>True for a sheet made by the user (no kind in IV2, or not native).</summary>
+        ''' <summary>True for a sheet made by the user (no kind in IV2, or not native; the hidden sheet of the labels, NAMES, is the program's).</summary>
         Public Shared Function IsUserSheet(Sheet As IWorksheet) As Boolean
             If Sheet Is Nothing Then Return False
-            Return SheetKindOf(Sheet) = "" OrElse Sheet.Cells(2, MarkerColumn).Text.Trim().ToUpperInvariant() <> "NATIVE"
+            Return SheetKindOf(Sheet) = "" OrElse (SheetKindOf(Sheet) <> "NAMES" AndAlso Sheet.Cells(2, MarkerColumn).Text.Trim().ToUpperInvariant() <> "NATIVE")
         End Function
 
         ''' <summary>True for a native sheet the user may hide (every native sheet except the summary and the currencies).</summary>
