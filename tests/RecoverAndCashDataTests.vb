@@ -33,7 +33,8 @@ Public Class RecoverAndCashDataTests
     ''' <summary>
     ''' The overhead tab's context menu "Insert cash data sheet" adds a cash data sheet with its month list and option box,
     ''' which the overhead window opens for editing (it links them to their cells). Clicked, each fills the sheet (one more
-    ''' month chosen gives it one more month); Compute all then shows no error box and the sheet keeps its labels and months.
+    ''' month chosen gives it one more month); Compute all then shows no error box and the sheet keeps its labels and months
+    ''' (the second month column is the month after the first).
     ''' </summary>
     <Fact>
     Public Sub AnInsertedCashDataSheetHasItsControlsAndIsEdited()
@@ -59,7 +60,8 @@ Public Class RecoverAndCashDataTests
             Assert.Equal({4, 1}, {controls("AddMonthBox").ControlFormat.ListIndex, controls("OptionCheckBox").ControlFormat.Value})
             Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
             Assert.Equal(New String() {}, shown.Concat(If(Common.GetSilentMessageStack(), {})))
-            Assert.Equal({"Cash flow data", CStr(lastMonth + 1)}, {sheet.Cells("B3").Text, sheet.Cells("I2").Text})
+            Dim secondMonth = DateTime.FromOADate(sheet.Cells("S7").Value).AddMonths(1)
+            Assert.Equal({"Cash flow data", CStr(lastMonth + 1), secondMonth.Month & "/" & secondMonth.ToString("yy")}, {sheet.Cells("B3").Text, sheet.Cells("I2").Text, sheet.Cells("T10").Text})
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

@@ -290,6 +290,9 @@ Namespace QDAPI
                 sheet.Name = UniqueSheetName(workbook, "Cash data")
                 MarkNativeSheet(sheet, "CASHDATA", "")
                 sheet.Cells("A1").Value = "CASH DATA"
+                ' the second month column (J, T once the engine puts its columns before it, copied to the later ones) holds the month after the one to its left
+                sheet.Cells("J5").Formula = "=YEAR(I8+1)"
+                sheet.Cells("J6").Formula = "=MONTH(I8+1)"
                 If AfterSheet IsNot Nothing Then sheet.MoveAfter(AfterSheet)
                 MustReFreshCashDataSheets = True
                 Return sheet
