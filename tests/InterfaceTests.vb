@@ -48,6 +48,9 @@ Public Class InterfaceTests
             ' the task as NewEstimateFile wrote it through WriteTaskInfo
             Assert.Equal({"1.1", "Walls", "m2", "5"}, {"WBS_Item", "WBS_Description", "WBS_Unit", "WBS_Quantity"}.Select(Function(c) rows(1)(c).ToString()))
             Assert.Equal("", es.CloseEstimate())
+            ' the report of the closed estimate no longer answers the ribbon's report commands (a snapshot: "not supported")
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ReportSnapshot)
+            Assert.Empty(If(Common.GetSilentMessageStack(), {}))
         Finally
             t.Stop()
             ' the interface starts the API as an outside program; the other tests run as the program

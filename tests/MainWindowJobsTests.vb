@@ -383,6 +383,9 @@ Public Class MainWindowJobsTests
         ' the user's profile folder, where the customisation is kept (the API makes it when it chooses it itself)
         Directory.CreateDirectory(p.Api.GetUserProfilePath())
         Dim hiddenTabs = CType(Member(p.MainWindow, "HiddenMenuTabsByDerogation"), List(Of String))
+        ' the customised ribbon is adapted to no open window, which disables the commands of an estimate's window: they are
+        ' given back afterwards, as the other tests (their main window unshown adapts no ribbon) find them
+        Dim enabled = GetType(Elegant.Ui.ApplicationCommands).GetFields().Select(Function(f) TryCast(f.GetValue(Nothing), Elegant.Ui.Command)).Where(Function(c) c IsNot Nothing).Distinct().ToDictionary(Function(c) c, Function(c) c.Enabled)
         Try
             ShowMainWindow(p.MainWindow)
             Assert.True(CustomiseRibbon(p.MainWindow, "TabPageCash", True), "the Cash tab and its groups are listed")
@@ -393,6 +396,9 @@ Public Class MainWindowJobsTests
             Assert.DoesNotContain("TabPageCash", hiddenTabs)
         Finally
             HideMainWindow(p.MainWindow)
+            For Each state In enabled
+                state.Key.Enabled = state.Value
+            Next
         End Try
     End Sub
 

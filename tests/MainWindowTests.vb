@@ -11,8 +11,9 @@ Public Class MainWindowTests
         Dim folder As String = Nothing
         Dim api = QdapiTests.NewApi(folder)
         Dim licenceManagerShown As Boolean = False, homeTabEnabled As Boolean = True
-        ' a main window keeps the program's recent documents and waiting bar in shared fields: this second one gives them back
-        Dim recent = Elegant.Ui.MainForm.RecentDocuments, waitingBar = Elegant.Ui.MainForm.MainWaitingBar, apiWaitingBar = QDAPI.clGuiWrapper.MainWaitingBar
+        ' a main window keeps the program's recent documents, waiting bar and its own wrapper (the ribbon the estimate windows
+        ' adapt) in shared fields: this second one gives them back
+        Dim recent = Elegant.Ui.MainForm.RecentDocuments, waitingBar = Elegant.Ui.MainForm.MainWaitingBar, apiWaitingBar = QDAPI.clGuiWrapper.MainWaitingBar, ribbon = QDAPI.Common.Mainform
         Using main As New Elegant.Ui.MainForm(QDAPI.CommonFunctions.EQDVModule.LorsaTro, api)
             Dim watch As New Timer With {.Interval = 200}
             AddHandler watch.Tick, Sub()
@@ -43,6 +44,7 @@ Public Class MainWindowTests
         Elegant.Ui.MainForm.RecentDocuments = recent
         Elegant.Ui.MainForm.MainWaitingBar = waitingBar
         QDAPI.clGuiWrapper.MainWaitingBar = apiWaitingBar
+        QDAPI.Common.Mainform = ribbon
     End Sub
 
 End Class

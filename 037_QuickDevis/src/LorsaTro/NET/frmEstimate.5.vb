@@ -280,6 +280,9 @@ Partial Public Class frmEstimate
                 Me.clReports.SaveProfileOrMultiProfile("")
             End If
             If Me.clReports IsNot Nothing Then
+                ' The report drops its command events before it is disposed, as when it is replaced:
+                ' a window never deactivated (opened through the interface or a macro) still holds them.
+                Me.clReports.UnSubscribeCommandEvents()
                 Me.clReports.dispose()
             End If
 
