@@ -94,22 +94,24 @@ Friend Class CoolPrintPreviewControl
         _pages.Clear()
         _startPage = 0
         _cancel = False
-        If _document IsNot Nothing AndAlso Not _rendering Then
+        ' the document rendered: the pages' DoEvents may give the control another one meanwhile
+        Dim document As PrintDocument = _document
+        If document IsNot Nothing AndAlso Not _rendering Then
             _rendering = True
-            Dim previousController As PrintController = _document.PrintController
+            Dim previousController As PrintController = document.PrintController
             Dim controller As New PreviewPrintController()
-            AddHandler _document.PrintPage, AddressOf Document_PrintPage
+            AddHandler document.PrintPage, AddressOf Document_PrintPage
             Try
-                _document.PrintController = controller
-                _document.Print()
+                document.PrintController = controller
+                document.Print()
                 For Each info As PreviewPageInfo In controller.GetPreviewPageInfo()
                     _pages.Add(info.Image)
                 Next
             Catch ex As Exception
                 ' No printer or a failing page: the preview shows the pages it could render.
             Finally
-                RemoveHandler _document.PrintPage, AddressOf Document_PrintPage
-                _document.PrintController = previousController
+                RemoveHandler document.PrintPage, AddressOf Document_PrintPage
+                document.PrintController = previousController
                 _rendering = False
             End Try
         End If
