@@ -15,6 +15,22 @@ Public Class ReportsTests
         End While
     End Sub
 
+    ''' <summary>
+    ''' The report's waiting bar is given no main window (see TheWbsReportIsLaidOutAndPreviewed) until
+    ''' GiveTheWaitingBarItsWindow gives back the window it returns.
+    ''' </summary>
+    Friend Shared Function TakeTheWaitingBarsWindow() As Object
+        Dim window = BarWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
+        BarWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Return window
+    End Function
+
+    Friend Shared Sub GiveTheWaitingBarItsWindow(window As Object)
+        BarWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, window)
+    End Sub
+
+    Private Shared ReadOnly BarWindow As Reflection.FieldInfo = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+
     ''' <summary>The report tab as a new user opens it: no report profile used before (the last one is kept in the user's folder).</summary>
     Friend Shared Sub OpenReportOfANewUser(w As frmEstimate)
         IO.File.Delete(EstimateWindowTests.TheProgram().Api.GetUserPath() & "LastUsedReportProfile.pfl")
@@ -27,9 +43,7 @@ Public Class ReportsTests
         Dim w = EstimateModulesTests.OpenNewEstimate("reports")
         ' the waiting bar of the report's work shows no window (under mono the message loop of its window thread takes the X events
         ' a tree of the main thread waits for when it scrolls, which then waits forever): the bar is given no main window meanwhile
-        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
-        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Dim mainWindow = TakeTheWaitingBarsWindow()
         Try
             ' a task of the WBS, inserted from the tree as the user does
             w.Form_Activate(Nothing, Nothing)
@@ -79,7 +93,7 @@ Public Class ReportsTests
             Assert.Equal({"Quick_Devis.NET.frmPrintPreview"}, shown.Select(Function(s) s.Split(":"c)(0)).Distinct())
             Assert.True(pages >= 1, "pages " & pages & EstimateModulesTests.ErrorsSince(before))
         Finally
-            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            GiveTheWaitingBarItsWindow(mainWindow)
             EstimateModulesTests.CloseWindow(w)
         End Try
     End Sub

@@ -29,9 +29,7 @@ Public Class RibbonStateTests
         Dim p = EstimateWindowTests.TheProgram()
         Dim w = EstimateModulesTests.OpenNewEstimate("ribbon")
         ' the report's waiting bar is given no main window meanwhile (see ReportsTests)
-        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
-        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Dim mainWindow = ReportsTests.TakeTheWaitingBarsWindow()
         ' shown, the main window activates the estimate's window itself
         MainWindowJobsTests.ShowMainWindow(p.MainWindow)
         Try
@@ -48,7 +46,7 @@ Public Class RibbonStateTests
             Assert.False(toggle.Pressed)
         Finally
             MainWindowJobsTests.HideMainWindow(p.MainWindow)
-            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            ReportsTests.GiveTheWaitingBarItsWindow(mainWindow)
             EstimateModulesTests.CloseWindow(w)
         End Try
     End Sub

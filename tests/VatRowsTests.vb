@@ -43,9 +43,7 @@ Public Class VatRowsTests
     Public Sub TheVatToggleShowsTheTaxAndTheTotalIncludingItInTheBoqAndTheReport()
         Dim w = EstimateWindowTests.NewEstimateInFront()
         ' the waiting bar of the report's work shows no window (under mono its window thread takes the X events the tree waits for)
-        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
-        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Dim mainWindow = ReportsTests.TakeTheWaitingBarsWindow()
         Try
             TypeThreeTasks(w)
             CType(EstimateModulesTests.Friendly(EstimateWindowTests.TheProgram().MainWindow, "ToggleButtonVAT"), Elegant.Ui.ToggleButton).PerformClick()
@@ -56,7 +54,7 @@ Public Class VatRowsTests
             ReportsTests.OpenReportOfANewUser(w)
             Assert.Equal(Expected, VatRows(ReportSheet(w), 7, "WBS_Description", "WBS_SellingPriceBeforeCoeffTotal"))
         Finally
-            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            ReportsTests.GiveTheWaitingBarItsWindow(mainWindow)
             EstimateWindowTests.CloseWindow(w)
         End Try
     End Sub
@@ -69,9 +67,7 @@ Public Class VatRowsTests
     <Fact>
     Public Sub TheReportsVatRowsToggleShowsTheTaxOnAReportFilledWithoutIt()
         Dim w = EstimateWindowTests.NewEstimateInFront()
-        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
-        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Dim mainWindow = ReportsTests.TakeTheWaitingBarsWindow()
         Try
             TypeThreeTasks(w)
             EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
@@ -83,7 +79,7 @@ Public Class VatRowsTests
             toggle.PerformClick()
             Assert.Empty(VatRows(ReportSheet(w), 7, "WBS_Description", "WBS_SellingPriceBeforeCoeffTotal"))
         Finally
-            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            ReportsTests.GiveTheWaitingBarItsWindow(mainWindow)
             EstimateWindowTests.CloseWindow(w)
         End Try
     End Sub
