@@ -211,6 +211,55 @@ End Namespace
         End Try
     End Sub
 
+    ''' <summary>
+    ''' After the request editor was opened and closed, an events macro written and saved in Events management (033
+    ''' EditorMini) runs when its event comes: macro button 1 of the ribbon shows its message, the message saved last
+    ''' once the macro was changed, and no error box (none either before an events macro was saved).
+    ''' </summary>
+    <Fact>
+    Public Sub AnEventsMacroSavedAfterTheRequestEditorRunsOnMacroButton1()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            w.CreateNewSubTask(Estimate.RootTaskIndex)
+            w.Form_Activate(Nothing, Nothing)
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0).Nodes(0)
+            w.SelectMainView("M")
+            Dim messages As New List(Of String)
+            Dim clickButton1 = Sub()
+                                   EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.UserMacro1,
+                                       Function(f)
+                                           If f.GetType().Name = "MessageBoxForm" Then messages.Add(CStr(EstimateModulesTests.Friendly(f, "msgbox_text")))
+                                           Return False
+                                       End Function)
+                                   ' the program's error boxes are kept silent in the tests
+                                   messages.AddRange(If(Common.GetSilentMessageStack(), {}))
+                               End Sub
+            ' in Events management: the event of macro button 1, the message typed for it, Save; then the editor is closed
+            Dim saveEventsMacro = Sub(text As String)
+                                      EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.EventsManagement,
+                                          Function(f)
+                                              If f.GetType().Name <> "EditorMini" OrElse EstimateModulesTests.Friendly(f, "_MacroProject") Is Nothing Then Return f.GetType().Name = "EditorMini"
+                                              Dim events = CType(EstimateModulesTests.Friendly(f, "LstEvents"), ListBox)
+                                              events.SelectedIndex = events.Items.Cast(Of Object)().ToList().FindIndex(Function(i) CStr(EstimateModulesTests.Friendly(i, "CanonicalName")) = "On_Macro_Button_1")
+                                              CType(EstimateModulesTests.Friendly(f, "edit"), Veldevik.Editor.SyntaxEdit).Source.Text = "Display_Message(""" & text & """, 0)"
+                                              CType(EstimateModulesTests.Friendly(f, "btnSaveRequests"), Button).PerformClick()
+                                              Return False
+                                          End Function)
+                                  End Sub
+            ' no events macro yet: the button shows nothing
+            clickButton1()
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.RequestEditor)
+            saveEventsMacro("Button 1 pressed")
+            clickButton1()
+            ' the events macro changed after it ran: the button runs the new one
+            saveEventsMacro("Button 1 again")
+            clickButton1()
+            Assert.Equal({"Button 1 pressed", "Button 1 again"}, messages)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
     ''' <summary>The first row inserted through the user API into a custom table of a management database whose rows were never read.</summary>
     <Fact>
     Public Sub ARowIsInsertedIntoACustomTableOfTheManagementDatabase()

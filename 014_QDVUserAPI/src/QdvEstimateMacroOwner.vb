@@ -35,6 +35,18 @@ Friend Class QdvEstimateMacroOwner
             underlyingEstimate.mustrecord = value
         End Set
     End Property
+    ''' <summary>
+    ''' Passes straight through to the estimate, so every owner of the estimate (the window's, the
+    ''' editors') sees an events macro saved through another one.
+    ''' </summary>
+    Public Overrides Property AvoidLoadingEventsMacro As Boolean
+        Get
+            Return underlyingEstimate.NoNeedForLoadingEventsMacro
+        End Get
+        Set(value As Boolean)
+            underlyingEstimate.NoNeedForLoadingEventsMacro = value
+        End Set
+    End Property
     Public Overrides ReadOnly Property Kind As MacroContainerKinds
         Get
             Return MacroContainerKinds.Estimate

@@ -154,6 +154,7 @@ Namespace QDAPI
                 If Not replace Then Return
                 File.Delete(savingLocation)
             End If
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(savingLocation)))
             File.WriteAllBytes(savingLocation, data)
         End Sub
 
