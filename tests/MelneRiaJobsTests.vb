@@ -159,7 +159,7 @@ Public Class MelneRiaJobsTests
                                 If Not TypeOf f Is MelneRia.frmGlobalVars Then Return False
                                 Dim grid = CType(Find(f, "MyWorkbookView1"), MelneRia.MyWorkbookView).ActiveWorksheet.Cells
                                 grid(1, MelneRia.frmGlobalVars.Cols.Name).Value = "Rate"
-                                grid(1, MelneRia.frmGlobalVars.Cols.Type2).Value = "Field type double"
+                                grid(1, MelneRia.frmGlobalVars.Cols.Type2).Value = "Double"
                                 grid(1, MelneRia.frmGlobalVars.Cols.Value).Value = 12.5
                                 Press(f, "btnOK")
                                 Return True
