@@ -102,4 +102,35 @@ Public Class EstimateDialogsTests
         End Try
     End Sub
 
+    ''' <summary>The ribbon's "Breakdown of the entire estimate" on an estimate of three tasks: the summary window, no error box.</summary>
+    <Fact>
+    Public Sub TheBreakdownOfTheEntireEstimateShowsItsTotals()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            Dim es = w.MatchingEstimate
+            For Each t In {({"Excavation", "12", "390"}), ({"Foundations", "8", "848"}), ({"Brick walls", "30", "1255"})}
+                Dim task = es.CreateNewSubTask(QDAPI.Estimate.RootTaskIndex)
+                Dim info As New QDAPI.Estimate.TaskInfo
+                es.GetTaskInfo(task, info)
+                info.Description = t(0) : info.Quantity = CDbl(t(1))
+                es.WriteTaskInfo(info, task)
+                es.InsertRowsIntoDetail(task, 1, 1)
+                es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", t(0)}, {"Quantity", 1.0}, {"MATERIAL_CostPerUnit", CDbl(t(2))}}, task, 1)
+            Next
+            w.ComputeAll()
+            Dim errors = EstimateModulesTests.ErrorLength()
+            Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.BreakdownEntireEstimate)
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(errors))
+            Assert.Empty(shown)
+            Dim summary = CType(Friendly(w, "frmSum"), Form)
+            Dim sheet = CType(Friendly(summary, "WorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook.Worksheets(0)
+            ' 12 x 390 + 8 x 848 + 30 x 1,255
+            Assert.StartsWith("Full estimate", sheet.Cells(0, 0).Text)
+            Assert.Equal("49114", sheet.Cells(11, 1).Text)
+            summary.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class
