@@ -116,4 +116,37 @@ Public Class WbsViewTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The column menu of the WBS tab (the condensed sheet) offers no column move, whose moves work on the BoQ tab's
+    ''' (expanded) columns: the Quantity column selected there keeps its values; on the BoQ tab it moves right.
+    ''' </summary>
+    <Fact>
+    Public Sub AColumnMovesOnTheBoQTabAndIsNotOfferedOnTheWbsTab()
+        Dim w As frmEstimate = Nothing
+        NewEstimateWithATask(w)
+        ' the main window's ribbon gives the commands their state in each view (RibbonStateTests)
+        Dim main = EstimateWindowTests.TheProgram().MainWindow
+        MainWindowJobsTests.ShowMainWindow(main)
+        Try
+            w.SelectMainView("A")
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            Assert.True(Typing.TypeIntoCell(view, 3, 3, "30"))
+            Dim right = CType(EstimateModulesTests.Friendly(w, "MoveColumnsRightToolStripMenuItem"), ToolStripMenuItem)
+            view.ActiveWorksheet.Cells(3, 3).EntireColumn.Select()
+            Assert.Equal({False, False}, {right.Enabled, CType(EstimateModulesTests.Friendly(w, "MoveColumnsLeftToolStripMenuItem"), ToolStripMenuItem).Enabled})
+            right.PerformClick()
+            Assert.Equal("30", view.ActiveWorksheet.Cells(3, 3).Text)
+            w.SelectMainView("B")
+            Dim expanded = view.ActiveWorksheet
+            Dim quantity = Enumerable.Range(26, 40).First(Function(c) expanded.Cells(10, c).Text = "Quantity")
+            expanded.Cells(10, quantity).EntireColumn.Select()
+            Assert.True(right.Enabled)
+            right.PerformClick()
+            Assert.Equal("Quantity", expanded.Cells(10, quantity + 1).Text)
+        Finally
+            MainWindowJobsTests.HideMainWindow(main)
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class
