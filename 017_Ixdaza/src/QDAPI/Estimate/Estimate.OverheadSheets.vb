@@ -113,6 +113,7 @@ Namespace QDAPI
             sheet.Cells("A1").Value = "CURRENCIES"
             sheet.Cells("E3").Value = "Currency of the estimate"
             sheet.Cells("F3").Value = GetMasterCurrency()
+            MarkListCell(sheet.Cells("F3"))
             sheet.Cells("A5").Value = "CURRENCY"
             SetTexts(sheet, 5, 2, "Rate", "Inverse rate", "Total amount in currency", "Total amount", "Repartition")
             sheet.Cells(FirstItemRow + 2, MarkerColumn).Value = TotalCoreEstimateMarker
@@ -128,18 +129,29 @@ Namespace QDAPI
             End Try
             MarkNativeSheet(sheet, kind, setOfFields)
             sheet.Cells("A1").Value = sheetName.ToUpperInvariant()
+            ' E3 the kind by default; I3 of a WORKFORCE sheet the unit of the list (the hours per unit are in it)
+            MarkListCell(sheet.Cells("E3"))
             Select Case kind
                 Case "MATERIAL"
                     sheet.Cells("A5").Value = "MATERIAL ITEM"
                     SetTexts(sheet, 5, 2, "Public cost", "Average rebate", "Cost after rebate", "Negotiation", "Net cost", "Repartition", "Relative", "Absolute", "Selling price", "Repartition")
                 Case "WORKFORCE"
                     sheet.Cells("A5").Value = "WORKFORCE ITEM"
+                    sheet.Cells("I3").Value = "Hour"
+                    MarkListCell(sheet.Cells("I3"))
                     SetTexts(sheet, 5, 2, "Unit", "Number of hours per unit", "Rate", "Currency", "Rate", "Gross time (unit)", "Gross time (hour)", "Efficiency",
                              "Net time (unit)", "Net time (hour)", "Repartition of times", "Net cost", "Repartition of costs", "Relative", "Absolute", "Rate", "Selling price", "Repartition")
             End Select
             ' One (empty) item row, then the total.
             sheet.Cells(FirstItemRow + 2, MarkerColumn).Value = TotalCoreEstimateMarker
             ApplyNativeSheetFormulas(sheet)
+        End Sub
+
+        ''' <summary>A cell the user fills from a list that a double click opens: a fill, a frame and a double bottom border.</summary>
+        Private Shared Sub MarkListCell(cell As IRange)
+            cell.Interior.ColorIndex = 19
+            cell.Borders.LineStyle = LineStyle.Continuous
+            cell.Borders(BordersIndex.EdgeBottom).LineStyle = LineStyle.Double
         End Sub
 
         ''' <summary>
@@ -214,6 +226,15 @@ Namespace QDAPI
                     UnlockInputColumns(sheet, count, 0, 1, 2)
                     sheet.Cells(totalRow, 1).Value = "Total"
                     sheet.Range("F" & total).Formula = "=SUM(F" & first & ":F" & last & ")"
+                    ' A rate typed in C is into the currency of the estimate (F3). When F3 changes, the
+                    ' typed rates are kept in IN as rates into a fixed currency (times IN3, the rate of F3
+                    ' there, 1 until it is known), and C takes the formula of the row under the items,
+                    ' which gives the rate into F3 from them.
+                    Dim lookup As String = "VLOOKUP($F$3,$A$" & first & ":$IN$" & total & ",248,FALSE)"
+                    sheet.Range("IN3").Formula = "=IF(ISNA(" & lookup & "),1,IF(" & lookup & "=0,1," & lookup & "))"
+                    Dim below As IRange = sheet.Cells(totalRow - 1, 2)
+                    below.Formula = "=IF(ISNA(" & lookup & "),IN" & total - 1 & ",IN" & total - 1 & "/$IN$3)"
+                    below.NumberFormat = ";;;"
             End Select
             ImplementFormulasForNestedOutlines(sheet)
             If wasProtected Then sheet.Protect("")

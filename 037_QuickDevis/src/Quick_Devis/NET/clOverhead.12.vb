@@ -306,8 +306,7 @@ Partial Public Class clOverhead
         Dim itemNew As Integer = Array.IndexOf(WorkforceUnits, newvalue)
         Dim itemOld As Integer = Array.IndexOf(WorkforceUnits, oldvalue)
 
-        ' Rows run from 12 to 11 + count, so row 11 is not adapted here.
-        For row As Integer = 12 To 12 + lastrow - 1
+        For row As Integer = 11 To 11 + lastrow - 1
             Dim qty As Double = sheet.Cells(row, 3).Value
             Dim iunit As Integer = Array.IndexOf(WorkforceUnits, sheet.Cells(row, 2).Text)
             ' Array.IndexOf returns -1 for a unit not in WorkforceUnits. A row changes only when
