@@ -37,10 +37,7 @@ Public Class SheetEditingTests
     Public Sub ADoubleClickOnTheUnitOfTheListChangesItAndTheTimesPerUnit()
         Dim w = EstimateWindowTests.OpenNewEstimateWindow()
         Try
-            w.SelectMainView("O")
-            w.Form_Activate(Nothing, Nothing)
-            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView)
-            view.Parent.Size = New Drawing.Size(1200, 800)
+            Dim view = OverheadView(w)
             Dim workforce = view.ActiveWorkbook.Worksheets("Workforce")
             workforce.Select()
             Assert.True(TypeIntoCell(view, 11, 0, "Masons"))
@@ -63,10 +60,7 @@ Public Class SheetEditingTests
     Public Sub ADoubleClickOnTheCurrencyOfTheEstimateChangesItAndTheRates()
         Dim w = EstimateWindowTests.OpenNewEstimateWindow()
         Try
-            w.SelectMainView("O")
-            w.Form_Activate(Nothing, Nothing)
-            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView)
-            view.Parent.Size = New Drawing.Size(1200, 800)
+            Dim view = OverheadView(w)
             Dim currencies = view.ActiveWorkbook.Worksheets("Currencies")
             currencies.Select()
             Assert.True(TypeIntoCell(view, 11, 0, "USD"))
@@ -77,6 +71,15 @@ Public Class SheetEditingTests
             EstimateWindowTests.CloseWindow(w)
         End Try
     End Sub
+
+    ''' <summary>The overhead tab of the window, its view given a window's size (the window is not shown).</summary>
+    Private Shared Function OverheadView(w As Quick_Devis.NET.frmEstimate) As MelneRia.MyWorkbookView
+        w.SelectMainView("O")
+        w.Form_Activate(Nothing, Nothing)
+        Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewOverhead"), MelneRia.MyWorkbookView)
+        view.Parent.Size = New Drawing.Size(1200, 800)
+        Return view
+    End Function
 
     ''' <summary>A user's double click on a cell (a click that selects it, then the second); the entry given is chosen in the list it opens, whose entries are returned.</summary>
     Private Shared Function PickFromTheList(view As SpreadsheetGear.Windows.Forms.WorkbookView, cell As SpreadsheetGear.IRange, entry As String) As List(Of String)

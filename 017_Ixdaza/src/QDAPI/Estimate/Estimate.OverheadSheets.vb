@@ -228,8 +228,8 @@ Namespace QDAPI
                     sheet.Range("F" & total).Formula = "=SUM(F" & first & ":F" & last & ")"
                     ' A rate typed in C is into the currency of the estimate (F3). When F3 changes, the
                     ' typed rates are kept in IN as rates into a fixed currency (times IN3, the rate of F3
-                    ' there, 1 until it is known), and C takes the formula of the row under the items,
-                    ' which gives the rate into F3 from them.
+                    ' there, 1 until it is known), and C takes the formula of the row under the items:
+                    ' IN / IN3, written behind the VLOOKUP test by which 037 tells it from a typed rate.
                     Dim lookup As String = "VLOOKUP($F$3,$A$" & first & ":$IN$" & total & ",248,FALSE)"
                     sheet.Range("IN3").Formula = "=IF(ISNA(" & lookup & "),1,IF(" & lookup & "=0,1," & lookup & "))"
                     Dim below As IRange = sheet.Cells(totalRow - 1, 2)
