@@ -66,17 +66,21 @@ namespace Dispatcher
         /// <summary>
         /// Registry keyed by user ID, then by connection ID. Users with no connections left are
         /// removed, so an entry never holds an empty inner dictionary. It is a plain Dictionary
-        /// with no lock around reads or writes.
+        /// whose reads and writes are all made under ClientConnectionsLock.
         /// </summary>
         static Dictionary<string, Dictionary<string, ClientConnection>> ClientConnections = new Dictionary<string, Dictionary<string, ClientConnection>>();
+        static readonly object ClientConnectionsLock = new object();
         public static ClientConnection GetClientConnection(string userID, string connectionID)
         {
             Log("get client connection: " + userID + " c: " + connectionID);
-            if (ClientConnections.ContainsKey(userID))
+            lock (ClientConnectionsLock)
             {
-                var webColl = ClientConnections[userID];
-                if (webColl.ContainsKey(connectionID))
-                    return webColl[connectionID];
+                if (ClientConnections.ContainsKey(userID))
+                {
+                    var webColl = ClientConnections[userID];
+                    if (webColl.ContainsKey(connectionID))
+                        return webColl[connectionID];
+                }
             }
             return null;
 
@@ -87,9 +91,12 @@ namespace Dispatcher
             // Matching on keys means the user whose dictionary holds connectionID is found without
             // knowing the user ID. FirstOrDefault over string keys yields null when no key
             // matches, so the != null test stands in for ContainsKey.
-            var connections = ClientConnections.Values.FirstOrDefault(cc => cc.Keys.FirstOrDefault(con => con == connectionID) != null);
-            if (connections != null)
-                return connections[connectionID];
+            lock (ClientConnectionsLock)
+            {
+                var connections = ClientConnections.Values.FirstOrDefault(cc => cc.Keys.FirstOrDefault(con => con == connectionID) != null);
+                if (connections != null)
+                    return connections[connectionID];
+            }
             return null;
 
         }
@@ -98,12 +105,14 @@ namespace Dispatcher
         {
             var threadID = AppDomain.GetCurrentThreadId();
             Log("get client connection from thread: " + threadID);
-            // Finds the first user with any connection registered on this thread. The user's last
-            // connection in enumeration order is then returned, which need not be the one whose
-            // ThreadID matched.
-            var connections = ClientConnections.Values.FirstOrDefault(cc => cc.Values.FirstOrDefault(con => con.ThreadID == threadID) != null);
-            if (connections != null)
-                return connections.Values.LastOrDefault();
+            // Finds the first user with any connection registered on this thread. That user's
+            // last connection in enumeration order whose ThreadID matched is then returned.
+            lock (ClientConnectionsLock)
+            {
+                var connections = ClientConnections.Values.FirstOrDefault(cc => cc.Values.FirstOrDefault(con => con.ThreadID == threadID) != null);
+                if (connections != null)
+                    return connections.Values.LastOrDefault(con => con.ThreadID == threadID);
+            }
             return null;
 
         }
@@ -113,53 +122,59 @@ namespace Dispatcher
             con.DateInitialized = DateTime.Now;
             var threadID = AppDomain.GetCurrentThreadId();
             Log("add client connection: " + con.UserID + " c: " + connectionID + " thread: " + threadID);
-            //lets see if it already exists
-            Dictionary<string, ClientConnection> conns;
-            if (!ClientConnections.ContainsKey(con.UserID))
+            lock (ClientConnectionsLock)
             {
-                conns = new Dictionary<string, ClientConnection>();
-                ClientConnections.Add(con.UserID, conns);//first time connection
-            }
-            else
-                conns = ClientConnections[con.UserID];//subsequent connections
+                //lets see if it already exists
+                Dictionary<string, ClientConnection> conns;
+                if (!ClientConnections.ContainsKey(con.UserID))
+                {
+                    conns = new Dictionary<string, ClientConnection>();
+                    ClientConnections.Add(con.UserID, conns);//first time connection
+                }
+                else
+                    conns = ClientConnections[con.UserID];//subsequent connections
 
-            // Records the thread that registers the connection.
-            // GetClientConnectionFromCurrentThread relies on this when messages are sent back, so
-            // registering from another thread would stop replies reaching this connection.
-            con.ThreadID = threadID;
-            if (!conns.ContainsKey(connectionID))
-                conns.Add(connectionID, con);
-            else
-            {
-                var exCon = conns[connectionID];
-                // On a reload or reconnect under the same connection ID, the new connection takes
-                // over the old estimate queues when there are any. Connection queues are not
-                // carried over; they start empty on the new object.
-                if (exCon.WorkQueuesEstimates.Count > 0)//keep work queues even if the user reconnects or reloads
-                    con.WorkQueuesEstimates = exCon.WorkQueuesEstimates;
-                conns[connectionID] = con;
+                // Records the thread that registers the connection.
+                // GetClientConnectionFromCurrentThread relies on this when messages are sent back, so
+                // registering from another thread would stop replies reaching this connection.
+                con.ThreadID = threadID;
+                if (!conns.ContainsKey(connectionID))
+                    conns.Add(connectionID, con);
+                else
+                {
+                    var exCon = conns[connectionID];
+                    // On a reload or reconnect under the same connection ID, the new connection takes
+                    // over the old estimate queues when there are any. Connection queues are not
+                    // carried over; they start empty on the new object.
+                    if (exCon.WorkQueuesEstimates.Count > 0)//keep work queues even if the user reconnects or reloads
+                        con.WorkQueuesEstimates = exCon.WorkQueuesEstimates;
+                    conns[connectionID] = con;
+                }
             }
         }
 
         public static void RemoveClientConnection(string connectionID)
         {
-            var conns = ClientConnections.Values.FirstOrDefault(cc => cc.Keys.FirstOrDefault(con => con == connectionID) != null);
-            if (conns != null)
+            lock (ClientConnectionsLock)
             {
-                var con = conns[connectionID];
-                // The user is looked up again through the connection's own UserID. This assumes
-                // the stored connection was added under that same user ID.
-                var list = ClientConnections[con.UserID];
-                list.Remove(connectionID);
-                Log("remove client con: " + connectionID);
-                // Dropping the user entry when its last connection goes keeps the per-user scan in
-                // the lookups limited to live users.
-                if (list.Count == 0)
+                var conns = ClientConnections.Values.FirstOrDefault(cc => cc.Keys.FirstOrDefault(con => con == connectionID) != null);
+                if (conns != null)
                 {
-                    Log("remove client complete: " + con.UserID);
-                    ClientConnections.Remove(con.UserID);
-                }
+                    var con = conns[connectionID];
+                    // The user is looked up again through the connection's own UserID. This assumes
+                    // the stored connection was added under that same user ID.
+                    var list = ClientConnections[con.UserID];
+                    list.Remove(connectionID);
+                    Log("remove client con: " + connectionID);
+                    // Dropping the user entry when its last connection goes keeps the per-user scan in
+                    // the lookups limited to live users.
+                    if (list.Count == 0)
+                    {
+                        Log("remove client complete: " + con.UserID);
+                        ClientConnections.Remove(con.UserID);
+                    }
 
+                }
             }
         }
 
