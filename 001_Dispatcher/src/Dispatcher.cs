@@ -69,7 +69,7 @@ namespace Dispatcher
                 if (payloadType == null)
                 {
                     ParameterInfo p = pms.LastOrDefault();
-                    if (p != null && p.Name != "ClientsCallbacks" && p.Name != "connectionId") {
+                    if (p != null && p.ParameterType.Name != "ClientsCallbacks" && p.Name != "connectionId") {
                         payloadType = p.ParameterType;
                     }
 
@@ -159,19 +159,21 @@ namespace Dispatcher
                     }
                     break;
                 case "OPEN_ESTIMATE":
+                    lock (wqs)
                     {
                         var payload = ac.payload;
                         var estName = ((dynamic)payload).estimateName.Value;
                         if (!wqs.ContainsKey(estName))
                         {
-                            wqs.Add(estName, new WorkQueue());
+                            var queue = new WorkQueue();
+                            wqs.Add(estName, queue);
                             StartSTATask(() => {
                                 WorkTask task = new WorkTask();
                                 while (!task.Abort)
                                 {
                                     try
                                     {
-                                        task = (WorkTask)wqs[estName].GetResultFromWorkQueue();
+                                        task = (WorkTask)queue.GetResultFromWorkQueue();
 
                                         if (!task.Abort)
                                         {
@@ -186,6 +188,7 @@ namespace Dispatcher
                                             if (_handlers.TryGetValue(act.type, out var callback2))
                                             {
                                                 if (act.type == "OPEN_ESTIMATE")
+                                                lock (wqs)
                                                 {
                                                     if (!connectionToEstimate.ContainsKey(task.ConnectionId))
                                                     {
@@ -198,6 +201,7 @@ namespace Dispatcher
                                                 }
                                                 ClientConnection.GetClientConnection(task.ConnectionId).ThreadID = AppDomain.GetCurrentThreadId();
                                                 object cb = callback2(new HandlerParams(((dynamic)task.Action).payload, task.Dispatcher, task.ConnectionId));
+                                                lock (wqs)
                                                 switch (act.type)
                                                 {
                                                     case "OPEN_ESTIMATE":
@@ -221,6 +225,7 @@ namespace Dispatcher
                                                         break;
                                                     case "CLOSE_ESTIMATE":
                                                         task.Abort = true;
+                                                        wqs.Remove(estName);
                                                         break;
                                                     case "REMOVE_CONNECTION":
                                                         {
@@ -240,7 +245,6 @@ namespace Dispatcher
                                     }
                                 }
                                 ClientConnection.Log("ABORTED " + estName + " " + task.ConnectionId);
-                                wqs.Remove(estName);
                             });
                         }
                         WorkTask work = new WorkTask();
@@ -252,6 +256,8 @@ namespace Dispatcher
                     }
                     break;
                 default:
+                    bool noThread = false;
+                    lock (wqs)
                     {
                         if (connectionToEstimate.ContainsKey(connectionId))
                         {
@@ -298,13 +304,18 @@ namespace Dispatcher
                                 else
                                 {
                                     ClientConnection.Log("Dispatch Before NOTHREAD " + ac.type + " to " + connectionId +" "+ connectionToEstimate.Count.ToString());
-                                    Func<HandlerParams, Object> callback;
-                                    if (_handlers.TryGetValue(ac.type, out callback))
-                                    {
-                                        callback(new HandlerParams(((dynamic)action).payload, dispatcher, connectionId));
-                                    }
+                                    noThread = true;
                                 }
                             }
+                        }
+                    }
+                    // The handler runs after the lock is released, as it may wait for the client.
+                    if (noThread)
+                    {
+                        Func<HandlerParams, Object> callback;
+                        if (_handlers.TryGetValue(ac.type, out callback))
+                        {
+                            callback(new HandlerParams(((dynamic)action).payload, dispatcher, connectionId));
                         }
                     }
                     break;
