@@ -269,9 +269,10 @@ public override int Depth
             }
 
             var dictv = dict[this.index].Values.ToList();
-            for (int j = 0, loopTo = values.Count() - 1; j <= loopTo; j++)
+            int copied = Math.Min(values.Count(), dictv.Count);
+            for (int j = 0, loopTo = copied - 1; j <= loopTo; j++)
                 values[j] = dictv.ElementAt(j);
-            return 1;
+            return copied;
         }
 
         public override bool IsClosed
