@@ -9,6 +9,7 @@ namespace LorsaTro.Server
 public class DbCommandService : DbCommand, IDisposable
 {
     private HttpClient client;
+    private bool ownsClient;
 
     private string staticAddress;
     public DbCommandService()
@@ -30,7 +31,7 @@ public class DbCommandService : DbCommand, IDisposable
                 dbParam.DbType = param.DbType;
                 dbParam.ParameterName = param.ParameterName;
                 dbParam.Size = param.Size;
-                if (dbParam.DbType == System.Data.DbType.Binary)
+                if (dbParam.DbType == System.Data.DbType.Binary && param.Value is byte[])
                 {
                     // Binary values are sent as base64 strings
                     dbParam.Value = Convert.ToBase64String((byte[])param.Value);
@@ -52,6 +53,7 @@ public class DbCommandService : DbCommand, IDisposable
         if ((client2 != null) && (client2.BaseAddress != null))
         {
             client = client2;
+            ownsClient = false;
         }
 
         if (client == null)
@@ -79,6 +81,8 @@ public class DbCommandService : DbCommand, IDisposable
             {
                 client.BaseAddress = new Uri("http://" + server.Replace("http://", ""));
             }
+
+            ownsClient = true;
         }
     }
 
@@ -92,6 +96,11 @@ public class DbCommandService : DbCommand, IDisposable
     {
         if (!disposedValue)
         {
+            if (disposing && ownsClient && client != null)
+            {
+                client.Dispose();
+                client = null;
+            }
         }
 
         disposedValue = true;
@@ -243,6 +252,10 @@ public class DbCommandService : DbCommand, IDisposable
                 var response2 = response.GetType().ToString();
                 resultList = Newtonsoft.Json.JsonConvert.DeserializeObject<System.Collections.Generic.List<System.Collections.Generic.Dictionary<string, object>>>(response.ToString());
             }
+            else
+            {
+                throw new LorsaTro.Data.DatabaseNotAccessibleException(DB.Server, DB.DatabaseName, false, null);
+            }
 
             var dbDataReader = new DBDataReaderService(resultList);
             return dbDataReader;
@@ -309,28 +322,29 @@ public class DbCommandService : DbCommand, IDisposable
                 int _PosProxy = connectionString.IndexOf(";Proxy=");
                 int _Posuser = connectionString.IndexOf(";User ID=");
                 int _Pospass = connectionString.IndexOf(";Password=");
+                int _PosIntegrated = connectionString.IndexOf(";Integrated Security=");
                 {
                     var withBlock = db;
-                    int leftLength = _PosDatabaseName - "Data Source=".Length;
+                    int leftLength = NextPartPos("Data Source=".Length, connectionString.Length, _PosDatabaseName, _PosProxy, _Posuser, _Pospass, _PosIntegrated) - "Data Source=".Length;
                     string text = connectionString.Substring("Data Source=".Length, leftLength);
                     withBlock.Server = text;
                     if (_PosDatabaseName > -1)
                     {
-                        int DatabaseNameLEN = _Posuser - (_PosDatabaseName + ";Initial Catalog=".Length);
+                        int DatabaseNameLEN = NextPartPos(_PosDatabaseName + ";Initial Catalog=".Length, connectionString.Length, _PosProxy, _Posuser, _Pospass, _PosIntegrated) - (_PosDatabaseName + ";Initial Catalog=".Length);
                         string DatabaseName = connectionString.Substring(_PosDatabaseName + ";Initial Catalog=".Length, DatabaseNameLEN);
                         withBlock.DatabaseName = DatabaseName;
                     }
 
                     if (_Posuser > -1)
                     {
-                        int usernameLen = _Pospass - (_Posuser + ";User ID=".Length);
+                        int usernameLen = NextPartPos(_Posuser + ";User ID=".Length, connectionString.Length, _PosDatabaseName, _PosProxy, _Pospass) - (_Posuser + ";User ID=".Length);
                         string username = connectionString.Substring(_Posuser + ";User ID=".Length, usernameLen);
                         withBlock.Username = username;
                     }
 
                     if (_Pospass > -1)
                     {
-                        int contentLen2 = _PosProxy - (_Pospass + ";Password=".Length);
+                        int contentLen2 = NextPartPos(_Pospass + ";Password=".Length, connectionString.Length, _PosDatabaseName, _PosProxy, _Posuser) - (_Pospass + ";Password=".Length);
                         string password = connectionString.Substring(_Pospass + ";Password=".Length, contentLen2);
                         withBlock.Password = password;
                     }
@@ -345,6 +359,20 @@ public class DbCommandService : DbCommand, IDisposable
 
             return db;
         }
+    }
+
+    private static int NextPartPos(int start, int length, params int[] positions)
+    {
+        int end = length;
+        foreach (int pos in positions)
+        {
+            if (pos >= start && pos < end)
+            {
+                end = pos;
+            }
+        }
+
+        return end;
     }
 
 
@@ -368,6 +396,10 @@ public class DbCommandService : DbCommand, IDisposable
             if (responsesMsg.IsSuccessStatusCode)
             {
                 result = Newtonsoft.Json.JsonConvert.DeserializeObject(responsesMsg.Content.ReadAsStringAsync().Result);
+            }
+            else
+            {
+                throw new LorsaTro.Data.DatabaseNotAccessibleException(DB.Server, DB.DatabaseName, false, null);
             }
 
             return result;
