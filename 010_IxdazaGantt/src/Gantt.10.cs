@@ -111,10 +111,6 @@ namespace Ixdaza.Gantt
                 if (historyGroups.CanUndo) { historyGroups.Undo(); }
                 if (historyResources.CanUndo) { historyResources.Undo(); }
                 if (historyTasks.CanUndo) { historyTasks.Undo(); }
-                // The view settings are read back straight away. The last selected item is looked
-                // up by key in the task and group collections, which have already been undone
-                // above.
-                if (historyGantt.CanUndo) { historyGantt.Undo(); GetGanttHistoryProxyValues(); }
                 // Restored collections must be finalized before use. Calendars and skills come
                 // first, ahead of the groups, resources and tasks.
                 m_CalendarList.FinalizeDeSerialization(this);
@@ -126,6 +122,10 @@ namespace Ixdaza.Gantt
                 // setters, so the collection events are hooked up again.
                 SetupCollectionEvents();
                 RebuildSelectedItems();
+                // The view settings are read back once the collections are finalized and the
+                // selection rebuilt, so the last selected item is looked up by key in the final
+                // task and group collections.
+                if (historyGantt.CanUndo) { historyGantt.Undo(); GetGanttHistoryProxyValues(); }
                 // m_ViewMode now holds the restored value, so the layout that matches the restored
                 // view is rebuilt.
                 if (m_ViewMode == ViewModes.Standard)
@@ -171,7 +171,7 @@ namespace Ixdaza.Gantt
                 m_Tasks.FinalizeDeSerialization(this);
                 SetupCollectionEvents();
                 RebuildSelectedItems();
-                // Unlike Undo, the view settings are restored only after the collections are
+                // As in Undo, the view settings are restored only after the collections are
                 // finalized and the selection rebuilt. The key lookup therefore searches the final
                 // collections.
                 if (historyGantt.CanRedo) { historyGantt.Redo(); GetGanttHistoryProxyValues(); }
@@ -758,7 +758,7 @@ namespace Ixdaza.Gantt
                 w = (int)((m_EndDate - m_StartDate).TotalDays * PixelsPerDay) + (margins.Left + margins.Right) + OffsetX;
                 if (NoTrimmingHeight == 0)
                 {
-                    h = TotalHeight() + margins.Bottom - ScrollOffsetY;
+                    h = TotalHeight() + margins.Bottom;
                 }
                 else
                 {
