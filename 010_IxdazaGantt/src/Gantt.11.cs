@@ -66,6 +66,7 @@ namespace Ixdaza.Gantt
                 {
                     i = list.FindIndex((TaskItem t) => t.Key == m_LastSelectedItem.Key);
                 }
+                num = i;
             }
             do
             {
