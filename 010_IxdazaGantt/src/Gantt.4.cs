@@ -219,6 +219,7 @@ namespace Ixdaza.Gantt
 
         protected override void OnMouseLeave(EventArgs e)
         {
+            base.OnMouseLeave(e);
             // Stops a pending tooltip from appearing after the pointer has left the control.
             tmrToolTip.Stop();
             HideTooltip();
@@ -1015,7 +1016,7 @@ namespace Ixdaza.Gantt
             }
             if (item.ItemType == GanttItemType.ResourceItem)
             {
-                SelectResource((ResourceItem)item);
+                SelectResource((ResourceItem)item, bSelect);
                 return;
             }
             // A task can appear in the resource bars under the same key, and every such copy gets
