@@ -822,11 +822,14 @@ namespace Ixdaza.Gantt
                 m_SelectedItems.Add(task);
             }
             AutoMoveItemsUpdate();
-            if (AfterAdd != null)
+            // A task added by a click raises AfterAdd once it is complete, in AddTask(X, Y).
+            if (AfterAdd != null && !m_AddingByClick)
             {
                 AfterAdd(this, new GanttItemEventArgs(task));
             }
         }
+
+        private bool m_AddingByClick;
 
         ///<summary>
         /// Adds a task
@@ -941,7 +944,16 @@ namespace Ixdaza.Gantt
             // Incremented before use, so the first task is named with "(1)".
             m_NewTaskCount++;
 
-            TaskItem task = AddTask(BeginDate, endDate, m_NewTaskName + " (" + m_NewTaskCount.ToString() + ")", rowindex);
+            TaskItem task;
+            m_AddingByClick = true;
+            try
+            {
+                task = AddTask(BeginDate, endDate, m_NewTaskName + " (" + m_NewTaskCount.ToString() + ")", rowindex);
+            }
+            finally
+            {
+                m_AddingByClick = false;
+            }
             // The milestone flag is set after AddTask, so the task was added and recalculated as a
             // normal task.
             if (MileStone)
@@ -955,6 +967,7 @@ namespace Ixdaza.Gantt
             // Set again after SelectNone and selecting, so it ends on the new task.
             m_LastSelectedItem = task;
             EnsureItemVisible(task);
+            // Raised once, when the milestone flag and the selection are set.
             if (AfterAdd != null)
             {
                 AfterAdd(this, new GanttItemEventArgs(task));
