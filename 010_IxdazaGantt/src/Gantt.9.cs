@@ -980,6 +980,7 @@ namespace Ixdaza.Gantt
 
 			Helpers.CursorWait();
 			Stream stream = null;
+			bool bLoaded = false;
 			SuspendItemLayout();
 			try
 			{
@@ -1005,13 +1006,21 @@ namespace Ixdaza.Gantt
 
 				int iVersion = (int)formatter.Deserialize(stream);
 
+				TaskItemCollection tasks = (TaskItemCollection)formatter.Deserialize(stream);
+				GroupItemCollection groups = (GroupItemCollection)formatter.Deserialize(stream);
+				ResourceItemCollection resources = (ResourceItemCollection)formatter.Deserialize(stream);
+				Calendars.CalendarCollection calendars = (Calendars.CalendarCollection)formatter.Deserialize(stream);
+				SkillItemCollection skills = (SkillItemCollection)formatter.Deserialize(stream);
+				clsProject project = (clsProject)formatter.Deserialize(stream);
+
 				this.ResetRowIndexCache();
-				this.m_Tasks = (TaskItemCollection)formatter.Deserialize(stream);
-				this.m_Groups = (GroupItemCollection)formatter.Deserialize(stream);
-				this.m_Resources = (ResourceItemCollection)formatter.Deserialize(stream);
-				this.m_CalendarList = (Calendars.CalendarCollection)formatter.Deserialize(stream);
-				this.m_Skills = (SkillItemCollection)formatter.Deserialize(stream);
-				this.m_Project = (clsProject)formatter.Deserialize(stream);
+				this.m_Tasks = tasks;
+				this.m_Groups = groups;
+				this.m_Resources = resources;
+				this.m_CalendarList = calendars;
+				this.m_Skills = skills;
+				this.m_Project = project;
+				bLoaded = true;
 			}
 			catch (Exception)
 			{
@@ -1027,27 +1036,30 @@ namespace Ixdaza.Gantt
 					stream.Dispose();
 				}
 
-				this.m_CalendarList.FinalizeDeSerialization(this);
-				this.m_CalendarList.AddDefaultCalendar(); // Sicherstellen, dass es einen Default-Calendar immer gibt !
-				this.m_Tasks.FinalizeDeSerialization(this);
-				this.m_Groups.FinalizeDeSerialization(this);
-				this.m_Resources.FinalizeDeSerialization(this);
-				this.m_Skills.FinalizeDeSerialization(this);
-				this.m_Project.FinalizeDeSerialization(this);
-				this.SetupCollectionEvents();
+				if (bLoaded)
+				{
+					this.m_CalendarList.FinalizeDeSerialization(this);
+					this.m_CalendarList.AddDefaultCalendar(); // Sicherstellen, dass es einen Default-Calendar immer gibt !
+					this.m_Tasks.FinalizeDeSerialization(this);
+					this.m_Groups.FinalizeDeSerialization(this);
+					this.m_Resources.FinalizeDeSerialization(this);
+					this.m_Skills.FinalizeDeSerialization(this);
+					this.m_Project.FinalizeDeSerialization(this);
+					this.SetupCollectionEvents();
 
-				// sicherstellen, dass die selectierten Items auch tatsächlich auf die Nodes im Tree zeigen:
-				this.RebuildSelectedItems();
-				this.HistoryClear();
+					// sicherstellen, dass die selectierten Items auch tatsächlich auf die Nodes im Tree zeigen:
+					this.RebuildSelectedItems();
+					this.HistoryClear();
 
-				// Die Standard-Ansicht ist eigentlich die Tasks-Ansicht
-				this.ViewMode = ViewModes.Tasks;
+					// Die Standard-Ansicht ist eigentlich die Tasks-Ansicht
+					this.ViewMode = ViewModes.Tasks;
 
-				RecalculateTasks();
-				AutoMoveItemsUpdate();
-				this.CalcParams(true);
+					RecalculateTasks();
+					AutoMoveItemsUpdate();
+					this.CalcParams(true);
 
-				this.ResetModified();
+					this.ResetModified();
+				}
 				this.ResumeItemLayout();
 
 				Helpers.CursorDefault();
