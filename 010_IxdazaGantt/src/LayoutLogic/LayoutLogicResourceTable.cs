@@ -77,6 +77,11 @@ namespace Ixdaza.Gantt.LayoutLogic
                     {
                         this.AutoArrangeRecursiveItem(child, ref i);
                     }
+                    else
+                    {
+                        child.RowIndex = -1;
+                        this.AutoArrangeRecursiveItem(child, ref i);
+                    }
                 }
             }
             else itm.RowIndex = i;
