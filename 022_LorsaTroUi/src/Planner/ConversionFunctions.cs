@@ -5,7 +5,7 @@ namespace LorsaTro.Ui.Planner
 {
     public class ConversionFunctions
     {
-        string DecimalSeparator = CultureInfo.CurrentUICulture.NumberFormat.NumberDecimalSeparator;
+        string DecimalSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
 
         /// <summary>
         /// Conversion between a user input string representing a number, in a situation where the computer language is constrained to US format
