@@ -37,8 +37,8 @@ namespace LorsaTro.Ui.Planner
                     Page2 = Conversion.USStringToDouble(Position2);
                 }
 
-                // Only when both positions are positive is a real order returned; every other case
-                // returns -1, even with the arguments swapped.
+                // When both positions are positive they decide the order; otherwise items with a
+                // positive position come first and the rest compare as equal.
                 if ((Page1 > 0) & (Page2 > 0))
                 {
 
@@ -47,14 +47,15 @@ namespace LorsaTro.Ui.Planner
                         return 0;
                     }
 
-                    // Equal positions on different items also return -1.
+                    // Equal positions on different items compare as equal.
                     if (Page1 > Page2)
                     {
                         return 1;
                     }
-                    else return -1;
+                    else return (Page1 < Page2) ? -1 : 0;
 
                 }
+                return (Page2 > 0).CompareTo(Page1 > 0);
             }
             return -1;
         }
