@@ -37,6 +37,11 @@ namespace LorsaTro.Ui.Scenarios
         /// </summary>
         private IWorkbook _wbsWorkbookInDSFormat;
 
+        /// <summary>
+        /// Head branch identifier used to build _wbsWorkbookInDSFormat.
+        /// </summary>
+        private string _headBranchIdentifierInDSFormat;
+
         private int lastColumnInExpanded;
 
         private bool oneRow;
@@ -136,12 +141,13 @@ namespace LorsaTro.Ui.Scenarios
         {
             try
             {
-                // The WBS workbook and the field lists are built once per instance and reused on
-                // later calls. They are always built from the default head branch, not from the
-                // headBranchIdentifier passed in.
-                if (_wbsWorkbookInDSFormat == null)
+                // The WBS workbook and the field lists are built once per head branch and reused on
+                // later calls for the same branch. They are built from the headBranchIdentifier
+                // passed in.
+                if (_wbsWorkbookInDSFormat == null || _headBranchIdentifierInDSFormat != headBranchIdentifier)
                 {
-                    GetWBSWorkbookInDataSourceFormat();
+                    GetWBSWorkbookInDataSourceFormat(headBranchIdentifier);
+                    _headBranchIdentifierInDSFormat = headBranchIdentifier;
                 }
 
                 //
@@ -548,6 +554,7 @@ namespace LorsaTro.Ui.Scenarios
                 {
                     Application auxExcelApp = null;
                     Workbook auxWorkbook = null;
+                    bool exportFileIsNew = false;
 
                     try
                     {
@@ -597,6 +604,7 @@ namespace LorsaTro.Ui.Scenarios
 
                         // File.Copy without overwrite throws if the export file already exists.
                         // That exception is handled by the catch below.
+                        exportFileIsNew = !System.IO.File.Exists(exportResultToFile);
                         System.IO.File.Copy(resultFileName, exportResultToFile);
                         return "";
                     }
@@ -625,9 +633,12 @@ namespace LorsaTro.Ui.Scenarios
                             }
                         }
 
-                        // On failure the export path is queued for deletion by the finally block,
-                        // so no result file is left after an error.
-                        tempFilesToDelete.Add(exportResultToFile);
+                        // On failure a new export path is queued for deletion by the finally block,
+                        // so no result file is left after an error. A file that existed before is kept.
+                        if (exportFileIsNew)
+                        {
+                            tempFilesToDelete.Add(exportResultToFile);
+                        }
                         return string.Format(LorsaTro.Ui.Properties.Resources.ErrorComputingWithDS,
                                    fullPathToReport, fullPathToDataSource) +
                                " " + ex.Message;
