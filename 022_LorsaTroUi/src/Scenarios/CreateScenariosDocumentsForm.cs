@@ -275,9 +275,8 @@ namespace LorsaTro.Ui.Scenarios
 						ListViewItem item = new ListViewItem();
 						item.Text = Path.GetFileName(reportPath);
 
-						// A report with any other extension gets no type sub-item. Its path then
-						// lands in column 1 rather than 2, and code that reads SubItems[2] would
-						// fail on that row.
+						// A report with any other extension gets an empty type sub-item, so its
+						// path still lands in column 2 and is saved back with the others.
 						if (Path.GetExtension(reportPath).ToUpper() == ".MRT")
 						{
 							item.SubItems.Add("Stimulsoft");
@@ -293,6 +292,10 @@ namespace LorsaTro.Ui.Scenarios
 						else if (Path.GetExtension(reportPath).ToUpper() == ".PFL")
 						{
 							item.SubItems.Add("QDV");
+						}
+						else
+						{
+							item.SubItems.Add("");
 						}
 
 
