@@ -270,6 +270,7 @@ namespace LorsaTro.Ui.Solver
             {
                 yTopOfSelectedCellFromScreen = yTopOfSelectedCellFromFormAtSheet;
                 wsh.Cells[yTopOfSelectedCellFromScreen, 1].Interior.Color = SpreadsheetGear.Colors.GreenYellow;
+                theFieldToAdjustAtGoalSeek = wsh.Cells[yTopOfSelectedCellFromScreen, 0].Text.ToUpper().Trim();
             }
 
             var frmScale = WorkbookView1.CreateGraphics();
