@@ -286,11 +286,15 @@ namespace LorsaTro.Ui
                         new frmMergeEstimateResults(matchedTasks.Select(mt => new MatchedTasksUI(mt)).ToList());
                     frm.ShowDialog();
 
-                    // The destination tasks are recomputed after the results dialog closes. This
-                    // happens after CopyMatchingTasks has already saved a destination that is not
-                    // fixed, so the recomputed values are not part of that save.
+                    // The destination tasks are recomputed after the results dialog closes. A
+                    // destination that is not fixed is then saved again, so the recomputed values
+                    // are kept.
                     foreach (var t in matchedTasks)
                         _destEstimate.ComputeTask(t.Item2.BOQHexIndex, false, false);
+                    if (!_isDestEstimateFixed)
+                    {
+                        _destEstimate.SaveEstimate(_destEstimate.FullPathOnDisk, true);
+                    }
                 }
                 else
                 {
