@@ -37,9 +37,9 @@ namespace Veldevik.Scripter.Debugger.UI.DataTips
             set
             {
                 var itemsInScrollPage = this.ItemsInScrollPage;
-                // Limits the top index from above. For example, 10 items with a height holding 4
-                // rows give at most 10 - 4 - 1 = 5.
-                var actualValue = Math.Min(value, this.items.Count - itemsInScrollPage - 1);
+                // Limits the top index to at least 0 and at most the last full page. For example,
+                // 10 items with a height holding 4 rows give at most 10 - 4 = 6.
+                var actualValue = Math.Max(0, Math.Min(value, this.items.Count - itemsInScrollPage));
 
                 this.topIndex = actualValue;
                 // Converts the index to a pixel offset: index 3 with ItemHeight 18 gives 54.
