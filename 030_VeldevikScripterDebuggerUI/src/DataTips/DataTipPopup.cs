@@ -293,9 +293,9 @@ namespace Veldevik.Scripter.Debugger.UI.DataTips
                     popup.Close();
                 }
 
-                // Returns true, unlike the other handlers. Any click, inside or outside, closes
-                // the tip when outside.
-                return true;
+                // A click outside closes the tip. Returning false lets the click through to the
+                // tip or the editor.
+                return false;
             }
 
             public bool OnInputSpyMouseMove(InputSpy.InputSpyMouseEventArgs e)
