@@ -92,6 +92,7 @@ namespace Veldevik.Scripter.Debugger.UI.DataTips
         protected override void OnMouseLeave(EventArgs e)
         {
             base.OnMouseLeave(e);
+            this.ScrollingStarterTimer.Stop();
             this.ScrollingTimer.Stop();
         }
 
