@@ -217,7 +217,10 @@ namespace Veldevik.Scripter.Debugger.UI
             // Any running evaluation is cancelled before the base closing logic runs.
             if (this.treeController?.IsEvaluationInProgress == true)
             {
+                e.Cancel = true;
                 await this.treeController.CancelEvaluationAsync();
+                this.Close();
+                return;
             }
 
             base.OnClosing(e);
