@@ -24,6 +24,7 @@ namespace Veldevik.Scripter.Debugger.UI
 		private volatile bool evaluationInProgress;
 		private CancellationTokenSource cancellationTokenSource = null;
 		private EvaluationResultsTreeImages images;
+		private int transactionCount;
 
 		public EvaluationResultsTreeController(
 			IExpressionEvaluator evaluator,
@@ -59,6 +60,7 @@ namespace Veldevik.Scripter.Debugger.UI
 		public async Task EvaluateExpressionsAsync(
 			IEnumerable<string> rootExpressions, EvaluationResultsTreeControllerOptions options)
 		{
+			int transactionCountAtStart = transactionCount;
 			try
 			{
 				// Expanded paths must be read before the tree is cleared, because clearing loses
@@ -86,8 +88,10 @@ namespace Veldevik.Scripter.Debugger.UI
 			}
 			catch (OperationCanceledException)
 			{
-				// A cancelled root evaluation leaves an empty tree rather than a partial one.
-				treeView.Nodes.Clear();
+				// A root evaluation cancelled without a newer evaluation starting leaves an empty
+				// tree rather than a partial one.
+				if (transactionCount == transactionCountAtStart + 1)
+					treeView.Nodes.Clear();
 			}
 		}
 
@@ -205,11 +209,21 @@ namespace Veldevik.Scripter.Debugger.UI
 			// Children load only after all siblings are added, one subtree at a time.
 			foreach (var childNode in expandedNodesChilds)
 			{
-				await EvaluateRecursivelyAsync(
-					() => evaluator.EvaluateChildrenAsync(
-						EvaluationResultsTreeHelper.GetResultFromNode(childNode).Expression,
-						cancellationTokenSource.Token),
-					childNode.Nodes, expandedNodePaths, false);
+				try
+				{
+					await EvaluateRecursivelyAsync(
+						() => evaluator.EvaluateChildrenAsync(
+							EvaluationResultsTreeHelper.GetResultFromNode(childNode).Expression,
+							cancellationTokenSource.Token),
+						childNode.Nodes, expandedNodePaths, false);
+				}
+				catch (OperationCanceledException)
+				{
+					// The tree is kept when a newer evaluation cancels this one, so the node's
+					// children load again on its next expand.
+					EvaluationResultsTreeHelper.MakeNodeToBeEvaluatedOnExpand(childNode);
+					throw;
+				}
 
 				childNode.Expand();
 			}
@@ -217,6 +231,7 @@ namespace Veldevik.Scripter.Debugger.UI
 
 		private async Task PerformEvaluationTransaction(Func<Task> action)
 		{
+			transactionCount++;
 			// Waits for the previous evaluation to stop, so its token and flag are never shared
 			// with the new one.
 			if (evaluationInProgress)
