@@ -16,6 +16,7 @@ namespace Veldevik.Scripter.Debugger.UI
     [ToolboxBitmap(typeof(Output), "Images.Output.Icon.bmp")]
     public partial class Output : UserControl
     {
+        private static ConsoleWriter currentConsoleOut;
         private IScriptDebuggerBase debugger;
         private ConsoleWriter consoleOut;
 
@@ -37,6 +38,17 @@ namespace Veldevik.Scripter.Debugger.UI
             // Console.WriteLine from any code lands in this pane. The most recently constructed
             // Output receives it.
             Console.SetOut(consoleOut);
+            currentConsoleOut = consoleOut;
+
+            // On dispose, detach from the writer and give the console back its standard output,
+            // unless a newer Output has taken the console since.
+            this.Disposed += (s, e) =>
+            {
+                consoleOut.WriteEvent -= Debugger_ConsoleMessageReceived;
+                consoleOut.WriteLineEvent -= Debugger_ConsoleMessageReceived;
+                if (currentConsoleOut == consoleOut)
+                    Console.SetOut(new StreamWriter(Console.OpenStandardOutput()) { AutoFlush = true });
+            };
         }
 
         /// <summary>
@@ -195,19 +207,22 @@ namespace Veldevik.Scripter.Debugger.UI
         {
             var sb = new StringBuilder();
 
-            if (showDebug)
+            lock (this.messageListsLock)
             {
-                foreach (var message in this.debugMessages)
+                if (showDebug)
                 {
-                    sb.AppendLine(message);
+                    foreach (var message in this.debugMessages)
+                    {
+                        sb.AppendLine(message);
+                    }
                 }
-            }
 
-            if (showGeneral)
-            {
-                foreach (var message in this.generalMessages)
+                if (showGeneral)
                 {
-                    sb.AppendLine(message);
+                    foreach (var message in this.generalMessages)
+                    {
+                        sb.AppendLine(message);
+                    }
                 }
             }
 
