@@ -225,10 +225,13 @@ namespace Veldevik.Scripter.Debugger.UI
 
         private void ChangeWatch(string oldExpression, string newExpression)
         {
-            // Replaces the first occurrence and throws when the old expression is not in the list.
+            // Replaces the first occurrence. When the old expression is not in the list, the new one is added.
             var index = this.watches.IndexOf(oldExpression);
             if (index == -1)
-                throw new Exception();
+            {
+                this.watches.Add(newExpression);
+                return;
+            }
 
             this.watches[index] = newExpression;
         }
