@@ -4,6 +4,7 @@ using System.Runtime.Remoting;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Ipc;
 using System.Runtime.Serialization.Formatters;
+using System.Security.Principal;
 using Veldevik.Scripter;
 
 namespace Veldevik.Scripter.Debugger
@@ -44,6 +45,7 @@ namespace Veldevik.Scripter.Debugger
             var properties = new Hashtable();
             properties["portName"] = ipcClientChannel ?? DefaultIpcClientChannel;
             properties["typeFilterLevel"] = TypeFilterLevel.Full;
+            properties["authorizedGroup"] = WindowsIdentity.GetCurrent().Name;
             channel = new IpcChannel(properties, null, new BinaryServerFormatterSinkProvider
             {
                 TypeFilterLevel = TypeFilterLevel.Full
@@ -66,7 +68,8 @@ namespace Veldevik.Scripter.Debugger
             var chanel = new IpcChannel(new Hashtable
             {
                 ["portName"] = ipcPortName ?? DefaultIpcPortName,
-                ["typeFilterLevel"] = TypeFilterLevel.Full
+                ["typeFilterLevel"] = TypeFilterLevel.Full,
+                ["authorizedGroup"] = WindowsIdentity.GetCurrent().Name
             }, null, new BinaryServerFormatterSinkProvider
             {
                 TypeFilterLevel = TypeFilterLevel.Full
