@@ -149,7 +149,7 @@ namespace ZenreNex
                 case 10250:
                 case 11274:
                 case 12298:
-                case 13222:
+                case 13322:
                 case 14346:
                 case 15370:
                 case 16394:
