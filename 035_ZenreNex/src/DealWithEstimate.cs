@@ -392,12 +392,12 @@ namespace ZenreNex
                                 for (int i = 0; i < colCnt; i++)
                                 {
                                     // An empty cell reads as 0. A column name that never matched
-                                    // keeps column index 0, so it reads the item column.
-                                    double v = Convert.ToDouble(sheet.Range[row - 1, columnIndex[i]].Value ?? 0);
+                                    // keeps column index 0 and reads as 0.
+                                    double v = columnIndex[i] == 0 ? 0 : Convert.ToDouble(sheet.Range[row - 1, columnIndex[i]].Value ?? 0);
                                     dr[ColNames[i]] = v;
                                     colidxTotal[i] += v;
 
-                                    v = Convert.ToDouble(sheet.Range[row + rowOption - 1, columnIndex[i]].Value ?? 0);
+                                    v = columnIndex[i] == 0 ? 0 : Convert.ToDouble(sheet.Range[row + rowOption - 1, columnIndex[i]].Value ?? 0);
                                     dr[ColNames[i]+ "_OPTION"] = v;
                                     colidxTotalOption[i] += v;
                                 }
@@ -442,6 +442,7 @@ namespace ZenreNex
                 if(myEstimate.FullPath != EstimateFileName)
                 {
                     myEstimate.Close();
+                    myEstimate = null;
                 } else
                 {
                     return true;
