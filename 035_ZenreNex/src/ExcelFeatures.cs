@@ -228,7 +228,7 @@ namespace ZenreNex
             // counts as empty.
             excelRng = ws.UsedRange;
             if (excelRng.Count == 1)
-                return (excelRng.Value == null) || (excelRng.Value2 == "");
+                return (excelRng.Value == null) || ((excelRng.Value2 as string) == "");
 
             return false;
         }
@@ -263,7 +263,7 @@ namespace ZenreNex
             var (destTopRow, destStartCol, destBottomRow, destEndCol) = ExcelFeatures.GetCornersOfRange(To);
 
             // Need same size
-            if (((sourceBottomRow - sourceTopRow) == (destEndCol - destStartCol)) && ((destBottomRow - destTopRow) == (sourceEndCol - sourceStartCol)))
+            if (((sourceBottomRow - sourceTopRow) == (destEndCol - destStartCol)) && ((destBottomRow - destTopRow) == (sourceEndCol - sourceStartCol)) && ((sourceBottomRow - sourceTopRow) != (sourceEndCol - sourceStartCol)))
             {
                 simpleCopy = true;
 
