@@ -150,6 +150,7 @@ namespace ZenreNex
             var (firstRowComparator, firstColComparator, lastRowComparator, lastColComparator) = ExcelFeatures.GetCornersOfRange(rangeComparator);
             var (firstRowRegion, firstColRegion, _, _) = ExcelFeatures.GetCornersOfRange((Range)sh.Range[region]);
             var ilistTarget = new List<Microsoft.Office.Interop.Excel.Range>();
+            var ilistNested = new List<string[]>();
             for (int i = firstRowComparator; i <= lastRowComparator; i++)
             {
                 for (int j = firstColComparator; j <= lastColComparator; j++)
@@ -178,7 +179,7 @@ namespace ZenreNex
                         // cell as it is.
                         if (!clStringEx.IsAllDigits(colStr2))
                             continue;
-                        recursivecomputation(ref sh, operationType, colStr1, colStr2, rowStr, Convert.ToDouble(rangeCell.Value2));
+                        ilistNested.Add(new[] { operationType, colStr1, colStr2, rowStr });
                         continue;
                     }
                     if (!string.IsNullOrWhiteSpace(formula) && rangeCell.HasFormula)
@@ -193,7 +194,11 @@ namespace ZenreNex
                 int colCell = rangeCell.Column;
                 // SUMIF splits the target evenly, so 100 over 4 cells writes 25 to each. AVERAGEIF
                 // writes the target itself, so the average equals it.
-                rangeCell.Value2 = (operation == "SUMIF") ? targetValue / ilistTarget.Count : targetValue;
+                rangeCell.Value2 = (operation == "SUMIF") ? targetValue / (ilistTarget.Count + ilistNested.Count) : targetValue;
+            }
+            foreach (string[] nested in ilistNested)
+            {
+                recursivecomputation(ref sh, nested[0], nested[1], nested[2], nested[3], (operation == "SUMIF") ? targetValue / (ilistTarget.Count + ilistNested.Count) : targetValue);
             }
         }
         /// <summary>
@@ -212,10 +217,9 @@ namespace ZenreNex
                 return retValue;
             }
             int indexMapping = -1;
-            // The text after "MAPPING#" must be numeric or Convert throws; n is 1-based and the
+            // The text after "MAPPING#" must be numeric or the sheet is rejected; n is 1-based and the
             // parameter index is n - 1, so zero or negative values are rejected.
-            int mappingIndex = Convert.ToInt32(clStringEx.Extract(worksheetName, 1, "MAPPING#"));
-            if (mappingIndex > 0) indexMapping = mappingIndex - 1;
+            if (int.TryParse(clStringEx.Extract(worksheetName, 1, "MAPPING#"), out int mappingIndex) && mappingIndex > 0) indexMapping = mappingIndex - 1;
             else
             {
                 retValue.ResultOK = false;
