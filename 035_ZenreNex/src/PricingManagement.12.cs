@@ -104,7 +104,7 @@ namespace ZenreNex {
 									// Cells that already hold a formula keep it. Only constant
 									// cells are replaced with the stored helper value.
 									if (!curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)].ToString().StartsWith("=")) {
-										curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)] = (double)curAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)];
+										curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)] = Convert.ToDouble(curAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)]);
 									}
 									else {
 										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = "";
@@ -117,12 +117,12 @@ namespace ZenreNex {
 								//on passe en valeur actuelle 
 								if (!rowTotal.Contains(i)) {
 									if (!curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)].ToString().StartsWith("=")) {
-										if (Convert.ToInt32(curMOQSuppciRange[(i - firstColumn + 1), 1]) != 0) {
+										if (Convert.ToDouble(curMOQSuppciRange[(i - firstColumn + 1), 1]) != 0) {
 											// The constant becomes the helper value divided by the
 											// MOQ. For example, a helper value of 300 with an MOQ
 											// of 100 gives 3. The helper formula written below
 											// multiplies it back by the MOQ row.
-											curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)] = (double)curAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] / (double)curMOQSuppciRange[(i - firstColumn + 1), 1];
+											curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)] = Convert.ToDouble(curAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)]) / (double)curMOQSuppciRange[(i - firstColumn + 1), 1];
 										}
 										else {
 											// A zero MOQ would divide by zero, so the cell is set
@@ -227,7 +227,7 @@ namespace ZenreNex {
 								//on cree le ratio
 								if (!rowTotal.Contains(i)) {
 									if (!curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)].ToString().StartsWith("=")) {
-										if (Convert.ToInt32(curMOQSuppciRange[1, (j - firstRow + 1)]) != 0) {
+										if (Convert.ToDouble(curMOQSuppciRange[1, (j - firstRow + 1)]) != 0) {
 											// An empty helper cell gives 0 rather than failing the
 											// double cast.
 											if (curAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] != null) {
