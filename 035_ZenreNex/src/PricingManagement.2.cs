@@ -144,10 +144,10 @@ namespace ZenreNex
                 int row = xlCell.Row;
                 int col = xlCell.Column;
 
-                // The right edge of the WBS table is col + 5 + key count - 1. For example, with
-                // col = 2 and one key, the edge is 2 + 5 + 1 - 1 = 6. The stored range runs from
-                // col to this column.
-                int topRightMappingTable = col + 5 + columnsToImport.Values.Count - 1; // Largeur de row + Value + Option + Types(titles, values, options) pour le mapping                
+                // The right edge of the WBS table is col + 3 + 2 × attribute count. For example,
+                // with col = 2 and one attribute, the edge is 2 + 3 + 2 = 7. The stored range runs
+                // from col to this column.
+                int topRightMappingTable = col + 3 + (NbColumns * 2); // Largeur de row + Value + Option + Types(titles, values, options) pour le mapping                
 
                 var ImportAttributesTitles = new List<string>();  // for future save
 
@@ -315,10 +315,9 @@ namespace ZenreNex
                 int row = xlCell.Row;
                 int col = xlCell.Column;
 
-                // The free-list right edge is col + 3 + 2 × key count - 1. For example, with col =
-                // 2 and one key, the edge is 2 + 3 + 2 - 1 = 6. It counts keys, not attributes, so
-                // it matches the data width only when the counts line up.
-                int topRightMappingTable = col + 3 + (columnsToImport.Values.Count * 2) - 1; // Largeur de row + Value + Option + Types(titles, values, options) pour le mapping                
+                // The free-list right edge is col + 3 + 2 × attribute count. For example, with col =
+                // 2 and one attribute, the edge is 2 + 3 + 2 = 7, the last option column.
+                int topRightMappingTable = col + 3 + (NbColumns * 2); // Largeur de row + Value + Option + Types(titles, values, options) pour le mapping                
 
                 var ImportAttributesTitles = new List<string>();  // for future save
 
