@@ -33,7 +33,7 @@ namespace ZenreNex
             Microsoft.Office.Interop.Excel.Worksheet SelectedMappingSheet = (Microsoft.Office.Interop.Excel.Worksheet)ExcelFeatures.GetWorksheet(
                 Global.goExcelActiveWorkbook, Global.goExcelCommonFeatures.CustomerMappingSheetName) ?? Global.goExcelActiveWorkbook.ActiveSheet;
 
-            Microsoft.Office.Interop.Excel.Range RngBase = null;
+            Microsoft.Office.Interop.Excel.Range RngBase = SelectedMappingSheet.UsedRange;
             string customerOriginAsJSON = Global.ParameterGetAsString(Global.QDVXLS_ParamCustomerOrigins, String.Empty);
             Dictionary<string, TargetOrigin> dicoCustomerOrigins = new Dictionary<string, TargetOrigin>();
             try
@@ -62,7 +62,7 @@ namespace ZenreNex
             if (dicoCustomerOrigins?.Count == 0)
             {
                 iColLoop = 0;
-                var myRngColLoop = ExcelFeatures.RangeToSingleColumnRange(RngBase, iColLoop, true);
+                var myRngColLoop = ExcelFeatures.RangeToSingleColumnRange(RngBase, iColLoop, false);
                 while (myRngColLoop != null)
                 {
                     // find long text
@@ -73,7 +73,7 @@ namespace ZenreNex
                         ColPosDescription = iColLoop;
                     }
                     iColLoop++;
-                    myRngColLoop = ExcelFeatures.RangeToSingleColumnRange(RngBase, iColLoop, true);
+                    myRngColLoop = ExcelFeatures.RangeToSingleColumnRange(RngBase, iColLoop, false);
                 }
 
                 if (ColPosDescription == -1)
