@@ -15,7 +15,7 @@ namespace ZenreNex
         /// origin gets a header row plus one row per surviving source row, and each manual zone is
         /// copied back at its new position. Updated origins are written back into TargetOrigins,
         /// and the new overall address is stored in the customer starting position parameter.
-        /// Exceptions are logged and swallowed, so ResultOK can stay true after a failed run.
+        /// Exceptions are logged and reported through ResultOK and the message.
         /// </summary>
         public static ReturnValue TargetRefreshFromReference(ref Worksheet TargetSheet, ref Dictionary<string, TargetOrigin> TargetOrigins)
         {
@@ -156,6 +156,8 @@ namespace ZenreNex
                             int maxRow = lItem.LastRow - lItem.StartRow + 1;
                             lItem.StartRow = liRow + liFCol;
                             lItem.LastRow = lItem.StartRow + maxRow - 1;
+                            objRange = ExcelFeatures.GetRange(xlsWorksheet, lItem.StartRow, liCol, lItem.LastRow, liCol + maxCol - 1);
+                            lItem.TargetAddress = objRange.Address[Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing];
 
                             for (int icol = 0; icol < maxRow; icol++)
                             {
@@ -226,7 +228,13 @@ namespace ZenreNex
 
                         // Source value formulas are read as one array, edited, and written back in
                         // a single call below. This avoids one interop call per cell.
-                        object[,] pastearray = objRangev.FormulaR1C1;
+                        object rawFormulas = objRangev.FormulaR1C1;
+                        object[,] pastearray = rawFormulas as object[,];
+                        if (pastearray == null)
+                        {
+                            pastearray = (object[,])Array.CreateInstance(typeof(object), new int[] { 1, 1 }, new int[] { 1, 1 });
+                            pastearray[1, 1] = rawFormulas;
+                        }
                         for (int irow = lItem.StartRow; irow <= lItem.LastRow; irow++)
                         {
                             liFCol++;
@@ -405,6 +413,9 @@ namespace ZenreNex
             catch (Exception ex)
             {
                 log.Error("Exception in TargetRefreshFromreference ", ex);
+                lROK.ResultOK = false;
+                lROK.MessageType = Global.MessageType.Critical;
+                lROK.Message = ex.Message;
 
             }
             

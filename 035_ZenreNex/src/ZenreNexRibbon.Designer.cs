@@ -399,7 +399,14 @@ namespace ZenreNex
                 {
                     try
                     {
-                        PricingManagement.TargetRefreshFromReference(ref custSheet, ref dTargets);
+                        pbr = PricingManagement.TargetRefreshFromReference(ref custSheet, ref dTargets);
+                        if (!pbr.ResultOK)
+                        {
+                            Global.MessageCritical(pbr.Message, "", pbr.ExtraMessage);
+                            custSheet.Application.Calculation = lwkb;
+                            ExcelFeatures.ScreenUpdatingStatusSave(true);
+                            return;
+                        }
                         Global.ParameterSet(Global.QDVXLS_ParamCustomerOrigins, JSONTools.ToJSONString<Dictionary<string, TargetOrigin>>(dTargets));
                         Global.TargetOrigins = JSONTools.FromJSONString<Dictionary<string, TargetOrigin>>(JSONTools.ToJSONString<Dictionary<string, TargetOrigin>>(dTargets));
                         Globals.ThisAddIn.TaskPanelPricingTool.isModified = false;
