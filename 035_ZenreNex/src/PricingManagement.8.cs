@@ -25,7 +25,7 @@ namespace ZenreNex
                     strSheetName = "MAPPING#" + (ii + 1).ToString();
                     if (ExcelFeatures.SheetExists(Globals.ThisAddIn.Application.ActiveWorkbook, strSheetName) != -1)
                     {
-                        shMAP = Globals.ThisAddIn.Application.ActiveWorkbook.ActiveSheet;
+                        shMAP = Globals.ThisAddIn.Application.ActiveWorkbook.Sheets[strSheetName];
                         // On deprotege la feuille pour pouvoir la modifier.
                         Global.goExcelCommonFeatures.ProtectSheet(shMAP, false);
                       }
