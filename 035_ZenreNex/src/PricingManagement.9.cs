@@ -329,7 +329,7 @@ namespace ZenreNex
                     if (rM == 0)
                     {
                         // manage range at the same level
-                        rM = endRow;
+                        rM = endRow + 1;
                     }
                     formula = $"=SUMIF(R{row+1}C2:R{rM-1}C2,{level+1},R[1]C:R[{rM-row-1}]C";
                     var rCell = sh.SetFormulaR1C1(row, 5, formula);
@@ -584,7 +584,7 @@ namespace ZenreNex
 
                 if (vals.CoordinatesOf<object>(vRM, 1).Item1 != -1)
                 {
-                    rgTmp = shCustomer.Cells[rg.Row, colTgt];
+                    rgTmp = shCustomer.Cells[rowStartM + vals.CoordinatesOf<object>(vRM, 1).Item1 - 1, colTgt];
                     rg = sh.Cells[row, 5];
                     rgTmp.NumberFormat = rg.NumberFormat;
                 }
