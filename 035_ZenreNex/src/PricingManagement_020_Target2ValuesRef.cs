@@ -89,10 +89,10 @@ namespace ZenreNex
 
                         for (int iRow = iRowStartNumbering; iRow <= iRowEndNumbering; iRow++)
                         {
-                            // Cells are read as strings, so a cell holding a number rather than
-                            // text cannot be assigned here.
-                            string sValueNumbering = eCustomerNumbering.Cells[iRow, icolStartNumbering].Value;
-                            string sValueToCopy = eCustomerNumbering.Cells[iRow, iColumnToCopy].Value;
+                            // Cells are converted to strings, so a cell holding a number rather than
+                            // text is read as its text form.
+                            string sValueNumbering = Convert.ToString((object)eCustomerNumbering.Cells[iRow, icolStartNumbering].Value);
+                            string sValueToCopy = Convert.ToString((object)eCustomerNumbering.Cells[iRow, iColumnToCopy].Value);
                             if (String.IsNullOrEmpty(sValueNumbering) &&
                                 !String.IsNullOrEmpty(sValueToCopy))
                             {
