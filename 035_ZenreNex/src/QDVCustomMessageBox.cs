@@ -197,6 +197,18 @@ namespace ZenreNex
                         DialogResult.Cancel
                     };
                     break;
+                case MessageBoxButtons.YesNo:
+                    xtraDialogArgs.Buttons = new DialogResult[] { DialogResult.Yes, DialogResult.No };
+                    break;
+                case MessageBoxButtons.YesNoCancel:
+                    xtraDialogArgs.Buttons = new DialogResult[] { DialogResult.Yes, DialogResult.No, DialogResult.Cancel };
+                    break;
+                case MessageBoxButtons.RetryCancel:
+                    xtraDialogArgs.Buttons = new DialogResult[] { DialogResult.Retry, DialogResult.Cancel };
+                    break;
+                case MessageBoxButtons.AbortRetryIgnore:
+                    xtraDialogArgs.Buttons = new DialogResult[] { DialogResult.Abort, DialogResult.Retry, DialogResult.Ignore };
+                    break;
                 case MessageBoxButtons.OK:
                 default:
                     xtraDialogArgs.Buttons = new DialogResult[]
