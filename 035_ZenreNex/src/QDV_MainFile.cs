@@ -681,9 +681,8 @@ namespace ZenreNex
             {
                 try
                 {
-                    // A false return shows an error and stops. An exception is only logged, and
-                    // reading then goes on with whatever estimate object already exists, so the
-                    // column reads below may themselves throw.
+                    // A false return shows an error and stops. An exception is logged, shows the
+                    // same error and also stops.
                     if (!Global.goDealWithEstimate.EstimateOpen(QDVFileName))
                     {
                         Global.MessageCritical(ZenreNex.Properties.Resources.ErrorWhileOpeningEstimate);
@@ -693,6 +692,8 @@ namespace ZenreNex
                 catch (Exception e)
                 {
                     log.Error("Error while opening the estimate " + QDVFileName, e);
+                    Global.MessageCritical(ZenreNex.Properties.Resources.ErrorWhileOpeningEstimate);
+                    return;
                 }
 
                 //Get the "WBS" columns
