@@ -121,9 +121,11 @@ namespace ZenreNex
                 if (li_sheet_num != -1)
                 {
                     dynamic ws = Global.goExcelActiveWorkbook.Sheets[li_sheet_num];
+                    var lbDisplayAlert = Globals.ThisAddIn.Application.DisplayAlerts;
                     ws.Application.DisplayAlerts = false;
                     ws.Visible = XlSheetVisibility.xlSheetVisible;
                     ws.Delete();
+                    Globals.ThisAddIn.Application.DisplayAlerts = lbDisplayAlert;
 
                     Global.goExcelCommonFeatures.SetApplicationTitle("");
 
@@ -364,6 +366,7 @@ namespace ZenreNex
                     {
                         if (Global.MessageConfirm(pbr.Message) != DialogResult.OK)
                         {
+                            custSheet.Application.Calculation = lwkb;
                             return;
                         }
                     }
