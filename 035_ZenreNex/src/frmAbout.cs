@@ -274,7 +274,7 @@ namespace ZenreNex
         {
             // A header click gives index -1; null cells or empty values are ignored because
             // SetText rejects an empty string.
-            var val = dgLOGS[e.ColumnIndex, e.RowIndex]?.Value?.ToString();
+            var val = (e.ColumnIndex < 0 || e.RowIndex < 0) ? null : dgLOGS[e.ColumnIndex, e.RowIndex]?.Value?.ToString();
 
             if (string.IsNullOrEmpty(val))
                 return;
