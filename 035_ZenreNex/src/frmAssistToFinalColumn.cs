@@ -120,7 +120,9 @@ namespace ZenreNex
             dgMODEL.Columns.Add(col1Col);
 
             // Load XLS reference structure
-            for (int i = 0; i < dgMODEL.DisplayedRowCount(true); i++)
+            Range usedRange = targetSheet.UsedRange;
+            int lastSheetRow = usedRange.Row + usedRange.Rows.Count - 1;
+            for (int i = 0; i < lastSheetRow; i++)
             {
                 Range startRange = ExcelFeatures.GetRange(targetSheet, i + 1, 1, i + 1, 1);
 
