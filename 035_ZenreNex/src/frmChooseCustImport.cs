@@ -41,11 +41,14 @@ namespace ZenreNex
 				// read.
 				bool app_bDisplayAlerts = ZenreNex.Globals.ThisAddIn.Application.DisplayAlerts;
 				bool app_bAskToUpdateLinks = ZenreNex.Globals.ThisAddIn.Application.AskToUpdateLinks;
+				Workbook wb = null;
+				try
+				{
 				ZenreNex.Globals.ThisAddIn.Application.DisplayAlerts = false;
 				ZenreNex.Globals.ThisAddIn.Application.AskToUpdateLinks = false;
 
 				//workbook
-				Workbook wb = ZenreNex.Globals.ThisAddIn.Application.Workbooks.Open((string)dlg.FileName, Type.Missing, true, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+				wb = ZenreNex.Globals.ThisAddIn.Application.Workbooks.Open((string)dlg.FileName, Type.Missing, true, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 				clbSHEETS.Items.Clear();
 				// Interop worksheet indexes start at 1.
 				for (int nSheet = 1; nSheet <= wb.Worksheets.Count; nSheet++)
@@ -56,11 +59,19 @@ namespace ZenreNex
 				}
 				// The workbook was opened read-only, so it is closed without saving.
 				wb.Close(false, Type.Missing, Type.Missing);
-
+				}
+				catch (Exception ex)
+				{
+					if (wb != null) { try { wb.Close(false, Type.Missing, Type.Missing); } catch { } }
+					Global.MessageCritical(ex.Message);
+				}
+				finally
+				{
 				//restore quietly
 				ZenreNex.Globals.ThisAddIn.Application.DisplayAlerts = app_bDisplayAlerts;
 				ZenreNex.Globals.ThisAddIn.Application.AskToUpdateLinks = app_bAskToUpdateLinks;
 				ExcelFeatures.ScreenUpdatingStatusSave(true);
+				}
 			}
 		}
 
