@@ -294,6 +294,11 @@ namespace ZenreNex
             {
                 components.Dispose();
             }
+            if (disposing)
+            {
+                timerHover.Tick -= TimerHover_Tick;
+                Global.TargetOriginsChanged -= G_TargetOriginsChanged;
+            }
             base.Dispose(disposing);
         }
 
