@@ -1011,43 +1011,43 @@ namespace ZenreNex
             repartParameter.ColumnToDeleteDuringCopy.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.ColumnToDeleteDuringCopy.HumanReadableAddress);
             repartParameter.WbsItem.HumanReadableAddress = tbWBSITEM.Text;
             repartParameter.WbsItem.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsItem.HumanReadableAddress);
-            repartParameter.WbsItem.ComboChoice = ((KeyValuePair<String, String>)cmbWBSITEM.SelectedItem).Key.ToString();
+            repartParameter.WbsItem.ComboChoice = cmbWBSITEM.SelectedValue?.ToString() ?? "";
             repartParameter.WbsDescription.HumanReadableAddress = tbWBSDESCRIPTION.Text;
             repartParameter.WbsDescription.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsDescription.HumanReadableAddress);
-            repartParameter.WbsDescription.ComboChoice = ((KeyValuePair<String, String>)cmbWBSDESCRIPTION.SelectedItem).Key.ToString();
+            repartParameter.WbsDescription.ComboChoice = cmbWBSDESCRIPTION.SelectedValue?.ToString() ?? "";
             repartParameter.WbsUnit.HumanReadableAddress = tbWBSUNIT.Text;
             repartParameter.WbsUnit.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsUnit.HumanReadableAddress);
-            repartParameter.WbsUnit.ComboChoice = ((KeyValuePair<String, String>)cmbWBSUNIT.SelectedItem).Key.ToString();
+            repartParameter.WbsUnit.ComboChoice = cmbWBSUNIT.SelectedValue?.ToString() ?? "";
             repartParameter.WbsQuantity.HumanReadableAddress = tbWBSQTY.Text;
             repartParameter.WbsQuantity.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsQuantity.HumanReadableAddress);
-            repartParameter.WbsQuantity.ComboChoice = ((KeyValuePair<String, String>)cmbWBSQTY.SelectedItem).Key.ToString();
+            repartParameter.WbsQuantity.ComboChoice = cmbWBSQTY.SelectedValue?.ToString() ?? "";
             repartParameter.WbsExtraCol1.HumanReadableAddress = tbWBSEXTRACOL1.Text;
             repartParameter.WbsExtraCol1.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsExtraCol1.HumanReadableAddress);
-            repartParameter.WbsExtraCol1.ComboChoice = ((KeyValuePair<String, String>)cmbWBSEXTRACOL1.SelectedItem).Key.ToString();
+            repartParameter.WbsExtraCol1.ComboChoice = cmbWBSEXTRACOL1.SelectedValue?.ToString() ?? "";
             repartParameter.WbsExtraCol2.HumanReadableAddress = tbWBSEXTRACOL2.Text;
             repartParameter.WbsExtraCol2.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsExtraCol2.HumanReadableAddress);
-            repartParameter.WbsExtraCol2.ComboChoice = ((KeyValuePair<String, String>)cmbWBSEXTRACOL2.SelectedItem).Key.ToString();
+            repartParameter.WbsExtraCol2.ComboChoice = cmbWBSEXTRACOL2.SelectedValue?.ToString() ?? "";
             repartParameter.WbsExtraCol3.HumanReadableAddress = tbWBSEXTRACOL3.Text;
             repartParameter.WbsExtraCol3.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsExtraCol3.HumanReadableAddress);
-            repartParameter.WbsExtraCol3.ComboChoice = ((KeyValuePair<String, String>)cmbWBSEXTRACOL3.SelectedItem).Key.ToString();
+            repartParameter.WbsExtraCol3.ComboChoice = cmbWBSEXTRACOL3.SelectedValue?.ToString() ?? "";
             repartParameter.WbsExtraCol4.HumanReadableAddress = tbWBSEXTRACOL4.Text;
             repartParameter.WbsExtraCol4.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsExtraCol4.HumanReadableAddress);
-            repartParameter.WbsExtraCol4.ComboChoice = ((KeyValuePair<String, String>)cmbWBSEXTRACOL4.SelectedItem).Key.ToString();
+            repartParameter.WbsExtraCol4.ComboChoice = cmbWBSEXTRACOL4.SelectedValue?.ToString() ?? "";
             repartParameter.WbsUnitarySellingPrice.HumanReadableAddress = tbWBSUNITARYSELLINGPRICE.Text;
             repartParameter.WbsUnitarySellingPrice.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsUnitarySellingPrice.HumanReadableAddress);
-            repartParameter.WbsUnitarySellingPrice.ComboChoice = ((KeyValuePair<String, String>)cmbWBSUNITARYSELLINGPRICE.SelectedItem).Key.ToString();
+            repartParameter.WbsUnitarySellingPrice.ComboChoice = cmbWBSUNITARYSELLINGPRICE.SelectedValue?.ToString() ?? "";
             repartParameter.WbsFirstLineToDuplicate.HumanReadableAddress = tbWBSFIRSTLINETODUPLICATE.Text;
             repartParameter.WbsFirstLineToDuplicate.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.WbsFirstLineToDuplicate.HumanReadableAddress);
 
             repartParameter.MinutesColDescription.HumanReadableAddress = tbMINUTESDESC.Text;
             repartParameter.MinutesColDescription.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.MinutesColDescription.HumanReadableAddress);
-            repartParameter.MinutesColDescription.ComboChoice = ((KeyValuePair<String, String>)cmbMINUTESDESC.SelectedItem).Key.ToString();
+            repartParameter.MinutesColDescription.ComboChoice = cmbMINUTESDESC.SelectedValue?.ToString() ?? "";
             repartParameter.MinutesColUnit.HumanReadableAddress = tbMINUTESUNIT.Text;
             repartParameter.MinutesColUnit.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.MinutesColUnit.HumanReadableAddress);
-            repartParameter.MinutesColUnit.ComboChoice = ((KeyValuePair<String, String>)cmbMINUTESUNIT.SelectedItem).Key.ToString();
+            repartParameter.MinutesColUnit.ComboChoice = cmbMINUTESUNIT.SelectedValue?.ToString() ?? "";
             repartParameter.MinutesColQuantity.HumanReadableAddress = tbMINUTESQUANTITY.Text;
             repartParameter.MinutesColQuantity.Range = GetRange(repartParameter.SheetToDuplicate, repartParameter.MinutesColQuantity.HumanReadableAddress);
-            repartParameter.MinutesColQuantity.ComboChoice = ((KeyValuePair<String, String>)cmbMINUTESQUANTITY.SelectedItem).Key.ToString();
+            repartParameter.MinutesColQuantity.ComboChoice = cmbMINUTESQUANTITY.SelectedValue?.ToString() ?? "";
 
         }
 
