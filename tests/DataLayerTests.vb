@@ -37,6 +37,25 @@ Public Class DataLayerTests
     End Sub
 
     <Fact>
+    Public Sub WebServicesProviderReportsAFailedScalarQuery()
+        Using api As New LorsaTroServerApi.ApiServer(Path.Combine(Path.GetTempPath(), "lorsatro-api-" & Guid.NewGuid().ToString("N")))
+            api.Start()
+            Dim cm As New ConnectionManager(EProvider.WebServices, api.Address, "TestDb", "user", "pwd", False)
+            Assert.Throws(Of DatabaseNotAccessibleException)(Sub() cm.ExecuteScalar("SELECT Qty FROM nowhere"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WebServicesProviderReachesTheDatabaseWithWindowsAuthentication()
+        Using api As New LorsaTroServerApi.ApiServer(Path.Combine(Path.GetTempPath(), "lorsatro-api-" & Guid.NewGuid().ToString("N")))
+            api.Start()
+            Dim cm As New ConnectionManager(EProvider.WebServices, api.Address, "TestDb", "", "", True)
+            cm.ExecuteNonQuery("CREATE TABLE T (Name TEXT)")
+            Assert.True(File.Exists(Path.Combine(api.DataDirectory, "TestDb.db")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WithoutALicenceTheCheckAnswersManage()
         Dim edition As LorsaTro.Common.LicenseVersion.QDV7Versions
         Dim free As LorsaTro.Common.LicenseVersion.FreeLicense
