@@ -81,4 +81,62 @@ Public Class GanttTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AMilestoneAddedByAClickIsReportedOnceAsAMilestone()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            g.AddTask(Monday, Monday.AddDays(1), "Design")
+            g.ZoomToFit()
+            g.Refresh()
+            Dim added As New List(Of Boolean)
+            AddHandler g.AfterAdd, Sub(s, e) added.Add(CType(e.Item, TaskItem).IsMilestone)
+            ' what a Shift double-click in the empty chart does
+            g.GetType().GetMethod("AddTask", BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, {GetType(Integer), GetType(Integer), GetType(Boolean)}, Nothing).
+                Invoke(g, {200, g.BarAreaTop + 60, True})
+            Assert.Equal({True}, added)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASearchInAResourcePlanGoesRoundToTasksBeforeTheSelectedOne()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            g.DiagramType = Gantt.DiagramTypes.ResourcePlan
+            g.AddResource("R0")
+            Dim tasks As New List(Of TaskItem)
+            For Each name In {"Alpha", "Beta", "Gamma"}
+                Dim t = g.AddTask(Monday, Monday.AddDays(1), name)
+                t.AddResource(g.AddResource("R" & tasks.Count + 1))
+                tasks.Add(t)
+            Next
+            g.AutoArrangeRows()
+            g.Refresh()
+            g.SelectGanttItem(tasks(1))
+            g.LastSelectedItem = tasks(1)
+            g.SearchSettings.SearchString = "Alpha"
+            Dim shown As New List(Of String)
+            Dim timer = EstimateWindowTests.AnswerDialogsSoon(shown)
+            Try
+                g.Search()
+            Finally
+                timer.Stop()
+            End Try
+            Assert.Empty(shown) ' no "not found" message
+            Assert.True(tasks(0).Selected)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AResourceCanBeDeselectedInTheResourcesView()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            Dim alice = g.AddResource("Alice", "Engineer", 50)
+            g.AddTask(Monday, Monday.AddDays(1), "Design").AddResource(alice)
+            g.ViewMode = Gantt.ViewModes.Resources
+            g.SelectGanttItem(alice)
+            g.SelectGanttItem(alice, False)
+            Assert.DoesNotContain(g.ResourceBars.Cast(Of TaskItem), Function(b) b.Selected)
+        End Using
+    End Sub
+
 End Class
