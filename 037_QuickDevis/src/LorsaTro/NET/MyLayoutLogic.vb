@@ -14,7 +14,7 @@ Public Class MyLayoutLogic : Inherits LayoutLogicStandard
     Dim da As SQLite.SQLiteDataAdapter
     Friend BehavesAsAWBSInsteadOfAWaterfall As Boolean = False
     Dim PlannerIsShownAsAWBS = False
-    Dim DecimalSeparator As String = System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.NumberDecimalSeparator
+    Dim DecimalSeparator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
     'Cette routine convertit les séparateurs décimaux (, ou . selon les paramètres linguistiques de l'utilisateur) 
     'en code national quel que soit le paramétrage du format
     Private Function AdaptDotToSeparator(ByVal PositionOnScreen As String) As String
