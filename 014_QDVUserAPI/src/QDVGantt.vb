@@ -25,7 +25,7 @@ Partial Public Class QDVGantt
     ''' <summary>
     ''' Captured once per instance and used only when parsing stored row positions.
     ''' </summary>
-    Private DecimalSeparator As String = System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.NumberDecimalSeparator
+    Private DecimalSeparator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
     Private _HammockTasksAllowed As Boolean = False
     ''' <summary>
     ''' Fixed at construction from the editing options. When False, hammock data is neither read nor
