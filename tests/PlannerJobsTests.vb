@@ -179,6 +179,38 @@ Public Class PlannerJobsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The documents of scenarios (022 ScenariosGenerator): the dialog opens on saved settings that list a report of
+    ''' another kind beside a Stimulsoft one; the user checks the Stimulsoft report and closes the dialog. The settings
+    ''' keep both reports and the check.
+    ''' </summary>
+    <Fact>
+    Public Sub TheScenariosDocumentsDialogSavesSettingsListingAReportOfAnotherKind()
+        Dim profile = Path.Combine(Path.GetTempPath(), "scenarios_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(profile)
+        Dim reports = {Path.Combine(profile, "notes.txt"), Path.Combine(profile, "prices.mrt")}
+        Dim generator As New LorsaTro.Ui.Scenarios.ScenariosGenerator(New Dictionary(Of String, clScenarios.ScenarioInfo),
+            New Dictionary(Of String, String) From {{"WBS_Quantity", "Quantity"}}, profile, Nothing)
+        generator.SaveSettings(New LorsaTro.Ui.Scenarios.ScenariosGenerator.ScenariosSettings With {.targetFolder = profile, .Reports = reports.ToList()})
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown,
+            Function(f)
+                If f.GetType().Name <> "CreateScenariosDocumentsForm" Then Return False
+                Dim list = CType(EstimateModulesTests.Friendly(f, "listViewReports"), ListView)
+                list.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "prices.mrt").Checked = True
+                CType(EstimateModulesTests.Friendly(f, "buttonClose"), Button).PerformClick()
+                Return True
+            End Function)
+        Try
+            generator.ShowCreateScenariosDocumentsForm(False)
+        Finally
+            t.Stop()
+        End Try
+        Dim settings = generator.LoadSettings()
+        Assert.Equal(reports, settings.Reports)
+        Assert.Equal({reports(1)}, settings.SelectedReports)
+    End Sub
+
     ''' <summary>The macro editor of the program (033) in this process, with its window.</summary>
     Private Shared Function OpenEditor(api As Common) As Ixdaza.EditorConnector.IEditor
         Dim provider As New QDV_Editor.LocalEditorProvider(New Ixdaza.EditorConnector.RemotingQdvEnvironment(api))
