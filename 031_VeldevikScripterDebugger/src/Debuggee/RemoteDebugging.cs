@@ -5,6 +5,7 @@ using System.Runtime.Remoting;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Ipc;
 using System.Runtime.Serialization.Formatters;
+using System.Security.Principal;
 
 namespace Veldevik.Scripter.Debugger
 {
@@ -123,6 +124,7 @@ namespace Veldevik.Scripter.Debugger
                 ["name"] = name,
                 ["portName"] = portName,
                 ["typeFilterLevel"] = TypeFilterLevel.Full,
+                ["authorizedGroup"] = WindowsIdentity.GetCurrent().Name,
             };
             return new IpcChannel(properties, new BinaryClientFormatterSinkProvider(),
                 new BinaryServerFormatterSinkProvider { TypeFilterLevel = TypeFilterLevel.Full });
