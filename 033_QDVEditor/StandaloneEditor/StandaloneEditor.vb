@@ -17,6 +17,7 @@ Module StandaloneEditor
         ' the editor here; objects go both ways by reference.
         Dim props As New Hashtable
         props("portName") = "Qdv_StandaloneEditor_" & Guid.NewGuid().ToString("N")
+        props("authorizedGroup") = System.Security.Principal.WindowsIdentity.GetCurrent().Name
         Dim serverProvider As New BinaryServerFormatterSinkProvider With {.TypeFilterLevel = Runtime.Serialization.Formatters.TypeFilterLevel.Full}
         ChannelServices.RegisterChannel(New IpcChannel(props, New BinaryClientFormatterSinkProvider, serverProvider), False)
 
