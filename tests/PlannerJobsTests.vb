@@ -323,6 +323,71 @@ Public Class PlannerJobsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' In the watches window, the user edits a member of an expanded watch (OK in the watch dialog): the member becomes
+    ''' a watch of its own.
+    ''' </summary>
+    <Fact>
+    Public Sub EditingAMemberOfAWatchAddsItAsAWatch()
+        Dim file = Path.Combine(Path.GetTempPath(), "member_" & Guid.NewGuid().ToString("N") & ".cs")
+        IO.File.WriteAllText(file, "public class Macro
+{
+    public static void Main()
+    {
+        int[] values = { 1, 2 };
+        int total = values[0] + values[1];
+    }
+}")
+        Dim run As New Veldevik.Scripter.ScriptRun With {.ScriptLanguage = Veldevik.Scripter.ScriptLanguage.CSharp, .ScriptMode = Veldevik.Scripter.ScriptMode.Debug, .AssemblyKind = Veldevik.Scripter.ScriptAssemblyKind.DynamicLibrary}
+        run.ScriptSource.Files.Add(file)
+        Using frm As New Form, dbg As New Veldevik.Scripter.Debugger.ScriptDebugger With {.ScriptRun = run}
+            Dim watches As New Veldevik.Scripter.Debugger.UI.Watches With {.Dock = DockStyle.Fill}
+            frm.Controls.Add(watches)
+            frm.Show()
+            watches.Debugger = dbg
+            dbg.EventsSyncAction = Sub(action) frm.BeginInvoke(action)
+            Assert.True(run.Compile())
+            Dim stops As Integer = 0
+            AddHandler dbg.ExecutionStopped, Sub(s, e) Threading.Interlocked.Increment(stops)
+            Dim waitFor = Function(condition As Func(Of Boolean)) As Boolean
+                              Dim until = DateTime.Now.AddSeconds(20)
+                              While Not condition() AndAlso DateTime.Now < until
+                                  Application.DoEvents()
+                                  Threading.Thread.Sleep(20)
+                              End While
+                              Return condition()
+                          End Function
+            Dim tree = CType(EstimateModulesTests.Friendly(watches, "watchesTreeView"), TreeView)
+            Dim shownTree = Function() String.Join(" | ", tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+            dbg.Breakpoints.AddBreakpoint(file, 6)
+            dbg.StartDebugging(New Veldevik.Scripter.Debugger.StartDebuggingOptions With {.BreakOnStart = False})
+            Assert.True(waitFor(Function() stops = 1))
+            watches.AddWatch("values")
+            Assert.True(waitFor(Function() tree.Nodes.Count = 1 AndAlso tree.Nodes(0).Text.StartsWith("values =")), shownTree())
+            tree.Nodes(0).Expand()
+            Dim member = Function() tree.Nodes(0).Nodes.Cast(Of TreeNode)().FirstOrDefault(Function(n) n.Text.EndsWith(" = 2"))
+            Assert.True(waitFor(Function() member() IsNot Nothing))
+            tree.SelectedNode = member()
+            ' the watch dialog is answered with OK
+            Dim shown As New List(Of String)
+            Dim answer = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                          CType(EstimateModulesTests.Friendly(f, "okButton"), Button).PerformClick()
+                                                                          Return True
+                                                                      End Function)
+            Try
+                ' the member's node double-clicked
+                GetType(Veldevik.Scripter.Debugger.UI.Watches).GetMethod("WatchesTreeView_NodeMouseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).
+                    Invoke(watches, {tree, New TreeNodeMouseClickEventArgs(tree.SelectedNode, MouseButtons.Left, 2, 0, 0)})
+            Finally
+                answer.Stop()
+            End Try
+            Assert.True(waitFor(Function() tree.Nodes.Count = 2 AndAlso tree.Nodes(1).Text.EndsWith(" = 2")), shownTree())
+            dbg.Breakpoints.Clear()
+            dbg.Continue()
+            Assert.True(waitFor(Function() Not dbg.IsStarted))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AWorkbookWithAFormulaComputesAndOpensAgainFromItsFile()
         Dim file = Path.Combine(Path.GetTempPath(), "formula_" & Guid.NewGuid().ToString("N") & ".xlsx")
