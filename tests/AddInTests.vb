@@ -103,6 +103,89 @@ Public Class AddInTests
         Assert.True(RibbonControl(ribbon, "btnLINKESTIMATE").Enabled)
     End Sub
 
+    <Fact>
+    Public Sub TheFinalColumnWizardListsEveryTypedRowOfTheCustomerMapping()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        ZenreNex.Global.ParameterSet(ZenreNex.Global.QDVXLS_ParamQDVImportColumns, "{""WBS"":[""QTY""]}")
+        ZenreNex.Global.ParameterSet(ZenreNex.Global.QDVXLS_ParamQDVNbValues, 1)
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Name = ZenreNex.Global.gvCUSTOMER_MAPPING
+        For row = 1 To 60
+            sheet.Range("A" & row).Value = "T" : sheet.Range("E" & row).Value = "Line " & row
+        Next
+        sheet.Activate()
+
+        Dim grid As DataGridView = Nothing
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                               grid = f.Controls.Find("dgMODEL", True).OfType(Of DataGridView).FirstOrDefault()
+                                                                               Return False
+                                                                           End Function)
+        CType(RibbonControl(ribbon, "btnFINALCOLUMN"), RibbonButton).PerformClick()
+        t.Stop()
+        Assert.Equal("Line 60", grid.Rows(59).Cells("DESCRIPTION").Value)
+    End Sub
+
+    <Fact>
+    Public Sub UnlinkingTheEstimateGivesExcelItsAlertsBack()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        excel.Workbooks.Add()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "estimate.qdv")
+        IO.File.WriteAllText(file, "")
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f) EstimateWindowTests.TypeFileName(f, file))
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        CType(RibbonControl(ribbon, "btnLINKESTIMATE"), RibbonButton).PerformClick()
+        t.Stop()
+        excel.DisplayAlerts = True
+
+        t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                           f.DialogResult = DialogResult.OK
+                                                                           Return True
+                                                                       End Function)
+        CType(RibbonControl(ribbon, "btnUNLINK"), RibbonButton).PerformClick()
+        t.Stop()
+        Assert.True(excel.DisplayAlerts)
+    End Sub
+
+    <Fact>
+    Public Sub EstimateToCustomerAsksBeforeUsingAMappingSheetHoldingOneNumber()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Name = "MAPPING#1"
+        sheet.Range("A1").Value = 5
+
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        CType(RibbonControl(ribbon, "btnQVV2CUST"), RibbonButton).PerformClick()
+        t.Stop()
+        Assert.Equal(1, shown.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TheRepartitionParametersAreSavedWhileNoColumnIsChosen()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        excel.Workbooks.Add()
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        Dim shownPane = Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Text = "Pricing tool")
+        If shownPane() Is Nothing Then CType(RibbonControl(ribbon, "btnTASKPANE"), RibbonButton).PerformClick()
+        Dim pane = shownPane()
+        Dim tabs = pane.Controls.Find("tabControl1", True).OfType(Of TabControl).Single()
+        tabs.SelectedTab = tabs.TabPages.Cast(Of TabPage).Single(Function(p) p.Name = "tabREPARTPARAM")
+
+        CType(pane.Controls.Find("btnREPARTPARAMSAVE", True).Single(), Button).PerformClick()
+        CType(RibbonControl(ribbon, "btnTASKPANE"), RibbonButton).PerformClick()
+        Dim saved = ZenreNex.Global.ParameterGetAsString(ZenreNex.Global.Repart_RepartParameter)
+        Assert.Contains("""ComboChoice"":""""", saved)
+        Assert.DoesNotContain("""ComboChoice"":null", saved)
+    End Sub
+
     Private Shared Function Texts(c As Control) As IEnumerable(Of String)
         Return {c.Text}.Concat(c.Controls.Cast(Of Control).SelectMany(AddressOf Texts))
     End Function
