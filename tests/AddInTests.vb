@@ -186,6 +186,65 @@ Public Class AddInTests
         Assert.DoesNotContain("""ComboChoice"":null", saved)
     End Sub
 
+    <Fact>
+    Public Sub DispatchingATotalOverItsChildrenKeepsTheTotalWhenAChildIsASubtotal()
+        Dim excel As Excel.Application = Nothing
+        LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Name = "MAPPING#1"
+        ZenreNex.Global.ParameterSet(ZenreNex.Global.QDVXLS_ParamQDVC2CustomerInputRange, "$E$2:$E$7", 0)
+        ' depths in B; E2 totals the depth-1 rows, E4 (depth 1) totals its own depth-2 rows
+        sheet.Range("B2:B7").Value = New Object(,) {{0}, {1}, {1}, {2}, {2}, {1}}
+        sheet.Range("E3:E7").Value = New Object(,) {{20}, {"=SUMIF(B5:B6,2,E5:E6)"}, {1}, {1}, {4}}
+        sheet.Range("E2").Formula = "=SUMIF(B3:B7,1,E3:E7)"
+
+        excel.RightClick(sheet.Range("E2"))
+        ZenreNex.PricingManagement.DispatchValue()
+
+        Assert.Equal(26.0, CDbl(sheet.Range("E2").Value2), 6)
+        Assert.Equal(26.0 / 3, CDbl(sheet.Range("E4").Value2), 6)
+    End Sub
+
+    <Fact>
+    Public Sub PercentValueOnACopiedMappingSheetSaysToSelectAMapping()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        sheet.Name = "MAPPING#1 (2)"
+        sheet.Activate()
+
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                           shown.AddRange(Texts(f))
+                                                                           Return False
+                                                                       End Function)
+        CType(RibbonControl(ribbon, "btnPERCENTVALUE"), RibbonButton).PerformClick()
+        t.Stop()
+        Assert.Contains("You must generate or select a resulting mapping to continue.", shown)
+    End Sub
+
+    <Fact>
+    Public Sub RefreshingATargetWithoutZonesGuessesItsItemAndDescriptionColumns()
+        Dim excel As Excel.Application = Nothing
+        Dim ribbon = LoadedRibbon(excel)
+        Dim book = excel.Workbooks.Add()
+        CType(RibbonControl(ribbon, "btnPRICING"), RibbonButton).PerformClick()
+        Dim sheet As Excel.Worksheet = book.Worksheets(1)
+        ' item, level (to be computed), description, value
+        sheet.Range("A1:D3").Value = New Object(,) {{"1", Nothing, "Earthworks", 10}, {"1.1", Nothing, "Trench digging", 4}, {"1.2", Nothing, "Backfilling", 6}}
+        sheet.Range("A1:D3").Select()
+        Dim menu = CType(RibbonControl(ribbon, "mnuTARGETDEFINE"), RibbonMenu)
+        menu.PerformItemsLoading()
+        CType(menu.Items(0), RibbonButton).PerformClick()
+        ZenreNex.Global.ParameterSet(ZenreNex.Global.QDVXLS_ParamCustomerOrigins, "{}")
+
+        CType(RibbonControl(ribbon, "btnCUSTREARRANGE"), RibbonButton).PerformClick()
+
+        Assert.Equal({0, 1, 2}, {ZenreNex.Global.QDVXLS_ParamCustomerPosItem, ZenreNex.Global.QDVXLS_ParamCustomerPosLevel, ZenreNex.Global.QDVXLS_ParamCustomerPosDescription}.Select(Function(p) CInt(ZenreNex.Global.ParameterGet(p))))
+    End Sub
+
     Private Shared Function Texts(c As Control) As IEnumerable(Of String)
         Return {c.Text}.Concat(c.Controls.Cast(Of Control).SelectMany(AddressOf Texts))
     End Function
