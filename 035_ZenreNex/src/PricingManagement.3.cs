@@ -50,7 +50,7 @@ namespace ZenreNex
 
             // Unsaved zone edits need explicit consent. A refusal returns a failure with
             // MessageType None, so no message is shown.
-            if ((Globals.ThisAddIn.TaskPanelPricingTool.isModified) && (Global.MessageConfirm(Properties.Resources.QuestionContinueWithoutSavingZones) != System.Windows.Forms.DialogResult.Yes))
+            if ((Globals.ThisAddIn.TaskPanelPricingTool.isModified) && (Global.MessageConfirm(Properties.Resources.QuestionContinueWithoutSavingZones) != System.Windows.Forms.DialogResult.OK))
             {
                 ReturnedResult.ResultOK = false;
                 ReturnedResult.MessageType = Global.MessageType.None;
