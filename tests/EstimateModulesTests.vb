@@ -148,6 +148,9 @@ Public Class EstimateModulesTests
                                                                       CType(f.AcceptButton, Button).PerformClick()
                                                                       Return True
                                                                   End Function)
+            ' the new task spans the chart's start + 10 days, which an empty chart takes from the clock (a month ago, hour
+            ' included, FixDateSpan): a fixed Monday at midnight instead, set while item layout is suspended so FixDateSpan keeps it
+            w.MatchingEstimate.Gantt1.SuspendItemLayout() : w.MatchingEstimate.Gantt1.StartDate = New Date(2026, 11, 9) : w.MatchingEstimate.Gantt1.ResumeItemLayout()
             Elegant.Ui.ApplicationCommands.InsertTaskInGantt.Execute()
             t.Stop()
             Assert.Equal("", ErrorsSince(before))
