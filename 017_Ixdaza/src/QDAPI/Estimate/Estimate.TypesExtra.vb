@@ -6,7 +6,7 @@ Namespace QDAPI
         ' read, added by helper-15 through partial declarations (noted in /tmp/team/requests.md, so
         ' they are not declared twice).
 
-        ''' <summary>The amounts an error of the overhead tells (038 EstimateCalculation.9.vb:185-207).</summary>
+        ''' <summary>The amounts an error of the overhead tells (038 EstimateCalculation.Compute.vb:185-207).</summary>
         Partial Public Class OverheadErrorData
             ''' <summary>The quantity that could not be loaded (Error_Loading_Calculated_Quantity...).</summary>
             Public Quantity As Double
