@@ -2,8 +2,9 @@ Namespace Quick_Devis.NET
 ''' <summary>
 ''' The state of the estimate window that its pieces share: the estimate and the API it works on,
 ''' the objects that run each view, the options read from the estimate by LoadGlobalOptions, and
-''' the busy flags of the event handlers. The constructor (frmEstimate.19) gives them their
-''' starting values and creates the view objects; Reindex (frmEstimate.25) creates them again.
+''' the busy flags of the event handlers. The constructor (frmEstimate.ConstructorAndMinutesMenu)
+''' gives them their starting values and creates the view objects; Reindex
+''' (frmEstimate.ReindexAndExport) creates them again.
 ''' </summary>
 Partial Public Class frmEstimate
 
