@@ -16,7 +16,7 @@ Namespace QDAPI
             Public Compensation As Double
         End Class
 
-        ''' <summary>What the tooltip of a row of a set shows (037 frmEstimate.13.vb), filled by GetCurrentSetInfo.</summary>
+        ''' <summary>What the tooltip of a row of a set shows (037 frmEstimate.MinutesTooltipAndCursorMoves.vb), filled by GetCurrentSetInfo.</summary>
         Partial Public Class SpecialinfoOnSetForTooltip
             ''' <summary>The throughput of the row (field THROUGHPUT_PACE) as text; "1" when it has none.</summary>
             Public currentRowThroughPut As String = "1"
