@@ -1,7 +1,7 @@
 Imports QDAPI
 Imports Quick_Devis.NET
 
-''' <summary>An estimate made from the ribbon and by typing only, as a new user makes it (issue 24).</summary>
+''' <summary>An estimate made from the ribbon and by typing only, as a new user makes it.</summary>
 Public Class TypedEstimateTests
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports QDAPI
 Imports Quick_Devis.NET
 
-''' <summary>The VAT rows of the BoQ (037 clBoq) and of the WBS report (clReportsWBS) as a new user shows them (issue 28).</summary>
+''' <summary>The VAT rows of the BoQ (037 clBoq) and of the WBS report (clReportsWBS) as a new user shows them.</summary>
 Public Class VatRowsTests
 
     ''' <summary>The three rows at the estimate's 21 % of the tasks 1.1 to 1.3 that <see cref="TypeThreeTasks"/> types.</summary>

@@ -646,7 +646,7 @@ ProcessFreeColumnAndWBSTasks:
                                     Dim lastGUID As String = ""
 
                                     ' Finish edit by calculating or not
-                                    'use return quantity columns instead of quantity=>issue 1002
+                                    'use return quantity columns instead of quantity
                                     If ColumnReturnQtyProgress <> -1 AndAlso ColumnQty <> -1 AndAlso estimate.IsProgressStatement AndAlso ExpandedWorksheet.Cells(Row, ColumnReturnQtyProgress).HasFormula AndAlso
                                         IsNumeric(ExpandedWorksheet.Cells(Row, ColumnReturnQtyProgress).Value) AndAlso
                                           ExpandedWorksheet.Cells(Row, ColumnQty).Value <> ExpandedWorksheet.Cells(Row, ColumnReturnQtyProgress).Value Then

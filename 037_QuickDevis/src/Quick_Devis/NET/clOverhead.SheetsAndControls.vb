@@ -366,7 +366,6 @@ Partial Public Class clOverhead
                 If WasProtected Then wbView.ActiveWorksheet.Protect("")
             End If
 
-            ' Issue 378
             ' the view was already wrong when we got here
             ' possible error Source
             ' first time the ActiveCell is "Busy" because we are holding a cell and the click in another sheet performs a Click in the original sheet 

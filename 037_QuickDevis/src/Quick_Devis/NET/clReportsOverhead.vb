@@ -961,7 +961,6 @@ Public Class clReportsOverhead
                 Dim MaxColumn As Integer = wks.UsedRange.Column + wks.UsedRange.ColumnCount - 1
                 Dim MaxRow As Integer = wks.UsedRange.Row + wks.UsedRange.RowCount - 1
 
-                'Issue 3249
                 For Each Shpe As IShape In wks.Shapes
                     If Shpe.BottomRightCell IsNot Nothing Then
                         If Shpe.BottomRightCell.Column > MaxColumn Then MaxColumn = Shpe.BottomRightCell.Column
