@@ -249,7 +249,6 @@ public class DbCommandService : DbCommand, IDisposable
             if (responsesMsg.IsSuccessStatusCode)
             {
                 var response = Newtonsoft.Json.JsonConvert.DeserializeObject(responsesMsg.Content.ReadAsStringAsync().Result);
-                var response2 = response.GetType().ToString();
                 resultList = Newtonsoft.Json.JsonConvert.DeserializeObject<System.Collections.Generic.List<System.Collections.Generic.Dictionary<string, object>>>(response.ToString());
             }
             else
