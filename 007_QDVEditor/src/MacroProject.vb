@@ -559,7 +559,7 @@ Class MacroProject
                             mainMacroNode.Nodes.Add(NewNodeInTree)
                             NewNode = NewNodeInTree
 
-                        ElseIf InStr(fileInfo.Name, ".cs", CompareMethod.Text) > 0 Then
+                        ElseIf InStr(fileInfo.Name, ".cs", CompareMethod.Text) > 0 AndAlso InStr(fileInfo.Name, ".MODULE.cs", CompareMethod.Text) = 0 Then
                             Dim nodeText As String = Replace(fileInfo.Name, Me.MacroID & ".", "", 1, -1, CompareMethod.Text)
                             NewNodeInTree = CreateCodeFileNode(fileInfo.FullName, nodeText, EditorTreeNode.NodeTypeEnum.NODE_CLASS, False)
                             mainMacroNode.Nodes.Add(NewNodeInTree)
