@@ -177,7 +177,7 @@ Friend Class CreatePMDatabase
                             ' give unknown and mark the column changed.
                             updateProjectTableIsChanged &= String.Format("@{0}_ischanged = case when isnull(i.{0},-999) = isnull(d.{0},-999) then 0 else 1 end,", pmcol.ColumnName)
                         Else
-                            updateProjectTableIsChanged &= String.Format("@{0}_ischanged = case when i.{0} = d.{0} then 0 else 1 end,", pmcol.ColumnName)
+                            updateProjectTableIsChanged &= String.Format("@{0}_ischanged = case when i.{0} = d.{0} or (i.{0} is null and d.{0} is null) then 0 else 1 end,", pmcol.ColumnName)
                         End If
                     End If
                 Next
@@ -189,7 +189,7 @@ Friend Class CreatePMDatabase
                         updateProjectTableSQL &= sysColumn & ", " & sysColumn & "_ischanged,"
                         updateProjectTableCoalesceParam &= sysColumn & ", @" & sysColumn & "_ischanged,"
                         projectTableParamCoalesceDefaultValue &= "@" & sysColumn & "_ischanged bit=0,"
-                        updateProjectTableIsChanged &= String.Format("@{0}_ischanged = case when i.{0} = d.{0} then 0 else 1 end,", sysColumn)
+                        updateProjectTableIsChanged &= String.Format("@{0}_ischanged = case when i.{0} = d.{0} or (i.{0} is null and d.{0} is null) then 0 else 1 end,", sysColumn)
                     Next
                 End If
             End If
@@ -242,11 +242,11 @@ Friend Class CreatePMDatabase
             sbProjectTable = sbProjectTable.Replace("getdate()", "getutcdate()")
             createScriptText = createScriptText.Replace("getdate()", "getutcdate()")
         End If
-        ' These placeholders are replaced as text before String.Format, so a brace in an inserted
-        ' value, such as PM_UCC_PSW, is read as a format item.
+        ' These placeholders are replaced as text before String.Format, so braces in an inserted
+        ' free-text value, such as PM_UCC_PSW, are doubled to be kept literally.
         createDatabaseAndTablesTemplate = createDatabaseAndTablesTemplate.Replace("@USE_UTC_TIMES", If(useUTCTimes, "1", "0"))
         createDatabaseAndTablesTemplate = createDatabaseAndTablesTemplate.Replace("@UCC_ENABLED", If(GetWorkbookDefinedName(wb, "PM_UCC_ENABLED", False), "1", "0"))
-        createDatabaseAndTablesTemplate = createDatabaseAndTablesTemplate.Replace("@UCC_PSW", SQLString(CStr(GetWorkbookDefinedName(wb, "PM_UCC_PSW", ""))))
+        createDatabaseAndTablesTemplate = createDatabaseAndTablesTemplate.Replace("@UCC_PSW", SQLString(CStr(GetWorkbookDefinedName(wb, "PM_UCC_PSW", ""))).Replace("{", "{{").Replace("}", "}}"))
         createDatabaseAndTablesTemplate = createDatabaseAndTablesTemplate.Replace("@CHANGE_TRACKING_ENABLED", If(changeTrackingEnabled, "1", "0"))
         ' Inverted: PM_QDV_FUNCTIONS_ENABLED true writes 0.
         createDatabaseAndTablesTemplate = createDatabaseAndTablesTemplate.Replace("@HideQDVEstimateButtons", If(GetWorkbookDefinedName(wb, "PM_QDV_FUNCTIONS_ENABLED", True), "0", "1"))
