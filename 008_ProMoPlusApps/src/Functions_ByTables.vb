@@ -37,7 +37,7 @@ Module Module1
         End If
         result = result.Replace("&", " + ").Replace("""", "'").Replace(table.ToLower & ".", tblAlias & ".").Replace("[", "").Replace("]", "")
 
-        If Not result.StartsWith(tblAlias.ToLower & ".") AndAlso Not field Like "concat(*,*)" Then
+        If Not result.StartsWith(tblAlias & ".", StringComparison.OrdinalIgnoreCase) AndAlso Not field Like "concat(*,*)" Then
             result = tblAlias & "." & result
         End If
         Return result
