@@ -82,6 +82,8 @@ Public Class MyWorkbookView
 	Private _readOnlyMode As Boolean = False
 	Private _enabledEditMode As Boolean = True
 	Private myEditControl As Control
+	Private myEditFont As Font = Nothing
+	Private typedEntry As Boolean = False
 
 	Private RepaintBusy As Boolean = False
 	Private Behavior As New MyWorkbookView.ViewBehavior
@@ -217,7 +219,7 @@ Public Class MyWorkbookView
 				Select Case e.KeyChar
 					Case Chr(13)
 						Exit Sub
-					Case Chr(25)
+					Case Chr(25), Chr(27)
 						Exit Sub
 					Case ControlChars.Tab
 						Exit Sub
@@ -227,7 +229,9 @@ Public Class MyWorkbookView
 						If Me.ActiveCell.Locked Then Exit Sub
 						If EnabledEditMode Then
 							Dim entry As PMControl = PMDesc.GetPMControl(Me.ActiveCell)
+							typedEntry = True
 							CreateMyControl(e.KeyChar, False)
+							typedEntry = False
 						End If
 						Exit Sub
 				End Select
@@ -335,7 +339,7 @@ Public Class MyWorkbookView
 								txt = CStr(s * 100)
 							End If
 						End If
-						myTextBox.Text = If(isReadOnly, text, txt)
+						myTextBox.Text = If(isReadOnly OrElse typedEntry, text, txt)
 					Case PMControlType.COMBOLIST 'Ok
 						myComboBox.Items.AddRange(alVals.ToArray)
 						myComboBox.SelectedItem = PMctl.Value
@@ -385,6 +389,7 @@ Public Class MyWorkbookView
 
 				Dim myFont As New Font(ActiveCell.Font.Name, size, style, GraphicsUnit.Point, 0)
 				myEditControl.Font = myFont
+				myEditFont = myFont
 
 				' Colors are copied only from cells with a fill. Otherwise the editor keeps its
 				' default colors.
@@ -708,8 +713,13 @@ Public Class MyWorkbookView
 		Try
 			LeaveEditMode()
 			If Not myEditControl Is Nothing Then
-				Me.Controls.Remove(myEditControl)
+				Dim oldControl As Control = myEditControl
+				Dim oldFont As Font = myEditFont
 				myEditControl = Nothing
+				myEditFont = Nothing
+				Me.Controls.Remove(oldControl)
+				oldControl.Dispose()
+				If Not oldFont Is Nothing Then oldFont.Dispose()
 			End If
 		Catch
 		End Try
@@ -1168,7 +1178,7 @@ Public Class MyWorkbookView
 			' A node may not be dropped onto empty space, its own parent or itself. It may not go
 			' under a child of a node named "-2", and a node with children may not go onto "-2"
 			' itself.
-			If DragToNode Is Nothing OrElse dragFromNode.Parent Is DragToNode OrElse dragFromNode Is DragToNode OrElse (Not (DragToNode.Parent Is Nothing) AndAlso DragToNode.Parent.Name = "-2") OrElse (DragToNode.Name = "-2" AndAlso dragFromNode.Nodes.Count > 0) Then
+			If DragToNode Is Nothing OrElse dragFromNode Is Nothing OrElse dragFromNode.Parent Is DragToNode OrElse dragFromNode Is DragToNode OrElse (Not (DragToNode.Parent Is Nothing) AndAlso DragToNode.Parent.Name = "-2") OrElse (DragToNode.Name = "-2" AndAlso dragFromNode.Nodes.Count > 0) Then
 				e.Effect = DragDropEffects.None
 				Exit Sub
 			End If
