@@ -815,6 +815,7 @@ Public Class PMApplication
         Dim wbkTemplate As IWorkbook = Nothing
         Dim templateUpgraded As Boolean
         Dim templateVersion As Double
+        Try
         wbkTemplate = SpreadsheetGear.Factory.GetWorkbook(UserTemplateFileName, CultureInfo.CurrentCulture)
 
         templateVersion = ProMoPlus.Common.CommonUtility.GetPMTemplateVersion(wbkTemplate)
@@ -884,7 +885,9 @@ Public Class PMApplication
         If templateUpgraded Then
             wbkTemplate.Save()
         End If
-        wbkTemplate.Close()
+        Finally
+            ProMoPlus.Common.CommonUtility.SafeCloseWorkbook(wbkTemplate)
+        End Try
     End Sub
 
     Public Sub RepairTemplate(templateWbk As IWorkbook, repairTemplateClient As IRepairTemplateClient)
