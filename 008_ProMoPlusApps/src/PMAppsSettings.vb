@@ -18,12 +18,15 @@ Public Class PMAppsSettingsLoader
 			' To write to a file, you create a StreamWriter object.
 			Dim WriteFileStream As New FileStream(tmpFilePath, FileMode.Create)
 			Dim myWriter As New StreamWriter(WriteFileStream)
-
-			' Serialize the settings object to the file.
-			SerializerObj.Serialize(myWriter, us)
-			myWriter.Close()
-			File.Copy(tmpFilePath, fileName, True)
-			CommonUtility.SafeDeleteFile(tmpFilePath, False)
+			Try
+				' Serialize the settings object to the file.
+				SerializerObj.Serialize(myWriter, us)
+				myWriter.Close()
+				File.Copy(tmpFilePath, fileName, True)
+			Finally
+				myWriter.Close()
+				CommonUtility.SafeDeleteFile(tmpFilePath, False)
+			End Try
 		Catch ex As Exception
 			CommonUtility.HandleGeneralError(ex, True, "An error occurred in PM user settings saving.")
 		End Try
@@ -43,7 +46,7 @@ Public Class PMAppsSettingsLoader
 				Dim SerializerObj As New XmlSerializer(GetType(PMAppsSettings))
 
 				' Open the file containing the data that you want to deserialize.
-				Dim ReadFileStream As New FileStream(settingsFile, FileMode.Open)
+				Dim ReadFileStream As New FileStream(settingsFile, FileMode.Open, FileAccess.Read)
 				myReader = New StreamReader(ReadFileStream)
 
 				' Call the Deserialize method and cast to the object type.
