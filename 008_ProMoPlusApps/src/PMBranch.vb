@@ -118,13 +118,13 @@ Public Class PMBranch
     Dim updated As Integer
 
     If AllUsersAccess Then
-      Using cmd = MasterConMgr.CreateCommand($"DELETE FROM eucc_projects_bu_access WHERE bu_id = {BUID} and pid = {pid}")
+      Using cmd = conMgr.CreateCommand($"DELETE FROM eucc_projects_bu_access WHERE bu_id = {BUID} and pid = {pid}")
         cmd.ExecuteNonQuery()
         cmd.CommandText = $"update eucc_projects_bu set all_bu_users_access = 1 where bu_id = {BUID} and pid = {pid}"
         cmd.ExecuteNonQuery()
       End Using
     Else
-      Using cmd = MasterConMgr.CreateCommand($"update eucc_projects_bu set all_bu_users_access = 0 where bu_id = {BUID} and pid = {pid}")
+      Using cmd = conMgr.CreateCommand($"update eucc_projects_bu set all_bu_users_access = 0 where bu_id = {BUID} and pid = {pid}")
         updated = cmd.ExecuteNonQuery()
         ' Without a eucc_projects_bu row no user row is written, yet the state is still taken as
         ' saved below.
