@@ -42,7 +42,7 @@ Public Class PMNumber
 
         ' LoadGLBSettings pads GLB_FixedText to at least four ";"-separated entries, one per part
         ' below.
-        Dim arrFix = Me.GLB_FixedText.Split(";")
+        Dim arrFix = (Me.GLB_FixedText & ";;;").Split(";")
 
         ' Each snapshot holds the number built so far and serves as the base for relative
         ' numbering. Example: parts "PRJ", none, "SALES", none give NumberPrefix "PRJ", NumberNext
@@ -106,9 +106,9 @@ Public Class PMNumber
                 Else
                     ' Takes the text after the last "-" of every project number under the chosen
                     ' base. "_" is escaped because it is a LIKE wildcard, and parts use it in
-                    ' place of spaces and other characters. A non-numeric maximum leaves
-                    ' autoNumber at 1.
-                    Dim obj As Object = conMgr.ExecuteScalar(String.Format("select MAX(REVERSE(SUBSTRING(REVERSE(number), 0, CHARINDEX('-', REVERSE(number))))) from projects with (updlock) where number like {1}", SQLString(numberBeforeAutoNum & "-%"), SQLString(numberBeforeAutoNum.Replace("_", "[_]") + "-%")))
+                    ' place of spaces and other characters. Non-numeric tails are skipped, and
+                    ' when none is left autoNumber stays at 1.
+                    Dim obj As Object = conMgr.ExecuteScalar(String.Format("select MAX(CASE WHEN t <> '' AND t NOT LIKE '%[^0-9]%' AND LEN(t) < 10 THEN CAST(t AS int) END) from (select REVERSE(SUBSTRING(REVERSE(number), 0, CHARINDEX('-', REVERSE(number)))) as t from projects with (updlock) where number like {1}) x", SQLString(numberBeforeAutoNum & "-%"), SQLString(numberBeforeAutoNum.Replace("_", "[_]") + "-%")))
                     If Not IsDBNull(obj) Then
                         Dim maxNumber As Integer
                         If Integer.TryParse(obj.ToString, maxNumber) Then autoNumber = maxNumber + 1
