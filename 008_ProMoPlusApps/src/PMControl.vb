@@ -135,7 +135,7 @@ Public Class PMControl
 
             ' The configured back colour shows only while the control can be edited. Otherwise the
             ' shared read-mode colour is used.
-            Me.Cell.Interior.Color = SpreadsheetGear.Drawing.Color.GetSpreadsheetGearColor(If(inEditMode AndAlso Me.Enabled, Me.BackColor, PMControl.BackgroundColorReadMode))
+            Me.Cell.Interior.Color = SpreadsheetGear.Drawing.Color.GetSpreadsheetGearColor(If(editable, Me.BackColor, PMControl.BackgroundColorReadMode))
 
         Finally
 
@@ -744,7 +744,7 @@ Public Class PMControl
                     Else
                         Dim val As String = CStr(If(Me.Code, "")).ToLower
                         ' A leading "@" is stripped before comparison. The text is lowercased.
-                        If (val.Substring(0, 1) = "@") Then
+                        If (val.StartsWith("@")) Then
                             val = val.Substring(1)
                         End If
                         If (op.ToLower Like "*like*") Then
@@ -943,8 +943,10 @@ Public Class PMControl
         Next
 
         tw.ExpandAll()
-        Dim selectedNodes As TreeNode() = tw.Nodes.Find(CStr(LastSelectedCode), True)
-        If selectedNodes.Count() > 0 Then tw.SelectedNode = selectedNodes(0)
+        If Not String.IsNullOrEmpty(CStr(LastSelectedCode)) Then
+            Dim selectedNodes As TreeNode() = tw.Nodes.Find(CStr(LastSelectedCode), True)
+            If selectedNodes.Count() > 0 Then tw.SelectedNode = selectedNodes(0)
+        End If
         tw.EndUpdate()
     End Sub
 
