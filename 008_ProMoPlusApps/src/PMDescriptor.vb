@@ -387,7 +387,7 @@ Public Class PMDescriptor
         Dim requestValues As String = String.Format(" VALUES ( @whoown, @number, {0}, @lastchguser, {0}, @projectid, ", MasterConMgr.GetDateFncName())
 
         For Each ctl In PMctls
-            If Not String.IsNullOrEmpty(ctl.ColumnName) AndAlso ctl.Visible AndAlso Not requestValues.Contains("@" + ctl.ColumnName) Then
+            If Not String.IsNullOrEmpty(ctl.ColumnName) AndAlso ctl.Visible AndAlso Not requestValues.Contains("@" + ctl.ColumnName + ", ") Then
                 request += ctl.ColumnName & ", "
                 requestValues += "@" + ctl.ColumnName & ", "
             End If
@@ -1609,7 +1609,7 @@ Public Class PMDescriptor
                     End If
                 Next
 
-                Dim number = CStr(dtChanges.Rows(0).Item("Lnumber"))
+                Dim number = CStrDb(dtChanges.Rows(0).Item("Lnumber"), "")
                 If String.IsNullOrEmpty(number) AndAlso PMtables(tableName).UseAutoNumbering Then
                     ' With auto-numbering and an empty number, a UTC timestamp string fills the
                     ' number. After an insert it is replaced by the new id (id 57 gives number
@@ -1660,6 +1660,9 @@ Public Class PMDescriptor
     Private Sub LoadLists(ByVal cmd As DbCommand, ByVal id As Integer)
         Using New TimeReport("LoadLists", logger)
             Try
+                For Each c In _PMControlCollection(PMControlCol.PMProjectMultiListControls)
+                    c.AddValue(Nothing, Nothing, False, True)
+                Next
                 cmd.Parameters.Clear()
                 CommandAddParameter(cmd, "source", "")
                 CommandAddParameter(cmd, "pid", id)
