@@ -55,7 +55,7 @@ Public Class PMSheetColumnNamesLoader
                     Else
                         Select Case sanitizedColumnName
                             Case "whoown", "number", "creationdate", "lastqdvpath", "lastchguser", "lastchgdate", "projectid", "projectver",
-                                "projectver_letter", "HasDocument", "NumberOfDocuments", "ltlabel", "project_creationdate"
+                                "projectver_letter", "hasdocument", "numberofdocuments", "ltlabel", "project_creationdate"
                                 columnName = sanitizedColumnName
                         End Select
                     End If
@@ -104,7 +104,7 @@ Public Class PMSheetColumnNamesLoader
                             If PMcolumns.ContainsKey("projects." + serieColName) Then columnName = PMcolumns("projects." + serieColName).ColumnAlias
                         Case "value"
                             columnName = serieColName
-                        Case "numberofprojects", "percentofprojects", "whoown", "number", "creationdate", "lastqdvpath", "lastchguser", "lastchgdate",
+                        Case "numberofprojects", "percentofprojects", "whoown", "creationdate", "lastqdvpath", "lastchguser", "lastchgdate",
                             "projectid", "projectver", "projectver_letter", "isactive", "ltlabel", "project_creationdate"
                             columnName = originalColumnName
                         Case Else
