@@ -318,8 +318,9 @@ Public Class PMUser
 
             cmd.CommandText = "INSERT INTO list_permissions (source, uid, settings) VALUES (?source, ?uid, ?settings)"
 
-            CommandAddParameter(cmd, "uid", ID)
             For Each perm As KeyValuePair(Of String, PMListPermission) In _listPermissions
+                cmd.Parameters.Clear()
+                CommandAddParameter(cmd, "uid", ID)
                 CommandAddParameter(cmd, "source", perm.Key)
                 CommandAddParameter(cmd, "settings", perm.Value)
                 cmd.ExecuteNonQuery()
@@ -362,6 +363,11 @@ Public Class PMUser
                         Dim num As Integer = cmd.ExecuteNonQuery
                         If num <> 1 Then Throw New UserChangedException
                     End If
+
+                    cmd.CommandText = "SELECT lastchgdate FROM users WHERE id = @id"
+                    cmd.Parameters.Clear()
+                    CommandAddParameter(cmd, "id", ID)
+                    LastChgDate = CDate(cmd.ExecuteScalar)
 
                     If saveListPerms Then SaveListPermissions()
                     tr.Complete()
