@@ -464,6 +464,8 @@ Public Class PMapps
                         pmApp.Close()
                         MessageBox.Show(String.Format(My.Resources.Resources.MsgBox_SQLFileCreated, sqlFileName, Crypto.DecryptData(pmApp.AppSettings.ConnectionConfig.Remote_Database), Crypto.DecryptData(pmApp.AppSettings.ConnectionConfig.Remote_Address)), My.Resources.Resources.MsgBox_SQLFileCreated_Title, MessageBoxButtons.OK, MessageBoxIcon.Information)
                         openProfileFolder(PMappName)
+                    Else
+                        pmApp.Close()
                     End If
                 Else
                     MessageBox.Show("The SQL file for creation of your PM database can be created only with 'Use my settings' option in Connection settings. Go to 'Edit' function to set it.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -578,10 +580,14 @@ Public Class PMapps
     ''' </summary>
     Private Function ValidateTemplate(PMappName As String) As Boolean
         Dim pmApp As New PMApplication(PMappName, True)
-        pmApp.UpgradeTemplate()
-        pmApp.InitializePMDescriptor(False)
-        Dim checkPassed As Boolean = CheckNotPassedValidations(pmApp, False)
-        pmApp.Close()
+        Dim checkPassed As Boolean
+        Try
+            pmApp.UpgradeTemplate()
+            pmApp.InitializePMDescriptor(False)
+            checkPassed = CheckNotPassedValidations(pmApp, False)
+        Finally
+            pmApp.Close()
+        End Try
         Return checkPassed
     End Function
 
