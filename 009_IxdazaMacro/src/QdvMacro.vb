@@ -293,7 +293,7 @@ Public Class QdvMacro
 
 	Public Sub SaveToMacroContainer(macroContainer As IMacroContainer, compileDll As Boolean)
 		'Note - The macro name (file name) can not be equal to the macro ID, but without the prefix, when passed to macroContainer.GetMacro. If so the GetMacro call will crash.
-		Dim macroTmpZipFile As String = Path.Combine(MacroTmpFolder, MacroName & ".zip")
+		Dim macroTmpZipFile As String = Path.Combine(MacroTmpFolder, QDAPI.Common.EscapeToSafeFileName(MacroName) & ".zip")
 		Try
 			' An earlier zip is deleted so the packed folder never contains a copy of itself. The
 			' finally block keeps the zip out of the folder afterwards.
