@@ -342,7 +342,7 @@ Public Class ReportProperties
         ' An empty paper size means A4. It is replaced before SetValue, because an empty string
         ' cannot be assigned to PaperSize?. This mapping applies to PaperSize only. Empty
         ' strings for the string options are stored as they are.
-        If p.Name = "PaperSize" AndAlso String.IsNullOrEmpty(strValue.ToString) Then
+        If p.Name = "PaperSize" AndAlso String.IsNullOrEmpty(Convert.ToString(strValue)) Then
           strValue = SpreadsheetGear.PaperSize.A4
         End If
 
