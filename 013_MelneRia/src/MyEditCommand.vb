@@ -33,7 +33,7 @@ Public Class MyEditCommand
 
     Protected Overrides ReadOnly Property UndoFlags As Commands.CommandRangeUndoFlags
         Get
-            Return Commands.CommandRangeUndoFlags.Recalc
+            Return Commands.CommandRangeUndoFlags.Formulas Or Commands.CommandRangeUndoFlags.Recalc
         End Get
     End Property
 

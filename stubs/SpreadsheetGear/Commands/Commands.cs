@@ -10,7 +10,7 @@ namespace SpreadsheetGear.Commands
 
     /// <summary>What a range command saves before it runs, so that Undo can put it back.</summary>
     [Flags]
-    public enum CommandRangeUndoFlags { None = 0, Values = 1, Recalc = 2, Comments = 4, Format = 8, ColumnWidth = 16, RowHeight = 32 }
+    public enum CommandRangeUndoFlags { None = 0, Values = 1, Recalc = 2, Comments = 4, Format = 8, ColumnWidth = 16, RowHeight = 32, Formulas = 64 }
 
     public abstract class Command : IDisposable
     {
