@@ -947,7 +947,7 @@ Public Class MyInsertCommandMergedCells
     Inherits MyInsertCommand
 
 
-    Private SupportsUndo As CommandUndoSupport = CommandUndoSupport.None
+    Private SupportsUndo As CommandUndoSupport = MyBase.UndoSupport
 
     Public Sub New(ByVal range As SpreadsheetGear.IRange)
         MyBase.New(range)
@@ -957,7 +957,7 @@ Public Class MyInsertCommandMergedCells
     End Sub
 
     ''' <summary>
-    ''' This returns the SupportsUndo field. No code in this class sets it to anything but None.
+    ''' This returns the SupportsUndo field. It starts from the base undo support and is set to None when merged cells are found.
     ''' </summary>
     Public Overrides ReadOnly Property UndoSupport() As CommandUndoSupport
         Get
@@ -1007,7 +1007,7 @@ Public Class MyDeleteCommandMergedCells
     Inherits MyDeleteCommand
 
 
-    Private SupportsUndo As CommandUndoSupport = CommandUndoSupport.None
+    Private SupportsUndo As CommandUndoSupport = MyBase.UndoSupport
 
     Public Sub New(ByVal range As SpreadsheetGear.IRange)
         MyBase.New(range)
@@ -1063,7 +1063,7 @@ Public Class MyCutCommandMergedCells
     Inherits MyCutCommand
 
 
-    Private SupportsUndo As CommandUndoSupport = CommandUndoSupport.None
+    Private SupportsUndo As CommandUndoSupport = MyBase.UndoSupport
 
 
     Public Sub New(ByVal range As SpreadsheetGear.IRange)
@@ -1115,7 +1115,7 @@ Public Class MyPasteCommandMergedCells
     Inherits MyPasteCommand
 
 
-    Private SupportsUndo As CommandUndoSupport = CommandUndoSupport.None
+    Private SupportsUndo As CommandUndoSupport = MyBase.UndoSupport
 
 
     Public Sub New(ByVal range As SpreadsheetGear.IRange)
