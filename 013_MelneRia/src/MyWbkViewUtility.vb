@@ -58,6 +58,8 @@ Public Class MyWbkViewUtility
         Next
 
 
+        wbkView.Dispose()
+        iWbk.Close()
         Return New ClipBoardData() With {.NbRows = nbRows, .NbCols = nbCols, .Values = vals, .Comments = cmts}
     End Function
     Public Shared Function EvaluateClipBoardText(iData As IDataObject, Optional DestRow As Integer = 0, Optional DestCol As Integer = 0, Optional ReturnNoFormulas As Boolean = False, Optional CheckForDates As Boolean = True) As ClipBoardData
@@ -103,7 +105,7 @@ Public Class MyWbkViewUtility
             Cols = Rows(row).Split(vbTab)
             For col As Integer = 0 To NbCols - 1
                 ' Trimming CR and LF removes the CR left by CRLF line endings.
-                Contents(row, col) = Cols(col).Trim(CrLf)
+                Contents(row, col) = If(col < Cols.Length, Cols(col).Trim(CrLf), "")
             Next
         Next
         Return New ClipBoardData() With {.NbRows = NbRows, .NbCols = NbCols, .Values = Contents, .Comments = Commments}
