@@ -116,7 +116,7 @@ Partial Public Class MyWorkbookView
 		AllowDrop = True
 		ShiftPanel.Visible = False
 
-		Me.Controls.Add(ShiftPanel)
+		If Not Me.Controls.Contains(ShiftPanel) Then Me.Controls.Add(ShiftPanel)
 		ShiftPanel.BorderStyle = BorderStyle.Fixed3D
 
 		ShiftPanel.AllowDrop = False
@@ -128,9 +128,11 @@ Partial Public Class MyWorkbookView
 		chkExtraWindow.Width = 17
 		chkExtraWindow.Visible = Me.Behavior.ShowCheckBox
 
-		Me.Controls.Add(chkExtraWindow)
+		If Not Me.Controls.Contains(chkExtraWindow) Then
+			Me.Controls.Add(chkExtraWindow)
 
-		AddHandler chkExtraWindow.CheckedChanged, AddressOf checkedchanged
+			AddHandler chkExtraWindow.CheckedChanged, AddressOf checkedchanged
+		End If
 
 	End Sub
 
@@ -204,8 +206,8 @@ Partial Public Class MyWorkbookView
 		Me.Behavior = behavior
 
 		' MyInit reads Behavior.ShowCheckBox, so Behavior must be assigned first. ShiftPanel
-		' and chkExtraWindow must already exist. Each call adds both controls and the
-		' CheckedChanged handler again.
+		' and chkExtraWindow must already exist. Both controls and the CheckedChanged handler
+		' are added only on the first call.
 		MyInit()
 
 	End Sub
