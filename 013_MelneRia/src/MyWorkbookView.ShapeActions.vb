@@ -139,6 +139,7 @@ Partial Public Class MyWorkbookView
                                                 RetMessage = CStr(qdv.CallCustomFunction(FName, InputRangeValues, OutputRangeValues))
                                             Catch ex As Exception
                                                 common.MsgBox("Unhandled error in 'CallCustomFunction' in Custom_Functions.dll!" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical)
+                                                RetMessage = "[CANCELED]"
                                             End Try
                                             ' "[CANCELED]" means no message and no write. Any
                                             ' other non-empty string is shown as an error, and the
@@ -148,11 +149,12 @@ Partial Public Class MyWorkbookView
                                                 If RetMessage <> "" Then
                                                     common.MsgBox(RetMessage, MsgBoxStyle.Critical)
                                                 ElseIf Not IsNothing(OutputRange) Then
+                                                    Dim PW As Boolean = False
                                                     Try
                                                         ' The protection state is captured before
                                                         ' unprotecting, so protection is restored only on
                                                         ' sheets that had it.
-                                                        Dim PW As Boolean = OutputRange.Worksheet.ProtectContents()
+                                                        PW = OutputRange.Worksheet.ProtectContents()
                                                         OutputRange.Worksheet.Unprotect("")
                                                         For OutputRowIDX As Integer = 0 To OutputRange.RowCount - 1
 
@@ -182,6 +184,9 @@ Partial Public Class MyWorkbookView
                                                         End If
 
                                                     Catch ex As Exception
+                                                        If PW Then
+                                                            OutputRange.Worksheet.Protect("")
+                                                        End If
                                                         common.MsgBox(ex.Message, MsgBoxStyle.Critical)
                                                     End Try
 
@@ -469,6 +474,9 @@ Partial Public Class MyWorkbookView
                                                     If S(4) = "FORMATSTOO" Then
                                                         InputRange.ClearFormats()
                                                     End If
+                                                    If PW Then
+                                                        InputRange.Worksheet.Protect("")
+                                                    End If
                                                     Sheet1Range.Save()
                                                     If MustAcknowledge Then
                                                         common.MsgBox(My.Resources.OperationSucess, MsgBoxStyle.Information)
@@ -594,7 +602,7 @@ Partial Public Class MyWorkbookView
                                                         ' undo stack is reset, so earlier undo steps are
                                                         ' dropped.
                                                         If IsNothing(Sheet1Range) Then
-                                                            If CommandLauncher.clundo IsNot Nothing Then
+                                                            If CommandLauncher IsNot Nothing AndAlso CommandLauncher.clundo IsNot Nothing Then
                                                                 CommandLauncher.clundo.BeginTransaction(String.Format(My.Resources.Button, BName))
                                                             End If
                                                         ElseIf CommandLauncher IsNot Nothing AndAlso CommandLauncher.clundo IsNot Nothing Then
@@ -635,7 +643,7 @@ Partial Public Class MyWorkbookView
                                                                 Next
                                                             End If
                                                         Next
-                                                        If IsNothing(Sheet1Range) AndAlso CommandLauncher.clundo IsNot Nothing Then
+                                                        If IsNothing(Sheet1Range) AndAlso CommandLauncher IsNot Nothing AndAlso CommandLauncher.clundo IsNot Nothing Then
                                                             CommandLauncher.clundo.CommitTransaction()
                                                         End If
                                                         If PW Then
@@ -861,9 +869,9 @@ Partial Public Class MyWorkbookView
                                             ' as an undo step. Values are pasted before formats
                                             ' here. If the destination is in this workbook, the
                                             ' undo stack is reset; otherwise the destination
-                                            ' workbook is saved. In this path only the
-                                            ' partial-merged-cell error is reported; any other
-                                            ' exception produces no message.
+                                            ' workbook is saved. In this path the
+                                            ' partial-merged-cell error gets a translated warning;
+                                            ' any other exception shows its own message.
                                             If SourceWS IsNot Nothing Or DestinationWS IsNot Nothing Then
                                                 Try
                                                     SRange.Copy(DRange, SpreadsheetGear.PasteType.Values, SpreadsheetGear.PasteOperation.None, False, False)
@@ -875,6 +883,9 @@ Partial Public Class MyWorkbookView
                                                             CommandLauncher.clundo.InitUndoStack()
                                                         End If
                                                     Else
+                                                        If PW Then
+                                                            DRange.Worksheet.Protect("")
+                                                        End If
                                                         DestinationWS.Save()
                                                     End If
                                                     If MustAcknowledge Then
@@ -885,6 +896,8 @@ Partial Public Class MyWorkbookView
                                                     ' this specific message gets the translated warning.
                                                     If Ex.Message.Contains("Operation is not valid for a partial merged cell") Then
                                                         common.MsgBox(My.Resources.OperationNotValidOnMerged, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
+                                                    Else
+                                                        common.MsgBox(Ex.Message, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
                                                     End If
                                                 End Try
                                             Else
