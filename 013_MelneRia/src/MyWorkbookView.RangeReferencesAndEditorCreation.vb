@@ -122,7 +122,7 @@ Partial Public Class MyWorkbookView
                         End If
                     Next
                     If IsNothing(NewWorkbook) Then
-                        ReDim ForeignWorkbook(ForeignWorkbook.Length)
+                        ReDim Preserve ForeignWorkbook(ForeignWorkbook.Length)
                         NewWorkbook = ForeignWorkbook(ForeignWorkbook.Length - 1)
                     End If
                 End If
@@ -470,10 +470,13 @@ Partial Public Class MyWorkbookView
         ' Font size is the same as the active cell.
         Dim MyFontSize As Single = Me.ActiveCell.Font.Size
         MyFontSize = MyFontSize * Me.ActiveWorksheet.WindowInfo.Zoom / 100
+        Dim OldFont As Font = Nothing
+        If Me.Controls.Contains(myAutoList) Then OldFont = myAutoList.Font
         Dim MyFont As New Font(Me.ActiveCell.Font.Name, MyFontSize, Style, GraphicsUnit.Point, 0)
         myAutoList.Font = MyFont
         myPanel.Controls.Add(myLabel)
         myLabel.Font = MyFont
+        If OldFont IsNot Nothing AndAlso OldFont IsNot MyFont Then OldFont.Dispose()
         myLabel.AutoSize = True
         myLabel.BorderStyle = BorderStyle.Fixed3D
         myToolTip.SetToolTip(myLabel, My.Resources.CtrlTabForChange)
