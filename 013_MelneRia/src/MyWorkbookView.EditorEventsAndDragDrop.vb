@@ -92,7 +92,7 @@ Partial Public Class MyWorkbookView
                 End If
                 ' Positions below 999 index FastOpenDbases. 999 is all favourites, 1000 is the
                 ' estimate's database and 1001 is the internal article name.
-                If FastOpenDbases.Count > -1 And FastAccessPosition < 999 Then
+                If FastOpenDbases.Count > 0 And FastAccessPosition < 999 Then
                     myLabel.BackColor = System.Drawing.Color.AliceBlue
                     myLabel.Text = "[" & FastAccessPosition & "] " & FastOpenDbases(FastAccessPosition)
                 ElseIf FastAccessPosition = 999 Then
@@ -423,9 +423,9 @@ Partial Public Class MyWorkbookView
                 LeaveEditMode(ListMode)
                 listBox.Dispose()
             Case Keys.Enter, Keys.Tab
-                ListLostFocus(sender, Nothing)
+                Dim accepted As Boolean = ListLostFocus(sender, Nothing)
                 ' Only Enter moves the cursor afterwards. Tab just commits.
-                If e.KeyCode = Keys.Enter Then
+                If accepted AndAlso e.KeyCode = Keys.Enter Then
                     HandleMovingcursor()
                 End If
         End Select
