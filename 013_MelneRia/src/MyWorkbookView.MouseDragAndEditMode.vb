@@ -152,7 +152,7 @@ Partial Public Class MyWorkbookView
                                 End If
                             End If
                         End If
-                        If GotoUrl <> "" Then
+                        If GotoUrl <> "" AndAlso MessageBox.Show(Me, "Open " & GotoUrl & " ?", "Hyperlink", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                             Process.Start(GotoUrl)
                         End If
                     Catch
@@ -480,6 +480,7 @@ Partial Public Class MyWorkbookView
                 MyCancelEditTimer.Interval = 200
                 MyCancelEditTimer.Enabled = True
             End If
+            editor.Dispose()
         End If
     End Sub
 
