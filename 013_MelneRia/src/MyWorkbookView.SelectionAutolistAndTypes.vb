@@ -171,6 +171,8 @@ Partial Public Class MyWorkbookView
 
     Delegate Sub StartAutoFillTimer_Delegate()
 
+    Private autolistSearchColumn As Integer
+
     Private Sub MyAutolistTimer_Tick(sender As Object, e As EventArgs) Handles MyAutolistTimer.Tick
 
         ' The timer is one-shot. Each tick disables it, and it runs again only when restarted.
@@ -186,10 +188,10 @@ Partial Public Class MyWorkbookView
                         myAutoList.Dispose()
                         myPanel.Dispose()
                         myAutoList = Nothing
-                        If Not AutolistBackground1 Is Nothing Then
-                            If AutolistBackground1.IsBusy Then
-                                AutolistBackground1.CancelAsync()
-                            End If
+                    End If
+                    If Not AutolistBackground1 Is Nothing Then
+                        If AutolistBackground1.IsBusy Then
+                            AutolistBackground1.CancelAsync()
                         End If
                     End If
                 Else
@@ -205,6 +207,7 @@ Partial Public Class MyWorkbookView
                     Else
                         ' The editor text is passed as the argument, so the worker searches the
                         ' text as it was at this tick.
+                        autolistSearchColumn = ActiveCell.Column
                         AutolistBackground1.RunWorkerAsync(myText.Text)
                     End If
                 End If
@@ -217,8 +220,8 @@ Partial Public Class MyWorkbookView
     Private Sub AutolistBackground1_DoWork(ByVal sender As Object, ByVal e As ComponentModel.DoWorkEventArgs) Handles AutolistBackground1.DoWork
 
 
-        If Not AutoFillList Is Nothing AndAlso AutoFillList.ContainsKey(ActiveCell.Column) Then
-            Dim myAutoFillListInfo = AutoFillList(ActiveCell.Column)
+        If Not AutoFillList Is Nothing AndAlso AutoFillList.ContainsKey(autolistSearchColumn) Then
+            Dim myAutoFillListInfo = AutoFillList(autolistSearchColumn)
 
             ' FastOpenDbases is passed ByRef, so the delegate may replace it. If it comes back
             ' Nothing, no result is set and the completed handler closes the list.
@@ -326,6 +329,10 @@ Partial Public Class MyWorkbookView
                     e.Result = Nothing
                 End If
             End If
+        End If
+
+        If CType(sender, ComponentModel.BackgroundWorker).CancellationPending Then
+            e.Cancel = True
         End If
 
     End Sub
