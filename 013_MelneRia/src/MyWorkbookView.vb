@@ -203,6 +203,7 @@ Partial Public Class MyWorkbookView
             g.DrawImage(MyResizedImage, New Rectangle(0, 0, cropRect.Width, cropRect.Height),
                         cropRect, GraphicsUnit.Pixel)
         End Using
+        MyResizedImage.Dispose()
         Return CroppedImage
     End Function
     Private Sub AdjustLevelBitmap(ZoomFactor As Integer, ByRef PictureBoxToAssignTo As PictureBox, SourceImage As Image)
@@ -309,6 +310,7 @@ Partial Public Class MyWorkbookView
             BtnLevel7.Dispose()
             BtnLevel8.Dispose()
             Me.Controls.Remove(PictureBox2)
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Dispose()
             ThumbNailsVisible = False
         End If
