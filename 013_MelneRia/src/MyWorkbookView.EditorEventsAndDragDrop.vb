@@ -43,11 +43,11 @@ Partial Public Class MyWorkbookView
                         .Size = New Size((RangeEndX - RangeStartX) * multiplyX, Math.Min(8, .Items.Count + 1) * .ItemHeight * 96 / 72)
                         ' The list is shifted left or up so it stays inside this view, never past
                         ' 0.
-                        If RangeStartX + .Size.Width > Location.X + Size.Width Then
-                            RangeStartX = Math.Max(0, (Location.X + Size.Width) - .Size.Width)
+                        If RangeStartX + .Size.Width > Size.Width Then
+                            RangeStartX = Math.Max(0, Size.Width - .Size.Width)
                         End If
-                        If RangeStartY + .Size.Height > Location.Y + Size.Height Then
-                            RangeStartY = Math.Max(0, (Location.Y + Size.Height) - .Size.Height)
+                        If RangeStartY + .Size.Height > Size.Height Then
+                            RangeStartY = Math.Max(0, Size.Height - .Size.Height)
                         End If
 
                         .Location = New Point(RangeStartX, RangeStartY)
@@ -77,15 +77,15 @@ Partial Public Class MyWorkbookView
                 ' The list is at least 400 px wide and shows up to 10 rows plus one. For example,
                 ' 25 items at ItemHeight 15 give 165 px.
                 myAutoList.Size = New Size(Math.Max(RangeEndX - RangeStartX, 400), (Math.Min(10, myAutoList.Items.Count) + 1) * myAutoList.ItemHeight)
-                If RangeStartX + myAutoList.Size.Width > Location.X + Size.Width Then
-                    RangeStartX = Math.Max(0, (Location.X + Size.Width) - myAutoList.Size.Width)
+                If RangeStartX + myAutoList.Size.Width > Size.Width Then
+                    RangeStartX = Math.Max(0, Size.Width - myAutoList.Size.Width)
                 End If
 
 
                 ' When the list would run past the bottom of the view and fits above the text box,
                 ' it is placed above the box. The label panel then moves just below the cell.
-                If RangeEndXAL + myAutoList.Size.Height > Location.Y + Size.Height Then
-                    If myText.Top - Me.Location.Y >= myAutoList.Size.Height Then
+                If RangeEndXAL + myAutoList.Size.Height > Size.Height Then
+                    If myText.Top >= myAutoList.Size.Height Then
                         RangeEndXAL = myText.Top - myAutoList.Size.Height ' AutoList goes up
                         RangeStartY = RangeEndY + 5
                     End If

@@ -491,8 +491,8 @@ Partial Public Class MyWorkbookView
         Dim a, b, c, d As Int32
         GetCoordinatesOfActivecell(a, b, c, d, Nothing)
 
-        If a + FormDialog.Size.Width > Location.X + Size.Width Then a = Math.Max(0, Location.X + Size.Width - FormDialog.Size.Width)
-        If c + FormDialog.Size.Height > Location.Y + Size.Height Then c = Math.Max(0, Location.Y + Size.Height - FormDialog.Size.Height)
+        If a + FormDialog.Size.Width > Size.Width Then a = Math.Max(0, Size.Width - FormDialog.Size.Width)
+        If c + FormDialog.Size.Height > Size.Height Then c = Math.Max(0, Size.Height - FormDialog.Size.Height)
         FormDialog.StartPosition = FormStartPosition.Manual
         FormDialog.Location = Me.PointToScreen(New Point(a, c))
         FormDialog.EditedString = TextToEdit

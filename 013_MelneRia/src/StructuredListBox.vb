@@ -357,8 +357,8 @@ Public Class StructuredListBox
         Target.Range(Target.UsedRange.RowCount, 0, 1048575, 0).EntireRow.Hidden = True
         ' Keeps the pop-up inside the right and bottom edges of the calling view and never at a
         ' negative offset. Size was set above.
-        If CellX + Size.Width > wbView.Location.X + wbView.Size.Width Then CellX = System.Math.Max(0, wbView.Location.X + wbView.Size.Width - Size.Width)
-        If CellY + Size.Height > wbView.Location.Y + wbView.Size.Height Then CellY = System.Math.Max(0, wbView.Location.Y + wbView.Size.Height - Size.Height)
+        If CellX + Size.Width > wbView.Size.Width Then CellX = System.Math.Max(0, wbView.Size.Width - Size.Width)
+        If CellY + Size.Height > wbView.Size.Height Then CellY = System.Math.Max(0, wbView.Size.Height - Size.Height)
         Dim NewLocation = wbView.PointToScreen(New Point(0, 0))
         Me.Location = New Point(NewLocation.X + CellX, NewLocation.Y + CellY)
         ' Failures while selecting or focusing are ignored, and setup goes on to protect the
