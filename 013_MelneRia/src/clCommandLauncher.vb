@@ -26,6 +26,7 @@ Public Class clCommandLauncher
                 CommandManagerUndo = Nothing
                 CommandManagerActive = Nothing
             Else
+                If Not clundo Is Nothing AndAlso CommandManagerUndo IsNot Nothing Then clundo.RemoveCommandManager(CommandManagerUndo)
                 CommandManagerUndo = New MyCommandmanager(value)
                 CommandManagerUndo.UndoLimit = 50
 
