@@ -662,11 +662,13 @@ Public Class clUndoBase2
 
                         ' Keys come from the current counts, so the undo and redo lists stay
                         ' numbered 0..n-1 in step.
-                        Dim ec As New ExcelCommandData(cmd, CommandManager, ConnectedWorkbookView, True)
-                        CurrentTransaction.RedoActions.Add(GetRedoActionId, ec)
+                        If Busy Then
+                            Dim ec As New ExcelCommandData(cmd, CommandManager, ConnectedWorkbookView, True)
+                            CurrentTransaction.RedoActions.Add(GetRedoActionId, ec)
 
-                        Dim ec2 As New ExcelCommandData(cmd, CommandManager, ConnectedWorkbookView, False)
-                        CurrentTransaction.UndoActions.Add(GetUndoActionId, ec2)
+                            Dim ec2 As New ExcelCommandData(cmd, CommandManager, ConnectedWorkbookView, False)
+                            CurrentTransaction.UndoActions.Add(GetUndoActionId, ec2)
+                        End If
                     ' A command that cannot be undone clears the whole history. InitUndoStack
                     ' also resets Busy and the depth, so any open step is dropped and the next
                     ' commit only commits the database transaction.
