@@ -274,6 +274,9 @@ Public Class frmCustomersList
 
     Private Function OpenSubRecords() As Integer
         'On affiche les sous-enregistrements
+        If Not IsNothing(SecondWorkbook) Then
+            SecondWorkbook.Close()
+        End If
         SecondWorkbook = WorkbookView1.ActiveWorkbookSet.Workbooks.OpenFromMemory(BlobWBK)
         SecondWorkbook.WorkbookSet.ReferenceStyle = SpreadsheetGear.ReferenceStyle.A1
         WorkbookView2.ActiveWorkbook = SecondWorkbook
@@ -309,8 +312,8 @@ Public Class frmCustomersList
 
         'On récupère le nombre de sous-enregistrements
         SubRecordRowCount = 0
-        For i As Integer = RowIndex + 1 To WorkbookView1.ActiveWorksheet.UsedRange.RowCount - 1
-            If WorkbookView1.ActiveWorksheet.Cells(i, FirstColumn).Text <> "" Then
+        For i As Integer = RowIndex + 1 To BackgroundWorkbook.Worksheets(0).UsedRange.RowCount - 1
+            If BackgroundWorkbook.Worksheets(0).Cells(i, FirstColumn - 1).Text <> "" Then
                 Exit For
             Else
                 SubRecordRowCount += 1
@@ -322,6 +325,7 @@ Public Class frmCustomersList
             SubRecordRowCount = SubRecordRowCount + 1
         Else
             ' A return of 0 tells ExpandOrReturn to return the row directly.
+            SecondWorkbook.Close()
             SecondWorkbook = Nothing
             Return 0
         End If
@@ -431,6 +435,8 @@ Public Class frmCustomersList
         For i As Integer = 2 To LastRow
             If IsNothing(ImageValues.Item(i, FirstColumn)) Then
                 WorkbookView1.ActiveWorksheet.Range(i, 0).EntireRow.Hidden = True
+            Else
+                WorkbookView1.ActiveWorksheet.Range(i, 0).EntireRow.Hidden = False
             End If
         Next
     End Sub
@@ -455,7 +461,7 @@ Public Class frmCustomersList
             Dim SK As New SpreadsheetGear.SortKey(WorkbookView2.ActiveCell.Column(), SortOrder, SpreadsheetGear.SortDataOption.TextAsNumbers)
             Dim SKA(0) As SpreadsheetGear.SortKey
             SKA(0) = SK
-            WorkbookView2.ActiveWorksheet.Range(3, 0, LastRow, 0).EntireRow.Sort(SpreadsheetGear.SortOrientation.Rows, False, SKA)
+            WorkbookView2.ActiveWorksheet.Range(3, 0, WorkbookView2.ActiveWorksheet.Range(WorkbookView2.DisplayReference).RowCount - 1, 0).EntireRow.Sort(SpreadsheetGear.SortOrientation.Rows, False, SKA)
             'Deleting the arrow in all cells
             For i As Integer = 0 To LastColumnIn2
                 Dim sText As String = WorkbookView2.ActiveWorksheet.Cells(2, i).Text
