@@ -49,6 +49,7 @@ Public Class frmSGEditor
                     Exit For
             End Select
         Next
+        Me.Close()
         Me.Dispose()
 
     End Sub
