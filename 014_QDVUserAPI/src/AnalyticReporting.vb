@@ -392,7 +392,6 @@ Public Class AnalyticReporting
                         End If
 
                         ColDefintion.Mnemonic = Fld.FieldMnemonicOrSheetName
-                        ColDefintion.IsSellingPriceDependent = False
                         ColDefintion.MustSplitInto8Levels = Fld.UseEightLevels
                         ListOfWBSFieldsInDS.Add(ColDefintion.Mnemonic, ColDefintion)
                     Else
@@ -420,7 +419,6 @@ Public Class AnalyticReporting
                         End If
 
                         ColDefintion.Mnemonic = Fld.FieldMnemonicOrSheetName
-                        ColDefintion.IsSellingPriceDependent = False
                         ColDefintion.MustSplitInto8Levels = Fld.UseEightLevels
                         ListOfMinutesFieldsInDS.Add(ColDefintion.Mnemonic, ColDefintion)
                     Else
@@ -446,7 +444,6 @@ Public Class AnalyticReporting
                         End If
 
                         ColDefintion.Mnemonic = Fld.FieldMnemonicOrSheetName
-                        ColDefintion.IsSellingPriceDependent = False
                         ColDefintion.MustSplitInto8Levels = False
                         ListOfGlobalVariablesInDS.Add(ColDefintion.Mnemonic, ColDefintion)
                     Else
@@ -542,7 +539,7 @@ Public Class AnalyticReporting
                                 End If
 
                                 ItemToAdd.IsOption = CInt(_wbsInDsFormat.Cells(RowWbs2, 4).Value)
-                                ItemToAdd.RowInWBSSource = RowWbs
+                                ItemToAdd.RowInWBSSource = RowWbs2
 
 
                                 WbsImageOption.Add(ItemToAdd)

@@ -182,7 +182,6 @@ namespace LorsaTro.Ui.Scenarios
                             }
 
                             tempRColumn.Mnemonic = auxFieldForQdvFldConfigFile.FieldMnemonicOrSheetName;
-                            tempRColumn.IsSellingPriceDependent = false;
                             tempRColumn.MustSplitInto8Levels = auxFieldForQdvFldConfigFile.UseEightLevels;
                             wbsColumns.Add(tempRColumn.Mnemonic, tempRColumn);
                         }
@@ -221,7 +220,6 @@ namespace LorsaTro.Ui.Scenarios
                             }
 
                             tempRColumn.Mnemonic = auxFieldForQdvFldConfigFile.FieldMnemonicOrSheetName;
-                            tempRColumn.IsSellingPriceDependent = false;
                             tempRColumn.MustSplitInto8Levels = auxFieldForQdvFldConfigFile.UseEightLevels;
                             minutesColumns.Add(tempRColumn.Mnemonic, tempRColumn);
                         }
@@ -259,7 +257,6 @@ namespace LorsaTro.Ui.Scenarios
                             }
 
                             tempRColumn.Mnemonic = auxFieldForQdvFldConfigFile.FieldMnemonicOrSheetName;
-                            tempRColumn.IsSellingPriceDependent = false;
                             // Global variables are never split into eight levels, whatever the
                             // field configuration says.
                             tempRColumn.MustSplitInto8Levels = false;
@@ -408,7 +405,7 @@ namespace LorsaTro.Ui.Scenarios
                                     wbsInfo.IsOption = 0;
                                 }
 
-                                wbsInfo.RowInWBSSource = i;
+                                wbsInfo.RowInWBSSource = j;
                                 lto.Add(wbsInfo);
                             }
                         }
