@@ -250,7 +250,7 @@ Friend Class ArticleDatabaseMiniMacroPreprocessor
 
                     ' WAH!!! ??? correzione.
                     If x.ToLower.Contains(".contains(") Or
-                       (x.ToLower.Contains(".startsWith(")) Or (x.ToLower.Contains(".endsWith(")) Then
+                       (x.ToLower.Contains(".startswith(")) Or (x.ToLower.Contains(".endswith(")) Then
                       toStringString = ""
                     End If
 
