@@ -107,13 +107,17 @@ Friend MustInherit Class DatabaseTree
                 For Each kvp In allItems
                     If kvp.Value Is item Then oldKey = kvp.Key
                 Next
+                ' A new code equal to another item's code throws here, before the database is
+                ' changed, because codes are dictionary keys.
+                Dim existingItem As DatabaseTreeItem = Nothing
+                If allItems.TryGetValue(item.Code, existingItem) AndAlso existingItem IsNot item Then
+                    Throw New ArgumentException($"An item with the code '{item.Code}' already exists.")
+                End If
                 ' If the item was not found, oldKey stays Nothing and DeleteItemInDb skips the
                 ' delete.
                 DeleteItemInDb(oldKey)
                 WriteItemToDb(item)
                 allItems.Remove(oldKey)
-                ' A new code equal to another item's code throws here, because codes are
-                ' dictionary keys.
                 allItems.Add(item.Code, item)
                 RebuildTreeStructure()
             Case ItemModificationKind.Text
@@ -161,9 +165,10 @@ Friend MustInherit Class DatabaseTree
         Next
         allItems.Clear()
         Dim reader As DbDataReader = Nothing
+        Dim cmd = connectionMgr.CreateCommand(
+                $"SELECT FamilyValue, FamilyText FROM TreeTable {If(treeID > -1, "WHERE TreeID = " & treeID.ToString(), "")} ORDER BY FamilyValue")
         Try
-            reader = connectionMgr.CreateCommand(
-                $"SELECT FamilyValue, FamilyText FROM TreeTable {If(treeID > -1, "WHERE TreeID = " & treeID.ToString(), "")} ORDER BY FamilyValue").ExecuteReader()
+            reader = cmd.ExecuteReader()
             While reader.Read()
                 Dim code As String = ToStr(DataUtility.GetReaderValue(reader, "FamilyValue"))
                 Dim rawText As String = ToStr(DataUtility.GetReaderValue(reader, "FamilyText"))
@@ -172,6 +177,7 @@ Friend MustInherit Class DatabaseTree
             End While
         Finally
             DataUtility.CloseReader(reader)
+            cmd.Dispose()
         End Try
         isDirty = False
     End Sub

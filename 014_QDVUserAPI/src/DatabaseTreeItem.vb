@@ -25,10 +25,17 @@ Friend Class DatabaseTreeItem
             ' VB string comparison treats Nothing as equal to "", so setting Nothing on an empty
             ' code does nothing. Otherwise Nothing is stored as "".
             If value <> _Code Then
+                Dim oldCode As String = _Code
                 _Code = If(value, "")
                 ' _Code must already hold the new value here, because the tree finds the old key
-                ' by scanning for this instance.
-                _Tree.OnItemModified(Me, DatabaseTree.ItemModificationKind.Code)
+                ' by scanning for this instance. A refused code (one already in use) puts the old
+                ' code back.
+                Try
+                    _Tree.OnItemModified(Me, DatabaseTree.ItemModificationKind.Code)
+                Catch
+                    _Code = oldCode
+                    Throw
+                End Try
             End If
         End Set
         Get
