@@ -332,7 +332,7 @@ Friend Class DynamicAssemblies
                     If silent Then
                         Throw exx
                     Else
-                        QDAPI.Common.MsgBox(ErrorRunningMacro & " " & ControlChars.NewLine & ControlChars.NewLine & exx.Message, MsgBoxStyle.Exclamation)
+                        QDAPI.Common.MsgBox(ErrorRunningMacro & " " & ControlChars.NewLine & ControlChars.NewLine & If(Not IsNothing(exx.InnerException) AndAlso exx.InnerException.Message <> "", exx.InnerException.Message, exx.Message), MsgBoxStyle.Exclamation)
                     End If
                 Finally
                     Me.QdvProxy.DoNotFireEvents = prevDoNotFireEvents
