@@ -96,7 +96,7 @@ Public Class ErrorHandling
                     If strTemplate.Contains("{3}") Then
                         NbOfParam = 4
                         If strTemplate.Contains("{4}") Then
-                            NbOfParam = 4
+                            NbOfParam = 5
                         End If
                     End If
                 End If
@@ -114,9 +114,9 @@ Public Class ErrorHandling
             Case 3
                 strMsg = String.Format(strTemplate, Param1, Param2, Param3)
             Case 4
-                strMsg = String.Format(strTemplate, Param1, Param2, Param2, Param4)
+                strMsg = String.Format(strTemplate, Param1, Param2, Param3, Param4)
             Case 5
-                strMsg = String.Format(strTemplate, Param1, Param2, Param2, Param4, Param5)
+                strMsg = String.Format(strTemplate, Param1, Param2, Param3, Param4, Param5)
         End Select
 
         SetGlobalErrorMessageIfEmpty(CallingFunctionName, strMsg, ErrorNumber)
