@@ -667,7 +667,7 @@ vbTab & "}" & vbCrLf &
             result.AppendLine()
             result.Append("Dim i As Integer = wbs.GetMinuteRowsCount(hexID)")
             result.AppendLine()
-            result.Append("tickVal = 1000 / i")
+            result.Append("If i > 0 Then tickVal = 1000 / i")
             result.AppendLine()
             result.Append("For x As Integer = 1 To i")
             result.AppendLine()
