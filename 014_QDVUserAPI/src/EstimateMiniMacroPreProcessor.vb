@@ -546,14 +546,14 @@ Friend Class EstimateMiniMacroPreprocessor
 
                                 ' References that are read become GetMinuteFieldValue calls.
                                 ' String and non-validated-string fields get ".tostring"
-                                ' unless the word contains ".contains(".
+                                ' unless the word contains ".contains(", ".startswith(" or ".endswith(".
                                 If bIsIfClause = False Then
                                     Dim sOptionalToString As String = ""
                                     If fmt = FieldFormat.TypeString OrElse fmt = FieldFormat.TypeNonValidatedString Then
                                         sOptionalToString = ".tostring"
                                     End If
                                     ' -- Leave the minutes.[FieldName] code, so the macro language test this context
-                                    If sW.ToLower.Contains(".contains(") Or sW.ToLower.Contains(".startsWith(") Or sW.ToLower.Contains(".endsWith(") Then
+                                    If sW.ToLower.Contains(".contains(") Or sW.ToLower.Contains(".startswith(") Or sW.ToLower.Contains(".endswith(") Then
                                         sOptionalToString = ""
                                     End If
 
@@ -704,10 +704,10 @@ Friend Class EstimateMiniMacroPreprocessor
                                         sOptionalToString = ".tostring"
                                     End If
                                     ' -- Leave the minutes.[FieldName] code, so the macro language test this context
-                                    If sW.ToLower.Contains(".contains(") Or sW.ToLower.Contains(".startsWith(") Or sW.ToLower.Contains(".endsWith(") Then
+                                    If sW.ToLower.Contains(".contains(") Or sW.ToLower.Contains(".startswith(") Or sW.ToLower.Contains(".endswith(") Then
                                         sOptionalToString = ""
                                     End If
-                                    sW = Left(sW, bIndex - 1) & "wbs.GetGlobalVariableValue(""" & sVariableName & """)" & sOptionalToString & Mid(sW, lIdxTmp + Len(sVariableNameRaw) + 2)
+                                    sW = Left(sW, bIndex - 1) & "wbs.GetGlobalVariableValue(""" & sVariableName & """)" & sOptionalToString & Mid(sW, lIdxTmp + Len(sVariableNameRaw))
                                     Exit For
                                 End If
                                 ' -- map to proper function
@@ -716,7 +716,7 @@ Friend Class EstimateMiniMacroPreprocessor
                                     sReturnValue = "CANCEL"
                                     GoTo done
                                 End If
-                                sW = Left(sW, bIndex - 1) & "wbs.SetGlobalVariableByProperty(""" & sVariableName & """)" & Mid(sW, lIdxTmp + Len(sVariableNameRaw) + 2)
+                                sW = Left(sW, bIndex - 1) & "wbs.SetGlobalVariableByProperty(""" & sVariableName & """)" & Mid(sW, lIdxTmp + Len(sVariableNameRaw))
                                 Exit For
                         End Select
                     Next lIdxTmp
