@@ -127,7 +127,7 @@ Friend MustInherit Class MacroCodeTransformation
          Next
          doc.Save(propFile)
       Catch ex As Exception
-
+         Throw New InvalidOperationException(String.Format("Couldn't save references to {0}.", propFile), ex)
       End Try
    End Sub
 
