@@ -417,9 +417,12 @@ Friend MustInherit Class MacroOwnerBase
 						QDAPI.Common.MustBeSilent = True
 						Dim errorMetWhileCompiling As Boolean = False
 						Dim compilerErrors As CompilerErrorCollection = Nothing
-						CompileAndRunNormalMacro(MacroName, macro.MacroTmpFolder, codeFiles, MacroID, lang, MessageStack, False, macro.MacroDllPath, True, linkLibs, compileOptions, compilerErrors, errorMetWhileCompiling, True)
+						Try
+							CompileAndRunNormalMacro(MacroName, macro.MacroTmpFolder, codeFiles, MacroID, lang, MessageStack, False, macro.MacroDllPath, True, linkLibs, compileOptions, compilerErrors, errorMetWhileCompiling, True)
+						Finally
+							QDAPI.Common.MustBeSilent = wasSilent
+						End Try
 						Dim firstCompilerErrors As CompilerErrorCollection = compilerErrors
-						QDAPI.Common.MustBeSilent = wasSilent
 						If errorMetWhileCompiling Then
 							' When the legacy transformation accepts the code, the compile is
 							' retried once. Errors from that retry are not displayed, but they
@@ -709,11 +712,11 @@ Friend MustInherit Class MacroOwnerBase
 				Return Nothing
 			End Try
 		End If
-		If IO.File.Exists(tmpFolder & DllName) Then
+		If IO.File.Exists(DllName) Then
 			Try
-				IO.File.Delete(tmpFolder & DllName)
+				IO.File.Delete(DllName)
 			Catch ex As Exception
-				err.ErrorMessage = String.Format(My.Resources.CannotDeleteFile, tmpFolder & DllName)
+				err.ErrorMessage = String.Format(My.Resources.CannotDeleteFile, DllName)
 				err.ErrorNumber = 4
 				Return Nothing
 			End Try
