@@ -62,8 +62,8 @@ Friend Class ManagementDatabase
     Public ReadOnly Property EstimateTable As IManagementDatabaseEstimateTable Implements IManagementDatabase.EstimateTable
         Get
             ' Either property loads both table kinds. If no workbook has BelongsToID 0, this
-            ' stays Nothing and every access reads all tables again.
-            If _EstimateTable Is Nothing Then
+            ' stays Nothing, and the tables are not read again.
+            If _CustomTables Is Nothing Then
                 RetrieveAllTables()
             End If
             Return _EstimateTable
@@ -151,7 +151,7 @@ Friend Class ManagementDatabase
     Public Sub Save() Implements IManagementDatabase.Save
         ' The estimate table is saved first, then custom tables in ID order. An exception
         ' stops the remaining saves.
-        EstimateTable.Save()
+        If EstimateTable IsNot Nothing Then EstimateTable.Save()
         For Each table As IManagementDatabaseCustomTable In CustomTables
             table.Save()
         Next
