@@ -116,6 +116,9 @@ Friend Class ManagementDatabaseCustomTable
         Try
 
             Dim dRow As Database_Management_API.DatabaseRow = GetInternalRow(rowGuid)
+            If dRow Is Nothing Then
+                Throw New ArgumentException("No loaded row has the given GUID.")
+            End If
 
             ' The row leaves the workbook list and the cache now. The database delete waits in
             ' deletedRows until Save.
