@@ -371,7 +371,7 @@ Friend Class ManagementDatabaseEstimate
                         ' The current GUID is compared case-insensitively. When it matches,
                         ' nothing changes and IsDirty stays as it was.
                         If row Is Nothing OrElse newValue.ToString.ToLower <> row.GUID.ToLower Then
-                            Dim newRow As DatabaseRow = TryCast(UnderlyingDb.GetDBRows(internalColumn.IDToShow, False).Where(Function(r) r.Guid = newValue.ToString).FirstOrDefault, DatabaseRow)
+                            Dim newRow As DatabaseRow = TryCast(UnderlyingDb.GetDBRows(internalColumn.IDToShow, False).Where(Function(r) String.Equals(r.Guid, newValue.ToString, StringComparison.OrdinalIgnoreCase)).FirstOrDefault, DatabaseRow)
 
                             ' The new row is looked up before the old link is removed, so an
                             ' unknown GUID leaves the existing link in place.
