@@ -249,7 +249,6 @@ Friend Class ManagementDatabaseMacroOwner
 			If Not JustCompile Then
 				Try
 					executionNestingLevel += 1
-					If executionNestingLevel = 1 Then Me.ExecutionContextProvider.OnBeforeMacroExecute(contextForMacro)
 					Dim StartUpClass As String = "QDV_Macro.Startup"
 					Dim EntryMethod As String = "EntryMethod"
 					Dim args As Object()
@@ -285,6 +284,7 @@ Friend Class ManagementDatabaseMacroOwner
 						args(1) = contextForForeignMacro
 						contextForMacro = contextForForeignMacro
 					End If
+					If executionNestingLevel = 1 Then Me.ExecutionContextProvider.OnBeforeMacroExecute(contextForMacro)
 
 					Dim dynamicAss As New DynamicAssemblies(Me.ExecutionContextProvider)
 					returned = dynamicAss.RunCompiledMacro(DLLasAssembly, StartUpClass, EntryMethod, args, DynamicAssemblies.MacroKind.NormalMacro, False, PathToDLL)
@@ -314,6 +314,7 @@ Friend Class ManagementDatabaseMacroOwner
 								 vbCrLf + vbCrLf + errorMessage,
 								 MsgBoxStyle.Exclamation)
 				Finally
+					QDAPI.Common.DontDowngradeOfUpgrade = False
 					' contextForMacro holds whatever was assigned above, so the after-hook
 					' receives the same context the macro was given.
 					If executionNestingLevel = 1 Then Me.ExecutionContextProvider.OnAfterMacroExecute(contextForMacro)
