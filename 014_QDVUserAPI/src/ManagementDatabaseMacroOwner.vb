@@ -233,9 +233,6 @@ Friend Class ManagementDatabaseMacroOwner
             If Not JustCompile Then
                 Try
                     executionNestingLevel += 1
-                    If executionNestingLevel = 1 Then
-                        ExecutionContextProvider.OnBeforeMacroExecute(contextOfTheMacro)
-                    End If
 
                     ' The type name is fixed. The templates tell users to keep the QDV_Macro
                     ' namespace and the Startup class name, because this lookup depends on
@@ -276,6 +273,10 @@ Friend Class ManagementDatabaseMacroOwner
                         contextOfTheMacro = context
                     End If
 
+                    If executionNestingLevel = 1 Then
+                        ExecutionContextProvider.OnBeforeMacroExecute(contextOfTheMacro)
+                    End If
+
                     Dim macroRunner = New DynamicAssemblies(ExecutionContextProvider)
                     returnedOrAssignedObject =
                         macroRunner.RunCompiledMacro(macroAssembly, macroType, macroEntryMethod, macroCallingParameters, DynamicAssemblies.MacroKind.NormalMacro, False, PathToDLL)
@@ -296,6 +297,7 @@ Friend Class ManagementDatabaseMacroOwner
                     If Not IsNothing(ex.InnerException) AndAlso ex.InnerException.Message <> "" Then errorMessage = ex.InnerException.Message
                     QDAPI.Common.MsgBox(My.Resources.CannotCompileOrRun & vbCrLf & vbCrLf & errorMessage, MsgBoxStyle.Exclamation)
                 Finally
+                    QDAPI.Common.PreventEstimatesDowngradeOrUpgrade = False
                     If executionNestingLevel = 1 Then
                         ExecutionContextProvider.OnAfterMacroExecute(contextOfTheMacro)
                     End If
@@ -353,6 +355,7 @@ Friend Class ManagementDatabaseMacroOwner
 
             Return executionResult
         Catch ex As Exception
+            MessageStack = ErrorHandling.GetSilentMessageStack()
         End Try
         Return executionResult
     End Function
