@@ -17,7 +17,7 @@ Public MustInherit Class MiniMacroPreprocessor
     ''' Quoted strings are matched whole so an apostrophe or REM inside quotes is not taken as a
     ''' comment; only COMMENT_TEXT is swapped. A comment ends at CRLF or at the end of input.
     ''' </summary>
-    Private Shared ReadOnly vbCommentRegex As Regex = New Regex("(?<STRING>""[^""]*"")|((REM\s|\')(?<COMMENT_TEXT>.*)(\r\n|$))", RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+    Private Shared ReadOnly vbCommentRegex As Regex = New Regex("(?<STRING>""[^""]*"")|((\bREM\s|\')(?<COMMENT_TEXT>.*)(\r\n|$))", RegexOptions.IgnoreCase Or RegexOptions.Compiled)
     ''' <summary>
     ''' Set by ReplaceComments and read by RestoreComments; Nothing until ReplaceComments runs.
     ''' </summary>
@@ -73,7 +73,8 @@ Public MustInherit Class MiniMacroPreprocessor
 
     Public Function TranslateCodeFromEN(ByVal CodeText As String, Lang As String) As String
         Dim s As String = CodeText
-        Dim Codechecklowercase As String = CodeText.ToLower
+        Dim StringstobeRestored As Dictionary(Of String, String) = StoreStringsOutsideCode(s)
+        Dim Codechecklowercase As String = s.ToLower
         Dim l As Integer = Len(Codechecklowercase)
         For i As Integer = 1 To l
             ' Rewrites a free-standing "else if" as " ElseIf". Both are 7 characters, so s and the
@@ -89,7 +90,6 @@ Public MustInherit Class MiniMacroPreprocessor
                 End If
             End If
         Next
-        Dim StringstobeRestored As Dictionary(Of String, String) = StoreStringsOutsideCode(s)
         Dim StringToBeReplacedInEn As New Dictionary(Of String, String)
         Dim StringToBeReplacedInLang As New Dictionary(Of String, String)
         Dim myResourceSet As ResourceSet = Nothing
@@ -157,7 +157,7 @@ Public MustInherit Class MiniMacroPreprocessor
         Dim KeyStringsDefinitionCount As Integer = 0
         Dim i As Integer = 1
         Do
-            If i >= Len(StringToProceed) Then
+            If i > Len(StringToProceed) Then
                 Exit Do
             End If
             If Mid(StringToProceed, i, 1) = Chr(34) Then
@@ -233,7 +233,7 @@ Public MustInherit Class MiniMacroPreprocessor
         Dim KeyStringsDefinitionCount As Integer = 0
         Dim i As Integer = 1
         Do
-            If i >= Len(StringToProceed) Then
+            If i > Len(StringToProceed) Then
                 Exit Do
             End If
             If Mid(StringToProceed, i, 1) = Chr(34) Then
