@@ -74,6 +74,7 @@ Partial Friend Class Minute
         Else
             Try
                 underlyingEstimate.ClearAllDataOnRow(Task.HexID, LineNumber)
+                ClearFullDataCache()
             Catch ex As Exception
                 SetGlobalErrorMessageIfEmpty(NameOf(ClearRowValues), My.Resources.Resources.CannotClearRowValuesFromMacro & ControlChars.NewLine & ControlChars.NewLine & ex.Message, -1)
             End Try
@@ -87,6 +88,7 @@ Partial Friend Class Minute
 
         Try
             underlyingEstimate.DeleteRowsFromDetail(Task.HexID, RowToDeleteFrom, NumberOfRows, RecalcTask)
+            ClearFullDataCache()
         Catch ex As Exception
             ' Failures are reported twice: once as the global message and once as a
             ' QdvApiException with this number.
@@ -103,6 +105,7 @@ Partial Friend Class Minute
         Try
             ' New rows go inline after RowToInsertAfter as plain line rows.
             underlyingEstimate.InsertRowsIntoDetail(Task.HexID, RowToInsertAfter, NumberOfRows, QDAPI.Estimate.InsertRowMode.Inline, QDAPI.Common.RowType.Line)
+            ClearFullDataCache()
         Catch ex As Exception
             Const errorNumber = 36
             Dim msg As String = $"Cannot insert rows into minute!{ControlChars.NewLine}{ex.Message}"
@@ -115,6 +118,7 @@ Partial Friend Class Minute
         Wbs.EnsureEstimateVersionIsEditable(Task.Wbs.Version)
         Try
             underlyingEstimate._InterfaceFrmEstimate.InsertSetAtRow(pathNumber, databaseName, _Task.HexID, lineNumber, setReference, setQuantity)
+            ClearFullDataCache()
         Catch ex As Exception
             ' InsertSetAtRow goes through the estimate form interface, which ClearRowValues treats
             ' as present only when called from macros.
@@ -152,6 +156,7 @@ Partial Friend Class Minute
                 AdjustFieldCommentsIfNeeded(LineNr, tmp)
                 Dim updatedGI As Boolean = False
                 underlyingEstimate.WriteRowInfo(tmp, Task.HexID, LineNr, False, True, True, True, False, updatedGI, True, False)
+                ClearFullDataCache()
                 ' The count includes a NewFreeTextField entry that AdjustFieldCommentsIfNeeded may
                 ' have added. Two fields passed in can therefore count as 3.
                 apiEstimate._CounterFieldsChanged += tmp.Count
@@ -162,6 +167,7 @@ Partial Friend Class Minute
                 AdjustFieldCommentsIfNeeded(LineNr, ColumnNamesWithValues)
                 Dim updatedGI As Boolean = False
                 underlyingEstimate.WriteRowInfo(ColumnNamesWithValues, Task.HexID, LineNr, False, True, True, True, False, updatedGI, True, False)
+                ClearFullDataCache()
                 apiEstimate._CounterFieldsChanged += ColumnNamesWithValues.Count
             End If
         Catch ex As Exception
@@ -215,6 +221,7 @@ Partial Friend Class Minute
                         AdjustFieldCommentsIfNeeded(LineNr, dic)
                         Dim updatedGI As Boolean = False
                         underlyingEstimate.WriteRowInfo(dic, Task.HexID, LineNr, False, True, True, True, False, updatedGI, True, False)
+                        ClearFullDataCache()
                     End If
                     apiEstimate._CounterFieldsChanged += 1
                 Else
@@ -485,7 +492,7 @@ Partial Friend Class Minute
         End If
 
         ' Rows are selected from the loaded table, which is loaded only if it is not already held.
-        ' Values written since then are not seen.
+        ' Writes through this minute drop it, so it is then read again.
         If MinuteTbl Is Nothing Then
             GetFullData()
         End If
@@ -510,7 +517,7 @@ Partial Friend Class Minute
                         Case TypeCode.DateTime
                             minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Date)(WhereColumnIdx) = CDate(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                         Case Else
-                            minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
+                            minutesToUpdate = (From tbl In MinuteTbl Where WhereColumnIdx > -1 AndAlso Not tbl.IsNull(WhereColumnIdx) AndAlso tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                     End Select
 
                 Case WhereConditionType.NotEqual
@@ -525,7 +532,7 @@ Partial Friend Class Minute
                         Case TypeCode.DateTime
                             minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Date)(WhereColumnIdx) <> CDate(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                         Case Else
-                            minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Double)(WhereColumnIdx) <> CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
+                            minutesToUpdate = (From tbl In MinuteTbl Where WhereColumnIdx > -1 AndAlso Not tbl.IsNull(WhereColumnIdx) AndAlso tbl.Field(Of Double)(WhereColumnIdx) <> CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                     End Select
 
                 Case WhereConditionType.Contains
@@ -541,7 +548,7 @@ Partial Friend Class Minute
                             ' StartsWith and EndsWith below.
                             minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Date)(WhereColumnIdx) = CDate(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                         Case Else
-                            minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
+                            minutesToUpdate = (From tbl In MinuteTbl Where WhereColumnIdx > -1 AndAlso Not tbl.IsNull(WhereColumnIdx) AndAlso tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                     End Select
 
                 Case WhereConditionType.StartsWith
@@ -555,7 +562,7 @@ Partial Friend Class Minute
                         Case TypeCode.DateTime
                             minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Date)(WhereColumnIdx) = CDate(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                         Case Else
-                            minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
+                            minutesToUpdate = (From tbl In MinuteTbl Where WhereColumnIdx > -1 AndAlso Not tbl.IsNull(WhereColumnIdx) AndAlso tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                     End Select
 
                 Case WhereConditionType.EndsWith
@@ -569,7 +576,7 @@ Partial Friend Class Minute
                         Case TypeCode.DateTime
                             minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Date)(WhereColumnIdx) = CDate(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                         Case Else
-                            minutesToUpdate = (From tbl In MinuteTbl Where tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
+                            minutesToUpdate = (From tbl In MinuteTbl Where WhereColumnIdx > -1 AndAlso Not tbl.IsNull(WhereColumnIdx) AndAlso tbl.Field(Of Double)(WhereColumnIdx) = CDbl(WhereValue) Select New TmpMinute With {.LineNr = tbl(0)}).ToList()
                     End Select
             End Select
 
@@ -589,9 +596,11 @@ Partial Friend Class Minute
                 apiEstimate._CounterFieldsChanged += 1
                 If Not String.IsNullOrEmpty(message) Then
                     SetGlobalErrorMessageIfEmpty("UpdateMinuteValueConditionally", message, -1)
+                    ClearFullDataCache()
                     Return False
                 End If
             Next
+            ClearFullDataCache()
         End If
         Return True
     End Function
@@ -645,6 +654,7 @@ Partial Friend Class Minute
                 Next
             End If
             underlyingEstimate.UpdateRows(Task.HexID, FromRow, ToRow, FieldsForUpdateDic, ValueForKeepInMinutes, Nothing, Nothing, 0, "", Nothing, RestrictToDatabases)
+            ClearFullDataCache()
         Catch ex As Exception
             Const errorNumber = 167
             Dim msg As String = $"Cannot update rows from databases!{ControlChars.NewLine}{ex.Message}"
@@ -665,9 +675,9 @@ Partial Friend Class Minute
     Public Function GetFieldsValues(ByVal FromRow As Integer, ByVal ToRow As Integer, ByVal ColumnNames As List(Of String), Optional CollapsedSets As Boolean = False) As Dictionary(Of String, Dictionary(Of Integer, Object)) Implements IMinute.GetFieldsValues
         Dim ColumnValues As Dictionary(Of String, Dictionary(Of Integer, Object)) = New Dictionary(Of String, Dictionary(Of Integer, Object))
 
-        ' Duplicates are removed before trimming, and blank names are skipped. If no names are
+        ' Names are trimmed before duplicates are removed, and blank names are skipped. If no names are
         ' left, error 11 is thrown.
-        For Each ColumnName As String In ColumnNames.Distinct
+        For Each ColumnName As String In ColumnNames.Select(Function(c) c.Trim).Distinct
             If ColumnName.Trim = "" Then Continue For
             ColumnValues.Add(ColumnName.Trim, Nothing)
         Next
@@ -731,10 +741,12 @@ Partial Friend Class Minute
         Return MinuteTbl
     End Function
     ''' <summary>
-    ''' MinuteTbl is not refreshed after writes. Call this so the next read reloads.
+    ''' Called after writes, so the next read reloads this minute, also when its branch was
+    ''' preloaded.
     ''' </summary>
     Friend Sub ClearFullDataCache()
         MinuteTbl = Nothing
+        If MinutesRawDataCache IsNot Nothing Then MinutesRawDataCache.Remove(Task.HexID)
     End Sub
 
     ''' <summary>
@@ -789,8 +801,8 @@ Partial Friend Class Minute
             Dim lineNrIdx As Integer = GetMinuteFieldID("LineNumber")
             If columnIdx > -1 Then
                 ' The row is matched on the LineNumber column as a Double, and rows without a line
-                ' number are skipped. The value is taken by the column's position in
-                ' MinutesColumnMappings. A missing row gives "", but a null cell is returned as
+                ' number are skipped. The value is taken by the column's position among the
+                ' readable MinutesColumnMappings. A missing row gives "", but a null cell is returned as
                 ' DBNull.
                 Dim result As Object = (From row In MinuteTbl Where Not row.IsNull(lineNrIdx) AndAlso row.Field(Of Double)(lineNrIdx) = LineNr Select row.Item(columnIdx)).FirstOrDefault
                 ErrorMessage = ""
@@ -826,11 +838,14 @@ Partial Friend Class Minute
     ''' <returns>The ID of the column; -1 if not fuond.</returns>
     Private Function GetMinuteFieldID(ByVal ColumnName As String) As Integer
         ' Mnemonics are compared case-insensitively and the first match wins. The index is a
-        ' position in MinutesColumnMappings, counting mappings that are not included for reading.
+        ' position among the mappings included for reading, matching the loaded table's columns.
+        Dim readableIdx As Integer = 0
         For intCount As Integer = 0 To MinutesColumnMappings.Count - 1
+            If Not MinutesColumnMappings.Item(intCount).IncludedForReading Then Continue For
             If MinutesColumnMappings.Item(intCount).Mnemonic.ToLower = ColumnName.ToLower Then
-                Return intCount
+                Return readableIdx
             End If
+            readableIdx += 1
         Next
         Return -1
     End Function
