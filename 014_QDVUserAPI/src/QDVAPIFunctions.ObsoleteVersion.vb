@@ -5,13 +5,13 @@ Imports Ixdaza.UserApi
 ''' build.
 ''' </summary>
 <Obsolete("Removed.")>
-Public Class QDVAPIFunctions
+Partial Public Class QDVAPIFunctions
     Implements ILegacyQDVAPIFunctions
     Implements IActiveDirectoryManager
 
     ''' <summary>User-visible operation context.</summary>
     <Obsolete("Use Qdv.UserApi.ICallingContext instead.")>
-    Public Class CallingContext
+    Partial Public Class CallingContext
         Inherits Global.QDVUserAPI.CallingContext
         ''' <inheritdoc />
         <System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)>
