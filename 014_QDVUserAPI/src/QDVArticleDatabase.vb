@@ -181,7 +181,7 @@ Partial Public Class QDVArticleDatabase
         Select Case Icon
 
             Case IconType.Critical
-                MessageBox.Show(MessageToBePosted, "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show(MessageToBePosted, "", MessageBoxButtons.OK, MessageBoxIcon.Stop)
             Case IconType.Information
                 MessageBox.Show(MessageToBePosted, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Case IconType.Question
@@ -287,7 +287,7 @@ Partial Public Class QDVArticleDatabase
         articlesDictionary = New Dictionary(Of Long, QdvArticleInfo)
 
         Try
-            Dim rowIDs As IList(Of Long) = GetAllArticleRowIDs()
+            Dim rowIDs As IList(Of Long) = _CurrentArticleDatabase.GetAllArticleRowIDs()
 
             'Add a possibility to view how many values are processing
             Dim allRowIDsCount As Integer = rowIDs.Count()
@@ -684,6 +684,7 @@ Partial Public Class QDVArticleDatabase
 
     <Obsolete("Use Qdv.UserApi.IArticleDatabase.PreLoadAllArticles instead.")>
     Public Function PreLoadAllArticles(progressTickAction As ExecutionProgressTick) As Boolean
+        If progressTickAction Is Nothing Then Return Me.IArticleDatabase_PreLoadAllArticles(Nothing)
         Return Me.IArticleDatabase_PreLoadAllArticles(DirectCast([Delegate].CreateDelegate(GetType(Ixdaza.UserApi.ExecutionProgressTick),
                                                                                             progressTickAction.Target,
                                                                                             progressTickAction.Method),

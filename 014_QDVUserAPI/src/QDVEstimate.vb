@@ -559,7 +559,7 @@ Partial Public Class QDVEstimate
     Public Sub PostMessageWithIcon(MessageToBePosted As String, Icon As IconType)
         Select Case Icon
             Case IconType.Critical
-                System.Windows.Forms.MessageBox.Show(MessageToBePosted, "", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Exclamation)
+                System.Windows.Forms.MessageBox.Show(MessageToBePosted, "", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Stop)
             Case IconType.Information
                 System.Windows.Forms.MessageBox.Show(MessageToBePosted, "", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)
             Case IconType.Question
