@@ -310,6 +310,7 @@ Friend Class QdvArticleDatabaseMacroOwner
             MessageStack = ErrorHandling.GetSilentMessageStack()
             Return compileAssembly
         Catch ex As Exception
+            MessageStack = New String() {ex.Message}
         End Try
         Return compileAssembly
     End Function
@@ -449,7 +450,6 @@ Friend Class QdvArticleDatabaseMacroOwner
                         Else
                             item.IsReadOnly = validFieldsDefs.Values(i).AllowEntry = 0
                         End If
-                        item.IsReadOnly = False
                         result.Add(validFieldsDefs.Keys(i), item)
                     End If
                 Next
