@@ -269,7 +269,7 @@ Friend Class TaskCommentRows
     ''' <param name="srcInfo">Identifies the buffer to load</param>
     Friend Sub LoadFromBoQTaskImage(srcInfo As Ixdaza.CommonApi.BlobManagement.BoQTaskImage)
         ' Uses MyBase.Clear so no default row is added. The row count afterwards equals the
-        ' buffer length, including zero.
+        ' buffer length, or one default row when the buffer is empty.
         MyBase.Clear()
 
         For index = 0 To srcInfo.BoQTaskBuffer.Length - 1
@@ -277,6 +277,9 @@ Friend Class TaskCommentRows
             tRow.LoadFromBoQTaskImage(srcInfo.BoQTaskBuffer(index))
             MyBase.Add(tRow)
         Next
+        If Me.Count = 0 Then
+            Init()
+        End If
     End Sub  ' LoadFromBoQTaskImage()
 
     ''' <summary>
