@@ -170,8 +170,10 @@ Friend Class QdvArticleDatabaseMacroOwner
         stb.Append("'TO BE REPLACED BY USED FIELDS")
         stb.AppendLine()
         stb.AppendLine("' used for IntelliSense")
-        stb.Append(String.Format("Private {1} as {0} = New {0}()", fieldClassName, MiniMacroProcessor.FieldAccessPrefix))
-        stb.AppendLine()
+        If Not ForEventsMacro AndAlso FieldList.Count > 0 Then
+            stb.Append(String.Format("Private {1} as {0} = New {0}()", fieldClassName, MiniMacroProcessor.FieldAccessPrefix))
+            stb.AppendLine()
+        End If
         stb.Append("Private Shared _RequestForExit as Boolean = False")
         stb.AppendLine()
         stb.Append("Public Shared Event Tick(currentTick as Decimal, maxTick As Integer, ByRef exitRequested As Boolean)")

@@ -226,8 +226,10 @@ Public Overrides Sub GetMiniMacroDeclarationAndEndCode(ByRef DeclarationCode As 
     returnValue.AppendLine("' used for IntelliSense")
     ' The variable name is the field access prefix itself, and its type is the generated
     ' "<prefix>FieldsClass".
-    returnValue.Append(String.Format("Private {1} as {0} = New {0}()", fieldAccessVarName, Me.MiniMacroProcessor.FieldAccessPrefix))
-    returnValue.AppendLine()
+    If ForEventsMacro = False AndAlso FieldList.Count > 0 Then
+      returnValue.Append(String.Format("Private {1} as {0} = New {0}()", fieldAccessVarName, Me.MiniMacroProcessor.FieldAccessPrefix))
+      returnValue.AppendLine()
+    End If
 
     ' The generated class keeps this flag and the Tick event as Shared members, because
     ' EntryMethod is Shared and is invoked without an instance.
@@ -666,6 +668,7 @@ Public Overrides Function GetFieldsList() As Dictionary(Of String, MiniMacroPrep
               Dim FieldDef As New MiniMacroPreprocessor.FieldAssociatedType
               FieldDef.FieldType = targetDict.Values(i).FieldFormat
 
+      FieldDef.IsReadOnly = False
       Select Case targetDict.Values(i).ColumnId
         Case "DatabaseSource", "DatabasePath"
           FieldDef.IsReadOnly = True
@@ -674,7 +677,6 @@ Public Overrides Function GetFieldsList() As Dictionary(Of String, MiniMacroPrep
       End Select
 
 
-      FieldDef.IsReadOnly = False
       returnVal.Add(targetDict.Keys(i), FieldDef)
 
       End If
