@@ -121,14 +121,6 @@ Partial Friend Class QdvEstimateMacroOwner
                                                         namespaceAndClassSignature, functionSignature, args,
                                                         DynamicAssemblies.MacroKind.NormalMacro, False, PathToDLL)
 
-                If Not CalledFromForeignEstimate Then
-                    ' Only this estimate's own runs release the workbook locks taken during
-                    ' execution.
-                    Me.apiEstimate.ReleaseLocksOnAllWorkbooks()
-                End If
-
-                QDAPI.Common.PreventEstimatesDowngradeOrUpgrade = False
-
                 ' Messages collected silently during the run are handed back through the ByRef
                 ' parameter.
                 MessageStack = ErrorHandling.GetSilentMessageStack()
@@ -147,6 +139,14 @@ Partial Friend Class QdvEstimateMacroOwner
                 End If
                 QDAPI.Common.MsgBox(My.Resources.Resources.CannotCompileOrRun & vbCrLf & vbCrLf & errorMessage, MsgBoxStyle.Exclamation)
             Finally
+                If Not CalledFromForeignEstimate Then
+                    ' Only this estimate's own runs release the workbook locks taken during
+                    ' execution.
+                    Me.apiEstimate.ReleaseLocksOnAllWorkbooks()
+                End If
+
+                QDAPI.Common.PreventEstimatesDowngradeOrUpgrade = False
+
                 ' The after hook receives the context built above, or Nothing if the failure
                 ' happened before it was assigned.
                 If executionNestingLevel = 1 Then
@@ -234,7 +234,7 @@ Partial Friend Class QdvEstimateMacroOwner
             MessageStack = ErrorHandling.GetSilentMessageStack()
 
         Catch ex As Exception
-
+            MessageStack = ErrorHandling.GetSilentMessageStack()
         End Try
 
         Return resultObject

@@ -362,7 +362,7 @@ namespace QDV_Macro
 
             Return ReturnedObj
         Catch ex As Exception
-
+            MessageStack = ErrorHandling.GetSilentMessageStack()
         End Try
         Return ReturnedObj
 
