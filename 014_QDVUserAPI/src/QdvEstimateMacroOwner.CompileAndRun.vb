@@ -68,12 +68,6 @@ Partial Friend Class QdvEstimateMacroOwner
                 ' the outermost run, and Finally decrements the count even when the run throws.
                 executionNestingLevel += 1
 
-                If executionNestingLevel = 1 Then
-                    ' callingContext is still Nothing at this point; it is filled in further down
-                    ' this block.
-                    Me.ExecutionContextProvider.OnBeforeMacroExecute(callingContext)
-                End If
-
                 Dim namespaceAndClassSignature = "QDV_Macro.Startup"
                 Dim functionSignature = "EntryMethod"
 
@@ -113,6 +107,10 @@ Partial Friend Class QdvEstimateMacroOwner
                     args(0) = Nothing
                     args(1) = newCallingContext
                     callingContext = newCallingContext
+                End If
+
+                If executionNestingLevel = 1 Then
+                    Me.ExecutionContextProvider.OnBeforeMacroExecute(callingContext)
                 End If
 
                 'Proceed to execution

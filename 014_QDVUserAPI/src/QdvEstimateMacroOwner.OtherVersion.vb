@@ -119,9 +119,6 @@ Friend Class QdvEstimateMacroOwner
                 'followed by loadplugin event, and oneventfinished for all other plugins installed where there is also
                 'a loadplugin event entry
 
-                If executionNestingLevel = 1 Then ExecutionContextProvider.OnBeforeMacroExecute(context)
-
-
                 Dim MacroClassFullName As String = "QDV_Macro.Startup"
                 Dim methodName = "EntryMethod"
 
@@ -162,6 +159,8 @@ Friend Class QdvEstimateMacroOwner
                     context = con
                 End If
 
+                If executionNestingLevel = 1 Then ExecutionContextProvider.OnBeforeMacroExecute(context)
+
                 'Launch execution of the macro
                 Dim assemblies As DynamicAssemblies = New DynamicAssemblies(ExecutionContextProvider)
                 result = assemblies.RunCompiledMacro(myAssembly, MacroClassFullName, methodName, Parameters, DynamicAssemblies.MacroKind.NormalMacro, False, PathToDLL)
@@ -196,6 +195,8 @@ Friend Class QdvEstimateMacroOwner
                 End If
                 Call QDAPI.Common.MsgBox(My.Resources.CannotCompileOrRun & vbCrLf & vbCrLf & errormsg, vbExclamation)
             Finally
+                QDAPI.Common.DontDowngradeOfUpgrade = False
+
                 ' Tested before the decrement so that only the outermost call raises the
                 ' after-execution event.
                 If executionNestingLevel = 1 Then ExecutionContextProvider.OnAfterMacroExecute(context)
@@ -666,7 +667,7 @@ Friend Class QdvEstimateMacroOwner
                     If j > BVAL Then Exit For
                     If Mid(procmacro, j, 1) = "]" Then
                         Dim strCrit As String = Mid(procmacro, i + 5, (j - (i + 5)))
-                        If lstWbs.Contains(strCrit) Then
+                        If lstWbs.Exists(Function(s) String.Equals(s, strCrit, StringComparison.OrdinalIgnoreCase)) Then
                             Exit For
                         End If
                         ' WBS names taken from brackets keep the casing of the source. MINUTES
