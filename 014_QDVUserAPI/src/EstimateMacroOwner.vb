@@ -552,15 +552,17 @@ vbTab & "}" & vbCrLf &
 
         result.Append("'TO BE REPLACED BY USED FIELDS")
         result.AppendLine()
-        If Not ForEventsMacro Then
+        If Not ForEventsMacro AndAlso FieldList.Count > 0 Then
             result.AppendLine("' used for IntelliSense")
             ' With prefix Fld, this emits "Private Fld as FldFieldsClass = New
             ' FldFieldsClass".
             result.Append(String.Format("Private {1} as {0} = New {0}", MiniMacroName, MiniMacroProcessor.FieldAccessPrefix))
             result.AppendLine()
         End If
-        result.Append("Private GlobalVariables as GlobalVariablesClass = New GlobalVariablesClass")
-        result.AppendLine()
+        If GlobalVariables.Count > 0 Then
+            result.Append("Private GlobalVariables as GlobalVariablesClass = New GlobalVariablesClass")
+            result.AppendLine()
+        End If
         result.Append("Private Shared _RequestForExit as Boolean = False")
         result.AppendLine()
         ' Event macros report errors through _ReturnedError. It is reset on each call and read

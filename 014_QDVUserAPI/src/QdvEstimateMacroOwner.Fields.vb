@@ -153,14 +153,16 @@ Partial Friend Class QdvEstimateMacroOwner
         ' stay.
         CodeDeclaration.Append("'TO BE REPLACED BY USED FIELDS")
         CodeDeclaration.AppendLine()
-        If Not ForEventsMacro Then
+        If Not ForEventsMacro AndAlso FieldList.Count > 0 Then
             CodeDeclaration.AppendLine("' used for IntelliSense")
             ' {1} is the field access prefix and {0} the class name built from it.
             CodeDeclaration.Append(String.Format("Private {1} as {0} = New {0}", FieldsClass, MiniMacroProcessor.FieldAccessPrefix))
             CodeDeclaration.AppendLine()
         End If
-        CodeDeclaration.Append("Private GlobalVariables as GlobalVariablesClass = New GlobalVariablesClass")
-        CodeDeclaration.AppendLine()
+        If GlobalVariables.Count > 0 Then
+            CodeDeclaration.Append("Private GlobalVariables as GlobalVariablesClass = New GlobalVariablesClass")
+            CodeDeclaration.AppendLine()
+        End If
         CodeDeclaration.Append("Private Shared _RequestForExit as Boolean = False")
         CodeDeclaration.AppendLine()
         If ForEventsMacro Then
@@ -257,7 +259,7 @@ Partial Friend Class QdvEstimateMacroOwner
             CodeDeclaration.AppendLine()
             CodeDeclaration.Append("Dim i As Integer = wbs.GetMinuteRowsCount(hexID)")
             CodeDeclaration.AppendLine()
-            CodeDeclaration.Append("tickVal = 1000 / i")
+            CodeDeclaration.Append("If i > 0 Then tickVal = 1000 / i")
             CodeDeclaration.AppendLine()
             CodeDeclaration.Append("For x As Integer = 1 To i")
             CodeDeclaration.AppendLine()
