@@ -41,7 +41,7 @@ Partial Friend Class QdvEstimateMacroOwner
                         ' For example, with "WBS.[Qty]" at i = 1, the name starts at 6 and "]" is
                         ' at 9, giving length 3 and "QTY".
                         Dim hexd As String = Mid$(HelpText, i + 5, y - (i + 5))
-                        If wbsFields.Contains(hexd) Then
+                        If wbsFields.Contains(hexd, StringComparer.OrdinalIgnoreCase) Then
                             Exit For
                         End If
                         ' WBS names keep their original case from mc; minute names are stored
