@@ -307,6 +307,7 @@ namespace QDV_Macro
 				End If
 				QDAPI.Common.MsgBox(My.Resources.CannotCompileOrRun & vbCrLf & vbCrLf & message, MsgBoxStyle.Exclamation, "")
 			Finally
+				QDAPI.Common.DontDowngradeOfUpgrade = False
 				' The level is checked before it is decremented. Swapping these two steps
 				' would make the outermost run skip OnAfterMacroExecute, while a nested run
 				' would fire it.
