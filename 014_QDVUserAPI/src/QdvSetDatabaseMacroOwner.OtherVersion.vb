@@ -240,9 +240,6 @@ namespace QDV_Macro
 		If Not JustCompile Then
 			Try
 				executionNestingLevel += 1
-				If executionNestingLevel = 1 Then
-					ExecutionContextProvider.OnBeforeMacroExecute(context)
-				End If
 
 				Dim className As String = "QDV_Macro.Startup"
 				Dim methodName As String = "EntryMethod"
@@ -283,6 +280,9 @@ namespace QDV_Macro
 					methodParameters(0) = Nothing
 					methodParameters(1) = calledFromCompilerCallingContext
 					context = calledFromCompilerCallingContext
+				End If
+				If executionNestingLevel = 1 Then
+					ExecutionContextProvider.OnBeforeMacroExecute(context)
 				End If
 
 				Dim macroRunner As New DynamicAssemblies(ExecutionContextProvider)

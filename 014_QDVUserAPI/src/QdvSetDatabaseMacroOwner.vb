@@ -246,9 +246,6 @@ namespace QDV_Macro
             Try
                 'on lance le macro
                 executionNestingLevel += 1
-                ' The before-hook fires only for the outermost run, so a macro calling another
-                ' macro through this owner does not trigger it twice.
-                If executionNestingLevel = 1 Then ExecutionContextProvider.OnBeforeMacroExecute(context)
                 ' Fixed entry point name. The templates tell users not to rename the QDV_Macro
                 ' namespace or the Startup class.
                 Dim functionNameSpaceAndClassName As String = "QDV_Macro.Startup"
@@ -285,6 +282,9 @@ namespace QDV_Macro
                     argsToPass(0) = Nothing
                     argsToPass(1) = actx
                 End If
+                ' The before-hook fires only for the outermost run, so a macro calling another
+                ' macro through this owner does not trigger it twice.
+                If executionNestingLevel = 1 Then ExecutionContextProvider.OnBeforeMacroExecute(context)
                 Dim dynAssembliesEM As DynamicAssemblies = New DynamicAssemblies(ExecutionContextProvider)
                 returnedObj = dynAssembliesEM.RunCompiledMacro(dynAssember, functionNameSpaceAndClassName, functionName, argsToPass, DynamicAssemblies.MacroKind.NormalMacro, False, PathToDLL)
                 Common.PreventEstimatesDowngradeOrUpgrade = False
@@ -305,6 +305,7 @@ namespace QDV_Macro
                 If Not IsNothing(ex.InnerException) AndAlso ex.InnerException.Message <> "" Then errMessaage = ex.InnerException.Message
                 Common.MsgBox(My.Resources.CannotCompileOrRun & vbCrLf & vbCrLf & errMessaage, MsgBoxStyle.Exclamation)
             Finally
+                Common.PreventEstimatesDowngradeOrUpgrade = False
                 ' Check before decrementing, so only the outermost run (level 1) fires the
                 ' after-hook.
                 If (executionNestingLevel = 1) Then Me.ExecutionContextProvider.OnAfterMacroExecute(context)
