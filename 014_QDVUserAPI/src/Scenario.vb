@@ -27,7 +27,7 @@ Friend Class Scenario
                 For Each scenarioValue In scenarioValues
                     Dim task As ITask = Wbs.GetTaskByGuid(scenarioValue.Key)
 
-                    _Values.Add(New ScenarioTaskItem(task, scenarioValue.Value))
+                    If task IsNot Nothing Then _Values.Add(New ScenarioTaskItem(task, scenarioValue.Value))
                 Next
             End If
 
