@@ -618,7 +618,7 @@ Partial Friend Class Task
                         MnemonicFieldName = "_Document"
                     End If
                     Dim knownHexId As String = HexID
-                    Dim sqlGetRowId As System.Data.Common.DbCommand = _
+                    Using sqlGetRowId As System.Data.Common.DbCommand = _
                         underlyingEstimate.ConMgr.CreateCommand("Select RowID From BoQ Where ProgressStatementItBelongs = 0" & underlyingEstimate.ProgressStatement & " AND BoQHexIndex = @BoQHexIndex")
                     sqlGetRowId.AddParameter("@BoQHexIndex", DbType.String, knownHexId)
                     ' CLng turns a Nothing from ExecuteScalar into 0.
@@ -633,11 +633,12 @@ Partial Friend Class Task
                         ' Update first. When no DataBoQFreeCols row matched, the same command
                         ' inserts one, reusing the parameter already attached.
                         If sqlGetRowId.ExecuteNonQuery() = 0 Then
-                            sqlGetRowId.CommandText = "Insert Into DataBoQFreeCols (IdInBoQ, ColumnID, Anydocument, TextValue) Values (" & idInBoqTable & ", '_Document', @AnyDocument, '" & anydocumentText & "')"
+                            sqlGetRowId.CommandText = "Insert Into DataBoQFreeCols (IdInBoQ, ColumnID, Anydocument, TextValue) Values (" & idInBoqTable & ", '" & MnemonicFieldName & "', @Anydocument, '" & anydocumentText & "')"
                             sqlGetRowId.ExecuteNonQuery()
                         End If
                         underlyingEstimate.mustrecord = True
                     End If
+                    End Using
                 Case "_MinuteWorkBook".ToLower
                     Dim dico As New Dictionary(Of String, Object)
                     dico.Add("EmbeddedExcel", blob)
