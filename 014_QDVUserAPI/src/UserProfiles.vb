@@ -129,15 +129,11 @@ Friend Class UserProfiles
         Dim tmpPwd As String
         Dim tmpNTGroup As String
 
-        If _Profiles Is Nothing Then
-            _Profiles = New List(Of UserProfile)
-        End If
-
         ' Take a snapshot of the objects already handed out before clearing. Rows whose ID is
         ' already known update that same instance, so callers holding it see the new values.
         ' Profiles no longer in the table are dropped.
-        Dim additionalProfiles As List(Of UserProfile) = _Profiles.ToList()
-        _Profiles.Clear()
+        Dim additionalProfiles As List(Of UserProfile) = If(_Profiles Is Nothing, New List(Of UserProfile), _Profiles.ToList())
+        Dim loadedProfiles As New List(Of UserProfile)
         tmpID = ""
         tmpFullName = ""
         tmpPwd = ""
@@ -166,10 +162,18 @@ Friend Class UserProfiles
                     Else
                         profToAdd = New UserProfile(tmpID, tmpFullName, tmpNTGroup)
                     End If
-                    _Profiles.Add(profToAdd)
+                    loadedProfiles.Add(profToAdd)
                 Next
             End Using
         End Using
+
+        If _Profiles Is Nothing Then
+            _Profiles = New List(Of UserProfile)
+        End If
+        _Profiles.Clear()
+        For Each loadedProfile As UserProfile In loadedProfiles
+            _Profiles.Add(loadedProfile)
+        Next
     End Sub
 
     ''' <summary>
