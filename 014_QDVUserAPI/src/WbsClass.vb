@@ -465,14 +465,14 @@ Partial Friend Class Wbs
                 Dim expandedValues = DirectCast(expandedSheet, SpreadsheetGear.Advanced.Cells.IValues)
 
                 For r = rowForHeaders To lastDataRow
-                    Dim valueIsText = expandedValues(r, colIndex)?.Type <> SpreadsheetGear.Advanced.Cells.ValueType.Text
+                    Dim valueIsText = expandedValues(r, colIndex)?.Type = SpreadsheetGear.Advanced.Cells.ValueType.Text
                     If (Not valueIsText.HasValue Or valueIsText) AndAlso Not String.IsNullOrEmpty(expandedValues(r, colIndex)?.Text) AndAlso valueIsText IsNot Nothing Then
                         Return True
                     End If
                 Next
 
                 For r = formulaRow + 1 To lastRow
-                    Dim valueIsText As Boolean? = expandedValues(r, colIndex)?.Type <> SpreadsheetGear.Advanced.Cells.ValueType.Text
+                    Dim valueIsText As Boolean? = expandedValues(r, colIndex)?.Type = SpreadsheetGear.Advanced.Cells.ValueType.Text
                     If (Not valueIsText.HasValue Or valueIsText) AndAlso Not String.IsNullOrEmpty(expandedValues(r, colIndex)?.Text) AndAlso valueIsText IsNot Nothing Then
                         Return True
                     End If
@@ -844,8 +844,8 @@ Partial Friend Class Wbs
               "Access the WBS fields via Qdv.UserApi.IEstimate.WbsFieldsRepository property.")>
     Public Function GetColumnPosition(columnNameOrUniqueIdentifier As String, Optional ByVal useUniqueIdentifierInstead As Boolean = False) As Integer Implements IWbs.GetColumnPosition
         underlyingEstimate.WbsFieldsRepository.AdaptFieldsPositions(-1)
-        For Each fld In GetFieldsByPartialMnemonicOrNumericId(columnNameOrUniqueIdentifier, useUniqueIdentifierInstead)
-            Return fld.Formatting.ColumnPosition
+        For Each fld In If(GetFieldsByPartialMnemonicOrNumericId(columnNameOrUniqueIdentifier, useUniqueIdentifierInstead), New List(Of QDAPI.WbsField))
+            Return fld.Formatting.ColumnPosition - 26
         Next
         Return -1
     End Function
