@@ -63,7 +63,7 @@ Friend Class WorksheetManager
                 searchID = "CUSTOM COLUMNS"
                 searchForSpecial = True
             Case Ixdaza.UserApi.NativeSheetType.LIST
-                searchID = "LIST "
+                searchID = "LIST BOX"
             Case Ixdaza.UserApi.NativeSheetType.NAMES
                 searchID = "NAMES"
             Case Ixdaza.UserApi.NativeSheetType.WBS
