@@ -92,7 +92,8 @@ Public Class frmDescriptionBuilder
                     ' A language header is "LANG:" followed by at least one character. The rest,
                     ' upper-cased, names the combo item, the tab and its RichTextBox.
                     ' RichTextBoxes has ten slots, so at most ten language columns fit.
-                    If Len(TextCell) > 5 AndAlso Strings.Left(TextCell, 5).ToUpper() = "LANG:".ToUpper() Then
+                    If Len(TextCell) > 5 AndAlso Strings.Left(TextCell, 5).ToUpper() = "LANG:".ToUpper() AndAlso
+                        ItemsInTab < RichTextBoxes.Length Then
                         'Column Lang
                         CellText = Mid(TextCell, 6).ToUpper()
                         LanguageBox.Items.Add(CellText)
@@ -119,6 +120,7 @@ Public Class frmDescriptionBuilder
             ColumnSortingOrder = -1 Or ColumnsLanguages(0) = -1 Or ColumnCharToInsertFirst = -1 Then
             QDAPI.Common.MsgBox(My.Resources.ExcelWronglyDefined, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
             Me.Dispose()
+            Exit Sub
         End If
         ' Setting SelectedIndex raises LanguageBox_SelectedIndexChanged while FormIsLoaded is
         ' still False, so level 1 is filled explicitly on the next line.
