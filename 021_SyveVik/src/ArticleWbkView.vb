@@ -200,7 +200,7 @@ Friend Class ArticleWbkView
                         If v IsNot Nothing Then ws.Range(v.Row, 0).EntireRow.Delete()
                     Next
                     ww.mLastRowIdx = -1
-                    If ws.UsedRange.RowCount >= ww.FirstDataRow Then deletedRowIdx = ww.FirstDataRow
+                    If ws.UsedRange.RowCount > ww.FirstDataRow Then deletedRowIdx = ww.FirstDataRow
             End Select
 
 
@@ -431,7 +431,7 @@ Friend Class ArticleWbkView
                         positionLabel.Visible = False
                     Case ScrollEventType.ThumbPosition
                         'users clicks directly on the target pos in the scrollcontrol. This event is fired after the Enditer event, let's ignore it then....
-                        If reader.RelativeScrollIndex + wp.ScrollRow - 1 <> e.NewValue Then
+                        If reader.RelativeScrollIndex + wp.ScrollRow - ww.FirstDataRow <> e.NewValue Then
                             reader.ScrollToIndex(e.NewValue, Await reader.GetScrollToValue(reader.SortedColumnName, e.NewValue))
                             positionLabel.Visible = False
                         End If
@@ -1043,6 +1043,7 @@ Friend Class ArticleWbkView
         ' them from the sheet.
         Scrolling.reader.RemoveRecord(mSelectedArticles.Keys.ToList())
         mSelectedArticles.Clear()
+        OnSelectedArticlesChanged()
 
     End Sub
 
@@ -1226,7 +1227,7 @@ Friend Class ArticleWbkView
         ' A requested sort column that is missing or hidden falls back to Description, or its
         ' language variant, and then to the first visible SmallText30c column. First throws when
         ' none exists. The scroll value is dropped because it belongs to the other column.
-        If sortByColumnID Is Nothing OrElse VarCols(sortByColumnID).PositionOfField < 1 Then
+        If sortByColumnID Is Nothing OrElse Not VarCols.ContainsKey(sortByColumnID) OrElse VarCols(sortByColumnID).PositionOfField < 1 Then
             sortByColumnID = (From a As ColumnDefiner In VarCols.Values Where a.PositionOfField > 0 AndAlso (a.ColumnId = "Description" OrElse a.ColumnId.StartsWith("DESCRIPTION_")) Select a.ColumnId).FirstOrDefault
             If String.IsNullOrEmpty(sortByColumnID) Then
                 sortByColumnID = (From a As ColumnDefiner In VarCols.Values Where a.PositionOfField > 0 AndAlso a.FieldFormat = FieldFormat.SmallText30c Select a.ColumnId).First
