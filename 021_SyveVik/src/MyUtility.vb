@@ -3,6 +3,8 @@ Public Class MyUtility
     Public Shared Function ArticleCanUseReferenceOnlyIdentification(ByVal conMgr As LorsaTro.Data.ConnectionManager) As String
         ' Returns one duplicated, null or empty reference; no row means references alone identify
         ' articles.
-        Return CStr(conMgr.ExecuteScalar("SELECT Reference FROM Articles GROUP BY Reference HAVING COUNT(*)>1 OR Reference is null OR Reference = ''", Nothing))
+        Dim value As Object = conMgr.ExecuteScalar("SELECT Reference FROM Articles GROUP BY Reference HAVING COUNT(*)>1 OR Reference is null OR Reference = ''", Nothing)
+        If TypeOf value Is DBNull Then Return String.Empty
+        Return CStr(value)
     End Function
 End Class
