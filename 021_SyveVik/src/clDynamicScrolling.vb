@@ -135,7 +135,9 @@ Public Class clDynamicScrolling
         Get
             SyncLock lock
                 ' Returns -1 while the key list for the current sort and filter is still loading.
-                Return If(CurrentScrollingKeys Is Nothing, C_INDEX_NOT_FOUND, CurrentScrollingKeys.Count)
+                Dim keys As List(Of Long) = Nothing
+                If Not _scrollingKeys.TryGetValue(CurrentScrollingKey, keys) OrElse keys Is Nothing Then Return C_INDEX_NOT_FOUND
+                Return keys.Count
             End SyncLock
         End Get
     End Property
@@ -153,6 +155,7 @@ Public Class clDynamicScrolling
             If Datasource.SortedColumnName <> Value Then
                 _reloadScrollingKeys = True
                 Datasource.SortedColumnName = Value
+                CurrentScrollingValues.Clear()
 
             End If
         End Set
@@ -288,7 +291,7 @@ Public Class clDynamicScrolling
         ' Nothing happens while the keys are loading (-1) or when there are none (0).
         Dim count = KeyCount
         If count > 0 Then
-            Dim lastIndex As Long = AllowedValue(CLng(count - 5), -1L, CLng(count - 1))
+            Dim lastIndex As Long = AllowedValue(CLng(count - 5), 0L, CLng(count - 1))
             Scroll(ScrollDirection.ScrollToValue, CInt(lastIndex), Await GetScrollToValue(SortedColumnName, CInt(lastIndex)))
         End If
     End Sub
@@ -310,8 +313,8 @@ Public Class clDynamicScrolling
         End SyncLock
 
         Dim value As String
-        ' Values are cached per RowID in CurrentScrollingValues, which is emptied only by
-        ' ClearCache.
+        ' Values are cached per RowID in CurrentScrollingValues, which is emptied by ClearCache
+        ' and when the sort column changes.
         If CurrentScrollingValues.ContainsKey(rowID) Then
             value = CurrentScrollingValues(rowID)
         Else
