@@ -674,7 +674,7 @@ Public Class frmArticleManager
                     ' The combo list is capped at C_MAX_FILTER_ITEMS entries, counting the two
                     ' fixed leading entries.
                     If cmbFilter.Items.Count > C_MAX_FILTER_ITEMS Then
-                        cmbFilter.Items.RemoveAt(1)
+                        cmbFilter.Items.RemoveAt(2)
                     End If
                 End If
             Else
@@ -733,7 +733,7 @@ Public Class frmArticleManager
         Dim minWidth As Integer = CInt((ww.getColumn(ww.SortedColumnIndex).Width + ww.getColumn(0).Width) * 1.5 + VScrollBar1.Width + 40)
         Me.MinimumSize = New Size(minWidth, 100)
         Me.ClientSize = New System.Drawing.Size(minWidth, 500 - tlpDetails.Height)
-        Me.MaximumSize = New Size(226, 70)
+        Me.MaximumSize = New Size(0, 0)
         With ww
             .ActiveWorksheetWindowInfo.ScrollColumn = ww.SortedColumnIndex
             .ActiveWorksheet.Cells(.ActiveCell.Row, ww.SortedColumnIndex).Activate()
@@ -792,7 +792,6 @@ Public Class frmArticleManager
         Set(value As String)
             Try
                 ww.SearchPrefix = value
-                MsgBox("Set it", MsgBoxStyle.Exclamation, "", 0)
             Catch ex As Exception
                 Utility.MyError(ex, True)
             End Try
@@ -1176,7 +1175,7 @@ Public Class frmArticleManager
                 If Not String.IsNullOrEmpty(exp) AndAlso Not cmbTreeFilter.Items.Contains(exp) Then
                     cmbTreeFilter.Items.Add(exp)
                     If cmbTreeFilter.Items.Count > C_MAX_FILTER_ITEMS Then
-                        cmbTreeFilter.Items.RemoveAt(1)
+                        cmbTreeFilter.Items.RemoveAt(2)
                     End If
                 End If
             End If
@@ -1660,7 +1659,7 @@ Public Class frmArticleManager
 
     Public Sub DeleteInRowDocument()
         ww.DeleteEmbeddedDocument(ww.ActiveCell.Row)
-        _currentSettings.ExcelDocumentInRow = False
+        _currentSettings.WordDocument = False
         AdaptRibbon()
     End Sub
 
