@@ -164,6 +164,10 @@ Public Class AssemblyInjector
                     If instruction.Offset >= handler.HandlerStart.Offset AndAlso instruction.Offset <= handler.HandlerEnd.Offset Then
                         Return True
                     End If
+                    If handler.HandlerType = ExceptionHandlerType.Filter AndAlso handler.FilterStart IsNot Nothing AndAlso
+                       instruction.Offset >= handler.FilterStart.Offset AndAlso instruction.Offset < handler.HandlerStart.Offset Then
+                        Return True
+                    End If
             End Select
         Next
 
