@@ -242,8 +242,19 @@ Public Class ComInteropProcessor : Implements IDisposable
         fichiers = IO.Directory.GetFiles(Me.MacroTmpFolder, "*", IO.SearchOption.AllDirectories)
         For Each f In fichiers
             'Faire un MOVE vers le nom de fichier enlevé du préfixe
-            IO.File.Move(f, GetRealFileNameWithPath(f))
+            Dim target = GetRealFileNameWithPath(f)
+            If Not String.Equals(f, target, StringComparison.OrdinalIgnoreCase) Then
+                If IO.File.Exists(target) Then
+                    IO.File.Delete(f)
+                Else
+                    IO.File.Move(f, target)
+                End If
+            End If
         Next
+
+        If _PropertiesFile IsNot Nothing Then
+            _PropertiesFile = GetRealFileNameWithPath(_PropertiesFile)
+        End If
 
         _VsProjectFile = Nothing
         ' A .vbproj is preferred. A .csproj is searched for only when none exists.

@@ -253,7 +253,13 @@ Friend Class EmbeddedResourcesProcessor
         filelist = Directory.GetFiles(MacroTmpFolder, "*", SearchOption.AllDirectories)
         For Each srcfile In filelist
             Dim destfile As String = Me.GetRealFileNameWithPath(srcfile)
-            File.Move(srcfile, destfile)
+            If Not String.Equals(srcfile, destfile, StringComparison.OrdinalIgnoreCase) Then
+                If File.Exists(destfile) Then
+                    File.Delete(srcfile)
+                Else
+                    File.Move(srcfile, destfile)
+                End If
+            End If
         Next
 
         'Find the vb project file
