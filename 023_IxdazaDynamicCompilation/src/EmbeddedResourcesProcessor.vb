@@ -359,7 +359,7 @@ Friend Class EmbeddedResourcesProcessor
         Try
             If Path.GetExtension(srcFile).ToLower = ".resources" Then
                 destFile = GenerateCorrectResourceFileName(srcFile)
-                File.Move(srcFile, destFile)
+                If File.Exists(srcFile) OrElse Not File.Exists(destFile) Then File.Move(srcFile, destFile)
                 Return destFile
             ElseIf Path.GetExtension(srcFile).ToLower = ".resx" Then
                 destFile = GenerateCorrectResourceFileName(srcFile)
@@ -375,7 +375,7 @@ Friend Class EmbeddedResourcesProcessor
                 Return destFile
             Else
                 destFile = GenerateCorrectResourceFileName(srcFile)
-                File.Move(srcFile, destFile)
+                If File.Exists(srcFile) OrElse Not File.Exists(destFile) Then File.Move(srcFile, destFile)
             End If
         Catch ex As Exception
             destFile = Nothing
