@@ -65,17 +65,19 @@ Public Class TypeLibInfo
         ' Returns Nothing when the GUID, version or LCID key is missing or anything throws.
         Dim info As TypeLibInfo = Nothing
         Try
-            Dim libKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("TypeLib\" & guid.ToString("B"))
+            Using libKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("TypeLib\" & guid.ToString("B"))
             If libKey IsNot Nothing Then
-                Dim versionRegKey As RegistryKey = GetVersionRegSubKey(libKey, versionMajor, versionMinor)
+                Using versionRegKey As RegistryKey = GetVersionRegSubKey(libKey, versionMajor, versionMinor)
                 If versionRegKey IsNot Nothing Then
-                    Dim lcidRegKey As RegistryKey = GetLcidRegSubKey(versionRegKey, lcid)
+                    Using lcidRegKey As RegistryKey = GetLcidRegSubKey(versionRegKey, lcid)
                     If lcidRegKey IsNot Nothing Then
                         info = New TypeLibInfo()
-                        Dim libFileKey As RegistryKey = lcidRegKey.OpenSubKey("win32")
-                        If libFileKey IsNot Nothing Then info.Win32File = libFileKey.GetValue("")
-                        libFileKey = lcidRegKey.OpenSubKey("win64")
-                        If libFileKey IsNot Nothing Then info.Win64File = libFileKey.GetValue("")
+                        Using libFileKey As RegistryKey = lcidRegKey.OpenSubKey("win32")
+                            If libFileKey IsNot Nothing Then info.Win32File = libFileKey.GetValue("")
+                        End Using
+                        Using libFileKey As RegistryKey = lcidRegKey.OpenSubKey("win64")
+                            If libFileKey IsNot Nothing Then info.Win64File = libFileKey.GetValue("")
+                        End Using
                         info.Guid = guid
                         info.VersionMajor = versionMajor
                         info.VersionMinor = versionMinor
@@ -91,8 +93,11 @@ Public Class TypeLibInfo
                         ' this fallback Name includes it.
                         If info.Name Is Nothing Then info.Name = info.DisplayName ' Back up: use the display name
                     End If
+                    End Using
                 End If
+                End Using
             End If
+            End Using
         Catch ex As Exception
         End Try
         Return info
@@ -161,15 +166,18 @@ Public Class TypeLibInfo
     Public Shared Function GetAllRegisteredTypeLibs() As IList(Of TypeLibInfo)
         Dim libs As New List(Of TypeLibInfo)()
         Dim guidSubKeyName As String
-        Dim libKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("TypeLib")
+        Using libKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("TypeLib")
         ' Subkey names that are not GUIDs throw in the Guid constructor and are skipped.
         For Each guidSubKeyName In libKey.GetSubKeyNames()
             Try
                 Dim guid As New Guid(guidSubKeyName)
-                libs.AddRange(GetRegisteredTypeLibsWithGuid(guid, libKey.OpenSubKey(guidSubKeyName)))
+                Using guidKey As RegistryKey = libKey.OpenSubKey(guidSubKeyName)
+                    libs.AddRange(GetRegisteredTypeLibsWithGuid(guid, guidKey))
+                End Using
             Catch ex As Exception
             End Try
         Next
+        End Using
         Return libs
     End Function
 
@@ -182,13 +190,15 @@ Public Class TypeLibInfo
                 Dim versionMajor As Integer, versionMinor As Integer
                 Dim parts As String() = subKeyName.Split("."c)
                 If (Int32.TryParse(parts(0), Globalization.NumberStyles.HexNumber, Nothing, versionMajor) And Int32.TryParse(parts(1), Globalization.NumberStyles.HexNumber, Nothing, versionMinor)) Then
-                    For Each locale In typeLibGuidRegKey.OpenSubKey(subKeyName).GetSubKeyNames()
+                    Using versionKey As RegistryKey = typeLibGuidRegKey.OpenSubKey(subKeyName)
+                    For Each locale In versionKey.GetSubKeyNames()
                         ' Enumerate all LCID subkeys
                         Dim lcid As Integer
                         ' CreateInfo can return Nothing, so the returned list may hold Nothing
                         ' entries.
                         If Int32.TryParse(locale, Globalization.NumberStyles.HexNumber, Nothing, lcid) Then libInfos.Add(CreateInfo(guid, versionMajor, versionMinor, lcid))
                     Next
+                    End Using
                 End If
             Catch ex As Exception
             End Try
@@ -270,19 +280,24 @@ Public Class TypeLibInfo
         Try
             Dim win32File As String = Nothing
             Dim win64File As String = Nothing
-            Dim libKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("TypeLib\" & guid.ToString("B"))
+            Using libKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("TypeLib\" & guid.ToString("B"))
             If libKey IsNot Nothing Then
-                Dim versionRegKey As RegistryKey = GetVersionRegSubKey(libKey, versionMajor, versionMinor)
+                Using versionRegKey As RegistryKey = GetVersionRegSubKey(libKey, versionMajor, versionMinor)
                 If versionRegKey IsNot Nothing Then
-                    Dim lcidRegKey As RegistryKey = GetLcidRegSubKey(versionRegKey, lcid)
+                    Using lcidRegKey As RegistryKey = GetLcidRegSubKey(versionRegKey, lcid)
                     If lcidRegKey IsNot Nothing Then
-                        Dim libFileKey As RegistryKey = lcidRegKey.OpenSubKey("win32")
-                        If libFileKey IsNot Nothing Then win32File = libFileKey.GetValue("")
-                        libFileKey = lcidRegKey.OpenSubKey("win64")
-                        If libFileKey IsNot Nothing Then win64File = libFileKey.GetValue("")
+                        Using libFileKey As RegistryKey = lcidRegKey.OpenSubKey("win32")
+                            If libFileKey IsNot Nothing Then win32File = libFileKey.GetValue("")
+                        End Using
+                        Using libFileKey As RegistryKey = lcidRegKey.OpenSubKey("win64")
+                            If libFileKey IsNot Nothing Then win64File = libFileKey.GetValue("")
+                        End Using
                     End If
+                    End Using
                 End If
+                End Using
             End If
+            End Using
             ' The win32 file is preferred; the win64 file is used only when no win32 path is
             ' registered.
             Dim file As String = win32File
