@@ -189,6 +189,7 @@ Public Class frmPivotGrid
         Grid.AllowDrop = True
         Dim AlreadyAdded As New List(Of String)
         Dim tobeRemoved As New List(Of PivotGridField)
+        Dim LayoutRestored As Boolean = False
         If ThisTemplate.PivotLayout IsNot Nothing Then
             Try
                 ' The stream may have been written or read before, so it is rewound. A layout that
@@ -196,6 +197,7 @@ Public Class frmPivotGrid
                 ' fields below.
                 ThisTemplate.PivotLayout.Position = 0
                 Grid.RestoreLayoutFromStream(ThisTemplate.PivotLayout, OptionsLayoutBase.FullLayout)
+                LayoutRestored = True
                 For Each pvf As PivotGridField In Grid.Fields
                     If Not AlreadyAdded.Contains(pvf.FieldName) Then
                         AlreadyAdded.Add(pvf.FieldName)
@@ -255,9 +257,9 @@ Public Class frmPivotGrid
 
         Next
         AdaptFormatting()
-        ' The default arrangement applies only without a saved pivot layout. Names absent from the
+        ' The default arrangement applies only when no saved pivot layout was restored. Names absent from the
         ' grid simply match nothing.
-        If ThisTemplate.PivotLayout Is Nothing Then
+        If Not LayoutRestored Then
             For Each fld As PivotGridField In Grid.Fields
                 Select Case fld.FieldName
                     Case "Manufacturer", "Family"
@@ -277,8 +279,10 @@ Public Class frmPivotGrid
         ' Saved templates open collapsed, and configure mode opens expanded.
         If template <> "" Then
             Grid.CollapseAll()
+            collapsed = True
         Else
             Grid.ExpandAll()
+            collapsed = False
         End If
 
     End Sub
