@@ -330,7 +330,7 @@ Public Class DatabaseManagement
                     realVersion = versions.Last
                 Else
                     If versions.IndexOf(projectVersion - 1) > -1 Then
-                        realVersion = versions.ElementAt(projectVersion - 1)
+                        realVersion = projectVersion - 1
                     End If
                 End If
             End If
@@ -500,7 +500,7 @@ Public Class DatabaseManagement
                                                     End Try
                                                 End If
                                             Else
-                                                If colName = "Projectver" AndAlso realVersion > -1 Then
+                                                If String.Equals(colName, "projectver", StringComparison.OrdinalIgnoreCase) AndAlso realVersion > -1 Then
                                                     val = realVersion
                                                 End If
                                                 If TypeOf val Is Double Then val = Convert.ToDouble(val, CultureInfo.InvariantCulture.NumberFormat)
@@ -516,6 +516,7 @@ Public Class DatabaseManagement
                                 End If
                                 reader.Close()
                             Catch ex As Exception
+                                reader.Close()
                                 WriteToLogFile(ex.Message)
                                 WriteToLogFile("ERRORED2")
                             End Try
@@ -816,10 +817,10 @@ Public Class DatabaseManagement
 
 
     ''' <summary>
-    ''' Each pass deletes the highest stored projectver of the project. The bounds only fix how
+    ''' Each pass deletes the highest stored history projectver of the project. The bounds only fix how
     ''' many versions go: min 2 and max 4 give three passes that remove the three highest stored
-    ''' versions, whatever their numbers. Once no history is left, the highest remaining row is
-    ''' the current row 0.
+    ''' versions, whatever their numbers. The current row 0 is never deleted, so passes beyond
+    ''' the available history do nothing.
     ''' </summary>
     Public Sub PurgeProjectHistory(projectID As Guid, minVersionToDelete As Integer, maxVersionToDelete As Integer) Implements IManagementBridge.PurgeProjectHistory
         Dim MyStopwatch = Stopwatch.StartNew()
@@ -831,10 +832,10 @@ Public Class DatabaseManagement
                     Try
                         Dim versionsToDeleteCount = maxVersionToDelete - minVersionToDelete + 1
                         For version = 0 To versionsToDeleteCount - 1
-                            command.CommandText = "SELECT max(projectver) as maxP from Estimates WHERE GUID = '" & projectID.ToString & "' "
+                            command.CommandText = "SELECT max(projectver) as maxP from Estimates WHERE GUID = '" & projectID.ToString & "' AND projectver > 0"
                             Dim reader = command.ExecuteReader()
                             Dim versionToDelete = -1
-                            If reader.Read Then
+                            If reader.Read AndAlso Not IsDBNull(reader("maxP")) Then
                                 versionToDelete = Convert.ToInt32(reader("maxP"))
                             End If
                             reader.Close()
@@ -1124,7 +1125,7 @@ Public Class DatabaseManagement
                                 While rowsReader.Read()
                                     For nr = 0 To 19
                                         Dim vref = rowsReader.GetValue(nr)
-                                        If vref IsNot Nothing AndAlso vref <> "" Then
+                                        If vref IsNot Nothing AndAlso Not IsDBNull(vref) AndAlso vref.ToString() <> "" Then
                                             Dim name = rowsReader.GetName(nr)
                                             actProjString &= ", " & name
                                             actProjStringPar &= ", @" & name
