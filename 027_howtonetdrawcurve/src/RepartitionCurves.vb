@@ -336,7 +336,7 @@ Public Class RepartitionCurves
         End If
 
         ' Create a comparer.
-        Me.ListView1.ListViewItemSorter = New ListViewComparer(e.Column, sort_order)
+        Me.ListView1.ListViewItemSorter = New ListViewComparer(e.Column, If(sort_order = System.Windows.Forms.SortOrder.Ascending, SpreadsheetGear.SortOrder.Ascending, SpreadsheetGear.SortOrder.Descending))
 
         ' Sort.
         Me.ListView1.Sort()
@@ -456,6 +456,8 @@ Public Class RepartitionCurves
                 Dim g As Graphics = Graphics.FromHwnd(PictureBox1.Handle)
                 Dim rect As Rectangle = New Rectangle(e.X - 3, e.Y - 3, 6, 6)
                 g.DrawRectangle(pointPen, rect)
+                g.Dispose()
+                pointPen.Dispose()
                 Dim found As Boolean = False
                 ' The first slot with both coordinates 0 is free. Points are stored as pixel
                 ' coordinates in the picture box.
@@ -504,6 +506,8 @@ Public Class RepartitionCurves
                     Dim g As Graphics = Graphics.FromHwnd(PictureBox1.Handle)
                     Dim rect As Rectangle = New Rectangle(PositionOfGraphicPoints(ptFound, 0) - 3, PositionOfGraphicPoints(ptFound, 1) - 3, 6, 6)
                     g.DrawRectangle(pointPen, rect)
+                    g.Dispose()
+                    pointPen.Dispose()
                     PositionOfGraphicPoints(ptFound, 0) = 0
                     PositionOfGraphicPoints(ptFound, 1) = 0
                     ' Later points shift down one slot so occupied slots stay packed at the front,
@@ -514,6 +518,7 @@ Public Class RepartitionCurves
                     Next
                     PositionOfGraphicPoints(50, 0) = 0
                     PositionOfGraphicPoints(50, 1) = 0
+                    CannotAddPoints = False
                 End If
 
                 PictureBox1.Refresh()
@@ -622,12 +627,14 @@ Public Class RepartitionCurves
                 Dim yLast As Single = -1
                 Dim xMax As Single = -1
                 Dim yMax As Single = -1
+                Dim pMax As Double = -1
 
                 For i As Integer = 0 To 50
                     If PositionOfGraphicPoints(i, 0) > 0 And PositionOfGraphicPoints(i, 1) > 0 Then
                         If PositionOfGraphicPoints(i, 0) > xMax Then
                             xMax = PositionOfGraphicPoints(i, 0)
                             yMax = PositionOfGraphicPoints(i, 1)
+                            pMax = DefinitionOfPoints(i, 1) * 100
                         End If
                         ReDim Preserve displayP(nbPoints)
                         displayP(nbPoints) = New Point(PositionOfGraphicPoints(i, 0), PositionOfGraphicPoints(i, 1))
@@ -657,7 +664,7 @@ Public Class RepartitionCurves
                     ReDim Preserve ptToUse(maxLn)
                     ptToUse(maxLn).x = 550
                     ptToUse(maxLn).y = yMax
-                    ptToUse(maxLn).Percent = yMax
+                    ptToUse(maxLn).Percent = pMax
                     maxLn = maxLn + 1
 
                 End If
@@ -725,6 +732,7 @@ Public Class RepartitionCurves
                 Dim pnWhite As Pen = New Pen(System.Drawing.Color.FromArgb(255, 255, 255))
                 pnWhite.Width = 0.0
                 e.Graphics.DrawRectangles(pnWhite, displayR)
+                pnWhite.Dispose()
                 For i As Integer = 0 To ptToUse.Length - 1
                     Dim displayfont As String = Format(ptToUse(i).Percent, "0.00")
                     Dim Lg As Integer = Len(displayfont)
@@ -752,6 +760,7 @@ Public Class RepartitionCurves
                     Else
                         e.Graphics.DrawString(displayfont, fontDisplayPercent, Brushes.Black, New Point(ptToUse(i).x + 1, ptToUse(i).y + 1))
                     End If
+                    fontDisplayPercent.Dispose()
 
                 Next
 
@@ -777,7 +786,11 @@ Public Class RepartitionCurves
                     e.Graphics.DrawRectangle(pnPink, displayP(j).X - 3, displayP(j).Y - 3, 6, 6)
                 Next
             End If
+            pnBlue.Dispose()
+            pnPink.Dispose()
         End If
+        fontDisplayCurve.Dispose()
+        fontDisplayPeriod.Dispose()
 
     End Sub
 
@@ -792,6 +805,8 @@ Public Class RepartitionCurves
                 Dim g As Graphics = Graphics.FromHwnd(PictureBox1.Handle)
                 Dim rect As Rectangle = New Rectangle(PositionOfGraphicPoints(i, 0) - 3, PositionOfGraphicPoints(i, 1) - 3, 6, 6)
                 g.DrawRectangle(pointPen, rect)
+                g.Dispose()
+                pointPen.Dispose()
             End If
         Next
     End Sub
@@ -898,6 +913,7 @@ Public Class RepartitionCurves
             ArrayData(x) = 141 - ArrayData(x)
         Next x
 
+        bmp.Dispose()
         EditMode = saveMode
     End Sub
 
@@ -957,6 +973,7 @@ Public Class RepartitionCurves
     ''' Marks every slot empty: positions 0,0 and definitions -1.
     ''' </summary>
     Private Sub ClearArrayOfPoints()
+        CannotAddPoints = False
         For i = 0 To 50
             PositionOfGraphicPoints(i, 0) = 0
             PositionOfGraphicPoints(i, 1) = 0
@@ -2013,10 +2030,10 @@ Public Class RepartitionCurves
                             Dim colI As Integer
                             For colI = 0 To 695
                                 Dim value As String = sr.ReadLine()
-                                ' Numeric lines are stored as integers through CInt; other lines
+                                ' Numeric lines are stored as numbers through CDbl; other lines
                                 ' are stored as text.
                                 If IsNumeric(value) Then
-                                    ws.Cells(lineI, colI).Value = CInt(value)
+                                    ws.Cells(lineI, colI).Value = CDbl(value)
                                 Else
                                     ws.Cells(lineI, colI).Value = value
                                 End If
@@ -2054,7 +2071,7 @@ Public Class RepartitionCurves
                                 For colI As Integer = 0 To 695
                                     Dim value As String = sr.ReadLine()
                                     If IsNumeric(value) Then
-                                        ws.Cells(newLine, colI).Value = CInt(value)
+                                        ws.Cells(newLine, colI).Value = CDbl(value)
                                     Else
                                         ws.Cells(newLine, colI).Value = value
                                     End If
@@ -2085,7 +2102,7 @@ Public Class RepartitionCurves
                     For colI As Integer = 0 To 695
                         Dim value As String = sr.ReadLine()
                         If IsNumeric(value) Then
-                            ws.Cells(newLine, colI).Value = CInt(value)
+                            ws.Cells(newLine, colI).Value = CDbl(value)
                         Else
                             ws.Cells(newLine, colI).Value = value
                         End If
