@@ -255,7 +255,7 @@ Public Class ConnectionManager
     ''' DB files are accepted; other providers throw.
     ''' </summary>
     Public Sub CreateConnection(fileName As String)
-        CloseConnection()
+        CloseConnection(True)
         _con = _df.CreateConnection()
 
         Select Case _currentProvider
@@ -749,7 +749,7 @@ Public Class ConnectionManager
     End Sub
 
     Public Sub UpdateParameterValue(cmd As DbCommand, parName As String, parValue As Object)
-        If _currentProvider = EProvider.Oracle Then parName = parName.Replace("@", ":")
+        If _currentProvider = EProvider.Oracle Then parName = parName.Replace("@", ":").Replace("RowID", IDColName)
         If Not parName.StartsWith(ParameterPrefix()) Then parName = ParameterPrefix() & parName
         ' The prefix is added as in AddParameter, and the parameter must already exist on the
         ' command.
