@@ -131,6 +131,7 @@ Public Class TableAdapter
             Me._insCmd.Parameters(paramName).Value = value
             If Me._supportUpdate Then
                 Me._updCmd.Parameters(paramName).Value = value
+                Me._updCmdByID.Parameters(paramName).Value = value
                 If Me._primaryKeys.Contains(fieldName) Then
                     Me._existsCmd.Parameters(paramName).Value = value
                 End If
@@ -231,7 +232,11 @@ Public Class TableAdapter
             Dim paramName As String = Me._conMgr.GetParameterName(fld)
             ' A value keyed "Table.Field" is used only when the bare field name is absent.
             If values.ContainsKey(fld) Then
-                cmd.Parameters(paramName).Value = values(fld)
+                If DateAsNumberFields.Contains(fld) AndAlso TypeOf values(fld) Is Date Then
+                    cmd.Parameters(paramName).Value = Me._conMgr.ToDbDateAsNumber(values(fld))
+                Else
+                    cmd.Parameters(paramName).Value = values(fld)
+                End If
             ElseIf values.ContainsKey(_tableName & "." & fld) Then
                 cmd.Parameters(paramName).Value = values(_tableName & "." & fld)
             End If
@@ -435,9 +440,12 @@ Public Class TableAdapter
     Public Sub RemoveParameter(fieldName As String)
 
         Me._fields.Remove(fieldName)
+        Me._cmdReady = False
         Dim paramName As String = Me._conMgr.GetParameterName(fieldName)
         Me._insCmd.Parameters.Remove(Me._insCmd.Parameters(paramName))
         If _updCmd IsNot Nothing Then Me._updCmd.Parameters.Remove(Me._updCmd.Parameters(paramName))
+        If _updCmdByID IsNot Nothing Then Me._updCmdByID.Parameters.Remove(Me._updCmdByID.Parameters(paramName))
+        If _existsCmd IsNot Nothing AndAlso Me._existsCmd.Parameters.Contains(paramName) Then Me._existsCmd.Parameters.Remove(Me._existsCmd.Parameters(paramName))
 
     End Sub
 
