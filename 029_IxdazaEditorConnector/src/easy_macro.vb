@@ -187,11 +187,23 @@ Public Class RemotingEditorProvider
     Private Sub KillExistingStandaloneEditors()
         Try
             Dim editors = System.Diagnostics.Process.GetProcessesByName(EDITOR_EXECUTABLE_NAME)
+            Dim currentProcessId As Integer
+            Using currentProcess = Process.GetCurrentProcess()
+                currentProcessId = currentProcess.Id
+            End Using
             For Each editor In editors
-                Dim editorExProcess = New ProcessEx(editor)
-                If editorExProcess.CommandLine.ToLower().Contains(String.Format("{0}.exe", EDITOR_EXECUTABLE_NAME).ToLower()) AndAlso editorExProcess.ParentProcessId = Process.GetCurrentProcess().Id AndAlso Not editor.HasExited Then
-                    editor.Kill()
-                End If
+                Dim editorExProcess As ProcessEx = Nothing
+                Try
+                    editorExProcess = New ProcessEx(editor)
+                    If editorExProcess.CommandLine.ToLower().Contains(String.Format("{0}.exe", EDITOR_EXECUTABLE_NAME).ToLower()) AndAlso editorExProcess.ParentProcessId = currentProcessId AndAlso Not editor.HasExited Then
+                        editor.Kill()
+                    End If
+                Catch ex As Exception
+                Finally
+                    Dim disposableWrapper = TryCast(CObj(editorExProcess), IDisposable)
+                    If disposableWrapper IsNot Nothing Then disposableWrapper.Dispose()
+                    editor.Dispose()
+                End Try
             Next editor
         Catch ex As Exception
         End Try
