@@ -226,12 +226,11 @@ Partial Public Class DB_API
                         Using SQLcmd = New SQLiteCommand(Connection)
                             For Each column In newColumns
 
-                                ' An existing column matches only on BelongsToID, Mnemonic and
-                                ' FirstHeader together. A header text that differs from the stored
-                                ' one makes the default count as new, so it is saved again beside
-                                ' the old column. LstColumns must already hold the stored columns.
+                                ' An existing column matches on BelongsToID and Mnemonic together,
+                                ' so a stored header text that differs from the default is updated
+                                ' below. LstColumns must already hold the stored columns.
                                 Dim col = (From co In LstColumns
-                                           Where co.BelongsToID = column.BelongsToID AndAlso co.Mnemonic = column.Mnemonic AndAlso co.FirstHeader = column.FirstHeader).FirstOrDefault
+                                           Where co.BelongsToID = column.BelongsToID AndAlso co.Mnemonic = column.Mnemonic).FirstOrDefault
 
                                 ' Columns missing from LstColumns are inserted with all their
                                 ' defaults, and then the loop moves on.
@@ -286,6 +285,7 @@ Partial Public Class DB_API
             Utility.MyError(ex, False)
         Finally
             If InTransaction Then
+                If SQLcommand IsNot Nothing Then SQLcommand.Dispose()
                 If Connection.State = ConnectionState.Open Then Connection.Close()
             End If
         End Try
@@ -339,6 +339,10 @@ Partial Public Class DB_API
         Finally
             ' transaction is set only when this method started one, so a connection used through a
             ' caller's command stays open.
+            If usingTransaction Then
+                command.Dispose()
+                transaction.Dispose()
+            End If
             If Not transaction Is Nothing AndAlso Connection.State = ConnectionState.Open Then
                 Connection.Close()
             End If
@@ -350,17 +354,17 @@ Partial Public Class DB_API
     Public Sub DeleteDatabaseRow(row As DatabaseRow, Optional cmd As SQLiteCommand = Nothing, Optional throwOnError As Boolean = False)
 
 
+        Dim command As SQLiteCommand = Nothing
+        Dim transation As SQLiteTransaction = Nothing
         Try
             'Open database if needed database is not in transaction
             If cmd Is Nothing AndAlso Connection.State <> ConnectionState.Open Then Connection.Open()
 
             'Use transaction if there is no command provided
-            Dim command As SQLiteCommand
 
             ' Same ownership rule as SaveDatabaseRow. The connection was opened above only in this
             ' case.
             Dim useTransaction As Boolean = cmd Is Nothing
-            Dim transation As SQLiteTransaction = Nothing
             If useTransaction Then
                 transation = Connection.BeginTransaction()
                 command = New SQLiteCommand(Connection)
@@ -385,6 +389,9 @@ Partial Public Class DB_API
             If throwOnError OrElse Not cmd Is Nothing Then Throw
         Finally
             ' The connection is closed only when no command was supplied, matching the open above.
+            ' Disposing an uncommitted transaction rolls it back.
+            If cmd Is Nothing AndAlso command IsNot Nothing Then command.Dispose()
+            If transation IsNot Nothing Then transation.Dispose()
             If cmd Is Nothing AndAlso Connection.State = ConnectionState.Open Then Connection.Close()
         End Try
     End Sub
