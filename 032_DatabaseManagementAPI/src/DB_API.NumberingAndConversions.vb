@@ -20,7 +20,7 @@ Partial Public Class DB_API
             If Connection.State = 0 Then Connection.Open()
             Using trans As SQLiteTransaction = Connection.BeginTransaction()
                 Try
-                    Dim Cmd As SQLiteCommand = Connection.CreateCommand()
+                    Using Cmd As SQLiteCommand = Connection.CreateCommand()
 
                     ' Numeric fields are inlined as quoted text, while text fields go through
                     ' parameters.
@@ -40,6 +40,7 @@ Partial Public Class DB_API
                     logger.Trace(Cmd.CommandText)
 
                     Cmd.ExecuteNonQuery()
+                    End Using
 
                     trans.Commit()
                 Catch e As Exception
@@ -203,8 +204,9 @@ Partial Public Class DB_API
 
                         trans.Commit()
                     Catch e As Exception
-                        ' Failures here are rolled back without a message, and the fields keep
+                        ' Failures here are logged and rolled back, and the fields keep
                         ' their values.
+                        Utility.MyError(e, False)
                         trans.Rollback()
                     End Try
                 End Using
@@ -295,7 +297,7 @@ Partial Public Class DB_API
                     If i = 0 Then
                         result += tmp
                     Else
-                        result += tmp / (i * 10)
+                        result += tmp / Math.Pow(10, i)
                     End If
                 End If
             Next
@@ -346,7 +348,7 @@ Partial Public Class DB_API
                 currentMonth += 12
             End If
             Dim iYearDiv100 As Double = CLng(Math.Floor(currentYear / 100))
-            Dim iA As Double = 2 - iYearDiv100 + CLng(Math.Floor(iYearDiv100 / 4)) * iGreg
+            Dim iA As Double = (2 - iYearDiv100 + CLng(Math.Floor(iYearDiv100 / 4))) * iGreg
             Dim iB As Double
             If currentYear < 0 Then
                 iB = CInt(Math.Floor(365.25 * currentYear - 0.75))
@@ -484,7 +486,7 @@ Partial Public Class DB_API
             numberStr = numberStr.Replace(".", "#DecimalSeparator#")
             numberStr = numberStr.Replace("#NumberGroupSeparator#", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator)
             numberStr = numberStr.Replace("#DecimalSeparator#", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-            Return System.Convert.ToDouble(numberStr, System.Globalization.CultureInfo.InvariantCulture.NumberFormat)
+            Return System.Convert.ToDouble(numberStr, System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
         Catch ex As Exception
             Utility.MyError(ex, False)
         End Try
