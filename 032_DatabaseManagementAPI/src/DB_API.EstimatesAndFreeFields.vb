@@ -260,11 +260,11 @@ Partial Public Class DB_API
                                 Dim bd As Double = 0
                                 ' Text that does not parse leaves the date at 0.
                                 If bdTxt IsNot Nothing Then
-                                    Double.TryParse(bdTxt.ToString, bd)
+                                    Double.TryParse(Convert.ToString(bdTxt, System.Globalization.CultureInfo.InvariantCulture), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, bd)
                                 End If
                                 Dim pd As Double = 0
                                 If pdTxt IsNot Nothing Then
-                                    Double.TryParse(pdTxt.ToString, pd)
+                                    Double.TryParse(Convert.ToString(pdTxt, System.Globalization.CultureInfo.InvariantCulture), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, pd)
                                 End If
 
                                 Dim estimatedprice As Double = CType(r("EstimatedPrice"), Double)
@@ -293,6 +293,7 @@ Partial Public Class DB_API
 
                     Catch ex As Exception
                         trans.Rollback()
+                        MyError(ex, False)
                     End Try
                 End Using
             End Using
@@ -365,7 +366,7 @@ Partial Public Class DB_API
         Catch ex As Exception
             ' Only a transaction begun here is rolled back; with a shared command the error is
             ' rethrown only when throwOnError is set.
-            If cmdInput Is Nothing Then trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             MyError(ex, False)
             Messenger.sharedMessage.NotifyMessage("error", ex.ToString)
 
@@ -406,7 +407,7 @@ Partial Public Class DB_API
                 trans.Commit()
             End If
         Catch ex As Exception
-            If cmd2 Is Nothing Then trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             MyError(ex, False)
 
             If throwOnError OrElse cmd2 IsNot Nothing Then Throw
@@ -445,7 +446,7 @@ Partial Public Class DB_API
                 trans.Commit()
             End If
         Catch ex As Exception
-            If cmd2 Is Nothing Then trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             MyError(ex, False)
 
         Finally
@@ -584,7 +585,7 @@ Partial Public Class DB_API
         Catch ex As Exception
             ' Only a transaction begun here is rolled back; the error is reported and not
             ' rethrown.
-            If cmd2 Is Nothing Then trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             MyError(ex, False)
 
         Finally
