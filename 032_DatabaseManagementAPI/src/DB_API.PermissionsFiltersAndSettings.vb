@@ -16,9 +16,9 @@ Partial Public Class DB_API
         Try
 
             If Connection.State <> ConnectionState.Open Then Connection.Open()
-            Dim cmd As SQLiteCommand = Connection.CreateCommand
+            Using cmd As SQLiteCommand = Connection.CreateCommand
             cmd.CommandText = "SELECT * FROM Permissions"
-            Dim RdrSelect As SQLiteDataReader = cmd.ExecuteReader
+            Using RdrSelect As SQLiteDataReader = cmd.ExecuteReader
 
             While RdrSelect.Read()
                 Dim k = RdrSelect("Key")
@@ -27,7 +27,9 @@ Partial Public Class DB_API
                 If Not DictPermissions(filename).ContainsKey(k) Then DictPermissions(filename).Add(k, RdrSelect("Value"))
             End While
             RdrSelect.Close()
+            End Using
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Utility.MyError(ex, False)
             Messenger.sharedMessage.NotifyMessage("error", ex.ToString)
@@ -41,9 +43,8 @@ Partial Public Class DB_API
             If Connection.State <> ConnectionState.Open Then Connection.Open()
             Using transaction As SQLiteTransaction = Connection.BeginTransaction
                 Using cmd As New SQLiteCommand(Connection)
-                    ' Any failed update rolls back the whole batch. This catch does not rethrow,
-                    ' so the outer handler only sees errors raised while opening the connection or
-                    ' beginning the transaction.
+                    ' Any failed update rolls back the whole batch and is rethrown to the outer
+                    ' handler.
                     Try
                         For Each kvp In DictPermissions(filename)
                             ' Only rows that already exist are changed; a key held in memory but
@@ -60,7 +61,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
-
+                        Throw
                     End Try
                 End Using
             End Using
@@ -185,6 +186,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
+                        Throw
                     End Try
                 End Using
             End Using
@@ -238,6 +240,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
+                        Throw
                     End Try
                 End Using
             End Using
@@ -277,6 +280,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
+                        Throw
                     End Try
                 End Using
             End Using
@@ -421,6 +425,7 @@ Partial Public Class DB_API
 
                     Catch ex As Exception
                         transaction.Rollback()
+                        Throw
                     End Try
                 End Using
             End Using
@@ -508,6 +513,7 @@ Partial Public Class DB_API
 
                     Catch ex As Exception
                         transaction.Rollback()
+                        Throw
                     End Try
                 End Using
             End Using
@@ -525,10 +531,11 @@ Partial Public Class DB_API
         Try
             If Connection.State <> ConnectionState.Open Then Connection.Open()
 
-            Dim cmd As New SQLiteCommand(Connection)
-            cmd.CommandText = "delete from ProfileReport where rowid = '" & rowid & "'"
-            logger.Trace(cmd.CommandText)
-            cmd.ExecuteNonQuery()
+            Using cmd As New SQLiteCommand(Connection)
+                cmd.CommandText = "delete from ProfileReport where rowid = '" & rowid & "'"
+                logger.Trace(cmd.CommandText)
+                cmd.ExecuteNonQuery()
+            End Using
 
         Catch ex As Exception
             Utility.MyError(ex, False)
