@@ -19,12 +19,13 @@ Partial Public Class DB_API
         Dim deletedColumns As Boolean = False
         Try
             Dim deleteCols As New List(Of Column)
+            Dim addedCols As New List(Of Column)
             If Connection.State <> ConnectionState.Open Then Connection.Open()
             Using trans As SQLite.SQLiteTransaction = Connection.BeginTransaction
                 Using Command As New SQLiteCommand(Connection)
                     Try
                         For Each colManagement In colsManagement
-                            Dim col = LstColumns.FirstOrDefault(Function(x) x.Mnemonic = colManagement.Mnemonic)
+                            Dim col = LstColumns.FirstOrDefault(Function(x) x.Mnemonic = colManagement.Mnemonic AndAlso x.BelongsToID = colManagement.BelongsToID)
                             If Not col Is Nothing Then
                                 ' update column
                                 If col.FirstHeader = "ArrowIndent" Then
@@ -68,6 +69,7 @@ Partial Public Class DB_API
                                 End While
                                 reader.Close()
                                 LstColumns.Add(col1)
+                                addedCols.Add(col1)
                             End If
                         Next
                         ' The delete pass uses the workbook of the first entry only, so all
@@ -92,6 +94,14 @@ Partial Public Class DB_API
                         trans.Commit()
                     Catch ex As Exception
                         trans.Rollback()
+                        For Each dc In deleteCols
+                            If Not LstColumns.Contains(dc) Then LstColumns.Add(dc)
+                        Next
+                        For Each ac In addedCols
+                            LstColumns.Remove(ac)
+                        Next
+                        deleteCols.Clear()
+                        deletedColumns = False
                         Common.MyMsgBoxForAPI(MainMessageError, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
                     End Try
                 End Using
@@ -163,7 +173,7 @@ Partial Public Class DB_API
                     Try
                         Dim infosToDelete = New List(Of WorkbookInfo)
                         For Each info In LstWorkBooks.Values
-                            If Not wbsToSave.FirstOrDefault(Function(x) x.BelongsTo = info.BelongsTo) Is Nothing Then
+                            If Not wbsToSave.FirstOrDefault(Function(x) If(info.BelongsToID <> 0, x.BelongsToID = info.BelongsToID, x.BelongsTo = info.BelongsTo)) Is Nothing Then
                                 Continue For
                             End If
 
@@ -181,14 +191,14 @@ Partial Public Class DB_API
                         ' Sheets are removed in a second loop because removing from
                         ' LstWorkBooks while enumerating its Values would throw.
                         For Each info In infosToDelete
-                            LstWorkBooks.Remove(LstWorkBooks.FirstOrDefault(Function(x) x.Value.BelongsTo = info.BelongsTo).Key)
+                            LstWorkBooks.Remove(LstWorkBooks.FirstOrDefault(Function(x) x.Value Is info).Key)
                         Next
                         For Each wb In wbsToSave
-                            ' Sheets are matched by BelongsTo name. A sheet added at the
-                            ' insert below is visible to later iterations, so a repeated name
-                            ' in wbsToSave is inserted once and then handled as an existing
-                            ' sheet.
-                            Dim infoFileDb = LstWorkBooks.Values.FirstOrDefault(Function(x) x.BelongsTo = wb.BelongsTo)
+                            ' Sheets are matched by BelongsToID, or by BelongsTo name while the
+                            ' ID is 0. A sheet added at the insert below is visible to later
+                            ' iterations, so a repeated new name in wbsToSave is inserted once
+                            ' and then handled as an existing sheet.
+                            Dim infoFileDb = LstWorkBooks.Values.FirstOrDefault(Function(x) If(wb.BelongsToID <> 0, x.BelongsToID = wb.BelongsToID, x.BelongsTo = wb.BelongsTo))
                             If infoFileDb Is Nothing Then
                                 ' neue Arbeitsmappe einfügen
                                 Dim col As New Column(filename) With {
@@ -310,10 +320,11 @@ Partial Public Class DB_API
                         Command.CommandText = "select LOWER(EstimateNumber) as estNr from Estimates where LOWER(EstimateNumber) = @EstimateNumber and Projectver = '0' "
                         logger.Trace(Command.CommandText & " " & estNr)
                         Command.Parameters.Add(New SQLiteParameter("@EstimateNumber", estNr.ToLower))
-                        Dim reader = Command.ExecuteReader
-                        If reader.Read Then ' find something
-                            exists = True
-                        End If
+                        Using reader = Command.ExecuteReader
+                            If reader.Read Then ' find something
+                                exists = True
+                            End If
+                        End Using
                         trans.Commit()
                     Catch ex As Exception
                         trans.Rollback()
@@ -387,16 +398,17 @@ Partial Public Class DB_API
     ''' Commits on success, rolls back otherwise.
     ''' </summary>
     Public Sub CloseTransaction(ByVal trans As SQLiteTransaction, ByVal success As Boolean)
+        Dim conn As SQLiteConnection = trans.Connection
         If success Then
             trans.Commit()
         Else
             trans.Rollback()
         End If
-        If Not trans Is Nothing AndAlso
-           Not trans.Connection Is Nothing AndAlso
-           trans.Connection.State = ConnectionState.Open Then
-            trans.Connection.Close()
+        If Not conn Is Nothing AndAlso
+           conn.State = ConnectionState.Open Then
+            conn.Close()
         End If
+        If Not conn Is Nothing AndAlso conn IsNot Me.Connection Then conn.Dispose()
     End Sub
 
 
@@ -524,6 +536,8 @@ Partial Public Class DB_API
                                 Throw New QDAPIException(30004)
                             End If
                         End If
+                    Catch ex As QDAPIException
+                        Throw
                     Catch ex As Exception
                         Throw New QDAPIException(30036, ex)
                     End Try
