@@ -18,7 +18,7 @@ Partial Public Class DB_API
 	Private Sub SaveFileToEnvironTable(ByVal recordName As String, ByVal sourceLocation As String, ByVal displayName As String, ByVal progressStatement As Integer)
 		' display name is the name under which we save file to the table
 
-		recordName = UCase(CommonFunctions.String2SQL(recordName, True))
+		recordName = UCase(recordName.Trim())
 
 		If sourceLocation = "" Then
 			Throw New QDAPIException(QDAPIError.TargetFileCanNotBeFound)
@@ -36,7 +36,7 @@ Partial Public Class DB_API
 
 
 		' Create a new command
-		Using myAccessCommand As DbCommand = ConnectionManager.CreateCommand("SELECT RowID, ProgressStatementItBelongs, ID, FileName, BinaryData FROM Environ WHERE ProgressStatementItBelongs = " & progressStatement & " AND UPPER(ID) = '" & UCase(recordName) & "'")
+		Using myAccessCommand As DbCommand = ConnectionManager.CreateCommand("SELECT RowID, ProgressStatementItBelongs, ID, FileName, BinaryData FROM Environ WHERE ProgressStatementItBelongs = " & progressStatement & " AND UPPER(ID) = '" & UCase(CommonFunctions.String2SQL(recordName, True)) & "'")
 			Using myAccessAdapter As DbDataAdapter = ConnectionManager.CreateDataAdapter(myAccessCommand)
 				' The builder generates the INSERT or UPDATE that Update runs, so RowID must stay
 				' in the SELECT list.
