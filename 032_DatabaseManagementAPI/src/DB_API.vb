@@ -97,6 +97,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
+                        MyError(ex, False)
                     End Try
                 End Using
             End Using
@@ -145,6 +146,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
+                        MyError(ex, False)
                     End Try
                 End Using
             End Using
@@ -247,6 +249,8 @@ Partial Public Class DB_API
             Catch ex As Exception
                 If tr IsNot Nothing Then tr.Rollback()
                 MyMsgBoxForAPI(MainMessageError, MsgBoxStyle.Exclamation, "", Nothing)
+                If cmd2 Is Nothing AndAlso cmd IsNot Nothing Then cmd.Dispose()
+                cmd = Nothing
             End Try
 
             If cmd IsNot Nothing Then
@@ -352,6 +356,7 @@ Partial Public Class DB_API
                             transaction.Commit()
                         Catch ex As Exception
                             transaction.Rollback()
+                            MyError(ex, False)
                         End Try
                     End Using
                 End Using
@@ -527,6 +532,7 @@ Partial Public Class DB_API
                         transaction.Commit()
                     Catch ex As Exception
                         transaction.Rollback()
+                        MyError(ex, False)
                     End Try
                 End Using
             End Using
