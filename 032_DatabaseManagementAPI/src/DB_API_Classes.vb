@@ -330,7 +330,7 @@ Public Class Settings
                    "', Formula = @Formula , WhichTotal = '" & col.WhichTotalEnum.GetHashCode & "', ListBoxData = @ListBoxData, BackColor = '" & col.Color &
                    "' , ForeColor = '" & col.FontColor & "' , Bold = '" & col.Bold.GetHashCode & "'  , Itelic = '" & col.Italic.GetHashCode &
                    "' , Strike = '" & col.Strike.GetHashCode & "',  Underline = '" & col.Underline.GetHashCode & "' , FontName = '" & QuoteLiteral(col.FontFamily) & "' , FontSize = '" & col.FontSize &
-                   "', PositionOfField = '" & col.Position & "' , HAlign = '" & col.Alignment.GetHashCode & "', Width = '" & col.Width & "' , FieldSize = '" & col.FieldSize &
+                   "', PositionOfField = '" & col.Position & "' , HAlign = '" & col.Alignment.GetHashCode & "'" & newWidth & " , FieldSize = '" & col.FieldSize &
                    "' , DoNotWordWrap = '" & col.DoNotWordWrap.GetHashCode & "', IsIdentifier = '" & col.IsIdentifier.GetHashCode &
                    "' , Visible = '" & col.IsVisible.GetHashCode & "', EntryAllowed = '" & col.ReadWrite.GetHashCode & "', BelongsToID = '" & col.BelongsToID &
                    "', IDToShow = '" & col.IDToShow & "', DefaultValueTextField = @DefaultValueTextField, DefaultValueNumericField = '" & col.DefaultValueNumericField &
@@ -422,8 +422,8 @@ Public Class Settings
     End Function
 
     Public Shared Sub SaveToLog(title As String, message As String, Optional exc As Boolean = False)
-        Dim todaySt = Date.Now.ToShortDateString
-        ' One log file per day, named by the culture's short date. The folder must already exist,
+        Dim todaySt = Date.Now.ToShortDateString.Replace("/", "-").Replace("\", "-")
+        ' One log file per day, named by the culture's short date with slashes turned into dashes. The folder must already exist,
         ' or CreateText throws, and nothing here catches it.
         Dim fp = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "QDV\\ManagementTools\\" & todaySt)
 
