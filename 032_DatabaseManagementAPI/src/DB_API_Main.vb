@@ -351,7 +351,7 @@ Partial Public Class DB_API
                         logger.Trace(cmd.CommandText)
                         Dim itbRangeEstimates As SQLiteDataReader = cmd.ExecuteReader()
                         While itbRangeEstimates.Read
-                            Dim RowIDOfestimatesTable As Object = itbRangeEstimates.Item("A.RowID")
+                            Dim RowIDOfestimatesTable As Object = itbRangeEstimates.Item(0)
                             ' The join returns one row per matching field value, so the same
                             ' estimate can arrive several times; only its first row builds an
                             ' Estimate2.
@@ -404,11 +404,12 @@ Partial Public Class DB_API
                         End While
                         itbRangeEstimates.Close()
                         ' The reader is closed before Commit. If anything in the loop throws,
-                        ' the rollback swallows the error without a message and the estimates
-                        ' read so far are still returned.
+                        ' the transaction is rolled back, the error goes through MyError and
+                        ' the estimates read so far are still returned.
                         SQLTransaction.Commit()
                     Catch ex As Exception
                         SQLTransaction.Rollback()
+                        Utility.MyError(ex, False)
                     End Try
                 End Using
             End Using
