@@ -246,7 +246,7 @@ Public Class DatabaseRow
                 If col.ListBoxData = "" Then
                     If retff.UseWhatC = UseWhat.datum Then
                         Dim jd As Double
-                        Double.TryParse(retff.data.ToString, jd)
+                        Double.TryParse(Convert.ToString(retff.data), jd)
                         ' A positive number is treated as a Julian day. A zero, negative or
                         ' unparsable value gives DateTime.MinValue when a date object is asked
                         ' for, and otherwise the raw data.
@@ -341,7 +341,7 @@ Public Class DatabaseRow
                 Return True
             Else
                 ' The values are compared as text, so 5 and "5" count as unchanged.
-                If retff.data.ToString = valNew.ToString Then
+                If Convert.ToString(retff.data) = valNew.ToString Then
                     Return False
                 Else
                     ' An existing list cell only accepts Double values. Anything else leaves it

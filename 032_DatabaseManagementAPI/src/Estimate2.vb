@@ -380,7 +380,7 @@ Public Class Estimate2
                         ' counts as unset.
                         If ff.UseWhatC = Database_Management_API.UseWhat.datum Then
                             Dim dv As Double
-                            Double.TryParse(ff.data.ToString, dv)
+                            Double.TryParse(Convert.ToString(ff.data), dv)
                             If dv > 0 Then
                                 Return dv
                             Else
@@ -632,7 +632,7 @@ Public Class Estimate2
                         If valNew IsNot Nothing Then
                             ' A DateTime is always rewritten, even when its text matches, because
                             ' the stored form is the Julian day, not the date's text.
-                            If TypeOf valNew Is DateTime OrElse ff.data.ToString <> valNew.ToString OrElse ff.IsNew Then
+                            If TypeOf valNew Is DateTime OrElse Convert.ToString(ff.data) <> valNew.ToString OrElse ff.IsNew Then
 
                                 If TypeOf valNew Is DateTime Then
                                     ' The "R" format keeps the full Double precision, so the day
