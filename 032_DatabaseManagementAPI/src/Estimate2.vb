@@ -610,8 +610,8 @@ Public Class Estimate2
                     ' text resolve to the first one.
                     Dim dr = estlistrowAsWidth.LstDRows(False).FirstOrDefault(Function(r) r.ToString = valNew)
                     If drow IsNot Nothing AndAlso drow IsNot dr Then
-                        lstDatabaseRowGUIDs.Add(drow.Guid)
-                        DatabaseRows.Add(drow)
+                        lstDatabaseRowGUIDs.Remove(drow.Guid)
+                        DatabaseRows.Remove(drow)
                         blnUpdate = True
                     End If
                     If dr IsNot Nothing AndAlso drow IsNot dr Then
@@ -680,7 +680,9 @@ Public Class Estimate2
                         ElseIf col.UseWhatEnum = UseWhat.Content Then
                             Try
                                 Dim dv As Double = 0
-                                Double.TryParse(valNew, dv)
+                                If Not TypeOf valNew Is Double AndAlso Double.TryParse(valNew, dv) Then
+                                    valNew = dv
+                                End If
                             Catch ex As Exception
                                 Utility.MyError(ex)
                             End Try
