@@ -213,9 +213,9 @@ Partial Public Class Estimates
                     If position = 4 Then
                         If est.EstimateNumber.Length < ipos + numberLong Then
                             ' When the number does not fit at the computed offset, reading
-                            ' restarts three characters before the end, and that number is
+                            ' restarts numberLong characters before the end, and that number is
                             ' then kept without the part match below.
-                            ipos = est.EstimateNumber.Length - 3
+                            ipos = est.EstimateNumber.Length - numberLong
                             bstartnext = True
                         End If
                         If est.EstimateNumber.Length >= ipos + numberLong Then strnum = est.EstimateNumber.Substring(ipos, numberLong)
@@ -223,8 +223,9 @@ Partial Public Class Estimates
                     If bstartnext Then
                         ' Only positive numeric slices count, so "0000" or text in the number
                         ' slot is ignored.
-                        If IsNumeric(strnum) AndAlso Convert.ToInt32(strnum) > 0 Then
-                            lstNumbers.Add(Convert.ToInt32(strnum))
+                        Dim num As Integer = 0
+                        If IsNumeric(strnum) AndAlso Int32.TryParse(strnum, num) AndAlso num > 0 Then
+                            lstNumbers.Add(num)
                         End If
                     Else
                         Dim partMatch = ""
@@ -242,8 +243,9 @@ Partial Public Class Estimates
                         ' included. If the number option is none of the four cases, partMatch
                         ' stays empty and only an empty partCompare can match.
                         If partCompare = partMatch Then
-                            If IsNumeric(strnum) AndAlso Convert.ToInt32(strnum) > 0 Then
-                                lstNumbers.Add(Convert.ToInt32(strnum))
+                            Dim num As Integer = 0
+                            If IsNumeric(strnum) AndAlso Int32.TryParse(strnum, num) AndAlso num > 0 Then
+                                lstNumbers.Add(num)
                             End If
                         End If
                     End If
