@@ -353,7 +353,10 @@ Public Class Filter
                         lineInPrimSubGroup += 1
                     End If
 
-                    Dim sortValue As Object = est.GetFieldValue(Me.ColPrimSub.Col)
+                    Dim sortValue As Object = Nothing
+                    If (Me.ColPrimSub IsNot Nothing) Then
+                        sortValue = est.GetFieldValue(Me.ColPrimSub.Col)
+                    End If
                     If (sortValue Is Nothing) Then
                         sortValue = ""
                     End If
@@ -362,7 +365,7 @@ Public Class Filter
                     ' secondary total.
                     If (sortValue.ToString() <> compareStringPrimSub And lineInPrimSubGroup > 0) Then
                         If (Not Me.ColSecSub Is Nothing) Then
-                            If (Me.lstResultWithTotals.Count = 0 OrElse Not TypeOf Me.lstResultWithTotals.LastOrDefault Is SubTotal) Then
+                            If (Me.lstResultWithTotals.Count = 0 OrElse Not TypeOf Me.lstResultWithTotals.LastOrDefault Is SubTotal OrElse DirectCast(Me.lstResultWithTotals.LastOrDefault, SubTotal).IsPrim) Then
                                 If (Not Me.IsBothSubEqual) Then
                                     For Each est2 As Object In Me.GetSortedList(Me.lstResultEsts, col, sortOrder)
                                         Me.lstResultWithTotals.Add(est2)
@@ -397,7 +400,7 @@ Public Class Filter
                         Me.lstResultWithTotals.Add(primTotal)
                         lineInPrimSubGroup = 0
                     End If
-                    sortStringPrimSub = est.GetFieldValue(Me.ColPrimSub.Col)
+                    sortStringPrimSub = If(Me.ColPrimSub IsNot Nothing, est.GetFieldValue(Me.ColPrimSub.Col), "")
                     If (Me.IsSecSub) Then
                         sortStringSecSub = est.GetFieldValue(Me.ColSecSub.Col)
                         compareStringSecSub = sortStringSecSub
@@ -423,6 +426,15 @@ Public Class Filter
                 ' The last group and its primary total are written after the loop. With no
                 ' matching estimates this still adds one primary total with Rows = 0.
                 For Each est As Object In Me.GetSortedList(Me.lstResultEsts, col, sortOrder)
+                    Dim loopEst As Estimate2 = est
+                    If (loopEst.Expanded AndAlso settings.timeTrackingEnabled = True) Then
+                        Dim nrOfOldLayers As Integer = loopEst.LstOldEstimateLayers.Count
+                        If (settings.readingDepth > nrOfOldLayers) Then
+                            lineInPrimSubGroup += nrOfOldLayers
+                        Else
+                            lineInPrimSubGroup += settings.readingDepth
+                        End If
+                    End If
                     Me.lstResultWithTotals.Add(est)
                 Next est
                 Me.lstResultEsts.Clear()
