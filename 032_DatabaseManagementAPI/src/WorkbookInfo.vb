@@ -644,11 +644,11 @@ Public Class WorkbookInfo
                 substractLayersEstimatePrice = ""
                 substractLayersPriceList.Clear()
                 substractLayer = Nothing
-                ' Begin(False) also calls BeginUpdate. The matching Endd(False) sits after the
-                ' SyncLock block, so it runs whether or not the fill throws.
+                ' Begin(False) also calls BeginUpdate. The matching Endd(False) sits in the Try
+                ' block after the fill, so it runs whether or not the fill throws.
                 Begin(False)
                 ' Calculation stays manual while rows and formulas are written. It is set back to
-                ' Automatic after the lock, before the display reference is recalculated.
+                ' Automatic after the fill, before the display reference is recalculated.
                 Book.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
                 LstDRows(refresh)
                 Dim br = Book.IsAccessible
@@ -794,7 +794,6 @@ Public Class WorkbookInfo
                 MyError(ex, False)
                 Erreur = ex.ToString
             End Try
-        End SyncLock
         Try
             Book.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Automatic
             ChangeDisplayReference()
@@ -819,6 +818,7 @@ Public Class WorkbookInfo
             MyError(ex, False)
             DoThis.Invoke("Error: " & ex.ToString)
         End Try
+        End SyncLock
     End Function
 
     Dim _rowToSelect As IDatabaseRow = Nothing
@@ -950,7 +950,7 @@ Public Class WorkbookInfo
                 If substractLayersPriceList.Count > 0 AndAlso lstOld.Count > 0 Then
                     Dim price = ""
                     Dim priceEs = ""
-                    For Each sp In substractLayersPriceList.Where(Function(p) p > startLayers + lstOld.Count).Reverse().ToList()
+                    For Each sp In substractLayersPriceList.Where(Function(p) p > startLayers).Reverse().ToList()
                         Dim moveTo = sp - lstOld.Count
                         substractLayersPrice = substractLayersPrice.ToString().Replace(" - " & BcolumnLetter & sp, "")
                         substractLayersEstimatePrice = substractLayersEstimatePrice.ToString().Replace(" - " & EstimateColumnLetter & sp, "")
@@ -1159,6 +1159,7 @@ Public Class WorkbookInfo
                                                 cells.SetNumber(row, col.Position, field)
                                             End If
                                         Catch ex As Exception
+                                            MyError(ex, False)
                                         End Try
                                     ElseIf col.UseWhatEnum = UseWhat.datum Then
                                         If TypeOf field Is Double Then
@@ -1252,7 +1253,7 @@ Public Class WorkbookInfo
 
                     ' Result columns evaluate the column's own formula against the totals row
                     ' instead of summing.
-                    cells(estC + 3, colFree.Position).Formula = "=" & colFree.GetFormulaReal(estC + 3)
+                    cells(estC + 3, colFree.Position).Formula = "=" & colFree.GetFormulaReal(estC + 4)
                 ElseIf colFree.WhichTotalEnum = WhichTotal.Sum Then
                     Dim BelSumL = DB_API.ColumnLetter(colFree.Position)
                     Dim BelsumFormula = "=SUM(" & BelSumL & "3:" & BelSumL & estC + 2 & ")"
@@ -1446,7 +1447,9 @@ Public Class WorkbookInfo
                             ' spreadsheet serial number.
                             Dim oadate = Settings.JulianToOA(field)
                             If Not oadate Is Nothing Then cells.SetNumber(rowNr, col.Position, oadate)
-                        ElseIf Not TypeOf field Is DateTime Then
+                        ElseIf TypeOf field Is DateTime Then
+                            cells.SetNumber(rowNr, col.Position, Book.ActiveWorkbook.DateTimeToNumber(CDate(field)))
+                        Else
                             Continue For
                         End If
                     Else
@@ -1621,6 +1624,7 @@ Public Class WorkbookInfo
                     End With
                 End If
                 colCounter = 0
+                colParentName = ""
                 ' Old merges in row 0 are undone first, so the groups below can be merged again
                 ' from scratch.
                 For Each co In cols
@@ -1856,7 +1860,7 @@ Public Class WorkbookInfo
                 Dim cell = cells(0, col)
                 Dim firstHeader As String = ""
                 If cell IsNot Nothing Then
-                    firstHeader = cell.Text
+                    firstHeader = If(cell.Text, "")
                 End If
                 If firstHeader IsNot Nothing AndAlso firstHeader = "Unique Identifier" Then
                     idRow = col
@@ -2011,7 +2015,7 @@ Public Class WorkbookInfo
                                 ' A new estimate needs an estimate number (RowID 3) that exists
                                 ' neither in layer 0, compared without case, nor in the database.
                                 ' An existing number is reported as a duplicate instead.
-                                If estNr <> "" Then
+                                If estNr IsNot Nothing AndAlso estNr.ToString() <> "" Then
                                     Dim est = DB.LstEstimates.GetEstimatesFromLayer(0).FirstOrDefault(Function(d) d.EstimateNumber.ToLower() = estNr.ToString().ToLower())
                                     Dim checkExist = est IsNot Nothing
                                     If Not checkExist Then
@@ -2051,7 +2055,7 @@ Public Class WorkbookInfo
 
                                             If val IsNot Nothing Then
                                                 If c.UseWhatEnum = UseWhat.datum Then
-                                                    Dim cLast = cells(row, c.Position)
+                                                    Dim cLast = cells(row, header.Value)
                                                     Dim rvalue As Object = If(cLast IsNot Nothing, cLast.Number, 0)
                                                     rvalue = Settings.OAToJulian(rvalue)
                                                     e.SetFieldValue(c, rvalue)
