@@ -69,7 +69,7 @@ Namespace CodeAnalysis
         Private Function IsEventHandlerViaConstructor(typ As SyntaxNodeAnalysisContext, method As ISymbol, ByRef events As IList(Of EventInfo)) As Boolean
             events = New List(Of EventInfo)()
             For Each descendantNode As ConstructorDeclarationSyntax In typ.Node.DescendantNodes().OfType(Of ConstructorDeclarationSyntax)()
-                For Each leftChilde As AssignmentExpressionSyntax In descendantNode.Body.DescendantNodes().OfType(Of AssignmentExpressionSyntax)().Where(Function(item) item.Kind() = SyntaxKind.AddAssignmentExpression)
+                For Each leftChilde As AssignmentExpressionSyntax In descendantNode.DescendantNodes().OfType(Of AssignmentExpressionSyntax)().Where(Function(item) item.Kind() = SyntaxKind.AddAssignmentExpression)
                     Dim eventSymbol As IEventSymbol = TryCast(typ.SemanticModel.GetSymbolInfo(leftChilde.Left).Symbol, IEventSymbol)
                     If eventSymbol IsNot Nothing Then
                         ' Every identifier on the right side is checked, so both "Foo" and "new
@@ -83,7 +83,8 @@ Namespace CodeAnalysis
                                 ' For "button1.Click" the first child is "button1", so the target
                                 ' name is "button1". If that child binds to no symbol, the event's
                                 ' declaring type name is used instead.
-                                Dim targetSymbol As ISymbol = typ.SemanticModel.GetSymbolInfo(leftChilde.Left.ChildNodes().FirstOrDefault()).Symbol
+                                Dim targetNode As SyntaxNode = leftChilde.Left.ChildNodes().FirstOrDefault()
+                                Dim targetSymbol As ISymbol = If(targetNode Is Nothing, Nothing, typ.SemanticModel.GetSymbolInfo(targetNode).Symbol)
                                 If targetSymbol IsNot Nothing Then
                                     name2 = targetSymbol.Name
                                 Else
