@@ -341,8 +341,8 @@ Namespace CodeAnalysis
                         ' o is the token value, so its name is used as the English spelling. EndIf
                         ' is the only two-word keyword and is spelled "End If" so that
                         ' LocalizeResword can match it.
-                        Dim res As String = o.ToString().ToLower()
-                        If res = VbLexerToken.EndIf.ToString().ToLower() Then
+                        Dim res As String = o.ToString()
+                        If res.ToLower() = VbLexerToken.EndIf.ToString().ToLower() Then
                             res = VbLexerToken.End.ToString() & " " & VbLexerToken.If.ToString()
                         End If
                         LocalizeResword(res)
