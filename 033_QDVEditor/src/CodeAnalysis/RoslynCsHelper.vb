@@ -60,7 +60,7 @@ Partial Class RoslynCsHelper
                     Dim str_type As String = String.Empty
                     Dim str_param As String = String.Empty
 
-                    str_param = syntPar.Type.GetText().ToString()
+                    str_param = syntPar.Type.GetText().ToString().Trim()
 
                     ' e.g. "System.Collections.Generic.List<string>" becomes "List<string>".
                     str_param = GetTypeShortName(str_param)
