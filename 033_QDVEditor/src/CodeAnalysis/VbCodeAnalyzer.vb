@@ -204,9 +204,11 @@ Namespace CodeAnalysis
 									' event, not the name of the object raising it.
 									Dim eventOwner As String = eventSymbol.ContainingType.ToDisplayString()
 									Dim typeSymbol As ISymbol = typ.SemanticModel.GetDeclaredSymbol(typ.Node)
+									Dim eventAccess As MemberAccessExpressionSyntax = TryCast(addStmt.EventExpression, MemberAccessExpressionSyntax)
+									Dim eventReceiver As ExpressionSyntax = If(eventAccess IsNot Nothing, eventAccess.Expression, Nothing)
 									' The target is the root component when the event is declared
-									' by this class itself.
-									If SymbolEqual(eventOwner, "MyBase") OrElse SymbolEqual(eventOwner, "Me") OrElse SymbolEqual(eventSymbol.ContainingType, typeSymbol) Then
+									' by this class itself or is raised by Me, MyBase or MyClass.
+									If TypeOf addStmt.EventExpression Is IdentifierNameSyntax OrElse TypeOf eventReceiver Is InstanceExpressionSyntax OrElse SymbolEqual(eventSymbol.ContainingType, typeSymbol) Then
 										eventTarget = New EventTargetDescriptor(eventOwner, Nothing, True)
 									Else
 										eventTarget = New EventTargetDescriptor(eventOwner, Nothing, False)
@@ -292,7 +294,8 @@ Namespace CodeAnalysis
 			Dim invocations = callingMethod.Node.DescendantNodes().OfType(Of InvocationExpressionSyntax)()
 			' Matching by name alone means a call to any overload with this name is accepted.
 			Dim firstFound = invocations.Where(Function(item As InvocationExpressionSyntax)
-												   Return SymbolEqual(callingMethod.SemanticModel.GetSymbolInfo(item).Symbol.Name, invokedMethodName)
+												   Dim invokedSymbol As ISymbol = callingMethod.SemanticModel.GetSymbolInfo(item).Symbol
+												   Return invokedSymbol IsNot Nothing AndAlso SymbolEqual(invokedSymbol.Name, invokedMethodName)
 											   End Function).FirstOrDefault()
 			If firstFound Is Nothing Then
 				Return Nothing
