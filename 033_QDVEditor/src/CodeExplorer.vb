@@ -303,6 +303,12 @@ Partial Friend Class CodeExplorer
             node = nodes.Add(text)
             node.Text = text
             Dim symbol As ISymbol = snode.SemanticModel.GetDeclaredSymbol(snode.Node)
+            If symbol Is Nothing AndAlso imageIndex = 31 Then
+                ' A field declaration has no symbol of its own, so its first declared variable is used.
+                Dim declarator As SyntaxNode = snode.Node.DescendantNodes().FirstOrDefault( _
+                    Function(n) TypeOf n Is VariableDeclaratorSyntax OrElse TypeOf n Is VisualBasic.Syntax.ModifiedIdentifierSyntax)
+                If declarator IsNot Nothing Then symbol = snode.SemanticModel.GetDeclaredSymbol(declarator)
+            End If
             imageIndex += GetImageIndexScopeOffset(symbol, imageIndex)
 
             node.ImageIndex = imageIndex
