@@ -118,7 +118,7 @@ Namespace CodeGeneration
             Dim eventName = e.DisplayName
             ' Example: "this.button1.Click += new System.EventHandler(this.button1_Click);"
             ' preceded by a line break.
-            Dim s = String.Format("{0}{1}.{2} += new {4}(this.{3});", vbCrLf, componentName, eventName, methodName, e.EventType.FullName)
+            Dim s = String.Format("{0}{1}.{2} += new {4}(this.{3});", vbCrLf, componentName, eventName, methodName, GetCsTypeName(e.EventType))
 
             Dim insertedLength = 0
             Dim txt = New Veldevik.Editor.TextSource.TextSource()
@@ -158,6 +158,14 @@ Namespace CodeGeneration
             Return res
         End Function
 
+        Private Function GetCsTypeName(typ As Type) As String
+            If Not typ.IsGenericType Then Return typ.FullName
+            Dim name = typ.GetGenericTypeDefinition().FullName
+            Dim idx = name.IndexOf("`"c)
+            If idx >= 0 Then name = name.Substring(0, idx)
+            Return name & "<" & String.Join(", ", typ.GetGenericArguments().Select(Function(a) GetCsTypeName(a))) & ">"
+        End Function
+
         Private Function GetEventParametersAsString(evt As ComponentModel.EventDescriptor) As String
             ' This signature is kept if reflection over the delegate's Invoke method throws for
             ' any reason.
@@ -175,7 +183,7 @@ Namespace CodeGeneration
                     End If
                     ' Parameter types are written by FullName. Only System.Object is shortened to
                     ' its keyword.
-                    Dim t = prm.ParameterType.FullName
+                    Dim t = If(prm.ParameterType.IsByRef, prm.ParameterType.GetElementType().FullName, prm.ParameterType.FullName)
                     If t = "System.Object" Then t = "object"
                     sb.Append(t)
                     sb.Append(" ")
@@ -406,10 +414,9 @@ Namespace CodeGeneration
                 Return Parser.Strings.Text
             End Get
             Set(value As String)
-                ' Reparsing happens only when the text differs under the parser's case rule. In a
-                ' case-insensitive language, a change that only alters letter case does not
-                ' trigger a reparse.
-                If Not SymbolEqual(Parser.Strings.Text, value) Then
+                ' Reparsing happens only when the text differs. A change that only alters letter
+                ' case also triggers a reparse.
+                If Not String.Equals(Parser.Strings.Text, value, StringComparison.Ordinal) Then
                     Dim tlist = New Veldevik.Editor.TextSource.TextStrings()
                     tlist.Text = value
                     Parser.Strings = tlist
@@ -527,7 +534,7 @@ Namespace CodeGeneration
             Dim txt = New Veldevik.Editor.TextSource.TextSource()
             txt.Text = Text
             If Microsoft.CodeAnalysis.VisualBasic.VisualBasicExtensions.Kind(typ) <> Microsoft.CodeAnalysis.VisualBasic.SyntaxKind.ClassBlock Then Return -1
-            Dim endt = typ.DescendantNodes.Where(Function(item) Microsoft.CodeAnalysis.VisualBasic.VisualBasicExtensions.Kind(item) = Microsoft.CodeAnalysis.VisualBasic.SyntaxKind.EndClassStatement).FirstOrDefault()
+            Dim endt = typ.ChildNodes.Where(Function(item) Microsoft.CodeAnalysis.VisualBasic.VisualBasicExtensions.Kind(item) = Microsoft.CodeAnalysis.VisualBasic.SyntaxKind.EndClassStatement).FirstOrDefault()
             If endt Is Nothing Then Return -1
             Dim pt = RoslynHelper.GetPointFromPosition(Parser.Repository.Document, endt.SpanStart)
             Dim intPos = txt.TextPointToAbsolutePosition(pt)
@@ -595,7 +602,7 @@ Namespace CodeGeneration
                     End If
                     sb.Append(prm.Name)
                     sb.Append(" As ")
-                    Dim t = prm.ParameterType.FullName
+                    Dim t = If(prm.ParameterType.IsByRef, prm.ParameterType.GetElementType().FullName, prm.ParameterType.FullName)
                     If t = "System.Object" Then t = "Object"
                     sb.Append(t)
                     first = False
