@@ -187,7 +187,7 @@ Partial Public Class EditorMini
     End Sub
     Private Sub lstConditions_DoubleClick(sender As Object, e As System.EventArgs) Handles lstConditions.DoubleClick
         'If the enabled property is false, then it means the editor is not avaible to edition.
-        If Me.EditEN.Enabled Then
+        If Me.EditEN.Enabled AndAlso CType(sender, ListBox).SelectedItem IsNot Nothing Then
             Dim DescToIns As String = CType(sender, ListBox).SelectedItem.ToString
             Dim Bk As Integer = 0
             If (DescToIns.Contains(My.Resources.DescrFunction1)) Then
@@ -213,7 +213,7 @@ Partial Public Class EditorMini
     End Sub
     Private Sub lstVerbs_DoubleClick(sender As Object, e As System.EventArgs) Handles LstVerbs.DoubleClick
         'If the enabled property is false, then it means the editor is not avaible to edition.
-        If Me.EditEN.Enabled Then
+        If Me.EditEN.Enabled AndAlso CType(sender, ListBox).SelectedItem IsNot Nothing Then
             Dim DescToIns As String = CType(sender, ListBox).SelectedItem.ToString
             Dim Bk As Integer = 0
             ' The ElseIf order decides the template when an item could match more than one
@@ -276,7 +276,10 @@ Partial Public Class EditorMini
             If macroItem IsNot Nothing AndAlso macroItem.MacroData IsNot Nothing AndAlso macroItem.MacroData.IsDefined Then
                 fontToUse = New Font(e.Font, FontStyle.Bold)
             End If
-            e.Graphics.DrawString(LstEvents.Items(e.Index).ToString(), fontToUse, New SolidBrush(e.ForeColor), e.Bounds)
+            Using br As New SolidBrush(e.ForeColor)
+                e.Graphics.DrawString(LstEvents.Items(e.Index).ToString(), fontToUse, br, e.Bounds)
+            End Using
+            If fontToUse IsNot e.Font Then fontToUse.Dispose()
             e.DrawFocusRectangle()
         Catch ex As Exception
 
