@@ -137,8 +137,10 @@ Partial Public Class EditorMini
             Next
         End If
 
-        LstFiles.Items(0).Selected = True
-        LstFiles.SelectedItems(0).Focused = True
+        If LstFiles.Items.Count > 0 Then
+            LstFiles.Items(0).Selected = True
+            LstFiles.SelectedItems(0).Focused = True
+        End If
         LstFiles.Focus()
     End Sub
 
