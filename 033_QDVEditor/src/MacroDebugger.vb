@@ -171,6 +171,20 @@ Class MacroDebugger
         ' captures it when it creates the instance.
         Dim registeredDebugger As IScriptDebugger = _Debugger
 
+        If _Debugger IsNot Nothing Then
+            RemoveHandler _Debugger.DebuggingStarted, AddressOf Debugger_DebuggingStarted
+            RemoveHandler _Debugger.DebuggingStopped, AddressOf Debugger_DebuggingStopped
+            RemoveHandler _Debugger.DebuggerErrorOccured, AddressOf Debugger_DebuggerErrorOccured
+            RemoveHandler _Debugger.ExecutionResumed, AddressOf Debugger_ExecutionResumed
+            RemoveHandler _Debugger.ExecutionStopped, AddressOf Debugger_ExecutionStopped
+            RemoveHandler _Debugger.StackFrameSwitched, AddressOf Debugger_StackFrameSwitched
+            RemoveHandler _Debugger.ActiveThreadChanged, AddressOf Debugger_ActiveThreadChanged
+            RemoveHandler editor.CallstackWindow.FramesChanged, AddressOf Callstack_StackFramesRetrieved
+            RemoveHandler editor.BreakpointsWindow.BreakpointClick, AddressOf Breakpoints_BreakpointClick
+            RemoveHandler editor.BreakpointsWindow.BreakpointDeleted, AddressOf Breakpoints_BreakpointDeleted
+            RemoveHandler editor.BreakpointsWindow.BreakpointStateChanged, AddressOf Breakpoints_BreakpointStateChanged
+        End If
+
         _Debugger = Nothing
 
         If registeredDebugger IsNot Nothing Then
@@ -182,6 +196,7 @@ Class MacroDebugger
 
         MasterAppProcessId = editor.QdvEnvironment.MainApplicationProcessId
 
+        RemoveHandler editor.ActiveDebugWindowChanged, AddressOf Editor_ActiveDebugWindowChanged
         AddHandler editor.ActiveDebugWindowChanged, AddressOf Editor_ActiveDebugWindowChanged
     End Sub
 
@@ -193,7 +208,7 @@ Class MacroDebugger
         Dim result As ScriptLanguage
         ' Requires ActiveMacroProject to be set. Any language other than exactly "C#" compiles as
         ' Visual Basic.
-        Dim macroLang As String = editor.ActiveMacroProject.MacroLanguage
+        Dim macroLang As String = editor.ActiveMacroProject?.MacroLanguage
         If macroLang = "C#" Then
             result = ScriptLanguage.CSharp
         Else
@@ -269,17 +284,23 @@ Class MacroDebugger
             Dim gfs = di.GetFiles()
             Dim f As System.IO.FileInfo
             For Each f In gfs
-                f.Delete()
+                Try
+                    f.Delete()
+                Catch
+                End Try
             Next
 
             Dim dirs = di.GetDirectories
             For Each ff In dirs
-                ff.Delete(True)
+                Try
+                    ff.Delete(True)
+                Catch
+                End Try
             Next
         Catch ex As Exception
         End Try
 
-        Dim lang As String = "VB.NET"
+        Dim lang As String = If(mp.MacroLanguage = "C#", "C#", "VB.NET")
 
         mp.OpenMacro(mp.MacroName, mp.MacroID, False, lang, mp.PathToExternalFile)
 
@@ -311,8 +332,8 @@ Class MacroDebugger
     End Function
 
     ''' <summary>
-    ''' Returns False on any exception. The compile is then skipped and the caller gets an
-    ''' unsuccessful result with no errors set.
+    ''' Returns False on any exception, after showing it. The compile is then skipped and the
+    ''' caller gets an unsuccessful result with no errors set.
     ''' </summary>
     Private Function SetScriptSource(mp As MacroProject) As Boolean
 
@@ -353,7 +374,8 @@ Class MacroDebugger
             End If
 
             Return True
-        Catch
+        Catch ex As Exception
+            MessageBox.Show(editor.Form, ex.ToString(), "Debugger Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
 
