@@ -469,7 +469,7 @@ Public Class MacroProject
                 FilesToProcess = Directory.GetFiles(MacroPath, String.Format("{0}.*.vb", _MacroID), SearchOption.AllDirectories)
             End If
             MacroCodeAnalyser.FixQdvManagerStaticPropertiesInMacro(MacroPath, FilesToProcess, MacroLanguage)
-            SaveMacro(False)
+            SaveMacro(False, If(MacroType = MacroTypeEnum.MINI, SaveMode.SaveAsMicroLanguage, If(MacroType = MacroTypeEnum.EVENTS, SaveMode.SaveAsEvents, SaveMode.SaveNormal)))
             If MacroFileName = "" Then
                 If Not MacroOwner Is Nothing Then
                     MacroOwner.IsDirty() = True
@@ -629,6 +629,7 @@ Public Class MacroProject
         If _ProjDataSet Is Nothing Then CreateDataset()
         If _ProjXMLFileFullName <> "" Then
             If System.IO.File.Exists(_ProjXMLFileFullName) Then
+                _ProjDataSet.Clear()
                 _ProjDataSet.ReadXml(_ProjXMLFileFullName)
 
                 Dim Table As DataTable = _ProjDataSet.Tables(_TableName)
@@ -881,7 +882,7 @@ Public Class MacroProject
                             CodeFileNode = CreateCodeFileNode(CodeFile.FullName, formName, EditorTreeNode.NodeTypeEnum.NODE_FORM, False)
                             ChildNodeMacroName.Nodes.Add(CodeFileNode)
                             ParentNode = CodeFileNode
-                        ElseIf InStr(CodeFile.Name, ".cs", CompareMethod.Text) > 0 Then
+                        ElseIf InStr(CodeFile.Name, ".cs", CompareMethod.Text) > 0 AndAlso InStr(CodeFile.Name, ".MODULE.cs", CompareMethod.Text) = 0 Then
                             Dim classname As String = Replace(CodeFile.Name, _MacroID & ".", "", Compare:=CompareMethod.Text)
                             CodeFileNode = CreateCodeFileNode(CodeFile.FullName, classname, EditorTreeNode.NodeTypeEnum.NODE_CLASS, False)
                             ChildNodeMacroName.Nodes.Add(CodeFileNode)
@@ -1016,13 +1017,15 @@ Public Class MacroProject
             If (success <> True) Then
                 Debug.Print(Zip.LastErrorText)
                 Zip.Dispose()
+                Zip = Nothing
                 Return False
             End If
             success = Zip.OpenZip(_ZipFileFullName)
             If (success <> True) Then
-                Zip.Dispose()
                 MsgBox(My.Resources.Resources.UnableToExpandMacroFile & vbCrLf & vbCrLf &
                        Zip.LastErrorText, MsgBoxStyle.Critical)
+                Zip.Dispose()
+                Zip = Nothing
                 Return False
             End If
             Dim rootPath As String = MacroPath
