@@ -301,7 +301,8 @@ Friend Class CodeElementSelector
                 e.Graphics.DrawImage(imageList.Images(imageIndex), imageBounds)
             End If
 
-            Dim textBrush As Brush = New SolidBrush(combo.ForeColor)
+            Dim foreBrush As New SolidBrush(combo.ForeColor)
+            Dim textBrush As Brush = foreBrush
 
             If isDisabled Then
                 textBrush = Brushes.Gray
@@ -315,6 +316,7 @@ Friend Class CodeElementSelector
             End If
 
             e.Graphics.DrawString(itemText, textFont, textBrush, CType(textBounds, RectangleF))
+            foreBrush.Dispose()
 
         End If
 
@@ -374,7 +376,8 @@ Friend Class CodeElementSelector
             End If
 
 
-            Dim textBrush As Brush = New SolidBrush(combo.ForeColor)
+            Dim foreBrush As New SolidBrush(combo.ForeColor)
+            Dim textBrush As Brush = foreBrush
 
             If isDisabled Then
                 textBrush = Brushes.Gray
@@ -400,6 +403,8 @@ Friend Class CodeElementSelector
             s.FormatFlags = s.FormatFlags Or StringFormatFlags.NoWrap
             s.LineAlignment = StringAlignment.Center
             e.Graphics.DrawString(itemText, textFont, textBrush, CType(textBounds, RectangleF), s)
+            s.Dispose()
+            foreBrush.Dispose()
         End If
 
     End Sub
@@ -797,6 +802,7 @@ Friend Class CodeElementSelector
             If RoslynHelper.IsCsharp(node) Then
                 Select Case CType(node.RawKind, CSharp.SyntaxKind)
                     Case CSharp.SyntaxKind.VariableDeclaration,
+                         CSharp.SyntaxKind.VariableDeclarator,
                          CSharp.SyntaxKind.EventFieldDeclaration
                         isVirtual = True
                 End Select
@@ -881,7 +887,8 @@ Friend Class CodeElementSelector
         ' events.
         If RoslynHelper.IsCsharp(eventTarget.Node) Then
             Select Case CType(eventTarget.Node.RawKind, CSharp.SyntaxKind)
-                Case CSharp.SyntaxKind.VariableDeclaration
+                Case CSharp.SyntaxKind.VariableDeclaration,
+                     CSharp.SyntaxKind.VariableDeclarator
                     isVirtual = True
             End Select
         Else
@@ -1131,6 +1138,10 @@ Friend Class CodeElementSelector
 
                     If typeDeclaration IsNot Nothing Then
                         Dim typeSyntax As SyntaxNode = typeDeclaration.DescendantNodes().FirstOrDefault
+
+                        If TypeOf typeDeclaration Is AsNewClauseSyntax Then
+                            typeSyntax = TryCast(DirectCast(typeDeclaration, AsNewClauseSyntax).NewExpression, ObjectCreationExpressionSyntax)?.Type
+                        End If
 
                         If typeSyntax IsNot Nothing Then
                             Return context.SemanticModel.GetSymbolInfo(typeSyntax).Symbol
