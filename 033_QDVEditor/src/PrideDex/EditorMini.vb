@@ -243,7 +243,7 @@ Partial Public Class EditorMini
             If Me.edit IsNot Nothing Then
                 Dim i As Integer
                 For i = 0 To list.Count - 1
-                    Dim lvi As ListViewItem = New ListViewItem(New String() {list(i).Position.Y.ToString(), _
+                    Dim lvi As ListViewItem = New ListViewItem(New String() {(list(i).Position.Y + 1).ToString(), _
                             list(i).Position.X.ToString(), list(i).Description})
                     lvi.ImageIndex = errImageIndex
                     lvi.Tag = list(i)
@@ -267,9 +267,10 @@ Partial Public Class EditorMini
         ' Compiler line numbers count from the top of the generated VB file. Removing the wrapper
         ' offset makes them count from the first line of user code. A value of -1 means the error
         ' has no line and is carried through untouched.
-        RealLine -= LineOffsetInNativeVbCode
-
-        If RealLine < 1 And RealLine <> -1 Then RealLine = 1
+        If RealLine <> -1 Then
+            RealLine -= LineOffsetInNativeVbCode
+            If RealLine < 1 Then RealLine = 1
+        End If
 
         Dim eventName As String = ""
         If IsEventsManagerMode Then
@@ -302,14 +303,15 @@ Partial Public Class EditorMini
         Else
             ' Request mode has one block only. The shift just turns the one-based compiler line
             ' into the editor's zero-based line index.
-            RealLine -= 1
+            If RealLine <> -1 Then RealLine -= 1
             eventName = Me.SelectedRequestName
         End If
 
         If RealLine <> -1 Then
             ' The error range covers the whole line, from column 0 to its length, because compiler
             ' errors here carry no usable column.
-            Dim len As Integer = Strings.Len(Me.edit.Lines.Item(RealLine))
+            Dim len As Integer = 0
+            If RealLine < CType(Me.edit.Lines, IList(Of String)).Count Then len = Strings.Len(Me.edit.Lines.Item(RealLine))
             Dim ae As ISyntaxError = New SyntaxError()
             Dim r As Veldevik.Common.Range = New Veldevik.Common.Range(0, RealLine, len, RealLine)
             ae.Description = ErrorDescription
@@ -331,7 +333,7 @@ Partial Public Class EditorMini
             lvi.ImageIndex = errImageIndex
             lvi.Tag = ae
             Dim lviTT As String = String.Format("{0}: {1} at {2}({3}, {4})", originalError.ErrorNumber, ErrorDescription, _
-                        eventName, RealLine, 1)
+                        eventName, RealLine + 1, 1)
             lvi.ToolTipText = lviTT
             Me.lvErrors.Items.Add(lvi)
             Me.lvErrors.ShowItemToolTips = True
@@ -731,13 +733,12 @@ Partial Public Class EditorMini
 
                     Return False
                 End If
-
+                Return True
 
             End If
         End If
-        ' True is also returned when there is no owner or OpenMacroMini reports failure. False
-        ' comes only from the explicit returns above.
-        Return True
+        ' False is returned when there is no owner or OpenMacroMini reports failure.
+        Return False
     End Function
 
     Private Sub OpenRequestFromFile(filename As String)
