@@ -315,7 +315,7 @@ Friend Class QdvEdit
       ' ExecutionPosition is 1-based, and Range is 0-based with the end column left as is.
       ' StartLine 10, StartColumn 5, EndColumn 12 gives columns 4 to 12 on row 9.
       Source.LineStyles.SetLineStyle(
-        New Veldevik.Common.Range(executionPos.StartColumn - 1, executionPos.StartLine - 1, executionPos.EndColumn, executionPos.EndLine - 1), BreakpointStyle)
+        New Veldevik.Common.Range(executionPos.StartColumn - 1, executionPos.StartLine - 1, executionPos.EndColumn, executionPos.EndLine - 1), TraceStyle)
       ' Clamps to row 0 when Line is 0 or less. This MakeVisible overload also moves the caret.
       MakeVisible(New Point(0, Math.Max(0, executionPos.Line - 1)), True)
     End If
@@ -500,12 +500,12 @@ Friend Class QdvEdit
 
         ' Is the breakpoint in an active statement in a stack frame?
         Dim activeBreakpoint As Boolean = False
-        If Me.MacroDebugger.Debugger.IsStarted OrElse
+        If Me.MacroDebugger.Debugger.IsStarted AndAlso
            Me.MacroDebugger.Debugger.State = DebuggerState.Break Then
           Dim execPos As ExecutionPosition = Me.MacroDebugger.GetExecutionPosition
           ' A gutter press inside the current execution range arms a drag of the execution point
           ' instead of a plain click.
-          If editLine >= execPos.StartLine AndAlso
+          If execPos IsNot Nothing AndAlso editLine >= execPos.StartLine AndAlso
              editLine <= execPos.EndLine Then
             activeBreakpoint = True
           End If
