@@ -139,9 +139,9 @@ Friend Class ScriptDebuggerEx
                                 .Position =
                             New ExecutionPosition() With {
                                 .File = pos.File,
-                                .Line = ip,
-                                .StartLine = ip,
-                                .EndLine = ip
+                                .Line = pos.Line,
+                                .StartLine = pos.StartLine,
+                                .EndLine = pos.EndLine
                             },
                                 .StopReason = ExecutionStopReason.StepComplete
                             })
@@ -235,6 +235,9 @@ Friend Class ScriptDebuggerEx
         Dim frames = Await GetStackFramesAsync()
         Do While frames.Frames.Any(Function(frame) frame.IsMyCode)
             res = Await ExitFunctionAsync()
+            If Not res.IsSuccess Then
+                Exit Do
+            End If
             ' This counts the frames taken before the exit. If only one user frame remained,
             ' ExitFunctionAsync already continued execution, so the loop stops.
             If frames.Frames.Count(Function(frame) frame.IsMyCode) = 1 Then
