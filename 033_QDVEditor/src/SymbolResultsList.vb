@@ -28,6 +28,15 @@ Friend Class SymbolResultsList
     ''' </summary>
     Public Event SymbolResultSelected As EventHandler(Of SymbolResultEventArgs)
 
+    Private _boldFont As Drawing.Font
+
+    Private Sub SymbolResultsList_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Disposed
+        If _boldFont IsNot Nothing Then
+            _boldFont.Dispose()
+            _boldFont = Nothing
+        End If
+    End Sub
+
     Public Sub Clear()
         ListView1.Items.Clear()
     End Sub
@@ -213,7 +222,10 @@ Friend Class SymbolResultsList
 
         item.Tag = syntaxErrorInFile
         ' Bold marks the definition row above its references.
-        item.Font = New Drawing.Font(item.Font, Drawing.FontStyle.Bold)
+        If _boldFont Is Nothing Then
+            _boldFont = New Drawing.Font(item.Font, Drawing.FontStyle.Bold)
+        End If
+        item.Font = _boldFont
         ListView1.Items.Add(item)
         ColumnHeader1.Width = -2
         ListView1.ShowItemToolTips = False
