@@ -177,13 +177,15 @@ Friend Class frmReferences
         Next
 
         Dim HasDiff As Boolean = False
-        ' Compared position by position, so the same names in another order count as a change. For
-        ' example, [a, b] against [b, a] differs at index 0.
+        ' Both lists are sorted and then compared position by position, so the same names in
+        ' another order do not count as a change.
         If tmpList.Count <> InitialCheckedList.Count Then
             HasDiff = True
         End If
 
         If HasDiff = False Then
+            tmpList.Sort(StringComparer.Ordinal)
+            InitialCheckedList.Sort(StringComparer.Ordinal)
             For i As Integer = 0 To tmpList.Count - 1
                 If InitialCheckedList(i).Trim <> tmpList(i).Trim Then
                     HasDiff = True
