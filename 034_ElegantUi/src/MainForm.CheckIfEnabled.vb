@@ -27,13 +27,12 @@ Partial Public Class MainForm
 
             'BoQ Condensed Button Set
             Case QDVView.BoQCondensed
-                ' And binds tighter than Or. So "x" enables the button even when the estimate is
-                ' locked, and "L" on its own enables it in any context while unlocked. Here "L"
-                ' widens access; in the other button sets it only restricts. Every other code
+                ' "L" withdraws the button while the estimate is locked, whatever code enabled
+                ' it, as in the other button sets. Every other code
                 ' tests Context2, never context. Or and And do not short-circuit, so every
                 ' Contains runs, and a Nothing BoQCondensed string throws even when "x" is
                 ' present.
-                CheckIfEnabled = If(info.BoQCondensed.Contains("x") Or info.BoQCondensed.Contains("L") And locked = False _
+                CheckIfEnabled = If((info.BoQCondensed.Contains("x") _
                                     Or (info.BoQCondensed.Contains("B") And Context2 = Context.BoQ) _
                                     Or (info.BoQCondensed.Contains("b") And Context2 = Context.BoQDetail) _
                                     Or (info.BoQCondensed.Contains("p") And Context2 = Context.BoQProd) _
@@ -43,7 +42,8 @@ Partial Public Class MainForm
                                     Or (info.BoQCondensed.Contains("a") And Context2 = Context.BoQAppr) _
                                     Or (info.BoQCondensed.Contains("T") And Context2 = Context.BoQOpt) _
                                     Or (info.BoQCondensed.Contains("t") And Context2 = Context.BoQOptDetail) _
-                                    Or (info.BoQCondensed.Contains("f") And Context2 = Context.BoQFree), True, False)
+                                    Or (info.BoQCondensed.Contains("f") And Context2 = Context.BoQFree)) _
+                                    And Not (info.BoQCondensed.Contains("L") And locked = True), True, False)
 
                 ' ProfileInfo lists the profile keys the user is barred from. A Nothing list or an
                 ' empty key on the button skips this filter. List.Contains compares strings
