@@ -139,6 +139,7 @@ Partial Public Class MainForm
                 QDAPI.Common.MsgBox("QDV deployed by ClickOnce is altered. Please reinstall the application using the ClickOnce installer!" & vbCrLf & vbCrLf &
                                     "Some files are missing!", MsgBoxStyle.Critical, "QDV installation was altered!")
                 Application.Exit()
+                Exit Sub
             End If
 
             Dim mustCheckFiles As Boolean
@@ -231,7 +232,10 @@ Partial Public Class MainForm
                     For Each Proc As System.Diagnostics.Process In arrProc
                         i += 1
                         If i > 10 Then Exit For
-                        Proc.Kill()
+                        Try
+                            Proc.Kill()
+                        Catch
+                        End Try
                     Next
                 Catch
                 End Try

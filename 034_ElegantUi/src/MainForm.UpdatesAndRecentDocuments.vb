@@ -144,7 +144,10 @@ Partial Public Class MainForm
 
                     count += 1
                     If count > 10 Then Exit For
-                    proc.Kill()
+                    Try
+                        proc.Kill()
+                    Catch
+                    End Try
                 Next
             Catch
             End Try
