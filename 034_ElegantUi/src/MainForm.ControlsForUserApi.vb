@@ -64,7 +64,7 @@ Partial Public Class MainForm
                 APINewMenu = New QDVMenus_APIControl
                 APINewMenu.ParentControlName = ApplicationMenuMain.Name
                 APINewMenu.ParentControlText = ApplicationMenuMain.Text
-                APINewMenu.ParentControlType = ApplicationMenuMain.GetType.ToString
+                APINewMenu.ParentControlType = ApplicationMenuMain.Type
                 APINewMenu.Text = MyControl.Text
                 APINewMenu.CommandName = MyControl.CommandName
                 APINewMenu.Type = MyControl.GetType.ToString
@@ -83,7 +83,7 @@ Partial Public Class MainForm
                                 Dim APIControl As QDVMenus_APIControl = New QDVMenus_APIControl
                                 APIControl.ParentControlName = APINewMenu.Name
                                 APIControl.ParentControlText = APINewMenu.Text
-                                APIControl.ParentControlType = APINewMenu.GetType.ToString
+                                APIControl.ParentControlType = APINewMenu.Type
                                 APIControl.Text = MyMenuControl.Text
                                 APIControl.CommandName = MyMenuControl.CommandName
                                 APIControl.Type = MyMenuControl.GetType.ToString
@@ -105,7 +105,7 @@ Partial Public Class MainForm
                                             APISubControl = New QDVMenus_APIControl
                                             APISubControl.ParentControlName = APIControl.Name
                                             APISubControl.ParentControlText = APIControl.Text
-                                            APISubControl.ParentControlType = APIControl.GetType.ToString
+                                            APISubControl.ParentControlType = APIControl.Type
                                             APISubControl.Text = MyPopupButton.Text
                                             APISubControl.CommandName = MyPopupButton.CommandName
                                             APISubControl.Type = MyPopupButton.GetType.ToString
@@ -143,7 +143,7 @@ Partial Public Class MainForm
                 Dim APIControlSingleMenu = New QDVMenus_APIControl
                 APIControlSingleMenu.ParentControlName = ApplicationMenuMain.Name
                 APIControlSingleMenu.ParentControlText = ApplicationMenuMain.Text
-                APIControlSingleMenu.ParentControlType = ApplicationMenuMain.GetType.ToString
+                APIControlSingleMenu.ParentControlType = ApplicationMenuMain.Type
                 APIControlSingleMenu.Text = MyControl.Text
                 APIControlSingleMenu.CommandName = MyControl.CommandName
                 APIControlSingleMenu.Type = MyControl.GetType.ToString
@@ -252,7 +252,7 @@ Partial Public Class MainForm
                 Dim APIGroup As QDVMenus_APIControl = New QDVMenus_APIControl
                 APIGroup.ParentControlName = TabPage.Name
                 APIGroup.ParentControlText = TabPage.Text
-                APIGroup.ParentControlType = TabPage.GetType.ToString
+                APIGroup.ParentControlType = TabPage.Type
                 APIGroup.Text = MyControl.Text
                 APIGroup.CommandName = MyControl.CommandName
                 APIGroup.Type = MyControl.GetType.ToString
@@ -270,7 +270,7 @@ Partial Public Class MainForm
                         Dim APISubControl As QDVMenus_APIControl = New QDVMenus_APIControl
                         APISubControl.ParentControlName = APIGroup.Name
                         APISubControl.ParentControlText = APIGroup.Text
-                        APISubControl.ParentControlType = APIGroup.GetType.ToString
+                        APISubControl.ParentControlType = APIGroup.Type
                         APISubControl.Text = MySubControl.Text
                         APISubControl.CommandName = MySubControl.CommandName
                         APISubControl.Type = MySubControl.GetType.ToString
@@ -451,7 +451,7 @@ Partial Public Class MainForm
             If Not CurrentUserIsAdmin() AndAlso CustomizedMenusWereLoadedFromAdmin Then
                 Dim MyMsg As String = String.Format(My.Resources.CustomizationOfMenus, vbNewLine)
                 ' DefaultButton2 makes No the default answer.
-                If MsgBox(MyMsg, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.Question, My.Resources.SettingsLocked) = MsgBoxResult.Yes Then
+                If MsgBox(MyMsg, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.Question, My.Resources.SettingsLocked) = MsgBoxResult.Yes Then
                     ' The stored owner password is decrypted before the dialog is shown and
                     ' compared as plain text.
                     Dim OwnerAdminPassword As String = DecryptData(OwnerCustomizedMenus.Password)
