@@ -499,14 +499,14 @@ Partial Public Class MainForm
             If resz = -1 Then
 
                 ' Read from it
-                Dim reader As New StreamReader(PathToTempFiles & "\ExtendedFunctionData.xml")
-                ' The serializer is built for the MacroInfo type, so the XML root must match
-                ' MacroInfo or Deserialize throws and the Catch returns Nothing.
-                Dim serializer As New XmlSerializer(New MacroInfo().GetType())
-                Dim MyMacroInfo As New MacroInfo()
-                MyMacroInfo = DirectCast(serializer.Deserialize(reader), MacroInfo)
-                reader.Close()
-                Return MyMacroInfo
+                Using reader As New StreamReader(PathToTempFiles & "\ExtendedFunctionData.xml")
+                    ' The serializer is built for the MacroInfo type, so the XML root must match
+                    ' MacroInfo or Deserialize throws and the Catch returns Nothing.
+                    Dim serializer As New XmlSerializer(New MacroInfo().GetType())
+                    Dim MyMacroInfo As New MacroInfo()
+                    MyMacroInfo = DirectCast(serializer.Deserialize(reader), MacroInfo)
+                    Return MyMacroInfo
+                End Using
             Else
                 Return Nothing
             End If
