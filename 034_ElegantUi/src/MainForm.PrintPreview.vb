@@ -233,11 +233,12 @@ Partial Public Class MainForm
                     PrintPreviewControl.chkOnDemand.Enabled = Not TooComplex
                     ' Preview is on demand when the estimate asks for it or the item is too
                     ' complex.
-                    PrintPreviewControl.chkOnDemand.Checked = If(Printobject.estimate.PrintPreviewOnDemand, True, TooComplex)
-                    PrintPreviewControl.btnPreview.Visible = If(Printobject.estimate.PrintPreviewOnDemand, True, TooComplex)
+                    Dim OnDemand As Boolean = Printobject.estimate IsNot Nothing AndAlso Printobject.estimate.PrintPreviewOnDemand
+                    PrintPreviewControl.chkOnDemand.Checked = If(OnDemand, True, TooComplex)
+                    PrintPreviewControl.btnPreview.Visible = If(OnDemand, True, TooComplex)
                     ' Automatic preview hands over to the delayed refresh, which also conforms the
                     ' GUI, so the steps below are skipped.
-                    If Not Printobject.estimate.PrintPreviewOnDemand AndAlso Not TooComplex Then
+                    If Not OnDemand AndAlso Not TooComplex Then
                         PopulatePreviewWindow()
                         Exit Sub
                     Else
@@ -540,6 +541,7 @@ Partial Public Class MainForm
                 PrintDocument.PrintController = New System.Drawing.Printing.StandardPrintController
                 PrintDocument.Print()
             Catch ex As Exception
+                QDAPI.Common.MsgBox(My.Resources.ErrorPrinting & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
             Finally
                 clGuiWrapper.MainWaitingBar.StopAllProcesses()
             End Try
