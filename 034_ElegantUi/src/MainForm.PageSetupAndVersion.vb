@@ -43,10 +43,11 @@ Partial Public Class MainForm
                     ElseIf PrintObj.WorkSheet IsNot Nothing Then
                         ' This dialog edits OurPageSettings in place; the edits are only stored
                         ' when it returns OK.
-                        Dim ofrmPageSettings As New Elegant.Ui.frmPageSettings(OurPageSettings, PaperSizesReduced, Not PrintObj.AllowPathInHeaders)
-                        If ofrmPageSettings.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                            StoreOurPageSettings(OurPageSettings)
-                        End If
+                        Using ofrmPageSettings As New Elegant.Ui.frmPageSettings(OurPageSettings, PaperSizesReduced, Not PrintObj.AllowPathInHeaders)
+                            If ofrmPageSettings.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                StoreOurPageSettings(OurPageSettings)
+                            End If
+                        End Using
                     End If
                 End If
             End If
