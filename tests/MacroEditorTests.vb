@@ -88,4 +88,57 @@ Public Class MacroEditorTests
         es.CloseEstimate()
     End Sub
 
+    ''' <summary>
+    ''' What the editor does when the user picks an event of the form or of one of its fields in the navigation bar (033
+    ''' CodeGeneration): the generator of the macro's language shows the handler, or writes it first; returns its result.
+    ''' </summary>
+    Private Shared Function ShowOrWriteHandler(generator As Object, code As String, target As String, root As Boolean, control As Type, eventName As String) As Object
+        Dim descriptor = Activator.CreateInstance(GetType(QDV_Editor.LocalEditorProvider).Assembly.GetType("QDV_Editor.CodeGeneration.EventTargetDescriptor"), target, If(root, Nothing, control), root)
+        Return generator.GetType().GetMethod("GetOrInsertEventhandler").Invoke(generator, {code, descriptor, ComponentModel.TypeDescriptor.GetEvents(control)(eventName)})
+    End Function
+
+    Private Shared Function NewGenerator(name As String) As Object
+        Return Activator.CreateInstance(GetType(QDV_Editor.LocalEditorProvider).Assembly.GetType("QDV_Editor.CodeGeneration." & name), True)
+    End Function
+
+    <Fact>
+    Public Sub AButtonHandlerIsWrittenInACsharpFormWhoseConstructorHandlesItsLoad()
+        Dim code = String.Join(vbCrLf, {"namespace QDV_Macro", "{", "    public class Form1 : System.Windows.Forms.Form", "    {",
+            "        private System.Windows.Forms.Button button1 = new System.Windows.Forms.Button();",
+            "        public Form1()", "        {", "            InitializeComponent();", "            Load += new System.EventHandler(Form1_Load);", "        }",
+            "        private void InitializeComponent() { }",
+            "        private void Form1_Load(object sender, System.EventArgs e) { }", "    }", "}", ""})
+        Dim final = CStr(EstimateModulesTests.Friendly(ShowOrWriteHandler(NewGenerator("CsharpRoslynCodeGenerator"), code, "button1", False, GetType(Button), "Click"), "FinalCode"))
+        Assert.Contains("this.button1.Click += new System.EventHandler(this.button1_Click);", final)
+        Assert.Contains("private void button1_Click(object sender, System.EventArgs e)", final)
+    End Sub
+
+    <Fact>
+    Public Sub TheFormsHandlerAddedInItsConstructorIsShownNotWrittenAgain()
+        Dim code = String.Join(vbCrLf, {"Namespace QDV_Macro", "    Public Class Form1", "        Inherits System.Windows.Forms.Form",
+            "        Public Sub New()", "            AddHandler MyBase.Load, New System.EventHandler(AddressOf Form1_Load)", "        End Sub",
+            "        Private Sub Form1_Load(sender As Object, e As System.EventArgs)", "        End Sub",
+            "    End Class", "End Namespace", ""})
+        Dim result = ShowOrWriteHandler(NewGenerator("VbRoslynCodeGenerator"), code, "Form1", True, GetType(Form), "Load")
+        Assert.Equal(code, CStr(EstimateModulesTests.Friendly(result, "FinalCode")))
+        Assert.Equal("Form1_Load", CStr(EstimateModulesTests.Friendly(result, "UserData")))
+    End Sub
+
+    <Fact>
+    Public Sub AHandlerWrittenAfterTheUserChangedTheCaseOfTheCodeKeepsTheChange()
+        Dim generator = NewGenerator("VbRoslynCodeGenerator")
+        Dim code = String.Join(vbCrLf, {"Namespace QDV_Macro", "    Public Class Form1", "        Inherits System.Windows.Forms.Form",
+            "        Friend WithEvents Button1 As New System.Windows.Forms.Button()",
+            "        Private Sub Form1_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load", "            Text = ""hello""", "        End Sub",
+            "    End Class", "End Namespace", ""})
+        ' the editor keeps the code written in its text source
+        Dim source As New Veldevik.Editor.TextSource.TextSource()
+        source.Text = CStr(EstimateModulesTests.Friendly(ShowOrWriteHandler(generator, code, "Button1", False, GetType(Button), "Click"), "FinalCode"))
+        ' the user writes the form's title with a capital, then picks another event of the button
+        source.Text = source.Text.Replace("""hello""", """Hello""")
+        Dim final = CStr(EstimateModulesTests.Friendly(ShowOrWriteHandler(generator, source.Text, "Button1", False, GetType(Button), "Leave"), "FinalCode"))
+        Assert.Contains("Handles Button1.Leave", final)
+        Assert.Contains("Text = ""Hello""", final)
+    End Sub
+
 End Class

@@ -314,6 +314,28 @@ Public Class MainWindowJobsTests
         End Try
     End Sub
 
+    ''' <summary>A sheet given to the print page with no estimate is previewed too.</summary>
+    <Fact>
+    Public Sub ThePrintPagePreviewsASheetGivenWithoutAnEstimate()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim sheet = SpreadsheetGear.Factory.GetWorkbook().Worksheets(0)
+        sheet.Cells("A1").Value = "A sheet"
+        Try
+            ShowMainWindow(p.MainWindow)
+            Dim printers = CType(Member(p.MainWindow, "ComboPrinter"), Elegant.Ui.ComboBox)
+            Assert.True(WaitFor(Function() printers.Items.Count > 0), "no printer listed")
+            CType(Member(p.MainWindow, "MainRibbon"), Elegant.Ui.Ribbon).BackstageViewVisible = True
+            CType(Member(p.MainWindow, "SampleBackstageView"), Elegant.Ui.BackstageView).CurrentPage = CType(Member(p.MainWindow, "BackstageViewPage2"), Elegant.Ui.BackstageViewPage)
+            p.MainWindow.AddPrintObject("A sheet", Nothing, sheet)
+            CType(Member(p.MainWindow, "ComboBoxPrintWhat"), Elegant.Ui.ComboBox).SelectedItem = "A sheet"
+            Dim preview = Member(Member(p.MainWindow, "PrintPreviewControl"), "PrintPreviewControl")
+            Assert.True(WaitFor(Function() CInt(Member(preview, "PageCount")) > 0), "no page previewed")
+        Finally
+            p.MainWindow.RemovePrintObject("A sheet")
+            HideMainWindow(p.MainWindow)
+        End Try
+    End Sub
+
     ''' <summary>Ticks (or unticks) a ribbon tab in the customisation dialog and saves it for the current user.</summary>
     Private Shared Function CustomiseRibbon(main As Elegant.Ui.MainForm, tab As String, hidden As Boolean) As Boolean
         Dim listed As Boolean = False
@@ -371,6 +393,26 @@ Public Class MainWindowJobsTests
         CType(Member(p.MainWindow, "ButtonCustomizeRibbon"), Elegant.Ui.Button).PerformClick()
         t.Stop()
         Assert.True(refused)
+    End Sub
+
+    ''' <summary>The tree of the ribbon the user API reads gives each entry the type of the control it sits in.</summary>
+    <Fact>
+    Public Sub TheMenuTreeOfTheUserApiGivesTheTypeOfEachParent()
+        Dim p = EstimateWindowTests.TheProgram()
+        ' the backstage view and its pages and buttons, the tabs, their groups and the controls in them
+        Dim checkChildren As Action(Of QDVMenus_APIControl) = Nothing
+        checkChildren = Sub(parent)
+                            For Each child In If(parent.Controls, New List(Of QDVMenus_APIControl))
+                                Assert.Equal(parent.Type, child.ParentControlType)
+                                checkChildren(child)
+                            Next
+                        End Sub
+        Dim tree = p.MainWindow.GetImageOfControlsForAPI()
+        Assert.Contains(tree, Function(c) c.Name = "SampleBackstageView" AndAlso c.Controls.Count > 0)
+        Assert.Contains(tree, Function(c) c.Name = "TabPageCash" AndAlso c.Controls.Count > 0)
+        For Each top In tree
+            checkChildren(top)
+        Next
     End Sub
 
     <Fact>

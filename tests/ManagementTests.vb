@@ -44,6 +44,50 @@ Public Class ManagementTests
     End Sub
 
     <Fact>
+    Public Sub ANumberTypedAsTextIntoAnExtendedFieldReadsBackAsThatNumber()
+        Dim folder As String = Nothing, projectGuid As String = Nothing
+        QdapiTests.NewApi(folder)
+        Dim file = NewManagementDatabase(folder, projectGuid)
+        Dim db As New DB_API(file)
+        db.FillColumns()
+        Dim budget = db.LstColumns.First(Function(c) c.Mnemonic = "Budget")
+        Dim estimate As New Estimate2(file) With {.EstimateNumber = "E-002"}
+        Assert.True(estimate.SetFieldValue(budget, "99.5"))
+        Assert.Equal(99.5, CDbl(estimate.GetFieldValue(budget)))
+        db.RemoveAll()
+    End Sub
+
+    <Fact>
+    Public Sub AFilterWithOnlySecondarySubtotalsStillListsTheEstimates()
+        Dim folder As String = Nothing, projectGuid As String = Nothing
+        QdapiTests.NewApi(folder)
+        Dim file = NewManagementDatabase(folder, projectGuid)
+        Dim db As New DB_API(file)
+        db.FillColumns()
+        db.LstWorkBooks = db.FillTables()
+        db.LstEstimates.Refresh(file)
+        Dim title = db.LstColumns.First(Function(c) c.BelongsToID = 0 AndAlso c.Mnemonic = "Title")
+        Dim filter As New Filter(file) With {.ColumnFilters = New List(Of ColumnFilter) From {New ColumnFilter With {.Col = title, .UseSecSubTotals = True}}}
+        Assert.Contains(filter(title, True), Function(row) TypeOf row Is Estimate2 AndAlso CType(row, Estimate2).EstimateNumber = "E-001")
+        db.RemoveAll()
+    End Sub
+
+    <Fact>
+    Public Sub AMacroWhoseNameHasAQuoteIsSavedAgainOverItself()
+        Dim folder As String = Nothing, projectGuid As String = Nothing
+        QdapiTests.NewApi(folder)
+        Dim file = NewManagementDatabase(folder, projectGuid)
+        Dim db As New DB_API(file)
+        db.AddMacroSupportIfNeeded()
+        Dim source = Path.Combine(folder, "macro.zip")
+        IO.File.WriteAllBytes(source, {1, 2, 3})
+        db.SaveMacro("O'Neil", source, "First")
+        db.SaveMacro("O'Neil", source, "Second")
+        Assert.Equal("Second", Assert.Single(db.GetAllMacros()).Value)
+        db.RemoveAll()
+    End Sub
+
+    <Fact>
     Public Sub AnEstimateIsLinkedToAManagedProjectThroughTheBridge()
         Dim folder As String = Nothing, projectGuid As String = Nothing
         Dim api = QdapiTests.NewApi(folder)
@@ -67,6 +111,18 @@ Public Class ManagementTests
         Assert.Equal("", CStr(bridge.GetProjectData(New Guid(projectID), -1, New List(Of String) From {"projects.lastqdvpath"})("projects.lastqdvpath")))
         bridge.CloseConnection()
         es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub PurgingTheHistoryOfAProjectWithoutHistoryKeepsTheProject()
+        Dim folder As String = Nothing, projectGuid As String = Nothing
+        Dim api = QdapiTests.NewApi(folder)
+        Dim management = NewManagementDatabase(folder, projectGuid)
+        Dim bridge As IManagementBridge = New DatabaseManagement(api)
+        bridge.Initialize(management, True, "", "")
+        bridge.PurgeProjectHistory(New Guid(projectGuid), 0, 0)
+        Assert.Equal({0}, bridge.GetProjectVersions(New Guid(projectGuid)))
+        bridge.CloseConnection()
     End Sub
 
 End Class

@@ -98,4 +98,13 @@ Public Class ReportsTests
         End Try
     End Sub
 
+    ''' <summary>Report options given as a table (the ProfileInfo of a report asked for through the user API) with no paper size load as A4.</summary>
+    <Fact>
+    Public Sub ReportOptionsWithoutAPaperSizeLoadAsA4()
+        Dim options As New Ixdaza.UserApi.ReportProperties()
+        options.LoadFromDictionary(New Dictionary(Of String, Object) From {{"PaperSize", Nothing}, {"Landscape", True}})
+        Assert.Equal(SpreadsheetGear.PaperSize.A4, options.PaperSize.Value)
+        Assert.True(options.Landscape.Value)
+    End Sub
+
 End Class

@@ -25,6 +25,19 @@ Public Class RibbonStateTests
     End Sub
 
     <Fact>
+    Public Sub ALockedEstimateWithdrawsACondensedBoQButtonMarkedL()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim check = GetType(Elegant.Ui.MainForm).GetMethod("CheckIfEnabled", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        ' a button of the condensed BoQ enabled in the BoQ ("B") but not while the estimate is locked ("L")
+        Dim info As New QDAPI.Common.ControlInfo With {.BoQCondensed = "BL"}
+        Dim enabled = Function(locked As Boolean, context2 As QDAPI.Common.Context) CBool(check.Invoke(p.MainWindow, {QDAPI.Common.QDVView.BoQCondensed, info, info, QDAPI.Common.Context.BoQ, locked, context2, Nothing, Nothing}))
+        Assert.True(enabled(False, QDAPI.Common.Context.BoQ))
+        Assert.False(enabled(True, QDAPI.Common.Context.BoQ))
+        ' "L" enables it in no other context
+        Assert.False(enabled(False, QDAPI.Common.Context.BoQDetail))
+    End Sub
+
+    <Fact>
     Public Sub ShowTotalRowsShowsTheSettingOfTheReportAndOneClickTurnsItOff()
         Dim p = EstimateWindowTests.TheProgram()
         Dim w = EstimateModulesTests.OpenNewEstimate("ribbon")

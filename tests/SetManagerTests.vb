@@ -306,6 +306,35 @@ Public Class SetManagerTests
     End Sub
 
     <Fact>
+    Public Sub CtrlEndInAListOfFewArticlesShowsThem()
+        Dim p = TheProgram()
+        Dim file = NewArticleDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As SyveVik.frmArticleManager = Nothing
+        Try
+            manager = OpenArticleManager(p, file)
+            Dim ww As Object = EstimateModulesTests.Friendly(manager, "ww")
+            Dim reader As Object = EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(ww, "Scrolling"), "reader")
+            Dim sheet As SpreadsheetGear.IWorksheet = ww.ActiveWorksheet
+            Dim first As Integer = ww.FirstDataRow
+            ' the search goes to CAB-1: the list starts there
+            Dim search As Elegant.Ui.TextBox = EstimateModulesTests.Friendly(manager, "txtField")
+            search.Text = "CAB-1"
+            Pump(1000)
+            Assert.Equal({"CAB-1", "CAB-2", ""}, Enumerable.Range(first, 3).Select(Function(r) sheet.Cells(r, 1).Text))
+            ' Ctrl+End: with fewer than five articles the list shows them all from the first one
+            reader.ScrollEnd()
+            Pump(300)
+            Report(shown)
+            Assert.Equal({"BOX-1", "CAB-1", "CAB-2"}, Enumerable.Range(first, 3).Select(Function(r) sheet.Cells(r, 1).Text))
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnArticleIsEditedInTheEditingViewAndStored()
         Dim p = TheProgram()
         Dim file = NewArticleDatabase(p.Api, p.Folder)

@@ -197,6 +197,89 @@ public class Startup {
         es.CloseEstimate()
     End Sub
 
+    ''' <summary>A macro whose name holds a "/" is converted for an older estimate file version and kept under its name.</summary>
+    <Fact>
+    Public Sub AMacroNamedWithASlashIsConvertedForAnOlderFileVersion()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        ' the macro's package holds its code file
+        Dim code = Path.Combine(folder, "costs")
+        Directory.CreateDirectory(code)
+        IO.File.WriteAllText(Path.Combine(code, "Costs.vb"), "Namespace QDV_Macro" & vbCrLf & "End Namespace" & vbCrLf)
+        Dim zip = Path.Combine(folder, "costs.zip")
+        owner.QdvApi.StretchDirectory(code, zip)
+        owner.SaveMacro("#NORMAL#COSTS", zip, "Labour/Material")
+        owner.ConvertAllMacrosToEstimateFileVersion(286D)
+        Assert.Equal("Labour/Material", owner.GetAllMacros()("#NORMAL#COSTS"))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub AMinuteReadThroughTheUserApiSeesTheWritesMadeThroughIt()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        OpenEstimateWithATask(folder, task, es)
+        Dim minute = DirectCast(UserApiObjectFactory.CreateQdvEstimate(es, Nothing), Ixdaza.UserApi.IEstimate).CurrentVersion.Wbs.Root.SubTasks(0).Minute
+        Assert.Equal(12.5, CDbl(minute.GetFieldValue(1, "Quantity")))
+        minute.SetFieldValue(1, "Quantity", 20.0)
+        Assert.Equal(20.0, CDbl(minute.GetFieldValue(1, "Quantity")))
+        ' the first value written back is a change too
+        minute.SetFieldValue(1, "Quantity", 12.5)
+        Dim row1 As New Dictionary(Of String, Object)
+        es.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row1)
+        Assert.Equal(12.5, CDbl(row1("Quantity")))
+        Dim rowsBefore = minute.GetRowsCount()
+        minute.InsertRows(2)
+        Assert.Equal(rowsBefore + 1, minute.GetRowsCount())
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub AMinuteFieldIsReadWhenAnEarlierFieldIsLeftUnread()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        OpenEstimateWithATask(folder, task, es)
+        Dim userEstimate = DirectCast(UserApiObjectFactory.CreateQdvEstimate(es, Nothing), Ixdaza.UserApi.IEstimate)
+        userEstimate.MinutesColumnMappings.First(Function(m) m.Mnemonic = "Reference").IncludedForReading = False
+        Dim minute = userEstimate.CurrentVersion.Wbs.Root.SubTasks(0).Minute
+        Assert.Equal("Socket", CStr(minute.GetFieldValue(2, "Description")))
+        Assert.Equal(3.0, CDbl(minute.GetFieldValue(2, "Quantity")))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub ATaskKeepsItsWorkbookAndItsDocumentApart()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        OpenEstimateWithATask(folder, task, es)
+        Dim t = DirectCast(UserApiObjectFactory.CreateQdvEstimate(es, Nothing), Ixdaza.UserApi.IEstimate).CurrentVersion.Wbs.Root.SubTasks(0)
+        t.StoreBlob("_WorkBook", New Byte() {1, 2, 3})
+        t.StoreBlob("_Document", New Byte() {4, 5})
+        Assert.Equal(New Byte() {1, 2, 3}, t.GetBlob("_WorkBook"))
+        Assert.Equal(New Byte() {4, 5}, t.GetBlob("_Document"))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub AMacroWhoseFolderHoldsAFileAddedTwiceRuns()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        ' the macro's export names the two copies of a file added twice "name;1" and "name;2"
+        Dim macroFolder = Path.Combine(folder, "macros", "MacroTwice")
+        Directory.CreateDirectory(macroFolder)
+        IO.File.WriteAllText(Path.Combine(macroFolder, "Notes.txt;1"), "notes")
+        IO.File.WriteAllText(Path.Combine(macroFolder, "Notes.txt;2"), "notes")
+        Assert.False(RunMacro(owner, folder, "MacroTwice.vb", "VB.NET",
+"Imports Ixdaza.UserApi
+Namespace QDV_Macro
+Public Class Startup
+    Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)
+        Es.CurrentVersion.Wbs.Root.SubTasks(0).SetFieldValue(""WBS_Description"", ""Walls twice"")
+    End Sub
+End Class
+End Namespace
+", New List(Of String)))
+        Assert.Equal("Walls twice", Description(es, task))
+        es.CloseEstimate()
+    End Sub
+
     <Fact>
     Public Sub AMiniMacroIsPreprocessedAndRuns()
         Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
@@ -220,6 +303,61 @@ public class Startup {
         es.GetRowInfo(task, 2, Estimate.GetRowInfoMode.Normal, row2)
         Assert.Equal(20.0, CDbl(row1("Quantity")))
         Assert.Equal(3.0, CDbl(row2("Quantity")))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub AMiniMacroReadsAGlobalVariableInAnExpression()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        es.WriteGlobalVariable("GLV_Rate", Estimate.EGlobalVarType.Double, 4, Estimate.EGlobalVarAccess.ReadWrite)
+        Dim fields = owner.GetMiniMacrosFieldsList()
+        Dim globals = owner.GetGlobalVariablesList()
+        Dim declaration As String = Nothing, ending As String = Nothing
+        owner.GetMiniMacroDeclarationAndEndCode(declaration, ending, False, fields, globals)
+        Dim before As New StringBuilder(declaration & vbCrLf), after As New StringBuilder(ending & vbCrLf)
+        Dim code As New StringBuilder("Minutes.[Quantity] = GlobalVariables.[GLV_Rate]*2" & vbCrLf)
+        owner.SpeedUpMiniMacroCode(code, before, after)
+        Dim vbCode = owner.MiniMacroProcessor.ConvertMiniMacroCodeToVB(code.ToString(), fields, globals)
+        Dim messages As String() = Nothing, errors As CodeDom.Compiler.CompilerErrorCollection = Nothing, errorMet As Boolean
+        owner.CompileAndRunMiniMacro("Mini", task.Substring(0, 3), before.ToString() & vbCode & vbCrLf & after.ToString(), "MINI1", messages, False, False, "", False, "", errors, errorMet)
+        Assert.False(errorMet)
+        Dim row1 As New Dictionary(Of String, Object)
+        es.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row1)
+        Assert.Equal(8.0, CDbl(row1("Quantity")))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub AMiniMacroWithoutGlobalVariablesRunsOverTheEmptyDatabaseOfTheEstimate()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        Dim fields = owner.GetMiniMacrosFieldsList()
+        Dim globals As New Dictionary(Of String, GlobalVariableInfo)
+        Dim declaration As String = Nothing, ending As String = Nothing
+        owner.GetMiniMacroDeclarationAndEndCode(declaration, ending, False, fields, globals)
+        Dim before As New StringBuilder(declaration & vbCrLf), after As New StringBuilder(ending & vbCrLf)
+        Dim code As New StringBuilder("Minutes.[Quantity] = 20" & vbCrLf)
+        owner.SpeedUpMiniMacroCode(code, before, after)
+        Dim vbCode = owner.MiniMacroProcessor.ConvertMiniMacroCodeToVB(code.ToString(), fields, globals)
+        Dim messages As String() = Nothing, errors As CodeDom.Compiler.CompilerErrorCollection = Nothing, errorMet As Boolean
+        ' the scope and the database of the estimate, which holds no rows
+        owner.CompileAndRunMiniMacro("Mini", task.Substring(0, 3), before.ToString() & vbCode & vbCrLf & after.ToString(), "MINI1", messages, True, False, "", False, "", errors, errorMet)
+        Assert.False(errorMet)
+        Assert.Null(messages)
+        Dim row1 As New Dictionary(Of String, Object)
+        es.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row1)
+        Assert.Equal(20.0, CDbl(row1("Quantity")))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
+    Public Sub TheMiniMacroTranslationLeavesTheTextOfStringsAsTyped()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        ' as the mini-macro editor (033 EditorMini) shows the stored English code
+        Dim code = "Display_Message(""walls else if floors"")" & vbCrLf & "Minutes.[Description] = ""cables and sockets"""
+        Assert.Equal(code, owner.MiniMacroProcessor.TranslateCodeFromEN(code, "EN"))
         es.CloseEstimate()
     End Sub
 
