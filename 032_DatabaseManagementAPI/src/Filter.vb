@@ -302,6 +302,17 @@ Public Class Filter
         End Try
     End Sub
 
+    ''' <summary>
+    ''' An expanded estimate with time tracking shows old layers under it, capped by readingDepth.
+    ''' For example, 5 old layers with readingDepth 3 add 3 rows.
+    ''' </summary>
+    Private Function ShownOldLayers(loopEst As Estimate2, settings As Settings) As Integer
+        If (loopEst.Expanded AndAlso settings.timeTrackingEnabled = True) Then
+            Return Math.Min(settings.readingDepth, loopEst.LstOldEstimateLayers.Count)
+        End If
+        Return 0
+    End Function
+
     Private Sub Sort(ByVal col As Column, ByVal sortOrder As Boolean)
         Try
             Dim result As Object = Nothing
@@ -380,18 +391,7 @@ Public Class Filter
                             End If
                         End If
                         For Each el As Object In Me.GetSortedList(Me.lstResultEsts, col, sortOrder)
-                            Dim loopEst As Estimate2 = el
-                            ' An expanded estimate with time tracking shows old layers under it,
-                            ' capped by readingDepth. For example, 5 old layers with readingDepth
-                            ' 3 add 3 rows.
-                            If (loopEst.Expanded AndAlso settings.timeTrackingEnabled = True) Then
-                                Dim nrOfOldLayers As Integer = loopEst.LstOldEstimateLayers.Count
-                                If (settings.readingDepth > nrOfOldLayers) Then
-                                    lineInPrimSubGroup += nrOfOldLayers
-                                Else
-                                    lineInPrimSubGroup += settings.readingDepth
-                                End If
-                            End If
+                            lineInPrimSubGroup += ShownOldLayers(el, settings)
                             Me.lstResultWithTotals.Add(el)
                         Next el
                         Me.lstResultEsts.Clear()
@@ -426,15 +426,7 @@ Public Class Filter
                 ' The last group and its primary total are written after the loop. With no
                 ' matching estimates this still adds one primary total with Rows = 0.
                 For Each est As Object In Me.GetSortedList(Me.lstResultEsts, col, sortOrder)
-                    Dim loopEst As Estimate2 = est
-                    If (loopEst.Expanded AndAlso settings.timeTrackingEnabled = True) Then
-                        Dim nrOfOldLayers As Integer = loopEst.LstOldEstimateLayers.Count
-                        If (settings.readingDepth > nrOfOldLayers) Then
-                            lineInPrimSubGroup += nrOfOldLayers
-                        Else
-                            lineInPrimSubGroup += settings.readingDepth
-                        End If
-                    End If
+                    lineInPrimSubGroup += ShownOldLayers(est, settings)
                     Me.lstResultWithTotals.Add(est)
                 Next est
                 Me.lstResultEsts.Clear()
