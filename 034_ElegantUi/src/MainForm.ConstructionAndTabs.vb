@@ -33,13 +33,13 @@ Partial Public Class MainForm
                 Me.DisableMdiChilds()
                 ' _SlaveAPP is declared WithEvents, so assigning it wires SlaveAPP_Exited.
                 ' EnableRaisingEvents must be True for Exited to be raised at all.
+                ' The flag is set before the timer starts so the first tick cannot see a leftover
+                ' False and unlock at once.
+                ExternalApplicationIsRunning = True
                 Me._SlaveAPP = value
                 Me._SlaveAPP.EnableRaisingEvents = True
                 CheckForeignApplicationTimer = New Timer
                 CheckForeignApplicationTimer.Interval = 1000
-                ' The flag is set before the timer starts so the first tick cannot see a leftover
-                ' False and unlock at once.
-                ExternalApplicationIsRunning = True
                 CheckForeignApplicationTimer.Enabled = True
             Else
                 Me._SlaveAPP = Nothing
@@ -446,7 +446,7 @@ Partial Public Class MainForm
                 Me.RibbonTabPlanner.Visible = False
                 Me.TabPageReport.Visible = False
                 Me.RibbonTabPage1.Visible = False
-                Me.RibbonTabPlanner.Visible = False
+                Me.TabPageCash.Visible = False
                 Me.ReportingContextualTab.Visible = False
                 Me.ContextualTabDatabase.Visible = False
                 Me.ContextualTabPlanner.Visible = False
@@ -464,7 +464,7 @@ Partial Public Class MainForm
                 Me.RibbonTabPlanner.Visible = False
                 Me.TabPageReport.Visible = False
                 Me.RibbonTabPage1.Visible = False
-                Me.RibbonTabPlanner.Visible = False
+                Me.TabPageCash.Visible = False
                 Me.ReportingContextualTab.Visible = False
                 Me.ContextualTabDatabase.Visible = False
                 Me.ContextualTabPlanner.Visible = False
