@@ -306,14 +306,9 @@ Partial Public Class MainForm
             Case Else : SeparatorVersion.Text = "Ultimate Edition" : ButtonGetExtendedEdition.Visible = False
         End Select
 
-        Try
-            ' The base call raises Load, so handlers see the theme colors, update entries and
-            ' edition already set. An InvalidOperationException from it is ignored and loading
-            ' goes on; any other exception still propagates.
-            MyBase.OnLoad(e)
-        Catch ex As InvalidOperationException
-
-        End Try
+        ' The base call raises Load, so handlers see the theme colors, update entries and
+        ' edition already set. An exception from it propagates to the caller.
+        MyBase.OnLoad(e)
     End Sub
 
     ''' <summary>
