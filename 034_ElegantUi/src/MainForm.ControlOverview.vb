@@ -278,7 +278,7 @@ Partial Public Class MainForm
                 Continue For
             Else
                 sheet.Cells(row, 0).Value = "StatusBar"
-                sheet.Cells(row, 1).Value = "SttusBar"
+                sheet.Cells(row, 1).Value = "StatusBar"
                 sheet.Cells(row, 2).Value = ctrl.name
                 sheet.Cells(row, 7).Value = ctrl.commandName
                 sheet.Cells(row, 8).Value = ctrl.GetType().ToString
