@@ -258,9 +258,16 @@ Partial Public Class MainForm
         If ExcelVersion = 11 AndAlso FileName.ToLower.EndsWith(".xlsx") AndAlso workbook IsNot Nothing Then
             FileName = FileName.Substring(0, FileName.Length - 1)
         End If
-        ' Any previous Excel session is closed and released before a new one is opened.
+        ' A previous Excel session that is still open is kept and the user is asked to close it;
+        ' one that can no longer be reached is released before a new one is opened.
         If xlsWb IsNot Nothing Then
-            ReleaseComObjectsExcel()
+            Try
+                If xlsWb.Worksheets.Count > 0 Then
+                    QDAPI.Common.MsgBox(String.Format(My.Resources.CloseExcelFilePlease, ExcelFileInUse), vbExclamation, My.Resources.CloseExcelWbk)
+                End If
+            Catch
+                ReleaseComObjectsExcel()
+            End Try
         End If
         If xlsWb Is Nothing Then
             If workbook IsNot Nothing Then 'version 2.5.11
