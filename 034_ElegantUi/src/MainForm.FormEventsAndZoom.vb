@@ -269,6 +269,7 @@ Partial Public Class MainForm
             Catch q As System.Exception
                 ' On any failure the user is told and Nothing is returned. Callers treat Nothing
                 ' as no customization.
+                Reader.Close()
                 QDAPI.Common.MsgBox(My.Resources.CannotCustomizeMenus & " " & FullFileName & vbCrLf & vbCrLf & q.Message, CType(MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, MsgBoxStyle), "", CType(0, MsgBoxResult))
                 Return Nothing
             End Try
@@ -387,7 +388,9 @@ Partial Public Class MainForm
     End Function
     ' Create a "background" of solid color for MDI forms
     Protected Overrides Sub OnPaintBackground(ByVal e As PaintEventArgs)
-        e.Graphics.FillRectangle(New SolidBrush(_formBackColor), Me.ClientRectangle)
+        Using BackBrush As New SolidBrush(_formBackColor)
+            e.Graphics.FillRectangle(BackBrush, Me.ClientRectangle)
+        End Using
     End Sub
     Private Sub MainForm_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         ' Each resize restarts the timer, and the first tick stops it again.
