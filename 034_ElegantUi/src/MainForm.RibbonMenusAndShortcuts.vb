@@ -88,9 +88,12 @@ Partial Public Class MainForm
                         End If
                         ' A missing file falls back to the numbered built-in icon for this slot.
                         If System.IO.File.Exists(imageFullPath) Then
-                            ' Image.FromFile keeps the file open for as long as the image lives.
+                            ' The file is copied into a new bitmap and closed straight away.
                             ' The same bitmap serves as both the large and the small image.
-                            Dim myImageFromName As Image = Image.FromFile(imageFullPath)
+                            Dim myImageFromName As Image
+                            Using fileImage As Image = Image.FromFile(imageFullPath)
+                                myImageFromName = New Bitmap(fileImage)
+                            End Using
                             controlname.DefaultLargeImage = myImageFromName
                             controlname.DefaultSmallImage = myImageFromName
                         Else
