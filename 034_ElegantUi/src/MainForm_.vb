@@ -53,6 +53,12 @@ Partial Public Class MainForm
                             End If
                         Catch e As System.Exception
                             QDAPI.Common.MsgBox(My.Resources.CannotOpenWord + vbCrLf + vbCrLf + e.Message, MsgBoxStyle.Critical, My.Resources.Warning)
+                            Try
+                                WordApp.Quit(False)
+                            Catch
+                            End Try
+                            If Marshal.IsComObject(WordApp) Then Marshal.ReleaseComObject(WordApp)
+                            WordApp = Nothing
                             Return Nothing
                         End Try
                     Else
