@@ -33,8 +33,9 @@ Public Class MyWorkbookPrintDocument
     End Sub
 
     Protected Overrides Sub OnBeginPrint(ByVal e As PrintEventArgs)
-        ' Runs while CurrentPage is still 0, so the default settings come from the first
+        ' Resets CurrentPage to 0, so the default settings come from the first
         ' printable or the given sheet.
+        CurrentPage = 0
         PageSetupToPageSettings(DefaultPageSettings)
         MyBase.OnBeginPrint(e)
     End Sub
