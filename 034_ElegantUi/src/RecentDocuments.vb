@@ -160,17 +160,18 @@ Public Class RecentDocuments
         If String.IsNullOrEmpty(filePath) Then
             Return
         End If
-        Dim directoryPath As String = System.IO.Path.GetDirectoryName(filePath)
+        Dim directoryPath As String = If(System.IO.Path.GetDirectoryName(filePath), filePath)
+        Dim placeKey As String = directoryPath.TrimEnd("\"c) & "\"
         ' Place keys end in "\". For example, "C:\Est\a.qdv" gives the key "C:\Est\", and
         ' pinned place keys must match that form.
-        If Not recentPlaceExists(directoryPath & "\") Then
+        If Not recentPlaceExists(placeKey) Then
             Dim folderName As String = System.IO.Path.GetFileName(directoryPath)
             ' For a root folder such as "C:\", GetFileName returns "", so the full path is
             ' shown instead.
             If String.IsNullOrEmpty(folderName) Then
                 folderName = directoryPath
             End If
-            Dim pinitem As New PinItem(folderName, directoryPath, My.Resources.folder_open_32x32, isPinned, directoryPath & "\")
+            Dim pinitem As New PinItem(folderName, directoryPath, My.Resources.folder_open_32x32, isPinned, placeKey)
             _pinListRecentPlaces.Items.Add(pinitem)
         End If
     End Sub
