@@ -154,7 +154,10 @@ Public Class frmCustomHeader
         ctrl.Text = txt
         If IsBold Then FontStyle = FontStyle Or System.Drawing.FontStyle.Bold
         If IsItalic Then FontStyle = FontStyle Or System.Drawing.FontStyle.Italic
-        ctrl.Font = New System.Drawing.Font(FontName, FontSize, FontStyle)
+        Try
+            ctrl.Font = New System.Drawing.Font(FontName, FontSize, FontStyle)
+        Catch ex As ArgumentException
+        End Try
     End Sub
 
     Private Function CombineTextAndFormat(ByVal ctrl As System.Windows.Forms.TextBox) As String
@@ -217,7 +220,12 @@ Public Class frmCustomHeader
         If Adapting Then Exit Sub
         If chkBold.Checked Then FontStyle = FontStyle Or System.Drawing.FontStyle.Bold
         If chkItalic.Checked Then FontStyle = FontStyle Or System.Drawing.FontStyle.Italic
-        Dim fnt As New System.Drawing.Font(cmbFont.SelectedItem.ToString(), CInt(cmbFontSize.SelectedItem), FontStyle)
+        Dim fnt As System.Drawing.Font
+        Try
+            fnt = New System.Drawing.Font(cmbFont.SelectedItem.ToString(), CInt(cmbFontSize.SelectedItem), FontStyle)
+        Catch ex As ArgumentException
+            Exit Sub
+        End Try
         LastFocusedTxtBox.Font = fnt
         ' Refocusing keeps this box as the target for the next toolbar insert.
         LastFocusedTxtBox.Select()
