@@ -107,7 +107,19 @@ Public Class frmPageSettings
         End Try
     End Sub
 
+    Private Function MarginsAreValid() As Boolean
+        Dim value As Double
+        For Each box As System.Windows.Forms.Control In New System.Windows.Forms.Control() {txtHeaderMargin, txtFooterMargin, txtTopMargin, txtBottomMargin, txtLeftMargin, txtRightMargin}
+            If Not Double.TryParse(box.Text, value) Then Return False
+        Next
+        Return True
+    End Function
+
     Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.Click
+        If Not MarginsAreValid() Then
+            MessageBox.Show("Margins must be numbers in millimetres.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return
+        End If
         With PageSettings
             .PrinterName = lstPrinters.Text
             For Each size As SpreadsheetGear.PaperSize In [Enum].GetValues(GetType(SpreadsheetGear.PaperSize))
@@ -157,6 +169,7 @@ Public Class frmPageSettings
             _txtHeaderCenter = form.CenterSection
             _txtHeaderRight = form.RightSection
         End If
+        form.Dispose()
     End Sub
 
     Private Sub btnFooters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFooters.Click
@@ -166,5 +179,6 @@ Public Class frmPageSettings
             _txtFooterCenter = form.CenterSection
             _txtFooterRight = form.RightSection
         End If
+        form.Dispose()
     End Sub
 End Class

@@ -197,7 +197,19 @@ Partial Public Class frmPageSettings
 
 #Region "CONTROLS EVENTS"
 
+    Private Function MarginsAreValid() As Boolean
+        Dim value As Double
+        For Each box As System.Windows.Forms.Control In New System.Windows.Forms.Control() {txtHeaderMargin, txtFooterMargin, txtTopMargin, txtBottomMargin, txtLeftMargin, txtRightMargin}
+            If Not Double.TryParse(box.Text, value) Then Return False
+        Next
+        Return True
+    End Function
+
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
+        If Not MarginsAreValid() Then
+            MessageBox.Show(My.Resources.MustBeNumeric, My.Resources.General_Error, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return
+        End If
         ' Updates the Excel PageSetup with user defined parameters
         ' With the Application Server, we may receive a printer name not valid on the server.
         If ReportSettings.PrinterName <> lstPrinters.Text Then
@@ -346,6 +358,7 @@ Partial Public Class frmPageSettings
             _txtHeaderCenter = frm.CenterSection
             _txtHeaderRight = frm.RightSection
         End If
+        frm.Dispose()
     End Sub
 
     Private Sub btnFooters_Click(sender As System.Object, e As System.EventArgs) Handles btnFooters.Click
@@ -357,6 +370,7 @@ Partial Public Class frmPageSettings
             _txtFooterCenter = frm.CenterSection
             _txtFooterRight = frm.RightSection
         End If
+        frm.Dispose()
     End Sub
 End Class
 End Namespace
