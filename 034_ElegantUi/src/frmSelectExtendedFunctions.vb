@@ -25,6 +25,9 @@ Public Class frmSelectExtendedFunctions
             ElseIf Environment.UserName = "devuser2" Then
                 FunctionFolder = "D:\QDV7\Extended Functions\" 'A ADAPTER SI NECESSAIRE
                 InstallationPath = "D:\QDV7\"
+            Else
+                FunctionFolder = LorsaTro.Common.CommonUtility.ApplicationStartupPath() & "\Extended Functions\" 'Folder when the application is installed
+                InstallationPath = LorsaTro.Common.CommonUtility.ApplicationStartupPath() & "\"
             End If
         Else
             FunctionFolder = LorsaTro.Common.CommonUtility.ApplicationStartupPath() & "\Extended Functions\" 'Folder when the application is installed
