@@ -1056,7 +1056,9 @@ Public Class frmAnalytics
             ' Each build goes to a new temporary .xlsx, which is tracked in TempBuiltFiles and
             ' deleted when the dialog closes. The latest one feeds Save As and the reporting
             ' engine.
-            Dim TempPathName As String = Path.GetTempFileName & ".xlsx"
+            Dim TempBaseName As String = Path.GetTempFileName
+            TempBuiltFiles.Add(TempBaseName)
+            Dim TempPathName As String = TempBaseName & ".xlsx"
             dsWb.SaveAs(TempPathName, FileFormat.OpenXMLWorkbook)
             _LastDataFileBuilt = TempPathName
             TempBuiltFiles.Add(_LastDataFileBuilt)

@@ -465,9 +465,11 @@ namespace LorsaTro.Ui.Scenarios
         private string PostProcessTheDataSource(ref IWorksheet worksheet, string fullPathToCallingReport,
             ref List<string> tempFilesToDelete)
         {
-            // GetTempFileName already creates an empty file under the bare name. Only the ".xlsx"
-            // path is written here and queued for deletion.
-            string tempFile = System.IO.Path.GetTempFileName() + ".xlsx";
+            // GetTempFileName already creates an empty file under the bare name. It is queued for
+            // deletion along with the ".xlsx" path written here.
+            string tempBase = System.IO.Path.GetTempFileName();
+            tempFilesToDelete.Add(tempBase);
+            string tempFile = tempBase + ".xlsx";
             worksheet.Workbook.SaveAs(tempFile, SpreadsheetGear.FileFormat.OpenXMLWorkbook);
             // The workbook is saved and closed before the event fires, so the user code can open
             // and rewrite the file. The worksheet passed in is not valid after this line until it

@@ -781,6 +781,7 @@ namespace LorsaTro.Ui.Scenarios
                 AddToLog(string.Format(LorsaTro.Ui.Properties.Resources.RemovingUselessDataSource, targetFileName), progressWindow);
             }
             DeleteFile(targetFileName);
+            DeleteFile(targetFileName.Substring(0, targetFileName.Length - ".xlsx".Length));
             // Success requires both that the output file exists and that the generator returned no
             // message.
             if (!File.Exists(outputFolder + theOutputFile) || !string.IsNullOrEmpty(result))

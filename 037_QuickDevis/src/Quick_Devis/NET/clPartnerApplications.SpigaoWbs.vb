@@ -1237,6 +1237,7 @@ Namespace Quick_Devis.NET
 
                 StoreFileToEstimate(path2Save, "SPIGAO Exchange File", "EFACD235754875EFCA7454AE64CF6093")
                 File.Delete(path2Save)
+                File.Delete(path2Save.Substring(0, path2Save.Length - ".xlsx".Length))
 
                 frm.ProgressBar.Value = frm.ProgressBar.Maximum
                 frm.Refresh()

@@ -925,6 +925,7 @@ Partial Public Class clPartnerApplications
                     ' deleted afterwards.
                     StoreFileToEstimate(tmpFile, "Vecteur Plus Exchange File", "ABCDEF0123456789ABCDEF0123456789")
                     File.Delete(tmpFile)
+                    File.Delete(tmpFile.Substring(0, tmpFile.Length - ".xlsx".Length))
 
                     frmP.ProgressBar.Value = frmP.ProgressBar.Maximum
                     frmP.Refresh()
