@@ -139,6 +139,10 @@ Public Class frmAnalyticsReports
 
                     If IsNothing(ItemToUpdate) Then
                         ItemToUpdate = ListViewDataSources.Items.Add(Path.GetFileNameWithoutExtension(FullPathToFile))
+                    Else
+                        Do While ItemToUpdate.SubItems.Count > 1
+                            ItemToUpdate.SubItems.RemoveAt(1)
+                        Loop
                     End If
 
                     ItemToUpdate.SubItems.Add(SourceWorkbookInfo.EstimateSource.Replace("""", ""))
@@ -718,7 +722,9 @@ Public Class frmAnalyticsReports
 
                 Dim workbookSet As SpreadsheetGear.IWorkbookSet = SpreadsheetGear.Factory.GetWorkbookSet()
                 Dim workbook As SpreadsheetGear.IWorkbook = workbookSet.Workbooks.Add()
-                Dim TempFile As String = IO.Path.GetTempFileName & ".xlsx"
+                Dim TempBase As String = IO.Path.GetTempFileName
+                TempFilesToKill.Add(TempBase)
+                Dim TempFile As String = TempBase & ".xlsx"
                 TempFilesToKill.Add(TempFile)
                 workbook.SaveAs(TempFile, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
                 workbook.Close()
