@@ -100,6 +100,7 @@ Public Class frmReports
         ''' </summary>
         Public InternalQuantityOfTheBranch As Double = 1.0
         Public MainBranchIsAnOption As Boolean = False
+        Public PreparedVersion As Integer = 0
     End Class
 
     ''' <summary>
@@ -139,6 +140,7 @@ Public Class frmReports
     Private EstimatesToAppend As List(Of String) = Nothing
     Private NodeToCollapse As TreeListNode = Nothing
     Private emptyEditor As New RepositoryItemCheckEdit()
+    Private BoldRootFont As Font = Nothing
     Private _LatestEstimateVersionProcessed As String = ""
     Private _MyAPI As QDAPI.Common
     Private TimerStartElasped As Boolean = False
@@ -298,7 +300,7 @@ Public Class frmReports
                     ' Eight strings fill the eight tree columns: take, name, opening comment,
                     ' closing comment, path, version id, type and letter.
                     Dim s() As String = New String(7) {}
-                    s(1) = Path.GetFileName(OpeningFileName) & ")"
+                    s(1) = Path.GetFileName(OpeningFileName)
                     s(2) = ""
                     s(3) = ""
                     s(4) = OpeningFileName
@@ -1289,6 +1291,7 @@ Public Class frmReports
         If ReturnedError = "" Then
             '  Save file (temporary, but view it for control purpose)
             Dim DataSourceFileName As String = Path.GetTempFileName() + ".xlsx"
+            TempBuiltFiles.Add(DataSourceFileName.Substring(0, DataSourceFileName.Length - ".xlsx".Length))
             WaitingForm.SetDescription = Estimate.IndicedEstimateName & ": " & My.Resources.WaitingMessage19
             ' Every generated file is recorded in TempBuiltFiles and deleted when the form closes.
             ' Reports must be shown before then.
@@ -1417,7 +1420,7 @@ Public Class frmReports
                                                 Info.IsAMinute = False
                                             End If
                                             Info.IsOption = wbsLine.Cells(Row1, 4).Value
-                                            Info.RowInWBSSource = Row
+                                            Info.RowInWBSSource = Row1
                                             ColWbsInfoCreatedByLine.Add(Info)
                                         End If
                                     End If
@@ -1444,6 +1447,7 @@ Public Class frmReports
                     If ReturnedError = "" Then
                         '  Save file
                         Dim DataSourceLineFileName As String = Path.GetTempFileName() + ".xlsx"
+                        TempBuiltFiles.Add(DataSourceLineFileName.Substring(0, DataSourceLineFileName.Length - ".xlsx".Length))
                         WaitingForm.SetDescription = Estimate.IndicedEstimateName & ": " & My.Resources.WaitingMessage19
                         wbLineOnly.SaveAs(DataSourceLineFileName, FileFormat.OpenXMLWorkbook)
                         TempBuiltFiles.Add(DataSourceLineFileName)
@@ -1495,6 +1499,9 @@ Public Class frmReports
                 Dim ReturnedMessageAfterMerge As List(Of String) = clQDVAnalytics.MergeAllFiles(ListOfTempDataToMerge, ReturnedfileMergedAllVersionFileName, TempBuiltFiles, WaitingForm, True)
                 Cursor = Cursors.Default
                 If Not ReturnedfileMergedAllVersionFileName = "" And IsNothing(ReturnedMessageAfterMerge) Then
+                    If IsNothing(_Estimate) OrElse Not Estimate.EstimateInQDAPIFormat Is _Estimate Then
+                        Return ReturnedfileMergedAllVersionFileName
+                    End If
                     ' The user event fires again for the merged file, with MergeAllVersions as the
                     ' origin, so handlers can tell it from a single-version file.
                     Estimate.EstimateInQDAPIFormat._InterfaceFrmEstimate.DataSourceCallingReportFileName = TheReportFileName
@@ -1680,23 +1687,25 @@ Public Class frmReports
 
     ''' <summary>
     ''' Loads the WBS workbook and fills the estimate's cached field lists. It reloads only when no
-    ''' workbook exists yet, or when the report needs selling prices and the cached workbook was
-    ''' filled while prices might still be out of date. In selection-only mode it does nothing.
+    ''' workbook exists yet, when another version is asked for, or when the report needs selling
+    ''' prices and the cached workbook was filled while prices might still be out of date. In
+    ''' selection-only mode it does nothing.
     ''' </summary>
     Private Sub PrepareWorkbook(ByRef Estimate As InfoOnEstimate, ByVal ReportRequiresSellingPrices As Boolean, clQDVAnalytics As QDAPI.clQDVAnalytics,
                                 ByVal SelectedVersion As Integer)
         Dim EstimateName As String = Estimate.EstimateFullPath.ToLower.Trim
         If _JustToSelectAReport Then
             ' Do nothing
-        ElseIf IsNothing(Estimate.WbsWorkbook) Or (ReportRequiresSellingPrices And Estimate.WbsWorkbookIsPopulatedWithWrongSellingPrices) Then
+        ElseIf IsNothing(Estimate.WbsWorkbook) Or (ReportRequiresSellingPrices And Estimate.WbsWorkbookIsPopulatedWithWrongSellingPrices) Or Estimate.PreparedVersion <> SelectedVersion Then
             Estimate.WbsWorkbook = Estimate.EstimateInQDAPIFormat.GetWBSWorkbook()
 
-            ' The available-field list is read once per estimate for the life of the form, even
-            ' when the workbook itself is reloaded.
-            If Not Estimate.DataGotFromEstimate Then
+            ' The available-field list is read once per estimate and version, even when the
+            ' workbook itself is reloaded.
+            If Not Estimate.DataGotFromEstimate Or Estimate.PreparedVersion <> SelectedVersion Then
                 GetDataFromEstimate(Estimate, clQDVAnalytics, SelectedVersion)
                 Estimate.DataGotFromEstimate = True
             End If
+            Estimate.PreparedVersion = SelectedVersion
 
             ' The wbs worksheet may not be populated with the version info
             Dim ItIsASubBranch As Boolean = False
@@ -1986,6 +1995,13 @@ Public Class frmReports
         DeleteAllTempBuiltFiles()
     End Sub
 
+    Private Sub frmReports_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        If Not IsNothing(BoldRootFont) Then
+            BoldRootFont.Dispose()
+            BoldRootFont = Nothing
+        End If
+    End Sub
+
     Private Sub ListViewMyReports_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ListViewMyReports.SelectedIndexChanged
         If _FormIsLoaded Then
             EnableDisableButtons()
@@ -2180,9 +2196,9 @@ Public Class frmReports
             End If
             If e.Node.Level = 0 Then
                 Dim ft As Font = e.Appearance.GetFont
-                ' A bold copy of the current font is made on each call.
-                Dim newFont As New Font(ft, FontStyle.Bold)
-                e.Appearance.Font = newFont
+                ' A bold copy of the current font is made once and reused.
+                If IsNothing(BoldRootFont) Then BoldRootFont = New Font(ft, FontStyle.Bold)
+                e.Appearance.Font = BoldRootFont
             End If
         End If
     End Sub
