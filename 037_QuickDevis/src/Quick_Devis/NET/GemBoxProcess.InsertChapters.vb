@@ -240,7 +240,9 @@ Partial Friend Class GemBoxProcess
                                     If possibleAppendixPath <> "" Then
 
                                         If (ds.AppendixTitleFieldWBS <> "") And (PositionOfAppendixTitleFieldWBSColumn > 0) Then
-                                            possibleAppendixTitle = Trim(EstimSheet(EstimateRow, PositionOfAppendixTitleFieldWBSColumn).Text)
+                                            If Not IsNothing(EstimSheet(EstimateRow, PositionOfAppendixTitleFieldWBSColumn)) Then
+                                                possibleAppendixTitle = Trim(EstimSheet(EstimateRow, PositionOfAppendixTitleFieldWBSColumn).Text)
+                                            End If
                                         End If
 
                                         possibleAppendixBookmark = PushToAppendixArray(possibleAppendixTitle, possibleAppendixPath, "")
@@ -358,6 +360,11 @@ Partial Friend Class GemBoxProcess
                     ' goes at RunIndex + 2, directly under it.
                     TheSection.Blocks.Insert(RunIndex + 1, TheNewPar)
 
+                    ' AddCounter counts blocks placed under the heading. Each blank paragraph,
+                    ' table, link or error paragraph increments it before being inserted at
+                    ' RunIndex + AddCounter.
+                    Dim AddCounter As Integer = 1
+
                     ' First let us put an appendix
 
                     If ds.AppendixText <> "" And possibleAppendixPath <> "" And possibleAppendixTitle <> "" And possibleAppendixBookmark <> "" Then
@@ -386,14 +393,10 @@ Partial Friend Class GemBoxProcess
                         AnAppPar.ParagraphFormat.Alignment = GemBox.Document.HorizontalAlignment.Left
 
 
-                        TheSection.Blocks.Insert(RunIndex + 2, AnAppPar)
+                        AddCounter += 1
+                        TheSection.Blocks.Insert(RunIndex + AddCounter, AnAppPar)
 
                     End If
-
-                    ' AddCounter counts blocks placed under the heading. Each blank paragraph,
-                    ' table, link or error paragraph increments it before being inserted at
-                    ' RunIndex + AddCounter.
-                    Dim AddCounter As Integer = 1
 
                     If ds.IncudeDocuments = IncludeDocumentsValues.WbsAndMinutes Or ds.IncudeDocuments = IncludeDocumentsValues.Wbs Then
 
@@ -417,6 +420,8 @@ Partial Friend Class GemBoxProcess
                         Dim dt As New DataTable
 
                         adapt.Fill(dt)
+                        adapt.Dispose()
+                        acomm.Dispose()
 
                         Dim rowcount As Integer = dt.Rows.Count
 
@@ -443,6 +448,8 @@ Partial Friend Class GemBoxProcess
                             End If
 
                         End If
+
+                        dt.Dispose()
 
                     End If
 
@@ -752,6 +759,7 @@ Partial Friend Class GemBoxProcess
 
                                             c += 1
                                         Loop Until c > 10000
+                                        MinuteCount = 0
                                     End If
 
 
