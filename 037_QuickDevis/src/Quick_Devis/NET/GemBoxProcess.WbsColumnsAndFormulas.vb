@@ -164,6 +164,10 @@ Partial Friend Class GemBoxProcess
         ' Mid from position 11 drops the ten characters of "NUM2WORDS(" and Left drops the closing
         ' bracket, so "NUM2WORDS(TOTAL,EN)" leaves "TOTAL,EN".
         x = Mid(GivenString, 11)
+        If x = "" Then
+            GetNumToWordsSettings = "Wrong Syntax in NUM2WORDS statement!"
+            Exit Function
+        End If
         ' Arguments are split on every comma, so no argument, such as a currency name, can contain
         ' a comma itself.
         y = Split(Left(x, Strings.Len(x) - 1), ",")
