@@ -657,7 +657,7 @@ Partial Friend Class GemBoxProcess
 
         End Sub
 
-        Private Shared Sub ExtractHeadingInfo(para As GemBox.Document.Paragraph, text As String, bookmarkName As String)
+        Private Shared Sub ExtractHeadingInfo(para As GemBox.Document.Paragraph, ByRef text As String, ByRef bookmarkName As String)
 
             ' Gets heading text and bookmark name.
             ' Assumes '_Toc...' type of bookmark.
