@@ -193,7 +193,7 @@ Partial Friend Class GemBoxProcess
                                     Else
                                         RowToPlace = WBSTableModel.Rows.Item(0).Clone(True)
                                         If ds.PatternWBS(i).ContainsMinutes Then
-                                            RowWithMinutes = WBSTableModel.Rows.Item(0).Clone(True)
+                                            RowWithMinutes = WBSTableModel.Rows.Item(1).Clone(True)
                                         End If
                                     End If
 
@@ -253,6 +253,8 @@ Partial Friend Class GemBoxProcess
                                     Dim SQLADdocfile As New SQLiteDataAdapter(SQLCMDdocfile)
                                     Dim dtdocfile As New DataTable
                                     SQLADdocfile.Fill(dtdocfile)
+                                    SQLADdocfile.Dispose()
+                                    SQLCMDdocfile.Dispose()
                                     ' A document is inserted only when exactly one stored
                                     ' '_Document' value exists for this hex index in the current
                                     ' progress statement.
@@ -593,8 +595,6 @@ Partial Friend Class GemBoxProcess
                         Next
                         If Not rowdoesnotincludesdocument Then
                             WBSTableModel.Rows.RemoveAt(rowndx)
-                        Else
-                            rowndx -= 1
                         End If
                     Next
 
