@@ -160,6 +160,7 @@ Namespace Quick_Devis.NET.Sharing
                                     Case 1 ' Yes
                                         Directory.CreateDirectory(sFolder)
                                     Case 2 ' No
+                                        frmYesNo.Dispose()
                                         Return results
                                     Case 3 ' All
                                         Directory.CreateDirectory(sFolder)
@@ -548,6 +549,7 @@ Namespace Quick_Devis.NET.Sharing
                             If TotalOfRows = 0 Then
                                 If Not silentMode Then clGuiWrapper.MainWaitingBar.StopAllProcesses()
                                 MdlCommonQDV.MsgBox(String.Format(My.Resources.EstimateForUserCannotBeCreated, Prefix), MsgBoxStyle.Exclamation, My.Resources.General_Warning)
+                                SourceEstimate.AttachEstimate(NewChildEstimate.FullPathInCache, "ChildEstimate", False)
                                 NewChildEstimate.CloseEstimate()
                                 NewChildEstimate = Nothing
 
@@ -730,7 +732,7 @@ Namespace Quick_Devis.NET.Sharing
                             End If
                             Continue For 'last part of the set
                         End If
-                        cmd = New System.Data.SQLite.SQLiteCommand("Select LineNumber, SetDepth, ReferenceToInternalArticle, RowID From Minutes Where ProgressStatementItBelongs = " & ChildEstimate.ProgressStatement & " And TaskIndex = 'YYYYYYYYYYYYYYYYYYYYYYYY' And LineNumber > " & TempLineNumber.ToString & " And LineNumber < 10000", ChildEstimate.EstimateConnection)
+                        cmd = New System.Data.SQLite.SQLiteCommand("Select LineNumber, SetDepth, ReferenceToInternalArticle, RowID From Minutes Where ProgressStatementItBelongs = " & ChildEstimate.ProgressStatement & " And TaskIndex = 'YYYYYYYYYYYYYYYYYYYYYYYY' And LineNumber > " & TempLineNumber.ToString & " And LineNumber < 10000 Order By LineNumber", ChildEstimate.EstimateConnection)
                         Dim dr2 As SQLiteDataReader = cmd.ExecuteReader
                         Dim CurrentDepth As Integer = SetDepth
                         Dim BranchStopped As Boolean = False 'shows whether we went through the whole branch of the template
@@ -1895,6 +1897,7 @@ Namespace Quick_Devis.NET.Sharing
                                                         LocalVarsCols = OriginalEstimate.GetAllColumnsFromTable("LocalVars")
                                                         Dim LocalVarColsFromChild As String
                                                         LocalVarColsFromChild = LocalVarsCols
+                                                        LocalVarColsFromChild = LocalVarColsFromChild.Replace("IDInWBS", T.ToString)
                                                         cmd.CommandText = "INSERT INTO LocalVars (" & LocalVarsCols & ") SELECT " & LocalVarColsFromChild & " FROM ChildEstimate.LocalVars Where IdInWBS = " & RowID
                                                         cmd.ExecuteNonQuery()
                                                     End If
