@@ -197,7 +197,7 @@ Partial Public Class clBoq
         If Not sourceMulticolumnField Is Nothing Then
             Dim mcfRange = GetWholeMulticolumnFieldRange(sourceRange.Column)
 
-            If targetColumn < mcfRange.Column OrElse targetColumn > mcfRange.Column + mcfRange.ColumnCount + 1 Then
+            If targetColumn < mcfRange.Column OrElse targetColumn > mcfRange.Column + mcfRange.ColumnCount Then
                 Return False
             Else
                 Return True
