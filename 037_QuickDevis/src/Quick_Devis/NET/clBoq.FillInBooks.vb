@@ -572,7 +572,9 @@ Namespace Quick_Devis.NET
 
                     ' Remove the remaining empty rows
                     If ParentTaskPassed = "" Then
-                        ExpandedWorksheet.Range(Format(LastRowInExpanded, "0") & ":65530").EntireRow.Delete()
+                        ' A1 row LastRowInExpanded is the last block's spare row: it goes too, since the
+                        ' template's own blank row follows the buffer.
+                        ExpandedWorksheet.Range(Format(LastRowInExpanded, "0") & ":" & Format(Math.Max(P_LastRowInExpanded, 65530), "0")).EntireRow.Delete()
                     Else
 
                         ExpandedWorksheet.Range(Format(LastRowInExpanded + 1, "0") & ":" & Format(P_LastRowInExpanded, "0")).EntireRow.Delete()
