@@ -632,8 +632,8 @@ Partial Public Class clBoq
                     End If
                 Next
                 If found Then Exit For
-                ' Later columns restart at row 1, not at the first data row.
-                row = 1
+                ' Later columns restart at the first data row.
+                row = If(wbView.ActiveTabIndex = 0, ri.FirstRowInCondensed, ri.FirstRowInExpanded)
             Next
         End If
 
@@ -657,9 +657,10 @@ Partial Public Class clBoq
 
     Private Function SearchCheck(ByVal row As Integer, ByVal col As Integer) As Boolean
         Dim ShownValues As SGAdvancedCells.IValues
-        ' Only location "B" reads the detailed values; every other location reads the condensed
+        ' Locations "B" and "C1" read the detailed values; every other location reads the condensed
         ' ones.
-        ShownValues = IIf(frmEstimate.WhereAmI(False, False) = "B", DetailedValues, CondensedValues)
+        Dim Location As String = frmEstimate.WhereAmI(False, False)
+        ShownValues = IIf(Location = "B" OrElse Location = "C1", DetailedValues, CondensedValues)
 
         If StoredSearchData.TextSearch Then
 
