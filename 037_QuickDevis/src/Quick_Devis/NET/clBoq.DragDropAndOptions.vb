@@ -55,6 +55,7 @@ Partial Public Class clBoq
             ' A NULL or 0 maximum means the task has no minute lines, and the drop is refused with
             ' the linked-task warning.
             If ScalarResult Is Nothing OrElse IsDBNull(ScalarResult) OrElse CInt(ScalarResult) = 0 Then
+                cmdLastRowWithThisTaskIndex.Dispose()
                 MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForLinkedTasks, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                 Return False
             End If
@@ -178,6 +179,7 @@ Partial Public Class clBoq
                         cmdLastRowWithThisTaskIndex.Parameters.AddWithValue("@TaskIndex", TaskIndex)
                         Dim ScalarResult As Object = cmdLastRowWithThisTaskIndex.ExecuteScalar
                         If ScalarResult Is Nothing OrElse IsDBNull(ScalarResult) OrElse CInt(ScalarResult) = 0 Then
+                            cmdLastRowWithThisTaskIndex.Dispose()
                             MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForLinkedTasks, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                             ' Rolling back here also discards rows already inserted for earlier
                             ' tasks in this drop, since all tasks share one undo transaction.
@@ -239,6 +241,7 @@ Partial Public Class clBoq
             Dim TaskIndex As String = CondensedValues(range.Row, 220).Text
             frmEstimate.DragBranches(Drag, TaskIndex)
             wbView.RangeSelection = wbView.ActiveWorksheet.Cells(wbView.ActiveCell.Row, 0, wbView.ActiveCell.Row, 19)
+            Return True
         ElseIf data.GetDataPresent(MelneRia.DragDrop.DragWordFromBuilder) Then
             Dim DocAsImage As Byte()
             DocAsImage = data.GetData(MelneRia.DragDrop.DragWordFromBuilder)
@@ -253,6 +256,7 @@ Partial Public Class clBoq
                     clUndo.InsertDocumentInBoq(TaskIndex, DocAsImage, ExpandedWorksheet.WindowInfo.RangeSelection, range.Row)
                     InsertWordDocumentToRow(TaskIndex, DocAsImage, ExpandedWorksheet.WindowInfo.RangeSelection, range.Row)
                     clUndo.CommitTransaction(Nothing)
+                    Return True
                 End If
             Catch ex As Exception
                 clUndo.RollBackTransaction()
@@ -293,11 +297,13 @@ Partial Public Class clBoq
                                     ", '_Document', @AnyDocument, 'ABC')"
                 cmd.ExecuteNonQuery()
             End If
+            cmd.Dispose()
         Else
             Dim cmd As New SQLiteCommand("Delete From DataBoQFreeCols Where IDInBoQ IN (Select RowID From BoQ Where ProgressStatementItBelongs = " &
                                          estimate.ProgressStatement & " AND BoQHexIndex = @TaskIndex) AND ColumnID = '_Document'", estimate.EstimateConnection)
             cmd.Parameters.AddWithValue("@TaskIndex", TaskIndex)
             cmd.ExecuteNonQuery()
+            cmd.Dispose()
         End If
 
         estimate.mustrecord = True
@@ -391,7 +397,7 @@ Partial Public Class clBoq
                                             UpdateProgressFieldColumnInExpanded(UpdatedField.NewFieldDefinition, UpdatedField.OldFieldDefinition, -1, False)
                                             If UpdatedField.OldFieldDefinition Is Nothing OrElse Not UpdatedField.OldFieldDefinition.Equals(UpdatedField.NewFieldDefinition) Then FieldNamesToUpdate = True
                                         Case Ixdaza.CommonApi.WbsFieldKind.BreakDown
-                                            Dim ColPos As Integer = GetColumnForFieldInExpanded(UpdatedField.OldFieldDefinition.NumericID, UpdatedField.OldFieldDefinition, True)
+                                            Dim ColPos As Integer = If(UpdatedField.OldFieldDefinition Is Nothing, -1, GetColumnForFieldInExpanded(UpdatedField.OldFieldDefinition.NumericID, UpdatedField.OldFieldDefinition, True))
                                             UpdateBreakdownFieldColumnInExpanded(UpdatedField.NewFieldDefinition, UpdatedField.OldFieldDefinition, ColPos, False, True)
                                             If UpdatedField.OldFieldDefinition Is Nothing OrElse Not UpdatedField.OldFieldDefinition.Equals(UpdatedField.NewFieldDefinition) Then
                                                 FieldNamesToUpdate = True
