@@ -94,6 +94,8 @@ Partial Public Class clMinutes
                 f.Dispose()
                 MelneRia.WbkViewColumns.FormatCellsStore(wbView, VarColsMinutes, AddressOf estimate.SetColumnDefinition, QDAPI.Estimate.View.Minutes, fmtdata, VarInfoOnPosition)
                 Me.RepaintView(True)
+            Else
+                f.Dispose()
             End If
             f = Nothing
         Catch ex As Exception
@@ -140,7 +142,7 @@ Partial Public Class clMinutes
 
     Public Sub PropertiesColumn()
         If wbView.RangeSelection.AreaCount > 1 Then Exit Sub
-        If wbView.RangeSelection.ColumnCount <> 1 AndAlso VarInfoOnPosition Is Nothing Then Exit Sub
+        If wbView.RangeSelection.ColumnCount <> 1 OrElse VarInfoOnPosition Is Nothing Then Exit Sub
         Dim Col As Integer = wbView.RangeSelection.Column
         Dim oldColDef As QDAPI.ColumnDefiner = VarColsMinutes.Item(VarInfoOnPosition.Item(Col).ColumnID)
         Dim colDef As QDAPI.ColumnDefiner = estimate.GetColumnDefinitionMap(QDAPI.Estimate.View.Articles, False, "").Item(VarInfoOnPosition.Item(Col).ColumnID)

@@ -16,10 +16,9 @@ Partial Public Class clNomen
 
     Public Sub PropertiesColumn()
         Dim selection = wbView.RangeSelection
-        ' Only a single-area selection opens the dialog. Its leftmost column picks the column
-        ' definition.
+        ' Only a selection of one column in one area opens the dialog.
         If selection.AreaCount > 1 Then Exit Sub
-        If selection.ColumnCount <> 1 AndAlso VarInfoOnPosition Is Nothing Then Exit Sub
+        If selection.ColumnCount <> 1 OrElse VarInfoOnPosition Is Nothing Then Exit Sub
         Dim SinglePos = selection.Column
         Dim colDefView = VarColsNomen(VarInfoOnPosition(SinglePos).ColumnID)
         ' The Freeze view definition is shown next to the current view's definition of the same
