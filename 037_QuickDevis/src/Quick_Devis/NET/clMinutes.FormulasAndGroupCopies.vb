@@ -69,7 +69,7 @@ Partial Public Class clMinutes
                             ' replacement that itself contains brackets is expanded too. The
                             ' Replace above swaps every occurrence of the same token at once.
                             i = counterOfStartOfVariable - 1
-                            If i < 0 Then i = 0
+                            If i < -1 Then i = -1
                             varString = ""
                             GoTo continueLoop
                         End If
