@@ -26,10 +26,12 @@ Namespace Quick_Devis.NET
                         ' refused before anything is written.
                         If TypeOf fields(key) Is Dictionary(Of Integer, Object) Then
                             'This is a curve
-                            Dim sqlc As New SQLiteCommand("Select Curve From Minutes m Inner Join DataMinutesPL d On m.RowID = d.IDInMinutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND TaskIndex = @TaskIndex" & " AND LineNumber = " & Linenumber & " AND SetOfFields = @SetOfFields", estimate.EstimateConnection)
-                            sqlc.Parameters.AddWithValue("@TaskIndex", Taskindex)
-                            sqlc.Parameters.AddWithValue("@SetOfFields", Definer.SetOfFields)
-                            Dim Cv = sqlc.ExecuteScalar
+                            Dim Cv As Object
+                            Using sqlc As New SQLiteCommand("Select Curve From Minutes m Inner Join DataMinutesPL d On m.RowID = d.IDInMinutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND TaskIndex = @TaskIndex" & " AND LineNumber = " & Linenumber & " AND SetOfFields = @SetOfFields", estimate.EstimateConnection)
+                                sqlc.Parameters.AddWithValue("@TaskIndex", Taskindex)
+                                sqlc.Parameters.AddWithValue("@SetOfFields", Definer.SetOfFields)
+                                Cv = sqlc.ExecuteScalar
+                            End Using
                             If Not Cv Is Nothing AndAlso Not IsDBNull(Cv) AndAlso Not Cv.ToString = "" Then
                                 errormessage = My.Resources.Resources.NotAllowedToEditIndividualValues
                                 MsgBox(errormessage, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
