@@ -1561,9 +1561,10 @@ Friend Class ArticleWbkView
     End Sub
 
     Friend Sub ColumnWidth() Implements IEditColumns.ColumnWidth
+        Dim f As frmColumnWidth = Nothing
         Try
             mInProgress = True
-            Dim f As frmColumnWidth = WbkViewColumns.ColumnWidth(Me, True)
+            f = WbkViewColumns.ColumnWidth(Me, True)
             Select Case f.result
                 Case "OK"
                     If Not IsNumeric(f.ColumnWidth) Then Exit Sub
@@ -1584,6 +1585,7 @@ Friend Class ArticleWbkView
             Utility.MyError(ex, True)
         Finally
             mInProgress = False
+            If f IsNot Nothing Then f.Dispose()
         End Try
     End Sub
 

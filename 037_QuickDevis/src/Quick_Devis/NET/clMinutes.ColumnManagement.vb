@@ -352,8 +352,9 @@ next_column:
 	End Sub
 
 	Friend Sub ColumnWidth()
+		Dim frmColumnWidth As frmColumnWidth = Nothing
 		Try
-			Dim frmColumnWidth As frmColumnWidth = WbkViewColumns.ColumnWidth(wbView, True)
+			frmColumnWidth = WbkViewColumns.ColumnWidth(wbView, True)
 			Select Case frmColumnWidth.result
 				Case "OK"
 					' A non-numeric width is ignored and the sheet is left unchanged.
@@ -372,9 +373,12 @@ next_column:
 						wsheet.WindowInfo.DisplayHeadings = True
 					End If
 			End Select
-			frmColumnWidth.Dispose()
 		Catch ex As Exception
 			MyError(ex, True)
+		Finally
+			If Not frmColumnWidth Is Nothing Then
+				frmColumnWidth.Dispose()
+			End If
 		End Try
 
 	End Sub
