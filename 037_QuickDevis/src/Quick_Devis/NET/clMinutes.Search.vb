@@ -162,7 +162,10 @@ Partial Public Class clMinutes
 
             Case Else
 
-                If Not VarColsMinutes.ContainsKey(sdata.ColumnID) Then Exit Select
+                If Not VarColsMinutes.ContainsKey(sdata.ColumnID) Then
+                    Selection_Where_Sql &= "0)"
+                    Exit Select
+                End If
 
                 Dim coldef As ColumnDefiner = VarColsMinutes(sdata.ColumnID)
                 StoredSearchColumn = coldef.PositionOfField
@@ -669,7 +672,7 @@ Partial Public Class clMinutes
                 Dim TextToUse As String = TextFromCell
                 If TextToUse <> "" Then
                     Dim p0 As Integer = TextToUse.IndexOf(" ")
-                    TextToUse = TextToUse.Substring(0, p0)
+                    If p0 >= 0 Then TextToUse = TextToUse.Substring(0, p0)
                 End If
                 Return TextToUse
 
