@@ -193,7 +193,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                                 Dim retObtained As Boolean = False
                                 Dim headerRow As Integer = GetRowWithHeader(wbView.ActiveCell.Row)
                                 Dim rowID As Long = GetRowID(wbView.ActiveCell.Row)
-                                Dim cmd As New SQLite.SQLiteCommand("Select WorkbookId From Minutes Where RowID = " & CStr(rowID), estimate.EstimateConnection)
+                                Using cmd As New SQLite.SQLiteCommand("Select WorkbookId From Minutes Where RowID = " & CStr(rowID), estimate.EstimateConnection)
                                 Dim res As Object = cmd.ExecuteScalar
                                 If res IsNot Nothing AndAlso Not IsDBNull(res) Then
                                     Dim wbKey As String = res.ToString
@@ -219,7 +219,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                                         End If
                                     End If
                                 End If
-                                cmd.Dispose()
+                                End Using
                                 If Not retObtained Then
                                     If wbView.ActiveWorksheet.Cells(wbView.ActiveCell.Row, ColExcel).Text = "x" Then EditInRowWorkbook("RET_" & FieldDef.ColumnId, -1)
                                 End If
