@@ -205,6 +205,7 @@ Partial Public Class clMinutes
                     estimate.CommitTransaction(False, False)
                 Catch ex As Exception
                     estimate.RollbackTransaction(False)
+                    Return False
                 End Try
 
                 If Not FromMacros AndAlso Not ForRecordingOfSet Then
