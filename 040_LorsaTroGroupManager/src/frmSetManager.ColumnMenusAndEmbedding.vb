@@ -557,8 +557,7 @@ Partial Public Class frmSetManager
             End If
         Catch ex As Exception
             ' A failure during activation rolls back through EmbeddedDeactivate. That includes
-            ' deleting the cover, so the cover must already exist by the time anything after it
-            ' can throw.
+            ' deleting the cover when it was already laid.
             EmbeddedDeactivate()
             Utility.MyError(ex, True)
         End Try
@@ -597,7 +596,12 @@ Partial Public Class frmSetManager
 
         ' The cover is removed only after selection and the context menu are restored on the set
         ' sheet.
-        GroupSheet.Shapes("EmbeddedCover").Delete()
+        For Each shp As IShape In GroupSheet.Shapes
+            If shp.Name = "EmbeddedCover" Then
+                shp.Delete()
+                Exit For
+            End If
+        Next
         AdaptRibbon()
 
 

@@ -140,11 +140,12 @@ Partial Public Class clBoq
             wbView.RangeSelection = ExpandedWorksheet.Cells(wbView.ActiveCell.Row, ColumnWorkbook)
         End If
         wbView.ContextMenuStrip = frmEstimate.ContextMenuBoQ
-        If wbView.ActiveTabIndex = 1 Then
-            ExpandedWorksheet.Shapes("EmbeddedCover").Delete()
-        Else
-            CondensedWorksheet.Shapes("EmbeddedCover").Delete()
-        End If
+        For Each shp As SpreadsheetGear.Shapes.IShape In If(wbView.ActiveTabIndex = 1, ExpandedWorksheet, CondensedWorksheet).Shapes
+            If shp.Name = "EmbeddedCover" Then
+                shp.Delete()
+                Exit For
+            End If
+        Next
         AdaptRibbon()
     End Sub
     Friend Sub EditInRowWorkbook(Optional ReturnName As String = "")

@@ -53,6 +53,7 @@ Partial Public Class clMinutes
             dict.Add("DataIsWrong", 1)
             dict.Add("SellingDataIsWrong", 1)
             Dim FirstTime As Boolean = True
+            Try
             If dbreader.HasRows Then
                 ' Only the first cleared row goes through clUndo.WriteRowInfo. The following rows
                 ' are written with estimate.WriteRowInfo.
@@ -77,7 +78,9 @@ Partial Public Class clMinutes
                     End If
                 Loop
             End If
-            dbreader.Close()
+            Finally
+                dbreader.Close()
+            End Try
             If SingleRow = True Then
                 ' The selected row can only become the compensation row when exactly one BOQ entry
                 ' is linked to its task. With zero matches nothing is marked and no message is
@@ -101,11 +104,11 @@ Partial Public Class clMinutes
                         End If
                         Dim NewField As String = dr("FreeField").ToString
                         Dim chars As Char() = NewField.ToCharArray()
-                        ' A FreeField shorter than 12 characters is replaced by 50 spaces, so
-                        ' whatever it held is lost. For example, "ABC" becomes 50 spaces with an
-                        ' 'X' at index 11.
+                        ' A FreeField shorter than 12 characters is padded with spaces to 50
+                        ' characters, keeping what it held. For example, "ABC" becomes "ABC"
+                        ' followed by spaces, with an 'X' at index 11.
                         If chars.Count < 12 Then
-                            NewField = " ".PadRight(50, " "c)
+                            NewField = NewField.PadRight(50, " "c)
                             chars = NewField.ToCharArray()
                         End If
                         chars(11) = "X"
@@ -289,7 +292,12 @@ Partial Public Class clMinutes
         frmEstimate.wbViewWBSMinutesBottom.Enabled = True
         Dim ColumnDefiner As ColumnDefiner = VarColsMinutes("EmbeddedExcel")
         wbView.ContextMenuStrip = frmEstimate.ContextMenuMinutes
-        wsheet.Shapes("EmbeddedCover").Delete()
+        For Each shp As IShape In wsheet.Shapes
+            If shp.Name = "EmbeddedCover" Then
+                shp.Delete()
+                Exit For
+            End If
+        Next
         AdaptRibbon()
     End Sub
 
@@ -319,6 +327,7 @@ Partial Public Class clMinutes
     Friend Sub DeleteInRowWorkbook()
         Dim TaskId As String = GetParentTaskId(wbView.ActiveCell.Row)
         Dim LineNr As Integer = GetLineNr(wbView.ActiveCell.Row)
+        Dim Committed As Boolean = False
         clUndo.BeginTransaction(Resources.DeleteWorkbook, GetPositionInfo, False)
         frmEstimate.UnprotectBOQ()
         Try
@@ -328,6 +337,7 @@ Partial Public Class clMinutes
             dict.Add("EmbeddedExcel", Nothing)
             clUndo.WriteRowInfo(dict, TaskId, LineNr, True, False, False, True)
             clUndo.CommitTransaction(Nothing)
+            Committed = True
             ' At task level the flag and the workbook cells are cleared directly. Row-level
             ' changes are refreshed with AdaptChangedRow.
             If LineNr = 0 Then
@@ -345,7 +355,10 @@ Partial Public Class clMinutes
             End If
             AdaptRibbon()
         Catch ex As Exception
-            clUndo.RollBackTransaction()
+            If Not Committed Then
+                clUndo.RollBackTransaction()
+            End If
+            MyError(ex, True)
         Finally
             frmEstimate.ProtectBOQ()
         End Try
@@ -414,6 +427,7 @@ Partial Public Class clMinutes
             AdaptRibbon()
         Catch ex As Exception
             clUndo.RollBackTransaction()
+            MyError(ex, True)
         Finally
             frmEstimate.ProtectBOQ()
         End Try
@@ -464,6 +478,7 @@ Partial Public Class clMinutes
             AdaptRibbon()
         Catch ex As Exception
             clUndo.RollBackTransaction()
+            MyError(ex, True)
         Finally
             frmEstimate.ProtectBOQ()
         End Try

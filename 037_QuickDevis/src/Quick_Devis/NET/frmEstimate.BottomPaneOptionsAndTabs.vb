@@ -169,7 +169,12 @@ Partial Public Class frmEstimate
 
         BottomWorkbookview.ActiveWorkbook.WindowInfo.DisplayHorizontalScrollBar = False
         ' The cover added by BottomActivate is found by its name, so both names must match.
-        MainSheet.Shapes("EmbeddedCover").Delete()
+        For Each shp As SpreadsheetGear.Shapes.IShape In MainSheet.Shapes
+            If shp.Name = "EmbeddedCover" Then
+                shp.Delete()
+                Exit For
+            End If
+        Next
 
         ' Selection-dependent state is rebuilt for the main view that is active again.
         Select Case WhereAmI(False, False)
