@@ -167,6 +167,13 @@ Partial Public Class clMultiReports
         If Guid <> "" AndAlso Reports.ContainsKey(Guid) Then
             If TypeOf clreport Is clReportsOverhead OrElse TypeOf clreport Is clReportsPivot Then
                 'Can not be in multireport'
+                For Each item In Reports.Values
+                    Dim oldreport As clReportsBase = item.Report
+                    If oldreport Is Nothing OrElse oldreport Is clreport Then Continue For
+                    If Not frmestimate Is Nothing AndAlso frmestimate.clReports Is oldreport Then oldreport.UnSubscribeCommandEvents()
+                    oldreport.CloseView(True)
+                    oldreport.dispose()
+                Next
                 Reports.Clear()
                 Return
             End If
@@ -223,7 +230,8 @@ Partial Public Class clMultiReports
         For Each rpt In MultiReportSettings.Reports
             Dim part As New PartInfo
             part.Guid = System.Guid.NewGuid.ToString
-            part.Position = rpt.Position
+            ' Numbered by the parts kept, so a skipped part leaves no gap in the positions.
+            part.Position = Reports.Count + 1
             part.Name = rpt.Name
             If frmestimate IsNot Nothing Then
                 Dim ReportSettings As New clReportSettings(frmestimate, Nothing, clReportSettings.ReportTypes.NotDefined, rpt.ReportBlob, True, "")
@@ -250,6 +258,7 @@ Partial Public Class clMultiReports
 
                 End Select
             End If
+            If part.Report Is Nothing Then Continue For
             part.Report.Guid = part.Guid
             part.Report.ParentMultiReport = Me
             Reports.Add(part.Guid, part)
