@@ -25,10 +25,10 @@ Partial Public Class clNomen
         Dim strAdd As String
         Dim bHandleOneTable As Boolean
 
-        ' Taken when either the norm set or the base set has exactly one table. Each enabled
+        ' Taken when every set being handled has exactly one table. Each enabled
         ' branch below then builds only its $1 table, and the method returns before the
         ' multi-table join code runs.
-        If (HandleNorm AndAlso Views.Count = 1) OrElse (HandleBase AndAlso ViewsBase.Count = 1) Then
+        If (Not HandleNorm OrElse Views.Count = 1) AndAlso (Not HandleBase OrElse ViewsBase.Count = 1) Then
             bHandleOneTable = True
             strAdd = ""
             Select Case ViewType
