@@ -139,10 +139,10 @@ Partial Public Class clNomen
                             iRow -= 1
                         Loop
                         Dim nRowsLookBackOn As Integer
-                        ' Example: marker at row 10, ActualRow 15: nRowsLookBackOn 5, EndRow 14,
-                        ' StartRow 10. Here the formulas go into the marked row itself and no row
+                        ' Example: marker at row 10, ActualRow 15: nRowsLookBackOn 4, EndRow 14,
+                        ' StartRow 11. Here the formulas go into the marked row itself and no row
                         ' is added.
-                        nRowsLookBackOn = ActualRow - iRow
+                        nRowsLookBackOn = ActualRow - iRow - 1
                         Dim fi As New FormulaInfo
                         fi.EndRow = ActualRow - 1
                         fi.StartRow = fi.EndRow - nRowsLookBackOn + 1
