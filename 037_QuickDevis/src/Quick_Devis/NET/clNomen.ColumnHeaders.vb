@@ -495,8 +495,8 @@ Partial Public Class clNomen
                         End If
 
                     End If
-                    ' Updated for every visible column, collapsible or not.
-                    If Not wsheet.Cells(0, NumCol).EntireColumn.Hidden Then
+                    ' Updated for every visible column that is not collapsible.
+                    If Not wsheet.Cells(0, NumCol).EntireColumn.Hidden AndAlso (VarColNomen.Collapsed And 1) <> 1 Then
                         LastColNotAllowedForCollapsed = VarColNomen.ParentNameL("")
                     End If
                 End If
