@@ -397,7 +397,7 @@ Partial Public Class clNomen
                 End If
 
             Case AddType.Expand
-                If Cells(Startrow, 1005).Number = 2 Then
+                If Cells(tmpstartrow, 1005).Number = 2 Then
                     SQLCommand = "SELECT " & SelectColumns & ", 2 as QDV_Type " & FromClauseNomenclatureTempExcelFormula &
                     " order by PosOnScreen,n.LineNumber"
                 Else
