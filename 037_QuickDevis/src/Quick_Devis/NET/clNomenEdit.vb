@@ -244,6 +244,7 @@ Partial Public Class clNomen
             ' Only the first selected row shows messages, so the questions are asked once per
             ' operation.
             ReplaceArticles(ArticlesImage, row, row.Row = wbView.RangeSelection.Row)
+            If NoUndoAlreadyAsked = False Then Exit For
         Next
         Return True
     End Function
@@ -342,6 +343,8 @@ Partial Public Class clNomen
                         frmKF.ShowDialog()
                         Select Case frmKF.Answer
                             Case frmKeepFields.result.RedCross
+                                frmKF.Dispose()
+                                If blnCloseDbAfter And db IsNot Nothing Then db.Close()
                                 Exit Sub
                             Case frmKeepFields.result.KeepAll
                                 cb = True
