@@ -418,6 +418,7 @@ Namespace QDAPI
             BoQTaskStart
             BoQTaskStartAccountView
             BoQHeader
+            ecOVHMacro
             Boq_Condensed = ColumnInCondensed
             ExtensionsInBoq = ColumnInExpanded
             Extension_B = ColumnInUser

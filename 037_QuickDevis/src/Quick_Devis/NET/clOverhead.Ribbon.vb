@@ -252,7 +252,7 @@ Partial Public Class clOverhead
                             If wbView.ActiveWorksheet.Range(cIV2).MergeArea.Text = "LIST BOX" AndAlso wbView.ActiveWorksheet.Range(cIV5).Text <> "" Then
 
                                 If Me.frmEstimate.WhereAmI(True, False) = "O" Then
-                                    Me.frmEstimate.AdaptRibbon(wbView.RangeSelection, wbView.RangeSelection, If(CurrentlyEditing, QDAPI.Common.Context.ecOVHMacroEnabled, QDAPI.Common.Context.ecOVHMacroEnabled), UpdatingList, QDAPI.Common.Context.ecClass, profilinfo, "")
+                                    Me.frmEstimate.AdaptRibbon(wbView.RangeSelection, wbView.RangeSelection, If(CurrentlyEditing, QDAPI.Common.Context.ecOVHMacroEnabled, QDAPI.Common.Context.ecOVHMacro), UpdatingList, QDAPI.Common.Context.ecClass, profilinfo, "")
                                 End If
 
                                 EnableInsertClass = False
