@@ -89,6 +89,8 @@ Partial Public Class clOverhead
                         Dim MyDataAdapter As New System.Data.SQLite.SQLiteDataAdapter(MyCommand)
                         Dim MyTable As New DataTable
                         MyDataAdapter.Fill(MyTable)
+                        MyDataAdapter.Dispose()
+                        MyCommand.Dispose()
                         If MyTable.Rows.Count > 0 Then
                             ' No keeps the targets but still switches. Cancel puts O3 back so the
                             ' dropdown matches O8.
@@ -114,9 +116,11 @@ Partial Public Class clOverhead
                     ' question even if matching rows exist.
                     If estimate.CalculationFlags.GetFlag(QDAPI.clCalculationFlags.FL.FLL_TargetMode) = True Then
 
-                        TargetValueCount = New SQLite.SQLiteCommand("Select Count(*) from Minutes Where " &
+                        Using TargetValueCommand As New SQLite.SQLiteCommand("Select Count(*) from Minutes Where " &
                                 "ProgressStatementItBelongs = " & estimate.ProgressStatement &
-                                " AND TakeForcedSellingPrice = 1 AND Taskindex <> '" & "ZZZZZZZZZZZZZZZZZZZZZZZZ" & "'", estimate.EstimateConnection()).ExecuteScalar
+                                " AND TakeForcedSellingPrice = 1 AND Taskindex <> '" & "ZZZZZZZZZZZZZZZZZZZZZZZZ" & "'", estimate.EstimateConnection())
+                            TargetValueCount = TargetValueCommand.ExecuteScalar
+                        End Using
 
                         If TargetValueCount IsNot Nothing AndAlso (Not IsDBNull(TargetValueCount)) AndAlso CInt(TargetValueCount) > 0 Then
                             MustForceConversionToCascade = True
@@ -125,9 +129,11 @@ Partial Public Class clOverhead
                     End If
 
                     If estimate.CalculationFlags.GetFlag(QDAPI.clCalculationFlags.FL.FLL_Forced1) = True Then
-                        ForcedBoqLinesCount = New SQLite.SQLiteCommand("Select Count(*) from BoQ Where " &
+                        Using ForcedBoqLinesCommand As New SQLite.SQLiteCommand("Select Count(*) from BoQ Where " &
                                 "ProgressStatementItBelongs = " & estimate.ProgressStatement &
-                                " AND BOQForcedMode <> 0", estimate.EstimateConnection()).ExecuteScalar
+                                " AND BOQForcedMode <> 0", estimate.EstimateConnection())
+                            ForcedBoqLinesCount = ForcedBoqLinesCommand.ExecuteScalar
+                        End Using
 
                         If ForcedBoqLinesCount IsNot Nothing AndAlso (Not IsDBNull(ForcedBoqLinesCount)) AndAlso CInt(ForcedBoqLinesCount) > 0 Then
                             MustForceConversionToCascade = True
@@ -235,9 +241,8 @@ Partial Public Class clOverhead
                     wbView.ActiveWorkbook.Worksheets(TabNameSummary).Range("F19").Locked = True
                 End If
             Else
-                ' This runs whenever the old mode is neither 1 nor 2, which covers mode 0 as well
-                ' as the cascade modes. If reading S4 fails, F19 is set to 0.
-                If OldCalcMode <> 1 And OldCalcMode <> 2 Then
+                ' This runs only when leaving one of the cascade modes. If reading S4 fails, F19 is set to 0.
+                If OldCalcMode = 3 Or OldCalcMode = 4 Then
                     Try
                         If Left(wbView.ActiveWorkbook.Worksheets(TabNameSummary).Range("S4").Formula & "  ", 2) = " =" Then
                             wbView.ActiveWorkbook.Worksheets(TabNameSummary).Range("F19").Formula = Trim(wbView.ActiveWorkbook.Worksheets(TabNameSummary).Range("S4").Formula)
