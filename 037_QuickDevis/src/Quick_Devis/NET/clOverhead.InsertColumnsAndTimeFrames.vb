@@ -212,10 +212,9 @@ Namespace Quick_Devis.NET
 
                 'Columns are inserted after current, not instead of current!
                 Dim PosSetOfField As Integer = InsertColumnsAndSets(Estimate.KindOfColumns.SetOfField)
-                ' A refused insert returns -1, and WriteValues is skipped.
+                ' A refused insert returns -1: WriteValues and the extra columns are skipped.
                 If PosSetOfField >= 0 Then
                     frmEnterSetOfField.WriteValues(wbView.ActiveWorksheet.Cells(4, PosSetOfField), True)
-                End If
 
                 If wbView.ActiveCell.Column = 0 Then
                     wbView.RangeSelection = wbView.ActiveWorksheet.Cells(0, PosSetOfField).EntireColumn
@@ -253,6 +252,7 @@ Namespace Quick_Devis.NET
 
                 End If
 
+                End If
             End If
             frmEnterSetOfField.Dispose()
 
@@ -574,9 +574,9 @@ Namespace Quick_Devis.NET
                 NewTimeFrameInfo = TimeFrameInfo.Clone
                 NewTimeFrameInfo.Periods = NumberOfMainPeriods
 
-                ' The requested count is clamped to the cap for this main/sub period pair, with a
-                ' floor of 2. For Quarter/Month, 40 becomes 25 and 1 becomes 2.
-                If NewTimeFrameInfo.Periods > MaxSubPeriods Then
+                ' The requested count is clamped to the cap for this main/sub period pair when one
+                ' is listed, with a floor of 2. For Quarter/Month, 40 becomes 25 and 1 becomes 2.
+                If MaxSubPeriods > 0 AndAlso NewTimeFrameInfo.Periods > MaxSubPeriods Then
                     NewTimeFrameInfo.Periods = MaxSubPeriods
                 ElseIf NewTimeFrameInfo.Periods < 2 Then
                     NewTimeFrameInfo.Periods = 2
@@ -591,7 +591,7 @@ Namespace Quick_Devis.NET
                 ' saves without asking.
                 If NewFieldValuesForDisplay.GetUpperBound(0) < OldFieldValuesForDisplay.GetUpperBound(0) Then
                     'Check if last periods contain values
-                    Dim CountCommand As New SQLite.SQLiteCommand("Select count(*) from DataMinutesPLDetail where SetOfFields  = @SetOfFields AND Position > " & NewFieldValuesForDisplay.GetUpperBound(0), estimate.EstimateConnection)
+                    Using CountCommand As New SQLite.SQLiteCommand("Select count(*) from DataMinutesPLDetail where SetOfFields  = @SetOfFields AND Position > " & NewFieldValuesForDisplay.GetUpperBound(0), estimate.EstimateConnection)
                     ' The name is passed as a parameter and upper-cased, matching how set-of-field
                     ' names are stored.
                     CountCommand.Parameters.AddWithValue("@SetOfFields", TimeFrameName.ToUpper)
@@ -600,6 +600,7 @@ Namespace Quick_Devis.NET
                             Exit Sub
                         End If
                     End If
+                    End Using
                 End If
 
                 estimate.SetSetOfFieldInfo(TimeFrameName.ToUpper, NewTimeFrameInfo, True)

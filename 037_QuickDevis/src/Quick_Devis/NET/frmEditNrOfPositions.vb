@@ -18,7 +18,8 @@ Public Class frmEditNrOfPositions
         If Info.DataType = 0 AndAlso Info.SubPeriod = QDAPI.EPeriod.em_Day Then
             NumericUpDown1.Minimum = 3
         End If
-        ' The upper limit depends on the pair of main and sub period.
+        ' The upper limit depends on the pair of main and sub period; a pair not listed keeps the
+        ' control's own limit.
         Dim iMax As Integer = 0
         Select Case Info.MainPeriod
             Case QDAPI.EPeriod.ep_Year
@@ -64,7 +65,7 @@ Public Class frmEditNrOfPositions
                         iMax = 75
                 End Select
         End Select
-        NumericUpDown1.Maximum = iMax
+        If iMax > 0 Then NumericUpDown1.Maximum = iMax
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
