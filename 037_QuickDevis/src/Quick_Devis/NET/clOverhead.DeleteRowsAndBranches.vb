@@ -324,11 +324,11 @@ Partial Public Class clOverhead
                                 ' when A10 holds True.
                                 For Each listSheet As IWorksheet In Me.wbView.ActiveWorkbook.Worksheets
 
-                                    ' Linked sheets are those with the same IV4 text and a
+                                    ' Linked sheets are the other sheets with the same IV4 text and a
                                     ' non-empty IV5. The offsets and rows computed on the active
                                     ' sheet are reused as is, so linked sheets must have identical
                                     ' zone positions.
-                                    If listSheet.Cells("IV4").Text = Me.wbView.ActiveWorksheet.Cells("IV4").Text AndAlso listSheet.Cells("IV5").Text <> "" Then
+                                    If listSheet IsNot Me.wbView.ActiveWorksheet AndAlso listSheet.Cells("IV4").Text = Me.wbView.ActiveWorksheet.Cells("IV4").Text AndAlso listSheet.Cells("IV5").Text <> "" Then
 
                                         listSheet.Unprotect()
 

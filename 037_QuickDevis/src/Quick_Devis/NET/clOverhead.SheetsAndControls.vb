@@ -136,7 +136,7 @@ Partial Public Class clOverhead
                     'Check if is a list
                     If MyActiveSheet.Cells("IV2").Text = "LIST BOX" AndAlso MyActiveSheet.Cells("A10").Value = True Then
                         For Each sheet As IWorksheet In wbView.ActiveWorkbook.Worksheets
-                            If sheet.Cells("IV4").Text = MyActiveSheet.Cells("IV4").Text _
+                            If sheet IsNot MyActiveSheet AndAlso sheet.Cells("IV4").Text = MyActiveSheet.Cells("IV4").Text _
                                     AndAlso sheet.Cells("IV5").Text <> "" Then
                                 sheet.Unprotect("")
 
@@ -307,6 +307,7 @@ Partial Public Class clOverhead
             errorstr = String.Format(
                 QDC.My.Resources.ResourceManager.GetString("Overhead_Msg_" & ErrorData.ErrNumber.ToString,
                                                         QDC.My.Resources.Culture), Errsheet)
+            MdlCommonQDV.MsgBox(errorstr, MsgBoxStyle.Critical, QDC.My.Resources.General_Error, 0)
 
             ' SkipConsistencyCheck is set only here, after an error location has been reported.
             ' CloseView and this function reset it at the start.
@@ -323,7 +324,7 @@ Partial Public Class clOverhead
         Dim RetValue As Boolean = True
 
         ' qd add sheets
-        If wbView.ActiveWorkbook.Sheets.Count >= 100 Then
+        If wbView.ActiveWorkbook.Sheets.Count >= 200 Then
             ' no more sheets can be added
             MdlCommonQDV.MsgBox(QDC.My.Resources.Overhead_Msg_CannotInsertMoreThan200Sheets, MsgBoxStyle.Exclamation,
                              QDC.My.Resources.General_Warning, 0)
