@@ -212,6 +212,20 @@ Partial Public Class clPartnerApplications
             End If
         End If
 
+        'Vérifs supplémentaires C
+        '-------------------------
+        ' Non-numeric figures are confirmed before the estimate is touched.
+        Dim ValuesConfirmed As Boolean = False
+        For Each clef As KeyValuePair(Of String, Integer) In WhereisitBreakdown
+            If Whereisit.ContainsKey(clef.Key) Then
+                If Len(ThirdWorksheet.Cells(clef.Value, 220).Text.Trim) <> 24 Then Exit For
+                If Not ConfirmTopDownCell(theWorksheet, Whereisit(clef.Key), HoursColumn, My.Resources.Resources.ValueExpectedInLine) Then Return False
+                If Not ConfirmTopDownCell(theWorksheet, Whereisit(clef.Key), CostOfLaborColumn, My.Resources.Resources.ExpectedCostOfLabor) Then Return False
+                If Not ConfirmTopDownCell(theWorksheet, Whereisit(clef.Key), CostOfNonLaborColumn, My.Resources.Resources.ExpectedCostOfNonLabor) Then Return False
+            End If
+        Next
+        ValuesConfirmed = True
+
         'contrôle validé
         '----------------
         Myestimate.RemoveFreeWbsColumnValues("_TopDownHours")
@@ -238,13 +252,13 @@ Partial Public Class clPartnerApplications
                 Dim TaskInfo As New QDAPI.Estimate.TaskInfo
                 Myestimate.GetTaskInfo(LineGuid, TaskInfo)
                 ' A numeric zero is not written, so the cell stays empty. A blank cell is skipped
-                ' silently. Any other non-numeric text asks the user whether to go on.
+                ' silently. Any other non-numeric text was already confirmed by the user.
                 If IsNumeric(theWorksheet.Cells(Whereisit(clef.Key), HoursColumn).Value) Then
                     If theWorksheet.Cells(Whereisit(clef.Key), HoursColumn).Value <> 0 Then
                         Myestimate.WriteFreeColumnValue(LineGuid, "_TopDownHours", theWorksheet.Cells(Whereisit(clef.Key), HoursColumn).Value)
                     End If
                 Else
-                    If theWorksheet.Cells(Whereisit(clef.Key), HoursColumn).Text.Trim <> "" Then
+                    If theWorksheet.Cells(Whereisit(clef.Key), HoursColumn).Text.Trim <> "" AndAlso Not ValuesConfirmed Then
                         ' Whereisit holds zero-based rows, so adding 1 gives the row as the user
                         ' sees it, e.g. 4 becomes 5.
                         If MsgBox(String.Format(My.Resources.Resources.ValueExpectedInLine, Whereisit(clef.Key) + CDbl(1.ToString)) & vbCrLf & vbCrLf & My.Resources.Resources.ContinueAnyway, MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.Resources.ValExpected, MsgBoxResult.Yes) <> MsgBoxResult.Yes Then
@@ -260,7 +274,7 @@ Partial Public Class clPartnerApplications
                         Myestimate.WriteFreeColumnValue(LineGuid, "_TopDownCostOfLabor", LineTotalCost)
                     End If
                 Else
-                    If theWorksheet.Cells(Whereisit(clef.Key), CostOfLaborColumn).Text.Trim <> "" Then
+                    If theWorksheet.Cells(Whereisit(clef.Key), CostOfLaborColumn).Text.Trim <> "" AndAlso Not ValuesConfirmed Then
                         If MsgBox(String.Format(My.Resources.Resources.ExpectedCostOfLabor, Whereisit(clef.Key) + CDbl(1.ToString)) & vbCrLf & vbCrLf & My.Resources.Resources.ContinueAnyway, MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.Resources.ValExpected, MsgBoxResult.Yes) <> MsgBoxResult.Yes Then
                             Return False
                         End If
@@ -272,7 +286,7 @@ Partial Public Class clPartnerApplications
                         LineTotalCost += theWorksheet.Cells(Whereisit(clef.Key), CostOfNonLaborColumn).Value
                     End If
                 Else
-                    If theWorksheet.Cells(Whereisit(clef.Key), CostOfNonLaborColumn).Text.Trim <> "" Then
+                    If theWorksheet.Cells(Whereisit(clef.Key), CostOfNonLaborColumn).Text.Trim <> "" AndAlso Not ValuesConfirmed Then
                         If MsgBox(String.Format(My.Resources.Resources.ExpectedCostOfNonLabor, Whereisit(clef.Key) + CDbl(1.ToString)) & vbCrLf & vbCrLf & My.Resources.Resources.ContinueAnyway, MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.Resources.ValExpected, MsgBoxResult.Yes) <> MsgBoxResult.Yes Then
                             Return False
                         End If
@@ -370,6 +384,10 @@ Partial Public Class clPartnerApplications
 
 #End Region
 
+    Private Function ConfirmTopDownCell(ByVal theWorksheet As SpreadsheetGear.IWorksheet, ByVal theRow As Integer, ByVal theColumn As Integer, ByVal theMessage As String) As Boolean
+        If IsNumeric(theWorksheet.Cells(theRow, theColumn).Value) OrElse theWorksheet.Cells(theRow, theColumn).Text.Trim = "" Then Return True
+        Return MsgBox(String.Format(theMessage, theRow + CDbl(1.ToString)) & vbCrLf & vbCrLf & My.Resources.Resources.ContinueAnyway, MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.Resources.ValExpected, MsgBoxResult.Yes) = MsgBoxResult.Yes
+    End Function
     ''' <summary>
     ''' Replaces each tab, CR or LF with one space, so the length is unchanged: "a" &amp; vbCrLf
     ''' &amp; "b" becomes "a  b".
