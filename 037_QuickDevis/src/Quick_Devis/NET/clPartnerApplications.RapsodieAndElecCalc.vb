@@ -248,6 +248,7 @@ Namespace Quick_Devis.NET
 
          If Not File.Exists(FullPathToFile) Then
             MsgBox(String.Format("The file: {0} doesn't exist!", FullPathToFile), MsgBoxStyle.Exclamation)
+            Exit Sub
          End If
 
          Dim checksumValue As String = QDAPI.CommonFunctions.GetChecksum(FullPathToFile)
@@ -269,8 +270,7 @@ Namespace Quick_Devis.NET
          Threading.Thread.Sleep(1)
 
          Dim Finished As Boolean = False
-         ' Any exception from the insert is swallowed and the insert is tried again, until it
-         ' succeeds.
+         ' Any exception from the insert is passed on to the caller.
          While Not Finished
             Try
                ' BoQHexIndex and BOQLinkedToParent both receive TaskIndex, and the new task starts
@@ -282,6 +282,8 @@ Namespace Quick_Devis.NET
                BasicSQLcmd.ExecuteNonQuery()
                Finished = True
             Catch ex As Exception
+               BasicSQLcmd.Dispose()
+               Throw
             End Try
          End While
 
@@ -320,6 +322,8 @@ Namespace Quick_Devis.NET
                BasicSQLcmd.ExecuteNonQuery()
                Finished = True
             Catch ex As Exception
+               BasicSQLcmd.Dispose()
+               Throw
             End Try
          End While
 
@@ -577,6 +581,8 @@ Namespace Quick_Devis.NET
                End If
             Next
 
+            eleccalcWkbook.Close()
+
             If LineCounter > 0 Then
                ' ElecCalc imports always import articles and compute costs.
                Me.clMinutes.InsertDataToMinutes(ImportMin, True, True)
@@ -615,7 +621,7 @@ Namespace Quick_Devis.NET
       'Get the information for the Trace Software as mentionned in ElecCalc
       ' True: only shows whether the configuration is valid, False: reads the list of databases
       Private Function GetInfoForTraceSoftware(ForInfoOnly As Boolean) As List(Of TraceObject)
-         ' Any exception ends in the empty catch, so the function returns Nothing.
+         ' Any exception is shown to the user and the function returns Nothing.
          Try
             Dim Everything_ok As Boolean = False
             Dim Path_Eleccalc_Location As String = ""
@@ -693,7 +699,7 @@ Namespace Quick_Devis.NET
             End If
 
          Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
          End Try
       End Function
 
