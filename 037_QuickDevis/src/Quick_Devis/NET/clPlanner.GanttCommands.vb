@@ -342,7 +342,7 @@ Partial Public Class clPlanner
                         lstGrp.Add(itT.Key)
                     End If
 
-                    itT.SetProperty("PositionOnScreen", " " & Format((ChildPosition - OffsetScreenPos), "0.000000"))
+                    itT.SetProperty("PositionOnScreen", " " & (ChildPosition - OffsetScreenPos).ToString("0.000000", System.Globalization.CultureInfo.InvariantCulture))
                     ChildPosition += 0.00001
 
                     ' Items keep their parent when it is a group met earlier in this loop, so

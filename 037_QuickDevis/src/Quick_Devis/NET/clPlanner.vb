@@ -348,7 +348,7 @@ Partial Public Class clPlanner
                     End If
                     ParentGroup = SelectedGanttItem.ParentItemKey
                     If estimate.DisplayOptions.GetFlag(clDisplayOptions.FL.GanttShownAsWBS) Then
-                        SelectedRowPositionOnScreen = CInt(SelectedGanttItem.GetProperty("PositionOnScreen"))
+                        If CStr(SelectedGanttItem.GetProperty("PositionOnScreen")) <> "" Then SelectedRowPositionOnScreen = CInt(ConvFunctions.USStringToDouble(CStr(SelectedGanttItem.GetProperty("PositionOnScreen"))))
                     End If
                 End If
             Else
@@ -423,7 +423,7 @@ Partial Public Class clPlanner
                         ' In WBS mode the new task gets a position just above the selected row's,
                         ' e.g. 12 gives " 12.000010", so it sorts directly after that row. The
                         ' renumbering that follows then recomputes every position.
-                        NewTask.SetProperty("PositionOnScreen", " " & Format(SelectedRowPositionOnScreen + 0.00001, "0.000000"))
+                        NewTask.SetProperty("PositionOnScreen", " " & (SelectedRowPositionOnScreen + 0.00001).ToString("0.000000", System.Globalization.CultureInfo.InvariantCulture))
                         Gantt1.Tasks.Add(NewTask)
                         ReumberAllWBSTasksIfNeeded()
                     Else
