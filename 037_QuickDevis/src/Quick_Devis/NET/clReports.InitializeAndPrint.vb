@@ -518,10 +518,12 @@ Namespace Quick_Devis.NET
                         End If
                     Next
                 Else
+                    dlg.Dispose()
                     Exit Sub
                 End If
                 If PrintList.Count = 0 Then
                     MsgBox(My.Resources.Resources.ThereIsNothingToPrint, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, CType(0, MsgBoxResult))
+                    dlg.Dispose()
                     Exit Sub
                 End If
                 PrintDoc = New MyPrintDocument(Me, PrintList, PrintList.Count, FromPage, ToPage, TotalPages)
@@ -567,6 +569,7 @@ Namespace Quick_Devis.NET
                     FromPage = dlg.FromPage
                     ToPage = dlg.ToPage
                 Else
+                    dlg.Dispose()
                     Exit Sub
                 End If
                 Try
@@ -574,6 +577,7 @@ Namespace Quick_Devis.NET
                     ExportToPDFProcess(FromPage, ToPage, dlg.SaveAsFile)
                 Finally
                     QDAPI.clGuiWrapper.MainWaitingBar.StopAllProcesses()
+                    dlg.Dispose()
                 End Try
             Else
                 dlg.Dispose()
