@@ -406,9 +406,9 @@ Partial Public MustInherit Class clReportsBase
     ''' Loads ProfileFile into the report window. With Complete True (a full load from the ribbon),
     ''' the current profiles are saved and every report is closed before the new one is built. With
     ''' Complete False (called from the multi-report), only this part is replaced or refilled.
-    ''' Returns True when a new report or multi-report was set up here, and False when not
-    ''' initialized, when the profile is refused or invalid, or when the password prompt is
-    ''' cancelled.
+    ''' Returns True when a new report or multi-report was set up here or the part was refilled,
+    ''' and False when not initialized, when the profile is refused or invalid, or when the
+    ''' password prompt is cancelled.
     ''' </summary>
     Friend Function ReFillBase(ByVal ProfileFile As String, ByVal Complete As Boolean) As Boolean
         If Not Initialized Then Return False
@@ -462,6 +462,10 @@ Partial Public MustInherit Class clReportsBase
                         Rep = New clReportsWBS(Me.frmEstimate, ReportSettings.ReportType, ProfileFile)
                     Case clReportSettings.ReportTypes.Nomenclatures
                         Rep = New clReportsNomen(Me.frmEstimate, ReportSettings.ReportType, ProfileFile)
+                    Case Else
+                        MsgBox(My.Resources.LoadedProfileIsInvalid, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
+                        Me.frmEstimate.ReInitReport()
+                        Return False
                 End Select
                 MultiReport.EnsureCurrentReport(Rep)
                 Me.frmEstimate.SetReportAsActiveReport(Rep)
@@ -486,6 +490,9 @@ Partial Public MustInherit Class clReportsBase
                         Rep = New clReportsWBS(Me.frmEstimate, ReportSettings.ReportType, ProfileFile)
                     Case clReportSettings.ReportTypes.Nomenclatures
                         Rep = New clReportsNomen(Me.frmEstimate, ReportSettings.ReportType, ProfileFile)
+                    Case Else
+                        MsgBox(My.Resources.LoadedProfileIsInvalid, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
+                        Return False
                 End Select
                 MultiReport.ChangeReport(Guid, Rep)
                 MultiReport.SynchronizeThisPartWithOthers(Guid)
@@ -497,7 +504,7 @@ Partial Public MustInherit Class clReportsBase
         ' Same report type: the part is refilled in place, taking its type from the profile
         ' because KeepCurrentReportType is False. An empty ProfileFile skips everything above and
         ' only refills.
-        ReFill(ProfileFile, False, Complete)
+        Return ReFill(ProfileFile, False, Complete)
 
     End Function
 
