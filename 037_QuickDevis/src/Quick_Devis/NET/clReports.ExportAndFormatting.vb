@@ -47,7 +47,7 @@ Namespace Quick_Devis.NET
             ' files from an earlier run are not mixed in.
             If Directory.Exists(tempDirectory) Then
                 Dim errorMessage As String = ""
-                CommonUtility.DeleteNonEmptyDirectory(tempDirectory, True, "*.*", Nothing)
+                CommonUtility.DeleteNonEmptyDirectory(tempDirectory, True, "*.*", errorMessage)
                 If errorMessage <> "" Then
                     MsgBox(My.Resources.CannotClearTempDir & " " & tempDirectory & vbNewLine & vbNewLine & errorMessage, MsgBoxStyle.Critical)
                     Exit Sub

@@ -1126,7 +1126,7 @@ Public Class clReportsOverhead
 
             If Directory.Exists(OutputDirectory) Then
                 Dim sError = ""
-                LorsaTro.Common.CommonUtility.DeleteNonEmptyDirectory(OutputDirectory, True, "*.*", Nothing)
+                LorsaTro.Common.CommonUtility.DeleteNonEmptyDirectory(OutputDirectory, True, "*.*", sError)
                 If sError <> "" Then
                     MsgBox(CommonResources.CannotClearTempDir & " " &
                               OutputDirectory & vbCrLf & vbCrLf & sError,
@@ -1185,7 +1185,7 @@ Public Class clReportsOverhead
                             If SplitString.Count = 2 Then
                                 ExcelPagingRange = Ws.Cells.GetSubrange(SplitString(0), SplitString(1))
                             Else
-                                Ws.NamedRanges.SetPrintArea(ExcelPagingRange)
+                                ExcelPagingRange = Ws.Cells.GetSubrange(SplitString(0), SplitString(0))
                             End If
 
                             Ws.NamedRanges.SetPrintArea(ExcelPagingRange)

@@ -432,7 +432,7 @@ Public Class clReportsPivot
             Dim tempProgName As String = estimate.MyAPI.GetQdvTempFileName(".xlsx", "QDVtemp_", False)
             If System.IO.Directory.Exists(FolderPath) Then
                 Dim msg As String = ""
-                LorsaTro.Common.CommonUtility.DeleteNonEmptyDirectory(FolderPath, True, "*.*", Nothing)
+                LorsaTro.Common.CommonUtility.DeleteNonEmptyDirectory(FolderPath, True, "*.*", msg)
                 If msg <> "" Then
                     MdlCommonQDV.MsgBox(My.Resources.Resources.CannotClearTempDir & " " & FolderPath & vbCrLf & vbCrLf & msg, MsgBoxStyle.Critical, "")
                     Exit Sub
