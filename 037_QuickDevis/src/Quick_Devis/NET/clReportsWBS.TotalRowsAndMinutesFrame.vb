@@ -75,8 +75,8 @@ Partial Public Class clReportsWBS
             Next
             ' The IN list is built only from integer keys, for example "3,7" for statements 3 and
             ' 7.
-            Dim cmd As New SQLiteCommand("Select Distinct BoQProgressPosOnscreen from BoQ Where ProgressStatementItBelongs IN(" & ProgListString & ")", estimate.EstimateConnection)
-            Dim DataAdapter As New SQLiteDataAdapter(cmd)
+            Using cmd As New SQLiteCommand("Select Distinct BoQProgressPosOnscreen from BoQ Where ProgressStatementItBelongs IN(" & ProgListString & ")", estimate.EstimateConnection)
+            Using DataAdapter As New SQLiteDataAdapter(cmd)
             Dim result As New DataTable
             DataAdapter.Fill(result)
 
@@ -98,6 +98,8 @@ Partial Public Class clReportsWBS
                     FillVars.PosOnScreenRefs(CDbl(row(0))).Add(prog, CInt(row(1)))
                 Next
             Next
+            End Using
+            End Using
         Else
             FillVars.PosOnScreenRefs = Nothing
         End If
