@@ -175,7 +175,7 @@ Partial Public Class clReportsWBS
                 End If
                 UnderlineCell = True
             End If
-            If ReportSettings.ReportType = clReportSettings.ReportTypes.Minutes AndAlso FormatAsModif.Length >= HeaderRow2 Then
+            If ReportSettings.ReportType = clReportSettings.ReportTypes.Minutes AndAlso FormatAsModif.Length > HeaderRow2 Then
                 If FormatAsModif(HeaderRow2) = "X" Then
                     ' The hatch starts at column 1, leaving column 0 unformatted like the row
                     ' fill.
