@@ -167,11 +167,11 @@ Partial Public Class clReportsWBS
                     ' Expected rows are extrapolated from the rows produced per source row so far.
                     ' Example: 10 header rows, 5 footer rows, current row 410 after 100 rows gives
                     ' 4 per row, and for 1000 rows the estimate is 10 + 5 + 4000 = 4015.
-                    Dim AddingMoreRows As Double = (FillVarsBase.CurrentRowInexpanded - HeaderRowsNb) / .RowInTbl
+                    Dim AddingMoreRows As Double = If(.RowInTbl > 0, (FillVarsBase.CurrentRowInexpanded - HeaderRowsNb) / .RowInTbl, 0)
                     FillVarsBase.ExpectedRows = CInt(HeaderRowsNb + FooterRowsNb + .tbl.Rows.Count * AddingMoreRows)
                 Else
-                    Dim AddingMoreRows As Double = (FillVarsBase.CurrentRowInexpanded - HeaderRowsNb) _
-                                                / .RowInPosOnScreenRefs
+                    Dim AddingMoreRows As Double = If(.RowInPosOnScreenRefs > 0, (FillVarsBase.CurrentRowInexpanded - HeaderRowsNb) _
+                                                / .RowInPosOnScreenRefs, 0)
                     FillVarsBase.ExpectedRows = CInt(HeaderRowsNb + FooterRowsNb + .PosOnScreenRefs.Count * AddingMoreRows)
                 End If
 
