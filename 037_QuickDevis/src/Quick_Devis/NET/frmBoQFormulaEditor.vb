@@ -551,7 +551,10 @@ Public Class frmBoQFormulaEditor
                 Dim MyDataAdapter As New SQLiteDataAdapter(InstructionSQL)
                 Dim dt As New DataTable
                 MyDataAdapter.Fill(dt)
-                If dt.Rows.Count <> 1 Then Exit Sub
+                If dt.Rows.Count <> 1 Then
+                    busy = False
+                    Exit Sub
+                End If
                 guidMinute = dt.Rows(0).Item(0)
                 guidboq = dt.Rows(0).Item(1)
                 parentTskIndex = dt.Rows(0).Item(2)
@@ -826,13 +829,13 @@ Public Class frmBoQFormulaEditor
     ''' Returns True when the caret lies inside a GetData call. Opening is then the start of its
     ''' name and Closing its ")", both valid positions in the original text. A GetData that starts
     ''' after the caret but before the next ")" means the caret is outside any call. The caret is
-    ''' raised to at least 2, so a caret at or right after the leading "=" counts as inside a call
-    ''' starting at index 1.
+    ''' raised to 2, or to the text length when the text is shorter, so a caret at or right after
+    ''' the leading "=" counts as inside a call starting at index 1.
     ''' </summary>
     Private Function CheckIfInGetdataField(ByRef Opening As Integer, ByRef Closing As Integer) As Boolean
         Dim formula As String
         Dim idx As Integer = txtFormula.SelectionStart
-        If txtFormula.TextLength > 0 And idx < 2 Then idx = 2
+        If txtFormula.TextLength > 0 And idx < 2 Then idx = Math.Min(2, txtFormula.TextLength)
         formula = GetNormalizedFormula(txtFormula.Text)
 
         Closing = formula.IndexOf(")", idx)
@@ -1146,8 +1149,9 @@ Public Class frmBoQFormulaEditor
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
             If txtFormula.SelectionLength > 0 Or (txtFormula.SelectionStart > OldSelectionStart And txtFormula.SelectionStart < OldSelectionStart + OldSelectionLenght) Then
                 Selection(True)
+            Else
+                Selection(True)
             End If
-            Selection(True)
         End If
         busy = False
     End Sub
