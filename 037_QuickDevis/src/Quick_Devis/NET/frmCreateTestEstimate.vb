@@ -58,12 +58,14 @@ Public Class frmCreateTestEstimate
             UserDefineds = CInt(txtUserDefined.Text)
             estimate.BeginTransaction("", False)
             Dim Command As New SQLiteCommand("", estimate.EstimateConnection)
-            ' Both minute tables are cleared before Initialize. Only BoQ rows flagged as minutes
-            ' are deleted, and other task rows stay.
+            ' Both minute tables are cleared before Initialize. All BoQ task rows are deleted,
+            ' parents as well as minutes, except the root task when it is a parent.
             Command.CommandText = "Delete from Minutes"
             Command.ExecuteNonQuery()
-            Command.CommandText = "Delete From BoQ Where BoQIsAMinute = 1"
+            Command.CommandText = "Delete From BoQ Where BoQIsAMinute = 1 Or BoQHexIndex <> @Root"
+            Command.Parameters.AddWithValue("@Root", QDAPI.Estimate.RootTaskIndex)
             Command.ExecuteNonQuery()
+            Command.Dispose()
             estimate.Initialize(False)
             ' Starts at 2 because set 1 is the estimate's own set, whose worksheet is named
             ' plainly "Material" or "Workforce".
@@ -240,10 +242,9 @@ Public Class frmCreateTestEstimate
         End Try
     End Sub
     Private Sub createTask(TaskIndex As String, Label As String, IsMinute As Integer)
-        Dim Command As New SQLiteCommand("", estimate.EstimateConnection)
+        Using Command As New SQLiteCommand("", estimate.EstimateConnection)
         Thread.Sleep(1)
-        ' Every failed insert is repeated with the same values, so the loop ends only after an
-        ' insert succeeds.
+        ' A failed insert is passed on to the caller, which rolls back the transaction.
         Do
             Try
                 ' The same index is written as both the hex index and the parent link. The GUID is
@@ -256,7 +257,7 @@ Public Class frmCreateTestEstimate
                 Command.Parameters.AddWithValue("@PosOnScreen", PosOnScreen)
                 Command.ExecuteNonQuery()
             Catch ex As Exception
-                Continue Do
+                Throw
             End Try
             Exit Do
         Loop
@@ -361,6 +362,7 @@ Public Class frmCreateTestEstimate
             End If
             RowID += 1
         Next
+        End Using
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Close()
