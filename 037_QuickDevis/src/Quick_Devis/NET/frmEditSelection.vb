@@ -253,7 +253,7 @@ Public Class frmEditSelection
                 If wbView.ActiveCell.ValueType <> SpreadsheetGear.ValueType.Number Then
                     MsgBox(My.Resources.Resources.InvalidFormula, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                     wbView.ActiveCell.Value = OldValue
-                    Text = OldValue.ToString
+                    Text = If(OldValue Is Nothing, "", OldValue.ToString)
                     Return False
                 End If
                 oValue = wbView.ActiveCell.Value
@@ -261,7 +261,7 @@ Public Class frmEditSelection
             Catch ex As Exception
                 MsgBox(My.Resources.Resources.InvalidFormula, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                 wbView.ActiveCell.Value = OldValue
-                Text = OldValue.ToString
+                Text = If(OldValue Is Nothing, "", OldValue.ToString)
                 Return False
             End Try
         End If
