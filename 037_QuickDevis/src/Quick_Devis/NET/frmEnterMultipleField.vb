@@ -459,7 +459,7 @@ Public Class frmEnterMultipleField
         End If
 
         'Check whether we are breaking down a native currency value => display a warning
-        If Me.Field.EndsWith("#") _
+        If Me.Field.Contains("#") _
                 AndAlso Varcols.ContainsKey(BreakdownField) AndAlso Not Varcols(BreakdownField).IsCurrencyField Then
             ' For these tables the user may go on after confirming. For any other table, a
             ' native-currency breakdown of a non-currency field is refused.
