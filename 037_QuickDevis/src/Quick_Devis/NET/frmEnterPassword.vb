@@ -45,6 +45,8 @@ Public Class frmEnterPassword
             Dim dba As New SQLiteDataAdapter(tmpSQLcmd)
             Dim tbl As New DataTable
             dba.Fill(tbl)
+            dba.Dispose()
+            tmpSQLcmd.Dispose()
 
             Dim UserarrProfileID As New Dictionary(Of String, String)
             Dim UserStrings As New List(Of String)
