@@ -89,6 +89,10 @@ Public Class frmEnterSetOfField
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         'Set the _SetOfFields strin  from the set of fields name selected in the comboBox
         SetOfFieldName = CStr(cmbSetOfFields.SelectedItem)
+        If SetOfFieldName Is Nothing OrElse Not SetOfFields.ContainsKey(SetOfFieldName) Then
+            MdlCommonQDV.MsgBox(My.Resources.Resources.NoSelection, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
+            Return
+        End If
         ' An item must be selected; only names loaded in Load resolve to a key.
         SetOfField = SetOfFields.Item(SetOfFieldName)
         WriteValues(Cell, False)
