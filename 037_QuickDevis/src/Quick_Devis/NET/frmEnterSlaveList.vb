@@ -131,7 +131,7 @@ Public Class frmEnterSlaveList
                     CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Unprotect("")
                     ' Puts the slave list label into the control sheet cell that row 1's formula
                     ' points to, so row 1 shows that label.
-                    CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Cells(QDAPI.SlaveID_Column & "16").Value = My.Resources.OVHXLS_SlaveList
+                    CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Cells(Chr(CUInt(QDAPI.SlaveID_Column) + 64) & "16").Value = My.Resources.OVHXLS_SlaveList
                     CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Protect("")
                     estimate.SetColumnKind(ws, col, QDAPI.Estimate.SortOfColumn.SlaveName)
                     If NewColumn Then
