@@ -82,7 +82,7 @@ Partial Public Class frmEstimate
             ' empty workbook counts as having no tree. This decides whether creating a tree asks
             ' for confirmation.
             Dim TreeStructureBound As Boolean = (wsTree.UsedRange.RowCount > 1)
-            Dim EditTree As New frmEditTree(wsTree, DbaseTreeBound, MyAPI.CommonSettings.UserInterfaceLanguageCode, True)
+            Using EditTree As New frmEditTree(wsTree, DbaseTreeBound, MyAPI.CommonSettings.UserInterfaceLanguageCode, True)
             If EditTree.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 ' Cleared first so rows removed in the editor do not survive. The copy pastes
                 ' values only, starting at the top-left cell.
@@ -107,6 +107,7 @@ Partial Public Class frmEstimate
                 FillTreeView3AndSelectNode(WantedArticleInDatabaseView)
                 clMinutes.OpenView(clMinutes.ViewType.Database, WantedArticleInDatabaseView, True, True)
             End If
+            End Using
         Catch ex As Exception
             Utility.MyError(ex, True)
         End Try
