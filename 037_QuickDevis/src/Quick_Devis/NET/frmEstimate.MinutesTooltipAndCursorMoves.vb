@@ -783,7 +783,7 @@ Partial Public Class frmEstimate
             Try
                 ' The progress statement is concatenated into the query text, and the task index
                 ' goes in as a parameter. The query returns the stored position plus one.
-                Dim sQ As New SQLite.SQLiteCommand("Select BOQPosOnScreen + 1 from BoQ Where ProgressStatementItBelongs = " &
+                Using sQ As New SQLite.SQLiteCommand("Select BOQPosOnScreen + 1 from BoQ Where ProgressStatementItBelongs = " &
                                                                CStr(MatchingEstimate.ProgressStatement) & " AND BoQHexIndex = @boqHexIndex", MatchingEstimate.EstimateConnection)
                 sQ.Parameters.AddWithValue("@boqHexIndex", sTask)
 
@@ -797,6 +797,7 @@ Partial Public Class frmEstimate
                     Me.clBoq.NavigateToTaskAndRow(sTask, CInt(retour), -1, False, False)
 
                 End If
+                End Using
 
             Catch ex As Exception
 
