@@ -57,6 +57,8 @@ Partial Public Class frmEstimate
             If Sharing.CreateFileForParent(MatchingEstimate, fs, False, False) Then
                 clGuiWrapper.MainWaitingBar.StopAllProcesses()
                 MsgBox(String.Format(My.Resources.FileForParentCreated, fs), MsgBoxStyle.Information, My.Resources.General_Information, Nothing)
+            Else
+                clGuiWrapper.MainWaitingBar.StopAllProcesses()
             End If
 
         Catch ex As Exception
@@ -260,6 +262,7 @@ Partial Public Class frmEstimate
                         ' caller gets Nothing.
                         If CurrentGuid = "" Then
                             Beep()
+                            VersionsFrm.Dispose()
                             SelectVersionIfAny = Nothing
                             Exit Function
                         End If
@@ -289,6 +292,7 @@ Partial Public Class frmEstimate
                         ' partial match still returns the versions that have it.
                         If HexIDInOtherVersions.Count = 0 Then
                             ' if specific branch not in one single select version => exit we will analyse nothing
+                            VersionsFrm.Dispose()
                             SelectVersionIfAny = Nothing
                             Exit Function
                         End If
