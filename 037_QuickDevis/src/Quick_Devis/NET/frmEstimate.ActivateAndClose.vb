@@ -143,7 +143,7 @@ Partial Public Class frmEstimate
         ProtectCounter -= 1
         If ProtectCounter < 0 Then ProtectCounter = 0
         If ProtectCounter = 0 Then
-            wbViewBoQ.ActiveWorkbook.Worksheets(0).Unprotect("")
+            wbViewBoQ.ActiveWorkbook.Worksheets(0).Protect("")
             wbViewBoQ.ActiveWorkbook.Worksheets(1).Protect("")
             If wbViewMinutes.ActiveWorkbook IsNot Nothing Then wbViewMinutes.ActiveWorkbook.Worksheets(0).Protect("")
             If wbViewNomen.ActiveWorkbook IsNot Nothing Then wbViewNomen.ActiveWorkbook.Worksheets(0).Protect("")
@@ -311,7 +311,7 @@ Partial Public Class frmEstimate
                         StoreBlobs(True)
                         If WhereAmI(False, False) = "M" AndAlso clMinutes IsNot Nothing Then
                             If Not clMinutes.CloseView() Then
-                                e.Cancel = True
+                                If e IsNot Nothing Then e.Cancel = True
                                 Return
                             End If
                         End If
@@ -328,7 +328,7 @@ Partial Public Class frmEstimate
                     Case MsgBoxResult.No
                         If WhereAmI(False, False) = "M" AndAlso clMinutes IsNot Nothing Then
                             If Not clMinutes.CloseView() Then
-                                e.Cancel = True
+                                If e IsNot Nothing Then e.Cancel = True
                                 Return
                             End If
                         End If
