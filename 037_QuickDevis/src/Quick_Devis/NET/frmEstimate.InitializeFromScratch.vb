@@ -172,7 +172,6 @@ Partial Public Class frmEstimate
                     vw.SetNumber(r, 25, r + 1)
                 Next
             End If
-            vw.Clear(1, 25)
 
             ' Failures here are swallowed, so the estimate still opens when the customer BoQs
             ' cannot take the functions.
