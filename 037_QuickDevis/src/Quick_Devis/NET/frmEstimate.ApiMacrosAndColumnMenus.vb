@@ -502,8 +502,9 @@ Partial Public Class frmEstimate
                                           MsgBoxStyle.Question + MsgBoxStyle.YesNo,
                                           My.Resources.General_Question, MsgBoxResult.Yes) = MsgBoxResult.Yes Then
             ' Only per-user layouts are deleted; rows whose User is empty are kept.
-            Dim cmd = New System.Data.SQLite.SQLiteCommand("Delete from Mincolsformatting Where User <> ''", MatchingEstimate.EstimateConnection)
-            cmd.ExecuteNonQuery()
+            Using cmd = New System.Data.SQLite.SQLiteCommand("Delete from Mincolsformatting Where User <> ''", MatchingEstimate.EstimateConnection)
+                cmd.ExecuteNonQuery()
+            End Using
             MdlCommonQDV.MsgBox(My.Resources.ResetColumnLayout2, MsgBoxStyle.Information, My.Resources.General_Information, Nothing)
         End If
 
