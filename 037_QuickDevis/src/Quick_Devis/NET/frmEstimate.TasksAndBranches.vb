@@ -229,6 +229,7 @@ Namespace Quick_Devis.NET
 
                 If MatchingEstimate.TaskHasProgressStatement(indexOfTaskToDelete) Then
                     If MsgBox(CommonResources.ProgressAndDeleting, MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, CommonResources.General_Question, MsgBoxResult.Yes) = MsgBoxResult.No Then
+                        If Operation = "CUT" Then MoveTaskOnPaste = False
                         Exit Sub
                     End If
                 End If
@@ -236,6 +237,7 @@ Namespace Quick_Devis.NET
                 If MatchingEstimate.UsedInBoQReferences(indexOfTaskToDelete) Then
                     If Operation = "CUT" Then
                         If MsgBox(String.Format(CommonResources.SelectionHasReferencesToBoqForCut, vbCrLf), MsgBoxStyle.Question + MsgBoxStyle.YesNo, CommonResources.General_Question, MsgBoxResult.Yes) = MsgBoxResult.No Then
+                            MoveTaskOnPaste = False
                             Exit Sub
                         End If
                     Else
