@@ -163,6 +163,9 @@ Partial Public Class clNomen
                 Dim wsheetApp As IWorkbook = Me.wbView.ActiveWorkbookSet.Workbooks.Add()
 
 
+                If estimate IsNot Nothing Then
+                    RemoveHandler estimate.EstimateChanged, AddressOf EstimateChanged
+                End If
                 estimate = frmEstimate.MatchingEstimate
                 clUndo = frmEstimate.clUndo
                 wsheet = wbView.ActiveWorkbook.Worksheets(0)
