@@ -269,7 +269,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub EditExternalDocument_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
-        Dim fdlg As New OpenFileDialog
+        Using fdlg As New OpenFileDialog
 
         fdlg.Title = "Select template document"
         fdlg.Filter = My.Resources.FILEDIALOG_WORD_FILTER
@@ -288,6 +288,7 @@ Partial Public Class frmEstimate
                 MainForm.EditFileInWord(filetotreat, "TechDoc", willbeprinted, True)
             End If
         End If
+        End Using
 
     End Sub
     Private Sub CreateExternalDocument_Executed(ByVal sender As System.Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
