@@ -100,7 +100,7 @@ Partial Public Class frmExcelMacrosSettings
         '-------------------------------------------------------------------------------------------------
         ' Overhead
         '-------------------------------------------------------------------------------------------------
-        MacroSettings.OverheadSettings.ExportWhere = TextBoxOverheadWhere.Text
+        MacroSettings.OverheadSettings.ExportWhere = TextBoxOverheadWhere.Text.Trim
         ' Only the "all sheets" radio button stores True. The sheet string below is built and
         ' saved in either case, so a selection of sheets survives a switch to "all sheets".
         If (RadioButtonOverheadAllSheets.Checked) Then
