@@ -106,6 +106,7 @@ Public Class frmFileToEstimate
                 ' line is skipped and the row stays.
                 LstFiles.SelectedItems(0).Remove()
             Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Critical, My.Resources.Resources.General_Error)
             End Try
         End If
 
@@ -160,7 +161,7 @@ Public Class frmFileToEstimate
             'Sélectionne le nouvel élément créé
             For i As Integer = 0 To LstFiles.Items.Count - 1
                 Dim item As ListViewItem = LstFiles.Items(i)
-                If item.SubItems(1).Text = Key Then
+                If "FILES" & item.SubItems(1).Text = Key Then
                     item.Selected = True
                     LstFiles.SelectedItems(0).Focused = True
                     Exit For
@@ -246,6 +247,7 @@ Public Class frmFileToEstimate
 
             ' With no current sort column, the next ColumnClick sorts ascending instead of
             ' toggling.
+            If m_SortingColumn IsNot Nothing Then m_SortingColumn.Text = m_SortingColumn.Text.Substring(2)
             m_SortingColumn = Nothing
             If Not KeepItemAsSelected Then
 
