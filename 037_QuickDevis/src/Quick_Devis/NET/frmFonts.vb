@@ -382,7 +382,7 @@ Partial Public Class frmFonts
 
             ApplyCheckBox()
 
-            chkMinutes.Checked = frmEstimate.BoQFontsMinuteMode
+            If OvhSheet Is Nothing Then chkMinutes.Checked = frmEstimate.BoQFontsMinuteMode
 
             ' Syncs the toolbar with the initial B2 selection; the handler is called with no
             ' sender or arguments.
