@@ -123,7 +123,7 @@ Partial Class frmImportSharedEstimate
         '
         resources.ApplyResources(Me.LineShape1, "LineShape1")
         Me.LineShape1.Cursor = System.Windows.Forms.Cursors.Default
-        Me.LineShape1.Name = "LineShape2"
+        Me.LineShape1.Name = "LineShape1"
         '
         'frmImportSharedEstimate
         '
