@@ -83,13 +83,14 @@ Public Class frmImportSharedEstimate
         Dim options As New Ixdaza.CommonApi.Sharing.ChildEstimateImportOptions
         Dim OK As Boolean = False
 
-        ' If the import throws, OK stays False, so the clean-up and the success message are
-        ' skipped without notice.
+        ' If the import throws, the clean-up and the success message are skipped and the
+        ' exception is passed on to the caller.
         Try
             frmestimate.Sharing.ImportSharedEstimate(ChildFileName, SyncMode, options, AddressOf PromptForSyncMode, False, ret, MessagePostImport)
             OK = True
         Catch ex As Exception
-
+            SyncMode = Estimate.ESynchroMode.LocalEstimateOnly
+            Throw
         End Try
 
         If OK Then
