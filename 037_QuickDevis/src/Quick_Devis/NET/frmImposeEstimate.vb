@@ -45,6 +45,7 @@ Public Class frmImposeEstimate
 		End If
 
 
+		Try
 		Dim varcolsarticles = AnalysisDb.GetColumnDefinitionMap()
 		varcols = estimate.GetColumnDefinitionMap()
 		For Each coldef In varcols.Values
@@ -133,10 +134,12 @@ Public Class frmImposeEstimate
 
 		FillNrJoins()
 
+		Finally
 		' A database that was already open is left open.
 		If WeOpenedTheAnalysisDb Then
 			AnalysisDb.Close()
 		End If
+		End Try
 	End Sub
 
 	Private Sub btnSelectAll_Click(sender As Object, e As EventArgs) Handles btnSelectAll.Click
