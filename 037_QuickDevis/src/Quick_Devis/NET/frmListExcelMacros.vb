@@ -303,7 +303,7 @@ Public Class frmListExcelMacros
                 Next
                 If FoundIt = False Then Exit For
             Next
-            NewNameWithoutExtention = IO.Path.GetFileNameWithoutExtension(NameToAdapt) & "~" & CounterFindName.ToString
+            NewNameWithoutExtention = NameToAdapt & "~" & CounterFindName.ToString
             Return NewNameWithoutExtention
         Else
             Return NameToAdapt
@@ -634,7 +634,7 @@ Public Class frmListExcelMacros
                 If (ListOfMacros(0).FullPath <> "" Or ListOfMacros(0).Name <> "") Then
                     'Into files
                     For Index As Integer = 0 To UBound(ListOfMacros)
-                        ListOfMacros(Index).ImgIndex = If(ListOfMacros(0).FullPath = "", 0, 1)
+                        ListOfMacros(Index).ImgIndex = If(ListOfMacros(Index).FullPath = "", 0, 1)
                         Dim TmpLstDoc As ListViewItem = LstFiles.Items.Add(ListOfMacros(Index).Name, ListOfMacros(Index).ImgIndex)
                         TmpLstDoc.SubItems.Add(ListOfMacros(Index).FullPath)
                         TmpLstDoc.SubItems.Add(ListOfMacros(Index).RootPath)
