@@ -242,6 +242,8 @@ Public Class frmPerformanceTuning
     Dim NbreFiles As Integer = 0
     If ComboBox1.SelectedIndex = 25 Then
       NbreFiles = 9999
+    ElseIf ComboBox1.SelectedIndex < 0 Then
+      NbreFiles = SizeOfCache
     Else
       NbreFiles = SizeFiles(ComboBox1.SelectedIndex)
       If NbreFiles < 25 Then NbreFiles = 250
