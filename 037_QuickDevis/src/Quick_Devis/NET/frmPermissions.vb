@@ -254,6 +254,7 @@ Public Class frmPermissions
                     Values.SetText(RowToEdit, 1, frm.UserProfile.FullName)
                     Values.SetText(RowToEdit, 2, frm.UserProfile.NTGroup)
                     wbView.EndUpdate()
+                    AdaptDefaultCombo()
                 End If
                 frm.Dispose()
             Else  ' New Profile
@@ -326,7 +327,7 @@ Public Class frmPermissions
                     OleDbSelectCommand.ExecuteNonQuery()
                     OleDbSelectCommand.CommandText = "Delete from UserProfileCols Where ProfileID = @ProfileId"
                     OleDbSelectCommand.ExecuteNonQuery()
-                    OleDbSelectCommand.CommandText = "Delete from MincolsFormatting Where User Like @ProfileId || '_%'"
+                    OleDbSelectCommand.CommandText = "Delete from MincolsFormatting Where substr(User, 1, length(@ProfileId) + 1) = @ProfileId || '_'"
                     OleDbSelectCommand.ExecuteNonQuery()
                     OleDbSelectCommand.CommandText = "Delete from MincolsFormatting Where User = @ProfileId"
                     OleDbSelectCommand.ExecuteNonQuery()
@@ -346,6 +347,7 @@ Public Class frmPermissions
         Catch ex As Exception
             estimate.RollbackTransaction(False)
             MyError(ex, True)
+            Exit Sub
         End Try
 
         ' Index 0 is the last-used entry, saved as an empty default.
