@@ -37,6 +37,7 @@ Partial Public Class frmPrintSettings
     Private Sub frmPrintSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Loading = True
+            cmbPrinter.Items.Clear()
 
 
             ' Parcours de la collection
@@ -153,8 +154,8 @@ Partial Public Class frmPrintSettings
         ' Printing waits until paging is complete whenever the end page is needed.
         Dim NeedEndPage As Boolean = False
         If CurrentPage = True Then
-            FromPage = CurrentPage
-            ToPage = CurrentPage
+            FromPage = _CurrentPage
+            ToPage = _CurrentPage
             NeedEndPage = clreport.MultiReport.EndPageNeeded
         ElseIf AllPages = True Then
             ' Printing all pages always waits for paging to finish.
