@@ -697,7 +697,7 @@ Public Class frmScenarios
             Dim theStoredWorkbook As SpreadsheetGear.IWorkbook = Me.theWorkbookStored
             Dim theStoredSheet As SpreadsheetGear.IWorksheet = theStoredWorkbook.Worksheets(1)
 
-            For c = startingFreeColumn To Me.endingFreeColumn
+            For c = startingFreeColumn To startingFreeColumn + 256
                 ' Row c - startingFreeColumn of the data sheet holds the mode keyword of free
                 ' column c, as written by SaveToEstimate. Anything other than FORMULA or ANYTHING,
                 ' including a blank cell, is taken as VALUES.
@@ -818,7 +818,9 @@ Public Class frmScenarios
                     Dim UID As String = worksheet.Cells(r, 0).Text
                     If UID <> "" Then
                         If oldGuidvsOldRowInTheFirstWorkbook.ContainsKey(UID) Then
-                            theOldRowNewRowDictionary.Add(oldGuidvsOldRowInTheFirstWorkbook.Item(UID), r + 1)
+                            If Not theOldRowNewRowDictionary.ContainsKey(oldGuidvsOldRowInTheFirstWorkbook.Item(UID)) Then
+                                theOldRowNewRowDictionary.Add(oldGuidvsOldRowInTheFirstWorkbook.Item(UID), r + 1)
+                            End If
                             Dim oldRow As Integer = oldGuidvsOldRowInTheFirstWorkbook.Item(UID) - 1
                             For c = Me.startingFreeColumn To Me.endingFreeColumn
                                 Select Case Me.theWorkbook.Worksheets(0).Cells(0, c).Text
@@ -1017,7 +1019,7 @@ Public Class frmScenarios
             If Me.theWorkbook.Worksheets(0).Range(1, c).EntireMergeArea.ColumnCount > 1 Then
                 Dim rangeGrouped As SpreadsheetGear.IRange = Me.theWorkbook.Worksheets(0).Range(1, c).EntireMergeArea
                 Me.theWorkbook.Worksheets(0).Range(1, rangeGrouped.Column + 1, 1, rangeGrouped.Column + rangeGrouped.ColumnCount - 1).EntireColumn.Group()
-                c = c + Me.theWorkbook.Worksheets(0).Range(1, c).EntireMergeArea.ColumnCount
+                c = c + Me.theWorkbook.Worksheets(0).Range(1, c).EntireMergeArea.ColumnCount - 1
             End If
         Next
     End Sub
@@ -1088,7 +1090,7 @@ Public Class frmScenarios
                     ' only when the selection is exactly one merged area.
                     If theRange.Row = 1 And theRange.RowCount = 1 Then
                         If theRange.ColumnCount > 1 Then
-                            If theRange.MergeCells AndAlso theRange Is theRange.EntireMergeArea Then
+                            If theRange.MergeCells AndAlso theRange.Address = theRange.EntireMergeArea.Address Then
                                 UnmergeCellsToolStripMenuItem.Enabled = True
                             Else
                                 MergeCellsToolStripMenuItem.Enabled = True
@@ -1154,7 +1156,7 @@ Public Class frmScenarios
             If theRange.Row = Me.rowForTitles And theRange.RowCount = 1 Then
                 If theRange.Column >= Me.startingFreeColumn And theRange.Column <= Me.endingFreeColumn Then
                     If theRange.ColumnCount > 1 Then
-                        If Not theRange.MergeCells OrElse Not theRange Is theRange.EntireMergeArea Then
+                        If Not theRange.MergeCells OrElse theRange.Address <> theRange.EntireMergeArea.Address Then
                             WorkbookView1.ActiveWorksheet.Unprotect("")
                             ' Pushed before merging so the undo entry records the cells as they
                             ' were.
@@ -1182,11 +1184,11 @@ Public Class frmScenarios
             If theRange.Row = Me.rowForTitles And theRange.RowCount = 1 Then
                 If theRange.Column >= Me.startingFreeColumn And theRange.Column <= Me.endingFreeColumn Then
                     If theRange.ColumnCount > 1 Then
-                        If theRange.MergeCells AndAlso theRange Is theRange.EntireMergeArea Then
+                        If theRange.MergeCells AndAlso theRange.Address = theRange.EntireMergeArea.Address Then
                             WorkbookView1.ActiveWorksheet.Unprotect("")
                             theRange = theRange.Cells(0, 0).EntireMergeArea
-                            theRange.UnMerge()
                             CType(WorkbookView1.ActiveCommandManager, clScenariosCommandManager).PushToUndoStack(theRange, My.Resources.Resources.UnmergeHeadings)
+                            theRange.UnMerge()
                             theRange.EntireColumn.Ungroup()
                             theRange.Borders(SpreadsheetGear.BordersIndex.EdgeLeft).LineStyle = SpreadsheetGear.LineStyle.None
                             theRange.Borders(SpreadsheetGear.BordersIndex.EdgeRight).LineStyle = SpreadsheetGear.LineStyle.None
@@ -1507,10 +1509,13 @@ Public Class frmScenarios
 
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        Me.fileIsSaved = False
         SaveToEstimate()
         'Saving to estimate
-        Me.WorkbookView1.ActiveWorkbook.IsModified = False
-        Me.Button1.Enabled = False
+        If Me.fileIsSaved Then
+            Me.WorkbookView1.ActiveWorkbook.IsModified = False
+            Me.Button1.Enabled = False
+        End If
     End Sub
 
     ''' <summary>
@@ -1588,9 +1593,10 @@ Public Class frmScenarios
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         If CheckNeedToSave() Then
-            ' Cleared after the check so the Closing handler, which reads IsModified, does not
-            ' count these edits again.
+            ' Cleared after the check so the Closing handler, which reads IsModified and
+            ' _mustSaveAnyway, does not count these edits again.
             Me.WorkbookView1.ActiveWorkbook.IsModified = False
+            Me._mustSaveAnyway = False
             Me.Close()
         End If
     End Sub
@@ -1602,8 +1608,9 @@ Public Class frmScenarios
         If Me.WorkbookView1.ActiveWorkbook.IsModified OrElse Me._mustSaveAnyway Then
             Dim Answer As MsgBoxResult = MsgBox(My.Resources.Resources.SceanriosHaveBeenModified, MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Resources.Resources.SaveYourChanges)
             If Answer = MsgBoxResult.Yes Then
+                Me.fileIsSaved = False
                 Me.SaveToEstimate()
-                Return True
+                Return Me.fileIsSaved
             ElseIf Answer = MsgBoxResult.No Then
                 Return True
             Else
