@@ -111,15 +111,16 @@ Public Class frmSelectLinkedTask
         SelectedTask = Labels(ListBox1.SelectedItem)
         If SelectedTask <> "" Then
             ' The grid row passed on is the stored screen position plus one.
-            Dim PosCommand As New SQLiteCommand("Select BOQPosOnScreen + 1 from BoQ Where ProgressStatementItBelongs = @ProgressStatement AND BoQHexIndex = @SelectedTask", estimate.EstimateConnection)
-            PosCommand.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
-            PosCommand.Parameters.AddWithValue("@SelectedTask", SelectedTask)
-            Dim index As Object = PosCommand.ExecuteScalar()
-            ' ExecuteScalar gives Nothing when no row matches and DBNull when the column is empty;
-            ' both leave the grid where it is.
-            If index IsNot Nothing AndAlso Not IsDBNull(index) Then
-                clboq.NavigateToTaskAndRow(SelectedTask, CInt(index), -1, False, False)
-            End If
+            Using PosCommand As New SQLiteCommand("Select BOQPosOnScreen + 1 from BoQ Where ProgressStatementItBelongs = @ProgressStatement AND BoQHexIndex = @SelectedTask", estimate.EstimateConnection)
+                PosCommand.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+                PosCommand.Parameters.AddWithValue("@SelectedTask", SelectedTask)
+                Dim index As Object = PosCommand.ExecuteScalar()
+                ' ExecuteScalar gives Nothing when no row matches and DBNull when the column is empty;
+                ' both leave the grid where it is.
+                If index IsNot Nothing AndAlso Not IsDBNull(index) Then
+                    clboq.NavigateToTaskAndRow(SelectedTask, CInt(index), -1, False, False)
+                End If
+            End Using
         End If
     End Sub
 
