@@ -96,6 +96,8 @@ Partial Public Class frmSummary
         Dim Adapter = New SQLiteDataAdapter(Cmd)
         Dim Dt As New DataTable
         Adapter.Fill(Dt)
+        Adapter.Dispose()
+        Cmd.Dispose()
         Dim myUserpath As String = estimate.UserPath
         ' With an empty user path, the current owner and its starred entry are not offered.
         If Not myUserpath = "" Then
