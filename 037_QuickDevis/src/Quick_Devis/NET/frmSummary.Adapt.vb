@@ -141,8 +141,8 @@ Partial Public Class frmSummary
                         If Strings.Len(boqtoparse) > 3 Then
                             barcode = "\" & barcode
                         End If
-                        boqtoparse = boqtoparse.Substring(0, Strings.Len(boqtoparse) - 3)
                     End If
+                    boqtoparse = boqtoparse.Substring(0, Strings.Len(boqtoparse) - 3)
                     reader.Close()
                 Loop
                 ' A zero quantity at any level makes the product zero. It falls back to 1, so the
@@ -665,10 +665,10 @@ Partial Public Class frmSummary
             Dim secondViewQuery As String
 
             ' The view filters use the aliases mn and bq, so the conditions built for m and b are
-            ' rewritten. Every occurrence of m. or b. in the text is replaced. baseNumber keeps
-            ' its ba alias.
-            clause = clause.Replace("m.", "mn.")
-            clause = clause.Replace("b.", "bq.")
+            ' rewritten. Only the alias references are replaced, not the quoted values. baseNumber
+            ' keeps its ba alias.
+            clause = clause.Replace("substr(m.Freefield", "substr(mn.Freefield")
+            clause = clause.Replace(" AND b.BOQTheTaskOwner ", " AND bq.BOQTheTaskOwner ")
             minuteNumber = minuteNumber.Replace("m.", "mn.")
 
             wherestatement = ""
@@ -762,12 +762,16 @@ Partial Public Class frmSummary
                         secondViewQuery = "SELECT "
                         sqlCommandForView = "SELECT "
                         For Each columnName In SortedSelectedColumnNamesMNoFinal.Keys
-                            secondViewQuery += "SUM(QTYPart2s * " & columnName & ") AS " & columnName & ","
-                            sqlCommandForView += "SUM(" & columnName & ") AS " & columnName & ","
+                            If dicoForCalculation(columnName) = index1 Then
+                                secondViewQuery += "SUM(QTYPart2s * " & columnName & ") AS " & columnName & ","
+                                sqlCommandForView += "SUM(" & columnName & ") AS " & columnName & ","
+                            End If
                         Next
                         For Each columnName In SortedSelectedColumnNamesM.Keys
-                            secondViewQuery += "SUM(QTYPart1s * " & columnName & ") AS " & columnName & ","
-                            sqlCommandForView += "SUM(" & columnName & ") AS " & columnName & ","
+                            If dicoForCalculation(columnName) = index1 Then
+                                secondViewQuery += "SUM(QTYPart1s * " & columnName & ") AS " & columnName & ","
+                                sqlCommandForView += "SUM(" & columnName & ") AS " & columnName & ","
+                            End If
                         Next
                         secondViewQuery = secondViewQuery.Trim(",")
                         sqlCommandForView = sqlCommandForView.Trim(",")
