@@ -76,12 +76,12 @@ Public Class frmUpdateRowsQuestions
         ' IdentifyOn is a bit mask and each set bit blanks one field: 1 reference, 2 description,
         ' 4 family, 8 manufacturer, 16 user field. For example, 3 blanks the reference and
         ' description and shows the other three.
-        lblDescription1.Text = If((IdentifyOn And 2) <> 0, "", drow("Description"))
+        lblDescription1.Text = If((IdentifyOn And 2) <> 0, "", drow("Description").ToString())
         lblReference1.Text = If((IdentifyOn And 1) <> 0, "", drow("Reference"))
-        lblFamily1.Text = If((IdentifyOn And 4) <> 0, "", drow("Family"))
-        lblManufacturer1.Text = If((IdentifyOn And 8) <> 0, "", drow("Manufacturer"))
+        lblFamily1.Text = If((IdentifyOn And 4) <> 0, "", drow("Family").ToString())
+        lblManufacturer1.Text = If((IdentifyOn And 8) <> 0, "", drow("Manufacturer").ToString())
 
-        Me.lblUserField1.Text = If((IdentifyOn And 16) <> 0, "", drow("UserDefinedField"))
+        Me.lblUserField1.Text = If((IdentifyOn And 16) <> 0, "", drow("UserDefinedField").ToString())
         Me.PictureBox1.Image = SystemIcons.Question.ToBitmap
 
         Me.btnContinue.Select()
