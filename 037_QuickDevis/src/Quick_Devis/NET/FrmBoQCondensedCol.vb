@@ -10,6 +10,7 @@ Partial Public Class frmBoQCondensedCol
 
     Friend wbView As MelneRia.MyWorkbookView
     Dim RowForName As Integer = 0
+    Dim ShownColumnID As String = ""
 
     ''' <summary>
     ''' This is False when the shown text already references a BoQXLS_ name (a case-sensitive test).
@@ -65,6 +66,8 @@ Partial Public Class frmBoQCondensedCol
                 txtColumnID.Text += "+" + ws.Cells(9, Cell.Column).Text
             End If
         End If
+
+        ShownColumnID = txtColumnID.Text
 
         txtNumberID.Text = CType(ws.Cells(1, Cell.Column).Value, Integer).ToString
 
@@ -134,7 +137,7 @@ Partial Public Class frmBoQCondensedCol
         ' The old identifier is read from row 7 and passed to the estimate rename before row 7 is
         ' overwritten. Reversing these two steps would pass the new ID as both the old and the new
         ' name.
-        If txtColumnID.Enabled AndAlso txtColumnID.Visible AndAlso Cell.Worksheet.Cells(7, Cell.Column).Value <> txtColumnID.Text Then
+        If txtColumnID.Enabled AndAlso txtColumnID.Visible AndAlso txtColumnID.Text <> ShownColumnID AndAlso Cell.Worksheet.Cells(7, Cell.Column).Value <> txtColumnID.Text Then
             estimate.ChangeFreeWbsColumnID(Cell.Worksheet.Cells(7, Cell.Column).Value, txtColumnID.Text)
             Cell.Worksheet.Cells(7, Cell.Column).Value = txtColumnID.Text
         End If
