@@ -119,7 +119,7 @@ Partial Friend Class GemBoxProcess
             End Try
         End If
 
-        ' Previous outputs under these three names are removed, so the existence test after saving
+        ' Previous outputs under these four names are removed, so the existence test after saving
         ' sees only files written in this run.
         If File.Exists(TargetFileNoSuffix & NaturalFileExtension) Then
             Try
@@ -127,6 +127,17 @@ Partial Friend Class GemBoxProcess
 
             Catch ex As Exception
                 Return My.Resources.Resources.CannotRemFile & " " & TargetFileNoSuffix & NaturalFileExtension & vbCrLf &
+                    vbCrLf &
+                    ex.Message
+            End Try
+        End If
+
+        Dim OtherWordExtension As String = If(NaturalFileExtension = ".docx", ".docm", ".docx")
+        If File.Exists(TargetFileNoSuffix & OtherWordExtension) Then
+            Try
+                File.Delete(TargetFileNoSuffix & OtherWordExtension)
+            Catch ex As Exception
+                Return My.Resources.Resources.CannotRemFile & " " & TargetFileNoSuffix & OtherWordExtension & vbCrLf &
                     vbCrLf &
                     ex.Message
             End Try
