@@ -509,7 +509,7 @@ Partial Friend Class GemBoxProcess
 
                                                 ElseIf i = EndIndex Then
                                                     ' removes thru run indexes
-                                                    If EndIndexInline > 0 Then
+                                                    If EndIndexInline > -1 Then
 
                                                         ' Removes EndIndexInline + 1 inlines from the front,
                                                         ' including the bookmark end. With the end at 3,
