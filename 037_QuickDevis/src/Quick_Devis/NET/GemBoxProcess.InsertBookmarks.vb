@@ -177,7 +177,7 @@ Namespace Quick_Devis.NET
 					QDAPI.clGuiWrapper.MainWaitingBar.StopAllProcesses()
 				End If
 				MdlCommonQDV.MsgBox(My.Resources.Resources.CantManageInsertBMK & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, My.Resources.Resources.CannotRefresh, 0)
-				Return False
+				Return My.Resources.Resources.CantManageInsertBMK & " " & ex.Message
 			End Try
 
 			If ds.BmkInsertArray.Length > 0 Then
