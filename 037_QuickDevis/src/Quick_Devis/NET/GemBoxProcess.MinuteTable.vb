@@ -226,8 +226,8 @@ Partial Class GemBoxProcess
                                                     MyRow(curCol) = ""
                                                     curCol = curCol + 1
                                                 Else
-                                                    Select Case VarColsWBS.FieldFormat
-                                                        Case FieldFormat.ffString
+                                                    Select Case VarcolsMinutes.Item(Trim(MySplittedFields(ij))).FieldFormat
+                                                        Case FieldFormat.ffString, FieldFormat.ffStringRequired
                                                             MyRow(curCol) = Fields.Item(Trim(MySplittedFields(ij))).Item(i).ToString
                                                             curCol = curCol + 1
                                                         Case Else
@@ -394,7 +394,7 @@ Partial Class GemBoxProcess
                 Else
                     'Let's add the headers. First let's see if the grouping is at the right top level
 
-                    If ds.PatternWBS(IndexOfWBSInPattern).ShowSortingTotals AndAlso GroupedStructKey(MyI - RowInMinutesToStartWith) <> KeyRangeInGroup Then
+                    If ds.PatternWBS(IndexOfWBSInPattern).ShowSortingTotals AndAlso Trim(GroupedStructKey(MyI - RowInMinutesToStartWith)) <> KeyRangeInGroup Then
                         ' The previous family got at least one row: its total is inserted and
                         ' duplicates are merged among its rows, from RowNumberPresentLine up to
                         ' the row before the total.
@@ -611,7 +611,8 @@ Partial Class GemBoxProcess
                 End If
 
                 ' Verify if there are requests to include documents imbedded in the minutes
-                If (Fields("EmbeddedWord")(MyI).ToString.ToLower = "x") Then
+                Dim EmbeddedFieldRow As Integer = If(sortedRangesFound, GroupedStructOrder(MyI - RowInMinutesToStartWith), MyI)
+                If (Fields("EmbeddedWord")(EmbeddedFieldRow).ToString.ToLower = "x") Then
                     Dim ToIncludeDocument As Boolean = False
                     If Not ToPopulateAWBS Then
                         If ds.IncudeDocuments = IncludeDocumentsValues.WbsAndMinutes Or _
@@ -633,7 +634,7 @@ Partial Class GemBoxProcess
                             ' The blob is looked up by task identifier and the row's LineNumber;
                             ' an empty or missing blob writes no file and is handled as a missing
                             ' file.
-                            Dim NummerInTask As Int32 = Fields("LineNumber")(MyI)
+                            Dim NummerInTask As Int32 = Fields("LineNumber")(EmbeddedFieldRow)
 
                             Dim BlobRowType As QDAPI.Common.RowType = Nothing
                             Dim blob() As Byte = estimate.GetRowInfoBlob(IdentifierToTask, NummerInTask, "EmbeddedWord", BlobRowType)
@@ -669,10 +670,10 @@ Partial Class GemBoxProcess
                                     ' Beginning of row
                                     If Not ToIncludeInMiddleOfTable Then
                                         InsertDocument(DocumentToManage, PicturetoManage, False, MergedCellRow, Nothing, 0, Nothing, _
-                                           IdentifierToTask, MyI, "", "", 0, -1, IndexOfWBSInPattern)
+                                           IdentifierToTask, EmbeddedFieldRow, "", "", 0, -1, IndexOfWBSInPattern)
                                     Else
                                         InsertDocument(DocumentToManage, PicturetoManage, False, MergedCellRow, Nothing, 0, Nothing, _
-                                           IdentifierToTask, MyI, "", "", PositionInMiddleOfTable - 1, -1, IndexOfWBSInPattern)
+                                           IdentifierToTask, EmbeddedFieldRow, "", "", PositionInMiddleOfTable - 1, -1, IndexOfWBSInPattern)
                                     End If
 
                                     MinuteTable.Rows.Insert(BeginRowInMinutesToAdd, MergedCellRow)
@@ -680,8 +681,8 @@ Partial Class GemBoxProcess
 
                                     DocumentToManage = Nothing
                                     PicturetoManage = Nothing
-                                    File.Delete(stringa)
                                 End If
+                                File.Delete(stringa)
                             Else
                                 If Not ds.IgnoreAllMissingFiles Then
 
