@@ -266,8 +266,8 @@ Partial Friend Class GemBoxProcess
             nameLastRow = New TableRow(document, New TableCell() {New TableCell(document, New Block() {New Paragraph(document)}) With {.ColumnSpan = GetColumnCountOfLastRow(MinuteTable)}})
         Else
             Dim MergedRow As TableRow = Nothing
-            ' The pattern's HasHeader is read even when ToPopulateAWBS is False.
-            If ds.PatternWBS(IndexOfWBSInPattern).HasHeader Then
+            ' HasHeader comes from the WBS pattern when ToPopulateAWBS is True, else from the minutes pattern.
+            If (ToPopulateAWBS AndAlso ds.PatternWBS(IndexOfWBSInPattern).HasHeader) OrElse (Not ToPopulateAWBS AndAlso ds.PatternMinutes.HasHeader) Then
                 MergedRow = MinuteTable.Rows(1).Clone(True)
             Else
                 MergedRow = MinuteTable.Rows(0).Clone(True)
