@@ -302,7 +302,10 @@ Partial Public Class LoadSettings
                         End If
                     End If
                 Next
-                If NoTrue Then orgws.Range.Columns(0, i).EntireColumn.Delete()
+                If NoTrue Then
+                    orgws.Range.Columns(0, i).EntireColumn.Delete()
+                    i -= 1
+                End If
             Next
             orgbk.Save()
 orgbkClose:
@@ -316,7 +319,7 @@ orgbkClose:
 
     Private Function FitInCrontrolWith(ByVal FullPathToFile As String, ByVal Control As System.Windows.Forms.ListBox) As String
         Dim origpath As String = FullPathToFile
-        Dim g As Graphics = Control.CreateGraphics
+        Using g As Graphics = Control.CreateGraphics
         If g.MeasureString(origpath, Control.Font).Width > Control.Width Then
             Dim Filename As String = System.IO.Path.GetFileName(origpath)
             ' Mid takes the character just before the file name, so the separator stays:
@@ -342,6 +345,7 @@ orgbkClose:
         Else
             Return FullPathToFile
         End If
+        End Using
     End Function
 
     Private Sub ListBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
@@ -458,6 +462,7 @@ orgbkClose:
                 With PanelOverhead
                     .Height += 24
                     Dim pic As New System.Windows.Forms.PictureBox
+                    pic.Name = "OVERHEAD_WARNING_" & i
                     pic.Image = My.Resources.WarningEnabled
                     If Not Me._fromNonTransparentChild Then
                         pic.Enabled = True
@@ -487,17 +492,22 @@ orgbkClose:
     Private Sub RemoveOverheadCheckBoxesAndHandlers()
         ' Matches are collected first and removed afterwards, because removing from Controls while
         ' enumerating it would break the loop.
-        Dim list As New System.Collections.Generic.List(Of Elegant.Ui.CheckBox)
+        Dim list As New System.Collections.Generic.List(Of System.Windows.Forms.Control)
         For Each i In PanelOverhead.Controls
-            If i.GetType.Name = "CheckBox" Then
-                Dim j As Elegant.Ui.CheckBox = i
-                If Strings.Left(j.Name & Space(17), 17) = "OVERHEAD_XTENDED_" Then
+            If i.GetType.Name = "CheckBox" OrElse TypeOf i Is System.Windows.Forms.PictureBox Then
+                Dim j As System.Windows.Forms.Control = i
+                If Strings.Left(j.Name & Space(17), 17) = "OVERHEAD_XTENDED_" OrElse Strings.Left(j.Name & Space(17), 17) = "OVERHEAD_WARNING_" Then
                     list.Add(j)
                 End If
             End If
         Next
         For Each i In list
             PanelOverhead.Controls.Remove(i)
+            If TypeOf i Is System.Windows.Forms.PictureBox Then
+                RemoveHandler i.Click, AddressOf ClickHelpForSetOfFields
+                RemoveHandler i.Click, AddressOf ClickHelpForUserSheets
+            End If
+            i.Dispose()
         Next
     End Sub
 
