@@ -153,8 +153,8 @@ Partial Public Class LoadSettings
             NavigationBar.Enabled = False
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
+            Dim Alles As QDAPI.Estimate = Nothing
             Try
-                Dim Alles As QDAPI.Estimate = Nothing
                 ' Reset before opening so that a failed read leaves NoGantt. The real value is
                 ' stored only after a successful read.
                 _ganttInSourceSelected = QDAPI.Estimate.EGantt.NoGantt
@@ -228,6 +228,7 @@ Partial Public Class LoadSettings
                 _ganttInSourceSelected = Alles.GanttFeature
 
                 Alles.CloseEstimate()
+                Alles = Nothing
 
                 ' This runs after both dictionaries are rebuilt for this source. Entries from any
                 ' earlier source were dropped when the dictionaries were recreated.
@@ -247,6 +248,7 @@ Partial Public Class LoadSettings
             Finally
                 ' The upgrade suppression applies to one read only, so it is cleared on every exit
                 ' path.
+                If Alles IsNot Nothing Then Alles.CloseEstimate()
                 frmestimate.EstimateHandler.DoNotUpgradeEstimate = False
                 WaitMessage.Visible = False
                 ListBox1.Visible = True
@@ -279,7 +281,7 @@ Partial Public Class LoadSettings
 
 
     Private Sub AddFile_Click(sender As Object, e As EventArgs) Handles AddFile.Click
-        Dim browse As New OpenFileDialog()
+        Using browse As New OpenFileDialog()
         browse.Title = My.Resources.Resources.MDI_OpenEstimate
         browse.Filter = My.Resources.Resources.EstimateSettings_Dlg_Filter1
 
@@ -309,6 +311,7 @@ Partial Public Class LoadSettings
                 ListBox1.SelectedIndex = lBox
             End If
         End If
+        End Using
     End Sub
 
 
