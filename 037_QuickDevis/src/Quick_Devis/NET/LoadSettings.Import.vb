@@ -345,12 +345,14 @@ Partial Public Class LoadSettings
                         estimate.SetRoundingLevels(RoundStrucCurrent)
                     End If
                 End If
-                ' The two BoQ blobs keep the source's ProgressStatementItBelongs value. The WBS
+                ' The two BoQ blobs are restamped with this estimate's progress statement. The WBS
                 ' rows of the current progress statement are then cleared and the WBS sheet is
                 ' rebuilt.
                 If WholeBOQ.Checked Then
-                    SQLiteExecNonQuery("Insert Or Replace Into Environ (ProgressStatementItBelongs, ID, BinaryData, FileName) Select ProgressStatementItBelongs, ID, BinaryData, FileName From SourceEstimate.Environ Where ID = '#WBSBOQ_Formatted#' AND ProgressStatementItBelongs = " & SourceEstimate.ProgressStatement, cmd)
-                    SQLiteExecNonQuery("Insert Or Replace Into Environ (ProgressStatementItBelongs, ID, BinaryData, FileName) Select ProgressStatementItBelongs, ID, BinaryData, FileName From SourceEstimate.Environ Where ID = '#ORIGINALBOQ#' AND ProgressStatementItBelongs = " & SourceEstimate.ProgressStatement, cmd)
+                    cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+                    SQLiteExecNonQuery("Insert Or Replace Into Environ (ProgressStatementItBelongs, ID, BinaryData, FileName) Select @ProgressStatement, ID, BinaryData, FileName From SourceEstimate.Environ Where ID = '#WBSBOQ_Formatted#' AND ProgressStatementItBelongs = " & SourceEstimate.ProgressStatement, cmd)
+                    SQLiteExecNonQuery("Insert Or Replace Into Environ (ProgressStatementItBelongs, ID, BinaryData, FileName) Select @ProgressStatement, ID, BinaryData, FileName From SourceEstimate.Environ Where ID = '#ORIGINALBOQ#' AND ProgressStatementItBelongs = " & SourceEstimate.ProgressStatement, cmd)
+                    cmd.Parameters.Clear()
                     SQLiteExecNonQuery("Delete From WBS Where ProgressStatementItBelongs = " & estimate.ProgressStatement, cmd)
                     frmestimate.clWBS.Initialize(True)
                     estimate.AdaptWBSEntries()
@@ -581,10 +583,12 @@ Partial Public Class LoadSettings
                     MustResetEstimate = True
                 Else
                     ' Updates are suspended and the calculation mode is replaced while sheets are
-                    ' copied. The saved mode and EndUpdate are applied at 886 and 887.
+                    ' copied. The saved mode and EndUpdate are applied in the Finally below.
                     Dim targetWBk As SpreadsheetGear.IWorkbook = estimate.GetOverheadWorkbook
                     targetWBk.WorkbookSet.BeginUpdate()
                     Dim calcMode As SpreadsheetGear.Calculation = targetWBk.WorkbookSet.Calculation
+                    Dim wbkSourceCopyWithOriginalData As SpreadsheetGear.IWorkbook = Nothing
+                    Try
                     targetWBk.WorkbookSet.Calculation = CType(0, SpreadsheetGear.Calculation)
                     Dim sourceWbk As SpreadsheetGear.IWorkbook = SourceEstimate.GetOverheadWorkbook
                     ' The source workbook is renamed so that links copied from it into this
@@ -598,7 +602,6 @@ Partial Public Class LoadSettings
                     ' is opened at 692 only when an existing sheet is replaced. Its cells then
                     ' serve as the original values compared at 822.
                     Dim ms As Byte() = targetWBk.SaveToMemory(CType(0, SpreadsheetGear.FileFormat))
-                    Dim wbkSourceCopyWithOriginalData As SpreadsheetGear.IWorkbook = Nothing
                     Dim newSheetsFormSource As List(Of SpreadsheetGear.IWorksheet)
                     Dim invalidrefCountCopied As Integer
                     Dim CellToCompareLinks As Dictionary(Of SpreadsheetGear.IRange, SpreadsheetGear.IWorksheet)
@@ -633,12 +636,12 @@ Partial Public Class LoadSettings
                             If nbOfRowsInSource <> nbOfRowsInTarget Then
                                 estimate.SetNbOfRows(ws2, nbOfRowsInSource)
                             End If
-                        End If
                         ws2.Unprotect("")
                         ws.Cells(11, 0, 11 + nbOfRowsInSource - 1, 1).Copy(ws2.Cells(11, 0, 11 + nbOfRowsInSource - 1, 1), CType(8, SpreadsheetGear.PasteType), SpreadsheetGear.PasteOperation.None, False, False)
                         ws.Cells(11, 247, 11 + nbOfRowsInSource - 1, 247).Copy(ws2.Cells(11, 247, 11 + nbOfRowsInSource - 1, 247), CType(8, SpreadsheetGear.PasteType), SpreadsheetGear.PasteOperation.None, False, False)
                         ws.Cells("$F$3").Copy(ws2.Cells("$F$3"), CType(8, SpreadsheetGear.PasteType), SpreadsheetGear.PasteOperation.None, False, False)
                         ws2.Protect("")
+                        End If
                         MustUpdateOverhead = True
                     End If
                     ' The matching sheets are found as follows. A "$" set of fields matches on IV4
@@ -970,6 +973,7 @@ Partial Public Class LoadSettings
                                     For Each name As String In nameOfNewSheetsFormSource
                                         If cell.Formula.Contains(name) Then
                                             CellsToPromptCheck.Add(cell)
+                                            Exit For
                                         End If
                                     Next
                                 End If
@@ -1019,9 +1023,11 @@ Partial Public Class LoadSettings
 
                     End If
                     sourceWbk.Close()
+                    Finally
                     If wbkSourceCopyWithOriginalData IsNot Nothing Then wbkSourceCopyWithOriginalData.Close()
                     targetWBk.WorkbookSet.Calculation = calcMode
                     targetWBk.WorkbookSet.EndUpdate()
+                    End Try
                 End If
                 If MiscellaneousVATRate.Checked Then
                     UpdateValue(SourceEstimate, "VATEnabled", False)
