@@ -67,6 +67,7 @@ Public Class MyPrintDocument
     Protected Overrides Sub OnBeginPrint(ByVal e As PrintEventArgs)
         MyBase.OnBeginPrint(e)
         ' Numbering starts at FromPage, and 0 counts as page 1.
+        Pagecount = 0
         currentpage = FromPage
 
         If currentpage = 0 Then
