@@ -13,6 +13,10 @@ Public Class TotalFromColumn
 
     Dim clReports As clReports
     Public Overrides Sub Evaluate(ByVal arguments As SpreadsheetGear.CustomFunctions.IArguments, ByVal result As SpreadsheetGear.CustomFunctions.IValue)
+        If clReports Is Nothing Then
+            result.Error = SpreadsheetGear.ValueError.NA
+            Exit Sub
+        End If
         ' Evaluations that share the same report object run one at a time.
         SyncLock clReports
             ' The column number from the letter is offset by 26 before it indexes the expanded
