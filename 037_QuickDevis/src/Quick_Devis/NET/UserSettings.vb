@@ -86,11 +86,11 @@ Friend Class UserSettings
 
             'First remove all old settings
             DatesToDelete = New List(Of String)
-            For Each MySetting In AllSettings.Values
+            For Each MySetting In AllSettings
                 ' Entries last saved more than 90 days ago are dropped. Their keys are collected
                 ' first because a dictionary cannot change while it is enumerated.
-                If MySetting.LastDate < Date.Now.Subtract(TimeSpan.FromDays(90)) Then
-                    DatesToDelete.Add(MySetting.FileName)
+                If MySetting.Value.LastDate < Date.Now.Subtract(TimeSpan.FromDays(90)) Then
+                    DatesToDelete.Add(MySetting.Key)
                 End If
             Next
             For Each LasSetting As String In DatesToDelete
