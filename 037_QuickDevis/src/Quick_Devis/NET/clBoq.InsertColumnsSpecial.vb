@@ -195,8 +195,8 @@ Partial Public Class clBoq
 
                 Case "_Allocate_SYSOverheadAmount"
                     ExpandedWorksheet.Cells(9, L).Value = "M"
-                    ExpandedWorksheet.Cells(10, L).Value = "=BoQXLS_Allocate"
-                    ExpandedWorksheet.Cells(11, L).Value = "=BoQXLS_SYSOverheadAmount"
+                    ExpandedWorksheet.Cells(10, L).Formula = "=BoQXLS_Allocate"
+                    ExpandedWorksheet.Cells(11, L).Formula = "=BoQXLS_SYSOverheadAmount"
                     ExpandedWorksheet.Workbook.Names.Add("BoQXLS_Allocate", "=""" & My.Resources.Resources.BoQXLS_Allocate & """")
                     ' This name is a fixed literal, not a resource string.
                     ExpandedWorksheet.Workbook.Names.Add("BoQXLS_SYSOverheadAmount", "=""SYS_Overhead_Amount""")
