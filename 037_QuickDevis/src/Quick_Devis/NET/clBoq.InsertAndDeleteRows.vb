@@ -47,6 +47,7 @@ Namespace Quick_Devis.NET
                     Dim CountCommand As New SQLiteCommand("Select Count(*) From BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BOQLinkedToParent = @Parent", estimate.EstimateConnection)
                     CountCommand.Parameters.AddWithValue("@Parent", Parent)
                     Dim Nbdocu As Long = CType(CountCommand.ExecuteScalar, Long)
+                    CountCommand.Dispose()
                     If Nbdocu > 1 Then
                         TaskforcedToCondsensed = True
                         OldestLinkedParent = Parent
@@ -59,6 +60,8 @@ Namespace Quick_Devis.NET
                         Dim mySQLiteAdapter As New SQLiteDataAdapter(MySelect)
                         Dim myDatatable As New DataTable()
                         mySQLiteAdapter.Fill(myDatatable)
+                        mySQLiteAdapter.Dispose()
+                        MySelect.Dispose()
 
                         For Each row3 As DataRow In myDatatable.Rows
                             Dim ParentOfLink As String = row3("BOQLinkedToParent").ToString().Trim
@@ -80,6 +83,8 @@ Namespace Quick_Devis.NET
                             Dim LinkedTasksAdapter As New SQLiteDataAdapter(LinkedTasks)
                             Dim LinkedTasksDatatable As New DataTable()
                             LinkedTasksAdapter.Fill(LinkedTasksDatatable)
+                            LinkedTasksAdapter.Dispose()
+                            LinkedTasks.Dispose()
 
                             For Each row4 As DataRow In LinkedTasksDatatable.Rows
                                 Dim TaskIndex As String = row4("BOQHexIndex").ToString().Trim
