@@ -398,13 +398,13 @@ Partial Public Class clBoq
 
         ' On restaure toutes les colonnes que l'utilisateur ne pourra pas déplacer/supprimer
         frmEstimate.UnprotectBOQ()
-        ' The range is 9 to 16, so Condensed column 17 and the Expanded columns mapped to it,
-        ' hidden by HideCoCColumns, stay hidden.
-        CondensedWorksheet.Cells(0, 9, 0, 16).EntireColumn.Hidden = False
+        ' The range is 9 to 17, matching the columns hidden by HideCoCColumns, together with
+        ' the Expanded columns mapped to them.
+        CondensedWorksheet.Cells(0, 9, 0, 17).EntireColumn.Hidden = False
 
         For Column As Integer = 26 To MaxCol
             If CondensedRefs.ContainsKey(Column) Then
-                If CondensedRefs(Column) >= 9 AndAlso CondensedRefs(Column) <= 16 Then
+                If CondensedRefs(Column) >= 9 AndAlso CondensedRefs(Column) <= 17 Then
                     ExpandedWorksheet.Cells(0, Column).EntireColumn.Hidden = False
                     If Not ExpandedWorksheet.Cells(6, Column).Text.Contains("V") Then ExpandedWorksheet.Cells(6, Column).Value = ExpandedWorksheet.Cells(6, Column).Text.Replace("H", "") & "V"
                 End If
