@@ -270,7 +270,7 @@ Partial Public Class clBoq
             WhereClause = WhereClause.Replace("WHERE ", "WHERE b.ProgressStatementItBelongs = " & estimate.ProgressStatement & " And m.ProgressStatementItBelongs = " & estimate.ProgressStatement & " And m.LineNumber = 0 And ")
         Else
             whereClauseBoqOnly = "WHERE b.ProgressStatementItBelongs = " & estimate.ProgressStatement
-            WhereClause = "WHERE b.ProgressStatementItBelongs = " & estimate.ProgressStatement & " And m.ProgressStatementItBelongs = " & estimate.ProgressStatement
+            WhereClause = "WHERE b.ProgressStatementItBelongs = " & estimate.ProgressStatement & " And m.ProgressStatementItBelongs = " & estimate.ProgressStatement & " And m.LineNumber = 0"
         End If
 
         Dim fieldsWithMinutes As String = ""
@@ -543,6 +543,9 @@ Partial Public Class clBoq
         ' Limiting the range to the used range keeps whole-row or whole-column selections from
         ' walking every cell.
         range = range.Intersect(range.Worksheet.UsedRange)
+        If range Is Nothing Then
+            Return Nothing
+        End If
 
         Dim listOfCells As SpreadsheetGear.IRange = Nothing
 
