@@ -389,14 +389,14 @@ Partial Public Class clBoq
             If SignificantPart.Length = 24 Then
                 ''it's a branch.
 
-                Dim command As New SQLite.SQLiteCommand("", estimate.EstimateConnection)
+                Using command As New SQLite.SQLiteCommand("", estimate.EstimateConnection)
                 Dim ss = QDAPI.CommonFunctions.GetSignificantPart(SignificantPart)
                 Dim pForcedPrice As Double = 0
                 Dim internalQty As Double
 
                 If ColumnInCondensed = 7 Then
                     ' Get cost
-                    command.CommandText = "Select SUM(BOQCostDataFromMinute * BoQInternalQuantity) from BoQ Where ProgressstatementItBelongs = @ProgressStatement AND BOQHexIndex Like @HexIndexPattern AND BoQIsAminute = 1"
+                    command.CommandText = "Select IFNULL(SUM(BOQCostDataFromMinute * BoQInternalQuantity), 0) from BoQ Where ProgressstatementItBelongs = @ProgressStatement AND BOQHexIndex Like @HexIndexPattern AND BoQIsAminute = 1"
                     command.Parameters.Clear()
                     command.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                     ' The prefix pattern matches every descendant of the branch.
@@ -439,9 +439,10 @@ Partial Public Class clBoq
                 command.Parameters.Clear()
                 command.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                 command.Parameters.AddWithValue("@HexIndexPattern", ss & "%")
-                Dim AR As New SQLite.SQLiteDataAdapter(command)
+                Using AR As New SQLite.SQLiteDataAdapter(command)
                 pDt = New DataTable
                 AR.Fill(pDt)
+                End Using
 
                 Dim varlist As New List(Of String)
                 Dim TotalRowInCondensed As String = ""
@@ -506,6 +507,7 @@ Partial Public Class clBoq
                         RecalcAllOrWriteRowsOnly(TotalRowInCondensed)
                     End If
                 End If
+                End Using
 
             End If
         End If
