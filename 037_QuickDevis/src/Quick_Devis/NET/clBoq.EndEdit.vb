@@ -143,7 +143,7 @@ Namespace Quick_Devis.NET
 
                         ' With forced mode 0 the undo value is empty, so undo clears the forced
                         ' column instead of restoring the displayed value.
-                        If (wbView.ActiveTabIndex = 0 AndAlso CondensedValues(Row, 229).Number = 0) _
+                        If (wbView.ActiveTabIndex = 0 AndAlso (CondensedValues(Row, 229) Is Nothing OrElse CondensedValues(Row, 229).Number = 0)) _
                            OrElse (wbView.ActiveTabIndex = 1 AndAlso DetailedValues(Row, 9) IsNot Nothing AndAlso DetailedValues(Row, 9).Number = 0) Then
                             OldValue = ""
                         ElseIf wbView.ActiveWorksheet.Cells(Row, Column).Value IsNot Nothing Then
@@ -291,6 +291,8 @@ Namespace Quick_Devis.NET
 
                         Catch ex As Exception
                             clUndo.RollBackTransaction()
+                            MyError(ex, True)
+                            Cancel = True
                             Exit Sub
                         End Try
 
@@ -609,6 +611,8 @@ ProcessFreeColumnAndWBSTasks:
                                             ' An exception rolls back the free-field change, and
                                             ' execution continues to the DirectWBSGoals check.
                                             clUndo.RollBackTransaction()
+                                            MyError(ex, True)
+                                            Cancel = True
                                         End Try
 
                                         ' This runs after the commit or rollback, outside the undo
@@ -729,7 +733,7 @@ ProcessFreeColumnAndWBSTasks:
                                 For i = Row To 12 Step -1
                                     GUID = ExpandedWorksheet.Cells(i, 0).Value
                                     If Len(GUID) = 24 Then
-                                        FirstRow = ExpandedWorksheet.Cells(i, 5).Value
+                                        FirstRow = ExpandedWorksheet.Cells(i, 5).Value - 1
                                         FirstQdetailFormula = ExpandedWorksheet.Cells(i, Column).Formula
                                         UpperRowToRecalc = i
                                         Exit For
