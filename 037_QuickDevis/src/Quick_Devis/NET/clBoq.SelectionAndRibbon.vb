@@ -233,7 +233,7 @@ Partial Public Class clBoq
                         frmEstimate.CurrentSettings.SetResetOption = CType(Task.IsAnOption, Boolean)
                         frmEstimate.CurrentSettings.SetUnitTotal = CType(Task.ByTotal, Boolean)
                     Catch ex As Exception
-                        Exit Sub
+                        MyError(ex, True)
                     End Try
                 End If
 
@@ -249,7 +249,7 @@ Partial Public Class clBoq
                 Context2 = GetContext2(Nothing, False, False)
 
 
-                Dim Cmd As New SQLite.SQLiteCommand("Select count(*) from BoQ b Inner Join DataBoQFreeCols d on b.Rowid = d.IDInBoQ Where ProgressStatementItbelongs = " & CStr(estimate.ProgressStatement) & " AND BoQHexIndex = @TaskIndex AND ColumnID = '_Document'", estimate.EstimateConnection)
+                Using Cmd As New SQLite.SQLiteCommand("Select count(*) from BoQ b Inner Join DataBoQFreeCols d on b.Rowid = d.IDInBoQ Where ProgressStatementItbelongs = " & CStr(estimate.ProgressStatement) & " AND BoQHexIndex = @TaskIndex AND ColumnID = '_Document'", estimate.EstimateConnection)
                 ' If turns a Nothing task index into "" so the parameter always has a value. The
                 ' command is reused at 247 with new text and the same parameter.
                 Cmd.Parameters.AddWithValue("@TaskIndex", If(ActualTaskIndex, ""))
@@ -261,6 +261,7 @@ Partial Public Class clBoq
                 Cmd.CommandText = "Select count(*) from BoQ b Inner Join DataBoQFreeCols d on b.Rowid = d.IDInBoQ Where ProgressStatementItbelongs = " & CStr(estimate.ProgressStatement) & " AND BoQHexIndex = @TaskIndex AND ColumnID = '_Workbook'"
                 res = CInt(Cmd.ExecuteScalar())
                 frmEstimate.CurrentSettings.ExcelDocumentWBS = If(res < 1, False, True)
+                End Using
                 ' Both are reset here on every call; nothing later in this method sets them.
                 frmEstimate.CurrentSettings.ExcelDocumentInRow = False
                 frmEstimate.CurrentSettings.ExcelDocumentMinutes = False
