@@ -567,15 +567,15 @@ Partial Public Class clBoq
                             GetRowInCondensed(2)
 
                             ' Walks up to the nearest task row. When no 24-character key is found,
-                            ' the loop leaves TaskRow1 at 11. A key found at row 12 itself also
-                            ' ends in the UnReliable return below.
+                            ' the loop leaves TaskRow1 at 11, which ends in the UnReliable return
+                            ' below. A key found at row 12 itself is accepted.
                             For TaskRow1 = TaskRow1 To 12 Step -1
 
                                 If Len(CStr(ExpandedWorksheet.Cells(TaskRow1, 0).Value)) = 24 Then Exit For
 
                             Next
 
-                            If TaskRow1 <= 12 Then Return CCF
+                            If TaskRow1 < 12 Then Return CCF
 
                         End If
 
