@@ -153,6 +153,7 @@ Partial Public Class clBoq
                     ColumnWidth(FColumnWidth.ColumnWidth)
                 End If
             Case "Cancel"
+                FColumnWidth.Dispose()
                 Exit Sub
             Case "Drag"
                 ' Drag mode records which selected columns are hidden before headings are shown,
@@ -505,6 +506,8 @@ Partial Public Class clBoq
             Dim selectedTranspose As Boolean = FPasteSpecial.Transpose
             FPasteSpecial.Dispose()
             Paste(selectedPasteType, selectedPasteOperation, selectedSkipBlanks, selectedTranspose)
+        Else
+            FPasteSpecial.Dispose()
         End If
 
     End Sub
