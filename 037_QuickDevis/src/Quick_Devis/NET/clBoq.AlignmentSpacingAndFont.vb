@@ -93,7 +93,7 @@ Partial Public Class clBoq
             If i = -1 Then
                 i = CInt(ExpandedWorksheet.Cells(tk, 5).Value - 1)
                 tk -= 1
-                If tk < -1 Then Return False
+                If tk < 0 AndAlso i = -1 Then Return False
             End If
         Loop Until i <> -1
         TaskLevel = CInt(CondensedWorksheet.Cells(i, 222).Value)
