@@ -160,7 +160,7 @@ Partial Public Class clBoq
                 ' borders never replace the sheet's own borders.
                 If pasteType = SpreadsheetGear.PasteType.All Then pasteType = SpreadsheetGear.PasteType.AllExceptBorders
                 ws.Cells(0, 0, Data.NbRows - 1, Data.NbCols - 1).Copy(RangeToBePasted, SpreadsheetGear.PasteType.Values, SpreadsheetGear.PasteOperation.None, False, False)
-                If iData.GetDataPresent("BoQFormat") AndAlso RangeToBePasted.ColumnCount = 1 AndAlso RangeToBePasted.Column = ColumnDesc OrElse ColumnDescLanguages.ContainsKey(RangeToBePasted.Column) Then
+                If iData.GetDataPresent("BoQFormat") AndAlso RangeToBePasted.ColumnCount = 1 AndAlso (RangeToBePasted.Column = ColumnDesc OrElse ColumnDescLanguages.ContainsKey(RangeToBePasted.Column)) Then
                     Dim bytes() As Byte = QDAPI.BlobManager.StrToByteArray(CType(iData.GetData("BoQFormat"), clClipBoardFmt).Value)
                     'convert tgeb clipboardformat into byte()
                     Dim BoQTaskImage = QDAPI.BlobManager.GetBoqTaskImage(bytes)
@@ -241,6 +241,7 @@ Partial Public Class clBoq
                             GetInfoOfDetailedRow(RangeToBePasted.Row, node, row, 0)
                         Else
                             'descriptor
+                            clUndo.RollBackTransaction()
                             Exit Sub
                         End If
 
