@@ -202,6 +202,9 @@ Partial Public Class clBoq
                                     ' this level only clears the columns fed from that level.
                                     If foundInfo.ProgressStatement = PgrLvl Then
                                         ExpandedWorksheet.Cells(ProgressCondensed, foundInfo.ColInReport).ClearContents()
+                                        For i As Integer = 1 To rInRepOrder - 1
+                                            ExpandedWorksheet.Cells(ProgressCondensed + i, foundInfo.ColInReport).ClearContents()
+                                        Next
                                         If TaskRepExpanded <> -1 AndAlso TaskRepExpanded <> ProgressCondensed Then
                                             ExpandedWorksheet.Cells(TaskRepExpanded, foundInfo.ColInReport).ClearContents()
                                         End If
