@@ -435,7 +435,7 @@ Partial Public Class clBoq
                 Dim boolControl As Boolean 'not in cell
 
                 If wbView.ActiveTabIndex = 0 Then
-                    'Expanded
+                    'Condensed
 
                     Col = wbView.ActiveCell.Column
 
@@ -452,7 +452,7 @@ Partial Public Class clBoq
                     End Select
                 Else
 
-                    ' The condensed column is mapped to its expanded column through CondensedRefs
+                    ' The expanded column is mapped to its condensed column through CondensedRefs
                     ' before the column is checked.
                     Col = CondensedRefs.Item(wbView.ActiveCell.Column)
 
@@ -623,7 +623,7 @@ Partial Public Class clBoq
             End If
         End If
         ' Whatever the sheet, the result is limited to the used range.
-        Range = Range.Intersect(Range.Worksheet.UsedRange)
+        If Range IsNot Nothing Then Range = Range.Intersect(Range.Worksheet.UsedRange)
         Return Range
 
     End Function
