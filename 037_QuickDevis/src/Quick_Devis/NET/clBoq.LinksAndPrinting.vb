@@ -369,19 +369,19 @@ Partial Public Class clBoq : Implements ISpecialCommands
                 ' Keep these hide lists identical to the restore lists in the Finally block below.
                 For Each key As Integer In CondensedRefs.Keys
                     Dim EnumContent As Integer = CondensedRefs(key)
-                    If EnumContent = 7 Or EnumContent = 8 Then
-                        ExpandedWorksheet.Cells(0, key).EntireColumn.Hidden = True
-                    End If
-                Next
-                CondensedWorksheet.Cells(0, 7, 0, 8).EntireColumn.Hidden = True
-            Case 3
-                For Each key As Integer In CondensedRefs.Keys
-                    Dim EnumContent As Integer = CondensedRefs(key)
                     If EnumContent = 4 Or EnumContent = 5 Then
                         ExpandedWorksheet.Cells(0, key).EntireColumn.Hidden = True
                     End If
                 Next
                 CondensedWorksheet.Cells(0, 4, 0, 5).EntireColumn.Hidden = True
+            Case 3
+                For Each key As Integer In CondensedRefs.Keys
+                    Dim EnumContent As Integer = CondensedRefs(key)
+                    If EnumContent = 2 Or EnumContent = 3 Then
+                        ExpandedWorksheet.Cells(0, key).EntireColumn.Hidden = True
+                    End If
+                Next
+                CondensedWorksheet.Cells(0, 2, 0, 3).EntireColumn.Hidden = True
             Case 0
                 Exit Sub
         End Select
@@ -394,19 +394,19 @@ Partial Public Class clBoq : Implements ISpecialCommands
                 Case 2
                     For Each key As Integer In CondensedRefs.Keys
                         Dim EnumContent As Integer = CondensedRefs(key)
-                        If EnumContent = 7 Or EnumContent = 8 Then
-                            ExpandedWorksheet.Cells(0, key).EntireColumn.Hidden = False
-                        End If
-                    Next
-                    CondensedWorksheet.Cells(0, 7, 0, 8).EntireColumn.Hidden = False
-                Case 3
-                    For Each key As Integer In CondensedRefs.Keys
-                        Dim EnumContent As Integer = CondensedRefs(key)
                         If EnumContent = 4 Or EnumContent = 5 Then
                             ExpandedWorksheet.Cells(0, key).EntireColumn.Hidden = False
                         End If
                     Next
                     CondensedWorksheet.Cells(0, 4, 0, 5).EntireColumn.Hidden = False
+                Case 3
+                    For Each key As Integer In CondensedRefs.Keys
+                        Dim EnumContent As Integer = CondensedRefs(key)
+                        If EnumContent = 2 Or EnumContent = 3 Then
+                            ExpandedWorksheet.Cells(0, key).EntireColumn.Hidden = False
+                        End If
+                    Next
+                    CondensedWorksheet.Cells(0, 2, 0, 3).EntireColumn.Hidden = False
             End Select
             frmEstimate.ProtectBOQ()
         End Try
