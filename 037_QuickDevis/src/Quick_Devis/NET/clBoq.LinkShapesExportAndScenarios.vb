@@ -57,7 +57,8 @@ Partial Public Class clBoq
         Dim MaxLevel = estimate.MaxDepth
         ' Every marker carries the name "LinkedTask", so all markers from the previous call are
         ' removed before redrawing.
-        For Each shape As IShape In wbView.ActiveWorksheet.Shapes
+        For i As Integer = wbView.ActiveWorksheet.Shapes.Count - 1 To 0 Step -1
+            Dim shape As IShape = wbView.ActiveWorksheet.Shapes(i)
             If shape.Name = "LinkedTask" Then
                 shape.Delete()
             End If
@@ -116,6 +117,8 @@ Partial Public Class clBoq
         Dim LinkedTasksDa As New SQLiteDataAdapter(Command)
         Dim TableLinkedTasks As New DataTable
         LinkedTasksDa.Fill(TableLinkedTasks)
+        LinkedTasksDa.Dispose()
+        Command.Dispose()
         ' This returns true only when two or more tasks share the parent. A lone task is not
         ' treated as linked.
         hasLinkedTasks = (TableLinkedTasks.Rows.Count > 1)
