@@ -158,7 +158,12 @@ Partial Public Class clBoq
         If tasklevel <> "" Then cmd.Parameters.AddWithValue("@BOQHexIndex", tasklevel)
         Dim dAdapter As New SQLiteDataAdapter(cmd)
         Dim dTable As New DataTable
-        dAdapter.Fill(dTable)
+        Try
+            dAdapter.Fill(dTable)
+        Finally
+            dAdapter.Dispose()
+            cmd.Dispose()
+        End Try
         ' Without a stored document a new workbook is opened only if creation is allowed;
         ' otherwise nothing happens.
         If dTable.Rows.Count = 0 OrElse IsDBNull(dTable.Rows(0)("Anydocument")) Then
