@@ -554,6 +554,7 @@ Namespace Quick_Devis.NET
                         frmEstimate.ProtectBOQ()
                     End If
                 Case "Cancel"
+                    frm.Dispose()
                     Exit Sub
                 Case "Drag"
                     ' Drag mode is entered only once. The hidden columns of the selection are
