@@ -52,7 +52,7 @@ Namespace Quick_Devis.NET
                             Dim InsertCode As String = CondensedWorksheet.Cells(row, 220).Value
                             ' Only a 24-character insert code gets its memo rewritten. Other rows
                             ' are coloured but leave no memo.
-                            If InsertCode.Length = 24 Then
+                            If Len(InsertCode) = 24 Then
                                 Dim Options As New QDAPI.Estimate.TaskInfo
                                 Dim Mask As New QDAPI.Estimate.TaskMask
                                 ' Clearing the mask and then enabling DataMemo makes WriteTaskInfo
