@@ -54,6 +54,7 @@ Partial Public Class clBoq
         ColumnHasWBSVariables = -1
         ColumnVariablesWorkbook = -1
         ColumnWorkbook = -1
+        ColumnQuantityForEvaluation = -1
 
         ' These are cleared rather than recreated, so both dictionaries must exist before the
         ' first call.
@@ -68,6 +69,7 @@ Partial Public Class clBoq
 
                 ' Row 1 holds each column's ref number; non-numeric cells are not entered in
                 ' ColumnRefs.
+                rn = -1
                 If IsNumeric(ExpandedWorksheet.Cells(1, UserField).Value) Then
                     rn = CInt(ExpandedWorksheet.Cells(1, UserField).Value)
                     ' Dictionary.Add throws ArgumentException if two columns carry the same ref
