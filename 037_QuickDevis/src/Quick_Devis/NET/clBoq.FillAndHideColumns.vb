@@ -57,8 +57,7 @@ Namespace Quick_Devis.NET
                     End If
                 End If
                 ' The sheet is refreshed only when the target column sits at expanded column 26 or
-                ' beyond. For a lower position the function reaches its end without a Return and
-                ' so yields False, although the estimate data above has already been written.
+                ' beyond. For a lower position only the estimate data above is written.
                 If positionOfTargetcolInExtended >= 26 Then
                     Try
                         ' Rows are read from index 2 up to the row before the last used row.
@@ -176,6 +175,7 @@ Namespace Quick_Devis.NET
                         Return False
                     End Try
                 End If
+                Return True
 
             Catch ex As Exception
                 MsgBox(My.Resources.CannotImportToSelectedColumn & vbNewLine & vbNewLine & ex.Message, MsgBoxStyle.Critical, My.Resources.CannotImportValues)
@@ -236,7 +236,7 @@ Namespace Quick_Devis.NET
         End Sub
 
         Private Function CleanupColumns() As Boolean
-            CleanupColumns = True
+            CleanupColumns = False
             Dim columnDeleted As Boolean = False
             'Modifications at column structure level
             Try
@@ -255,8 +255,8 @@ Namespace Quick_Devis.NET
                             columnDeleted = True
                         End If
                     Else
-                        ' CleanupColumns is always True at this point, so every column from 26
-                        ' onwards with a non-BOQ context is deleted.
+                        ' CleanupColumns is True only once a BOQ column has been met to the right,
+                        ' so non-BOQ columns after the last BOQ column are kept.
                         If CleanupColumns Then
                             'This column should be deleted.
                             ExpandedWorksheet.Cells(0, i).EntireColumn.Delete()
@@ -314,6 +314,8 @@ Namespace Quick_Devis.NET
                         Dim sqlAdapter As New SQLiteDataAdapter(sqlGetAllAllowedCols)
                         Dim dtConcernedCol As New DataTable
                         sqlAdapter.Fill(dtConcernedCol)
+                        sqlAdapter.Dispose()
+                        sqlGetAllAllowedCols.Dispose()
                         For Each dr As DataRow In dtConcernedCol.Rows
                             If Not lstAllowedCols.Contains(CType(dr(0), Integer)) Then
                                 lstAllowedCols.Add(CInt(dr(0)))
@@ -356,6 +358,7 @@ Namespace Quick_Devis.NET
                             Next
 
                         End If
+                        frmUnhideColumns.Dispose()
                     End If
                 Else
                     'Get the current state of hidden and displayed columns
