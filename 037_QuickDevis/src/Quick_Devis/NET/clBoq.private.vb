@@ -355,6 +355,7 @@ Partial Public Class clBoq
             End If
             UndoInfo.AlsoAction = True
             wbView.BeginUpdate()
+            Try
             For Each Column In UndoInfo.ChangedFields.Keys
                 Dim ChangeForColumn As MultiEditInfo.OldNewData = UndoInfo.ChangedFields(Column)
                 Dim AutomatedChange As Boolean = False
@@ -372,12 +373,14 @@ Partial Public Class clBoq
                     End If
                 End If
             Next
+            Finally
             wbView.EndUpdate()
             ' Returns to tab "A" only when the user started on tab 0, undoing the switch made
             ' above.
             If SelectedTab = 0 AndAlso Me.frmEstimate.Tabs.ContainsKey("A") Then
                 Me.frmEstimate.TabControl1.SelectedIndex = Me.frmEstimate.Tabs("A")
             End If
+            End Try
             Return UndoInfo
         Else
             Return UndoInfo
