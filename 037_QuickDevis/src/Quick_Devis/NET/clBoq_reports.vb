@@ -120,6 +120,7 @@ Partial Public Class clBoq
                     Label = NotNull(myRow("BOQLabel"))
                     PosOnScreen = myRow("BOQPosOnScreen")
 
+                    ToolTipText = ""
                     Me.GetDescriptionForTree(True, PosOnScreen + 1, ColDescOfTree, Label, Label, ToolTipText)
 
                     ' Parents must come before their children, since ritems(Level - 1) is the last

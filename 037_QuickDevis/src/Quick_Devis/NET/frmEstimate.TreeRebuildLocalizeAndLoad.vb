@@ -120,6 +120,7 @@ Partial Public Class frmEstimate
                             ReadFirst = Trim(Datareader.GetString(Datareader.GetOrdinal("BOQHexIndex")))
                             FirstLine = NotNull(Datareader.GetString(Datareader.GetOrdinal("BOQLabel")))
                             BoQPos = Datareader.GetInt32(Datareader.GetOrdinal("BOQPosOnScreen"))
+                            ToolTips = ""
                             clBoq.GetDescriptionForTree(True, BoQPos + 1, BoQLabelColumNumber, FirstLine, FirstLine, ToolTips)
 
                             NodeListe(level) = NodeListe(level - 1).Nodes.Add("K" & Format(recIndex, "00000"), FirstLine) 'BOQHexIndex
