@@ -1124,8 +1124,8 @@ Partial Public Class clEstimateHandler
             ' opened in mode 1 with recording on, the chosen parts are removed, and the file is
             ' cleaned, saved and closed. Any failure shows the cannot-open message.
             If RepairEstimate.result = "Repair" Then
+                Dim clEs As QDAPI.Estimate = Nothing
                 Try
-                    Dim clEs As QDAPI.Estimate
                     clEs = MyAPI.OpenEstimate(LoadEstimate.FileName, 1, True, 0)
                     clEs.TransactionsAreManagedOutside = True
 
@@ -1139,6 +1139,9 @@ Partial Public Class clEstimateHandler
                     clEs.SaveEstimate(, True)
                     clEs.CloseEstimate()
                 Catch
+                    If clEs IsNot Nothing Then
+                        clEs.CloseEstimate()
+                    End If
                     msgbox(My.Resources.MDI_Msg_EstimateCannotBeOpened, MsgBoxStyle.Critical,
                                 My.Resources.General_Error)
                 End Try
@@ -1638,9 +1641,11 @@ Partial Public Class clEstimateHandler
                         Return Nothing
                     End If
                 Catch ex As Exception
+                    MyError(ex)
                     If Not IsNothing(ChildForm) Then
                         ChildForm.Close()
                     End If
+                    Return Nothing
                 Finally
                     If Not IsNothing(ChildForm) Then
                         ChildForm.PreventUserEventsFromBeingFired = mustprevent
