@@ -218,13 +218,15 @@ Partial Public Class clMinutes
                         Dim columnValues As New Dictionary(Of String, Object)
                         '..extend value to string representation of Dictionary of changes
 
-                        Dim commentsCommand As New SQLite.SQLiteCommand("Select NewFreeTextField from Minutes Where ProgressStatementItBelongs = " & _
+                        Dim commentsMin As QDAPI.Comments
+                        Using commentsCommand As New SQLite.SQLiteCommand("Select NewFreeTextField from Minutes Where ProgressStatementItBelongs = " & _
                                         estimate.ProgressStatement & " AND Taskindex = @TaskIndex AND LineNumber = " & lineNr, estimate.EstimateConnection)
-                        commentsCommand.Parameters.AddWithValue("@TaskIndex", beginKeyInGroup)
-                        ' The line's stored comments are loaded so the clipboard's formula and
-                        ' comment replace only this column's entry. They are written back only
-                        ' when IsChanged is set.
-                        Dim commentsMin As QDAPI.Comments = QDAPI.Comments.DeSerialize(CStr(commentsCommand.ExecuteScalar))
+                            commentsCommand.Parameters.AddWithValue("@TaskIndex", beginKeyInGroup)
+                            ' The line's stored comments are loaded so the clipboard's formula and
+                            ' comment replace only this column's entry. They are written back only
+                            ' when IsChanged is set.
+                            commentsMin = QDAPI.Comments.DeSerialize(CStr(commentsCommand.ExecuteScalar))
+                        End Using
 
                         Dim formula As String = ""
                         Dim comment As String = ""
