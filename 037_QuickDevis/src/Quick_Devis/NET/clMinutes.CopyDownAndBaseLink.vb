@@ -158,7 +158,7 @@ Partial Public Class clMinutes
         Dim goBackToBase As Boolean = False
 
         Try
-            Dim ClipBoardText As String = wbView.RangeSelection.Cells(0, 0).Value.ToString()
+            Dim ClipBoardText As String = If(wbView.RangeSelection.Cells(0, 0).Value Is Nothing, "", wbView.RangeSelection.Cells(0, 0).Value.ToString())
 
             Dim OldComment As String = ""
             OldComment = If(wbView.RangeSelection.Cells(0, 0).Comment IsNot Nothing, wbView.RangeSelection.Cells(0, 0).Comment.ToString, "")
