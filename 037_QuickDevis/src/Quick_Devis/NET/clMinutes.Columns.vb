@@ -13,6 +13,7 @@ Partial Public Class clMinutes
             Me.clUndo.BeginTransaction("", Nothing, False)
             For Each rng As IRange In wbView.RangeSelection.Areas
                 For i As Integer = rng.Column To rng.Column + rng.ColumnCount - 1
+                    If Not VarInfoOnPosition.ContainsKey(i) Then Continue For
                     Dim clCD As QDAPI.ColumnDefiner = VarColsMinutes(VarInfoOnPosition(i).ColumnID)
                     clCD.HAlign = HorAlign
                     estimate.SetColumnDefinition(QDAPI.Estimate.View.View_Minutes, clCD, False, True, "", True)

@@ -395,7 +395,7 @@ Partial Public Class clMinutes
                         CC = New SpreadsheetGear.Commands.CommandRange.Copy(wbView.RangeSelection)
                         wbView.ActiveCommandManager.Execute(CC)
                     End If
-                    RemoveRows(My.Resources.ContextMenu_RemoveRows, False)
+                    RemoveRows(My.Resources.ContextMenu_RemoveRows, cut)
 
             End Select
             Return True
@@ -478,10 +478,12 @@ Partial Public Class clMinutes
                         Me.clUndo.BeginTransaction("", Nothing, False)
                         For Each rng As IRange In wbView.RangeSelection.Areas
                             For i As Integer = rng.Column To rng.Column + rng.ColumnCount - 1
+                                If VarInfoOnPosition.ContainsKey(i) Then
                                 Dim clCD As QDAPI.ColumnDefiner = VarColsMinutes(VarInfoOnPosition(i).ColumnID)
                                 ' Color.Empty is turned into white for column backgrounds.
                                 clCD.BackColor = If(newColor = Color.Empty, Color.White, newColor)
                                 estimate.SetColumnDefinition(QDAPI.Estimate.View.View_Minutes, clCD, False, True, "", True)
+                                End If
                             Next
                         Next
                         Me.clUndo.CommitTransaction(Nothing)

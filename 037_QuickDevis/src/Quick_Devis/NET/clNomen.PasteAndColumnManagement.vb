@@ -300,8 +300,8 @@ Namespace Quick_Devis.NET
                             clUndo.BeginTransaction("", Nothing, False)
                             For Each r As SpreadsheetGear.IRange In wbView.RangeSelection.Areas
                                 For col As Integer = r.Column To r.Column + r.ColumnCount - 1
-                                    ' A selected column without position info throws here. The
-                                    ' catch then rolls back the whole transaction.
+                                    ' A selected column without position info is skipped.
+                                    If Not VarInfoOnPosition.ContainsKey(col) Then Continue For
                                     Dim cdef As QDAPI.ColumnDefiner = VarColsNomen(VarInfoOnPosition(col).ColumnID)
                                     ' An empty colour is stored as white.
                                     cdef.BackColor = If(bgColor = System.Drawing.Color.Empty, System.Drawing.Color.White, bgColor)

@@ -85,8 +85,8 @@ Partial Public Class clNomen
             If wsheet.WindowInfo.RangeSelection.IsEntireColumns Then
                 For Each area As IRange In wbView.RangeSelection.Areas
                     For i = area.Column To area.Column + area.ColumnCount - 1
-                        ' A selected column with no mapped field raises KeyNotFound. The whole
-                        ' transaction is then rolled back.
+                        ' A selected column with no mapped field is skipped.
+                        If Not VarInfoOnPosition.ContainsKey(i) Then Continue For
                         Dim coldef As ColumnDefiner = VarColsNomen(VarInfoOnPosition(i).ColumnID)
 
                         coldef.NumberFormat = QDAPI.clGlobalization.FormatNumberToUS(coldef.FieldFormat, format)

@@ -98,6 +98,7 @@ Partial Public Class clNomen
             clUndo.BeginTransaction("", Nothing, False)
             For Each r As IRange In wbView.RangeSelection.Areas
                 For col As Integer = r.Column To r.Column + r.ColumnCount - 1
+                    If Not VarInfoOnPosition.ContainsKey(col) Then Continue For
                     Dim cdef As QDAPI.ColumnDefiner = VarColsNomen(VarInfoOnPosition(col).ColumnID)
                     cdef.HAlign = HorAlign
                     estimate.SetColumnDefinition(ViewForColumnDefs, cdef, False, True, "", True)
