@@ -287,6 +287,7 @@ Namespace Quick_Devis.NET
                 ' self-references resolve to each one's own letter.
                 For x = coldef.PositionOfField To coldef.PositionOfField + NrOfColumns - 1
                     With wsh.Cells(rw, x).FormatConditions
+                        .Delete()
                         For Each Rule In cndRules
                             Dim frms = Rule.Split(Qtm, StringSplitOptions.None)
                             Dim frm = frms(0)
