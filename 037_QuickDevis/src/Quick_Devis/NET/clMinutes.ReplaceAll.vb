@@ -127,7 +127,7 @@ Partial Public Class clMinutes
                                 & ",@OldText,@NewText) Where IDInMinutes IN (Select IDInMinutes From MinutesSearch) AND SetOfFields = @SetOfFields"
                             cmd.ExecuteNonQuery()
                         Case FromWhichTableEnum.FromDataMinutesExtended
-                            cmd.CommandText = "Update DataMinutesExtended Set TextValue = Replace(" & Text _
+                            cmd.CommandText = "Update DataMinutesExtended Set TextValue = Replace(TextValue" _
                                 & ",@OldText,@NewText) Where IDInMinutes IN (Select IDInMinutes From MinutesSearch) AND ColumnID = @ColumnID"
                             cmd.ExecuteNonQuery()
                     End Select
@@ -242,7 +242,7 @@ Partial Public Class clMinutes
                                                     Dim TimeKindID As String = CD.DefaultValueTextField
                                                     If Text = "PlannerKindID" Then TimeKindID = TextOut
                                                     cmd.Parameters.AddWithValue("@KindID", If(TimeKindID, ""))
-                                                    cmd.CommandText = "Insert INTO DataMinutesWF (IDInMinutes,SetOfFields,TimeKindID) Values(" _
+                                                    cmd.CommandText = "Insert INTO DataMinutesPL (IDInMinutes,SetOfFields,PlannerKindID) Values(" _
                                                         & "@IDInMinutes" _
                                                         & ",@SetOfFields, @KindID)"
                                                     cmd.ExecuteNonQuery()
