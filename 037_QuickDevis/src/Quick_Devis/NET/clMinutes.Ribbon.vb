@@ -105,10 +105,12 @@ Partial Public Class clMinutes
                 firstline = StoredLastLineNr + 1
                 NrLines = 1
             Else
-                Dim dblcmdCheck As New SQLite.SQLiteCommand("Select Max(LineNumber) as MaxLineNr From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex", estimate.EstimateConnection)
-                dblcmdCheck.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
-                dblcmdCheck.Parameters.AddWithValue("@TaskIndex", taskindex)
-                firstline = dblcmdCheck.ExecuteScalar() + 1
+                Using dblcmdCheck As New SQLite.SQLiteCommand("Select Max(LineNumber) as MaxLineNr From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex", estimate.EstimateConnection)
+                    dblcmdCheck.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+                    dblcmdCheck.Parameters.AddWithValue("@TaskIndex", taskindex)
+                    Dim maxLine As Object = dblcmdCheck.ExecuteScalar()
+                    firstline = If(maxLine Is Nothing OrElse IsDBNull(maxLine), 0, CInt(maxLine)) + 1
+                End Using
                 NrLines = 1
             End If
         Else
