@@ -198,7 +198,7 @@ Partial Public Class clMinutes
             frmEstimate.UnprotectBOQ()
 
 
-            Dim frm As New frmSelectDatabase(estimate.MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Dbase, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
+            Using frm As New frmSelectDatabase(estimate.MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Dbase, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
             frm.AdaptToRecordArticlesOrSets()
             If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 If frm.MyFileName <> "" Then
@@ -213,6 +213,7 @@ Partial Public Class clMinutes
                     MsgBox(My.Resources.Resources.Minutes_Msg_RecordArticlesRequiresDatabase, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                 End If
             End If
+            End Using
         Catch ex As Exception
             clUndo.RollBackTransaction()
             MyError(ex)
@@ -223,10 +224,10 @@ Partial Public Class clMinutes
 
     Friend Sub DbaseImposeEstimateScheme()
         Try
-            Dim frm As New frmSelectDatabase(estimate.MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Dbase, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
+            Using frm As New frmSelectDatabase(estimate.MyAPI, frmSelectDatabase.EAllowedDatabaseTypes.Dbase, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
 
             If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                Dim frmSelectColumns = New frmImposeEstimate(estimate, frm.SelectedDatabase)
+                Using frmSelectColumns = New frmImposeEstimate(estimate, frm.SelectedDatabase)
                 If frmSelectColumns.ShowDialog() = DialogResult.OK Then
                     ' The confirmation defaults to OK. The scheme is imposed within its own undo
                     ' transaction.
@@ -236,9 +237,10 @@ Partial Public Class clMinutes
                         clUndo.CommitTransaction()
                     End If
                 End If
-                frmSelectColumns.Dispose()
+                End Using
             End If
             frm.Close()
+            End Using
         Catch ex As Exception
             clUndo.RollBackTransaction()
             MyError(ex)
