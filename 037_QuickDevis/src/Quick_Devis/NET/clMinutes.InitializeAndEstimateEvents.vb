@@ -200,6 +200,7 @@ Partial Public Class clMinutes
         If estimate IsNot Nothing Then
             RemoveHandler estimate.EstimateChanged, AddressOf EstimateChanged
             RemoveHandler estimate.QuantityChangedInSet, AddressOf QuantityChangedInSet
+            RemoveHandler estimate.RowsDeletedInMinutes, AddressOf RowsDeletedInMinutes
         End If
         ' Replacing the behaviour with an empty one drops the drag and drop delegates pointing at
         ' this instance.
