@@ -77,7 +77,8 @@ Partial Public Class clMinutes
                 clUndo.WriteRowInfoBegin(taskindex, linenr, LastAffectedLine - linenr + 1, False, False)
                 Level = 1
             End If
-            Level = GetLevelFillTreeQuantities(taskindex, linenr, estimate, Overwrite, 0)
+            Dim ComputedLevel As Integer = GetLevelFillTreeQuantities(taskindex, linenr, estimate, Overwrite, 0)
+            If Level <> 1 Then Level = ComputedLevel
             ' A level of 0 is treated as 1.
             If Level = 0 Then Level = 1
             Dim BackupOldFields As New Dictionary(Of String, Dictionary(Of Integer, Object)),
@@ -160,6 +161,7 @@ Partial Public Class clMinutes
                                     AskKeepFields = False
                                     KeepAllDescriptionFields = False
                                 Case frmKeepFields.result.RedCross
+                                    frm.Dispose()
                                     clUndo.RollBackTransaction()
                                     Return False
                             End Select
