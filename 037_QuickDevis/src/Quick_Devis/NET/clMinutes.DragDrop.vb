@@ -47,7 +47,8 @@ Partial Public Class clMinutes
                 Using cmd As New SQLiteCommand("Select Max(LineNumber) as MaxLineNr From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex", estimate.EstimateConnection)
                     cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                     cmd.Parameters.AddWithValue("@TaskIndex", Taskindex)
-                    lineNr = cmd.ExecuteScalar()
+                    Dim MaxLineNr As Object = cmd.ExecuteScalar()
+                    lineNr = If(MaxLineNr Is Nothing OrElse IsDBNull(MaxLineNr), 0, CInt(MaxLineNr))
                 End Using
 
             ElseIf Not MinutesShowTotal AndAlso MinutesShowFirstRow AndAlso lineNr = 0 AndAlso range.Row > 2 Then
@@ -56,7 +57,8 @@ Partial Public Class clMinutes
                 Using cmd As New SQLiteCommand("Select Max(LineNumber) as MaxLineNr From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex", estimate.EstimateConnection)
                     cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                     cmd.Parameters.AddWithValue("@TaskIndex", Taskindex)
-                    lineNr = cmd.ExecuteScalar()
+                    Dim MaxLineNr As Object = cmd.ExecuteScalar()
+                    lineNr = If(MaxLineNr Is Nothing OrElse IsDBNull(MaxLineNr), 0, CInt(MaxLineNr))
                 End Using
             ElseIf lineNr < 0 Then
 
@@ -67,7 +69,8 @@ Partial Public Class clMinutes
                     Using cmd As New SQLiteCommand("Select Max(LineNumber) as MaxLineNr From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex", estimate.EstimateConnection)
                         cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                         cmd.Parameters.AddWithValue("@TaskIndex", Taskindex)
-                        lineNr = cmd.ExecuteScalar()
+                        Dim MaxLineNr As Object = cmd.ExecuteScalar()
+                        lineNr = If(MaxLineNr Is Nothing OrElse IsDBNull(MaxLineNr), 0, CInt(MaxLineNr))
                     End Using
                 End If
             Else
@@ -99,9 +102,9 @@ Partial Public Class clMinutes
                             LastLineNr = Math.Max(LastLineNr, GetLastAffectedLineInSet(CheckMode.NoAction, Taskindex, lineNr + 1, 1))
                             clUndo.WriteRowInfoBegin(Taskindex, lineNr + 1, LastLineNr - (lineNr + 1) + 1, False, False)
                             NrSetLines = 1
+                        Else
+                            NrSetLines = GetLevelFillTreeQuantities(Taskindex, lineNr + 1, estimate, False, 0)
                         End If
-
-                        NrSetLines = GetLevelFillTreeQuantities(Taskindex, lineNr + 1, estimate, False, 0)
 
                         ' CreateGroup is always given at least one set level.
                         If NrSetLines = 0 Then NrSetLines = 1
@@ -306,6 +309,7 @@ Partial Public Class clMinutes
                 Return True
             Catch ex As System.Exception
                 clUndo.RollBackTransaction()
+                frmEstimate.ProtectBOQ()
                 MyError(ex, True)
                 Return False
             End Try
