@@ -125,6 +125,7 @@ Partial Public Class clMinutes
                             KeepQuantities = False
                         ' Closing the dialog undoes the deletion and the insert together.
                         Case frmKeepFields.result.RedCross
+                            frm.Dispose()
                             clUndo.RollBackTransaction()
                             Return False
                     End Select
@@ -605,9 +606,10 @@ Partial Public Class clMinutes
                 CommandString = "Select LineNumber From Minutes Where RowID = @RowID"
 
                 sqlCommand = New SQLiteCommand(CommandString, estimate.EstimateConnection)
-                sqlCommand.Parameters.AddWithValue("@RowID", CurrentBeforeRowID)
-                result = sqlCommand.ExecuteScalar
-                sqlCommand.Dispose()
+                Using sqlCommand
+                    sqlCommand.Parameters.AddWithValue("@RowID", CurrentBeforeRowID)
+                    result = sqlCommand.ExecuteScalar
+                End Using
                 If result IsNot Nothing AndAlso Not IsDBNull(result) Then
                     Return CInt(result) + NrOfVirtualRows
                 End If
