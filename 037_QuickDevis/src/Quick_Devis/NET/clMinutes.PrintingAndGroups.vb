@@ -117,7 +117,12 @@ eindegetminmax:
         Dim wbView2 As SpreadsheetGear.Windows.Forms.WorkbookView = SetPageSetup(Nothing) ' seemed to be required to avoid memory triggered tears... update to SpreadSheet2014
 
         If wbView2 IsNot Nothing Then
-            wbView2.Print(SpreadsheetGear.Printing.PrintWhat.Sheet, True)
+            Try
+                wbView2.Print(SpreadsheetGear.Printing.PrintWhat.Sheet, True)
+            Finally
+                wbView2.ActiveWorkbookSet.Workbooks.Close()
+                wbView2.Dispose()
+            End Try
         End If
     End Sub
     Friend Sub PrintPreview(ByVal landscape As Boolean)
@@ -125,7 +130,12 @@ eindegetminmax:
         Dim wbView2 As SpreadsheetGear.Windows.Forms.WorkbookView = SetPageSetup(Nothing) ' seemed to be required to avoid memory triggered tears... update to SpreadSheet2014
 
         If wbView2 IsNot Nothing Then
-            wbView2.PrintPreview(SpreadsheetGear.Printing.PrintWhat.Sheet)
+            Try
+                wbView2.PrintPreview(SpreadsheetGear.Printing.PrintWhat.Sheet)
+            Finally
+                wbView2.ActiveWorkbookSet.Workbooks.Close()
+                wbView2.Dispose()
+            End Try
         End If
     End Sub
     Friend Function GetWorkSheetCallBack(ByVal Name As String, ByVal PageSettings As Elegant.Ui.QDV.OurPageSettings) As SpreadSheetGear.IWorksheet
@@ -145,7 +155,7 @@ eindegetminmax:
 
         ' Case (b):
         Dim ChapterOfActualTask As String = QDAPI.CommonFunctions.GetSignificantPart(ActualTaskIndex)
-        Dim CountCommand As New SQLiteCommand("Select Count(*) From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND Taskindex Like @TaskPattern", estimate.EstimateConnection)
+        Using CountCommand As New SQLiteCommand("Select Count(*) From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND Taskindex Like @TaskPattern", estimate.EstimateConnection)
         CountCommand.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
         ' The pattern is the chapter's significant part followed by %, so rows of every subchapter
         ' are counted too.
@@ -153,6 +163,7 @@ eindegetminmax:
         Dim CountRowsMins As Integer = CInt(CountCommand.ExecuteScalar)
         ' Strictly less: 999 rows allow auto preview, 1000 rows do not.
         Return CountRowsMins < MaxRowsAutoPreview
+        End Using
 
     End Function
 
@@ -359,7 +370,10 @@ eindegetminmax:
 
             Dim frmSelectDb As New MelneRia.frmSelectDatabase(estimate.MyAPI, MelneRia.frmSelectDatabase.EAllowedDatabaseTypes.ArticleBasesAndGroupBases, True, Elegant.Ui.MainForm.MainWaitingBar, Mainform)
             frmSelectDb.AdaptToRecordArticlesOrSets()
-            If frmSelectDb.ShowDialog <> DialogResult.OK Then Exit Sub
+            If frmSelectDb.ShowDialog <> DialogResult.OK Then
+                frmSelectDb.Dispose()
+                Exit Sub
+            End If
             Dim mypath As Integer = frmSelectDb.myPath
             Dim MyFileName As String = frmSelectDb.MyFileName
             frmSelectDb.Dispose()

@@ -498,7 +498,12 @@ Namespace Quick_Devis.NET
 
             Dim wb = SetPageSetup(landscape, Nothing)
             If wb Is Nothing Then Exit Sub
-            wb.Print(SpreadsheetGear.Printing.PrintWhat.ActiveSheet, True)
+            Try
+                wb.Print(SpreadsheetGear.Printing.PrintWhat.ActiveSheet, True)
+            Finally
+                wb.ActiveWorkbookSet.Workbooks.Close()
+                wb.Dispose()
+            End Try
 
         End Sub
 
@@ -506,7 +511,12 @@ Namespace Quick_Devis.NET
 
             Dim wb = SetPageSetup(landscape, Nothing)
             If wb Is Nothing Then Exit Sub
-            wb.PrintPreview(SpreadsheetGear.Printing.PrintWhat.ActiveSheet)
+            Try
+                wb.PrintPreview(SpreadsheetGear.Printing.PrintWhat.ActiveSheet)
+            Finally
+                wb.ActiveWorkbookSet.Workbooks.Close()
+                wb.Dispose()
+            End Try
 
         End Sub
 
