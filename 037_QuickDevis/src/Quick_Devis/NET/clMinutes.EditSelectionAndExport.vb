@@ -218,6 +218,7 @@ Namespace Quick_Devis.NET
                             cmdComment.Parameters.AddWithValue("@TaskIndex", SingleTaskIndex)
                             cmdComment.Parameters.AddWithValue("@LineNumber", linenr)
                             Dim fc As QDAPI.Comments = QDAPI.Comments.DeSerialize(CStr(cmdComment.ExecuteScalar()))
+                            cmdComment.Dispose()
                             ' set comment-info
                             For Each p As Integer In dicCol.Keys
                                 Dim colEdit As frmEditSelection.EditInfo = dicCol(p)
@@ -337,8 +338,9 @@ Namespace Quick_Devis.NET
                 ' this is a structure item, get the full branch, when one of these are executed
                 ' the last task is returned
                 Dim sgp As String = QDAPI.CommonFunctions.GetSignificantPart(Me.ActualTaskIndex)
-                cmdSq.CommandText = "Select BOQHexIndex From BOQ Where BOQHExindex LIKE @Pattern" & " ORDER BY BOQPosOnScreen Desc LIMIT 1"
+                cmdSq.CommandText = "Select BOQHexIndex From BOQ Where ProgressStatementItBelongs = @ProgressStatement AND BOQHExindex LIKE @Pattern" & " ORDER BY BOQPosOnScreen Desc LIMIT 1"
                 cmdSq.Parameters.Clear()
+                cmdSq.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                 cmdSq.Parameters.AddWithValue("@Pattern", sgp & "%")
                 result = cmdSq.ExecuteScalar()
                 ' The branch query result is used only when it is a 24-character index. Otherwise
@@ -417,7 +419,7 @@ Namespace Quick_Devis.NET
                 If OnlySelection And WithoutHiddenColumns Then
                     ' multi selected, never with text below nor above
                     iws.Cells(EndRow + 1, 0, (iws.UsedRange.RowCount - 1), 0).EntireRow.Delete()
-                    iws.Cells(2, 0, StartRow - 1, 0).EntireRow.Delete()
+                    If StartRow > 2 Then iws.Cells(2, 0, StartRow - 1, 0).EntireRow.Delete()
                 Else
                     Dim LastRow As Integer = 0
 
