@@ -337,8 +337,9 @@ Partial Public Class clMinutes
                         AdaptRibbon()
                         AdaptContextMenus()
                     Catch ex As Exception
-                        ' Any failure rolls the transaction back without showing a message.
+                        ' Any failure rolls the transaction back and shows the error.
                         clUndo.RollBackTransaction()
+                        MyError(ex, True)
                     Finally
                         frmEstimate.ProtectBOQ()
                     End Try
