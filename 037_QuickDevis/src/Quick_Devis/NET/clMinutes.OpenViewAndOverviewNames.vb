@@ -373,13 +373,13 @@ Partial Public Class clMinutes
                                         If Not namesToInit.Contains("LABEL_" & setname.ToUpper & "_UnitOfTheList".ToUpper) Then
                                             Exit For
                                         End If
-                                        iNames.Add("LABEL_" & setname & "_UnitOfTheList", "=""" & ws.Cells("I3").Text & """")
+                                        iNames.Add("LABEL_" & setname & "_UnitOfTheList", "=""" & ws.Cells("I3").Text.Replace("""", """""") & """")
                                         Exit For
                                     Else
                                         If Not namesToInit.Contains("LABEL_" & setname.ToUpper & "_UnitOfTheList".ToUpper) Then
                                             Exit For
                                         End If
-                                        iNames.Add("LABEL_" & setname & "_UnitOfTheList", "=""" & ws.Cells("H3").Text & """")
+                                        iNames.Add("LABEL_" & setname & "_UnitOfTheList", "=""" & ws.Cells("H3").Text.Replace("""", """""") & """")
                                         Exit For
                                     End If
 
