@@ -31,7 +31,7 @@ Partial Public Class clMinutes
                ' at the other rows.
                Dim index As Integer = wbView.RangeSelection.Row
                If estimate.MyAPI.MainSettings.OverviewInMinutes And index >= 2 Then
-                  Dim wbvCode As String = wsheet.Cells(index, 1001).Value
+                  Dim wbvCode As String = wsheet.Cells(index, 1001).Text
                   Dim mTopValueRow As Integer = 0
                   Dim mBottomValueRow As Integer = 0
                   Dim mAtLeastOneSet As Boolean = False
@@ -305,7 +305,7 @@ Partial Public Class clMinutes
                                                 If VarColsMinutes(colId).IsVisibleRelatedToProgress(True) Then
                                                    Select Case colId.ToUpper
                                                       Case "Unit".ToUpper, "Description".ToUpper, "Reference".ToUpper, "Manufacturer".ToUpper, "Family".ToUpper, "UserDefinedField".ToUpper, "VARIABLES_FOR_SETS"
-                                                         .Item("HEADINGOFGROUP_" & colId).RefersTo = "=""" & wsheet.Cells(mTopOfGroup, ci).Text & """"
+                                                         .Item("HEADINGOFGROUP_" & colId).RefersTo = "=""" & wsheet.Cells(mTopOfGroup, ci).Text.Replace("""", """""") & """"
                                                       ' Quantity columns show only the header row's own
                                                       ' value, never a sum.
                                                       Case "Quantity".ToUpper, "QuantityPerUnit".ToUpper, QuantityRep
@@ -534,6 +534,7 @@ Partial Public Class clMinutes
                                  Exit For
                               End If
                               mStartLevelSave = nivN
+                              mEndRow = i
                            Next
                            For Each ci In VarInfoOnPosition.Keys
                               If ci < FirstSysCol Or ci > 1010 Then
@@ -546,7 +547,7 @@ Partial Public Class clMinutes
                                           ' its own value. Other columns sum from the set row
                                           ' through mEndRow, and a non-number gives NA().
                                           Case "Unit".ToUpper, "Description".ToUpper, "Reference".ToUpper, "Manufacturer".ToUpper, "Family".ToUpper, "UserDefinedField".ToUpper, "VARIABLES_FOR_SETS"
-                                             .Item("HEADINGOFSET_" & colId).RefersTo = "=""" & wsheet.Cells(mRowOfSet, ci).Text & """"
+                                             .Item("HEADINGOFSET_" & colId).RefersTo = "=""" & wsheet.Cells(mRowOfSet, ci).Text.Replace("""", """""") & """"
                                           Case "Quantity".ToUpper, "QuantityPerUnit".ToUpper, QuantityRep
                                              If wsheet.Cells(mRowOfSet, ci).ValueType = SpreadsheetGear.ValueType.Number Then
                                                 .Item("HEADINGOFSET_" & colId).RefersTo = "=" & CType(wsheet.Cells(mRowOfSet, ci).Value, Object).ToString
@@ -599,7 +600,7 @@ Partial Public Class clMinutes
                                        If vc.IsVisibleRelatedToProgress(True) Then
                                           Select Case colId.ToUpper
                                              Case "Unit".ToUpper, "Description".ToUpper, "Reference".ToUpper, "Manufacturer".ToUpper, "Family".ToUpper, "UserDefinedField".ToUpper, "VARIABLES_FOR_SETS"
-                                                If wsheet.Cells(mTopValueRow, ci).ValueType = SpreadsheetGear.ValueType.Error Then
+                                                If mTopValueRow <= 0 OrElse wsheet.Cells(mTopValueRow, ci).ValueType = SpreadsheetGear.ValueType.Error Then
                                                    .Item("HEADINGOFSET_" & colId).RefersTo = "=""#N/A"""
                                                 Else
                                                    Dim str As String = wsheet.Cells(mTopValueRow, ci).Text
@@ -610,7 +611,7 @@ Partial Public Class clMinutes
                                                    .Item("HEADINGOFSET_" & colId).RefersTo = "=""" & str & """"
                                                 End If
                                              Case Else
-                                                If wsheet.Cells(mBottomValueRow, ci).ValueType = SpreadsheetGear.ValueType.Error Then
+                                                If mBottomValueRow <= 0 OrElse wsheet.Cells(mBottomValueRow, ci).ValueType = SpreadsheetGear.ValueType.Error Then
                                                    .Item("HEADINGOFSET_" & colId).RefersTo = "=""#N/A"""
                                                 ElseIf wsheet.Cells(mBottomValueRow, ci).ValueType = SpreadsheetGear.ValueType.Number Then
                                                    Dim value As Double = wsheet.Cells(mBottomValueRow, ci).Value
