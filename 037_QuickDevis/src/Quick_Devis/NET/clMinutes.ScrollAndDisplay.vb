@@ -276,6 +276,8 @@ Partial Class clMinutes
         ' Only the maximum for the current view is reset here. Integer Nothing is 0.
         If ActualViewType = ViewType.Database Then
             MaxcolB = Nothing
+        ElseIf ActualViewType = ViewType.Hat Then
+            MaxcolH = Nothing
         Else
             MaxcolN = Nothing
         End If
