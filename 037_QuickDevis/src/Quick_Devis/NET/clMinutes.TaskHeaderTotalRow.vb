@@ -198,10 +198,10 @@ Partial Public Class clMinutes
         ' With no WBS columns configured, the database is not queried.
         If ColWBSFields.Count > 0 Then
 
-            Dim SQLcmd As New SQLiteCommand("Select * from BoQViewHeaders Where ProgressStatementItBelongs = @ProgressStatement AND BoQHexIndex = @TaskIndex", estimate.EstimateConnection)
+            Using SQLcmd As New SQLiteCommand("Select * from BoQViewHeaders Where ProgressStatementItBelongs = @ProgressStatement AND BoQHexIndex = @TaskIndex", estimate.EstimateConnection)
             SQLcmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
             SQLcmd.Parameters.AddWithValue("@TaskIndex", TaskIndex)
-            Dim sqladap As New SQLiteDataAdapter(SQLcmd)
+            Using sqladap As New SQLiteDataAdapter(SQLcmd)
             Dim TaskVals As New DataTable
             Try
                 sqladap.Fill(TaskVals)
@@ -226,6 +226,8 @@ Partial Public Class clMinutes
                     GetWBSValues.Add(ColWBSFields(theColNr), thetest)
                 Next
             End If
+            End Using
+            End Using
         End If
     End Function
 
