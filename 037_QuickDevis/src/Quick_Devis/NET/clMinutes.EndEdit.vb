@@ -195,9 +195,9 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                         Return False
                     End If
 
-                    ' Text coming from the WBS variables formula editor is passed on without
-                    ' separator conversion.
-                    If estimate.mustHandleFormulaOnQuantity AndAlso kind = "FORMULA_FOR_QUANTITY" AndAlso Not ComeFromWBSVariablesFormulaEditor Then
+                    ' Text coming from the WBS variables formula editor, or a formula already
+                    ' converted above, is passed on without separator conversion.
+                    If estimate.mustHandleFormulaOnQuantity AndAlso kind = "FORMULA_FOR_QUANTITY" AndAlso Not ComeFromWBSVariablesFormulaEditor AndAlso SpecialFormula = "" Then
                         Dim amendedFormulaOnQuantity As String = QDAPI.CommonFunctions.AdaptComaAndSeparatorInFormula(Text, QDAPI.Common.DecimalSeparator, QDAPI.Common.ListSeparator, ".", ",")
                         ValueToFillIn = amendedFormulaOnQuantity
                         Text = amendedFormulaOnQuantity
@@ -256,16 +256,16 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                     If ColumnDefiner.ColumnId = "ReferenceToInternalArticle" Then
 
                         ' Changing the internal article reference resets every enterable field,
-                        ' plus DatabasePath and DatabaseSource, to its default. Quantity-related
-                        ' columns, depth, group header, the reference itself and hosting-oriented
-                        ' columns are excluded. Dates reset to 1 Jan 1900, and TaskInGantt is
-                        ' cleared through the numeric set.
+                        ' plus DatabasePath, DatabaseSource and the take-forced flag, to its
+                        ' default. Quantity-related columns, depth, group header, the reference
+                        ' itself and hosting-oriented columns are excluded. Dates reset to 1 Jan
+                        ' 1900, and TaskInGantt is cleared through the numeric set.
                         For Each ColDef As QDAPI.ColumnDefiner In VarColsMinutes.Values
                             If ColDef.ColumnId = "SetVisibility" Then
                                 If estimate.DisplayOptions.GetFlag(QDAPI.clDisplayOptions.FL.VisibilityVisible) Then
                                     NewValues.Add("SetVisibility", 1)
                                 End If
-                            ElseIf ColDef.AllowEntry = 1 OrElse ColDef.ColumnId = "DatabasePath" OrElse ColDef.ColumnId = "DatabaseSource" OrElse estimate.IsTakeForcedField(ColumnDefiner) Then
+                            ElseIf ColDef.AllowEntry = 1 OrElse ColDef.ColumnId = "DatabasePath" OrElse ColDef.ColumnId = "DatabaseSource" OrElse estimate.IsTakeForcedField(ColDef) Then
                                 If QuantityReps.Contains(ColDef.ColumnId) = False Then
                                     Select Case ColDef.ColumnId
                                         Case QuantityRep, "QuantityPerUnit", "SetDepth", "IsGroupHeader", "ReferenceToInternalArticle", "QuantityInMinutes"
@@ -406,7 +406,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                         clUndo.WriteRowInfoBegin(LineNum, LineID, LastAffectedLine - LineID + 1, False, False)
 
                         TextResult = AdaptRow(NewValues, LineNum, LineID, Row, WbOrTradeInserted)
-                        clUndo.WriteRowInfoEnd(LineNum, LineID, 1)
+                        clUndo.WriteRowInfoEnd(LineNum, LineID, LastAffectedLine - LineID + 1)
                         clUndo.CommitTransaction(Nothing)
                         WbOrTradeInserted = True
 
@@ -571,17 +571,6 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
 
                                 End If
 
-                                ' The database list is rebuilt from favourites here. With no
-                                ' favourite databases defined, the entry is rejected before
-                                ' anything is written.
-                                If qdvUserAPI.UserFavoriteDatabases.Count > 0 Then
-                                    List = MelneRia.FavoritesUtility.GetMixedPreferentialList(List, qdvUserAPI.UserFavoriteDatabases)
-
-                                Else
-                                    'no fav db being defined
-                                    Return False
-                                End If
-
                                 ' Look up path to database
 
                                 Dim i As Integer = 0
@@ -601,7 +590,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                                 Try
                                     If Not IsNothing(DbaseInfo) Then
                                         ' make current field not filled yet
-                                        NewValues.Add("ReferenceToInternalArticle", "")
+                                        If Not NewValues.ContainsKey("ReferenceToInternalArticle") Then NewValues.Add("ReferenceToInternalArticle", "")
 
                                         TextResult = AdaptRow(NewValues, LineNum, LineID, Row, WbOrTradeInserted)
 
