@@ -299,6 +299,8 @@ Partial Public Class clMinutes
         Finally
             estimate.ProgressStatement = SavedProgressStatement
             estimate.CalcInit(False, False)
+            da.Dispose()
+            cmd.Dispose()
         End Try
         ' Row is the 0-based index after the last written row, which equals the 1-based number of
         ' that row in A1 terms. Starting at 2 with three versions found, Row is 5, and "1:5" spans
