@@ -186,8 +186,9 @@ Partial Public Class clMinutes
             clUndo.WriteRowInfoEnd(TaskIndex, LineNumber, Nrlines)
             clUndo.CommitTransaction()
         Catch ex As Exception
-            ' Any exception is rolled back with no message, and the view is repainted either way.
+            ' Any exception is rolled back and reported, and the view is repainted either way.
             clUndo.RollBackTransaction()
+            MyError(ex)
         End Try
 
         RepaintView()
@@ -215,6 +216,7 @@ Partial Public Class clMinutes
             clUndo.CommitTransaction()
         Catch ex As Exception
             clUndo.RollBackTransaction()
+            MyError(ex)
         End Try
 
         RepaintView()
