@@ -165,7 +165,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                                     If wbView.ActiveCell.ValueType <> SpreadsheetGear.ValueType.Number Then
                                         MsgBox(My.Resources.Resources.InvalidFormula, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                                         wbView.ActiveCell.Value = PreviousValue
-                                        Text = PreviousValue.ToString
+                                        Text = Convert.ToString(PreviousValue)
                                         Return False
                                     Else
                                         ' The line stores the computed value, and the formula is
@@ -178,7 +178,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                             Catch ex As Exception
                                 MsgBox(My.Resources.Resources.InvalidFormula, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                                 wbView.ActiveCell.Value = PreviousValue
-                                Text = PreviousValue.ToString
+                                Text = Convert.ToString(PreviousValue)
                                 Return False
 
                             End Try
@@ -191,7 +191,7 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                     If estimate.mustHandleFormulaOnQuantity AndAlso Text.StartsWith("=") AndAlso kind = QuantityRep Then
                         MsgBox(String.Format(My.Resources.Resources.CannotInsertFormulasWhenFormulaForQuantityColumn, vbCrLf), MsgBoxStyle.Exclamation, "", Nothing)
                         wbView.ActiveCell.Value = PreviousValue
-                        Text = PreviousValue.ToString
+                        Text = Convert.ToString(PreviousValue)
                         Return False
                     End If
 

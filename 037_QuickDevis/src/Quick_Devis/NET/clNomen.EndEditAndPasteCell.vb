@@ -156,7 +156,7 @@ SkipReturnFalse:
                             If wbView.ActiveCell.ValueType <> SpreadsheetGear.ValueType.Number Then
                                 MsgBox(My.Resources.Resources.InvalidFormula, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                                 wbView.ActiveCell.Value = PrevValuebeforeFormulaWasApplied
-                                Text = PrevValuebeforeFormulaWasApplied.ToString
+                                Text = Convert.ToString(PrevValuebeforeFormulaWasApplied)
                                 Return False
                             End If
                             Value = wbView.ActiveCell.Value
@@ -167,7 +167,7 @@ SkipReturnFalse:
                     Catch ex As Exception
                         MsgBox(My.Resources.Resources.InvalidFormula, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                         wbView.ActiveCell.Value = PrevValuebeforeFormulaWasApplied
-                        Text = PrevValuebeforeFormulaWasApplied.ToString
+                        Text = Convert.ToString(PrevValuebeforeFormulaWasApplied)
                         Return False
                     End Try
 
@@ -181,7 +181,7 @@ SkipReturnFalse:
                            MsgBoxStyle.Exclamation, "")
 
                     wbView.ActiveCell.Value = PrevValuebeforeFormulaWasApplied
-                    Text = PrevValuebeforeFormulaWasApplied.ToString
+                    Text = Convert.ToString(PrevValuebeforeFormulaWasApplied)
 
                     ' While the quantity formula rule applies, the quantity cell only takes
                     ' values; the formula has to go in FORMULA_FOR_QUANTITY.
