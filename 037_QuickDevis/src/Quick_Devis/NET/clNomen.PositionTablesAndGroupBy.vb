@@ -370,6 +370,7 @@ Partial Public Class clNomen
         ' The order table is dropped on every call. After an early exit, or when no sheet matches,
         ' it is absent and UseOverheadOrder stays False.
         cmd0 = New SQLite.SQLiteCommand("Drop table if exists NomenClatures_Order", estimate.EstimateConnection)
+        Try
         cmd0.ExecuteNonQuery()
 
 
@@ -475,7 +476,9 @@ Partial Public Class clNomen
 
 
         End Select
-        cmd0.Dispose()
+        Finally
+            cmd0.Dispose()
+        End Try
     End Sub
 
     Private Sub CreateFormulas()
