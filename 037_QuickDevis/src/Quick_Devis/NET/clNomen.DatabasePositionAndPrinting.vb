@@ -939,6 +939,10 @@ Namespace Quick_Devis.NET
 
                         RepaintView(True, False, True)
 
+                    Else
+
+                        myDialog.Dispose()
+
                     End If
 
 
