@@ -70,9 +70,9 @@ Partial Public Class clNomen
                             Dim TimeKindID As String = OvhSheet.Cells("IV4").Text
                             If TimeKindID = ColDef.SetOfFields Then
                                 If OvhSheet.Cells("IV2").Text = "WORKFORCE" Then
-                                    SourceNames.Add("LABEL_" & TimeKindID & "_UnitOfTheList", "=" & Chr(34) & OvhSheet.Cells("I3").Text & Chr(34))
+                                    SourceNames.Add("LABEL_" & TimeKindID & "_UnitOfTheList", "=" & Chr(34) & OvhSheet.Cells("I3").Text.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
                                 Else
-                                    SourceNames.Add("LABEL_" & TimeKindID & "_UnitOfTheList", "=" & Chr(34) & OvhSheet.Cells("H3").Text & Chr(34))
+                                    SourceNames.Add("LABEL_" & TimeKindID & "_UnitOfTheList", "=" & Chr(34) & OvhSheet.Cells("H3").Text.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
                                 End If
                                 Exit For
                             End If
