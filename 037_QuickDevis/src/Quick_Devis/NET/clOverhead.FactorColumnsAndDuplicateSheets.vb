@@ -269,7 +269,11 @@ Partial Public Class clOverhead
 
                     Case 3
                         For Row = 11 To 10 + MaxRows
-                            EstimationSheet.Range(Row, ColumnFactor2).Value = EstimationSheet.Range("IH" & Format(Row + 1, "0")).Value ' Fixed Amount
+                            If Left(Trim(EstimationSheet.Range("IH" & Format(Row + 1, "0")).Text) & " ", 1) = "=" Then
+                                EstimationSheet.Range(Row, ColumnFactor2).Formula = Trim(EstimationSheet.Range("IH" & Format(Row + 1, "0")).Text)
+                            ElseIf RestoreOnlyFormulas = False Then
+                                EstimationSheet.Range(Row, ColumnFactor2).Value = EstimationSheet.Range("IH" & Format(Row + 1, "0")).Value ' Fixed Amount
+                            End If
                         Next
 
 
@@ -547,7 +551,7 @@ Partial Public Class clOverhead
                             ActiveSheet.Cells(5, column).Value = BreakdownFieldInfo.ShownFieldNameL("") & " " & _
                              My.Resources.Resources.Overhead_For & " " & myFieldInfo.ShownName("")
                         End If
-                        Dim s = FieldItems(i)
+                        Dim s = If(i < FieldItems.Count, FieldItems(i), "")
                         ' The leading apostrophe stores the item as text, so an item such as "01"
                         ' keeps its leading zero.
                         ActiveSheet.Cells(6, column).Value = "'" & s
