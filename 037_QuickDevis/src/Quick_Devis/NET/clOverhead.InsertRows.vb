@@ -220,12 +220,12 @@ Partial Public Class clOverhead
                                         ColFormula = QDAPI.Common.GetColumnAsLetters(col)
                                         RowFormula = 12
                                         For row = TotalCoreEstimate + 2 To TotalOverhead - 1
-                                            Values.SetFormula(row, col, ColFormula & RowFormula.ToString)
+                                            Values.SetFormula(row, col, "=" & ColFormula & RowFormula.ToString)
                                             RowFormula += 1
                                         Next
                                         RowFormula = 12
                                         For row = TotalOverhead + 2 To TotalOptionArea - 1
-                                            Values.SetFormula(row, col, ColFormula & RowFormula.ToString)
+                                            Values.SetFormula(row, col, "=" & ColFormula & RowFormula.ToString)
                                             RowFormula += 1
                                         Next
                                     End If
@@ -277,6 +277,9 @@ Partial Public Class clOverhead
                     ' same message as an invalid area.
                     If RowType = 19 Then
                         wbView.ActiveWorksheet.Unprotect("")
+                        ' This is nested inside the outer BeginUpdate. The EndUpdate in the
+                        ' Finally below balances only this call.
+                        wbView.BeginUpdate()
                         Try
                             ' The A1 row string is one-based, hence the + 1. Example: zero-based
                             ' rows 4-6 give "5:7".
@@ -287,9 +290,6 @@ Partial Public Class clOverhead
                             ' Formats for columns 0-4 come from the former first row, now just
                             ' below the new block.
                             wbView.ActiveWorksheet.Range(CashLastRow + 1, 0, CashLastRow + 1, 4).Copy(wbView.ActiveWorksheet.Range(CashFirstRow, 0, CashLastRow, 4), PasteType.Formats, PasteOperation.None, False, False)
-                            ' This is nested inside the outer BeginUpdate. The EndUpdate in this
-                            ' Finally balances only this call.
-                            wbView.BeginUpdate()
                             If RowType = 19 Then
                                 For row = CashFirstRow To CashLastRow
                                     Dim IsManualArea As Boolean = False
