@@ -144,6 +144,28 @@ Public Class EstimateJobsTests
     End Sub
 
     ''' <summary>
+    ''' A note written beside the expanded BoQ, right of its last column (as a macro writes into the WBS workbook); Unhide
+    ''' columns on the expanded tab: the note's column is no BoQ column out of place, it stays with its note.
+    ''' </summary>
+    <Fact>
+    Public Sub UnhidingColumnsOfTheExpandedBoqKeepsANoteBesideIt()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            ' the BoQ tab (its expanded sheet) reached from the WBS tab, as a user clicks them
+            w.SelectMainView("A")
+            w.SelectMainView("B")
+            Dim expanded = w.MatchingEstimate.GetWBSWorkbook().Worksheets(1)
+            Dim column = CInt(EstimateModulesTests.Friendly(EstimateModulesTests.Friendly(w, "clBoq"), "MaxCol")) + 2
+            expanded.Cells(13, column).Value = "See the site plan"
+            Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.UnhideColumns)
+            Console.WriteLine(String.Join(" | ", shown.Concat(Messages())))
+            Assert.Equal("See the site plan", expanded.Cells(13, column).Text)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Three tasks with two minute rows each, computed, saved and opened again, the planner and the WBS tab switched on as the
     ''' options dialog does; the overhead sheets exported, given an overhead of 6 in Excel and imported again, then computed;
     ''' saved and opened again with no message (the imported sheets open with the program's password).

@@ -254,6 +254,18 @@ Public Class EstimateModulesTests
     End Sub
 
     <Fact>
+    Public Sub ANewEstimateKeepsTheColumnZSeededInItsExpandedSheet()
+        Dim w = OpenNewEstimate("columnz")
+        Try
+            ' the window seeds Z1:Z12 of the expanded sheet with 1 to 12, each kept
+            Dim expanded = w.MatchingEstimate.GetWBSWorkbook().Worksheets(1)
+            Assert.Equal(Enumerable.Range(1, 12).Select(Function(i) CStr(i)), Enumerable.Range(0, 12).Select(Function(r) expanded.Cells(r, 25).Text))
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheBoqShowsTheWbsWithItsFieldColumns()
         Dim before = ErrorLength()
         Dim w = OpenNewEstimate("boqcolumns")

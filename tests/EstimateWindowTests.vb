@@ -279,6 +279,46 @@ Public Class EstimateWindowTests
     End Sub
 
     <Fact>
+    Public Sub AWordIsReplacedInAFieldOfTheUserMatchingTheCase()
+        Dim w = NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Dim task = Strings.Left(CStr(w.TreeView1.SelectedNode.Tag), 24)
+            ' a text field of the user, as the field manager adds it, shown after the other columns of the minutes
+            Dim es = w.MatchingEstimate
+            Dim last = es.GetColumnDefinitionMap(Estimate.View.Minute).Values.Where(Function(d) d.PositionOfField < 1000).Max(Function(d) d.PositionOfField + Math.Max(d.NrOfPositions, 1) - 1)
+            es.FieldsAdd(New Dictionary(Of String, ColumnDefiner) From {{"MYTEXT", New ColumnDefiner With {.ColumnId = "MYTEXT", .HardColumnName = "MYTEXT", .ShownFieldName = "MYTEXT",
+                                                                                 .FromWhichTable = FromWhichTableEnum.DataMinutesExtended, .FieldFormat = Ixdaza.CommonApi.FieldFormat.formatText}}})
+            es.SetColumnPositions(Estimate.View.AllColumns, New Dictionary(Of String, Integer) From {{"MYTEXT", last + 1}})
+            es.ColumnDefinitionAdapted()
+            es.WriteRowInfo(New Dictionary(Of String, Object) From {{"MYTEXT", "Cable 3x2.5"}}, task, 1)
+            w.SelectMainView("M")
+            ' the user replaces the word in that field, the case matching
+            Click(Elegant.Ui.ApplicationCommands.Replace)
+            Dim search = CType(Member(w, "MinutesSearch"), Form)
+            Dim match = CType(Member(search, "chkMatch"), CheckBox)
+            Try
+                Dim field As Elegant.Ui.ComboBox = Member(search, "cmbField")
+                field.SelectedItem = "MYTEXT"
+                match.Checked = True
+                CType(Member(search, "cmbText2"), ComboBox).Text = "Cable"
+                CType(Member(search, "cmbReplace"), ComboBox).Text = "Wire"
+                CType(Member(search, "BtnReplaceAll"), Button).PerformClick()
+            Finally
+                match.Checked = False
+                search.Close()
+            End Try
+            Tell("replace")
+            Dim row As New Dictionary(Of String, Object)
+            w.MatchingEstimate.GetRowInfo(task, 1, Estimate.GetRowInfoMode.Normal, row)
+            Assert.Equal("Wire 3x2.5", row("MYTEXT"))
+        Finally
+            CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AColumnLayoutSavedIsLoadedBackAfterAColumnIsRemoved()
         Dim p = TheProgram()
         Dim w = NewEstimateInFront()

@@ -336,6 +336,41 @@ Public Class MainWindowJobsTests
         End Try
     End Sub
 
+    ''' <summary>Ranges of two sheets given to the print page print each page in its own sheet's orientation, also when printed again after the preview.</summary>
+    <Fact>
+    Public Sub PrintablesPrintedAgainKeepTheOrientationOfEachPage()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim book = SpreadsheetGear.Factory.GetWorkbook()
+        Dim upright = book.Worksheets(0)
+        Dim wide = book.Worksheets.Add()
+        upright.Cells("A1").Value = "Upright"
+        wide.Cells("A1").Value = "Wide"
+        wide.PageSetup.Orientation = SpreadsheetGear.PageOrientation.Landscape
+        Try
+            ShowMainWindow(p.MainWindow)
+            Dim printers = CType(Member(p.MainWindow, "ComboPrinter"), Elegant.Ui.ComboBox)
+            Assert.True(WaitFor(Function() printers.Items.Count > 0), "no printer listed")
+            CType(Member(p.MainWindow, "MainRibbon"), Elegant.Ui.Ribbon).BackstageViewVisible = True
+            CType(Member(p.MainWindow, "SampleBackstageView"), Elegant.Ui.BackstageView).CurrentPage = CType(Member(p.MainWindow, "BackstageViewPage2"), Elegant.Ui.BackstageViewPage)
+            p.MainWindow.AddPrintablesObject("Two sheets", New List(Of SpreadsheetGear.IPrintable) From {upright.Cells("A1"), wide.Cells("A1")})
+            CType(Member(p.MainWindow, "ComboBoxPrintWhat"), Elegant.Ui.ComboBox).SelectedItem = "Two sheets"
+            Dim preview = Member(Member(p.MainWindow, "PrintPreviewControl"), "PrintPreviewControl")
+            Assert.True(WaitFor(Function() CInt(Member(preview, "PageCount")) > 0), "no page previewed")
+            ' printed again (as the print button does after the preview): page by page, the orientation of its sheet
+            Dim document = CType(Member(preview, "Document"), Drawing.Printing.PrintDocument)
+            Dim landscape As New List(Of Boolean)
+            Dim onPage As Drawing.Printing.PrintPageEventHandler = Sub(sender, e) landscape.Add(e.PageSettings.Landscape)
+            AddHandler document.PrintPage, onPage
+            document.PrintController = New Drawing.Printing.PreviewPrintController
+            document.Print()
+            RemoveHandler document.PrintPage, onPage
+            Assert.Equal({False, True}, landscape.ToArray())
+        Finally
+            p.MainWindow.RemovePrintObject("Two sheets")
+            HideMainWindow(p.MainWindow)
+        End Try
+    End Sub
+
     ''' <summary>Ticks (or unticks) a ribbon tab in the customisation dialog and saves it for the current user.</summary>
     Private Shared Function CustomiseRibbon(main As Elegant.Ui.MainForm, tab As String, hidden As Boolean) As Boolean
         Dim listed As Boolean = False

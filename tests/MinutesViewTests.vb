@@ -94,6 +94,34 @@ Public Class MinutesViewTests
     End Sub
 
     <Fact>
+    Public Sub CopyDownOfAnEmptyCellEmptiesTheCellsBelow()
+        Dim w As frmEstimate = Nothing
+        Dim shown As New List(Of String)
+        Dim t As Timer = Nothing
+        Try
+            Dim task = NewTaskInMinutes(w)
+            Dim es = w.MatchingEstimate
+            ' three lines: the first with no description, the two below with one
+            es.InsertRowsIntoDetail(task, 1, 2)
+            For line = 2 To 3
+                es.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 3x2.5"}}, task, line)
+            Next
+            Dim minutes = EstimateModulesTests.Friendly(w, "clMinutes")
+            minutes.GetType().GetMethod("RepaintView", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {GetType(Boolean)}, Nothing).Invoke(minutes, {True})
+            ' the user selects the three description cells and copies the top one down (context menu)
+            Dim view = w.wbViewMinutes
+            view.RangeSelection = view.ActiveWorksheet.Cells(3, Column(w, "Description"), 5, Column(w, "Description"))
+            t = EstimateWindowTests.AnswerDialogsSoon(shown)
+            GetType(frmEstimate).GetMethod("cmCopyDown_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {Nothing, EventArgs.Empty})
+            Assert.Empty(shown)
+            Assert.Equal({"", ""}, {CStr(RowInfo(w, task, 2)("Description")), CStr(RowInfo(w, task, 3)("Description"))})
+        Finally
+            If t IsNot Nothing Then t.Stop()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ARowIsReplacedByASetOfTheSetManager()
         Dim p = SetManagerTests.TheProgram()
         Dim file = SetManagerTests.NewSetDatabase(p.Api, p.Folder)

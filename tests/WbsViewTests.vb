@@ -39,6 +39,22 @@ Public Class WbsViewTests
     End Sub
 
     <Fact>
+    Public Sub BothSheetsOfTheWbsAreProtectedAgainAfterTyping()
+        Dim w As frmEstimate = Nothing
+        NewEstimateWithATask(w)
+        Try
+            w.SelectMainView("A")
+            Dim view = CType(EstimateModulesTests.Friendly(w, "wbViewBoQ"), SpreadsheetGear.Windows.Forms.WorkbookView)
+            Assert.True(Typing.TypeIntoCell(view, 3, 1, "Walls"))
+            ' the edit unprotects the condensed and expanded sheets, and protects both again when done
+            Assert.True(view.ActiveWorkbook.Worksheets(0).ProtectContents)
+            Assert.True(view.ActiveWorkbook.Worksheets(1).ProtectContents)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ATaskCopiedAndPastedBringsItsMinutes()
         Dim w As frmEstimate = Nothing
         Dim task = NewEstimateWithATask(w)
@@ -110,6 +126,45 @@ Public Class WbsViewTests
             Assert.False(es.GetRowInfo("001002002".PadRight(24, "0"c), 3, Estimate.GetRowInfoMode.Normal, New Dictionary(Of String, Object)))
             Assert.Equal("LST002", CStr(row("LIST001")))
             Assert.Equal({"", "LST001", "LST002"}, es.GetListBoxKinds("LIST001"))
+        Finally
+            barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The dialog run a second time over the test estimate it made: the tasks it made before go, even the parent ones,
+    ''' so the second run gives the same tree again, with no error.
+    ''' </summary>
+    <Fact>
+    Public Sub ATestEstimateIsCreatedAgainOverTheOneBefore()
+        Dim w As frmEstimate = Nothing
+        NewEstimateWithATask(w)
+        Dim barWindow = GetType(Elegant.Ui.QDV.WaitingBar).GetField("_mainform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim mainWindow = barWindow.GetValue(Elegant.Ui.MainForm.MainWaitingBar)
+        barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, Nothing)
+        Try
+            ' 2 tasks of 1 sub-task each, one of each other thing; OK, twice
+            Dim inputs As New Dictionary(Of String, String) From {{"txtTask1", "2"}, {"txtTask3", "0"}, {"txtTask4", "0"}, {"txtTask5", "0"}, {"txtNrLists", "0"}}
+            For run = 1 To 2
+                Dim filled = False
+                Dim errors = EstimateModulesTests.ErrorLength()
+                EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.CreateTestEstimate,
+                    Function(f)
+                        If TypeOf f IsNot frmCreateTestEstimate OrElse filled Then Return False
+                        filled = True
+                        For Each box In {"txtTask1", "txtTask2", "txtTask3", "txtTask4", "txtTask5", "txtMinutes", "txtMaterialSets", "txtWorkforceSets", "txtNrLists", "txtExtendedFields",
+                                         "txtMaterialKinds", "txtWorkforceKinds", "txtListKinds", "txtFamilies", "txtManufacturers", "txtSuplliers", "txtUserDefined"}
+                            CType(EstimateModulesTests.Friendly(f, box), TextBox).Text = If(inputs.ContainsKey(box), inputs(box), "1")
+                        Next
+                        CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
+                        Return True
+                    End Function)
+                Assert.Equal("", EstimateModulesTests.ErrorsSince(errors))
+                Dim root = w.TreeView1.Nodes(0)
+                Assert.Equal({"1", "2"}, root.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+                Assert.Equal({"2.1"}, root.Nodes(1).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Next
         Finally
             barWindow.SetValue(Elegant.Ui.MainForm.MainWaitingBar, mainWindow)
             EstimateWindowTests.CloseWindow(w)
