@@ -129,7 +129,7 @@ Partial Public Class clOverhead
         IncomeSerie.Smooth = False
 
         CashFlowSerie = MyChart.SeriesCollection.Add
-        CashFlowSerie.ChartType = ChartType.StockHiLoClose
+        CashFlowSerie.ChartType = ChartType.Line
         CashFlowSerie.Name = "Cash"
         CashFlowSerie.AxisGroup = AxisGroup.Secondary
         CashFlowSerie.Smooth = False
@@ -248,7 +248,7 @@ Partial Public Class clOverhead
                 Select Case frm.ReturnedName
                     ' An empty name means the dialog was left without a choice, so nothing is
                     ' inserted.
-                    Case "" : Exit Sub
+                    Case "" : frm.Dispose() : Exit Sub
                     Case Else : rtnCashDataSheetName = frm.ReturnedName
                 End Select
                 frm.Dispose()
@@ -269,7 +269,7 @@ Partial Public Class clOverhead
             End If
             ' Only Yes (with liabilities) and No (without) insert a chart. Any other answer
             ' inserts nothing.
-            Dim IncludeAnswer As MsgBoxResult = MsgBox(CommonRes.DoYouWishToIncludeCurvesFor, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question Or MsgBoxStyle.OkCancel, CommonRes.IncludeLiabilities, MsgBoxResult.Yes)
+            Dim IncludeAnswer As MsgBoxResult = MsgBox(CommonRes.DoYouWishToIncludeCurvesFor, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, CommonRes.IncludeLiabilities, MsgBoxResult.Yes)
 
             If IncludeAnswer = MsgBoxResult.Yes Then
                 InsertNewCashCurve(MyCashDataSheet, True)
