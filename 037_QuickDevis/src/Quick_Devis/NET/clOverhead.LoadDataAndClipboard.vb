@@ -93,8 +93,9 @@ Partial Public Class clOverhead
             ' Flags every Minutes row that uses the variable OVH_Overhead for recalculation. While
             ' MustStoreOverheadSheet stays set, later calls skip this update and only invalidate
             ' the estimate.
-            Dim cmd As New SQLiteCommand("Update Minutes Set EmbeddedExcelNeedsCalc = 1 Where RowID IN (Select m.RowID from Minutes m Inner Join VarsUsage v ON m.RowID = v.IDInMinutes Where v.VarName = 'OVH_Overhead')", estimate.EstimateConnection)
-            cmd.ExecuteNonQuery()
+            Using cmd As New SQLiteCommand("Update Minutes Set EmbeddedExcelNeedsCalc = 1 Where RowID IN (Select m.RowID from Minutes m Inner Join VarsUsage v ON m.RowID = v.IDInMinutes Where v.VarName = 'OVH_Overhead')", estimate.EstimateConnection)
+                cmd.ExecuteNonQuery()
+            End Using
             estimate.mustrecord = True
             MustStoreOverheadSheet = True
         End If
@@ -343,6 +344,8 @@ Partial Public Class clOverhead
                         Dim copy2 As New MyCopyCommand(wbView2.ActiveWorksheet.UsedRange)
                         wbView2.ActiveCommandManager.Execute(copy2)
                     End If
+                    wb2.Close()
+                    wbView2.Dispose()
                 End If
         End Select
         PasteBuffer = "Copy"
@@ -419,6 +422,7 @@ Partial Public Class clOverhead
         If IsEditableSheet(wbView.ActiveWorksheet) Then
             Dim frmPasteSpecial As New frmPasteSpecial
             If frmPasteSpecial.ShowDialog <> System.Windows.Forms.DialogResult.OK Then
+                frmPasteSpecial.Dispose()
             Else
                 ' Options are read before the dialog is disposed. Cancelling pastes nothing.
                 Dim pastetype As PasteType = frmPasteSpecial.PasteType
