@@ -84,6 +84,8 @@ Namespace Quick_Devis.NET
 
                             'Get range to be pasted in the spreadsheet
                             goodRange = wbView.ActiveWorksheet.Cells(wbkRange.Row, wbkRange.Column, wbkRange.Row + tempPastedRange.RowCount - 1, wbkRange.Column + tempPastedRange.ColumnCount - 1)
+                        Else
+                            Exit Sub
                         End If
 
 
@@ -213,7 +215,7 @@ Namespace Quick_Devis.NET
                         Dim cmetier As String = goodRange.Worksheet.Cells("IV2").Text
                         If (cmetier = "MATERIAL" OrElse cmetier = "WORKFORCE" OrElse cmetier = "TIMEFRAMEM" OrElse cmetier = "TIMEFRAMEW" OrElse cmetier = "LIST BOX") Then
                             Dim lastrow As Integer = QDAPI.Estimate.GetLastRow(goodRange.Worksheet)
-                            For Each cll As IRange In wbView.RangeSelection.Cells
+                            For Each cll As IRange In goodRange.Cells
                                 Dim rw As Integer = cll.Row
                                 Dim cl As Integer = cll.Column
                                 If rw > 10 AndAlso estimate.GetColumnKind(goodRange.Worksheet, cl) = QDAPI.Estimate.SortOfColumn.FormulaDiscount Then
@@ -372,10 +374,11 @@ Namespace Quick_Devis.NET
                             Me.clUndo.CommitTransaction()
 
                         Catch ex As Exception
-                            ' Errors in the applied paste are not shown to the user. The
-                            ' transaction is rolled back, and the editing state is still set
-                            ' below.
+                            ' Errors in the applied paste are shown to the user. The
+                            ' transaction is rolled back, and the editing state is not set.
                             Me.clUndo.RollBackTransaction()
+                            MyError(ex)
+                            Exit Sub
                         End Try
 
                         SetCurrentlyEditingIfUserSheet()
@@ -474,6 +477,8 @@ Namespace Quick_Devis.NET
 
             Catch ex As Exception
                 MyError(ex)
+            Finally
+                If tempWbkView IsNot Nothing Then tempWbkView.Dispose()
             End Try
 
         End Sub
