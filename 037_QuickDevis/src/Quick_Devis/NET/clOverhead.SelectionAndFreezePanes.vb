@@ -42,6 +42,8 @@ Partial Public Class clOverhead
                 Case "CASHDATA"
                     wbView.ValidationList = Nothing
                     vb.OwnEdit = False
+                    vb.NoDoubleClick = False
+                    frmEstimate.FormulaBar2.Enabled = True
                 Case "SUMMARY", "CURRENCIES", "MATERIAL", "WORKFORCE", "TIMEFRAMEM", "TIMEFRAMEW", "FAMILIES", "PLANNER", "MANUFACTURERS", "SUPPLIERS", "USER DEFINED FIELDS", "CUSTOM COLUMNS", "LIST BOX", "WBS"
                     'FM-01-07, SQL-01-05, MAT-01-13, TF-01-01, WF-01-01
 
@@ -51,9 +53,13 @@ Partial Public Class clOverhead
                         ' Rows and columns are zero-based, so this covers the first four rows.
                         ' Rows 4 to 9 fall to the next branch.
                         vb.OwnEdit = True
+                        vb.NoDoubleClick = False
+                        frmEstimate.FormulaBar2.Enabled = True
                     ElseIf wbView.RangeSelection.Row < 10 Then
                         wbView.ValidationList = Nothing
                         vb.OwnEdit = False
+                        vb.NoDoubleClick = False
+                        frmEstimate.FormulaBar2.Enabled = True
                     Else
                         Dim _column As Integer = wbView.RangeSelection.Column
                         vb.OwnEdit = False
@@ -144,6 +150,8 @@ Partial Public Class clOverhead
                     'FM-01-07
                     wbView.ValidationList = Nothing
                     vb.OwnEdit = False
+                    vb.NoDoubleClick = False
+                    frmEstimate.FormulaBar2.Enabled = True
                     ' Format painting stays allowed only on sheets not listed above. CASHDATA and
                     ' the listed sheets turn it off at the top of this method.
                     vb.AllowFormatPainting = True
