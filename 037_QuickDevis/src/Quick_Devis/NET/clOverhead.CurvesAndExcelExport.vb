@@ -483,7 +483,8 @@ Partial Public Class clOverhead
 
             ExportSet.CalculateFull()
 
-            For Each Sheet As IWorksheet In ExportBook.Worksheets
+            For SheetI As Integer = ExportBook.Worksheets.Count - 1 To 0 Step -1
+                Dim Sheet As IWorksheet = ExportBook.Worksheets(SheetI)
                 If Sheet.Visible = SheetVisibility.Visible Then
                     Dim LastCol, LastRow As Integer
 
@@ -537,7 +538,7 @@ Partial Public Class clOverhead
                 Else
                     Sheet.Delete()
                 End If
-            Next
+            Next SheetI
 
             MelneRia.Utility.StoreWorkbookWithoutLocalFormulas(FileName, ExportBook, True)
             ExportBook.Close()
