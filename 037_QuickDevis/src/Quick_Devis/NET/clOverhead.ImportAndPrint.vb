@@ -112,7 +112,7 @@ Partial Public Class clOverhead
                                         ' ErrNumber 5 gives "Overhead_Msg_5Import".
                                         MsgBox(String.Format(My.Resources.Resources.ResourceManager.GetString("Overhead_Msg_" & ErrorData.ErrNumber.ToString & "Import", My.Resources.Resources.Culture), celladdress), MsgBoxStyle.Exclamation, My.Resources.Resources.General_Error)
                                         If FileNameParam <> "" Then
-                                            Mainform.EditFileInExcel(FileNameParam, Nothing)
+                                            If Mainform IsNot Nothing Then Mainform.EditFileInExcel(FileNameParam, Nothing)
                                         End If
                                     Case 0, 1
                                         ' Commit comes first; the referenced-area check, save and
@@ -172,11 +172,13 @@ Partial Public Class clOverhead
         ' backslash the whole string is kept.
         filename = filename.Substring(filename.LastIndexOf("\") + 1)
         Dim printarea As String = ""
-        ' Each entry has the form "Sheet!Range"; the first entry containing the active sheet's
-        ' name supplies the range after the last "!". If none matches, printarea stays empty.
+        ' Each entry has the form "Sheet!Range" or "[Book]Sheet!Range"; the first entry whose sheet
+        ' part equals the active sheet's name supplies the range after the last "!". If none
+        ' matches, printarea stays empty.
         Dim Worksheets() As String = displayreference.Split(QDAPI.Common.ListSeparator)
         For i As Integer = 0 To UBound(Worksheets)
-            If Worksheets(i).Contains(wbView.ActiveWorksheet.Name) Then
+            Dim SheetPart As String = Worksheets(i).Substring(0, Math.Max(Worksheets(i).LastIndexOf("!"), 0)).Trim().Trim("'"c)
+            If SheetPart.Substring(SheetPart.IndexOf("]") + 1).Trim("'"c) = wbView.ActiveWorksheet.Name Then
                 printarea = Worksheets(i).Substring(Worksheets(i).LastIndexOf("!") + 1)
                 Exit For
             End If
