@@ -80,7 +80,6 @@ Partial Public Class clOverhead
                                     ElseIf ws.Range(iR, 245).Value = "RELATIVE" And wbView.ActiveCell.Column = iColFactorAbs Then
                                         ws.Unprotect("")
                                         clUndo.ExcelEditFactor(wbView.ActiveWorksheet.Cells(iR, wbView.ActiveCell.Column), "1")
-                                        clUndo.CommitTransaction(Nothing)
                                         AssignFactors(ws, True, iR, iR)
                                         ws.Protect("")
                                     End If
@@ -188,10 +187,10 @@ Partial Public Class clOverhead
                 End If
             ElseIf ws.Cells("IV2").Text = "MANUFACTURERS" OrElse ws.Cells("IV2").Text = "FAMILIES" OrElse ws.Cells("IV2").Text = "SUPPLIERS" OrElse ws.Cells("IV2").Text = "USER DEFINED FIELDS" Then
 
+                Dim begintransaction = False
                 Try
                     ' Only one confirmation and one undo transaction for the whole selection. A
                     ' cancel at the first prompt leaves before anything is changed.
-                    Dim begintransaction = False
                     Dim ic As Integer
                     For ic = wbView.RangeSelection.Column To wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1
                         ' Row 7 holds the column name used as the key into VarCols; columns
@@ -246,9 +245,10 @@ Partial Public Class clOverhead
                     Next
                 Catch ex As Exception
                     clUndo.RollBackTransaction()
+                    begintransaction = False
                     MyError(ex, True)
                 Finally
-                    clUndo.CommitTransaction(Nothing)
+                    If begintransaction Then clUndo.CommitTransaction(Nothing)
 
                 End Try
                 MustReturnNextFocustoCellContent = True
