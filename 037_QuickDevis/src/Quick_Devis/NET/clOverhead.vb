@@ -128,6 +128,7 @@ Partial Public Class clOverhead
         Dim frmGoalSeek As New frmGoalSeek(rg)
 
         frmGoalSeek.ShowDialog()
+        frmGoalSeek.Dispose()
 
     End Sub
 
@@ -190,7 +191,7 @@ Partial Public Class clOverhead
                 nbRows = estimate.GetNbOfRows(w)
                 ' Data rows start at row index 11. When nbRows is 0 the loop body never runs.
                 For i As Integer = 11 To 11 + nbRows - 1
-                    If w.Cells(i, 5).Text = oldname Then
+                    If oldname <> "" AndAlso w.Cells(i, 5).Text = oldname Then
                         w.Cells(i, 5).Value = newname
                     End If
                 Next
