@@ -1605,7 +1605,7 @@ changeRow:
                         mBOQUser.Cells(K, 0).EntireRow.RowHeight = sheetRowHeight
                     Next
 
-                    mBOQUser.Cells(Where & ":" & Where + FrameHeight - 1).EntireRow.Locked = True
+                    mBOQUser.Cells(Where + 1 & ":" & Where + FrameHeight).EntireRow.Locked = True
                     PlaceImages(WhichHeader, Where)
                 End If
 
