@@ -41,7 +41,9 @@ Partial Public Class clPartnerApplications
         Dim specialKey As String = "EFACD235754875EFCA7454AE64CF6093"
         ' GetTempFileName already creates an empty .tmp file. Appending ".xlsx" gives a separate
         ' path that the attached file is written to.
-        Dim mypathFileTemp As String = Path.GetTempFileName & ".xlsx"
+        Dim mypathFileTempBase As String = Path.GetTempFileName
+        Dim mypathFileTemp As String = mypathFileTempBase & ".xlsx"
+        Try
 		Try
 			' The workbook attached to the estimate under this key is the platform's line list.
 			' Without it there is nothing to match against, so the export stops.
@@ -133,6 +135,8 @@ Partial Public Class clPartnerApplications
 				Dim wbTemp As IWorkbook = Nothing
 				Dim wsSPIGAO As IWorksheet = Nothing
 				Dim feedSpigaoWBS As New feedSPIGAOWBS
+				Dim thefProgress As frmProgress = Nothing
+				Dim rowReader As SQLite.SQLiteDataReader = Nothing
 
 				Try
 					Try
@@ -144,7 +148,7 @@ Partial Public Class clPartnerApplications
 						Exit Sub
 					End Try
 
-					Dim thefProgress As New frmProgress
+					thefProgress = New frmProgress
 					thefProgress.ProgressBar.Maximum = 100
 					thefProgress.LabelMain.Text = My.Resources.Initializing
 					thefProgress.LabelSecond.Text = My.Resources.CollectingIdentifiers
@@ -155,7 +159,7 @@ Partial Public Class clPartnerApplications
 					Dim dicoBOQRefArticle As New Dictionary(Of String, String) 'key is BOQ Guid, value is the Ref-Article
 					' Only BOQ lines of the current progress statement are read. Only those whose
 					' hex index starts with "001" are kept, and the first row per Guid wins.
-					Dim rowReader As SQLite.SQLiteDataReader = Myestimate.GetReader("SELECT BOQHexIndex, BOQGuid from Boq WHERE ProgressStatementItBelongs = " & Myestimate.ProgressStatement.ToString)
+					rowReader = Myestimate.GetReader("SELECT BOQHexIndex, BOQGuid from Boq WHERE ProgressStatementItBelongs = " & Myestimate.ProgressStatement.ToString)
 
 					If rowReader.HasRows Then
 						While rowReader.Read
@@ -283,6 +287,8 @@ Partial Public Class clPartnerApplications
 					' Runs on every exit path, including the early Exit Sub after a read failure,
 					' so the temporary workbook is always closed.
 					If Information.IsNothing(wbTemp) = False Then wbTemp.Close()
+					If rowReader IsNot Nothing Then rowReader.Close()
+					If thefProgress IsNot Nothing Then thefProgress.Dispose()
 				End Try
 
 				Try
@@ -310,6 +316,10 @@ Partial Public Class clPartnerApplications
 				End Try
 			End If
 		End If
+        Finally
+            If File.Exists(mypathFileTemp) Then File.Delete(mypathFileTemp)
+            If File.Exists(mypathFileTempBase) Then File.Delete(mypathFileTempBase)
+        End Try
     End Sub
 
 	Friend Sub DownloadAndInstallSpigao()
