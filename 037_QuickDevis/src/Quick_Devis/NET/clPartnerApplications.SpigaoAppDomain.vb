@@ -74,17 +74,21 @@ Partial Public Class clPartnerApplications
             Exit Sub
         End If
         Dim sFileFromSPIGAO As String = "EFACD235754875EFCA7454AE64CF6093"
-        Dim sLocalShortFile As String =
-            System.IO.Path.GetTempFileName & ".xlsx"
+        Dim sTempFile As String = ""
+        Dim sLocalShortFile As String = ""
         ' The GUID map is built once and cached. Any load failure resets it to Nothing, so the
         ' next call reloads it.
         If IsNothing(_GUIDsVsSPIGAOIDs) Then
+            sTempFile = System.IO.Path.GetTempFileName
+            sLocalShortFile = sTempFile & ".xlsx"
             Try
                 Myestimate.GetFileAddedFromEstimate("FILES" & sFileFromSPIGAO, sLocalShortFile, True)
                 _GUIDsVsSPIGAOIDs = New Dictionary(Of String, String)
                 Dim w As SpreadsheetGear.IWorksheet = Nothing
+                Dim wb As SpreadsheetGear.IWorkbook = Nothing
                 Try
-                    w = SpreadsheetGear.Factory.GetWorkbook(sLocalShortFile).Worksheets(0)
+                    wb = SpreadsheetGear.Factory.GetWorkbook(sLocalShortFile)
+                    w = wb.Worksheets(0)
                     ' The used range may not start at row 0. For example, Row 2 and RowCount 10
                     ' give rMax 11, and the loop from 0 still reaches the last used row.
                     Dim rMax As Integer = w.UsedRange.Row + w.UsedRange.RowCount - 1
@@ -102,12 +106,22 @@ Partial Public Class clPartnerApplications
                     _GUIDsVsSPIGAOIDs = Nothing
                     MessageBox.Show(My.Resources.FileCannotBeRead & vbCrLf & vbCrLf & ex.Message, My.Resources.CannotReadFromFile)
                     Exit Sub
+                Finally
+                    If Not IsNothing(wb) Then
+                        wb.Close()
+                    End If
                 End Try
             Catch ex As Exception
                 _GUIDsVsSPIGAOIDs = Nothing
                 MsgBox(String.Format(My.Resources.CannotFindFileFromSPIGAO, vbCrLf), _
                        MsgBoxStyle.Exclamation)
                 Exit Sub
+            Finally
+                Try
+                    System.IO.File.Delete(sTempFile)
+                    System.IO.File.Delete(sLocalShortFile)
+                Catch
+                End Try
             End Try
         End If
 
@@ -144,7 +158,7 @@ Partial Public Class clPartnerApplications
                 If sMin.Length <> 24 Then
                     ' The minutes view searches downward instead. The level is re-read with each
                     ' row so it matches the row found.
-                    For r As Integer = rSel To CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.UsedRange.RowCount - 1
+                    For r As Integer = rSel To CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.UsedRange.Row + CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.UsedRange.RowCount - 1
                         sMin = CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(r, 1001).Text.Trim
                         lMinLevel = CInt(CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(r, 1002).Value)
                         If sMin.Length = 24 Then
