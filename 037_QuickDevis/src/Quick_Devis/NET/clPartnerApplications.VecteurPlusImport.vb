@@ -142,10 +142,12 @@ Partial Public Class clPartnerApplications
                     ws = wb.Worksheets(0)
                 Catch ex As Exception
                     MsgBox(Resources.CannotReadFromDiskFile & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Resources.CannotReadFromFile)
+                    If Not IsNothing(wb) Then wb.Close()
                     Exit Sub
                 End Try
                 ' No is the default button, because the estimate is wiped on Yes.
                 If MsgBox(String.Format(Resources.EstimateAboutToBeOverwrittenConfirm, vbCrLf), MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, Resources.EstimateWillBeOverwritten) <> MsgBoxResult.Yes Then
+                    wb.Close()
                     Exit Sub
                 End If
 
@@ -192,6 +194,7 @@ Partial Public Class clPartnerApplications
                         ' An empty _validated means the form was closed without confirming, and
                         ' the import stops.
                         If validated = "" Then
+                            wb.Close()
                             If IsNothing(frmSelectSource) Then
                                 Exit Sub
                             Else
@@ -211,6 +214,8 @@ Partial Public Class clPartnerApplications
                     If AllWBSPartsAreMinutes Then
                         UseForQuantity = selItemQtyMinutes.Substring(selItemQtyMinutes.Length - 100).Trim
                     End If
+                Else
+                    frmSelectSource.Dispose()
                 End If
 
                 ' Rows 0 to 2 hold the three estimate values that become global variables. All
@@ -221,6 +226,7 @@ Partial Public Class clPartnerApplications
 
                 If estimateInfos.Trim = "" Or estimateObjet.Trim = "" Or estimateMOA.Trim = "" Then
                     MsgBox(Resources.SomeMissingVariables, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Resources.MissingVariables)
+                    wb.Close()
                     Exit Sub
                 End If
 
@@ -236,6 +242,7 @@ Partial Public Class clPartnerApplications
                     MsgBox(Resources.IdentifiersAreWrong,
                            MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly,
                            Resources.MissingColumnIdentifiers)
+                    wb.Close()
                     Exit Sub
                 End If
 
@@ -244,6 +251,7 @@ Partial Public Class clPartnerApplications
                 ' 10 more: RowCount + 22 in all. The margin of 30 keeps it under the maximum.
                 frmP.ProgressBar.Maximum = ws.UsedRange.RowCount + 30
                 Dim NewEstimate As Boolean = False
+                Dim cmd As SQLite.SQLiteCommand = Nothing
 
                 Try
                     Myestimate.MustBeSaved = True
@@ -291,7 +299,7 @@ Partial Public Class clPartnerApplications
                     frmP.LabelSecond.Text = Resources.DeletingFullContent
                     frmP.Refresh()
                     Myestimate.BeginTransaction("", False)
-                    Dim cmd As New SQLite.SQLiteCommand("", Myestimate.EstimateConnection)
+                    cmd = New SQLite.SQLiteCommand("", Myestimate.EstimateConnection)
                     cmd.CommandText = "Delete from Minutes;"
                     cmd.ExecuteNonQuery()
                     cmd.CommandText = "Delete From BoQ;"
@@ -386,9 +394,9 @@ Partial Public Class clPartnerApplications
                         Dim IndexUnique As String = "001001000000000000000000"
                         Dim DescriptionUnique As String = ws.Cells(4, 2).Text
                         CreateBasicTask(IndexUnique, DescriptionUnique, 0, 2, False) 'Pseudo first level
-                        ' In this layout, row 4's task data is written to the root, not to the
-                        ' pseudo first level.
-                        irowToIndex.Add(4, Index)
+                        ' In this layout, row 4's task data is written to the pseudo first level,
+                        ' not to the root.
+                        irowToIndex.Add(4, IndexUnique)
                         iRow = 3
                         Identation(1) = 1
                         Identation(2) = 1
@@ -454,6 +462,8 @@ Partial Public Class clPartnerApplications
                                 ' The leaf row, and every level-0 row directly under it, are
                                 ' mapped to the leaf's index.
                                 If isWF = 1 Then
+                                    ' The task pass skips leaves, so their counter step is taken back.
+                                    Identation(Level) -= 1
                                     irowToIndex4Minutes.Add(irow2, Index)
                                     For irow4 As Integer = irow2 + 1 To ws.UsedRange.RowCount - 1
                                         ' Level-0 rows directly below a leaf are its detail lines.
@@ -919,13 +929,17 @@ Partial Public Class clPartnerApplications
                     End If
 
                     Dim tmpFile As String = Path.GetTempFileName & ".xlsx"
-                    wb.SaveAs(tmpFile, FileFormat.OpenXMLWorkbook)
-                    wb.Close()
-                    ' The saved workbook is kept inside the estimate, and the temporary copy is
-                    ' deleted afterwards.
-                    StoreFileToEstimate(tmpFile, "Vecteur Plus Exchange File", "ABCDEF0123456789ABCDEF0123456789")
-                    File.Delete(tmpFile)
-                    File.Delete(tmpFile.Substring(0, tmpFile.Length - ".xlsx".Length))
+                    Try
+                        wb.SaveAs(tmpFile, FileFormat.OpenXMLWorkbook)
+                        wb.Close()
+                        wb = Nothing
+                        ' The saved workbook is kept inside the estimate, and the temporary copy is
+                        ' deleted afterwards.
+                        StoreFileToEstimate(tmpFile, "Vecteur Plus Exchange File", "ABCDEF0123456789ABCDEF0123456789")
+                    Finally
+                        File.Delete(tmpFile)
+                        File.Delete(tmpFile.Substring(0, tmpFile.Length - ".xlsx".Length))
+                    End Try
 
                     frmP.ProgressBar.Value = frmP.ProgressBar.Maximum
                     frmP.Refresh()
@@ -947,6 +961,12 @@ Partial Public Class clPartnerApplications
                 Finally
                     If Not IsNothing(frmP) Then
                         frmP.Dispose()
+                    End If
+                    If Not IsNothing(cmd) Then
+                        cmd.Dispose()
+                    End If
+                    If Not IsNothing(wb) Then
+                        wb.Close()
                     End If
                 End Try
             End If
