@@ -42,7 +42,8 @@ Partial Public Class clPartnerApplications
         Dim linkId As String = "ABCDEF0123456789ABCDEF0123456789"
 
         'Naming of the file to open and save in Excel
-        Dim excelFile As String = System.IO.Path.GetTempFileName() & ".xlsx"
+        Dim tempFile As String = System.IO.Path.GetTempFileName()
+        Dim excelFile As String = tempFile & ".xlsx"
         Dim VPlusIdentifier As String = ""
         Dim spreadGearModified As Boolean = False
 
@@ -52,6 +53,7 @@ Partial Public Class clPartnerApplications
             MsgBox( _
                 String.Format(My.Resources.CannotFindFileFromVPlus, vbNewLine), _
                 MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
+            DeleteExportFiles(tempFile, excelFile)
             Exit Sub
         End Try
 
@@ -68,6 +70,7 @@ Partial Public Class clPartnerApplications
         ' A missing identifier, or one containing a space, stops the export before any login.
         If VPlusIdentifier = "" Or VPlusIdentifier.Contains(" ") Then
             MsgBox(My.Resources.CannotFindVecteurPlusIdentifier, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
+            DeleteExportFiles(tempFile, excelFile)
             Exit Sub
         End If
 
@@ -116,6 +119,7 @@ Partial Public Class clPartnerApplications
                 Dim vErrMsg As String = ""
                 vResult = BridgeVecteurPlus.Functions.GetCredentials(settingsFolder & "VecteurPlusSettings.dat", vErrMsg)
                 If vResult = -1 Then
+                    DeleteExportFiles(tempFile, excelFile)
                     Exit Sub
                 ElseIf vResult = 1 Then
                     usertoken = vErrMsg
@@ -184,6 +188,7 @@ Partial Public Class clPartnerApplications
             If selValidated = "" Then
                 If Not IsNothing(v) Then
                     v.Dispose()
+                    DeleteExportFiles(tempFile, excelFile)
                     Exit Sub
                 End If
             Else
@@ -212,6 +217,7 @@ Partial Public Class clPartnerApplications
             ws = book.Worksheets(0)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(My.Resources.FileCannotBeRead + vbNewLine & vbNewLine & ex.Message, My.Resources.CannotReadFromFile)
+            DeleteExportFiles(tempFile, excelFile)
             Exit Sub
         End Try
 
@@ -428,8 +434,8 @@ Partial Public Class clPartnerApplications
                 Dim ErrorInQdvExport As String = ""
 
                 ' Success is detected by "StatusCode: 200" appearing anywhere in the returned
-                ' text, in any case. Only 400, 401 and 404 produce an error message. Other
-                ' responses continue to the completion messages.
+                ' text, in any case. 400, 401 and 404 produce a specific error message, and any
+                ' other response produces a generic one.
                 If Not __success.ToLower.Contains("StatusCode: 200".ToLower) Then
                     'There was an error
                     If __success.ToLower.Contains("StatusCode: 400".ToLower) Then
@@ -441,6 +447,8 @@ Partial Public Class clPartnerApplications
                     ElseIf __success.ToLower.Contains("StatusCode: 404".ToLower) Then
                         '"The requested project doesn't exist" Cas if Update action and the project cannot be found
                         ErrorInQdvExport = My.Resources.RequestedProjectDoesntExist
+                    Else
+                        ErrorInQdvExport = My.Resources.CannotPushToVecteurPlus
                     End If
                 End If
 
@@ -482,8 +490,19 @@ Partial Public Class clPartnerApplications
             If Not IsNothing(p) Then
                 p.Dispose()
             End If
+            DeleteExportFiles(tempFile, excelFile)
         End Try
 
+    End Sub
+
+    Private Sub DeleteExportFiles(ByVal ParamArray paths() As String)
+        For Each path As String In paths
+            Try
+                If System.IO.File.Exists(path) Then System.IO.File.Delete(path)
+            Catch
+                'do nothing
+            End Try
+        Next
     End Sub
 
 #End Region
