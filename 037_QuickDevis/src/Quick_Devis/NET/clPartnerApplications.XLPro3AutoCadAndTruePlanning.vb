@@ -389,10 +389,13 @@ Partial Public Class clPartnerApplications
             If res = 0 Then 'add the tpmap file
                 If SourceTPMapFile <> "" Then
                     If Myestimate.MyAPI.AddFileToArchive(SourceTPMapFile, TargetFile, FileNameWithoutPath & ".tpmap") <> 0 Then
+                        Return False
                     End If
                 End If
+            Else
+                Return False
             End If
-            ' False is returned only when an exception occurs.
+            ' False is returned when compressing or adding the map file fails, or when an exception occurs.
             Return True
         Catch ex As Exception
             MdlCommonQDV.MsgBox(ex.Message, MsgBoxStyle.Critical, My.Resources.ErrorWhileCompressing)
