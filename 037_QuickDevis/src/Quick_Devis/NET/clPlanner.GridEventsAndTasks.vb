@@ -97,7 +97,7 @@ Partial Public Class clPlanner
             If e.Item.ItemType = GanttItemType.Group Then
                 Dim sOwner As String = CStr(e.Item.GetProperty("Owner"))
                 If Not String.IsNullOrEmpty(sOwner) Then
-                    Dim tasks = Gantt1.Tasks.Where(Function(t) t.ParentGroup Is e.Item.ParentGroup)
+                    Dim tasks = Gantt1.Tasks.Where(Function(t) t.ParentGroup Is e.Item)
                     For Each task In tasks
                         CType(task, KS.Gantt.BaseItemTextProperties).SetProperty("Owner", sOwner)
                     Next
@@ -294,7 +294,7 @@ Partial Public Class clPlanner
         ' Returns the task's text, not its key, and "" for anything else.
         If GanttDataGrid1.SelectedRowIndex >= 0 Then
             Dim CurrentGanttTaskItem As GanttItem = Gantt1.ItemByRowIndex(GanttDataGrid1.SelectedRowIndex)
-            If CurrentGanttTaskItem.ItemType = GanttItemType.Task Then
+            If CurrentGanttTaskItem IsNot Nothing AndAlso CurrentGanttTaskItem.ItemType = GanttItemType.Task Then
                 Return CurrentGanttTaskItem.Text
             End If
         End If
@@ -424,6 +424,7 @@ Partial Public Class clPlanner
             cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
             cmd.Parameters.AddWithValue("@HexIndex", HexIndex)
             Dim co As Object = cmd.ExecuteScalar
+            cmd.Dispose()
 
             If Not co Is Nothing AndAlso Not IsDBNull(co) Then
                 ItemKey = co.ToString
