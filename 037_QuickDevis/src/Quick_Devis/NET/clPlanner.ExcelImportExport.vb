@@ -68,7 +68,8 @@ Partial Public Class clPlanner
                     Gantt1.HistorySetUndoPoint()
                     UndoText = ""
                     ' NewKeys collects every key in use so imported keys never duplicate existing
-                    ' tasks, groups or resources. After replacing everything it starts empty.
+                    ' tasks, groups or resources. After replacing everything it starts with the
+                    ' resource keys only.
                     Dim NewKeys As New List(Of String)
 
                     Dim nPositionOnScreen As Double = 0
@@ -93,11 +94,11 @@ Partial Public Class clPlanner
                                     nPositionOnScreen = CType(group.GetProperty("PositionOnScreen"), Double)
                                 End If
                             Next
-                            For Each res As ResourceItem In Gantt1.Resources
-                                NewKeys.Add(res.Key)
-                            Next
                         End If
                     End If
+                    For Each res As ResourceItem In Gantt1.Resources
+                        NewKeys.Add(res.Key)
+                    Next
 
 
                     Dim Groups(8) As GroupItem
@@ -128,6 +129,7 @@ Partial Public Class clPlanner
                             BaseItem = Group
                         Else
                             MsgBox(String.Format(My.Resources.InvalidOutlineAtRow, iRow + 1), MsgBoxStyle.Exclamation, My.Resources.General_Warning)
+                            clUndo.Undo()
                             Exit Sub
                         End If
 
@@ -347,8 +349,9 @@ Partial Public Class clPlanner
                     End If
                 Catch ex As Exception
                     ' Any failure inside the import goes to clUndo.Undo, after the undo point set
-                    ' before the first change.
+                    ' before the first change, and is then reported.
                     clUndo.Undo()
+                    MyError(ex, True)
                 End Try
 
             End If
