@@ -186,11 +186,13 @@ Partial Public Class clPlanner
         ' With no tasks selected the IN list would be empty, so the query is skipped and cnt stays
         ' 0.
         If cpt > 0 Then
-            Dim cmd As New SQLiteCommand("Select distinct KeyInGantt from DataMinutesGantt Where KeyInGantt IN (" & sKeyList & ")", estimate.EstimateConnection)
-            Dim adapter As New SQLiteDataAdapter(cmd)
-            Dim MyTable As New DataTable
-            adapter.Fill(MyTable)
-            cnt = MyTable.Rows.Count
+            Using cmd As New SQLiteCommand("Select distinct KeyInGantt from DataMinutesGantt Where KeyInGantt IN (" & sKeyList & ")", estimate.EstimateConnection)
+                Using adapter As New SQLiteDataAdapter(cmd)
+                    Dim MyTable As New DataTable
+                    adapter.Fill(MyTable)
+                    cnt = MyTable.Rows.Count
+                End Using
+            End Using
         End If
 
         ' cnt is the number of distinct selected tasks that have rows in DataMinutesGantt, and it
