@@ -172,6 +172,8 @@ Partial Public Class clPlanner
         Select Case WhereAmI
             Case "PR"
                 Select Case cell.Column
+                    Case 2 'Skill
+                        If Not ValidationCheck(cell.Column, entry) Then Return False
                     Case 3 'cost/h
                         If Not IsNumeric(entry) Then
                             MsgBox(My.Resources.Resources.MustBeNumeric, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
