@@ -332,6 +332,7 @@ Partial Public Class clPlanner
         Dim IsOnLastRow As Boolean = False
         Dim ParentGroup As String = ""
         Dim SelectedRowPositionOnScreen As Integer = 0
+        Dim SelectedTaskIndex As Integer = -1
 
         If Gantt1.SelectedItems.Count > 0 Then
             If GanttDataGrid1.SelectedRowIndex >= 0 Then
@@ -347,6 +348,7 @@ Partial Public Class clPlanner
                         EndDate = StartDate.AddDays(10)
                     End If
                     ParentGroup = SelectedGanttItem.ParentItemKey
+                    If TypeOf SelectedGanttItem Is TaskItem Then SelectedTaskIndex = Gantt1.Tasks.IndexOf(CType(SelectedGanttItem, TaskItem))
                     If estimate.DisplayOptions.GetFlag(clDisplayOptions.FL.GanttShownAsWBS) Then
                         If CStr(SelectedGanttItem.GetProperty("PositionOnScreen")) <> "" Then SelectedRowPositionOnScreen = CInt(ConvFunctions.USStringToDouble(CStr(SelectedGanttItem.GetProperty("PositionOnScreen"))))
                     End If
@@ -415,8 +417,8 @@ Partial Public Class clPlanner
             ' Layout stays suspended while the task is placed and resumes before rows are
             ' arranged.
             Gantt1.SuspendLayout()
-            ' Row 0 or no row selected falls through to Add. Only an index above 0 reaches
-            ' Insert(SelectedRowIndex - 1), so that index never goes below 0.
+            ' Row 0 or no row selected falls through to Add. In waterfall mode Insert uses the
+            ' selected task's list index less one; a selected group or first task falls to Add.
             If GanttDataGrid1.SelectedRowIndex > 0 Then
                 If estimate.DisplayOptions.GetFlag(clDisplayOptions.FL.GanttShownAsWBS) Then
                     If NewTask.ParentItemKey = ParentGroup And Not IsOnLastRow Then
@@ -433,7 +435,11 @@ Partial Public Class clPlanner
                         Gantt1.Tasks.Add(NewTask)
                     End If
                 Else
-                    Gantt1.Tasks.Insert(GanttDataGrid1.SelectedRowIndex - 1, NewTask)
+                    If SelectedTaskIndex > 0 Then
+                        Gantt1.Tasks.Insert(SelectedTaskIndex - 1, NewTask)
+                    Else
+                        Gantt1.Tasks.Add(NewTask)
+                    End If
                 End If
             Else
                 Gantt1.Tasks.Add(NewTask)
