@@ -514,6 +514,7 @@ Public Class clMultiReportSettings
 
             Try
                 Dim serializer As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                serializer.Binder = New ReportSettingsBinder(GetType(clMultiReportSettings), GetType(CommonReportSettings), GetType(ReportInfo), GetType(ReportInfo()))
                 Deserialize = serializer.Deserialize(stream)
             Catch
             Finally

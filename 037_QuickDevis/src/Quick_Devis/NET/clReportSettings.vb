@@ -35,6 +35,7 @@ Public Class clReportSettingsOverhead
             Dim fs As New System.IO.FileStream(filename, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Try
                 Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                formatter.Binder = New ReportSettingsBinder(GetType(clReportSettingsOverhead))
                 DesesrializedClass = formatter.Deserialize(fs)
             Catch
             Finally
@@ -72,6 +73,7 @@ Public Class clReportSettingsPivot
             Dim fs As New System.IO.FileStream(filename, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Try
                 Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                formatter.Binder = New ReportSettingsBinder(GetType(clReportSettingsPivot), GetType(QDAPI.PivotTemplate), GetType(QDAPI.PivotTemplate.FieldInfo), GetType(Dictionary(Of String, QDAPI.PivotTemplate.FieldInfo)), GetType(KeyValuePair(Of String, QDAPI.PivotTemplate.FieldInfo)), GetType(KeyValuePair(Of String, QDAPI.PivotTemplate.FieldInfo)()), GetType(Ixdaza.CommonApi.FieldFormat), GetType(Ixdaza.CommonApi.ColumnHalign), GetType(QDAPI.EPeriod), GetType(Color), GetType(System.IO.MemoryStream))
                 DesesrializedClass = formatter.Deserialize(fs)
 
                 ' Ajoute car les setting de la rubrique n'a pas d'influence sur la currency 
@@ -87,6 +89,7 @@ Public Class clReportSettingsPivot
                 End If
 
             Catch
+                DesesrializedClass = Nothing
             Finally
                 fs.Close()
             End Try
@@ -95,4 +98,25 @@ Public Class clReportSettingsPivot
     End Function
 
 End Class
+
+''' <summary>
+''' Lets a report settings file hold only the types given, plus the core string comparers a
+''' Dictionary keeps with its entries; any other type stops the reading.
+''' </summary>
+Friend NotInheritable Class ReportSettingsBinder
+    Inherits System.Runtime.Serialization.SerializationBinder
+    Private ReadOnly AllowedTypes() As Type
+    Friend Sub New(ByVal ParamArray types() As Type)
+        AllowedTypes = types
+    End Sub
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        Dim FoundType As Type = Type.GetType(typeName & ", " & assemblyName, False)
+        If FoundType IsNot Nothing Then
+            If Array.IndexOf(AllowedTypes, FoundType) >= 0 Then Return FoundType
+            If FoundType.Assembly Is GetType(String).Assembly AndAlso GetType(IEqualityComparer(Of String)).IsAssignableFrom(FoundType) Then Return FoundType
+        End If
+        Throw New System.Runtime.Serialization.SerializationException("Unexpected type in report settings file: " & typeName)
+    End Function
+End Class
+
 End Namespace
