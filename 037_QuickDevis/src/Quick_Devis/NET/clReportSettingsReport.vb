@@ -647,9 +647,9 @@ Partial Public Class clReportSettings
         If wSheet.Cells("D3").Value IsNot Nothing Then ReportDetailsOfOptions = CBool(wSheet.Cells("D3").Value)
         If wSheet.Cells("D4").Value IsNot Nothing Then ReportGroupsContents = CBool(wSheet.Cells("D4").Value)
         If wSheet.Cells("D5").Value IsNot Nothing Then ReportContractingFactors = CBool(wSheet.Cells("D5").Value)
-        ' This test runs on the type read from C4. Legacy values 1 and 2 therefore end with both
-        ' VAT totals False, and so does every type other than WBS, Minutes and call-off contract.
-        If ReportType = ReportTypes.WBS OrElse ReportType = ReportTypes.Minutes OrElse ReportType = ReportTypes.CallOffContract Then
+        ' This test runs on the type read from C4, counting legacy values 1 and 2 as WBS. Every
+        ' type other than WBS, Minutes and call-off contract ends with both VAT totals False.
+        If ReportType = ReportTypes.WBS OrElse CInt(ReportType) = 1 OrElse CInt(ReportType) = 2 OrElse ReportType = ReportTypes.Minutes OrElse ReportType = ReportTypes.CallOffContract Then
             If wSheet.Cells("D6").Value IsNot Nothing Then ReportTotalIncludingVAT = CBool(wSheet.Cells("D6").Value)
             If wSheet.Cells("D14").Value IsNot Nothing Then
                 ReportTotalExcludingVAT = CBool(wSheet.Cells("D14").Value)
