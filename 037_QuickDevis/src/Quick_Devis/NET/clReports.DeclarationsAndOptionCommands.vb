@@ -296,7 +296,7 @@ Namespace Quick_Devis.NET
 
             Try
 
-                Dim f As New frmEditTree(clPageBreak.TreeStructureSheet, ReportSettings.ReportTreeStructureBound, ReportSettings.ReportLanguage, False)
+                Using f As New frmEditTree(clPageBreak.TreeStructureSheet, ReportSettings.ReportTreeStructureBound, ReportSettings.ReportLanguage, False)
                 If f.ShowDialog() = DialogResult.OK Then
 
                     ' The whole sheet is cleared before pasting. When the edited table is smaller,
@@ -315,6 +315,7 @@ Namespace Quick_Devis.NET
                     ReFill()
 
                 End If
+                End Using
 
             Catch ex As Exception
 
@@ -557,6 +558,9 @@ Namespace Quick_Devis.NET
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
                 ReportSettings.ReportAccurateSellingPrices = CBool(CType(e, CommandEventArgs).Command.Data)
+
+                SaveProfile()
+                ReFill()
 
             End If
 
