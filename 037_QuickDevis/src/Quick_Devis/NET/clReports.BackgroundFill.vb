@@ -515,6 +515,8 @@ TryAgain:
                                         FillVarsBase.InsertionPoint += jt2 - EndPageRow - 1
                                     End If
                                     EngineVars.CurrentRepaginateRow = jt2
+                                Else
+                                    EngineVars.CurrentRepaginateRow = EndPageRow + 1
                                 End If
 
                                 Dim DisplayReference As String = ""
