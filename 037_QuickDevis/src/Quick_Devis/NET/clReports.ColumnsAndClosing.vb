@@ -335,6 +335,8 @@ Partial Public MustInherit Class clReports
             If Not MoveColumnsRight(clPageBreak.HeaderSheet, ColumnToTheRight - 26, NrColumns, clPageBreak.HeaderSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
             If Not MoveColumnsRight(clPageBreak.NextSheet, ColumnToTheRight - 26, NrColumns, clPageBreak.NextSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
             If Not MoveColumnsRight(clPageBreak.OptionSheet, ColumnToTheRight - 26, NrColumns, clPageBreak.OptionSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
+            If Not MoveColumnsRight(clPageBreak.BottomSheet, ColumnToTheRight - 26, NrColumns, clPageBreak.BottomSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
+            If Not MoveColumnsRight(clPageBreak.WBSBottomSheet, ColumnToTheRight - 26, NrColumns, clPageBreak.WBSBottomSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
 
             FillColumnTables()
             RepaginateAll()
@@ -429,6 +431,8 @@ Partial Public MustInherit Class clReports
             If Not MoveColumnsLeft(clPageBreak.HeaderSheet, ColumnToTheLeft - 26, NrColumns, clPageBreak.HeaderSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
             If Not MoveColumnsLeft(clPageBreak.NextSheet, ColumnToTheLeft - 26, NrColumns, clPageBreak.NextSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
             If Not MoveColumnsLeft(clPageBreak.OptionSheet, ColumnToTheLeft - 26, NrColumns, clPageBreak.OptionSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
+            If Not MoveColumnsLeft(clPageBreak.BottomSheet, ColumnToTheLeft - 26, NrColumns, clPageBreak.BottomSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
+            If Not MoveColumnsLeft(clPageBreak.WBSBottomSheet, ColumnToTheLeft - 26, NrColumns, clPageBreak.WBSBottomSheet.Cells(0, StartCol, 0, EndCol).EntireColumn, ThisColumn - 26) Then Return
 
             FillColumnTables()
             RepaginateAll()
