@@ -611,7 +611,7 @@ Partial Public MustInherit Class clReports
         ' A selection that reaches or passes the end of the used range also counts as containing a
         ' break. With used rows 0 to 99, a selection starting at row 95 with 5 rows gives 100 >=
         ' 100.
-        If selection.Row + selection.RowCount >= selection.Worksheet.UsedRange.Row + selection.Worksheet.UsedRange.RowCount Then
+        If selection IsNot Nothing AndAlso selection.Row + selection.RowCount >= selection.Worksheet.UsedRange.Row + selection.Worksheet.UsedRange.RowCount Then
             Return True
         End If
         Return False
