@@ -905,7 +905,7 @@ Public Class clReportsNomen
                 ' The report may not grow beyond column 1000, the same limit used for field
                 ' positions and column scanning.
                 If MaxCol + ColCount - ColumnsInsertedInBand > 1000 Then
-                    Call MdlCommonQDV.MsgBox(My.Resources.Resources.BoQ_Msg_NumberOfColumnsIsLimited, vbOKOnly + vbExclamation, My.Resources.Resources.General_Warning, CType(0, MsgBoxResult)) : Exit Sub
+                    Call MdlCommonQDV.MsgBox(My.Resources.Resources.BoQ_Msg_NumberOfColumnsIsLimited, vbOKOnly + vbExclamation, My.Resources.Resources.General_Warning, CType(0, MsgBoxResult)) : Protect() : Exit Sub
                 End If
 
                 FirstCol = FirstAddressableCol
@@ -1051,6 +1051,7 @@ Public Class clReportsNomen
                     Protect()
                 End Try
             End If
+            fC.Dispose()
             fC = Nothing
         End If
     End Sub
