@@ -247,6 +247,7 @@ Public Class clReportsOverhead
         If File.Exists(ProfileFile) Then
             Try
                 LoadTemplate(ProfileFile)
+                ReFill = True
             Catch ex As Exception
                 CreateDefaultTemplate()
             End Try

@@ -122,6 +122,7 @@ Public Class clReportsPivot
         If System.IO.File.Exists(ProfileFile) Then
             Try
                 LoadTemplate(ProfileFile)
+                ReFill = True
             Catch ex As Exception
                 CreateDefaultTemplate()
             End Try
@@ -271,6 +272,7 @@ Public Class clReportsPivot
         frm.Dispose()
         Dim frm1 As New IxbeTec.frmSumEstimates(estimate)
         PivotTemplate = frm1.AdaptDefaultTemplate(PivotTemplate)
+        frm1.Dispose()
     End Sub
 
     Friend Overrides Sub RangeSelectionChanged()
