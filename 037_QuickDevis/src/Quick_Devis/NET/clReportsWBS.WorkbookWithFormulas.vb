@@ -209,6 +209,7 @@ Partial Public Class clReportsWBS
             ' parts.
             wb.Worksheets(0).Delete()
             wb.Worksheets(0).Select()
+            wbs.Calculation = Calculation.Automatic
             Return wb
 
         Catch ex As Exception
