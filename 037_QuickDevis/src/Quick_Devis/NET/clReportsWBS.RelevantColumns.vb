@@ -185,7 +185,7 @@ Namespace Quick_Devis.NET
                                 VarInfoOnPosition.Add(i, New VarInfo("Description"))
                                 AddSortingColumnIfVisible(i)
 
-                                If DescriptionFields.ContainsKey(estimate.ProgressStatement) AndAlso Not DescriptionFields(estimate.ProgressStatement) = "" Then
+                                If DescriptionFields.ContainsKey(estimate.ProgressStatement) AndAlso Not DescriptionFields(estimate.ProgressStatement) = "" AndAlso Not Fields.ContainsKey(DescriptionFields(estimate.ProgressStatement)) Then
                                     Fields.Add(DescriptionFields(estimate.ProgressStatement), Nothing)
                                 End If
 
@@ -215,7 +215,7 @@ Namespace Quick_Devis.NET
                                 VarInfoOnPosition.Add(i, New VarInfo("Unit"))
                                 AddSortingColumnIfVisible(i)
 
-                                If UnitFields.ContainsKey(estimate.ProgressStatement) AndAlso Not UnitFields(estimate.ProgressStatement) = "" Then
+                                If UnitFields.ContainsKey(estimate.ProgressStatement) AndAlso Not UnitFields(estimate.ProgressStatement) = "" AndAlso Not Fields.ContainsKey(UnitFields(estimate.ProgressStatement)) Then
                                     Fields.Add(UnitFields(estimate.ProgressStatement), Nothing)
                                 End If
 
@@ -275,7 +275,7 @@ Namespace Quick_Devis.NET
                                             If Not Fields.ContainsKey("Description" & extension) Then Fields.Add("Description" & extension, Nothing)
                                             VarInfoOnPosition.Add(i, New VarInfo("Description" & extension))
                                             AddSortingColumnIfVisible(i)
-                                            If DescriptionFields.ContainsKey(progressLevel) AndAlso Not DescriptionFields(progressLevel) = "" Then
+                                            If DescriptionFields.ContainsKey(progressLevel) AndAlso Not DescriptionFields(progressLevel) = "" AndAlso Not Fields.ContainsKey(DescriptionFields(progressLevel)) Then
                                                 Fields.Add(DescriptionFields(progressLevel), Nothing)
                                             End If
 
@@ -286,7 +286,7 @@ Namespace Quick_Devis.NET
                                             VarInfoOnPosition.Add(i, New VarInfo("Unit" & extension))
                                             AddSortingColumnIfVisible(i)
 
-                                            If UnitFields.ContainsKey(progressLevel) AndAlso Not UnitFields(progressLevel) = "" Then
+                                            If UnitFields.ContainsKey(progressLevel) AndAlso Not UnitFields(progressLevel) = "" AndAlso Not Fields.ContainsKey(UnitFields(progressLevel)) Then
                                                 Fields.Add(UnitFields(progressLevel), Nothing)
                                             End If
 
