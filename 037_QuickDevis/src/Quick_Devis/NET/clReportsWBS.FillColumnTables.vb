@@ -286,9 +286,9 @@ ShouldBeDone:
                                                 AlternativeColumnName = "WBS_SellingPriceTotal"
                                         End Select
                                         If AlternativeColumnName <> "" Then
-                                            ColExpd = FindColumnInExpanded(RefInfo.ExpandedWorkbook.Worksheets(1), AlternativeColumnName, estimate.GetFieldMnemonic(ExpandedWorksheet.Cells(8, colIndex).Text), ExpandedWorksheet.Cells(9, colIndex).Text, ExpandedWorksheet.Cells(6, colIndex).Text.Contains("W"))
-                                            If ColExpd <> -1 Then
-                                                RefInfo.AlternativColInExpanded = ColExpd
+                                            Dim AltColExpd As Integer = FindColumnInExpanded(RefInfo.ExpandedWorkbook.Worksheets(1), AlternativeColumnName, estimate.GetFieldMnemonic(ExpandedWorksheet.Cells(8, colIndex).Text), ExpandedWorksheet.Cells(9, colIndex).Text, ExpandedWorksheet.Cells(6, colIndex).Text.Contains("W"))
+                                            If AltColExpd <> -1 Then
+                                                RefInfo.AlternativColInExpanded = AltColExpd
                                             End If
                                         End If
                                     End If
