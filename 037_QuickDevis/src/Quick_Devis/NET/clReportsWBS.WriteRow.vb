@@ -332,11 +332,12 @@ Partial Class clReportsWBS
 
                                 ' ExecuteScalar returns the first column of the first matching
                                 ' row, or Nothing when the statement has no row at this position.
-                                Dim SqlCmd As New SQLiteCommand("Select BoQDataMemo From Boq Where ProgressStatementItBelongs = @ProgressStatement AND BoQProgressPosOnScreen = @Progress", estimate.EstimateConnection)
+                                Using SqlCmd As New SQLiteCommand("Select BoQDataMemo From Boq Where ProgressStatementItBelongs = @ProgressStatement AND BoQProgressPosOnScreen = @Progress", estimate.EstimateConnection)
 
-                                SqlCmd.Parameters.AddWithValue("@ProgressStatement", ProgressStatement)
-                                SqlCmd.Parameters.AddWithValue("@Progress", ProgressPosOnScreen)
-                                lTmpBoQValue = SqlCmd.ExecuteScalar
+                                    SqlCmd.Parameters.AddWithValue("@ProgressStatement", ProgressStatement)
+                                    SqlCmd.Parameters.AddWithValue("@Progress", ProgressPosOnScreen)
+                                    lTmpBoQValue = SqlCmd.ExecuteScalar
+                                End Using
 
                                 If Not lTmpBoQValue Is Nothing AndAlso Not IsDBNull(lTmpBoQValue) Then
                                     BoQMemoTmp = CType(lTmpBoQValue, Byte())
@@ -374,7 +375,7 @@ Partial Class clReportsWBS
 
 
                         If lFillOptionRows > 1 Then
-                            For optionRow As Integer = PositionInReport + 1 To PositionInReport + lFillOptionRows
+                            For optionRow As Integer = PositionInReport + 1 To PositionInReport + lFillOptionRows - 1
 
                                 DetailedValues.SetNumber(optionRow, 15, If(IsAMinute = True, 4, 2)) ' line style
                                 ' fill extra rows formula
@@ -453,6 +454,8 @@ Partial Class clReportsWBS
                             Dim SqlDtb As New SQLiteDataAdapter(SqlCmd)
                             Dim TblSql As New DataTable
                             SqlDtb.Fill(TblSql)
+                            SqlDtb.Dispose()
+                            SqlCmd.Dispose()
 
                             For Each BoqRow As DataRow In TblSql.Rows
                                 lPercentageOpt = 1
