@@ -249,6 +249,7 @@ Partial Public Class clBoq
                 frmEstimate.ProtectBOQ()
             End Try
         End If
+        sFormat.Dispose()
         sFormat = Nothing
         If ContainsValues Then
             ' This runs even when the dialog was cancelled. Fonts are reapplied at level 14 when

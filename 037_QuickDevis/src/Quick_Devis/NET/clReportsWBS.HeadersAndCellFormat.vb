@@ -155,13 +155,13 @@ Partial Public Class clReportsWBS : Inherits clReports : Implements IEditColumns
                                                 If Multilang Then
                                                     ParentName = "=" & ColDef.ShownNameAsMultiLangFormula("SYS_LANG_REPORT", True) & "&" & Chr(34) & " " & Chr(34) & "&" & MelneRia.Utility.GetMultiLanguageString("Overhead_For", "SYS_LANG_REPORT", False) & "&" & Chr(34) & " " & Chr(34) & "&" & RowDefiner.ShownNameAsMultiLangFormula("SYS_LANG_REPORT", False) & "&" & Chr(34) & " " & Chr(34) & "&" & MelneRia.Utility.GetMultiLanguageString("ExpressedInCurrency", "SYS_LANG_REPORT", False)
                                                 Else
-                                                    ParentName = ColDef.ShownNameNoSlash(ReportSettings.ReportLanguage, True, True) & " & " & Chr(34) & " " & My.Resources.Resources.Overhead_For & " " & RowDefiner.ShownNameNoSlash(ReportSettings.ReportLanguage, False, False) & " " & My.Resources.Resources.ExpressedInCurrency & Chr(34)
+                                                    ParentName = ColDef.ShownNameNoSlash(ReportSettings.ReportLanguage, True, True) & " " & My.Resources.Resources.Overhead_For & " " & RowDefiner.ShownNameNoSlash(ReportSettings.ReportLanguage, False, False) & " " & My.Resources.Resources.ExpressedInCurrency
                                                 End If
                                             Else
                                                 If Multilang Then
                                                     ParentName = "=" & ColDef.ShownNameAsMultiLangFormula("SYS_LANG_REPORT", True) & "&" & Chr(34) & " " & Chr(34) & "&" & MelneRia.Utility.GetMultiLanguageString("Overhead_For", "SYS_LANG_REPORT", False) & "&" & Chr(34) & " " & Chr(34) & "&" & RowDefiner.ShownNameAsMultiLangFormula("SYS_LANG_REPORT", False)
                                                 Else
-                                                    ParentName = ColDef.ShownNameNoSlash(ReportSettings.ReportLanguage, True, True) & " & " & Chr(34) & " " & My.Resources.Resources.Overhead_For & " " & RowDefiner.ShownNameNoSlash(ReportSettings.ReportLanguage, False, False) & Chr(34)
+                                                    ParentName = ColDef.ShownNameNoSlash(ReportSettings.ReportLanguage, True, True) & " " & My.Resources.Resources.Overhead_For & " " & RowDefiner.ShownNameNoSlash(ReportSettings.ReportLanguage, False, False)
                                                 End If
                                             End If
                                         End If
@@ -300,6 +300,7 @@ Partial Public Class clReportsWBS : Inherits clReports : Implements IEditColumns
                 Protect()
             End Try
         End If
+        dlg.Dispose()
         dlg = Nothing
     End Sub
 
