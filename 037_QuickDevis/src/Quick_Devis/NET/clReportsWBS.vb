@@ -118,10 +118,12 @@ Namespace Quick_Devis.NET
                     Return False
                 End If
             End If
-            Dim Cmd As New SQLiteCommand("Select Count(*) from BoQ where BOQIsAnOption > 0 and ProgressStatementItBelongs = @ProgressStatement",
+            Dim Ans As Object
+            Using Cmd As New SQLiteCommand("Select Count(*) from BoQ where BOQIsAnOption > 0 and ProgressStatementItBelongs = @ProgressStatement",
                                         estimate.EstimateConnection)
-            Cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
-            Dim Ans As Object = Cmd.ExecuteScalar
+                Cmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+                Ans = Cmd.ExecuteScalar
+            End Using
             ' A missing or null count is treated as no options.
             If Ans IsNot Nothing AndAlso Not IsDBNull(Ans) AndAlso CInt(Ans) > 0 Then
                 Return True
@@ -274,23 +276,27 @@ Namespace Quick_Devis.NET
                                 Case Ixdaza.CommonApi.FieldFormat.TextBox
                                     DetailedValues.SetText(RowInExpanded, c, If(IsDBNull(Row.Item("Col" & c)), "", Row.Item("Col" & c).ToString))
                                 Case Ixdaza.CommonApi.FieldFormat.DateBox
-                                    Dim netDate As Date = QDAPI.Common.DateTimeFromJulianDay(CDbl(Row.Item("Col" & c)), 0)
-                                    ' Dates whose year is 1900 or earlier leave the cell
-                                    ' unwritten, so whatever it already holds stays. Otherwise the
-                                    ' Julian day is stored as an OLE Automation date number.
-                                    If netDate.Year > 1900 Then
-                                        Dim dateOADate As Double = netDate.ToOADate()
-                                        DetailedValues.SetNumber(RowInExpanded, c, dateOADate)
+                                    If Not IsDBNull(Row.Item("Col" & c)) Then
+                                        Dim netDate As Date = QDAPI.Common.DateTimeFromJulianDay(CDbl(Row.Item("Col" & c)), 0)
+                                        ' Dates whose year is 1900 or earlier leave the cell
+                                        ' unwritten, so whatever it already holds stays. Otherwise the
+                                        ' Julian day is stored as an OLE Automation date number.
+                                        If netDate.Year > 1900 Then
+                                            Dim dateOADate As Double = netDate.ToOADate()
+                                            DetailedValues.SetNumber(RowInExpanded, c, dateOADate)
+                                        End If
                                     End If
                             End Select
                         Else
                             If FieldTitle = "_MergingDate" Then
-                                Dim netDate As Date = QDAPI.Common.DateTimeFromJulianDay(CDbl(Row.Item("Col" & c)), 0)
-                                ' Same rule as the DateBox case: dates whose year is 1900 or
-                                ' earlier are not written.
-                                If netDate.Year > 1900 Then
-                                    Dim dateOADate As Double = netDate.ToOADate()
-                                    DetailedValues.SetNumber(RowInExpanded, c, dateOADate)
+                                If Not IsDBNull(Row.Item("Col" & c)) Then
+                                    Dim netDate As Date = QDAPI.Common.DateTimeFromJulianDay(CDbl(Row.Item("Col" & c)), 0)
+                                    ' Same rule as the DateBox case: dates whose year is 1900 or
+                                    ' earlier are not written.
+                                    If netDate.Year > 1900 Then
+                                        Dim dateOADate As Double = netDate.ToOADate()
+                                        DetailedValues.SetNumber(RowInExpanded, c, dateOADate)
+                                    End If
                                 End If
                             ElseIf FieldTitle = "_SourceFile" OrElse FieldTitle = "_Document" OrElse FieldTitle = "_Workbook" _
                                 OrElse FieldTitle = "_HasWBSVariables" OrElse FieldTitle = "_VariablesWorkbook" Then
