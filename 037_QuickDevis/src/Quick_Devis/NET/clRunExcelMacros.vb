@@ -175,10 +175,11 @@ Public Class clRunExcelMacros
                     Dim MacroReader As New IO.StreamReader(TempDeflated)
                     Dim MacroSerializer As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(TheSettings.GetType)
                     Try
-                        ' If parsing fails, TheSettings keeps its defaults, so every Export flag
-                        ' is False.
+                        ' If parsing fails, the reader is closed and an error is returned.
                         TheSettings = DirectCast(MacroSerializer.Deserialize(MacroReader), MacroSettings)
-                    Catch
+                    Catch ex As Exception
+                        MacroReader.Close()
+                        Return String.Format(My.Resources.CannotReadFrom, MacroSettingsFile) + vbCrLf + vbCrLf + ex.Message
                     End Try
                     MacroReader.Close()
                 Else
@@ -895,6 +896,7 @@ Public Class clRunExcelMacros
                 Try
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Bmp)
+                    If Not MyImG Is Nothing Then MyImG.Dispose()
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Bmp)
                 Catch ex As Exception
@@ -907,6 +909,7 @@ Public Class clRunExcelMacros
                 Try
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    If Not MyImG Is Nothing Then MyImG.Dispose()
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Jpeg)
                 Catch ex As Exception
@@ -919,6 +922,7 @@ Public Class clRunExcelMacros
                 Try
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Png)
+                    If Not MyImG Is Nothing Then MyImG.Dispose()
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Png)
                 Catch ex As Exception
@@ -931,6 +935,7 @@ Public Class clRunExcelMacros
                 Try
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Tiff)
+                    If Not MyImG Is Nothing Then MyImG.Dispose()
                     MyImG = _FrmEstimate.GanttDataGrid1.GetBitmap()
                     If Not MyImG Is Nothing Then MyImG.Save(Filename, System.Drawing.Imaging.ImageFormat.Tiff)
                 Catch ex As Exception
