@@ -144,16 +144,16 @@ Namespace Quick_Devis.NET
                     Dim rowsCount As Integer = copyBuffer.RowCount
                     Dim columnsCount As Integer = copyBuffer.ColumnCount
 
-                    If pasteType = SpreadsheetGear.PasteType.Values Then
-                        PushToUndoStack(range, CommonResources.PasteValues)
-                    Else
-                        PushToUndoStack(range, CommonResources.Paste)
-                    End If
                     ' The target grows to at least the size of the copied block, keeping its
                     ' top-left cell. Example: a 1x1 target at row 5, column 3 with a 3x2 copy
                     ' becomes rows 5-7, columns 3-4.
                     If range.RowCount < copyBuffer.RowCount Then range = _theSheet.Range(range.Row, range.Column, range.Row + copyBuffer.RowCount - 1, range.Column + range.ColumnCount - 1)
                     If range.ColumnCount < copyBuffer.ColumnCount Then range = _theSheet.Range(range.Row, range.Column, range.Row + range.RowCount - 1, range.Column + copyBuffer.ColumnCount - 1)
+                    If pasteType = SpreadsheetGear.PasteType.Values Then
+                        PushToUndoStack(range, CommonResources.PasteValues)
+                    Else
+                        PushToUndoStack(range, CommonResources.Paste)
+                    End If
                     Try
                         If pasteType = SpreadsheetGear.PasteType.Values Then
                             copyBuffer.Copy(range, SpreadsheetGear.PasteType.Values, SpreadsheetGear.PasteOperation.None, False, False)
@@ -189,10 +189,9 @@ Namespace Quick_Devis.NET
                                 range.Worksheet.Cells(_startingDataRow, range.Column + i).Copy(range.Worksheet.Range(_startingDataRow + 1, range.Column + i, range.Worksheet.UsedRange.RowCount - 1, range.Column + i), SpreadsheetGear.PasteType.Formulas, SpreadsheetGear.PasteOperation.None, False, False)
                             End If
                         ElseIf range.Worksheet.Cells(0, range.Column + i).Text = CommonResources.Values Then
-                            ' Copying the range onto itself as values replaces every formula in
-                            ' the whole pasted range with its current result, not only the
-                            ' formulas in this column.
-                            range.Copy(range, SpreadsheetGear.PasteType.Values, SpreadsheetGear.PasteOperation.None, False, False)
+                            ' Copying this column of the pasted range onto itself as values
+                            ' replaces its formulas with their current results.
+                            range.Worksheet.Range(range.Row, range.Column + i, range.Row + range.RowCount - 1, range.Column + i).Copy(range.Worksheet.Range(range.Row, range.Column + i, range.Row + range.RowCount - 1, range.Column + i), SpreadsheetGear.PasteType.Values, SpreadsheetGear.PasteOperation.None, False, False)
                         End If
                     Next
                     SetValuesTo1InAllBranchesButOptions(range.Column, range.Column + range.ColumnCount - 1)
