@@ -1232,8 +1232,9 @@ Public Class clUndo
             Dim strbuilder As New StringBuilder()
             ' Example: startingrow 10 with 4 records reads rows 10–13 into positions 0–3.
             For i = rowStartsAt To rowStartsAt + NbreofRows - 1
+                strbuilder.Length = 0
                 mywsboq(i, 0).GetText(strbuilder)
-                ArrayWithLabels(i - rowStartsAt) = strbuilder.ToString()
+                ArrayWithLabels(i - rowStartsAt) = strbuilder.ToString().TrimStart()
             Next
             previous.ArrayWithLabels = ArrayWithLabels
             CurrentTransaction.UndoActions.Add(GetUndoActionId, previous)
@@ -1838,11 +1839,13 @@ Public Class clUndo
             With DirectCast(obj, SetFreeAreaSizeData)
                 frmEstimate.FreeAreaSize = .Size
                 estimate.SetInformation("FreeAreaSize", .Size)
+                Return True
             End With
         End If
         If TypeOf obj Is SetBackGroundColorWBSData Then
             Dim info As SetBackGroundColorWBSData = obj
             clBoq.BackgroundColor(info.Color, info.Range)
+            Return True
         End If
 
         If TypeOf obj Is WriteTaskInfoData Then
