@@ -67,7 +67,7 @@ Partial Class frmAutoNumbering
             RdbRenumberAll.Enabled = True
 
             RdbRenumberBranch.Checked = False
-            RdbRenumberBranch.Enabled = True
+            RdbRenumberBranch.Enabled = TaskIndexPassed <> ""
         End If
     End Sub
 
@@ -88,9 +88,9 @@ Partial Class frmAutoNumbering
         AutoTextChanged()
         TreeView1.ExpandAll()
 
-        ' With no task index, the branch option stays available, but Apply then only beeps.
+        ' With no task index, the branch option is disabled.
         If TaskIndexPassed = "" Then ' then there is no selectable node to run RdbRenumberBranch 
-            RdbRenumberBranch.Enabled = True 'the situation: when one creates a first compartment to structure the control budget.
+            RdbRenumberBranch.Enabled = False 'the situation: when one creates a first compartment to structure the control budget.
         End If
 
         If Me.frmEstimate.MatchingEstimate.UserPath <> "" Then
@@ -178,11 +178,11 @@ Partial Class frmAutoNumbering
     Private Sub RadioButtonNumeric_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButtonNumeric.CheckedChanged
         If ReadWrite = False Then
             If RadioButtonNumeric.Checked Then
+                ' Type codes: 1 numeric, 2 letters, 3 Roman, as read back in ReadNBStructure.
+                TypeEnCours = 1
                 TextBoxVariable.Text = ""
                 TextBoxVariable.Focus()
                 TextBoxVariable.Select()
-                ' Type codes: 1 numeric, 2 letters, 3 Roman, as read back in ReadNBStructure.
-                TypeEnCours = 1
             End If
         End If
 
@@ -191,10 +191,10 @@ Partial Class frmAutoNumbering
     Private Sub RadioButtonText_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButtonText.CheckedChanged
         If ReadWrite = False Then
             If RadioButtonText.Checked Then
+                TypeEnCours = 2
                 TextBoxVariable.Text = ""
                 TextBoxVariable.Focus()
                 TextBoxVariable.Select()
-                TypeEnCours = 2
             End If
         End If
     End Sub
@@ -202,10 +202,10 @@ Partial Class frmAutoNumbering
     Private Sub RadioButtonRoman_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButtonRoman.CheckedChanged
         If ReadWrite = False Then
             If RadioButtonRoman.Checked Then
+                TypeEnCours = 3
                 TextBoxVariable.Text = ""
                 TextBoxVariable.Focus()
                 TextBoxVariable.Select()
-                TypeEnCours = 3
             End If
         End If
     End Sub
@@ -281,7 +281,7 @@ Partial Class frmAutoNumbering
         ' Set before filling the controls, because each TextChanged and CheckedChanged would
         ' otherwise save the partly loaded level.
         ReadWrite = True
-        NbLevel.Text = PlaceNB(ActualLevel).NB_Level
+        NbLevel.Text = ActualLevel + 1
         TextBoxBegins.Text = PlaceNB(ActualLevel).NB_start
         TextBoxVariable.Text = PlaceNB(ActualLevel).NB_Variable
         ' A level without a type inherits the previous level's type; at level 1 a type of 0
