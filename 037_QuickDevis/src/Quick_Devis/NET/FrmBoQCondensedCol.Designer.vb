@@ -76,7 +76,7 @@ Partial Class frmBoQCondensedCol
         'LineShape1
         '
         resources.ApplyResources(Me.LineShape1, "LineShape1")
-        Me.LineShape1.Name = "LneShowName"
+        Me.LineShape1.Name = "LineShape1"
         '
         'LneShowName
         '

@@ -403,7 +403,7 @@ Partial Class frmBoQUserColumns
         '
         resources.ApplyResources(Me.LineShape1, "LineShape1")
         Me.LineShape1.Cursor = System.Windows.Forms.Cursors.Default
-        Me.LineShape1.Name = "LneUnique"
+        Me.LineShape1.Name = "LineShape1"
         '
         'LneShowName
         '
