@@ -123,8 +123,7 @@ Public Class frmBookMarklist
                 Dim ColumnMnemonic As String = ""
                 Dim RelativeColumnInTimeFrames As Integer = -1
                 Dim GuidID As String = ""
-                ' Entries without a Guid are always treated as Minutes bookmarks, because
-                ' FromWhere is read only when a Guid exists.
+                ' Each entry is routed by its stored FromWhere, with or without a Guid.
                 Dim FromWhere As EFromWhere = EFromWhere.Minutes
                 Dim rowInCondensed As Integer = -1
                 For x As Integer = 0 To 24
@@ -135,8 +134,8 @@ Public Class frmBookMarklist
                         ' The Guid finds the row's current task and line, which may have moved
                         ' since the bookmark was saved. The stored ID24 and RowNumber are used
                         ' only when the lookup does not return exactly one row.
-                        If GuidID <> "" Then
-                            FromWhere = BookMarksTable(x).FromWhere
+                        FromWhere = BookMarksTable(x).FromWhere
+                        If GuidID <> "" OrElse FromWhere <> EFromWhere.Minutes Then
                             If FromWhere = EFromWhere.Minutes Then
                                 Dim cmd As New SQLite.SQLiteDataAdapter("Select Taskindex, LineNumber from Minutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND Guid = @Guid", estimate.EstimateConnection)
                                 cmd.SelectCommand.Parameters.AddWithValue("@Guid", GuidID)
@@ -148,10 +147,12 @@ Public Class frmBookMarklist
                                     LineNumberInDB = CInt(result.Rows(0).Item(1))
                                 End If
                             Else
-                                Dim cmd As New SQLite.SQLiteDataAdapter("Select BOQHexIndex, BOQPosOnScreen from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BoQGuid = @Guid", estimate.EstimateConnection)
-                                cmd.SelectCommand.Parameters.AddWithValue("@Guid", GuidID)
+                                Dim cmd As New SQLite.SQLiteDataAdapter("Select BOQHexIndex, BOQPosOnScreen from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & If(GuidID <> "", " AND BoQGuid = @Guid", " AND BOQHexIndex = @Guid"), estimate.EstimateConnection)
+                                cmd.SelectCommand.Parameters.AddWithValue("@Guid", If(GuidID <> "", GuidID, TaskID))
                                 Dim result As New DataTable
                                 cmd.Fill(result)
+                                cmd.SelectCommand.Dispose()
+                                cmd.Dispose()
                                 If result.Rows.Count = 1 Then
                                     TaskID = result.Rows(0).Item(0)
                                     ' If the lookup fails, rowInCondensed stays -1.
@@ -295,7 +296,7 @@ Public Class frmBookMarklist
             Serializer = New XmlSerializer(BookMarksTable.GetType)
             Value = New StringWriter
             Serializer.Serialize(Value, BookMarksTable)
-            DataByte = System.Text.Encoding.ASCII.GetBytes(Value.ToString)
+            DataByte = System.Text.Encoding.UTF8.GetBytes(Value.ToString)
             ' The key must match the one read in ReadBookmarkListFromBlob.
             estimate.SaveBlobToEnviron("#BOOKMARKS#", DataByte, 0, True)
         Catch ex As Exception
@@ -313,7 +314,7 @@ Public Class frmBookMarklist
             ' With no stored blob the table keeps its 25 empty slots.
             If Not IsNothing(DataByte) Then
                 ' The encoding must match the one used in StoreBookmarkListToBlob.
-                DataStr = System.Text.Encoding.ASCII.GetString(DataByte)
+                DataStr = System.Text.Encoding.UTF8.GetString(DataByte)
                 Deserializer = New XmlSerializer(BookMarksTable.GetType)
                 Value = New StringReader(DataStr)
                 ' The stored array replaces the table. Other code indexes 0 to 24, so it must hold
