@@ -249,8 +249,8 @@ Partial Public Class frmCtrlK
                          & " Where ProgressStatementItBelongs = " & estimate.ProgressStatement _
                          & " AND TaskIndex = '" & TaskIndex.Replace("'", "''") _
                          & "' AND LineNumber = " & LineNumber
-            Dim localcmd As New SQLiteCommand(tQuery, estimate.EstimateConnection)
-            Dim localadapter As New SQLiteDataAdapter(localcmd)
+            Using localcmd As New SQLiteCommand(tQuery, estimate.EstimateConnection)
+            Using localadapter As New SQLiteDataAdapter(localcmd)
             Dim TempTable As New DataTable
             localadapter.Fill(TempTable)
             ' If the source row is not found exactly once, the method leaves without a message and
@@ -354,6 +354,7 @@ Partial Public Class frmCtrlK
                     Catch ex As Exception
                         MyError(ex, True)
                         clUndo.RollBackTransaction()
+                        Exit Sub
                     End Try
                 Else
                     estimate.WriteRowInfoMultiple(dicFieldsToUpdate, tasks.ToArray, True, False, False)
@@ -377,6 +378,8 @@ Partial Public Class frmCtrlK
 
                 MsgBox(String.Format(clResources.RowsAdapted, tasks.Count), MsgBoxStyle.Information, clResources.General_Information, Nothing)
             End If
+            End Using
+            End Using
             Me.Close()
         Catch ex As Exception
             MyError(ex, True)
