@@ -80,7 +80,7 @@ Public Class frmEditNrOfPositions
             ' A smaller upper bound means detail positions past the new bound would be lost; for
             ' example, going from bound 9 to 5 counts the stored rows at Position 6 to 9.
             If TextValues2.GetUpperBound(0) < TextValues1.GetUpperBound(0) Then
-                Dim CommandRecords As SQLiteCommand = New SQLiteCommand("Select count(*) from DataMinutesPLDetail where SetOfFields  = @SetOfField AND Position > " & TextValues2.GetUpperBound(0), estimate.EstimateConnection)
+                Using CommandRecords As SQLiteCommand = New SQLiteCommand("Select count(*) from DataMinutesPLDetail where SetOfFields  = @SetOfField AND Position > " & TextValues2.GetUpperBound(0), estimate.EstimateConnection)
                 CommandRecords.Parameters.AddWithValue("@SetOfField", SetOfField)
 
                 Dim count As Integer = CInt(CommandRecords.ExecuteScalar())
@@ -89,6 +89,7 @@ Public Class frmEditNrOfPositions
                     ' Answering No keeps the dialog open with nothing saved.
                     If UserResponse = MsgBoxResult.No Then Exit Sub
                 End If
+                End Using
             End If
             estimate.SetSetOfFieldInfo(SetOfField, temp, True)
         End If
