@@ -1471,9 +1471,9 @@ Public Class frmEditProfile
                 cmd.CommandText = "Delete From GlobalOptions Where Profile = @Profile"
                 cmd.ExecuteNonQuery()
 
-                ' Also removes MincolsFormatting rows whose User starts with the profile ID and is
-                ' longer than it.
-                cmd.CommandText = "Delete From MincolsFormatting Where User Like @Profile || '_%'"
+                ' Also removes MincolsFormatting rows whose User starts with the profile ID followed
+                ' by an underscore.
+                cmd.CommandText = "Delete From MincolsFormatting Where substr(User, 1, length(@Profile) + 1) = @Profile || '_'"
                 cmd.ExecuteNonQuery()
                 cmd.CommandText = "Delete From HiddenColumns Where User = @Profile"
                 cmd.ExecuteNonQuery()
