@@ -4026,6 +4026,12 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property FreeResultingPercent() As String
+            Get
+                Return ResourceManager.GetString("FreeResultingPercent", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property FreeSellingFactor() As String
             Get
                 Return ResourceManager.GetString("FreeSellingFactor", resourceCulture)

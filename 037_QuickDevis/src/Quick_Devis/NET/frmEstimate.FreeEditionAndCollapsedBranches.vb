@@ -169,7 +169,7 @@ Namespace Quick_Devis.NET
                         Case "Free_ResultingFactor".ToLower
                             RN.RefersTo = My.Resources.Resources.FreeResultingFactor
                         Case "Free_ResultingPercent".ToLower
-                            RN.RefersTo = My.Resources.Resources.FreeRelativePercent
+                            RN.RefersTo = My.Resources.Resources.FreeResultingPercent
                         Case "Free_SellingFactor".ToLower
                             RN.RefersTo = My.Resources.Resources.FreeSellingFactor
                         Case "Free_SellingPrice".ToLower
