@@ -15,7 +15,7 @@ Partial Public Class frmEstimate
     ''' range.
     ''' </summary>
     Friend Sub ReBuildTheTreeViewOnly(FillWorkBookTasksNum As Boolean, Treeview As TreeView, ShowDescription As Boolean, Optional CollapsedTaskIndices As List(Of String) = Nothing)
-        Dim Datareader As SQLiteDataReader
+        Dim Datareader As SQLiteDataReader = Nothing
         Dim level, i As Integer
         Dim NodeListe(8) As TreeNode
 
@@ -243,6 +243,8 @@ Partial Public Class frmEstimate
         Catch exp3 As Exception
             MyError(exp3, True)
         Finally
+            If Datareader IsNot Nothing Then Datareader.Close()
+
             'we restore the collapses tasks by default
             RestoreCollapsedTaskIndices(CollapsedTaskIndices, Treeview)
 
