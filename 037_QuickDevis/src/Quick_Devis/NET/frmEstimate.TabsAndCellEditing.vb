@@ -321,6 +321,7 @@ Partial Class frmEstimate
                     cancel = Me.clNomen.EndEdit(myTextToReplace, False)
                 End If
                 e.cancel = True
+                formulaText = retour
             End While
         End If
     End Sub
@@ -564,7 +565,7 @@ Partial Class frmEstimate
                                                             False, 0, True, True, Nothing, True)
 
                     tempText = LinesValues("VARIABLES_FOR_SETS").ToString.Trim
-                    tempText = CommonFunctions.AdaptComaAndSeparatorInFormula(tempText, ".", ",", DecimalSeparator, ListSeparator)
+                    tempText = CommonFunctions.AdaptComaAndSeparatorInFormula(tempText, ".", ";", DecimalSeparator, ListSeparator)
                 End If
 
                 Do While tempText.StartsWith("=")
