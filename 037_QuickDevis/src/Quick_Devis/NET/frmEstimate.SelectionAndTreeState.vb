@@ -533,7 +533,7 @@ Partial Public Class frmEstimate
                 Dim Index As String = Microsoft.VisualBasic.Left(CStr(e.Node.Tag), 24)
 
                 If Index.Length = 24 Then
-                    Dim Cmd As New SQLite.SQLiteCommand("Select RowID From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex AND Linenumber = 0", Me.MatchingEstimate.EstimateConnection)
+                    Using Cmd As New SQLite.SQLiteCommand("Select RowID From Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex AND Linenumber = 0", Me.MatchingEstimate.EstimateConnection)
                     Cmd.Parameters.AddWithValue("@ProgressStatement", Me.MatchingEstimate.ProgressStatement)
                     Cmd.Parameters.AddWithValue("@TaskIndex", Index)
                     Dim M As Object = Cmd.ExecuteScalar()
@@ -543,6 +543,7 @@ Partial Public Class frmEstimate
                         Me.CurrentEnvironment.linenumber = 0
                         Me.CurrentEnvironment.RowID = RowID
                     End If
+                    End Using
                 End If
 
             Case Else
