@@ -98,8 +98,8 @@ Namespace Quick_Devis.NET
 
                 End Select
 
+                bLock = False
             End If
-            bLock = False
         End Sub
         ''' <summary>
         ''' Brings the tree's top node into line with the task at the BoQ scroll row, only when
