@@ -46,7 +46,7 @@ Partial Public Class frmEstimate
             ' selected, empty values are passed.
             If TreeView1.SelectedNode.Text.IndexOf("-[") > -1 Then
                 frm.TaskLabelPassed = Trim(TreeView1.SelectedNode.Text.Substring(0, TreeView1.SelectedNode.Text.IndexOf("-[")))
-                frm.TaskLabelParentPassed = Trim(TreeView1.SelectedNode.Parent.Text.Substring(0, TreeView1.SelectedNode.Parent.Text.IndexOf("-[")))
+                frm.TaskLabelParentPassed = Trim(If(TreeView1.SelectedNode.Parent.Text.IndexOf("-[") > -1, TreeView1.SelectedNode.Parent.Text.Substring(0, TreeView1.SelectedNode.Parent.Text.IndexOf("-[")), TreeView1.SelectedNode.Parent.Text))
             Else
                 frm.TaskLabelParentPassed = Trim(TreeView1.SelectedNode.Parent.Text)
                 frm.TaskLabelPassed = Trim(TreeView1.SelectedNode.Text)
@@ -80,6 +80,7 @@ Partial Public Class frmEstimate
                 Try
                     clUndo.RenumberBoq(MatchingEstimate.NumberingArray, "", "", 0)
                 Catch ex As Exception
+                    Done = True
                     clUndo.RollBackTransaction()
                     MyError(ex, True)
                 End Try
@@ -167,6 +168,7 @@ Partial Public Class frmEstimate
                 EnableRenumber(True, False)
             Catch ex As Exception
                 clUndo.RollBackTransaction()
+                EnableRenumber(True, False)
                 MyError(ex, True)
             End Try
         End If
