@@ -213,6 +213,7 @@ Partial Public Class frmEstimate
     End Sub
 
     Friend Sub Reindex(Optional ByVal repairWbsFields As Boolean = True)
+        Dim waitingBarStarted As Boolean = False
         Try
             ' The tree stays hidden during the rebuild and is shown again in the Finally block,
             ' whatever happens.
@@ -239,6 +240,7 @@ Partial Public Class frmEstimate
             clUserProfile = New UserProfile(clUserProfile.ProfileID, MatchingEstimate, True, clUserProfile.StoreThisPassword)
             MatchingEstimate.UserProfile = clUserProfile
             clGuiWrapper.MainWaitingBar.StartProcess(My.Resources.Resources.ReindexBusy, 100, True, False)
+            waitingBarStarted = True
             ' Exit Sub still runs the Finally block, so the tree view is made visible again even
             ' when the rebuild stops here.
             If LeaveTab("") = False Then Exit Sub 'if it's not possible to create successfully a file with PBS, there is a pb and you are not allowed to accurately validate the hour numbers
@@ -306,6 +308,7 @@ Partial Public Class frmEstimate
             End If
 
             clGuiWrapper.MainWaitingBar.StopProcess()
+            waitingBarStarted = False
 
             ' Only the outer call repairs fields. RepairIncorrectlyImportedWbsFields calls
             ' Reindex(False) when something was repaired, so the recursion stops after one extra
@@ -314,6 +317,7 @@ Partial Public Class frmEstimate
                 RepairIncorrectlyImportedWbsFields()
             End If
         Finally
+            If waitingBarStarted Then clGuiWrapper.MainWaitingBar.StopProcess()
             Me.TreeView1.Visible = True
         End Try
     End Sub
