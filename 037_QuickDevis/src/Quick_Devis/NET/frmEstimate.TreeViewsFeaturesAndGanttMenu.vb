@@ -464,7 +464,7 @@ Partial Public Class frmEstimate
                         If CStr(SetTreeNode.Tag) = OldTopNode Then TopNodeBranch = SetTreeNode
                         TreeView3Nodes.Add(CStr(SetTreeNode.Tag), SetTreeNode)
                         If ArticleName = "" Then
-                            ArticleName = BranchNode.Key
+                            ArticleName = ArticleSet
                             SetFound = True
                         End If
                         If Not Found Then
