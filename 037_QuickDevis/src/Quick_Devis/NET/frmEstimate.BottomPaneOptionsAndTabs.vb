@@ -804,7 +804,7 @@ Partial Public Class frmEstimate
                 reader.Close()
 
                 For I As Integer = 0 To UBound(definition)
-                    If MacroName.ToLower() = definition(I).Name.ToLower() Then
+                    If definition(I).Name IsNot Nothing AndAlso MacroName.ToLower() = definition(I).Name.ToLower() Then
                         MacroFile = definition(I).FullPath
                         RootPath = definition(I).RootPath
                         Dim Img As String = definition(I).ImgIndex
