@@ -398,6 +398,7 @@ Partial Public Class frmEstimate
                 If IsNothing(AutoFillDatabases) OrElse AutoFillDatabases.Count <> _FastOpenDbases.Count Then
                     'A new database might have been opened/closed
                     SaveFastAccessPositionInSettings(Settings, FastAccessPosition)
+                    CloseAutoFillDatabase()
                     ReDim AutoFillDatabases(_FastOpenDbases.Count - 1)
                 End If
 
@@ -421,7 +422,7 @@ Partial Public Class frmEstimate
                     Dim FastAccessPositionDbase As String = PositionsOfDbases(FastAccessPosition).Trim.ToLower
                     'Here no need to verify if the order of databases has changed
 
-                    If PositionsOfAutoFillDbases(FastAccessPosition) <> "" AndAlso FastAccessPositionDbase <> "" AndAlso PositionsOfDbases(FastAccessPosition).Trim.ToLower = FastAccessPositionDbase Then
+                    If PositionsOfAutoFillDbases(FastAccessPosition) <> "" AndAlso FastAccessPositionDbase <> "" AndAlso PositionsOfAutoFillDbases(FastAccessPosition).Trim.ToLower = FastAccessPositionDbase Then
                         SaveFastAccessPositionInSettings(Settings, FastAccessPosition)
                         Return AutoFillDatabases
                     Else
@@ -429,9 +430,10 @@ Partial Public Class frmEstimate
                         'Close here all the others databases
                         If FastAccessPositionDbase <> "" Then
                             ' Any other slot that holds the same fast-access path is closed, so
-                            ' that path stays open in its own slot only.
+                            ' that path stays open in its own slot only. A different database
+                            ' held in the fast-access slot itself is closed as well.
                             For Each pos As KeyValuePair(Of Integer, String) In PositionsOfAutoFillDbases
-                                If pos.Value.Trim.ToLower = FastAccessPositionDbase AndAlso pos.Key <> FastAccessPosition Then
+                                If (pos.Value.Trim.ToLower = FastAccessPositionDbase AndAlso pos.Key <> FastAccessPosition) OrElse (pos.Key = FastAccessPosition AndAlso pos.Value <> "") Then
                                     ' A failing Close is ignored on purpose. The slot is set to
                                     ' Nothing in every case so it gets reopened cleanly.
                                     Try
