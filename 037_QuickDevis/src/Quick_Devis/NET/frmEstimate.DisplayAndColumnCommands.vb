@@ -31,11 +31,10 @@ Partial Public Class frmEstimate
                 cmd.ExecuteNonQuery()
                 cmd.CommandText = "Delete From GlobalOptions Where Profile = @Profile"
                 cmd.ExecuteNonQuery()
-                ' In LIKE, "_" matches any single character, not a literal underscore. This
-                ' pattern therefore removes every row whose User starts with the profile ID and
-                ' has at least one more character. For profile "Sales" it removes "Sales_1" and
-                ' also "Salesman". SQLite's LIKE ignores ASCII case by default.
-                cmd.CommandText = "Delete From MincolsFormatting Where User Like @Profile || '_%'"
+                ' The prefix is compared exactly, including case, so this removes every row whose
+                ' User starts with the profile ID followed by a literal underscore. For profile
+                ' "Sales" it removes "Sales_1" but not "Salesman".
+                cmd.CommandText = "Delete From MincolsFormatting Where substr(User, 1, length(@Profile) + 1) = @Profile || '_'"
                 cmd.ExecuteNonQuery()
                 cmd.CommandText = "Delete From HiddenColumns Where User = @Profile"
                 cmd.ExecuteNonQuery()
