@@ -1682,7 +1682,7 @@ Partial Class frmEstimate
         'TabRightHat
         '
         Me.TabRightHat.BackColor = System.Drawing.Color.Gold
-        resources.ApplyResources(Me.TabRightMinutes, "TabRightMinutes")
+        resources.ApplyResources(Me.TabRightHat, "TabRightHat")
         Me.TabRightHat.Name = "TabRightHat"
         '
         'TabRightNomen
