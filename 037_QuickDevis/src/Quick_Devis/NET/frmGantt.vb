@@ -283,7 +283,7 @@ Public Class frmGantt
                         End If
 
                     End If
-                    If Not IsAMinute Then
+                    If Not IsAMinute AndAlso NewTask.IsGroup Then
                         SummaryTaskBoqHexindex = GetSignificantPart(CurrentTask)
                         CmdSelKeyInGantt.CommandText = "Select count(*) from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BoQHexIndex like @Pattern AND BoQKeyInGantt <> ''"
                         CmdSelKeyInGantt.Parameters.Clear()
@@ -341,10 +341,15 @@ Public Class frmGantt
 
                     ' Busy is True, so the SelectedIndex change above did not assign; the
                     ' assignment is done explicitly here.
-                    AssignGanttTask(OldKeyInGantt, NewTask.KeyInGantt, CurrentTask)
-
-                    KeyInGantt = NewTask.KeyInGantt
-                    OldKeyInGantt = KeyInGantt
+                    clundo.BeginTransaction(My.Resources.AssignGanttTask, Nothing, False)
+                    If AssignGanttTask(OldKeyInGantt, NewTask.KeyInGantt, CurrentTask) Then
+                        clundo.CommitTransaction(Nothing)
+                        KeyInGantt = NewTask.KeyInGantt
+                        OldKeyInGantt = KeyInGantt
+                    Else
+                        clundo.RollBackTransaction()
+                        SelectTask()
+                    End If
                 End If
             End If
         Catch ex As Exception
@@ -373,6 +378,8 @@ Public Class frmGantt
                 clPlanner.RemoveTask(KeyInGantt)
                 clundo.InitUndoStack()
 
+                UnAssignGanttTask(KeyInGantt)
+
                 AdaptTaskInfoAndCombo()
                 cmbTask.SelectedIndex = 0
 
@@ -380,8 +387,6 @@ Public Class frmGantt
                 btnNewGroup.Enabled = (Not IsAMinute) AndAlso AddRemoveTasksAllowed
                 btnRemoveTask.Enabled = False
                 btnRemoveGroup.Enabled = False
-
-                UnAssignGanttTask(KeyInGantt)
 
                 KeyInGantt = ""
                 OldKeyInGantt = KeyInGantt
