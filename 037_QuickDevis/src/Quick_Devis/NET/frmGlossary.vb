@@ -300,6 +300,9 @@ Public Class frmGlossary
         End If
 
         ' Sort the grid according to the desired 
+        wsheet.Cells(0, 0).Value = My.Resources.Resources.General_SymbolNumber
+        wsheet.Cells(0, 1).Value = My.Resources.Resources.General_Description
+        wsheet.Cells(0, 2).Value = My.Resources.Resources.General_Reference
         wsheet.Cells(1, SortColumn, NrOfRows, SortColumn).Interior.Color = Colors.LightYellow
         Sort()
 
