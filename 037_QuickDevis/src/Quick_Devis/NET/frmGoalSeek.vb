@@ -97,7 +97,7 @@ Public Class frmGoalSeek
         End If
 
         'Target cell must be a formula
-        If TargetRange.Formula = "" Then
+        If Not TargetRange.HasFormula Then
             Label7.Text = Resources.TargetMustContainAFormula
             Label7.ForeColor = Color.Red
             TextBox1.Focus()
