@@ -182,6 +182,7 @@ Public Class frmInsertSetFollowUp
                                             frmEstimate.InsertSubGroupTitle, frmEstimate.BlankRowsBetweenSets, frmEstimate.MarkImportedGroup, visibilityChanged)
         txtError.Visible = False
         btnContinue.Enabled = False
+        btnContinueAlways.Enabled = False
         btnStop.Enabled = False
         Try
             If visibilityChanged Then
@@ -196,9 +197,11 @@ Public Class frmInsertSetFollowUp
                 ' fixed task index is created first, after its highest line number.
                 If (taskindex = "YYYYYYYYYYYYYYYYYYYYYYYY" AndAlso PrimaryDepth < 2) = False Then
                     'Create/Get last group following on last "YYYYYYYYYYYYYYYYYYYYY"
-                    Dim cmd As New SQLite.SQLiteCommand("Select MAX(LineNumber) From Minutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " And taskindex = 'YYYYYYYYYYYYYYYYYYYYYYYY'",
+                    Dim b As Object
+                    Using cmd As New SQLite.SQLiteCommand("Select MAX(LineNumber) From Minutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " And taskindex = 'YYYYYYYYYYYYYYYYYYYYYYYY'",
                                                         estimate.EstimateConnection)
-                    Dim b = cmd.ExecuteScalar
+                        b = cmd.ExecuteScalar
+                    End Using
                     Dim mainlinenr As Integer = 1
                     If b IsNot Nothing AndAlso IsDBNull(b) = False Then
                         mainlinenr = CInt(b)
