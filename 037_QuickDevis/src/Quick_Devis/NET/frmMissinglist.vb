@@ -57,7 +57,7 @@ Public Class frmMissinglist
         ' Before load finishes, cmbFilter has no selection, so the filter is read only once
         ' Initialized is set.
         If Initialized AndAlso cmbFilter.SelectedItem.ToString.Contains("/") Then
-            Dim arr() As String = cmbFilter.SelectedItem.ToString.Split("/")
+            Dim arr() As String = cmbFilter.SelectedItem.ToString.Split(New Char() {"/"c}, 2)
             filteritem = arr(0)
             filtersource = arr(1)
         End If
@@ -307,15 +307,16 @@ Public Class frmMissinglist
     Private Sub AdaptDeleteButton() ' Define whether delete button is allowed
         Dim fieldid As String = ""
         Dim filtersource As String = ""
+        result = ""
         If ListView1.SelectedItems.Count = 1 Then
             fieldid = ListView1.SelectedItems(0).SubItems(1).Text
             filtersource = ListView1.SelectedItems(0).SubItems(2).Text
         ElseIf cmbFilter.SelectedItem.ToString.Contains("/") AndAlso ListView1.Items.Count > 0 Then
-            Dim arr() As String = cmbFilter.SelectedItem.ToString.Split("/")
+            Dim arr() As String = cmbFilter.SelectedItem.ToString.Split(New Char() {"/"c}, 2)
             fieldid = arr(0)
             filtersource = arr(1)
         ElseIf cmbFilter.Items.Count = 2 AndAlso ListView1.Items.Count > 0 Then ' If there only one element in the list
-            Dim arr() As String = cmbFilter.Items(1).ToString.Split("/")
+            Dim arr() As String = cmbFilter.Items(1).ToString.Split(New Char() {"/"c}, 2)
             fieldid = arr(0)
             filtersource = arr(1)
         End If
@@ -376,20 +377,20 @@ Public Class frmMissinglist
             FieldID = ListView1.SelectedItems(0).SubItems(1).Text
             FilterSource = ListView1.SelectedItems(0).SubItems(2).Text
         ElseIf cmbFilter.SelectedItem.ToString.Contains("/") Then
-            Dim arr() As String = cmbFilter.SelectedItem.ToString.Split("/")
+            Dim arr() As String = cmbFilter.SelectedItem.ToString.Split(New Char() {"/"c}, 2)
             FieldID = arr(0)
             FilterSource = arr(1)
         ElseIf cmbFilter.Items.Count <> 2 Then
             Exit Sub ' we should not arrive here
         Else ' If there only one element in the list
-            Dim arr() As String = cmbFilter.Items(1).ToString.Split("/")
+            Dim arr() As String = cmbFilter.Items(1).ToString.Split(New Char() {"/"c}, 2)
             FieldID = arr(0)
             FilterSource = arr(1)
         End If
 
         Dim sourceLiteral As String = ToSqlLiteral(FilterSource)
         Dim condition As String = ""
-        Dim comm As New SQLiteCommand With {.Connection = estimate.EstimateConnection}
+        Using comm As New SQLiteCommand With {.Connection = estimate.EstimateConnection}
         If VarCols.ContainsKey(FieldID) Then
             ' AllowEntry and the source table are checked again, so only fields from the detail
             ' tables are written.
@@ -466,6 +467,7 @@ Public Class frmMissinglist
             MsgBox(String.Format(My.Resources.Resources.XOccurrencesRemoved, rows, FieldID & "/" & FilterSource), MsgBoxStyle.Information,
                    My.Resources.Resources.General_Information, 0)
         End If
+        End Using
     End Sub
 
     ''' <summary>
