@@ -220,7 +220,12 @@ Public Class frmMultiSettings
         If ListView1.SelectedItems.Count = 1 Then
             Dim PartGuid As String = ListView1.SelectedItems(0).SubItems(1).Text
             ' The name is stored trimmed. The refresh then shows it and reselects the active part.
-            MultiReport.ChangePartName(PartGuid, TextBox1.Text.Trim)
+            Dim NewName As String = TextBox1.Text
+            For Each RefusedChar As Char In "/\:*?[]"
+                NewName = NewName.Replace(RefusedChar, "")
+            Next
+            If NewName.Length > 30 Then NewName = NewName.Substring(0, 30)
+            MultiReport.ChangePartName(PartGuid, NewName.Trim)
             Call RefreshList()
         End If
     End Sub
