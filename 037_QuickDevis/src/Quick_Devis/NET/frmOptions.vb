@@ -133,7 +133,7 @@ Partial Public Class frmOptions
             NewRoundings.NoRoundInMinutes = IIf(cbSPM.SelectedIndex = 0, True, False)
 
             ' BottomOfBoQ ...
-            If chkVAT.Checked AndAlso Not IsNumeric(txtVATRate.Text) Then
+            If Not IsNumeric(txtVATRate.Text) Then
                 ' Returning here keeps the dialog open. The application settings assigned above
                 ' stay set in memory, but SaveQDVSettings has not run yet.
                 MsgBox(String.Format(My.Resources.Options_Msg_VatrateMustBeNumeric, Me.frmEstimate.TaxLabelSmall), MsgBoxStyle.Exclamation, My.Resources.General_Warning)
@@ -364,7 +364,7 @@ Partial Public Class frmOptions
                 ' As for WBS201 view, PLANNER shows all hammocks duration depending on selection of its children rows, but if option for editing hammock tasks is relieved
                 ' we no longer can keep with the former duration value given by the user, as he is loosing modifcation rights. Supposedly when user wants to edit a hammock task,
                 ' he reduces selection to a single row, so we re-adapt all hammock tasks to this single row selection case.
-                If OldHammockTasksAllowed And Not estimate.EditingOptions.GetFlag(QDAPI.clEditingOptions.FL.clFydHammockedTaskAllowed) Then
+                If OldHammockTasksAllowed And Not estimate.EditingOptions.GetFlag(QDAPI.clEditingOptions.FL.clFydHammockedTaskAllowed) AndAlso Not IsNothing(frmEstimate.clPlanner) Then
                     ' The hammock flag has just gone from allowed to not allowed, so user-set
                     ' hammock durations are recomputed as for a single-row selection.
                     frmEstimate.clPlanner.ResetAllHammockTasks()
@@ -1218,7 +1218,7 @@ Partial Public Class frmOptions
                 InProgress = True
                 If Not chkDatabaseOfEstimate.Checked Then     ' trying to desactivate it
                     ' verify that no longer a progress statement
-                    Dim Sqlcmd As New SQLite.SQLiteCommand("Select Count(*) from Minutes Where ProgressStatementItBelongs > 0 and ReferenceToInternalArticle <> ''", estimate.EstimateConnection)
+                    Using Sqlcmd As New SQLite.SQLiteCommand("Select Count(*) from Minutes Where ProgressStatementItBelongs > 0 and ReferenceToInternalArticle <> ''", estimate.EstimateConnection)
                     ' The database of estimate cannot be turned off once progress statements refer
                     ' to its articles. The box is put back to checked.
                     If CInt(Sqlcmd.ExecuteScalar()) > 0 Then
@@ -1234,6 +1234,7 @@ Partial Public Class frmOptions
                         chkDatabaseOfEstimate.Checked = True
                         Exit Sub
                     End If
+                    End Using
                 ElseIf Not estimate.UserPath = "" AndAlso estimate.Transparency Then
                     MsgBox(My.Resources.FeatureCannotBeActivatedInChildEstimate, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
                     chkDatabaseOfEstimate.Checked = False
