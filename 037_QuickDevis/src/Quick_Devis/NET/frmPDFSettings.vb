@@ -83,8 +83,8 @@ Public Class frmPDFSettings
         Dim ReportNotReady As Boolean = False
 
         If Me.CurrentPage = True Then
-            Me.FromPage = CInt(Me.CurrentPage)
-            Me.ToPage = CInt(Me.CurrentPage)
+            Me.FromPage = _CurrentPage
+            Me.ToPage = _CurrentPage
 
             ReportNotReady = Me._clReport.MultiReport.EndPageNeeded()
 
@@ -134,12 +134,16 @@ Public Class frmPDFSettings
             End If
             If dlg.ShowDialog = System.Windows.Forms.DialogResult.OK _
                 And dlg.FileName <> "" Then
-                ' Any existing file at the chosen path is removed first. File.Delete does nothing
-                ' when the file is absent.
-                System.IO.File.Delete(dlg.FileName)
+                ' Any existing file at the chosen path is removed once the print checks pass.
+                ' File.Delete does nothing when the file is absent.
                 Me.SaveAsFile = dlg.FileName
                 ' Runs the print checks. The form closes with OK only if they pass.
                 btnPrint_Click(sender, e)
+                If Me.DialogResult = DialogResult.OK Then
+                    System.IO.File.Delete(dlg.FileName)
+                Else
+                    Me.SaveAsFile = ""
+                End If
                 Exit Sub
             End If
         Catch ex As Exception
