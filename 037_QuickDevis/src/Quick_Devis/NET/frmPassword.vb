@@ -17,7 +17,7 @@ Public Class frmPassword
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         If txtPassword.Text = Me.CurrentPassword Then
-            ' Only a matching entry sets OK; the button's designer result is Cancel.
+            ' Only a matching entry sets OK; after a wrong one the dialog stays open for another try.
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Exit Sub
         End If
