@@ -426,7 +426,7 @@ Public Class frmProperties
 
         If ToggleOption = True Then
             AdjustColumn(lwGrouping, {30, 30, 20, 20})
-            AdjustColumn(lwVisibility, {20, 20, 20, 20, 20, 20, 20})
+            AdjustColumn(lwVisibility, {15, 15, 14, 14, 14, 14, 14})
             AdjustColumn(LwNomenclature, {33, 33})
         End If
     End Sub
