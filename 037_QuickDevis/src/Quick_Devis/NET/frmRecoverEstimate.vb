@@ -192,15 +192,20 @@ Public Class frmRecoverEstimate
                 ' The delete-all confirmation is only offered when a row is focused.
                 If MsgBox(My.Resources.Resources.MDI_Msg_AreYouSureToDeleteAll, vbQuestion + vbYesNo + vbCritical, My.Resources.Resources.General_Confirmation, MsgBoxResult.Yes) = vbYes Then
                     Try
+                        Dim Idx As Integer = 0
+                        Dim LastError As Exception = Nothing
                         For I As Integer = 0 To Lv.Items.Count - 1
                             Try
-                                ' Always index 0: each removal shifts the remaining items up, and
-                                ' the loop bound is fixed at the starting count.
-                                System.IO.File.Delete(Fi & Lv.Items(0).Name)
-                                Lv.Items.Remove(Lv.Items(0))
+                                ' Index Idx: each removal shifts the remaining items up, items that
+                                ' cannot be deleted are skipped, and the loop bound is fixed at the starting count.
+                                System.IO.File.Delete(Fi & Lv.Items(Idx).Name)
+                                Lv.Items.Remove(Lv.Items(Idx))
                             Catch ex As Exception
+                                Idx += 1
+                                LastError = ex
                             End Try
                         Next
+                        If LastError IsNot Nothing Then MyError(LastError, True)
                     Catch ex As Exception
                         MyError(ex, True)
                     End Try
