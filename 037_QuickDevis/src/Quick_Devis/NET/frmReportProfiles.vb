@@ -293,8 +293,9 @@ Public Class frmReportProfiles
             Next
         End If
 
-        ' Forgetting the last header makes ColumnClick sort ascending on SortColumn; the
-        ' StartsWith(">") test keeps an existing ">>" from being doubled.
+        ' The old header prefix is removed first; forgetting the last header then makes
+        ' ColumnClick sort ascending on SortColumn.
+        If m_SortingColumn IsNot Nothing Then m_SortingColumn.Text = m_SortingColumn.Text.Substring(2)
         m_SortingColumn = Nothing
         ColumnClick(Me.ListView1, SortColumn)
     End Sub
@@ -406,7 +407,7 @@ Public Class frmReportProfiles
     Private Sub AdjustResize()
         ' Runs only when a resize ends, so columns keep their designer widths until the first
         ' resize.
-        AdjustColumn(Me.ListView1, New Integer() {33, 77})
+        AdjustColumn(Me.ListView1, New Integer() {33, 67})
     End Sub
 
 
