@@ -313,7 +313,7 @@ Partial Class frmSearch
         'LineShape4
         '
         resources.ApplyResources(Me.LineShape4, "LineShape4")
-        Me.LineShape4.Name = "LineShape2"
+        Me.LineShape4.Name = "LineShape4"
         '
         'PnOptions
         '
