@@ -35,7 +35,6 @@ Public Class frmSearch
         Else
             SearchData.text = cmbText2.Text
         End If
-        SearchData.text = cmbText.Text
         SearchData.OptionMatch = chkMatch.Checked
         SearchData.OptionWholeWord = chkWholeWord.Checked
         SearchData.OptionInWholeEstimate = chkInEstimate.Checked
