@@ -36,6 +36,8 @@ Public Class frmSelectNewParentTask
         Dim dataT As New DataTable
 
         adapt.Fill(dataT)
+        adapt.Dispose()
+        sqlReq.Dispose()
 
         Dim TaskLabels As New Dictionary(Of String, String)
 

@@ -42,6 +42,8 @@ Public Class frmSelectParentTask
         Dim dataT As New DataTable
 
         adapt.Fill(dataT)
+        adapt.Dispose()
+        sqlReq.Dispose()
 
         Dim TaskLabels As New Dictionary(Of String, String)
 
