@@ -103,6 +103,7 @@ Public Class frmSelectParentTask
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+        If ListBox1.SelectedItem Is Nothing Then Exit Sub
         SelectedTask = Labels(ListBox1.SelectedItem)
         Me.DialogResult = DialogResult.OK
         Me.Close()
