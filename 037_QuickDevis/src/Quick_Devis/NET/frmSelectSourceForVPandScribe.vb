@@ -10,6 +10,12 @@ Public Class frmSelectSourceForVPandScribe
     Public _selectedItemSellingPriceMinutes As String = ""
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        If ListBoxQtyWBS.SelectedItem Is Nothing _
+            OrElse (ListBoxSellingPriceWBS.Visible AndAlso ListBoxSellingPriceWBS.SelectedItem Is Nothing) _
+            OrElse (PanelMinutes.Visible AndAlso (ListBoxQtyMinutes.SelectedItem Is Nothing _
+                OrElse (ListBoxSellingPricesMinutes.Visible AndAlso ListBoxSellingPricesMinutes.SelectedItem Is Nothing))) Then
+            Exit Sub
+        End If
         _validated = "OK"
         _selectedItemQtyWBS = ListBoxQtyWBS.SelectedItem.ToString
         ' A hidden list leaves its field empty; each visible list needs a selected item before OK.
