@@ -234,7 +234,7 @@ Public Class frmShareEstimate
             Close()
 
         Catch ex As Exception
-
+            clTopMostMessageBox.Show(ex.Message, Resources.General_Warning, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -399,7 +399,7 @@ Public Class frmShareEstimate
             ' Without transparency, subtasks stays disabled and keeps the value
             ' rbNo_CheckedChanged set.
             If rbFull.Checked Then
-                chkAllowSubTasks.Enabled = True
+                chkAllowSubTasks.Enabled = frmestimate.SubtasksEnabled
                 chkAllowSubTasks.Checked = False
             End If
         End If
@@ -416,9 +416,9 @@ Public Class frmShareEstimate
         Else
             ' Without transparency, forced prices stays locked and both keep their current values.
             If rbFull.Checked Then
-                chkAllowQuantity.Enabled = True
+                chkAllowQuantity.Enabled = frmestimate.QuantityEnabled
                 chkAllowQuantity.Checked = False
-                chkAllowForced.Enabled = True
+                chkAllowForced.Enabled = frmestimate.ForcedEnabled
                 chkAllowForced.Checked = False
             End If
         End If
