@@ -21,7 +21,7 @@ Partial Public Class frmSummary
     End Sub
 
     Private Function CreateOrGetTimeFrameSheet(TimeFrameSetOfField As String, SheetId As TimeFrameSheet) As IWorksheet
-        Dim TimeFrameSheet As IWorksheet
+        Dim TimeFrameSheet As IWorksheet = Nothing
 
         Try
             For Each Sheet As IWorksheet In SumWbook.Worksheets
@@ -161,6 +161,8 @@ Partial Public Class frmSummary
 
             Return TimeFrameSheet
         Catch ex As Exception
+            If TimeFrameSheet IsNot Nothing Then TimeFrameSheet.Delete()
+            MyError(ex, True)
             Return Nothing
         End Try
 
@@ -209,7 +211,7 @@ Partial Public Class frmSummary
                 Formula = Formula & "B" & (totalRow + 1).ToString()
             Next
 
-            If Formula = "" Then Formula = "=0"
+            If Formula = "" Then Formula = "=0" Else Formula = "=" & Formula
             SumValues.SetFormula(CInt(RowInGrid), 1, Formula)
         ElseIf HeaderName = "MainHeader" Then
             ' A main header starts a new section, so the grand total only covers subtotals added
