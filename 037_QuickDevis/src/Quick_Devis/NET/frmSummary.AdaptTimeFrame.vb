@@ -798,6 +798,9 @@ Partial Public Class frmSummary
                         Case Else
                             Exit Sub
                     End Select
+                Case Else
+                    ' No time-frame query exists for this selection, so the sheet is left as it is.
+                    Exit Sub
             End Select
 
             If Estimate.DatabaseOfEstimate Then
