@@ -261,7 +261,7 @@ Partial Public Class frmSummary
     Private wbView As MyWorkbookView
     Private VarColsMinutes As Dictionary(Of String, ColumnDefiner)
     Private VarColsNomen As Dictionary(Of String, ColumnDefiner)
-    Private ColorButton As Elegant.Ui.ToggleButton = btnWhite
+    Private ColorButton As Elegant.Ui.ToggleButton
     Private SumWbook As IWorkbook
     Private SumWorksheet As IWorksheet
     Private SumValues As SpreadsheetGear.Advanced.Cells.IValues
@@ -272,6 +272,7 @@ Partial Public Class frmSummary
 
     Public Sub New(ByVal _frmEstimate As frmEstimate, ByVal type As frmSummary.type)
         InitializeComponent()
+        ColorButton = btnWhite
         StoredType = type
         ' This must be set before MatchingEstimate and wbViewBoQ are read from it.
         Me.frmEstimate = _frmEstimate
