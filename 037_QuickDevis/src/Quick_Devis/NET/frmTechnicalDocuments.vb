@@ -42,7 +42,7 @@ Partial Public Class frmTechnicalDocuments
                 ListView1.Items.Add(newitem)
             Next
 
-            If ListView1.SelectedItems.Count > 0 Then
+            If ListView1.Items.Count > 0 Then
                 ListView1.Items(ListView1.Items.Count - 1).Selected = True
                 ListView1.Items(ListView1.Items.Count - 1).Focused = True
                 ListView1.Focus()
@@ -205,6 +205,8 @@ lbl_Exit:
                 ReleaseComObjectsWord()
                 System.Threading.Thread.CurrentThread.CurrentCulture = tmpCurrentCulture
             End Try
+        Else
+            ReleaseComObjectsWord()
         End If
     End Sub
     Private Sub ReleaseComObjectsWord()
@@ -218,6 +220,8 @@ lbl_Exit:
             End Try
             System.Runtime.InteropServices.Marshal.FinalReleaseComObject(WordDoc)
             WordDoc = Nothing
+        End If
+        If WordApp IsNot Nothing Then
             Try
                 WordApp.Quit()
             Catch ex As Exception
@@ -361,7 +365,7 @@ lbl_Exit:
     ''' <summary>
     ''' Production runs only when FireUserEvent returns False. A cancelled start also skips the end
     ''' event, but once the Try is entered, the end event fires even after an error, because errors
-    ''' are swallowed.
+    ''' are caught.
     ''' </summary>
     Private Sub btnCreateFromTemplate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCreateFromTemplate.Click
 
@@ -514,6 +518,8 @@ lbl_Exit:
                 Me.Cursor = Cursors.Default
             Next
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
+            MyError(ex, True)
         End Try
 
         frmEstimate.FireUserEvent("On_End_Produce_Word_Document")
