@@ -32,6 +32,11 @@ Public Class frmTreeViewReport
     Dim Wantedlevel As Integer = -1
 
     Friend Level As Integer = -1
+
+    ''' <summary>
+    ''' True once the saved state has been applied for the current showing of the dialog.
+    ''' </summary>
+    Dim StateRestored As Boolean = False
     Public Sub New(frmestimate As frmEstimate, level As Integer)
 
 
@@ -184,10 +189,12 @@ Public Class frmTreeViewReport
     End Sub
 
     ''' <summary>
-    ''' Activated fires on every activation, not just the first, so the saved state is reapplied
-    ''' each time.
+    ''' Activated fires on every activation, not just the first, so the saved state is applied
+    ''' only on the first activation of each showing.
     ''' </summary>
     Private Sub frmTreeView_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+        If StateRestored Then Exit Sub
+        StateRestored = True
         SelectionBusy = True
 
         If Wantedlevel > -1 Then
@@ -206,6 +213,10 @@ Public Class frmTreeViewReport
 
         SelectionBusy = False
 
+    End Sub
+
+    Private Sub frmTreeView_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        StateRestored = False
     End Sub
 
     Private Sub frmTreeView_Load(sender As Object, e As EventArgs) Handles Me.Load
