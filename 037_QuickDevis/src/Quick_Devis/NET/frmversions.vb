@@ -735,7 +735,10 @@ Public Class frmVersions
                 Return False
         End Select
 
-        If Not frmestimate.StoreBlobs() Then Return False
+        If Not frmestimate.StoreBlobs() Then
+            estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(0), Estimate.EGlobalVarAccess.Writing, False)
+            Return False
+        End If
         estimate.StoreBlobs(True, True, True)
         'no need to change version document to current
         estimate.CreateNewProgressStatement(2, CloseComment, frmestimate.CreationDate, frmestimate.CreationComment, Environment.UserName, FreezeDate)
