@@ -123,6 +123,7 @@ Partial Friend Class GemBoxProcess
                 Continue For
             End If
             Dim IsText As Boolean = False
+            Dim IsForcedZero As Boolean = False
             If fields(Fieldv)(RowInFields) Is Nothing Then
                 If Colpos.FieldFormat = Ixdaza.CommonApi.FieldFormat.Date Then
                     TextCell = ""
@@ -196,6 +197,7 @@ Partial Friend Class GemBoxProcess
                             ' A forced flag of 1 marks the zero as forced.
                             If fields(FieldToCheck)(RowInFields) = 1 Then
                                 TextCell = "0"
+                                IsForcedZero = True
                             Else
                                 If ToPopulateAWBS Then
                                     MinutesofWBSValues.SetNumber(0, currentCol, 0)
@@ -237,9 +239,9 @@ Partial Friend Class GemBoxProcess
                 TextCell = ClGemBoxInAPI.RemoveChar13and10and9(TextCell)
             End If
             TextCell = Trim(TextCell)
-            ' Any text that parses as zero is blanked, whatever path produced it. For example, "0"
+            ' Any text that parses as zero is blanked, except a forced zero. For example, "0"
             ' or "0.00" becomes "".
-            If IsNumeric(TextCell) Then
+            If IsNumeric(TextCell) AndAlso Not IsForcedZero Then
                 If CDbl(TextCell) = 0 Then
                     TextCell = ""
                 End If
