@@ -133,11 +133,12 @@ Partial Public Class clReportsWBS
 
             If HeaderRow > 0 Then
 
+                Dim NoDesc As Boolean = False
                 For Each Language As Int32 In ColumnDescLanguagesProgress.Keys
-                    ColumnDescLanguagesProgress(Language).ContainsKey(ExpRefInfo.ColInReport)
+                    If ColumnDescLanguagesProgress(Language).ContainsKey(ExpRefInfo.ColInReport) Then NoDesc = True
                 Next
                 ' Item and description columns keep their own header text.
-                If Not ColumnDescs.ContainsValue(ExpRefInfo.ColInReport) AndAlso Not ColumnItems.ContainsValue(ExpRefInfo.ColInReport) Then
+                If Not NoDesc AndAlso Not ColumnDescs.ContainsValue(ExpRefInfo.ColInReport) AndAlso Not ColumnItems.ContainsValue(ExpRefInfo.ColInReport) Then
                     ExpandedWorksheet.Cells(HeaderRow, ExpRefInfo.ColInReport).Value = ExpRefInfo.ExpandedWorkbook.Worksheets(1).Cells(LanguageInexpanded, CondensedCol).Value
                 End If
             End If
@@ -235,7 +236,12 @@ Partial Public Class clReportsWBS
         Dim SQLAdapt As New SQLiteDataAdapter(SQLCmd)
         Dim SQLTbl As New DataTable
 
-        SQLAdapt.Fill(SQLTbl)
+        Try
+            SQLAdapt.Fill(SQLTbl)
+        Finally
+            SQLAdapt.Dispose()
+            SQLCmd.Dispose()
+        End Try
 
         For Each RowItm As DataRow In SQLTbl.Rows
             AllowedRows.Add(RowItm.Item(0))
