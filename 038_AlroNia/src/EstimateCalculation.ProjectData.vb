@@ -351,7 +351,7 @@ Partial Public Class EstimateCalculation
                 ' The read runs first so that variables and the path check are current. The read
                 ' may also unlink the estimate, which the version check below then reports.
                 Case 0, CodePoint.Saving
-                    If Not ReadProjectData(codePoint, False) Then Return False
+                    If Not ReadProjectData(codePoint, forced) Then Return False
             End Select
 
             ' A user profile without project-data rights skips the push unless forced.
