@@ -313,6 +313,8 @@ Partial Public Class EstimateCalculation
             varsSetAdptr = New SQLiteDataAdapter(varsCmd)
             VarsDT = New DataTable
             varsSetAdptr.Fill(VarsDT)
+            varsSetAdptr.Dispose()
+            varsCmd.Dispose()
             ' VarName is made the primary key so that the Rows.Find(curName) below works on the
             ' filtered table.
             Dim prmryk(0) As DataColumn
