@@ -81,7 +81,7 @@ Partial Public Class EstimateCalculation
                     End If
                 Next
                 If TimeFramesReference Then
-                    sheetPlanner.Unprotect("")
+                    sheetPlanner.Protect("")
                 End If
             End If
             ' Scroll position and selection are kept only when the cash sheet is active, and
@@ -174,7 +174,7 @@ Partial Public Class EstimateCalculation
                         ' sheet-name quoting do not count as a change. Any other difference in
                         ' label or sum forces the blocks to be rebuilt.
                         Dim titi As String = CashData.Cells(CashPositionRowTimeFrames, 1).Formula.ToLower.Replace("'", "")
-                        Dim tata As String = "=LOWER('" & TimeFrames(i).TimeFrameID & "'!A1)&"" - ""&'" & TimeFrames(i).TimeFrameID & "'!A" & (TimeFrames(i).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ""
+                        Dim tata As String = "=""" & TimeFrames(i).TimeFrameID & """&"" - ""&'" & TimeFrames(i).TimeFrameID & "'!A" & (TimeFrames(i).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ""
                         tata = tata.ToLower.Replace("'", "")
                         If titi <> tata Then
                             bDateMustBeModified = True
@@ -290,6 +290,7 @@ Partial Public Class EstimateCalculation
             If IsNothing(AddMonthOption) Then
                 'Creation of the checkboxes
                 FillBoxes()
+                AddMonthOption = GetControlShapeByName(CashData, "AddMonthBox")
             Else
                 'version 2.3.34.4
                 'option offset in months in the cash sheet
@@ -299,6 +300,7 @@ Partial Public Class EstimateCalculation
             If IsNothing(OptionBox) Then
                 'Creation of the checkboxes
                 FillBoxes()
+                OptionBox = GetControlShapeByName(CashData, "OptionCheckBox")
             ElseIf OptionBox.ControlFormat.Value = 0 Then
                 bAddonsToDisplay = False
             Else
@@ -506,7 +508,7 @@ Partial Public Class EstimateCalculation
             Dim nextYear As Integer = yFirstDayTf
             If nextMonth > 12 Then
                 nextMonth = 1
-                yFirstDayTf = yFirstDayTf + 1
+                nextYear = nextYear + 1
             End If
 
             'begin loop on every month to calculate nNbMonths
