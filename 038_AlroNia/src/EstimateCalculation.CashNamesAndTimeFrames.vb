@@ -77,9 +77,9 @@ Partial Public Class EstimateCalculation
             '
             GivenNameA = CashData.Name.ToUpper.Replace(" ", "_").Replace("(", "").Replace(")", "").Replace("-", "_").Replace("+", "_").Replace("'", "_") & GivenName
             '
-            If CashData.Name.Contains(" ") Then
+            If Not System.Text.RegularExpressions.Regex.IsMatch(CashData.Name, "^\w+$") Then
                 '
-                OneSheetAddress &= "='" & CashData.Name & "'!" & CashData.Range(FirstRow, 0, LastRow, 16383).Address
+                OneSheetAddress &= "='" & CashData.Name.Replace("'", "''") & "'!" & CashData.Range(FirstRow, 0, LastRow, 16383).Address
                 '
             Else
                 '
@@ -246,9 +246,8 @@ Partial Public Class EstimateCalculation
 
                         Next i
 
-                        ' Leaves the sheet loop on a mismatch, or when no list has been met so
-                        ' far.
-                        If ListCreated = False Or NeedToBeReexamined Then
+                        ' Leaves the sheet loop on a mismatch.
+                        If NeedToBeReexamined Then
                             Exit For
                         End If
                     End If
@@ -398,7 +397,9 @@ Partial Public Class EstimateCalculation
                     End If
                 Next
                 '
-                CashData.Range(StartingRowForTFLists - 2, 1, StartingRowForTFLists - 1, 1).EntireRow.Hidden = False
+                If StartingRowForTFLists > 0 Then
+                    CashData.Range(StartingRowForTFLists - 2, 1, StartingRowForTFLists - 1, 1).EntireRow.Hidden = False
+                End If
             End If
 
             '
