@@ -42,7 +42,7 @@ Partial Public Class EstimateCalculation
 
         ' The mnemonic labels go into column index 8 (column I) before positions are read back, so
         ' these offsets are measured on the sheet as it stands after the ten-row insert.
-        CashData.Cells(11 + NbRows + 1 + 2 + NbRows + 2 + 1, 8).Value = "Header_AdditionalOutcome"
+        CashData.Cells(21 + NbRows + 1 + 2 + NbRows + 1 + 2, 8).Value = "Header_AdditionalOutcome"
         CashData.Cells(21 + NbRows + 1 + 2 + NbRows + 1 + 2 + 8, 8).Value = "Total_AdditionalOutcome"
         CashData.Cells(21 + NbRows + 1 + 2 + NbRows + 1 + 2 + 8 + 1, 8).Value = "Header_Invoicing"
         CashData.Cells(21 + NbRows + 1 + 2 + NbRows + 1 + 2 + 8 + 2 + 8, 8).Value = "Total_Invoicing"
