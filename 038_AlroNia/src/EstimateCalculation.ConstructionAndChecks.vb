@@ -43,8 +43,8 @@ Partial Public Class EstimateCalculation
                 ' 16383 and 1048575 are the last zero-based column and row of a sheet; a view
                 ' scrolled there shows no data, so it is moved back to the start. Any error is
                 ' ignored.
-                If ws.WindowInfo.ScrollColumn >= 16383 Then ws.WindowInfo.ScrollColumn = 1
-                If ws.WindowInfo.ScrollRow >= 1048575 Then ws.WindowInfo.ScrollRow = 1
+                If ws.WindowInfo.ScrollColumn >= 16383 Then ws.WindowInfo.ScrollColumn = 0
+                If ws.WindowInfo.ScrollRow >= 1048575 Then ws.WindowInfo.ScrollRow = 0
             Next
         Catch
         End Try
@@ -180,6 +180,7 @@ Partial Public Class EstimateCalculation
                 ' Only an estimate that has its own database is offered the clean-up; otherwise
                 ' the keys are just gathered into the summary message.
                 If estimate.DatabaseOfEstimate = True Then
+                    _sqlupd.CommandText = ""
                     If key = "#References#" Then
                         MyMsgBoxForAPI(KeyMsg, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                     ElseIf key = "#ArticleNames#" Then
@@ -265,8 +266,10 @@ Partial Public Class EstimateCalculation
             If cd.Formula <> "" Then
                 ' LIKE matches the prefix case-insensitively for ASCII. A single message is shown
                 ' whatever the number of erroring rows.
-                Dim _sqlGanttError As New SQLiteCommand("Select count(*) from Minutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND TaskInGantt Like '#Error%'", estimate.EstimateConnection)
-                Dim obj As Object = _sqlGanttError.ExecuteScalar
+                Dim obj As Object
+                Using _sqlGanttError As New SQLiteCommand("Select count(*) from Minutes Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND TaskInGantt Like '#Error%'", estimate.EstimateConnection)
+                    obj = _sqlGanttError.ExecuteScalar
+                End Using
                 If obj IsNot Nothing AndAlso IsDBNull(obj) = False AndAlso CInt(obj) > 0 Then
                     Dim shownName As String = cd.ShownFieldNameL("")
                     MyMsgBoxForAPI(String.Format(My.Resources.Resources.TaskInGanttCalculationErrored, shownName, "#Error"), MsgBoxStyle.Critical, My.Resources.Resources.General_Error, Nothing)
