@@ -365,11 +365,14 @@ Partial Public Class EstimateCalculation
             Dim RowccC As Integer
             Dim view3 As DataRow
             Try
-                ' If the view cannot be read the sub exits silently. The outer Finally still
-                ' restores calculation and ends the update.
+                ' If the view cannot be read the error goes to the outer handler. The outer Finally
+                ' still restores calculation and ends the update.
                 MainDA.Fill(rs3)
             Catch ex As Exception
-                Exit Sub
+                Throw
+            Finally
+                MainDA.Dispose()
+                maincom.Dispose()
             End Try
             For Each view3 In rs3.Rows
                 Rowcc3 = view3("BOQPosOnScreen") + 1
