@@ -207,7 +207,7 @@ Public Class AddConnectionDialog
 
     Private Sub btnCreateIndexes_Click(sender As Object, e As EventArgs) Handles btnCreateIndexes.Click
         Try
-            Dim d As New CreateIndexes()
+            Using d As New CreateIndexes()
             If d.ShowDialog = DialogResult.OK Then
                 Me.Cursor = Cursors.WaitCursor
                 QDAPI.QDVDatabaseList.PublishArticleDatabases(New LorsaTro.Data.ConnectionManager(_providerName, Me.ServerName, "", Me.DatabaseName, Me.UserName,
@@ -215,6 +215,7 @@ Public Class AddConnectionDialog
                                           _waitingBar, d.BreakdownColumnName, d.ToPublishDatabases, d.ToPublishRebateManufacturers, d.ToPublishRebateCodes, d.ToDeletePublishDatabases, Nothing, True)
                 MsgBox(My.Resources.AllArticles, MsgBoxStyle.Information + MsgBoxStyle.OkOnly, My.Resources.General_Information, CType(0, MsgBoxResult))
             End If
+            End Using
         Catch ex As Exception
             Utility.MyError(ex, True)
         Finally
