@@ -544,6 +544,11 @@ Public Class clGuiConnector
 
       If form.ShowDialog() = DialogResult.OK Then
          If form.SelectedSheet = My.Resources.Formatting_MoveToEnd Then
+            ' With no other visible sheet, the active sheet is already the last visible one.
+            If sheetlist.Count < 2 Then
+               form.Dispose()
+               Return False
+            End If
             ' The "move to end" entry is always the last item, so Count - 2 is the last real
             ' sheet in the list. Example: visible sheets A, B, C with B active gives [A, C,
             ' MoveToEnd]; Count is 3, index 1 is C, and B is moved after C.
@@ -620,6 +625,8 @@ Public Class clGuiConnector
                   AdaptFontControlsData()
                   ChangesDone = True
                End If
+            Else
+               .Dispose()
             End If
          End With
       Catch ex As Exception
@@ -1012,6 +1019,8 @@ Public Class clGuiConnector
          transpose = psform.Transpose
          psform.Dispose()
          PasteSpecial(wbview.RangeSelection, pasteType, pasteOperation, skipBlanks, transpose)
+      Else
+         psform.Dispose()
       End If
    End Sub
 
@@ -1134,9 +1143,9 @@ Public Class clGuiConnector
    End Sub
 
    Public Overridable Sub Save(ByVal FileName As String)
-      ' Only names ending exactly in lowercase ".xls" use the binary format; every other name
+      ' Only names ending in ".xls", in any letter case, use the binary format; every other name
       ' is written as Open XML.
-      If FileName.EndsWith(".xls") Then
+      If FileName.EndsWith(".xls", StringComparison.OrdinalIgnoreCase) Then
          wbview.ActiveWorkbook.SaveAs(FileName, FileFormat.Excel8)
       Else
          wbview.ActiveWorkbook.SaveAs(FileName, FileFormat.OpenXMLWorkbook)

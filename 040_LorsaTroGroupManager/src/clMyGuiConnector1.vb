@@ -204,6 +204,8 @@ Public Class clMyGuiConnector1
                 AdaptFontControlsData()
                 frmSetManager.FormatCells(Format)
                 ChangesDone = True
+            Else
+                FormatCellDialogue.Dispose()
             End If
             FormatCellDialogue = Nothing
         Catch ex As Exception

@@ -58,6 +58,11 @@ Public Class clMyGuiConnector2
             Dim frmMoveSheet As New frmMoveSheet(sheets)
             If frmMoveSheet.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 If frmMoveSheet.SelectedSheet = My.Resources.Resources.Formatting_MoveToEnd Then
+                    ' With no other listed sheet, the active sheet is already the last one.
+                    If sheets.Count < 2 Then
+                        frmMoveSheet.Dispose()
+                        Return False
+                    End If
                     ' Count - 2 is the last listed sheet before the move-to-end entry. With sheets
                     ' C and D listed, Count is 3 and index 1 gives D.
                     Dim stringlast As String = sheets(sheets.Count - 2)             'last sheet in the view
