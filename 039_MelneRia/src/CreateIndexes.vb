@@ -60,9 +60,10 @@ Public Class CreateIndexes
     rbManufacturer.Checked = True
   End Sub
 
-  Private Sub rbManufacturer_CheckedChanged(sender As Object, e As EventArgs) Handles rbManufacturer.CheckedChanged
-    ' Only rbManufacturer is handled, so the sender is always that button.
-    chkPublishDatabases.Text = String.Format(My.Resources.PublishData, CType(sender, RadioButton).Text)
+  Private Sub rbManufacturer_CheckedChanged(sender As Object, e As EventArgs) Handles rbManufacturer.CheckedChanged, rbFamily.CheckedChanged, rbUserDefinedField.CheckedChanged, rbReference.CheckedChanged, rbDescription.CheckedChanged
+    ' Every breakdown button is handled; only the button becoming checked sets the caption.
+    Dim rb As RadioButton = CType(sender, RadioButton)
+    If rb.Checked Then chkPublishDatabases.Text = String.Format(My.Resources.PublishData, rb.Text)
   End Sub
 
   Private Sub chkPublishDatabases_CheckedChanged(sender As Object, e As EventArgs) Handles chkPublishDatabases.CheckedChanged
