@@ -134,6 +134,7 @@ Namespace CustomComboBox
                     fillBrush = New HatchBrush(_hatchStyles(e.ItemIndex), _patternColor, System.Drawing.Color.White)
                 End If
                 e.Graphics.FillRectangle(fillBrush, New Rectangle(pattBounds.X, pattBounds.Y, pattBounds.Width, pattBounds.Height))
+                fillBrush.Dispose()
             End If
         End Sub
 
