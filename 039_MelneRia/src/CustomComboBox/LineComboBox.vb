@@ -148,7 +148,7 @@ Namespace CustomComboBox
             End If
             ' The None item shows only the background.
             If sample.LineStyle <> LineStyle.None Then
-                Dim samplePen As New Pen(SampleLineColor(), sample.DashWidth)
+                Using samplePen As New Pen(SampleLineColor(), sample.DashWidth)
                 samplePen.DashStyle = sample.DashStyle
                 ' Drawn across the 158 px sample at mid-height, y = 28 / 2 = 14.
                 e.Graphics.DrawLine(samplePen, 0, CSng(Me._itemSampleSize.Height / 2), CSng(Me._itemSampleSize.Width), CSng(Me._itemSampleSize.Height / 2))
@@ -156,6 +156,7 @@ Namespace CustomComboBox
                     ' The second line of Double sits 3 px higher, at y = 11.
                     e.Graphics.DrawLine(samplePen, 0, CSng(Me._itemSampleSize.Height / 2) - 3, CSng(Me._itemSampleSize.Width), CSng(Me._itemSampleSize.Height / 2) - 3)
                 End If
+                End Using
             End If
         End Sub
     End Class
