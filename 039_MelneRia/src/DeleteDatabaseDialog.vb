@@ -31,8 +31,8 @@ Public Class DeleteDatabaseDialog
     End If
 
     lblPath.Text = _dirName
-    clbObsoleteDatabases.Enabled = False
-    ChkAll.Enabled = False
+    clbObsoleteDatabases.Enabled = rbDeleteObsoleteDbs.Checked OrElse rbDeleteAllObsoleteDbs.Checked
+    ChkAll.Enabled = rbDeleteObsoleteDbs.Checked OrElse rbDeleteAllObsoleteDbs.Checked
   End Sub
 
 
