@@ -51,7 +51,7 @@ Public Class FavoritesUtility
         Dim n As Integer = 0
         For Each favoriteDb In UserFavoriteDatabases
             If favoriteDb IsNot Nothing Then
-                If favoriteDb <> "" And Not FastOpenDbases.Contains(favoriteDb) Then
+                If favoriteDb <> "" AndAlso (IsNothing(FastOpenDbases) OrElse Not FastOpenDbases.Contains(favoriteDb)) Then
                     mixedFavoriteDbList.Add(favoriteDb)
                 ElseIf Not IsNothing(FastOpenDbases) Then
                     Dim grpCount As Integer = FastOpenDbases.Count
