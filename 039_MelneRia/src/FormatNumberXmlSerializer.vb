@@ -46,10 +46,13 @@ Public Class NumberSpecialCollection
         Serialize(Me, CultureName)
 
         'Deserialize
-        NumberSpecials.Clear()
         Dim c As NumberSpecialCollection = Deserialize(CultureName)
-        For Each numberSpecial As NumberSpecial In c.NumberSpecials
-        Next
+        If c IsNot Nothing Then
+            NumberSpecials.Clear()
+            For Each numberSpecial As NumberSpecial In c.NumberSpecials
+                NumberSpecials.Add(numberSpecial)
+            Next
+        End If
 
     End Sub
 
