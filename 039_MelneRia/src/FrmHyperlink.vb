@@ -16,6 +16,11 @@ Public Class FrmHyperlink
     Private _TextToDisplay As String = ""
     Private _SubAddress As String = ""
 
+    ' The link found on the cell when the dialog opened: Address, SubAddress, ScreenTip,
+    ' TextToDisplay, EmailSubject.
+    Private _HadLink As Boolean = False
+    Private _OrigLink As String() = {"", "", "", "", ""}
+
     Private Avoid As Boolean = False
     Private BkCol As New SpreadsheetGear.Color
 
@@ -49,6 +54,8 @@ Public Class FrmHyperlink
                         _EmailSubject = CheckIfNothing(_CellIn.Worksheet.Hyperlinks(i).EmailSubject).ToString.Trim
                         _TextToDisplay = CheckIfNothing(_CellIn.Worksheet.Hyperlinks(i).TextToDisplay).ToString.Trim
                         _SubAddress = CheckIfNothing(_CellIn.Worksheet.Hyperlinks(i).SubAddress).ToString.Trim
+                        _HadLink = True
+                        _OrigLink = {_Address, _SubAddress, _ScreenTip, _TextToDisplay, _EmailSubject}
                         Exit For
                     End If
                 Next
@@ -182,7 +189,7 @@ Public Class FrmHyperlink
                     _CellIn.Worksheet.Hyperlinks.Add(_CellIn, "file://" & CheckIfNothing(_Address).Trim, "", CheckIfNothing(_ScreenTip).Trim, CheckIfNothing(_TextToDisplay).Trim).EmailSubject = ""
                 Case My.Resources.Resources.Hyper_PlaceInThisWorkbook
                     'ToolTip De l'hyperlien dans SubAddress "sbjt"
-                    _CellIn.Worksheet.Hyperlinks.Add(_CellIn, "", CheckIfNothing(_Address).Trim, CheckIfNothing(_ScreenTip).Trim, CheckIfNothing(_TextToDisplay).Trim).EmailSubject = ""
+                    _CellIn.Worksheet.Hyperlinks.Add(_CellIn, If(_OrigLink(1) <> "", _OrigLink(0), ""), CheckIfNothing(_Address).Trim, CheckIfNothing(_ScreenTip).Trim, CheckIfNothing(_TextToDisplay).Trim).EmailSubject = ""
             End Select
             ' The cell colour captured when the dialog opened is put back after the link is added.
             If Not IsNothing(BkCol) Then
@@ -191,6 +198,8 @@ Public Class FrmHyperlink
                 End If
             End If
         Catch ex As Exception
+            CommonUtility.DeleteHyperlinks(_CellIn.Cells(0, 0))
+            If _HadLink Then _CellIn.Worksheet.Hyperlinks.Add(_CellIn, _OrigLink(0), _OrigLink(1), _OrigLink(2), _OrigLink(3)).EmailSubject = _OrigLink(4)
             ' On failure the dialog stays open so the user can correct the settings.
             MdlCommonIXDAZA.MsgBox(My.Resources.Resources.InvalidSettings, MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
             Exit Sub
