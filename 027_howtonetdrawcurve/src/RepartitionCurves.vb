@@ -383,7 +383,7 @@ Public Class RepartitionCurves
                 ' Numbers compare by value and dates by date before falling back to plain text.
                 ' Any order but Ascending reverses the arguments.
                 If IsNumeric(string_x) And IsNumeric(string_y) Then
-                    Return Val(string_x).CompareTo(Val(string_y))
+                    Return CDbl(string_x).CompareTo(CDbl(string_y))
                 Else
                     If IsDate(string_x) And IsDate(string_y) Then
                         Return DateTime.Parse(string_x).CompareTo(DateTime.Parse(string_y))
@@ -393,7 +393,7 @@ Public Class RepartitionCurves
                 End If
             Else
                 If IsNumeric(string_x) And IsNumeric(string_y) Then
-                    Return Val(string_y).CompareTo(Val(string_x))
+                    Return CDbl(string_y).CompareTo(CDbl(string_x))
                 Else
                     If IsDate(string_x) And IsDate(string_y) Then
                         Return DateTime.Parse(string_y).CompareTo(DateTime.Parse(string_x))

@@ -37,7 +37,7 @@ Public Class ListViewComparer
             ' Numeric or date comparison is used only when both values qualify. A mixed pair such
             ' as "10" and "abc" falls back to string comparison.
             If IsNumeric(string_x) And IsNumeric(string_y) Then
-                Return Val(string_x).CompareTo(Val(string_y))
+                Return CDbl(string_x).CompareTo(CDbl(string_y))
             ElseIf IsDate(string_x) And IsDate(string_y) Then
                 Return DateTime.Parse(string_x).CompareTo(DateTime.Parse(string_y))
             Else
@@ -45,7 +45,7 @@ Public Class ListViewComparer
             End If
         Else
             If IsNumeric(string_x) And IsNumeric(string_y) Then
-                Return Val(string_y).CompareTo(Val(string_x))
+                Return CDbl(string_y).CompareTo(CDbl(string_x))
             ElseIf IsDate(string_x) And IsDate(string_y) Then
                 Return DateTime.Parse(string_y).CompareTo(DateTime.Parse(string_x))
             Else

@@ -349,7 +349,7 @@ Partial Public Class frmSelectDatabase
                 If IsNumeric(stringX) And IsNumeric(stringY) Then
                     ' Numeric comparison keeps "9" before "10", which text comparison would
                     ' reverse.
-                    Return Val(stringX).CompareTo(Val(stringY))
+                    Return CDbl(stringX).CompareTo(CDbl(stringY))
                 End If
 
                 If IsDate(stringX) And IsDate(stringY) Then
@@ -360,7 +360,7 @@ Partial Public Class frmSelectDatabase
             Else
                 ' Comparer des nombres si cela est possible.
                 If IsNumeric(stringX) And IsNumeric(stringY) Then
-                    Return Val(stringY).CompareTo(Val(stringX))
+                    Return CDbl(stringY).CompareTo(CDbl(stringX))
                 End If
 
                 If IsDate(stringX) And IsDate(stringY) Then
