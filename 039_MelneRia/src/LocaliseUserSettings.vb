@@ -96,6 +96,7 @@ Public Module LocaliseUserSettings
         ' Canceled is set only by the form's Button2, so any other close returns the edited grid.
         If dlgFrm.Canceled Then
             EditMultiLanguageString = "\CANCELED\"
+            dlgFrm.Dispose()
             Exit Function
         End If
         'Collect results
@@ -110,6 +111,7 @@ Public Module LocaliseUserSettings
                 MultiLanguageString = MultiLanguageString & "{" & UCase(MyRange(I, 1).Text) & "}" & Trim(MyRange(I, 2).Text)
             End If
         Next I
+        dlgFrm.Dispose()
         EditMultiLanguageString = MultiLanguageString
     End Function
 
@@ -130,7 +132,7 @@ Public Module LocaliseUserSettings
     End Function
 
     Public Function GetUserInterfaceLanguagesList() As AvailaibleLanguages()
-        Dim RetVal(8) As AvailaibleLanguages
+        Dim RetVal(7) As AvailaibleLanguages
         RetVal(0).LanguageID = "ZH"
         RetVal(0).LanguageName = "Chinese"
         RetVal(0).IsAvailaible = False
