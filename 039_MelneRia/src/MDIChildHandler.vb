@@ -79,7 +79,7 @@ Public Class MDIChildHandler
                 MyMainForm.FillWindowsSelectionMenu(NewToggleButtons)
 
             Catch EX As Exception
-
+                Utility.MyError(EX, False)
             Finally
                 ' Reset even when building fails, so later selection clicks are not ignored.
                 FillSelectionBusy = False
