@@ -217,7 +217,10 @@ Public Class MinutesFieldAdmin : Implements IDisposable : Implements IMinutesFie
 
         ' The first entry of sList is the fallback. For example, MainPeriod Week with
         ' SubPeriod Day becomes Month. If MainPeriod matches no case, sList stays empty and
-        ' sList(0) throws ArgumentOutOfRangeException.
+        ' the time frame is rejected with ArgumentException.
+        If sList.Count = 0 Then
+            Throw New ArgumentException("The main period of the time frame is not valid.")
+        End If
         If Not sList.Contains(setInfo.SubPeriod) Then
             setInfo.SubPeriod = sList(0)
         End If
