@@ -178,6 +178,8 @@ Public Class MinutesFieldProperties
                     s = My.Resources.FieldManager_FieldTypeText
                 Case CommonApi.FieldColumnType.Word
                     s = My.Resources.FieldManager_FieldTypeWord
+                Case CommonApi.FieldColumnType.ExcelData
+                    s = My.Resources.FieldManager_FieldTypeExcel
                 Case Else
                     Return
             End Select
