@@ -281,8 +281,8 @@ Public Class OverheadUtilities
         Name = Name.Replace("CASHDATA", "'" & Utility.SheetName(My.Resources.Overhead_Tab_CashData) & "'")
         Name = Name.Replace("MANUFACTURERS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_Manufacturers) & "'")
         Name = Name.Replace("SUPPLIERS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_Suppliers) & "'")
-        Name = Name.Replace("USER DEFINED FIELDS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_Suppliers) & "'") '"Have to be before Customs columns because of SHEET NAME!"
-        Name = Name.Replace("CUSTOM COLUMNS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_UserDefinedFields) & "'")
+        Name = Name.Replace("USER DEFINED FIELDS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_UserDefinedFields) & "'") '"Have to be before Customs columns because of SHEET NAME!"
+        Name = Name.Replace("CUSTOM COLUMNS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_CustomColumns) & "'")
         Name = Name.Replace("LIST BOX", "'" & Utility.SheetName(My.Resources.Overhead_Tab_CustomColumns) & "'")
         Name = Name.Replace("WBS", "'" & Utility.SheetName(My.Resources.Overhead_Tab_WBS) & "'")
         Return Name
