@@ -101,10 +101,10 @@ Public Class Utility
                 dr.NextResult()
                 EndMeasurePerformance(perfId3, "Reader get data", True)
             Else
+                DataUtility.CloseReader(dr)
                 dr = conMgr.CreateCommand(newcmds(1)).ExecuteReader
-                ' The second reader's first row is consumed here before the copy loop begins,
-                ' so the loop below starts from whatever row comes next.
-                dr.Read()
+                ' The second reader is left before its first row, so the copy loop below
+                ' starts from the first data row.
             End If
 
 
@@ -492,7 +492,7 @@ Public Class Utility
     Public Shared Function GetSQLiteDateFromOADate(ByVal value As Object) As String
         Dim d As Date = Now()
         If TryParseDateTime(value, d) Then
-            Return String.Format("'{0}'", d.ToString("yyyy-MM-dd hh:mm:ss", Globalization.CultureInfo.InvariantCulture))
+            Return String.Format("'{0}'", d.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
         End If
         Return "null"
     End Function
@@ -585,7 +585,7 @@ Public Class Utility
                 Dim texrang As String = formula.Substring(iLoop, colrowidx - iLoop)
                 Dim rng As String = ""
                 If takeValuesInsteadOfTexts Then
-                    rng = wsheet.Cells(texrang).Value.ToString
+                    rng = If(wsheet.Cells(texrang).Value, "").ToString
                     res = res & rng.Trim()
                 Else
                     rng = wsheet.Cells(texrang).Text
@@ -1525,7 +1525,7 @@ Public Class Utility
             fileName = frmSaveFile.FileName
 
             'Check if the xls exist and ask the user for overwriting it otherwise cancel the export but ask also the user if he wants to overwrite the Word File
-            Dim xlsfilename As String = fileName.Replace(".docx", ".xls")
+            Dim xlsfilename As String = System.IO.Path.ChangeExtension(fileName, ".xls")
             ' Answering No here cancels the whole export, so the Word file is not written
             ' either.
             If TempXlsFile <> "" AndAlso File.Exists(xlsfilename) AndAlso MsgBox(String.Format(My.Resources.ThisWillAlsoOverwriteXLSFile, xlsfilename, vbCrLf), MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Resources.General_Question, MsgBoxResult.Yes) = MsgBoxResult.No Then
@@ -1595,13 +1595,13 @@ Public Class Utility
                     End Try
                     ' The COM objects are released and a collection is forced so the Word
                     ' process can exit after Quit.
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(wordDoc)
+                    If wordDoc IsNot Nothing Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(wordDoc)
                     wordDoc = Nothing
                     Try
                         wordApp.Quit()
                     Catch exc As Exception
                     End Try
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(wordApp)
+                    If wordApp IsNot Nothing Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(wordApp)
                     wordApp = Nothing
                     ' Any failure in the Word steps is swallowed here, and the success message
                     ' below is still shown.
