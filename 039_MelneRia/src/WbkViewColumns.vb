@@ -33,7 +33,11 @@ Public Class WbkViewColumns
             If Column.PositionOfField < 1 AndAlso Column.Allowed = 1 AndAlso Not Column.ReservedForSystem AndAlso
                 Column.IsVisibleRelatedToProgress() Then
                 If lcfList.ContainsKey(Column.ShownNameCur) Then
-                    Call lcfList.Add(Column.ShownNameCur & "1", Column.ColumnId)
+                    Dim Key As String = Column.ShownNameCur & "1"
+                    While lcfList.ContainsKey(Key)
+                        Key &= "1"
+                    End While
+                    Call lcfList.Add(Key, Column.ColumnId)
                 Else
                     Call lcfList.Add(Column.ShownNameCur, Column.ColumnId)
                 End If
@@ -53,7 +57,11 @@ Public Class WbkViewColumns
             If (Column.Allowed = 1 Or (Column.AllowedDef = 4 And ForReports)) And Not Column.ReservedForSystem And
                 Column.IsVisibleRelatedToProgress() Then
                 If ColumnList.ContainsKey(Column.ShownNameCur) Then
-                    Call ColumnList.Add(Column.ShownNameCur & "1", Column.ColumnId)
+                    Dim Key As String = Column.ShownNameCur & "1"
+                    While ColumnList.ContainsKey(Key)
+                        Key &= "1"
+                    End While
+                    Call ColumnList.Add(Key, Column.ColumnId)
                 Else
                     Dim ID As String
                     If VisibleMin Then
