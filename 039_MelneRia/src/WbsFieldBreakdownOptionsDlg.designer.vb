@@ -156,7 +156,7 @@ Partial Class WbsFieldBreakdownOptionsDlg
         '
         resources.ApplyResources(Me.LineShape6, "LineShape6")
         Me.LineShape6.Cursor = System.Windows.Forms.Cursors.Default
-        Me.LineShape6.Name = "LineShape5"
+        Me.LineShape6.Name = "LineShape6"
         '
         'LineShape5
         '
