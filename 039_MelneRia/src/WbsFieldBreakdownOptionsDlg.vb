@@ -92,7 +92,7 @@ Partial Public Class WbsFieldBreakdownOptionsDlg
 
             If BreakdownMainColumnDefinerExists Then
                 Dim columnName = BreakdownMainColumnDefiner.ShownNameCur
-                If BreakdownMainColumnDefiner.ColumnId = QDAPI.ColumnId.GroupSellingTotalPrice Then
+                If BreakdownMainField = QDAPI.ColumnId.GroupSellingTotalPrice Then
                     ' This title must match the one built in GetValidBreakdownMainFields, or
                     ' SelectedItem finds no item.
                     columnName = MinuteFields(QDAPI.ColumnId.LineSellingTotalPrice).ShownNameCur & " " & My.Resources.Grouped
@@ -278,7 +278,7 @@ Partial Public Class WbsFieldBreakdownOptionsDlg
 
         ' A native split on a main field that is not a currency field needs confirmation for
         ' catalogue, WBS and line totals fields. Any other source is refused.
-        If Me.tmpBreakdownByField.EndsWith("#") AndAlso MinuteFields.ContainsKey(tmpBreakdownMainField) Then
+        If (Me.tmpBreakdownByField.EndsWith("#") OrElse Me.tmpBreakdownByField.Contains("#$")) AndAlso MinuteFields.ContainsKey(tmpBreakdownMainField) Then
             Dim cd = MinuteFields(tmpBreakdownMainField)
             If cd.IsCurrencyField = False Then
                 Select Case cd.FromWhichTable
