@@ -504,7 +504,7 @@ Partial Public Class WbsFieldManager
 
             Case WbsFieldValidationErrorKind.InvalidFieldBreakdownByFieldMissing
                 navigationColumn = 15
-                msg = My.Resources.WbsFieldmanager_Msg_BreakdownCannotSetUseUnitAndAlsoShowTotals
+                msg = String.Format(My.Resources.WbsFieldmanager_Msg_BreakdownByFieldDoesntExist, firstErrorData)
 
             Case WbsFieldValidationErrorKind.InvalidFieldBreakdownDiscreteValueMissing
                 navigationColumn = 15
