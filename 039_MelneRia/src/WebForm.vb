@@ -401,12 +401,14 @@ Public Class WebForm
             action.type = "SHOW_FORM_DATA"
             action.payload = New With {.dialogID = DialogID, .data = WebData, .title = Text, .helpPage = GetHelpPage(), .name = Name, .isDialog = False}
             Dim ThreadID = AppDomain.GetCurrentThreadId
-            If Not dict.ContainsKey(ThreadID) Then
-                dict.Add(ThreadID, New Dictionary(Of Guid, WebForm))
-            End If
-            ' Registers the form so HandleEvent can find it. Add throws if the dialog ID is
-            ' already present.
-            dict(ThreadID).Add(DialogID, Me)
+            SyncLock dict
+                If Not dict.ContainsKey(ThreadID) Then
+                    dict.Add(ThreadID, New Dictionary(Of Guid, WebForm))
+                End If
+                ' Registers the form so HandleEvent can find it. Add throws if the dialog ID is
+                ' already present.
+                dict(ThreadID).Add(DialogID, Me)
+            End SyncLock
             ClientConnection.Log("Show: " & Text)
             With ClientConnection.GetClientConnectionFromCurrentThread
                 With .Callbacks
