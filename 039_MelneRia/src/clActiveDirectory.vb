@@ -39,7 +39,7 @@ Public Class clActiveDirectory
         End Using
     End Function
     Public Shared Sub Dispose()
-        AD.Dispose()
+        If AD IsNot Nothing Then AD.Dispose()
         ' Clearing the instance makes the next lookup build a new one from the settings it is
         ' given.
         AD = Nothing
