@@ -53,8 +53,9 @@ Public Class clControls
             Dim shape As SpreadsheetGear.Shapes.IShape = wbview.ShapeSelection.Item(0)
             ' The link is read before and after the dialog so the change can be detected.
             Dim oldrng As SpreadsheetGear.IRange = GetLinkedCell(shape)
-            Dim shpExplorer As New SpreadsheetGear.Windows.Forms.ShapeExplorer(wbview.ActiveWorkbookSet)
-            shpExplorer.ShowDialog(wbview)
+            Using shpExplorer As New SpreadsheetGear.Windows.Forms.ShapeExplorer(wbview.ActiveWorkbookSet)
+                shpExplorer.ShowDialog(wbview)
+            End Using
             Dim newrng As SpreadsheetGear.IRange = GetLinkedCell(shape)
             If oldrng Is Nothing And newrng IsNot Nothing Then
                 newrng.Locked = False
@@ -62,9 +63,9 @@ Public Class clControls
                 oldrng.ClearContents()
                 oldrng.Locked = True
             ElseIf oldrng IsNot Nothing And newrng IsNot Nothing Then
-                ' Absolute addresses are compared so a link that still points at the same cell is
-                ' not cleared.
-                If oldrng.GetAddress(True, True) <> newrng.GetAddress(True, True) Then
+                ' Sheet names and absolute addresses are compared so a link that still points at
+                ' the same cell is not cleared.
+                If oldrng.Worksheet.Name <> newrng.Worksheet.Name OrElse oldrng.GetAddress(True, True) <> newrng.GetAddress(True, True) Then
                     oldrng.ClearContents()
                     oldrng.Locked = True
                     newrng.Locked = False
@@ -85,8 +86,9 @@ Public Class clControls
             If wbview.ShapeSelection Is Nothing Then Return False
             If wbview.ShapeSelection.Count <> 1 Then Return False
             Dim btn As SpreadsheetGear.Shapes.IShape = wbview.ShapeSelection.Item(0)
-            Dim btnform As New frmBuiltInFunctions(btn, Context, wbview.ActiveWorkbook, ListOfMacrosAndRequests)
-            btnform.ShowDialog(wbview)
+            Using btnform As New frmBuiltInFunctions(btn, Context, wbview.ActiveWorkbook, ListOfMacrosAndRequests)
+                btnform.ShowDialog(wbview)
+            End Using
             Return True
         Catch ex As Exception
             MyError(ex, True)
@@ -101,8 +103,9 @@ Public Class clControls
             ShapeExplorerBusy = True
             If wbview.ShapeSelection Is Nothing Then Return False
             If wbview.ShapeSelection.Count <> 1 Then Return False
-            Dim chrtExplorer As New SpreadsheetGear.Windows.Forms.ChartExplorer(wbview.ActiveWorkbookSet)
-            chrtExplorer.ShowDialog(wbview)
+            Using chrtExplorer As New SpreadsheetGear.Windows.Forms.ChartExplorer(wbview.ActiveWorkbookSet)
+                chrtExplorer.ShowDialog(wbview)
+            End Using
             Return True
         Catch ex As Exception
             MyError(ex, True)
