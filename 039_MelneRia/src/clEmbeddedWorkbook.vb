@@ -150,7 +150,7 @@ Public Class clEmbeddedWorkbook
         Me.ContextMenuErase.ShortcutKeys = System.Windows.Forms.Keys.Delete
         Me.ToolStripSeparator11.Name = "ToolStripSeparator11"
         Me.ToolStripSeparator11.Size = New System.Drawing.Size(229, 6)
-        Me.InsertControlToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CheckBoxToolStripMenuItem, Me.ComboBoxToolStripMenuItem, Me.ListBoxToolStripMenuItem, Me.SpinnerToolStripMenuItem, Me.ButtonWithFunctionToolStripMenuItem, Me.ToolStripSeparator47, Me.ChartToolStripMenuItem})
+        Me.InsertControlToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CheckBoxToolStripMenuItem, Me.ComboBoxToolStripMenuItem, Me.ListBoxToolStripMenuItem, Me.ScrollBarToolStripMenuItem, Me.SpinnerToolStripMenuItem, Me.ButtonWithFunctionToolStripMenuItem, Me.ToolStripSeparator47, Me.ChartToolStripMenuItem})
         Me.InsertControlToolStripMenuItem.Size = New System.Drawing.Size(232, 22)
         Me.InsertControlToolStripMenuItem.Name = "InsertControlToolStripMenuItem"
         Me.InsertControlToolStripMenuItem.Text = My.Resources.InsertControl
@@ -441,7 +441,7 @@ Public Class clEmbeddedWorkbook
     ''' No raises WorkbookClosed and discards the edits.
     ''' </summary>
     Private Sub CloseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CloseToolStripMenuItem.Click
-        If Not estimate.VersionFrozen Then
+        If estimate Is Nothing OrElse Not estimate.VersionFrozen Then
             If (MyGuiConnector.ChangesDone = True) Or MustBeStored Then
                 If MsgBox(My.Resources.WantToSaveChanges, MsgBoxStyle.YesNo + MsgBoxStyle.Question, My.Resources.General_Question, MsgBoxResult.Yes) = MsgBoxResult.Yes Then
                     SaveAndCloseToolStripMenuItem_Click(sender, e)
@@ -466,9 +466,9 @@ Public Class clEmbeddedWorkbook
         RemoveHandler wbView.RangeSelectionChanged, AddressOf wbView_RangeSelectionChanged
         RemoveHandler wbView.RangeChanged, AddressOf Me.wbView_RangeChanged
         RemoveHandler wbView.ShapeSelectionChanged, AddressOf Me.wbView_ShapeSelectionChanged
-        ' This disposes whichever strip is currently assigned to the view: ContextMenuStrip1,
-        ' or ShapeMenuStrip while shapes are selected.
-        wbView.ContextMenuStrip.Dispose()
+        ' This disposes both strips used by the view: ContextMenuStrip1 and ShapeMenuStrip.
+        ContextMenuStrip1.Dispose()
+        ShapeMenuStrip.Dispose()
         wbView.CommandLauncher = Nothing
     End Sub
 
@@ -589,7 +589,7 @@ Public Class clEmbeddedWorkbook
         DefineNameToolStripMenuItem.Enabled = False
         ' In view mode only Copy, Save and close and Close stay available. Save and close is
         ' disabled for frozen versions.
-        SaveAndCloseToolStripMenuItem.Enabled = Not estimate.VersionFrozen
+        SaveAndCloseToolStripMenuItem.Enabled = estimate Is Nothing OrElse Not estimate.VersionFrozen
         For Each sheet As IWorksheet In WorkBook.Worksheets
             sheet.Protect()
             sheet.WindowInfo.DisplayGridlines = False
@@ -1037,7 +1037,7 @@ Public Class clEmbeddedWorkbook
                 ShapeExplorerToolStripMenuItem.Enabled = False
                 ChartExplorerToolStripMenuItem.Enabled = False
                 ButtonFunctionsToolStripMenuItem.Enabled = False
-                If myshape.Type = ShapeType.OLEObject Then
+                If myshape.Type = ShapeType.FormControl OrElse myshape.Type = ShapeType.OLEObject Then
                     ShapeExplorerToolStripMenuItem.Enabled = True
                     If myshape.FormControlType = FormControlType.[Button] Then ButtonFunctionsToolStripMenuItem.Enabled = True
                 ElseIf myshape.Type = ShapeType.Chart Then
