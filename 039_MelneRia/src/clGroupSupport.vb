@@ -32,6 +32,7 @@ Public Class clGroupSupport
         articlesSheet.Range("A1").EntireRow.Value = wb.Worksheets(0).Range("A1").EntireRow.Value
         articlesSheet.Range("A1").RowHeight = wb.Worksheets(0).Range("A1").RowHeight
         wb.Worksheets(0).Range.Copy(articlesSheet.Range, PasteType.Formats)
+        wb.Close()
         LocalizeArticlesWorksheet(articlesSheet)
     End Sub
     Public Shared Sub SetNrOfFields(wbook As IWorkbook, NrOfFields As Integer)
