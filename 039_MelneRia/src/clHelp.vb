@@ -17,7 +17,7 @@ Public Class clHelp
             End If
         Else
             ' With an empty code the language folder is left out of the address.
-            Help.ShowHelp(CallingForm, "http://www.helpsite.example/qdv7helper/" & If(languageCode = "", "", languageCode & "/") & "HTML/index.html" & If(ContextPage <> "", "?", "") & ContextPage & ".htm" & If(Anchor <> "", "#" & Anchor, ""))
+            Help.ShowHelp(CallingForm, "http://www.helpsite.example/qdv7helper/" & If(languageCode = "", "", languageCode & "/") & "HTML/index.html" & If(ContextPage <> "", "?" & ContextPage & ".htm", "") & If(Anchor <> "", "#" & Anchor, ""))
         End If
     End Sub
 
