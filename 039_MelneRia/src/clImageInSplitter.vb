@@ -77,6 +77,7 @@ Public Class clImageInSplitter
         ElseIf panel.Visible = False And panel2.Visible = True Then
             imageInSplitter.Top = CInt((splitter.Height / 2) - (imageInSplitter.Height / 2) - 10)
             imageInSplitter.Image = splitterImage1
+            imageInSplitter.Visible = True
         Else
             imageInSplitter.Top = CInt((splitter.Height / 2) - (imageInSplitter.Height / 2) + 10)
             imageInSplitter.Image = splitterImage1
