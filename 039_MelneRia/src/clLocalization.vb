@@ -16,7 +16,10 @@ Public Class clLocalization
         Dim localizationpath As String = CommonUtility.ApplicationStartupPath() & "\InstalLang.inf"
 
         If File.Exists(localizationpath) Then
-            Dim lang As String = (New StreamReader(localizationpath)).ReadLine
+            Dim lang As String
+            Using reader As New StreamReader(localizationpath)
+                lang = reader.ReadLine
+            End Using
             ' Only the length is checked, as in "fr" or "fr-FR", and the value is upper-cased. An
             ' empty file gives Nothing, whose length is 0, so EN-US is used.
             If Len(lang) = 2 Or Len(lang) = 5 Then
