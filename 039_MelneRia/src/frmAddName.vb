@@ -30,9 +30,9 @@ Public Class frmAddName
                 Dim v As String = ""
                 ' 12.5 becomes =12.5, and any other value becomes a quoted text constant.
                 If TypeOf (value) Is Double Then
-                    v = "=" & value
+                    v = "=" & CDbl(value).ToString("R", System.Globalization.CultureInfo.InvariantCulture)
                 Else
-                    v = "=" & Chr(34) & value & Chr(34)
+                    v = "=" & Chr(34) & CStr(value).Replace("""", """""") & Chr(34)
                 End If
 
                 Dim my_name As SpreadsheetGear.IName = wbook.Names.Add(p, v)
