@@ -390,8 +390,8 @@ Public Class frmBuiltInFunctions
                 ' BtnOK_Click, Load and ComboBox7_SelectedIndexChanged, so every copy must stay
                 ' identical. It is always item 0.
                 ComboBox7.Items.Add("{External Macro}")
-                ' With no dictionary, ComboBox7 holds only the external entry, is disabled, and
-                ' gets no selected index here.
+                ' With no dictionary, ComboBox7 holds only the external entry, which is selected,
+                ' and is disabled.
                 If Not (IsNothing(ListOfMacrosAndRequests)) Then
                     For Each kvp As KeyValuePair(Of String, String) In ListOfMacrosAndRequests
                         ' This reserved key is left out of the list, so it can never be chosen or
@@ -407,6 +407,7 @@ Public Class frmBuiltInFunctions
                         ComboBox7.Enabled = False
                     End If
                 Else
+                    ComboBox7.SelectedIndex = 0
                     ComboBox7.Enabled = False
                 End If
                 ComboBox7.Visible = True
@@ -594,6 +595,8 @@ Public Class frmBuiltInFunctions
                 NewFunction += "|"
                 NewFunction += "|"
                 NewFunction += "|"
+                If CheckBox4.Checked Then NewFunction += "R:"
+                NewFunction += Trim(TextBox4.Text)
                 NewFunction += "|"
                 If CheckBox5.Checked Then NewFunction += "ACK"
             Case My.Resources.SetCompensation
