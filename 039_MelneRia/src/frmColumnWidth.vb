@@ -52,13 +52,13 @@ Public Class frmColumnWidth
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        result = "OK"
         If Not IsNumeric(txtWidth.Text) Then
             MdlCommonIXDAZA.MsgBox(My.Resources.General_Msg_OnlyNumericAllowed, MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
             txtWidth.Text = ""
         ElseIf CInt(txtWidth.Text) < Me.MinValue Or CInt(txtWidth.Text) > Me.MaxValue Then
             MdlCommonIXDAZA.MsgBox(String.Format(My.Resources.General_ValueOutsideRange, Me.MyName, Me.MinValue.ToString(), Me.MaxValue.ToString), MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
         Else
+            result = "OK"
             Me.ColumnWidth = CInt(txtWidth.Text)
             Me.Close()
         End If
