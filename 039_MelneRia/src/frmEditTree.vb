@@ -115,7 +115,7 @@ Public Class frmEditTree
     End Sub
     Private Sub btnImport_Click(sender As Object, e As EventArgs) Handles btnImport.Click
         Try
-            Dim openOirginatorTree As New OpenFileDialog
+            Using openOirginatorTree As New OpenFileDialog
             With openOirginatorTree
                 .Title = My.Resources.OPENFILEDIALOG_OPENTREETABLE_TITLE
                 .Filter = My.Resources.XLS_XLSX_Filter
@@ -124,6 +124,7 @@ Public Class frmEditTree
             If openOirginatorTree.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 ww.Import(openOirginatorTree.FileName)
             End If
+            End Using
         Catch ex As Exception
             MyError(ex, True)
         End Try
