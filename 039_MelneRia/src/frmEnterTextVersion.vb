@@ -52,9 +52,11 @@ Public Class frmEnterTextVersion
 
         ' If there is no wordTemplate from the last build
         Dim selectCmd = "Select Count(*) from Environ Where ProgressStatementItBelongs = @ProgressStatement AND ID Like 'TechDoc_%'"
-        Dim command = New SQLiteCommand(selectCmd, estimate.EstimateConnection)
-        command.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
-        Dim result = command.ExecuteScalar()
+        Dim result As Object
+        Using command = New SQLiteCommand(selectCmd, estimate.EstimateConnection)
+            command.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+            result = command.ExecuteScalar()
+        End Using
         ' Template copy starts unchecked. It can be ticked only when the current progress
         ' statement has at least one TechDoc_ row and the mode is not 2; a null or DBNull count
         ' counts as none.
