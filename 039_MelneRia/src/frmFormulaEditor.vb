@@ -498,7 +498,7 @@ Public Class frmFormulaEditor
         For cpt = 0 To AvailableFieldNames.Count - 1
             If AvailableFieldNames.Keys(cpt).ToUpper.Contains(TxbSearch.Text.ToUpper) Or _
             AvailableFieldNames.Values(cpt).ToUpper.Contains(TxbSearch.Text.ToUpper) Then
-                Dim LstItem As ListViewItem = ListView1.Items.Add(AvailableFieldNames.Keys(cpt))
+                Dim LstItem As ListViewItem = ListView1.Items.Add(AvailableFieldNames.Values(cpt))
                 Dim Fm1 As String = AvailableFieldNames.Values(cpt)
                 Dim deb As Integer = Fm1.IndexOf("/")
                 Dim Fm2 As String = Mid(Fm1, deb + 2, Fm1.Length)
@@ -630,7 +630,11 @@ Public Class frmFormulaEditor
             rule.Filter = ""
             rule.CellFormat = New FormatCellsData()
             Dim newIndex As Integer = InsertRule(rule, dialog.InsertPosition)
+            Dim tmp As Boolean = Me.ignore_cmbRule_SelectedIndexChanged
+            Me.ignore_cmbRule_SelectedIndexChanged = True
             Me.cmbRule.SelectedIndex = newIndex
+            Me.ignore_cmbRule_SelectedIndexChanged = tmp
+            UpdateRuleControls()
         Else
             Me.cmbRule.SelectedIndex = Me.SelectedRuleIdx
         End If
