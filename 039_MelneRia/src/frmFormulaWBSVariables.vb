@@ -63,7 +63,7 @@ Public Class frmFormulaWBSVariables
             Me.wbViewWBSVariables.Visible = False
             Me.TextBoxFormulaWBSVariables.Dock = DockStyle.Fill
             Me.TextBoxFormulaWBSVariables.Top = 0
-            Me.Width = CInt(Me.Width = 345)
+            Me.Width = 345
             Me.Height = Me.TextBoxFormulaWBSVariables.Height + 2
         End If
 
@@ -341,7 +341,7 @@ Public Class frmFormulaWBSVariables
             Next
             LastOfGLVs = i - 1 ' starts with 0
             If atLeastOneVariableOfType_GLV Then
-                Me.wbViewWBSVariables.ActiveWorksheet.Range(LastOfWBSVars + 1, 0, LastOfGLVs, 2).Interior.Color = Colors.LightSkyBlue
+                Me.wbViewWBSVariables.ActiveWorksheet.Range(Math.Max(LastOfLocVars, LastOfWBSVars) + 1, 0, LastOfGLVs, 2).Interior.Color = Colors.LightSkyBlue
             End If
         End If
         With Me.wbViewWBSVariables.ActiveWorksheet
