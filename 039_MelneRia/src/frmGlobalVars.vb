@@ -317,6 +317,8 @@ Public Class frmGlobalVars
             Dim adapter As New SQLiteDataAdapter(command)
             dt = New DataTable
             adapter.Fill(dt)
+            adapter.Dispose()
+            command.Dispose()
             wsheet.Unprotect("")
             Dim wbGLV As SpreadsheetGear.IWorkbook = estimate.GetOverheadWorkbook
 
@@ -549,6 +551,10 @@ Public Class frmGlobalVars
                                             Try
                                                 varValue = Date.FromOADate(CDbl(varValue))
                                             Catch ex As Exception
+                                                estimate.RollbackTransaction(False)
+                                                wsheet.Cells(counter, Cols.Value).Activate()
+                                                MsgBox(My.Resources.NoValidDate, MsgBoxStyle.Exclamation, My.Resources.General_Warning, Nothing)
+                                                Return False
 
                                             End Try
                                         End If
@@ -588,6 +594,7 @@ Public Class frmGlobalVars
                                     Return False
                                 End If
                             Catch ex As Exception
+                                Utility.MyError(ex, True)
                                 errored = True
                             End Try
                             If errored Then
@@ -671,6 +678,11 @@ Public Class frmGlobalVars
                                         Try
                                             varValue = Date.FromOADate(CDbl(varValue))
                                         Catch ex As Exception
+                                            estimate.RollbackTransaction(False)
+                                            estimate.GlobalVarsChanged()
+                                            wsheet.Cells(counter, Cols.Value).Activate()
+                                            MsgBox(My.Resources.NoValidDate, MsgBoxStyle.Exclamation, My.Resources.General_Warning, Nothing)
+                                            Return False
 
                                         End Try
                                     End If
@@ -1089,7 +1101,7 @@ Public Class frmGlobalVars
         If IndexRowLocalQEval > ScrollRow Then
             Dim Height As Integer = 0
             For i As Integer = ScrollRow To IndexRowLocalQEval - 1
-                Height += wsheet.Cells(IndexRowLocalQEval, 0).EntireRow.Height
+                Height += wsheet.Cells(i, 0).EntireRow.Height
             Next
             If Height > MyWorkbookView1.Height Then
                 MyWorkbookView1.ActiveWorksheetWindowInfo.ScrollRow = IndexRowLocalQEval
