@@ -208,7 +208,7 @@ Public Class frmGotoField
         For m = 0 To NamesOfFields.Count - 1
             ' The match ignores case and checks both the key and the whole value.
             If NamesOfFields.Keys(m).ToUpper.Contains(TxbSearch.Text.ToUpper) Or NamesOfFields.Values(m).ToUpper.Contains(TxbSearch.Text.ToUpper) Then
-                line = ListView1.Items.Add(NamesOfFields.Keys(m))
+                line = ListView1.Items.Add(NamesOfFields.Values(m))
                 paths = NamesOfFields.Values(m)
                 fil = paths
                 Fp = fil.IndexOf("/")
