@@ -153,7 +153,7 @@ Public Class frmInsertColumns
                 Dim ColumnArray As ColumnDefiner() = QDAPI.Common.DefaultColumnsSettings
                 Dim listColumnDefiner As Generic.Dictionary(Of String, ColumnDefiner) =
                   _grid.GetColumnDefinitionMap
-                Dim columnIdToInsert As New Generic.SortedList(Of Integer, String)
+                Dim columnIdToInsert As New Generic.SortedList(Of Double, String)
                 ' incPos is not reset for each set, so later sets continue the count. Keys must
                 ' stay unique, because SortedList.Add throws on a duplicate; the Catch then
                 ' reports it and the dialog stays open.
@@ -163,7 +163,7 @@ Public Class frmInsertColumns
                         ' Each selected set of fields gets its own block of 1000 keys, in the
                         ' order it was ticked. The SortedList then yields the columns grouped by
                         ' set. Example: the second set ticked (index 1) with a default field at
-                        ' position 3 gets key 1003.
+                        ' position 3 gets key 1002.5.
                         Dim pos As Integer = List.IndexOf(ColumnDef.SetOfFields) * 1000
                         Select Case ColumnDef.FromWhichTable
                             Case FromWhichTableEnum.TablePyType, FromWhichTableEnum.TablePyUser, FromWhichTableEnum.ViewBoQMinutes
@@ -197,7 +197,7 @@ Public Class frmInsertColumns
                                     If ColumnDef.FromWhichTable = DefaultColumn.FromWhichTable AndAlso
                                        ColumnDef.HardColumnName = DefaultColumn.HardColumnName AndAlso
                                        DefaultColumn.PositionOfField > 0 Then
-                                        columnIdToInsert.Add(pos + DefaultColumn.PositionOfField, ColumnDef.ColumnId)
+                                        columnIdToInsert.Add(pos + DefaultColumn.PositionOfField - 0.5, ColumnDef.ColumnId)
                                     End If
                                 Next
                         End Select
