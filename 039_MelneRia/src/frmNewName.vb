@@ -76,8 +76,9 @@ Public Class frmNewName
                If _DefName.Name.ToUpper <> (prefix & Me.txtName.Text).ToUpper Then
                   If wbook.Names(prefix & Me.txtName.Text) IsNot Nothing Then
                      If wbook.Names(prefix & Me.txtName.Text).RefersTo = "" Then
+                        Dim added As SpreadsheetGear.IName = wbook.Names.Add(prefix & Me.txtName.Text, Me.txtRefersto.Text)
                         _DefName.Delete()
-                        _DefName = wbook.Names.Add(prefix & Me.txtName.Text, Me.txtRefersto.Text)
+                        _DefName = added
                      Else
                         MsgBox(My.Resources.Resources.NameAlreadyExists, vbExclamation + vbOKOnly, My.Resources.Resources.General_Warning, CType(0, MsgBoxResult))
                         Exit Sub
