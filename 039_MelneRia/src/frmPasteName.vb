@@ -266,7 +266,9 @@ Public Class frmPasteName
         Next i
     End Sub
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        ' Runs once, 250 ms after loading; it relies on the list holding at least one item.
+        ' Runs once, 250 ms after loading; an empty list leaves nothing to select.
+        Me.Timer1.Stop()
+        If Me.ListView1.Items.Count = 0 Then Exit Sub
         Me.ListView1.Items(0).Selected = True
         Me.ListView1.Items(0).Focused = True
         Me.ListView1.Focus()
@@ -292,7 +294,11 @@ Public Class frmPasteName
             cmbProgress.SelectedItem = ""
         End If
         ' The version is kept in upper case.
-        txtVersion.Text = txtVersion.Text.ToUpper
+        Dim caret As Integer = txtVersion.SelectionStart
+        If txtVersion.Text <> txtVersion.Text.ToUpper Then
+            txtVersion.Text = txtVersion.Text.ToUpper
+            txtVersion.SelectionStart = caret
+        End If
         ListView1.Select()
     End Sub
 
