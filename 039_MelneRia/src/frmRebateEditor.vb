@@ -189,7 +189,7 @@ Friend Class frmRebateEditor
             ' Column 1 is the derogation column; values that fail IsRebateValid are blanked on
             ' entry.
             If e.Range.Column = 1 Then
-                For r = 0 To Utility.RangeLastRow(e.Range)
+                For r = 0 To e.Range.RowCount - 1
                     If e.Range(r, 0).Value IsNot Nothing Then
                         If Not QDAPI.Rebates.IsRebateValid(e.Range(r, 0).Value) Then e.Range(r, 0).Value = Nothing
                     End If
@@ -728,9 +728,10 @@ Friend Class frmRebateEditor
                 End If
             End If
         Catch ex As Exception
-            ' The workbook is closed here only when an exception occurs.
-            LorsaTro.Common.CommonUtility.CloseWorkbook(textWB)
             Utility.MyError(ex, True)
+        Finally
+            ' The workbook is closed here whether or not an exception occurs.
+            LorsaTro.Common.CommonUtility.CloseWorkbook(textWB)
         End Try
 
     End Sub
