@@ -55,7 +55,7 @@ Public Class frmColumnWidth
         If Not IsNumeric(txtWidth.Text) Then
             MdlCommonIXDAZA.MsgBox(My.Resources.General_Msg_OnlyNumericAllowed, MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
             txtWidth.Text = ""
-        ElseIf CInt(txtWidth.Text) < Me.MinValue Or CInt(txtWidth.Text) > Me.MaxValue Then
+        ElseIf Math.Round(CDbl(txtWidth.Text)) < Me.MinValue Or Math.Round(CDbl(txtWidth.Text)) > Me.MaxValue Then
             MdlCommonIXDAZA.MsgBox(String.Format(My.Resources.General_ValueOutsideRange, Me.MyName, Me.MinValue.ToString(), Me.MaxValue.ToString), MsgBoxStyle.Exclamation, My.Resources.General_Warning, CType(0, MsgBoxResult))
         Else
             result = "OK"

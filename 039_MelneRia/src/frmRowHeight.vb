@@ -47,17 +47,17 @@ Public Class frmRowHeight
         txtWidth.Select()
     End Sub
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        result = "OK"
         'check correct value
         If Not IsNumeric(txtWidth.Text) Then
             MsgBox(My.Resources.General_Msg_OnlyNumericAllowed, MsgBoxStyle.Exclamation, My.Resources.General_Warning)
             txtWidth.Text = ""
-        ElseIf CInt(txtWidth.Text) < MinValue Or CInt(txtWidth.Text) > MaxValue Then
+        ElseIf Math.Round(CDbl(txtWidth.Text)) < MinValue Or Math.Round(CDbl(txtWidth.Text)) > MaxValue Then
             MsgBox(String.Format(My.Resources.General_ValueOutsideRange, MyName, MinValue.ToString, MaxValue.ToString), MsgBoxStyle.Exclamation, My.Resources.General_Warning)
         Else
             ' The range check above keeps the value within MinValue and MaxValue, so with the
             ' default 0 to 255 it fits a UShort.
             RowHeight = CUShort(CInt(txtWidth.Text))
+            result = "OK"
             Me.Close()
         End If
         txtWidth.SelectAll()
