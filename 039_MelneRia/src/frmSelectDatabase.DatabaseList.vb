@@ -363,7 +363,7 @@ Partial Public Class frmSelectDatabase
                 ' Only article databases offer pruning of obsolete versions. Every other type just
                 ' asks for a plain confirmation.
                 If QDAPI.Common.GetDatabaseType(SelectedDatabase) = QDAPI.Common.DatabaseType.ARTICLE_DATABASE Then
-                    Dim dlg As DeleteDatabaseDialog = New DeleteDatabaseDialog(SelectedDatabase)
+                    Using dlg As DeleteDatabaseDialog = New DeleteDatabaseDialog(SelectedDatabase)
                     If dlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                         If dlg.DeleteObsoleteDatabases Then
                             Dim list As List(Of String) = dlg.SelectedObsoleteDatabases
@@ -387,6 +387,7 @@ Partial Public Class frmSelectDatabase
                             DeleteSelectedDatabase()
                         End If
                     End If
+                    End Using
                 Else
                     If MessageBox.Show(String.Format(My.Resources.ARTICLEDB_MSGBOX_DELETE_DB, SelectedDatabase), My.Resources.ARTICLEDB_MSGBOX_DELETE_DB_TITLE, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                         DeleteSelectedDatabase()
@@ -451,9 +452,10 @@ Partial Public Class frmSelectDatabase
 
     Private Sub btnInfo_Click(sender As Object, e As EventArgs) Handles btnInfo.Click
         Try
-            Dim frm As New frmDatabaseInfo
-            frm.DatabaseInfo = SelectedDatabase
-            frm.ShowDialog()
+            Using frm As New frmDatabaseInfo
+                frm.DatabaseInfo = SelectedDatabase
+                frm.ShowDialog()
+            End Using
         Catch ex As Exception
             Utility.MyError(ex, True)
         End Try
