@@ -575,6 +575,7 @@ Partial Public Class frmSelectDatabase
         ' stops at the first row whose column 2 is empty. Column 2 must hold integer text for
         ' CInt. Version goes through Val, so non-numeric text gives 0.
         Dim workbook As SpreadsheetGear.IWorkbook = SpreadsheetGear.Factory.GetWorkbook(FullPathNameFile)
+        Try
         Dim worksheet As SpreadsheetGear.IWorksheet = workbook.Sheets(0)
         Dim cells As SpreadsheetGear.Advanced.Cells.IValues = worksheet
         Dim rowNo As Integer = 1
@@ -591,7 +592,9 @@ Partial Public Class frmSelectDatabase
             listPrefixXlsx.Add(lineXlsx)
             rowNo += 1
         End While
-        workbook.Close()
+        Finally
+            workbook.Close()
+        End Try
         Return listPrefixXlsx
     End Function
 
