@@ -111,8 +111,11 @@ Partial Public Class frmSelectDatabase
             Dim newFile As New FileInfo(YourPath)
             If Not newFile.Exists Then
                 Dim TmpworkBook As SpreadsheetGear.IWorkbook = SpreadsheetGear.Factory.GetWorkbook()
-                TmpworkBook.SaveAs(YourPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
-                TmpworkBook.Close()
+                Try
+                    TmpworkBook.SaveAs(YourPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+                Finally
+                    TmpworkBook.Close()
+                End Try
             End If
             ModifiedPrefix = True
             Return True
@@ -132,18 +135,22 @@ Partial Public Class frmSelectDatabase
 
     Private Function SavePrefixList(ByVal YourPath As String) As Boolean
         Dim SelectedPath As Integer = SelectedPathNo
+        Dim workbook As SpreadsheetGear.IWorkbook = Nothing
         Try
             _waitingBar.StartProcess(String.Format(My.Resources.Prefix_Save, SelectedPath.ToString), 100, True, False, 5000)
 
             Dim newFile As New FileInfo(YourPath)
             If Not newFile.Exists Then
                 Dim TmpworkBook As SpreadsheetGear.IWorkbook = SpreadsheetGear.Factory.GetWorkbook()
-                TmpworkBook.SaveAs(YourPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
-                TmpworkBook.Close()
+                Try
+                    TmpworkBook.SaveAs(YourPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+                Finally
+                    TmpworkBook.Close()
+                End Try
             End If
 
             ' Write DataList
-            Dim workbook As SpreadsheetGear.IWorkbook = SpreadsheetGear.Factory.GetWorkbook(YourPath)
+            workbook = SpreadsheetGear.Factory.GetWorkbook(YourPath)
             Dim worksheet = DirectCast(workbook.Sheets(0), SpreadsheetGear.IWorksheet)
             Dim values = DirectCast(worksheet, SpreadsheetGear.Advanced.Cells.IValues)
 
@@ -193,10 +200,12 @@ Partial Public Class frmSelectDatabase
 
             Return True
         Catch uae As UnauthorizedAccessException
+            If workbook IsNot Nothing Then workbook.Close()
             _waitingBar.StopAllProcesses()
             MdlCommonIXDAZA.MsgBox(uae.Message, MsgBoxStyle.Critical, My.Resources.ErrorExclamation, 0)
             Return False
         Catch ex As Exception
+            If workbook IsNot Nothing Then workbook.Close()
             _waitingBar.StopAllProcesses()
             Utility.MyError(ex, True)
             Return False
@@ -368,7 +377,7 @@ Partial Public Class frmSelectDatabase
         If SaveFileXlsx And TabControl.SelectedTab Is TabPrefix Then
             MdlCommonIXDAZA.MsgBox(My.Resources.Prefix_SaveFile, MsgBoxStyle.Information, My.Resources.General_Information, 0)
         End If
-        ModifiedPrefix = False
+        If SaveFileXlsx Then ModifiedPrefix = False
         BtnSavePrefix.Enabled = ModifiedPrefix
     End Sub
 
@@ -652,8 +661,8 @@ Partial Public Class frmSelectDatabase
                     If Not IsNothing(_estimateOptions) Then
                         Dim nbDB As Integer = _estimateOptions.FavoriteDatabases.Count
                         If (nbDB > 0) Then
-                            ' The index advances only when that option entry resolves, so an
-                            ' unresolved one is tried again for the next empty slot.
+                            ' The index advances for each option entry tried, so an unresolved
+                            ' one is skipped and the next empty slot takes the following entry.
                             If OptionIndexFavorite < nbDB Then
                                 Dim tmp As List(Of String) = _estimateOptions.FavoriteDatabases.GetRange(OptionIndexFavorite, 1)
 
@@ -673,8 +682,8 @@ Partial Public Class frmSelectDatabase
 
                                     setFavoriteButtons()
 
-                                    OptionIndexFavorite += 1
                                 End If
+                                OptionIndexFavorite += 1
 
                             End If
                         End If
