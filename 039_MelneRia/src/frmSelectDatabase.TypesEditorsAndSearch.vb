@@ -190,12 +190,12 @@ Partial Public Class frmSelectDatabase
 #End Region
 
     ''' <summary>
-    ''' Sub-group title stays enabled only while insert-as-set is off and it is already checked.
+    ''' Sub-group title stays enabled only while insert-as-set is off and the group title is checked.
     ''' Marking imported groups follows the group-title box.
     ''' </summary>
     Private Sub setSetsEditorButtons()
         chkInsertGroupTitle.Enabled = Not chkInsertAsSet.Checked
-        chkInsertSubGroupTitle.Enabled = Not chkInsertAsSet.Checked AndAlso chkInsertSubGroupTitle.Checked
+        chkInsertSubGroupTitle.Enabled = Not chkInsertAsSet.Checked AndAlso chkInsertGroupTitle.Checked
         chkMarkImportedGroup.Enabled = chkInsertGroupTitle.Checked
     End Sub
 
@@ -256,7 +256,7 @@ Partial Public Class frmSelectDatabase
     Private Sub ShowConnectionDialog(providerName As String)
         Try
             If lwPaths.SelectedItems.Count > 0 Then
-                Dim dlg As New AddConnectionDialog(providerName, _waitingBar, _myAPI, btnRebatesEditor.Enabled)
+                Using dlg As New AddConnectionDialog(providerName, _waitingBar, _myAPI, btnRebatesEditor.Enabled)
                 Try
                     Dim mgr As LorsaTro.Data.ConnectionManager = Common.GetConnectionManager(SelectedFullPathInPathLW, "")
                     If Not mgr Is Nothing AndAlso Not mgr.IsFileDatabase Then
@@ -278,6 +278,7 @@ Partial Public Class frmSelectDatabase
                     LoadPaths(True)
                     lwPaths.Focus()
                 End If
+                End Using
             End If
         Catch ex As Exception
             Utility.MyError(ex, True)
