@@ -116,10 +116,12 @@ Public Class frmSelectFields
         Select Case KindOfField
             Case EKindOfField.InputFromGlobals
                 If estimate IsNot Nothing Then
-                    Dim scmd As SQLiteCommand = New SQLiteCommand("Select * from GlobalVars Where ProgressStatementItBelongs = @ProgressStatement ORDER BY VarName", estimate.EstimateConnection)
-                    scmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
-                    Dim sda = New SQLiteDataAdapter(scmd)
-                    sda.Fill(GlobalVars)
+                    Using scmd As SQLiteCommand = New SQLiteCommand("Select * from GlobalVars Where ProgressStatementItBelongs = @ProgressStatement ORDER BY VarName", estimate.EstimateConnection)
+                        scmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+                        Using sda = New SQLiteDataAdapter(scmd)
+                            sda.Fill(GlobalVars)
+                        End Using
+                    End Using
                     Dim pk(0) As DataColumn
                     pk(0) = GlobalVars.Columns("VarName")
                     GlobalVars.PrimaryKey = pk
@@ -338,12 +340,14 @@ Public Class frmSelectFields
         ' on lines above 0 of this task in the current progress statement.
         If TaskIndex <> "" AndAlso LineNumber = 0 Then
             If estimate IsNot Nothing Then
-                Dim scmd As SQLiteCommand = New SQLiteCommand("Select distinct WorkbookID from Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex AND Linenumber > 0 AND WorkbookID <> ''", estimate.EstimateConnection)
-                scmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
-                scmd.Parameters.AddWithValue("@TaskIndex", TaskIndex)
-                Dim sda = New SQLiteDataAdapter(scmd)
                 Dim tbl As DataTable = New DataTable()
-                sda.Fill(tbl)
+                Using scmd As SQLiteCommand = New SQLiteCommand("Select distinct WorkbookID from Minutes Where ProgressStatementItBelongs = @ProgressStatement AND TaskIndex = @TaskIndex AND Linenumber > 0 AND WorkbookID <> ''", estimate.EstimateConnection)
+                    scmd.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
+                    scmd.Parameters.AddWithValue("@TaskIndex", TaskIndex)
+                    Using sda = New SQLiteDataAdapter(scmd)
+                        sda.Fill(tbl)
+                    End Using
+                End Using
                 For Each dr As DataRow In tbl.Rows
                     cmbID.Items.Add(dr(0))
                 Next
