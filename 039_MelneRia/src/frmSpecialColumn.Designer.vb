@@ -150,7 +150,7 @@ Partial Class frmSpecialColumn
         '
         resources.ApplyResources(Me.LineShape4, "LineShape4")
         Me.LineShape4.Cursor = System.Windows.Forms.Cursors.Default
-        Me.LineShape4.Name = "LineShape3"
+        Me.LineShape4.Name = "LineShape4"
         '
         'cmbProgress
         '
