@@ -28,13 +28,13 @@ Public Class frmTestFormatCells
                 ExportAndOpenInExcel()
             End If
         End If
-        dialog = Nothing
+        dialog.Dispose()
     End Sub
 
     Private Sub ExportAndOpenInExcel()
         Dim output As String = String.Empty
         ' Fixed path. Each export overwrites the previous file.
-        output = "c:\format_cells_dialog.xlsx"
+        output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "format_cells_dialog.xlsx")
 
         'Try saving the worksheet.  (An exception will be thrown if the file is already open in Excel).
         Try
@@ -54,7 +54,7 @@ Public Class frmTestFormatCells
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         Try
-            Dim ds As New OpenFileDialog
+            Using ds As New OpenFileDialog
             ds.Title = My.Resources.OPENFILEDIALOG_OPENTREETABLE_TITLE
             ds.Filter = My.Resources.XLS_XLSX_Filter
             ds.CheckFileExists = True
@@ -69,6 +69,7 @@ Public Class frmTestFormatCells
 
                 ww.BackgroundCalculation = False
             End If
+            End Using
         Catch ex As Exception
             Elegant.Ui.MessageBox.Show(ex.Message)
         End Try
