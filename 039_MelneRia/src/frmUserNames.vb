@@ -135,11 +135,13 @@ Public Class frmUserNames
 
         ' The match on UserPath followed by % selects UserPath's descendants. Excluding UserPath
         ' itself keeps the root out of the list.
-        Dim cmd As New SQLiteCommand("Select * from UserNames Where UserName like '" & estimate.UserPath.Replace("'", "''") & "%'" & " AND Username <> '" & estimate.UserPath.Replace("'", "''") & "'" & " ORDER BY UserName", estimate.EstimateConnection)
+        Dim cmd As New SQLiteCommand("Select * from UserNames Where UserName like '" & LikePrefix(estimate.UserPath) & "%' ESCAPE '!'" & " AND Username <> '" & estimate.UserPath.Replace("'", "''") & "'" & " ORDER BY UserName", estimate.EstimateConnection)
         Dim da As New SQLiteDataAdapter(cmd)
         dt = New DataTable
 
         da.Fill(dt)
+        da.Dispose()
+        cmd.Dispose()
         Dim myView As New MyWorkbookView.ViewBehavior With _
                 {
                     .OwnEdit = True
@@ -189,6 +191,7 @@ Public Class frmUserNames
         Dim cmd As SQLiteCommand
         Dim cmdDelete As SQLiteCommand
         Dim cmdUpdate As SQLiteCommand
+        Dim RenamedBefore As New Dictionary(Of String, String)(_RenamedUsers)
         Try
             estimate.BeginTransaction("frmUserNames1", False)
 
@@ -279,14 +282,14 @@ Public Class frmUserNames
                         'Delete children
                         If UpdateScopeRoot IsNot Nothing AndAlso UpdateScopeRoot <> "" AndAlso UpdateScopeRoot <> estimate.UserPath & Values(i, ColumnNames.OwnerName).Text & "\" Then
                             'Cancel all WorkFlow tasks affected by merge
-                            cmd5.CommandText = "Update BoQ Set BOQTheTaskOwner = '" & (estimate.UserPath & Values(i, ColumnNames.OwnerName).Text).Replace("'", "''") & "\" & "' Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BOQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "'"
+                            cmd5.CommandText = "Update BoQ Set BOQTheTaskOwner = '" & (estimate.UserPath & Values(i, ColumnNames.OwnerName).Text).Replace("'", "''") & "\" & "' Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BOQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "' ESCAPE '!'"
                             If cmd5.ExecuteNonQuery > 0 Then
                                 UpdateWBSNeeded = True
                             End If
 
                             ' This runs after the exact-match update above, so it is meant to
                             ' catch tasks owned by descendants of the renamed contributor.
-                            cmd5.CommandText = "Select RowID, BOQTheTaskOwner From BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BOQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "%'"
+                            cmd5.CommandText = "Select RowID, BOQTheTaskOwner From BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND BOQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!'"
                             da.Fill(dt)
                             For Each r1 As DataRow In dt.Rows
                                 Dim rid As Long = r1.Item(0)
@@ -311,14 +314,14 @@ Public Class frmUserNames
                         cmdUpdate.ExecuteNonQuery()
                         Dim NewName = estimate.UserPath & (Values(i, ColumnNames.OwnerName).Text & "\")
                         ' The comparison ignores case, so a change of case alone is not recorded
-                        ' as a rename. Dictionary.Add throws on a repeated key, and that exception
-                        ' rolls back the whole transaction.
+                        ' as a rename. A later rename of the same old name replaces the earlier
+                        ' entry.
                         If Not UpdateScopeRoot.Equals(NewName, StringComparison.CurrentCultureIgnoreCase) Then
-                            RenamedUsers.Add(UpdateScopeRoot, NewName)
+                            RenamedUsers(UpdateScopeRoot) = NewName
                         End If
 
                         'Update Children
-                        cmd5.CommandText = "Select RowID, UserName From UserNames Where UserName Like '" & UpdateScopeRoot.Replace("'", "''") & "%'"
+                        cmd5.CommandText = "Select RowID, UserName From UserNames Where UserName Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!'"
                         dt = New DataTable
                         da.Fill(dt)
                         For Each r1 As DataRow In dt.Rows
@@ -329,6 +332,7 @@ Public Class frmUserNames
                             cmd5.ExecuteNonQuery()
                         Next
                         cmd5.Dispose()
+                        da.Dispose()
                     End If
 
                 Else
@@ -362,23 +366,27 @@ Public Class frmUserNames
                 cmdDelete.ExecuteNonQuery()
                 'Delete children
                 If UpdateScopeRoot IsNot Nothing AndAlso Not IsDBNull(UpdateScopeRoot) AndAlso UpdateScopeRoot <> "" Then
-                    cmd1.CommandText = "Delete from UserNames where Username Like '" & UpdateScopeRoot.Replace("'", "''") & "%'"
+                    cmd1.CommandText = "Delete from UserNames where Username Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!'"
                     cmd1.ExecuteNonQuery()
                 End If
 
                 'Remove all data associated with deleted users
-                cmd1.CommandText = "Select count(*) from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "%'"
+                If String.IsNullOrEmpty(UpdateScopeRoot) Then
+                    cmd1.Dispose()
+                    Continue For
+                End If
+                cmd1.CommandText = "Select count(*) from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!'"
                 Dim count As Integer = cmd1.ExecuteScalar
                 If count > 0 Then
-                    cmd1.CommandText = "Delete From DataBoqFreeCols Where ColumnId = '_SourceFile' And IdInBoq IN (Select RowID from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "%')"
+                    cmd1.CommandText = "Delete From DataBoqFreeCols Where ColumnId = '_SourceFile' And IdInBoq IN (Select RowID from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!')"
                     cmd1.ExecuteNonQuery()
-                    cmd1.CommandText = "Delete From DataBoqFreeCols Where ColumnId = '_MergingDate' And IdInBoq IN (Select RowID from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "%')"
+                    cmd1.CommandText = "Delete From DataBoqFreeCols Where ColumnId = '_MergingDate' And IdInBoq IN (Select RowID from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!')"
                     cmd1.ExecuteNonQuery()
-                    cmd1.CommandText = "Delete From DataBoqFreeCols Where ColumnId = '_MergingVersion' And IdInBoq IN (Select RowID from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "%')"
+                    cmd1.CommandText = "Delete From DataBoqFreeCols Where ColumnId = '_MergingVersion' And IdInBoq IN (Select RowID from BoQ Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!')"
                     cmd1.ExecuteNonQuery()
 
 
-                    cmd1.CommandText = "Update BoQ Set BoQTheTaskOwner = '' Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & UpdateScopeRoot.Replace("'", "''") & "%'"
+                    cmd1.CommandText = "Update BoQ Set BoQTheTaskOwner = '' Where ProgressStatementItBelongs = " & estimate.ProgressStatement & " AND " & "BoQTheTaskOwner Like '" & LikePrefix(UpdateScopeRoot) & "%' ESCAPE '!'"
                     cmd1.ExecuteNonQuery()
 
                     UpdateWBSNeeded = True
@@ -411,10 +419,22 @@ Public Class frmUserNames
             ' Any exception rolls back every change made in this click. It selects the name cell
             ' of row i, the row being processed when the error happened.
             estimate.RollbackTransaction(False)
+            _RenamedUsers.Clear()
+            For Each kv In RenamedBefore
+                _RenamedUsers.Add(kv.Key, kv.Value)
+            Next
             MyWorkbookView1.RangeSelection = wsheet.Cells(i, ColumnNames.OwnerName)
             MsgBox(My.Resources.UserNamesMustBeUnique, MsgBoxStyle.Exclamation, "")
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            If cmdDelete IsNot Nothing Then cmdDelete.Dispose()
+            If cmdUpdate IsNot Nothing Then cmdUpdate.Dispose()
         End Try
     End Sub
+
+    Private Shared Function LikePrefix(ByVal s As String) As String
+        Return s.Replace("!", "!!").Replace("%", "!%").Replace("_", "!_").Replace("'", "''")
+    End Function
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Close()
@@ -699,14 +719,14 @@ Public Class frmUserNames
         If Loaded Then
             Dim ps As Boolean = wsheet.ProtectContents
             wsheet.Unprotect("")
-            If e.Range.Row <> 0 Then
-                For j As Integer = e.Range.Row To e.Range.Row + e.Range.RowCount - 1
+            If e.Range.Row + e.Range.RowCount - 1 > 0 Then
+                For j As Integer = Math.Max(1, e.Range.Row) To e.Range.Row + e.Range.RowCount - 1
                     If wsheet.Cells(j, ColumnNames.OwnerName).Text <> "" OrElse wsheet.Cells(j, ColumnNames.OwnerPath).Text <> "" Then
                         ApplyCheckBox(j, estimate.MyAPI.CommonSettings.RegisterChildProtec)
                     End If
                 Next
-                If ps Then wsheet.Protect("")
             End If
+            If ps Then wsheet.Protect("")
         End If
     End Sub
 
