@@ -404,6 +404,7 @@ Public Class frmVariablesForSet
     Private Sub TextBoxEditedVariablesForSet_GotFocus(sender As Object, e As EventArgs) Handles TextBoxEditedVariablesForSet.GotFocus
         If formloaded Then
             BuildStringFromList()
+            TextBoxEditedVariablesForSet.Text = variablesForTheSet
             TextBoxEditedVariablesForSet.SelectionStart = TextBoxEditedVariablesForSet.Text.Length
             TextBoxEditedVariablesForSet.SelectionLength = 0
             TextBoxEditedVariablesForSet.Select()
