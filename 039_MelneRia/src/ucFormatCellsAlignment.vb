@@ -237,13 +237,14 @@ Public Partial Class ucFormatCellsAlignment
                 Dim ix As Integer = lblOrientation.Font.Height / 2
                 Dim iy As Integer = lblOrientation.Height / 2
 
-                Dim sf As New StringFormat
-                sf.LineAlignment = StringAlignment.Center
+                Using sf As New StringFormat
+                    sf.LineAlignment = StringAlignment.Center
 
-                ' The angle is negated because positive GDI+ angles turn clockwise on screen, and
-                ' positive degrees should tilt the text upward.
-                Call RotateAt(gr, ix, iy, -nupDegrees.Value)
-                gr.DrawString(txt, lblOrientation.Font, Brushes.Black, ix, iy, sf)
+                    ' The angle is negated because positive GDI+ angles turn clockwise on screen, and
+                    ' positive degrees should tilt the text upward.
+                    Call RotateAt(gr, ix, iy, -nupDegrees.Value)
+                    gr.DrawString(txt, lblOrientation.Font, Brushes.Black, ix, iy, sf)
+                End Using
             End If
         Catch
         End Try
