@@ -74,7 +74,7 @@ Public Class ucFormatCellsDate
     Public Property NumberFormat As String
         Set(value As String)
             ' Cleared first so an unmatched code leaves nothing selected; matching ignores case.
-            Me.lstNumberDateType.SelectedIndex = -1
+            Me.NumberFormatDefined = False
             For i = 0 To Me.lstNumberDateType.Items.Count - 1
                 Dim datFormat As DateFormat = CType(Me.lstNumberDateType.Items(i), DateFormat)
                 If datFormat.DateFormatExcel.ToLower() = value.ToLower Then
