@@ -189,6 +189,7 @@ Namespace Quick_Devis.NET
                             ' Advances only when a file was written, so the Page files are always
                             ' numbered 1..n with no gaps. The merge below relies on this.
                             AutoIncrement += 1
+                            AutoIncrementTotal += 1
 
                         End If
 
