@@ -43,6 +43,38 @@ Public Class EstimateDialogsTests
         End Try
     End Sub
 
+    ''' <summary>The rules of the test above, the whole estimate renumbered, then the ribbon's Undo: the tasks take back their numbers.</summary>
+    <Fact>
+    Public Sub UndoingTheRenumberingOfTheEstimateGivesBackTheFormerNumbers()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTask)
+            Dim done As Boolean = False
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.NumberingRulesMain,
+                Function(f)
+                    If f.GetType().Name <> "frmAutoNumbering" Then Return False
+                    If Not done Then
+                        done = True
+                        f.BeginInvoke(Sub()
+                                          CType(Friendly(f, "PlusLevel"), Button).PerformClick()
+                                          CType(Friendly(f, "RadioButtonText"), RadioButton).Checked = True
+                                          CType(Friendly(f, "TextBoxVariable"), TextBox).Text = "A"
+                                          CType(Friendly(f, "BtnOK"), Button).PerformClick()
+                                      End Sub)
+                    End If
+                    Return True
+                End Function)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.NumberEntireEstimate)
+            Assert.Equal({"1.A", "1.B"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.Undo)
+            Assert.Equal({"1.1", "1.2"}, w.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheFontsWindowSetsTheFontOfItsPreview()
         Dim w = EstimateWindowTests.NewEstimateInFront()
@@ -74,6 +106,38 @@ Public Class EstimateDialogsTests
             Assert.Equal("Description", sheet.Cells(0, 1).Text)
             Assert.Equal("01", sheet.Cells(1, 0).Text)
             glossary.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The technical documents window: a template added from a file (its New button, the file dialog answered) is the
+    ''' selected item of the list, so its edit button can be used at once.
+    ''' </summary>
+    <Fact>
+    Public Sub ATemplateAddedToTheTechnicalDocumentsIsSelected()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Dim file = IO.Path.Combine(EstimateWindowTests.TheProgram().Folder, "offer_" & Guid.NewGuid().ToString("N") & ".docx")
+        IO.File.WriteAllBytes(file, {80, 75, 3, 4})
+        Try
+            Dim selected As String() = Nothing, editable As Boolean, started As Boolean
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.NewTechnicalDocument,
+                Function(f)
+                    If EstimateWindowTests.TypeFileName(f, file) Then Return True
+                    If f.GetType().Name <> "frmTechnicalDocuments" Then Return False
+                    If Not started Then
+                        started = True
+                        f.BeginInvoke(Sub()
+                                          CType(Friendly(f, "btnNew"), Button).PerformClick()
+                                          selected = CType(Friendly(f, "ListView1"), ListView).SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+                                          editable = CType(Friendly(f, "btnEditTemplate"), Button).Enabled
+                                      End Sub)
+                    End If
+                    Return selected Is Nothing
+                End Function)
+            Assert.Equal({IO.Path.GetFileName(file)}, selected)
+            Assert.True(editable)
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try
@@ -128,6 +192,40 @@ Public Class EstimateDialogsTests
             Assert.StartsWith("Full estimate", sheet.Cells(0, 0).Text)
             Assert.Equal("49114", sheet.Cells(11, 1).Text)
             summary.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>The ribbon's user management: the user empties the name of contributor "a_b" and presses OK; "axb" stays.</summary>
+    <Fact>
+    Public Sub AContributorDeletedLeavesTheOneItsNameWouldMatchAsAPattern()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            Using cmd = w.MatchingEstimate.EstimateConnection.CreateCommand()
+                cmd.CommandText = "INSERT INTO UserNames (UserName, UpperUserName) VALUES ('a_b\', 'A_B\'), ('axb\', 'AXB\')"
+                cmd.ExecuteNonQuery()
+            End Using
+            Dim pressed = False
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.UserManagement,
+                Function(f)
+                    If f.GetType().Name <> "frmUserNames" Then Return False
+                    If Not pressed Then
+                        pressed = True
+                        f.BeginInvoke(Sub()
+                                          Dim sheet = CType(Friendly(f, "MyWorkbookView1"), SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+                                          Dim row = Enumerable.Range(1, 2).Single(Function(r) sheet.Cells(r, 1).Text = "a_b")
+                                          sheet.Cells(row, 1).Value = ""
+                                          CType(Friendly(f, "btnOK"), Button).PerformClick()
+                                      End Sub)
+                    End If
+                    Return True
+                End Function)
+            Assert.True(pressed)
+            Using cmd = w.MatchingEstimate.EstimateConnection.CreateCommand()
+                cmd.CommandText = "SELECT group_concat(UserName, '|') FROM UserNames"
+                Assert.Equal("axb\", Convert.ToString(cmd.ExecuteScalar()))
+            End Using
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

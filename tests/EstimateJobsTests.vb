@@ -123,6 +123,31 @@ Public Class EstimateJobsTests
         End Try
     End Sub
 
+    ''' <summary>A missing currency written with a slash ("X/Y"), chosen in the list's filter: its row is still listed.</summary>
+    <Fact>
+    Public Sub AMissingCurrencyWithASlashIsListedByItsFilter()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim task = EstimateModulesTests.AddWallsWithCables(w)
+            w.MatchingEstimate.InsertRowsIntoDetail(task, 1, 1)
+            w.MatchingEstimate.WriteRowInfo(New Dictionary(Of String, Object) From {{"Description", "Cable 5x6"}, {"MATERIAL_Currency", "X/Y"}}, task, 2)
+            w.Form_Activate(Nothing, Nothing)
+            w.SelectMainView("M")
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ComputeAll)
+            Dim list = CType(EstimateModulesTests.Friendly(w, "frmMissingList"), Form)
+            Assert.NotNull(list)
+            Dim filter = CType(EstimateModulesTests.Friendly(list, "cmbFilter"), ComboBox)
+            Assert.Equal("MATERIAL_Currency/'X/Y'", CStr(filter.Items(1)))
+            filter.SelectedIndex = 1
+            Dim listView = CType(EstimateModulesTests.Friendly(list, "ListView1"), ListView)
+            Dim item = Assert.Single(listView.Items.Cast(Of ListViewItem))
+            Assert.Equal("'X/Y'", item.SubItems(2).Text)
+            list.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheUnhideColumnsListOfTheBoqNamesItsColumns()
         Dim w = EstimateWindowTests.OpenNewEstimateWindow()
@@ -138,6 +163,35 @@ Public Class EstimateJobsTests
             Console.WriteLine(String.Join(" | ", listed))
             Assert.NotEmpty(listed)
             Assert.DoesNotContain("", listed)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The ribbon's reset of the profile "Sales" drops the column formatting kept for it ("Sales_1") and keeps that of
+    ''' the profile "Salesman".
+    ''' </summary>
+    <Fact>
+    Public Sub ResettingAProfileKeepsTheColumnsOfAnotherProfile()
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            ' the columns of the estimate kept for both profiles
+            Using cmd As New System.Data.SQLite.SQLiteCommand("", w.MatchingEstimate.EstimateConnection)
+                For Each user In {"Sales_1", "Salesman"}
+                    cmd.CommandText = "Insert Into MincolsFormatting (ColumnID, User, ViewedWhere) Select ColumnID, '" & user & "', ViewedWhere From MincolsFormatting Where User = ''"
+                    cmd.ExecuteNonQuery()
+                Next
+                cmd.CommandText = "Select Count(*) From MincolsFormatting Where User = 'Salesman'"
+                Dim kept = CInt(cmd.ExecuteScalar())
+                Assert.True(kept > 0)
+                ' the user works under the profile "Sales" and resets it (the question is answered Yes)
+                CType(EstimateModulesTests.Friendly(w, "clUserProfile"), UserProfile).ProfileID = "Sales"
+                EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ResetProfile)
+                Assert.Equal(kept, CInt(cmd.ExecuteScalar()))
+                cmd.CommandText = "Select Count(*) From MincolsFormatting Where User = 'Sales_1'"
+                Assert.Equal(0, CInt(cmd.ExecuteScalar()))
+            End Using
         Finally
             EstimateWindowTests.CloseWindow(w)
         End Try

@@ -69,6 +69,37 @@ Public Class ExcelImportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A workbook whose third item jumps two outline levels below the second: the import stops at that row with a
+    ''' message and the planner is left as it was, without the items read before it.
+    ''' </summary>
+    <Fact>
+    Public Sub AWorkbookWithAnOutlineJumpLeavesThePlannerAsItWas()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            EstimateModulesTests.AddWallsWithCables(w)
+            GetType(frmEstimate).GetMethod("CreateGanttFeature", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {Estimate.EGantt.ByMinutes})
+            w.SelectMainView("P")
+            w.Form_Activate(Nothing, Nothing)
+            Dim file = WriteWorkbook({
+                New String() {"Text", "StartDate", "Duration"},
+                New String() {"Name", "Start", "Duration"},
+                New String() {"Digging", "46000", "3"},
+                New String() {"Walls", "46003", "5"},
+                New String() {"Bricks", "46003", "2"}})
+            Dim book = SpreadsheetGear.Factory.GetWorkbook(file)
+            Dim sheet = book.Worksheets(0)
+            sheet.Cells(4, 0).EntireRow.OutlineLevel = sheet.Cells(3, 0).EntireRow.OutlineLevel + 2
+            book.Save()
+            book.Close()
+            Import(Elegant.Ui.ApplicationCommands.ImportFromExcel, file)
+            Assert.Equal({"Invalid outline at row 4"}, Messages())
+            Assert.Empty(w.MatchingEstimate.Gantt1.Tasks.Cast(Of Ixdaza.Gantt.TaskItem))
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AWorkbookImportedInTheWbsTabBecomesTheCustomerBoq()
         Dim w = EstimateWindowTests.OpenNewEstimateWindow()

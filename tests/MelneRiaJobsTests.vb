@@ -85,6 +85,20 @@ Public Class MelneRiaJobsTests
     End Sub
 
     <Fact>
+    Public Sub MovingTheOnlySheetToTheEndLeavesItInPlace()
+        Using sheet As New Sheet
+            Dim shown = Run(Elegant.Ui.ApplicationCommands.MoveSheet,
+                            Function(f)
+                                If Not TypeOf f Is MelneRia.frmMoveSheet Then Return False
+                                CType(Find(f, "lstSheets"), ListBox).SelectedIndex = 0
+                                Press(f, "BtnOK")
+                                Return True
+                            End Function)
+            Assert.Equal({"MelneRia.frmMoveSheet"}, shown.Select(Function(s) s.Split(":"c)(0)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ColumnsAreInsertedAndDeleted()
         Using sheet As New Sheet
             sheet.Cells("B2").Value = "b"

@@ -72,4 +72,18 @@ Public Class MelneRiaTests
         Assert.Equal("", clip.Values(1, 1))
     End Sub
 
+    <Fact>
+    Public Sub TreeTableValuesReadFromSQLiteKeepTheFirstRow()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "tree_" & Guid.NewGuid().ToString("N") & ".s3db")
+        Dim cm As New LorsaTro.Data.ConnectionManager(LorsaTro.Data.EProvider.SQLite, file)
+        cm.ExecuteNonQuery("CREATE TABLE TreeTable (FamilyValue TEXT, FamilyText TEXT, RowID INTEGER, TreeID INTEGER)")
+        cm.ExecuteNonQuery("INSERT INTO TreeTable VALUES ('A', 'a', 1, 5), ('B', 'b', 2, 5), ('C', 'c', 3, 5)")
+        Dim source As New DatasourceStructure With {.TableName = "TreeTable", .Columns = "FamilyValue, FamilyText, RowID", .PrimaryKey = "RowID", .SortedColumnName = "FamilyValue", .RowCountLimit = -1}
+        Dim values As Object(,) = Nothing
+        Dim primaryKeyIdx, sortedColumnIdx, rowCount As Integer
+        Utility.GetValues(cm, source, "SELECT COUNT(*) FROM TreeTable WHERE TreeID = 5;SELECT FamilyValue, FamilyText, RowID FROM TreeTable WHERE TreeID = 5 ORDER BY FamilyValue", "ASC", values, primaryKeyIdx, sortedColumnIdx, rowCount)
+        Assert.Equal(3, rowCount)
+        Assert.Equal(New Object() {"A", "B", "C"}, {values(0, 0), values(1, 0), values(2, 0)})
+    End Sub
+
 End Class

@@ -200,6 +200,35 @@ Public Class MinutesViewTests
     End Sub
 
     <Fact>
+    Public Sub AColumnWidthDialogClosedAfterAWrongWidthLeavesTheWidths()
+        Dim w As frmEstimate = Nothing
+        Dim t As Timer = Nothing
+        Try
+            NewTaskInMinutes(w)
+            Dim sheet = w.wbViewMinutes.ActiveWorksheet
+            Dim c = Column(w, "Description")
+            Dim before = {sheet.Cells(0, c).ColumnWidth, sheet.Cells(0, c + 1).ColumnWidth}
+            Assert.NotEqual(before(0), before(1))
+            ' two columns of different widths: the dialog starts empty; the user types a wrong width, OK warns, then the
+            ' user closes the dialog
+            sheet.Cells(3, c, 3, c + 1).Select()
+            t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(f)
+                                                                               If TypeOf f IsNot MelneRia.frmColumnWidth Then Return False
+                                                                               EstimateModulesTests.Friendly(f, "txtWidth").Text = "abc"
+                                                                               CType(EstimateModulesTests.Friendly(f, "btnOK"), Button).PerformClick()
+                                                                               f.Close()
+                                                                               Return True
+                                                                           End Function)
+            CType(EstimateModulesTests.Friendly(w, "ColumnWidthToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            t.Stop()
+            Assert.Equal(before, {sheet.Cells(0, c).ColumnWidth, sheet.Cells(0, c + 1).ColumnWidth})
+        Finally
+            If t IsNot Nothing Then t.Stop()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ADescriptionOfTheBuilderIsInsertedAsALineOfTheMinutes()
         Dim w As frmEstimate = Nothing
         Dim builder As Description_Builder.frmDescriptionBuilder = Nothing

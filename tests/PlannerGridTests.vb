@@ -115,4 +115,49 @@ Public Class PlannerGridTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Three groups inserted from the ribbon, each put in the one before it, and a task put in the last: with that task
+    ''' selected in the grid (its row counts the groups above it, the planner's list of tasks does not), a task inserted
+    ''' from the ribbon joins the planner in the same group.
+    ''' </summary>
+    <Fact>
+    Public Sub ATaskInsertedBesideATaskUnderGroupsJoinsItsGroup()
+        Dim w = PlannerWindow(Estimate.EGantt.ByMinutes)
+        Try
+            For Each title In {"Phase 1", "Phase 2", "Phase 3"}
+                EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertGroupInGantt, Function(f)
+                                                                                       Dim dialog = TryCast(f, Dialogs.GroupEditDialog)
+                                                                                       If dialog Is Nothing Then Return False
+                                                                                       dialog.txtTitle.Text = title
+                                                                                       dialog.cmdOK.PerformClick()
+                                                                                       Return True
+                                                                                   End Function)
+            Next
+            Dim accept = Function(f As Form)
+                             If f.AcceptButton Is Nothing Then Return False
+                             CType(f.AcceptButton, Button).PerformClick()
+                             Return True
+                         End Function
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, accept)
+            Dim gantt = w.MatchingEstimate.Gantt1
+            Dim groups = gantt.Groups.Cast(Of GroupItem).OrderBy(Function(g) g.Text).ToList()
+            Dim task = gantt.Tasks.Cast(Of TaskItem).Single()
+            groups(0).AddChild(groups(1))
+            groups(1).AddChild(groups(2))
+            groups(2).AddChild(task)
+            gantt.AutoArrangeRows()
+            Dim grid = CType(EstimateModulesTests.Friendly(w, "GanttDataGrid1"), GanttDataGrid)
+            grid.SelectItem(task)
+            grid.SelectedRowIndex = task.RowIndex
+            gantt.SelectGanttItem(task)
+            Dim before = EstimateModulesTests.ErrorLength()
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertTaskInGantt, accept)
+            Assert.Equal("", EstimateModulesTests.ErrorsSince(before))
+            Assert.Equal(2, gantt.Tasks.Count)
+            Assert.All(gantt.Tasks.Cast(Of TaskItem), Sub(t) Assert.Same(groups(2), t.ParentItem))
+        Finally
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

@@ -335,6 +335,35 @@ Public Class SetManagerTests
     End Sub
 
     <Fact>
+    Public Sub AnArticleGetsAnInRowWorkbookWithNoEstimateOpen()
+        Dim p = TheProgram()
+        Dim file = NewArticleDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As SyveVik.frmArticleManager = Nothing
+        Try
+            manager = OpenArticleManager(p, file)
+            Dim search As Elegant.Ui.TextBox = EstimateModulesTests.Friendly(manager, "txtField")
+            search.Text = "CAB-2"
+            Pump(1000)
+            ' the user creates the in-row workbook of CAB-2: it opens in the embedded view
+            manager.CreateInRowWorkbook()
+            Pump(300)
+            Report(shown)
+            Assert.NotNull(EstimateModulesTests.Friendly(manager, "clEmbed"))
+            Dim view As SpreadsheetGear.Windows.Forms.WorkbookView = EstimateModulesTests.Friendly(manager, "wbViewEmbedded")
+            Assert.True(view.Visible)
+            Assert.NotNull(view.ActiveWorkbook)
+        Finally
+            ' the user closes the in-row workbook (its commands leave the ribbon), then the manager
+            Dim embedded = If(manager Is Nothing, Nothing, EstimateModulesTests.Friendly(manager, "clEmbed"))
+            If embedded IsNot Nothing Then CType(EstimateModulesTests.Friendly(embedded, "CloseToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnArticleIsEditedInTheEditingViewAndStored()
         Dim p = TheProgram()
         Dim file = NewArticleDatabase(p.Api, p.Folder)

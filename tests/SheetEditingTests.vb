@@ -29,6 +29,27 @@ Public Class SheetEditingTests
     End Sub
 
     ''' <summary>
+    ''' The cost of a Material item (F12) is computed: the formula bar is off while it is selected, and on again on the
+    ''' heading of the sheet (B3) selected next.
+    ''' </summary>
+    <Fact>
+    Public Sub TheFormulaBarIsOnAgainOnTheHeadingAfterTheCostOfAMaterialItem()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim view = OverheadView(w)
+            Dim bar = CType(EstimateModulesTests.Friendly(w, "FormulaBar2"), Control)
+            Dim material = view.ActiveWorkbook.Worksheets("Material")
+            material.Select()
+            material.Cells("F12").Select()
+            Assert.False(bar.Enabled)
+            material.Cells("B3").Select()
+            Assert.True(bar.Enabled)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' On the Workforce sheet of a new estimate, a new item is counted in the unit of the list, hours; in half days it
     ''' takes 3.5 hours per unit. A double click on the unit of the list (I3, "Hour") lists the nine units, and "Day"
     ''' chosen gives the item's time per unit in days.
