@@ -264,7 +264,7 @@ Imports SpreadsheetGear
                     Dim sf = New StringFormat()
                     sf.Alignment = StringAlignment.Center
                     sf.LineAlignment = StringAlignment.Center
-                    e.Graphics.DrawString("Text", lblBorderPreview.Font, New SolidBrush(System.Drawing.Color.FromKnownColor(KnownColor.WindowText)), r, sf)
+                    e.Graphics.DrawString("Text", lblBorderPreview.Font, SystemBrushes.WindowText, r, sf)
                 End If
             Next
 

@@ -4,8 +4,8 @@ Public Class ucFormatCellsFill
     Private _colorPickerBack As UtilityColorPicker
     Private _colorPickerPattern As UtilityColorPicker
     ''' <summary>
-    ''' This holds the categories the user changed since the control was created. Nothing shown here
-    ''' clears it.
+    ''' This holds the categories the user changed since Initialize. Nothing else shown here clears
+    ''' it.
     ''' </summary>
     Private _definedCategories As FormatDefinedFlags
     Private _initializing As Boolean
@@ -26,7 +26,11 @@ Public Class ucFormatCellsFill
         Set(ByVal Value As FormatDefinedFlags)
             ' Only cleared flags act here: each resets its control to "not set". A set flag leaves
             ' the control as it is.
-            If Not Utility.IsFlagSet(Value, FormatDefinedFlags.Pattern) Then cmbPatternStyle.SelectedIndex = -1
+            If Not Utility.IsFlagSet(Value, FormatDefinedFlags.Pattern) Then
+                _initializing = True
+                cmbPatternStyle.SelectedIndex = -1
+                _initializing = False
+            End If
             If Not Utility.IsFlagSet(Value, FormatDefinedFlags.Color) Then BackgroundAutoColor = True
             If Not Utility.IsFlagSet(Value, FormatDefinedFlags.PatternColor) Then PatternAutoColor = True
         End Set
@@ -134,6 +138,12 @@ Public Class ucFormatCellsFill
         ' or PatternColor is used.
         _colorPickerBack = New UtilityColorPicker(cpBackColor, New System.EventHandler(AddressOf cpColor_BackColorChanged), tbBackAutoColor, True)
         _colorPickerPattern = New UtilityColorPicker(cpPatternColor, New System.EventHandler(AddressOf cpColor_BackColorChanged), tbPatternAutoColor, False)
+        ' The pattern list selects its first item when it binds, here or when the dialog was
+        ' shown; neither is the user's choice.
+        _initializing = True
+        Dim context As BindingContext = cmbPatternStyle.BindingContext
+        _initializing = False
+        _definedCategories = FormatDefinedFlags.None
     End Sub
 
     Private Sub cmbPatternStyle_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbPatternStyle.SelectedIndexChanged
@@ -147,12 +157,13 @@ Public Class ucFormatCellsFill
 
     Private Sub lblFillSample_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles lblFillSample.Paint
         Try
-            Dim Brush As Drawing.Brush = _getPatternBrush(_colorPickerPattern.SelectedColor, _colorPickerBack.SelectedColor)
+            Using Brush As Drawing.Brush = _getPatternBrush(_colorPickerPattern.SelectedColor, _colorPickerBack.SelectedColor)
             If Brush IsNot Nothing Then
                 e.Graphics.FillRectangle(Brush, e.ClipRectangle)
             Else
                 Me.lblFillSample.BackColor = System.Drawing.Color.Transparent
             End If
+            End Using
 
         Catch
         End Try
@@ -160,12 +171,13 @@ Public Class ucFormatCellsFill
 
     Private Sub lblSelPatStyle_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles lblSelPatStyle.Paint
         Try
-            Dim Brush As Drawing.Brush = _getPatternBrush(_colorPickerPattern.SelectedColor, _colorPickerBack.SelectedColor)
+            Using Brush As Drawing.Brush = _getPatternBrush(_colorPickerPattern.SelectedColor, _colorPickerBack.SelectedColor)
             If Brush IsNot Nothing Then
                 e.Graphics.FillRectangle(Brush, e.ClipRectangle)
             Else
                 Me.lblSelPatStyle.BackColor = System.Drawing.Color.Transparent
             End If
+            End Using
 
         Catch
         End Try
