@@ -98,6 +98,7 @@ Public Class ucFormatCellsFont
         LoadListControl(cmbUnderline, arr, 0)
     End Sub
     Private _ApplyingFont As Boolean
+    Private _previewFont As Drawing.Font
     Private Sub PreviewFont()
         Dim style As Drawing.FontStyle
         If _ApplyingFont Then Exit Sub
@@ -114,8 +115,19 @@ Public Class ucFormatCellsFont
         Else
             lblPreview.ForeColor = colorPicker.SelectedColor
         End If
-        ' Style text that matches no list item previews as Regular.
+        ' Style text that matches no list item previews as Regular, or as the family's first
+        ' available style when it has no Regular.
         Dim fsValue As Drawing.FontStyle = If(validateFontStyle(cmbFontStyle.Text, True, style), style, 0)
+        If fsValue = 0 Then
+            Using family As New FontFamily(cmbFontName.SelectedItem.ToString())
+                For Each ds As Drawing.FontStyle In {Drawing.FontStyle.Regular, Drawing.FontStyle.Italic, Drawing.FontStyle.Bold, Drawing.FontStyle.Bold Or Drawing.FontStyle.Italic}
+                    If family.IsStyleAvailable(ds) Then
+                        fsValue = ds
+                        Exit For
+                    End If
+                Next
+            End Using
+        End If
         ' Index -1 (undefined) and index 0 both preview without underline. Every other kind
         ' previews as one plain underline, the only kind a Drawing.Font has.
         If cmbUnderline.SelectedIndex > 0 Then
@@ -124,10 +136,19 @@ Public Class ucFormatCellsFont
         If chkStrikethrough.Checked Then
             fsValue = fsValue Or Drawing.FontStyle.Strikeout
         End If
-        lblPreview.Font = New Drawing.Font(cmbFontName.SelectedItem.ToString(), Single.Parse(cmbFontSize.Text), fsValue)
+        Dim newFont As New Drawing.Font(cmbFontName.SelectedItem.ToString(), Single.Parse(cmbFontSize.Text), fsValue)
+        ' A control given a font equal to its own keeps its own, so that one must not be disposed.
+        If newFont.Equals(lblPreview.Font) Then
+            newFont.Dispose()
+        Else
+            lblPreview.Font = newFont
+            If _previewFont IsNot Nothing Then _previewFont.Dispose()
+            _previewFont = newFont
+        End If
     End Sub
     Private Sub fontSetting_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles chkStrikethrough.CheckedChanged, _
-        cmbUnderline.SelectedIndexChanged, cmbFontStyle.TextChanged, cmbFontSize.TextChanged
+        cmbUnderline.SelectedIndexChanged, cmbFontStyle.TextChanged, cmbFontSize.TextChanged, _
+        chkSuperscript.CheckedChanged, chkSubscript.CheckedChanged
         If _ApplyingFont Then Exit Sub
         PreviewFont()
         ' Any setting change not caused by the reset clears the normal-font box.
@@ -159,26 +180,29 @@ Public Class ucFormatCellsFont
     Private Sub cmbFontName_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbFontName.SelectedIndexChanged
         If _ApplyingFont Then Exit Sub
         _ApplyingFont = True
-        Dim family As New FontFamily(cmbFontName.Text)
         ' Same order as LoadFontStyles, so Regular comes first whenever the family has it.
         Dim arr() As Drawing.FontStyle = {Drawing.FontStyle.Regular, Drawing.FontStyle.Italic, Drawing.FontStyle.Bold, _
             Drawing.FontStyle.Bold Or Drawing.FontStyle.Italic}
         With cmbFontStyle
-            ' With no style selected the style stays undefined, so the list is not rebuilt.
-            If .SelectedIndex > -1 Then
+            ' With no style selected the style stays undefined, so the list is not rebuilt; nor is
+            ' it rebuilt when the name matches no listed family.
+            If .SelectedIndex > -1 AndAlso cmbFontName.SelectedIndex > -1 Then
                 .BeginUpdate()
                 .Items.Clear()
-                For Each ds As Drawing.FontStyle In arr
-                    If family.IsStyleAvailable(ds) Then
-                        .Items.Add(New FontStyleItem(ds))
-                    End If
-                Next
+                Using family As New FontFamily(cmbFontName.SelectedItem.ToString())
+                    For Each ds As Drawing.FontStyle In arr
+                        If family.IsStyleAvailable(ds) Then
+                            .Items.Add(New FontStyleItem(ds))
+                        End If
+                    Next
+                End Using
                 .SelectedIndex = 0
                 .EndUpdate()
             End If
         End With
         _ApplyingFont = False
         PreviewFont()
+        If Not applyingNormalFont Then Me.chkNormalFont.Checked = False
     End Sub
     ''' <summary>
     ''' Only an exact, whole-name match selects an item. The caret is put back at the end so typing
