@@ -151,6 +151,8 @@ Partial Public Class WbsFieldManager
     Private Sub wbView_MyKeyPress(sender As MyWorkbookView, e As KeyPressEventArgs) Handles wbView.MyKeyPress
         ' Typing "=" on a formula cell opens the editor with the old formula discarded.
         If CStr(e.KeyChar) = "=" Then
+            ' Formulas cannot be edited in read-only mode.
+            If readOnlyMode Then Exit Sub
             If wbView.RangeSelection.Row >= 2 And Not wbView.RangeSelection.Interior.Color.ToArgb = HideColor.ToArgb AndAlso FormulaCols.Contains(wbView.RangeSelection.Column) Then
                 EditFormula(True)
             End If
@@ -171,6 +173,7 @@ Partial Public Class WbsFieldManager
                 ' Whole-column or whole-row changes and the header rows 0 and 1 are ignored.
                 If Not rc.IsEntireColumns AndAlso Not rc.IsEntireRows AndAlso rc.Row >= 2 Then
                     wbView.BeginUpdate()
+                    Try
                     For curRow As Integer = rc.Row To rc.Row + rc.RowCount - 1
                         ' Capture the progress settings before UpdateFieldFromRow overwrites them
                         ' from the row, so the change can be detected afterwards.
@@ -206,7 +209,9 @@ Partial Public Class WbsFieldManager
                         DisableIrrelevantCells(rc.Worksheet.Index, curRow)
                         AdaptDynamicValidationLists(rc.Worksheet.Index, curRow)
                     Next
+                    Finally
                     wbView.EndUpdate()
+                    End Try
                 End If
             Finally
                 ignoreRangeChangedEvent = False
@@ -225,16 +230,18 @@ Partial Public Class WbsFieldManager
         Dim source As IRange = CopyRange
         Dim destination As IRange = wbView.RangeSelection
         If CanPaste(source, destination) Then
+            ' A single destination row receives the whole source, so the range covers all pasted rows.
+            If destination.RowCount = 1 Then destination = destination.Resize(source.RowCount, destination.ColumnCount)
             source.Copy(destination, PasteType.Formulas, PasteOperation.None, False, False)
             'unterm überkopierten Inhalte ggf den Inhalt von #Perscalc de-/aktivieren
             If 3 >= source.Column And 3 <= (source.Column + source.ColumnCount - 1) Then
                 Dim sourceR As IRange = source.Worksheet.Cells(source.Row, 20, source.Row + source.RowCount - 1, 20)
-                Dim DestR As IRange = source.Worksheet.Cells(destination.Row, 20, destination.Row + destination.RowCount - 1, 20)
+                Dim DestR As IRange = destination.Worksheet.Cells(destination.Row, 20, destination.Row + destination.RowCount - 1, 20)
                 sourceR.Copy(DestR, PasteType.Formulas, PasteOperation.None, False, False)
             End If
             If 4 >= source.Column And 4 <= (source.Column + source.ColumnCount - 1) Then
                 Dim sourceR As IRange = source.Worksheet.Cells(source.Row, 21, source.Row + source.RowCount - 1, 21)
-                Dim DestR As IRange = source.Worksheet.Cells(destination.Row, 21, destination.Row + destination.RowCount - 1, 21)
+                Dim DestR As IRange = destination.Worksheet.Cells(destination.Row, 21, destination.Row + destination.RowCount - 1, 21)
                 sourceR.Copy(DestR, PasteType.Formulas, PasteOperation.None, False, False)
             End If
 
