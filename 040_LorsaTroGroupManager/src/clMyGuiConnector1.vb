@@ -86,9 +86,11 @@ Public Class clMyGuiConnector1
     ''' and Finally protects the sheet again on every path.
     ''' </summary>
     Public Overrides Function ColumnWidth() As System.Windows.Forms.DialogResult
+        Dim result As System.Windows.Forms.DialogResult
         wbview.ActiveWorksheet.Unprotect("")
         Try
-            If MyBase.ColumnWidth() = System.Windows.Forms.DialogResult.OK Then
+            result = MyBase.ColumnWidth()
+            If result = System.Windows.Forms.DialogResult.OK Then
                 frmSetManager.ColumnWidth()
             End If
         Catch ex As Exception
@@ -96,6 +98,7 @@ Public Class clMyGuiConnector1
         Finally
             wbview.ActiveWorksheet.Protect("")
         End Try
+        Return result
     End Function
 
 
@@ -124,9 +127,10 @@ Public Class clMyGuiConnector1
             frmSetManager.GroupDB.CommitTransaction()
 
         Catch ex As Exception
-            ' An exception takes the same rollback and reload path and is not reported.
+            ' An exception takes the same rollback and reload path and is reported.
             frmSetManager.GroupDB.RollbackTransaction()
             frmSetManager.LoadListOfSets(wbview.ActiveCell.Row, True)
+            Utility.MyError(ex, True)
         Finally
             ' This runs on every path, including the early exit after a refused cell.
             frmSetManager.ProtectWorkBooks()
