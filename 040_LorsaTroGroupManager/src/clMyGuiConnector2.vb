@@ -146,7 +146,7 @@ Public Class clMyGuiConnector2
                 If MessageBeforeImport Then
                     ' When the user was asked first, the rejected file is copied beside itself, so
                     ' book.xls becomes book1.xls. An existing copy is overwritten.
-                    Dim Filename1 As String = Filename.Replace(".xls", "1.xls")
+                    Dim Filename1 As String = IO.Path.Combine(IO.Path.GetDirectoryName(Filename), IO.Path.GetFileNameWithoutExtension(Filename) & "1" & IO.Path.GetExtension(Filename))
                     IO.File.Copy(Filename, Filename1, True)
                 End If
                 Exit Sub
