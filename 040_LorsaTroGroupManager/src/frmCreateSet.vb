@@ -240,9 +240,9 @@ Public Class frmCreateSet
         End If
         Try
             GroupDB = myAPI.OpenGroupDatabase(filename, False)
-            Dim cmd As DbCommand = GroupDB.GetNewCommand
+            Using cmd As DbCommand = GroupDB.GetNewCommand
             cmd.CommandText = "select RowID,* from Groups"
-            Dim reader As DbDataReader = cmd.ExecuteReader
+            Using reader As DbDataReader = cmd.ExecuteReader
             ' Set rows start at 3. Row 0 is the header, row 1 the edit row and row 2 the banner.
             Dim row As Integer = 3
 
@@ -262,8 +262,8 @@ Public Class frmCreateSet
             MaxRow = row - 1
             EditRow = 1
             SortGroups()
-            reader.Close()
-            cmd.Dispose()
+            End Using
+            End Using
             Return True
         Catch ex As QDAPIException
             ' Every QDAPIException path returns False without a message for 30111. The general
@@ -769,7 +769,7 @@ Public Class frmCreateSet
                 QDAPI.Common.MsgBox(My.Resources.Resources.SetWithSameReferenceFieldsAlreadyExist, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                 Return False
             ElseIf ex.ContainsErrorNumber(30196) Then
-                QDAPI.Common.MsgBox(My.Resources.Resources.SetWithSameReferenceAlreadyExist & GroupSheet.Cells(EditRow, ColRowID).Value, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
+                QDAPI.Common.MsgBox(My.Resources.Resources.SetWithSameReferenceAlreadyExist & GroupPars.Reference, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                 Return False
             Else
                 Utility.MyError(ex, True)
