@@ -440,14 +440,15 @@ Public Class frmOpenMacro
          MacroTemp.MacroType = QDV_Editor.MacroProject.MacroTypeEnum.NORMAL
          Try
             ' DeleteMacro takes the prefixed ID, and CloseMacro takes the bare ID. Any exception
-            ' here is swallowed. The row is only removed if DeleteMacro returns without throwing.
+            ' here is shown to the user. The row is only removed if DeleteMacro returns without throwing.
             MacroTemp.DeleteMacro(True, MyString)
             lstFiles.SelectedItems(0).Remove()
 
-                If MacroOwner IsNot Nothing Then
+                If MacroOwner IsNot Nothing AndAlso EditorConnector IsNot Nothing Then
                     EditorConnector.CloseMacro(MacroOwner, MyString.Replace("#NORMAL#", ""))
                 End If
-            Catch
+            Catch ex As Exception
+                QDAPI.Common.MsgBox(ex.Message, MsgBoxStyle.Exclamation)
             End Try
             'end bug 1716
       End If
@@ -539,6 +540,9 @@ Public Class frmOpenMacro
       If m_SortingColumn Is Nothing Then
          ' New column. Sort ascending.
          sort_order = SortOrder.Ascending
+         If new_sorting_column.Text.StartsWith(">>") OrElse new_sorting_column.Text.StartsWith("<<") Then
+            new_sorting_column.Text = new_sorting_column.Text.Substring(2)
+         End If
       Else
          ' See if this is the same column.
          If new_sorting_column.Equals(m_SortingColumn) Then
@@ -738,6 +742,7 @@ Public Class frmOpenMacro
             dlg.ShowDialog()
 
             Dim devenvPath = dlg.SelectedDevenvPath
+            dlg.Dispose()
 
             If Not String.IsNullOrEmpty(devenvPath) Then
                 Dim oldPath As String = MyAPI.CommonSettings.DevenvPathForMacros
