@@ -163,7 +163,7 @@ Partial Public Class frmSetManager
             End If
             Range.Locked = True
         Else
-            For Each Name As IName In wbView2.ActiveWorkbook.Names
+            For Each Name As IName In wbView2.ActiveWorkbook.Names.Cast(Of IName)().ToList()
                 If Name IsNot Nothing Then
                     If Name.Name.StartsWith("QDV_Input_") Then
                         If Name.RefersToRange IsNot Nothing Then
