@@ -578,7 +578,7 @@ Partial Public Class frmSetManager
         SubscribeCommandsEvents()
 
         ConnectConnector()
-        wbView2.ActiveWorkbookWindowInfo.DisplayHorizontalScrollBar = True
+        wbView1.ActiveWorkbookWindowInfo.DisplayHorizontalScrollBar = True
 
         lblPanel3Top.Text = OldPanelText
 
