@@ -637,10 +637,10 @@ Partial Public Class frmSetManager
                         LastImage.Articles.Add(data.Articles.Item(i))
                     Next
 
-                    ' With Row = 10 and RowCount = 3, the insert position is 12, the last replaced
-                    ' row. The positional convention of AddArticlesOrGroupsToGroup decides where
+                    ' With Row = 10 and RowCount = 3, the insert position is 13, just after the last
+                    ' replaced row. The positional convention of AddArticlesOrGroupsToGroup decides where
                     ' the new rows land.
-                    clundo.AddArticlesOrGroupsToGroup(CurrentGroupID, LastImage, wbView2.RangeSelection.Row + wbView2.RangeSelection.RowCount - 1, True)
+                    clundo.AddArticlesOrGroupsToGroup(CurrentGroupID, LastImage, wbView2.RangeSelection.Row + wbView2.RangeSelection.RowCount, True)
                 Else
                     ReplaceArticles(data, data.Articles.Count, wbView2.RangeSelection.Row)
                 End If
