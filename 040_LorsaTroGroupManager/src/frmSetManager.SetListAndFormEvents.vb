@@ -30,7 +30,7 @@ Partial Public Class frmSetManager
             If MouseDown Then
                 ' On mouse down, a row with no quantity starts Timer2 with a 500 ms delay and
                 ' remembers the range. Any non-null range returns True here.
-                If SelectedRange.Row >= 1 And SelectedRange.RowCount <= MaxRow Then
+                If SelectedRange.Row >= 1 And SelectedRange.Row <= MaxRow Then
                     If GroupValues(SelectedRange.Row, ColQuantity) Is Nothing OrElse
                    GroupValues(SelectedRange.Row, ColQuantity).Text = "" Then
                         ClickedRange = SelectedRange
@@ -41,7 +41,7 @@ Partial Public Class frmSetManager
                 Return True
             Else
                 ' Without the button down, only rows that have a quantity count as draggable.
-                If SelectedRange.Row >= 1 And SelectedRange.RowCount <= MaxRow Then
+                If SelectedRange.Row >= 1 And SelectedRange.Row <= MaxRow Then
                     If Not GroupValues(SelectedRange.Row, ColQuantity) Is Nothing AndAlso
                    GroupValues(SelectedRange.Row, ColQuantity).Text <> "" Then
                         Return True
@@ -191,6 +191,8 @@ Partial Public Class frmSetManager
         ' leaves an outer caller's flag in place.
         Dim OldOwnChangesBusy As Boolean = OwnChangesBusy
         OwnChangesBusy = True
+        Dim selCMD As DbCommand = Nothing
+        Dim reader As DbDataReader = Nothing
 
         Try
             VarCols = GetColumnDefinitionMap()
@@ -229,11 +231,11 @@ Partial Public Class frmSetManager
             ' The field-name list is stored under key 3 of the validation list data.
             ValidationListData.Add(3, fieldnamesData)
 
-            Dim selCMD As DbCommand = GroupDB.GetNewCommand
+            selCMD = GroupDB.GetNewCommand
             selCMD.CommandText = "select RowID,* from " & GroupDB.DatabaseInfo.ViewName & _
                                  getFilterCondition()
 
-            Dim reader As DbDataReader = selCMD.ExecuteReader
+            reader = selCMD.ExecuteReader
             ' When the filter matches nothing, the full list is shown instead and the method
             ' returns False so the caller can tell.
             If Not reader.HasRows Then
@@ -336,6 +338,8 @@ Partial Public Class frmSetManager
         Catch ex As Exception
             Utility.MyError(ex, True)
         Finally
+            If reader IsNot Nothing Then reader.Close()
+            If selCMD IsNot Nothing Then selCMD.Dispose()
             OwnChangesBusy = OldOwnChangesBusy
             ProtectWorkBooks()
         End Try
