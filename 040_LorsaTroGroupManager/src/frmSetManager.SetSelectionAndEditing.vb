@@ -102,8 +102,8 @@ Partial Public Class frmSetManager
         CreateNewGroup = -1
         Dim n As Integer
         ' Up to 100 references are tried. Attempt 0 uses the plain name and attempts 1 to 99 use
-        ' the numbered name. Any exception in an attempt, not only a duplicate reference, moves on
-        ' to the next name.
+        ' the numbered name. An exception before the group exists moves on to the next name. Once
+        ' the group exists, a later exception removes it again and ends the loop.
         For n = 0 To 99
             Try
                 ' Each attempt unprotects and then reprotects through its own Finally, so a failed
@@ -128,6 +128,15 @@ Partial Public Class frmSetManager
 
                 Exit For
             Catch ex As Exception
+                If CreateNewGroup <> -1 Then
+                    Try
+                        GroupDB.DeleteGroup(CreateNewGroup)
+                    Catch
+                    End Try
+                    CreateNewGroup = -1
+                    MelneRia.Utility.MyError(ex, True)
+                    Exit For
+                End If
             Finally
                 ProtectWorkBooks()
             End Try
