@@ -86,7 +86,8 @@ Partial Public Class frmSetManager
             ' selection is kept.
             If myRowNr = 1 And MyColNr <> 0 Then
                 If CurrentViewMode = LorsaTro.Common.ViewMode.Editing Then
-                    Dim myRange As IRange = WbView1.RangeSelection.EntireColumn.Intersect(GroupSheet.UsedRange).Subtract(GroupSheet.Range(0, 0, 1, 0).EntireRow)
+                    Dim myRange As IRange = WbView1.RangeSelection.EntireColumn.Intersect(GroupSheet.UsedRange)
+                    If myRange IsNot Nothing Then myRange = myRange.Subtract(GroupSheet.Range(0, 0, 1, 0).EntireRow)
 
                     If Not myRange Is Nothing Then
                         WbView1.RangeSelection = myRange
