@@ -495,7 +495,7 @@ Partial Public Class frmSetManager
     End Sub
 
     Private Sub SetPanel2Text(ByVal node As System.Windows.Forms.TreeNode)
-        If node.Tag Is Nothing Then
+        If node.Tag IsNot Nothing Then
             lblPanel3Top.Text = My.Resources.Resources.GRP_ListOfArticles
         Else
             lblPanel3Top.Text = My.Resources.Resources.GRP_NoGroupSelected
