@@ -410,6 +410,7 @@ Partial Public Class frmSetManager
 
             Dim form As New SpreadsheetGear.Windows.Forms.ShapeExplorer(wbView2.ActiveWorkbookSet)
             form.ShowDialog(wbView2)
+            form.Dispose()
 
             Dim NewRange As IRange
             NewRange = Utility.GetLinkedCell(sh)
@@ -448,6 +449,7 @@ Partial Public Class frmSetManager
 
                 Dim form As New SpreadsheetGear.Windows.Forms.ChartExplorer(wbView2.ActiveWorkbookSet)
                 form.ShowDialog(wbView2)
+                form.Dispose()
 
                 MustBeStored = True
             End If
