@@ -260,6 +260,49 @@ End Namespace
         End Try
     End Sub
 
+    ''' <summary>
+    ''' In the macro list (ribbon "Open macro") the name column is sorted descending, then a macro package is imported:
+    ''' the rebuilt list is sorted ascending and its header carries that one mark.
+    ''' </summary>
+    <Fact>
+    Public Sub AMacroImportedIntoAListSortedDescendingLeavesOneMarkOnTheHeader()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Dim package = Path.Combine(EstimateWindowTests.TheProgram().Folder, "costs_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(package)
+        File.WriteAllText(Path.Combine(package, "Costs.vb"), "Namespace QDV_Macro" & vbCrLf & "End Namespace" & vbCrLf)
+        w.MatchingEstimate.MyAPI.StretchDirectory(package, package & ".QDVMACRO")
+        Dim name As String = Nothing, header As String = Nothing
+        Dim answer = EstimateWindowTests.AnswerDialogsSoon(New List(Of String),
+            Function(f)
+                If f.GetType().Name <> "frmOpenMacro" Then Return False
+                Dim list = CType(EstimateModulesTests.Friendly(f, "lstFiles"), ListView)
+                name = list.Columns(0).Text.TrimStart(">"c)
+                ' the user clicks the name header until it sorts descending
+                For i = 1 To 2
+                    If list.Columns(0).Text.StartsWith("<<") Then Exit For
+                    GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(list, {New ColumnClickEventArgs(0)})
+                Next
+                ' the file dialog of Import is given the package
+                Dim files = EstimateWindowTests.AnswerDialogsSoon(New List(Of String), Function(d) d Is f OrElse EstimateWindowTests.TypeFileName(d, package & ".QDVMACRO"))
+                Try
+                    CType(EstimateModulesTests.Friendly(f, "btnImport"), Button).PerformClick()
+                Finally
+                    files.Stop()
+                End Try
+                header = list.Columns(0).Text
+                f.Close()
+                Return True
+            End Function)
+        Try
+            w.Form_Activate(Nothing, Nothing)
+            Elegant.Ui.ApplicationCommands.OpenQDVMacro.Execute()
+        Finally
+            answer.Stop()
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+        Assert.Equal(">>" & name, header)
+    End Sub
+
     ''' <summary>The first row inserted through the user API into a custom table of a management database whose rows were never read.</summary>
     <Fact>
     Public Sub ARowIsInsertedIntoACustomTableOfTheManagementDatabase()

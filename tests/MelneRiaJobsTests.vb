@@ -85,6 +85,28 @@ Public Class MelneRiaJobsTests
     End Sub
 
     <Fact>
+    Public Sub FormatCellsLeavesMixedFillPatternsAlone()
+        Using sheet As New Sheet
+            sheet.Cells("B2").Interior.Pattern = Pattern.Gray50
+            sheet.Cells("C2").Interior.Pattern = Pattern.Solid
+            sheet.Cells("B2:C2").Select()
+            ' the user opens the Fill tab and presses OK without choosing a pattern; the second time
+            ' the dialog opens on that tab
+            For Each visit In {1, 2}
+                Run(Elegant.Ui.ApplicationCommands.FormatCells,
+                    Function(f)
+                        If Not TypeOf f Is MelneRia.FormatCells.FormatCellsDialog Then Return False
+                        CType(Find(f, "tabControl1"), Elegant.Ui.TabControl).SelectedTabPage = CType(Find(f, "tabFill"), Elegant.Ui.TabPage)
+                        Press(f, "btnOk")
+                        Return True
+                    End Function)
+                Assert.Equal(Pattern.Gray50, sheet.Cells("B2").Interior.Pattern)
+                Assert.Equal(Pattern.Solid, sheet.Cells("C2").Interior.Pattern)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MovingTheOnlySheetToTheEndLeavesItInPlace()
         Using sheet As New Sheet
             Dim shown = Run(Elegant.Ui.ApplicationCommands.MoveSheet,
@@ -333,6 +355,47 @@ Public Class MelneRiaJobsTests
             Assert.False(w.MatchingEstimate.GetGlobalVariables(-1).ContainsKey("GLV_Rate"))
         Finally
             EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ACaptionPastedOnAnotherSheetLeavesTheCopiedSheetsCaptions()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim file = Path.Combine(p.Folder, "wbs_" & Guid.NewGuid().ToString("N") & ".qdv")
+        p.Api.CreateEstimate(file, True)
+        Dim es = p.Api.OpenEstimate(file, 1, True)
+        Try
+            ' a free field, so the free fields' sheet has a row with a shown name
+            es.WbsFieldsRepository.AddField(es.WbsFieldsRepository.CreateFieldInstance(Ixdaza.CommonApi.WbsFieldKind.FreeField, "MyFree"))
+            Dim manager As New MelneRia.WbsFieldManager(p.Api, es.WbsFieldsRepository, es)
+            Dim view = CType(Find(manager, "wbView"), MelneRia.MyWorkbookView)
+            Dim natives = view.ActiveWorkbook.Worksheets(2).Cells, frees = view.ActiveWorkbook.Worksheets(0).Cells
+            Dim before As String = Nothing
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String),
+                        Function(f)
+                            If f IsNot manager OrElse before IsNot Nothing Then Return False
+                            before = natives(2, 20).Text
+                            ' the second native field's shown name is copied onto the free field's
+                            view.ActiveWorkbook.Worksheets(2).Select()
+                            natives(3, 3).Select()
+                            view.ContextMenuStrip.Items("CopyToolStripMenuItem").PerformClick()
+                            view.ActiveWorkbook.Worksheets(0).Select()
+                            frees(2, 3).Select()
+                            view.ContextMenuStrip.Items("PasteToolStripMenuItem").PerformClick()
+                            Press(f, "btnCancel")
+                            Return True
+                        End Function)
+            Try
+                manager.ShowDialog(False, -1)
+            Finally
+                t.Stop()
+            End Try
+            Assert.Equal(natives(3, 3).Text, frees(2, 3).Text)
+            Assert.Equal(before, natives(2, 20).Text)
+            Assert.Equal(natives(3, 20).Text, frees(2, 20).Text)
+            manager.Dispose()
+        Finally
+            es.CloseEstimate()
         End Try
     End Sub
 

@@ -147,6 +147,70 @@ Public Class SetManagerTests
     End Sub
 
     <Fact>
+    Public Sub MoreArticlesThanSelectedRowsAreAddedAfterTheReplacedRows()
+        Dim p = TheProgram()
+        Dim file = NewSetDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As frmSetManager = Nothing
+        Try
+            manager = OpenSetManager(p, file)
+            SelectSet(manager, "REF1")
+            Dim content As MelneRia.MyWorkbookView = EstimateModulesTests.Friendly(manager, "wbView2")
+            Dim articles = content.ActiveWorkbook.Worksheets(0)
+            Dim image = Function(refs As String()) As ArticleDatabase.ArticlesImage
+                            Dim img As New ArticleDatabase.ArticlesImage
+                            For Each r In refs
+                                img.Articles.Add(New ArticleDatabase.ArticlesImage.ArticlesImg With {.Reference = r, .Description = r, .Quantity = 1})
+                            Next
+                            Return img
+                        End Function
+            Dim completed As Boolean
+            ' the article manager's Insert on the header row: A and B become the set's articles
+            content.RangeSelection = articles.Cells(0, 0).EntireRow
+            manager.DetailCopyArticles(Nothing, image({"A", "B"}), False, completed)
+            ' its Insert with replace of X, Y and Z over both rows: Z follows them
+            content.RangeSelection = articles.Range(2, 0, 3, 0).EntireRow
+            completed = False
+            manager.DetailCopyArticles(Nothing, image({"X", "Y", "Z"}), True, completed)
+            Report(shown)
+            Assert.True(completed)
+            Assert.Equal({"X", "Y", "Z", ""}, Enumerable.Range(2, 4).Select(Function(r) articles.Cells(r, 2).Text))
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheSetListGetsItsScrollBarBackWhenTheInRowWorkbookCloses()
+        Dim p = TheProgram()
+        Dim file = NewSetDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As frmSetManager = Nothing
+        Try
+            manager = OpenSetManager(p, file)
+            SelectSet(manager, "REF2")
+            Dim list As MelneRia.MyWorkbookView = EstimateModulesTests.Friendly(manager, "wbView1")
+            ' the user creates the in-row workbook of REF2, then closes it
+            GetType(frmSetManager).GetMethod("CreateInRowWorkbook", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(manager, Nothing)
+            Pump(300)
+            Dim embedded = EstimateModulesTests.Friendly(manager, "clEmbed")
+            Assert.NotNull(embedded)
+            Assert.False(list.ActiveWorkbookWindowInfo.DisplayHorizontalScrollBar)
+            CType(EstimateModulesTests.Friendly(embedded, "CloseToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            Pump(300)
+            Report(shown)
+            Assert.Null(EstimateModulesTests.Friendly(manager, "clEmbed"))
+            Assert.True(list.ActiveWorkbookWindowInfo.DisplayHorizontalScrollBar)
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheSetManagerSwitchesBetweenReducedStandardAndEditingViews()
         Dim p = TheProgram()
         Dim file = NewSetDatabase(p.Api, p.Folder)
@@ -170,6 +234,32 @@ Public Class SetManagerTests
             manager = clSetManagement.GroupManagers.Single(Function(m) m.GetdatabaseName.ToLower = file.ToLower)
             Assert.Equal(LorsaTro.Common.ViewMode.Editing, manager.CurrentViewMode)
             Assert.Same(p.MainWindow, manager.MdiParent)
+        Finally
+            t.Stop()
+            If manager IsNot Nothing Then manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AClickOnTheFieldNameOfAnEmptyColumnInTheEditingViewGivesNoError()
+        Dim p = TheProgram()
+        Dim file = NewSetDatabase(p.Api, p.Folder)
+        Dim shown As New List(Of String)
+        Dim t = EstimateWindowTests.AnswerDialogsSoon(shown)
+        Dim manager As frmSetManager = Nothing
+        Try
+            manager = OpenSetManager(p, file)
+            Assert.Equal(LorsaTro.Common.ViewMode.Editing, manager.CurrentViewMode)
+            Dim list As MelneRia.MyWorkbookView = EstimateModulesTests.Friendly(manager, "wbView1")
+            Dim sheet As SpreadsheetGear.IWorksheet = EstimateModulesTests.Friendly(manager, "GroupSheet")
+            Dim before = EstimateModulesTests.ErrorLength()
+            ' row 1 (the field names) of a column right of the used ones
+            list.RangeSelection = sheet.Cells(1, sheet.UsedRange.Column + sheet.UsedRange.ColumnCount + 1)
+            Pump(200)
+            Dim errors = EstimateModulesTests.ErrorsSince(before)
+            Report(shown)
+            Assert.Equal("", errors)
+            Assert.True(CBool(EstimateModulesTests.Friendly(manager, "ColumnSelected")))
         Finally
             t.Stop()
             If manager IsNot Nothing Then manager.Close()
