@@ -289,7 +289,8 @@ Public Class MainWindowJobsTests
             Dim what = CType(Member(p.MainWindow, "ComboBoxPrintWhat"), Elegant.Ui.ComboBox)
             If what.SelectedItem Is Nothing Then what.SelectedIndex = 0
             Dim preview = Member(Member(p.MainWindow, "PrintPreviewControl"), "PrintPreviewControl")
-            Assert.True(WaitFor(Function() CInt(Member(preview, "PageCount")) > 0), "no page previewed")
+            ' a refresh clears the document for 100 ms before it sets the new one
+            Assert.True(WaitFor(Function() CInt(Member(preview, "PageCount")) > 0 AndAlso Member(preview, "Document") IsNot Nothing), "no page previewed")
             ' the pane draws it: a white page over much of the preview (a preview left at its first size shows nothing)
             Dim pane = CType(preview, Control)
             Dim shot As New Drawing.Bitmap(Math.Max(1, pane.Width), Math.Max(1, pane.Height))
