@@ -399,4 +399,40 @@ Public Class MelneRiaJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheFormulaEditorOpensOnAFieldsFormulaCell()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim file = Path.Combine(p.Folder, "wbs_" & Guid.NewGuid().ToString("N") & ".qdv")
+        p.Api.CreateEstimate(file, True)
+        Dim es = p.Api.OpenEstimate(file, 1, True)
+        Try
+            es.WbsFieldsRepository.AddField(es.WbsFieldsRepository.CreateFieldInstance(Ixdaza.CommonApi.WbsFieldKind.FreeField, "MyFree"))
+            Dim manager As New MelneRia.WbsFieldManager(p.Api, es.WbsFieldsRepository, es)
+            Dim view = CType(Find(manager, "wbView"), MelneRia.MyWorkbookView)
+            Dim shown As New List(Of String), asked = False
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(shown,
+                        Function(f)
+                            If f IsNot manager Then Return False
+                            If asked Then Return True
+                            asked = True
+                            ' the free field's formula cell, then the menu's formula editor
+                            view.ActiveWorkbook.Worksheets(0).Cells(2, 10).Select()
+                            f.BeginInvoke(Sub()
+                                              view.ContextMenuStrip.Items("FormulaEditorToolStripMenuItem").PerformClick()
+                                              Press(f, "btnCancel")
+                                          End Sub)
+                            Return True
+                        End Function)
+            Try
+                manager.ShowDialog(False, -1)
+            Finally
+                t.Stop()
+            End Try
+            Assert.Contains(shown, Function(s) s.StartsWith("MelneRia.frmFormulaEditor"))
+            manager.Dispose()
+        Finally
+            es.CloseEstimate()
+        End Try
+    End Sub
+
 End Class
