@@ -714,16 +714,16 @@ Public Class frmVersions
         If FireEvents Then If frmestimate.FireUserEvent("On_Before_Freeze") Then Return False
         ' The frozen flag is written before ReIndexAll so the recalculation runs with it set. Each
         ' failure branch below writes it back to 0 before returning.
-        estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(1), Estimate.EGlobalVarAccess.Writing, False)
+        estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, 1, Estimate.EGlobalVarAccess.Writing, False)
         GlobalVariablesInError = New List(Of String)
         Select Case frmestimate.ReIndexAll(True, GlobalVariablesInError)
             Case 1
                 MsgBox(My.Resources.Resources.SynchroWithPMNotPossbile, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
-                estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(0), Estimate.EGlobalVarAccess.Writing, False)
+                estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, 0, Estimate.EGlobalVarAccess.Writing, False)
                 Return False
             Case 2
                 MsgBox(My.Resources.Resources.CalculationProblemsOnFreeze, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
-                estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(0), Estimate.EGlobalVarAccess.Writing, False)
+                estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, 0, Estimate.EGlobalVarAccess.Writing, False)
                 Return False
             Case 3
                 Dim str As String = My.Resources.Resources.GlobalVariablesInError
@@ -731,12 +731,12 @@ Public Class frmVersions
                     str = str & vbCrLf & "-" & item
                 Next
                 MsgBox(str, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
-                estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(0), Estimate.EGlobalVarAccess.Writing, False)
+                estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, 0, Estimate.EGlobalVarAccess.Writing, False)
                 Return False
         End Select
 
         If Not frmestimate.StoreBlobs() Then
-            estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(0), Estimate.EGlobalVarAccess.Writing, False)
+            estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, 0, Estimate.EGlobalVarAccess.Writing, False)
             Return False
         End If
         estimate.StoreBlobs(True, True, True)
@@ -744,7 +744,7 @@ Public Class frmVersions
         estimate.CreateNewProgressStatement(2, CloseComment, frmestimate.CreationDate, frmestimate.CreationComment, Environment.UserName, FreezeDate)
         estimate.CommitTransaction()
         ' The flag is rewritten with read-only access once the frozen version is stored.
-        estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, CInt(1), Estimate.EGlobalVarAccess.ReadOnly, False)
+        estimate.WriteGlobalVariable("SYS_Version_Frozen", Estimate.EGlobalVarType.type_integer, 1, Estimate.EGlobalVarAccess.ReadOnly, False)
         estimate.VersionFrozen = True
         frmestimate.SaveEstimate()
         LoadGrid()
