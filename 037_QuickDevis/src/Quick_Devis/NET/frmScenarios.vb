@@ -927,7 +927,6 @@ Public Class frmScenarios
     ''' prefix.
     ''' </summary>
     Private Function AdaptReferencesInFormulas(ByVal formula As String, ByVal theOldRowNewRowDictionary As Dictionary(Of Integer, Integer)) As String
-        Dim ReturnString As String
         Dim InDoubleQuotes As Boolean = False
         Dim Reference As String = ""
         Dim ResultString As String = ""
@@ -996,8 +995,7 @@ Public Class frmScenarios
             End Select
             ResultString = ResultString + c
         Next
-        ReturnString = ResultString.Trim
-        Return ReturnString
+        Return ResultString.Trim
     End Function
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
