@@ -290,7 +290,6 @@ Public Class frmListExcelMacros
         Next
 
         If AlreadyIn = True Then
-            Dim NewNameWithoutExtention As String
             Dim CounterFindName As Integer = 0
             For Index As Integer = 1 To 1000
                 CounterFindName = Index
@@ -303,8 +302,7 @@ Public Class frmListExcelMacros
                 Next
                 If FoundIt = False Then Exit For
             Next
-            NewNameWithoutExtention = NameToAdapt & "~" & CounterFindName.ToString
-            Return NewNameWithoutExtention
+            Return NameToAdapt & "~" & CounterFindName.ToString
         Else
             Return NameToAdapt
         End If
