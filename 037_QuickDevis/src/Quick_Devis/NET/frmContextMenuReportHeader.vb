@@ -18,16 +18,15 @@ Public Class frmContextMenuReportHeader
     End Sub
     Public Sub AttachContextMenu()
 
-        ' Replaces any menu the view already had. CType throws if wbView is not a SpreadsheetGear
-        ' WorkbookView.
-        CType(clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ContextMenuStrip = ContextMenuHeader
+        ' Replaces any menu the view already had.
+        clReport.wbView.ContextMenuStrip = ContextMenuHeader
 
     End Sub
     Public Sub DetachContextMenu()
 
         ' Leaves the view with no context menu at all; a menu it had before AttachContextMenu is
         ' not restored.
-        CType(clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ContextMenuStrip = Nothing
+        clReport.wbView.ContextMenuStrip = Nothing
 
     End Sub
 
