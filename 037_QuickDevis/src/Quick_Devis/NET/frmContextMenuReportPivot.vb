@@ -10,12 +10,11 @@ Public Partial Class frmContextMenuReportPivot
         InitializeComponent()
     End Sub
     Public Sub AttachContextMenu()
-        ' The cast throws unless wbView is a WorkbookView. The menu is disposed with this form,
-        ' not on detach.
-        CType(clReport.wbView, WorkbookView).ContextMenuStrip = Me.ContextMenuHeader
+        ' The menu is disposed with this form, not on detach.
+        clReport.wbView.ContextMenuStrip = Me.ContextMenuHeader
     End Sub
     Public Sub DetachContextMenu()
-        CType(clReport.wbView, WorkbookView).ContextMenuStrip = Nothing
+        clReport.wbView.ContextMenuStrip = Nothing
     End Sub
 
     Private Sub ConfigureAvailableColumnsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ConfigureAvailableColumnsToolStripMenuItem.Click
