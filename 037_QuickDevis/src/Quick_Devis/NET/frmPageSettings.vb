@@ -32,7 +32,7 @@ Partial Public Class frmPageSettings
         ' Only overhead reports read the worksheet's page setup. All other reports read the stored
         ' report settings.
         If TypeOf clReport Is clReportsOverhead Then
-            With CType(clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.PageSetup
+            With clReport.wbView.ActiveWorksheet.PageSetup
                 rbOrientLandscape.Checked = IIf(.Orientation = PageOrientation.Landscape, True, False)
                 rbOrientPortrait.Checked = IIf(.Orientation = PageOrientation.Portrait, True, False)
                 chkPrintBW.Checked = .BlackAndWhite
@@ -141,7 +141,7 @@ Partial Public Class frmPageSettings
 
                 ' We only create a collection with the paper size from our PageSetup.
                 If TypeOf clReport Is clReportsOverhead Then
-                    PaperSizes.Add(CType(clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.PageSetup.PaperSize, Nothing)
+                    PaperSizes.Add(clReport.wbView.ActiveWorksheet.PageSetup.PaperSize, Nothing)
                 Else
                     PaperSizes.Add(CType(ReportSettings.PaperSize, System.Drawing.Printing.PaperKind), Nothing)
                 End If
@@ -166,7 +166,7 @@ Partial Public Class frmPageSettings
                 lstPapers.Items.Add(psPaperSize)
 
                 If TypeOf clReport Is clReportsOverhead Then
-                    If CType(clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.PageSetup.PaperSize = oPaperSize Then
+                    If clReport.wbView.ActiveWorksheet.PageSetup.PaperSize = oPaperSize Then
                         lstPapers.SelectedItem = psPaperSize
                         bFound = True
                     End If
@@ -222,7 +222,7 @@ Partial Public Class frmPageSettings
         ' Overhead and pivot reports write to the worksheet page setup. Every report except
         ' overhead also writes ReportSettings, so pivot reports update both.
         If (TypeOf clReport Is clReportsOverhead) OrElse (TypeOf clReport Is clReportsPivot) Then
-            With CType(clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.PageSetup
+            With clReport.wbView.ActiveWorksheet.PageSetup
                 ' If no enum name equals the selected entry, for example when nothing is selected,
                 ' the paper size keeps its current value.
                 For Each wsPaperSize As SpreadsheetGear.PaperSize In [Enum].GetValues(GetType(SpreadsheetGear.PaperSize))
