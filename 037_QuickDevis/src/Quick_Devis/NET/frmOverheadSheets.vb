@@ -17,7 +17,7 @@ Public Class frmOverheadSheets
         'Add a fake sheet, cause wb is empty
 
 
-        Dim dummySheet As IWorksheet = DirectCast(clreport.wbView, WorkbookView).ActiveWorkbook.Worksheets.AddBefore(DirectCast(clreport.wbView, WorkbookView).ActiveWorkbook.Worksheets.Item(0))
+        Dim dummySheet As IWorksheet = clreport.wbView.ActiveWorkbook.Worksheets.AddBefore(clreport.wbView.ActiveWorkbook.Worksheets.Item(0))
 
         ' Naming can throw, for example when a sheet of that name already exists; the copy still
         ' works with the default name, so the error is ignored.
@@ -39,7 +39,7 @@ Public Class frmOverheadSheets
 
                     ' A report sheet with the same name blocks the copy. The key stays out of
                     ' NamesMapping, so the item shows unticked next time.
-                    If DirectCast(clreport.wbView, WorkbookView).ActiveWorkbook.Worksheets(key) Is Nothing Then 'Ok plus de une avec même nom
+                    If clreport.wbView.ActiveWorkbook.Worksheets(key) Is Nothing Then 'Ok plus de une avec même nom
 
                         'Copie de la sheet
                         Dim currentSheet As IWorksheet = olddoc.Worksheets(key).CopyAfter(currentCopySheet)
@@ -80,7 +80,7 @@ Public Class frmOverheadSheets
                     End If
                 Else 'Was copied previously
                     ' An already copied sheet becomes the anchor, so new copies land after it.
-                    currentCopySheet = DirectCast(clreport.wbView, WorkbookView).ActiveWorkbook.Worksheets(clreport.NamesMapping(key))
+                    currentCopySheet = clreport.wbView.ActiveWorkbook.Worksheets(clreport.NamesMapping(key))
                 End If
 
             Else 'pas sélectionnée pour copie
@@ -88,7 +88,7 @@ Public Class frmOverheadSheets
                 If clreport.NamesMapping.ContainsKey(key) = True Then 'Est déjà copiée
                     'On la remove
 
-                    Dim sheetToRemove As IWorksheet = DirectCast(clreport.wbView, WorkbookView).ActiveWorkbook.Worksheets(clreport.NamesMapping(key))
+                    Dim sheetToRemove As IWorksheet = clreport.wbView.ActiveWorkbook.Worksheets(clreport.NamesMapping(key))
                     ' Uses the sheet name before Delete, so the tracking lists drop it.
                     If clreport.NativeSheets.Contains(sheetToRemove.Name) Then
                         clreport.NativeSheets.Remove(sheetToRemove.Name)
