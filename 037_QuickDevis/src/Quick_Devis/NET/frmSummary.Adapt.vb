@@ -852,10 +852,10 @@ Partial Public Class frmSummary
                 ' Every row below the last written row is hidden. With other custom columns, their
                 ' last row gets a thin bottom border and hiding starts right after it; otherwise
                 ' hiding starts one row higher.
-                SumWorksheet.Cells(RowInGrid, 0, CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.MaxRows - 1, 0).EntireRow.Hidden = True
+                SumWorksheet.Cells(RowInGrid, 0, wbView.ActiveWorkbookSet.MaxRows - 1, 0).EntireRow.Hidden = True
 
             Else
-                SumWorksheet.Cells(RowInGrid - 1, 0, CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.MaxRows - 1, 0).EntireRow.Hidden = True
+                SumWorksheet.Cells(RowInGrid - 1, 0, wbView.ActiveWorkbookSet.MaxRows - 1, 0).EntireRow.Hidden = True
             End If
         Catch ex As Exception
             ' Errors are reported and not rethrown. The sheet keeps what was written so far, and
