@@ -216,7 +216,7 @@ Public Class frmBookMarklist
             _FrmEstimate.clMinutes.Search(mySearchData, True)
             Dim appelee As String = ""
             Dim cpt As Integer = 0
-            With CType(_FrmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+            With _FrmEstimate.wbViewMinutes.ActiveWorksheet
                 ' One mnemonic can occupy several columns. The loop selects the occurrence whose
                 ' zero-based count equals PositionInTimeFrames; for example, 2 selects the third
                 ' matching column. It stops at the first column with no info or an empty ID.
@@ -229,7 +229,7 @@ Public Class frmBookMarklist
                     If appelee = "" Then Exit For
                     If appelee = ColumnMnemonic Then
                         If cpt >= PositionInTimeFrames Then
-                            .Cells(CType(_FrmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveCell.Row, a).Select()
+                            .Cells(_FrmEstimate.wbViewMinutes.ActiveCell.Row, a).Select()
                             Exit For
                         Else
                             cpt += 1
