@@ -814,7 +814,7 @@ Partial Public Class frmEstimate
             End If
         Else
 
-            Dim MacroList As Dictionary(Of String, String) = DirectCast(MacroOwner, Ixdaza.Macro.IMacroContainer).GetAllMacros()
+            Dim MacroList As Dictionary(Of String, String) = MacroOwner.GetAllMacros()
 
             Dim TempMacroFound As String = ""
             Dim TempExcelMacroName As String = ""
@@ -843,7 +843,7 @@ Partial Public Class frmEstimate
                 Dim MacroPath As String = MyAPI.GetQdvTempFileName("qdvxlmacro", "QDVtemp_", False)
 
                 Try
-                    DirectCast(MacroOwner, Ixdaza.Macro.IMacroContainer).GetMacro(KeyExcelMacro, MacroPath, True)
+                    MacroOwner.GetMacro(KeyExcelMacro, MacroPath, True)
                 Catch myerr As Exception
                     MsgBox(My.Resources.Resources.UnableToGetXLMacro & vbCrLf & vbCrLf & myerr.Message & "!", MsgBoxStyle.Exclamation, "", Nothing)
 

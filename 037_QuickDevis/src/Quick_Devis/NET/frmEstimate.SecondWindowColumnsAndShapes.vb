@@ -583,8 +583,7 @@ Partial Public Class frmEstimate
 
     Private Sub ButtonFunctionsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ButtonFunctionsToolStripMenuItem.Click
 
-        ' CType throws InvalidCastException if MacroOwner does not implement IMacroContainer.
-        Dim AllMacros As Dictionary(Of String, String) = CType(MacroOwner, Ixdaza.Macro.IMacroContainer).GetAllMacros()
+        Dim AllMacros As Dictionary(Of String, String) = MacroOwner.GetAllMacros()
         If clControls.ButtonFunctions(wbViewOverhead, "_OVERHEAD", ShapeExplorerBusy, AllMacros) Then
             clOverhead.SetCurrentlyEditingIfUserSheet(Nothing)
         End If
