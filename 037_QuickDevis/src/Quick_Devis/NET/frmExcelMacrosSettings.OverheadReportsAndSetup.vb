@@ -490,7 +490,7 @@ Partial Public Class frmExcelMacrosSettings
             If Me._GUID <> "" Then
                 Dim strMacroTypeExcel As String = "#EXCEL#"
                 Try
-                    CType(_FrmEstimate.MacroOwner, Ixdaza.Macro.IMacroContainer).SaveMacro(strMacroTypeExcel & Me._GUID, _FullPath, _MacroName & "|" & _RootPath)
+                    _FrmEstimate.MacroOwner.SaveMacro(strMacroTypeExcel & Me._GUID, _FullPath, _MacroName & "|" & _RootPath)
                     ' Flags the estimate as modified, so the stored macro is kept when the
                     ' estimate is saved.
                     Me._FrmEstimate.MatchingEstimate.MustBeSaved = True
