@@ -272,10 +272,10 @@ Partial Public Class frmEstimate
             .IsFromEventMacro = isFromEventMacro
             .IsForeignMacro = isForeignMacro
 
-            .Estimate = CType(EstimateInUserAPIFormat, Ixdaza.UserApi.IEstimate)
+            .Estimate = EstimateInUserAPIFormat
             ' Points back at the same object being returned, so both views of the context carry
             ' identical values.
-            .ActiveEstimateContext = CType(newCallingContext, Ixdaza.UserApi.IEstimateCallingContext)
+            .ActiveEstimateContext = newCallingContext
 
 
         End With
