@@ -606,7 +606,7 @@ Public Class frmEditProfile
                         For Each ws As IWorksheet In wbToView.Worksheets
                             ' A sheet is listed only if it is not visible in the workbook or
                             ' carries the {HIDESHEET} marker in A1 or A2.
-                            If CType(ws, ISheet).Visible <> SheetVisibility.Visible OrElse ws.Cells("A1").Text = "{HIDESHEET}" OrElse ws.Cells("A2").Text = "{HIDESHEET}" Then
+                            If ws.Visible <> SheetVisibility.Visible OrElse ws.Cells("A1").Text = "{HIDESHEET}" OrElse ws.Cells("A2").Text = "{HIDESHEET}" Then
                                 ' LIST BOX sheets are listed only when IV5 is empty.
                                 If ws.Cells("IV2").Text <> "LIST BOX" OrElse ws.Cells("IV5").Text = "" Then
                                     FillOverheadSheet(Row, ws, tabname, tp.Tag)
@@ -930,7 +930,7 @@ Public Class frmEditProfile
                 Row = Row + 1
 
                 For Each ws As IWorksheet In currentEstimate.GetOverheadWorkbook.Worksheets
-                    If CType(ws, ISheet).Visible <> SheetVisibility.Visible Then
+                    If ws.Visible <> SheetVisibility.Visible Then
                         If ws.Cells("IV2").Text <> "LIST BOX" OrElse ws.Cells("IV5").Text = "" Then
                             FillOverheadSheet(Row, ws, tabname, tp.Tag)
                             Dim sheetProfile As UserProfile.Profile = UserProfile.GetSheetProfile(tp.Tag, wsheet2.Cells(Row, cols.SheetID1).Text, wsheet2.Cells(Row, cols.SheetID2).Text, wsheet2.Cells(Row, cols.SheetID3).Text, False)
