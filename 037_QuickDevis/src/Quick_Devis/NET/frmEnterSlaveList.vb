@@ -128,11 +128,11 @@ Public Class frmEnterSlaveList
                     ' Converts the numeric SlaveID_Column to a column letter, e.g. 3 + 64 = 67 =
                     ' "C", giving "C16". This holds only for columns 1 to 26.
                     ws.Cells(1, col).Formula = "=" & MdlQDV_NET.CtlNames & "!" & Chr(CUInt(QDAPI.SlaveID_Column) + 64) & "16"
-                    CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Unprotect("")
+                    ws.Workbook.Worksheets(MdlQDV_NET.CtlNames).Unprotect("")
                     ' Puts the slave list label into the control sheet cell that row 1's formula
                     ' points to, so row 1 shows that label.
-                    CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Cells(Chr(CUInt(QDAPI.SlaveID_Column) + 64) & "16").Value = My.Resources.OVHXLS_SlaveList
-                    CType(ws.Workbook, SpreadsheetGear.IWorkbook).Worksheets(MdlQDV_NET.CtlNames).Protect("")
+                    ws.Workbook.Worksheets(MdlQDV_NET.CtlNames).Cells(Chr(CUInt(QDAPI.SlaveID_Column) + 64) & "16").Value = My.Resources.OVHXLS_SlaveList
+                    ws.Workbook.Worksheets(MdlQDV_NET.CtlNames).Protect("")
                     estimate.SetColumnKind(ws, col, QDAPI.Estimate.SortOfColumn.SlaveName)
                     If NewColumn Then
                         Dim nbrows As Integer = estimate.GetNbOfRows(ws)
