@@ -544,7 +544,7 @@ Partial Public Class frmExcelMacrosSettings
                 ' second column of the first WBS sheet. When that cell holds a value, it is
                 ' appended, as in "Walls - 2.1".
                 If wksValue(BOQPosOnScreen + 1, 1) IsNot Nothing Then
-                    Label &= " - " & CStr(wksValue(BOQPosOnScreen + 1, 1).Text)
+                    Label &= " - " & wksValue(BOQPosOnScreen + 1, 1).Text
                 End If
                 NodeTask = Label
             End If
