@@ -49,7 +49,7 @@ Public Class frmOverheadSheets
                         clreport.NativeSheets.Add(key)
 
                         'Pour éviter que des choix décalent les charts
-                        Dim oldUsedAddress As String = CStr(olddoc.Worksheets(key).UsedRange.Address)
+                        Dim oldUsedAddress As String = olddoc.Worksheets(key).UsedRange.Address
 
                         ' Leaves the copy unprotected so the paste and lock changes below can
                         ' apply.
