@@ -473,7 +473,7 @@ Partial Class frmEstimate
                     LinesValues.Add("FORMULA_FOR_QUANTITY", Nothing)
                     MatchingEstimate.GetRowInfo(myContext.taskIndex, _
                                                             myContext.rowNumber, _
-                                                            CType(1, QDAPI.Estimate.GetRowInfoMode), _
+                                                            QDAPI.Estimate.GetRowInfoMode.Minutes, _
                                                             LinesValues, _
                                                             False, 0, True, True, Nothing, True)
 
@@ -560,7 +560,7 @@ Partial Class frmEstimate
                     LinesValues.Add("VARIABLES_FOR_SETS", Nothing)
                     MatchingEstimate.GetRowInfo(myContext.taskIndex, _
                                                             myContext.rowNumber, _
-                                                            CType(1, QDAPI.Estimate.GetRowInfoMode), _
+                                                            QDAPI.Estimate.GetRowInfoMode.Minutes, _
                                                             LinesValues, _
                                                             False, 0, True, True, Nothing, True)
 
