@@ -42,7 +42,7 @@ Partial Public Class frmSummary
             ' The workbook is saved under a temporary xlsx name and then opened with the program
             ' Windows associates with that file. Any failure goes to MyError.
             Dim NewFileName As String = estimate.MyAPI.GetQdvTempFileName("xlsx", "XLStats_", False)
-            WorkbookView1.ActiveWorkbook.SaveAs(NewFileName, CType(2, FileFormat))
+            WorkbookView1.ActiveWorkbook.SaveAs(NewFileName, FileFormat.OpenXMLWorkbook)
             Process.Start(NewFileName)
         Catch ex As Exception
             MyError(ex, True)
