@@ -640,19 +640,19 @@ Public Class frmScenarios
             ' Converts the stored zoom percent to the 0-100 slider scale, the inverse of
             ' ZoomSlider_ValueChanged. 10-100% maps to 0-50 and 100-400% maps to 50-100. Example:
             ' 250% gives (250 - 100) * 50 / 300 + 50 = 75.
-            Dim zm34 As Double = worksheetStored.WindowInfo.Zoom
-            Dim ZoomSave As Double = zm34
-            worksheet.WindowInfo.Zoom = zm34
-            If zm34 < 10 Then zm34 = 10
-            If zm34 > 400 Then zm34 = 400
-            If zm34 <= 100 Then
-                zm34 = (zm34 - 10) * (50 / 90)
+            Dim zoom As Double = worksheetStored.WindowInfo.Zoom
+            Dim ZoomSave As Double = zoom
+            worksheet.WindowInfo.Zoom = zoom
+            If zoom < 10 Then zoom = 10
+            If zoom > 400 Then zoom = 400
+            If zoom <= 100 Then
+                zoom = (zoom - 10) * (50 / 90)
             Else
-                zm34 = (zm34 - 100) * (50 / 300) + 50
+                zoom = (zoom - 100) * (50 / 300) + 50
             End If
-            If zm34 < 0 Then zm34 = 0
-            If zm34 > 100 Then zm34 = 100
-            Me.ZoomSliderScenarios.Value = zm34
+            If zoom < 0 Then zoom = 0
+            If zoom > 100 Then zoom = 100
+            Me.ZoomSliderScenarios.Value = zoom
 
             Me.Label1.Text = Format(ZoomSave, "0") + "%"
 
@@ -1622,18 +1622,18 @@ Public Class frmScenarios
 
     Private Sub ZoomSlider_ValueChanged(sender As Object, e As Elegant.Ui.SliderValueChangedEventArgs) Handles ZoomSliderScenarios.ValueChanged
         If Me.formloaded Then
-            Dim zm34 As Double = ZoomSliderScenarios.Value
+            Dim zoom As Double = ZoomSliderScenarios.Value
             ' Two linear pieces put 100% at the middle of the slider. 0-50 covers 10-100% (25
             ' gives 55%), and 50-100 covers 100-400% (75 gives 250%).
-            If zm34 < 50 Then
-                zm34 = zm34 * 1.8 + 10
+            If zoom < 50 Then
+                zoom = zoom * 1.8 + 10
             Else
-                zm34 = zm34 * 6 - 200
+                zoom = zoom * 6 - 200
             End If
-            If zm34 < 10 Then zm34 = 10
-            If zm34 > 400 Then zm34 = 400
-            Me.Label1.Text = Format(zm34, "0") + "%"
-            Me.theWorkbook.Worksheets(0).WindowInfo.Zoom = zm34
+            If zoom < 10 Then zoom = 10
+            If zoom > 400 Then zoom = 400
+            Me.Label1.Text = Format(zoom, "0") + "%"
+            Me.theWorkbook.Worksheets(0).WindowInfo.Zoom = zoom
             ' The zoom is saved with the workbook and restored by MixBothWorkbooks, so a zoom
             ' change counts as a change to save.
             Me.theWorkbook.IsModified = True
