@@ -41,17 +41,17 @@ Partial Public Class frmEstimate
         ' With no profile file, the caption shows the full estimate path, not shortened.
         If ProfileFile <> "" Then
 
-            Dim MacimatedCustFile As String = MatchingEstimate.FullPathOnDisk
+            Dim ShortenedEstimatePath As String = MatchingEstimate.FullPathOnDisk
             Dim FileDecomposed() = MatchingEstimate.FullPathOnDisk.Split("\")
             ' Paths with more than four segments keep the first two and last two, e.g.
             ' C:\a\b\c\d.qdv becomes C:\a\...\c\d.qdv.
-            If FileDecomposed.Count > 4 Then MacimatedCustFile = FileDecomposed(0) & "\" & FileDecomposed(1) & "\...\" & FileDecomposed(FileDecomposed.Count - 2) & "\" & FileDecomposed(FileDecomposed.Count - 1)
+            If FileDecomposed.Count > 4 Then ShortenedEstimatePath = FileDecomposed(0) & "\" & FileDecomposed(1) & "\...\" & FileDecomposed(FileDecomposed.Count - 2) & "\" & FileDecomposed(FileDecomposed.Count - 1)
 
             FileDecomposed = ProfileFile.Split("\")
             If FileDecomposed.Count > 4 Then ProfileFile = FileDecomposed(0) & "\" & FileDecomposed(1) & "\...\" & FileDecomposed(FileDecomposed.Count - 2) & "\" & FileDecomposed(FileDecomposed.Count - 1)
 
             ' Four spaces, then the profile path in parentheses after the estimate path.
-            Me.Text = MacimatedCustFile & "    (" & ProfileFile & ")"
+            Me.Text = ShortenedEstimatePath & "    (" & ProfileFile & ")"
         Else
             Me.Text = MatchingEstimate.FullPathOnDisk
         End If
