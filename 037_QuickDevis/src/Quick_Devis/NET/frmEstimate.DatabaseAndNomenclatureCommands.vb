@@ -396,7 +396,7 @@ Partial Public Class frmEstimate
     Private Sub NomenclaturesGroupBy_DataChanged(sender As Object, e As CommandDataEventArgs)
         ' The ribbon's Data string is passed unchanged to the active view, and the same
         ' AdaptRibbonBusy guard applies.
-        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenGroupBy(CType(e, CommandEventArgs).Command.Data)
+        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenGroupBy(e.Command.Data)
     End Sub
     Public Sub NomenGroupBy(GroupBy As String) Implements QDAPI.IMacrosFrmEstimate.NomenGroupBy
         Select Case WhereAmI(False, False)
@@ -422,7 +422,7 @@ Partial Public Class frmEstimate
 
 #Region "Sort By"
     Private Sub NomenclaturesSortBy_DataChanged(sender As Object, e As CommandDataEventArgs)
-        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenSortBy(CType(e, CommandEventArgs).Command.Data)
+        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenSortBy(e.Command.Data)
     End Sub
     Public Sub NomenSortBy(SortBy As String) Implements QDAPI.IMacrosFrmEstimate.NomenSortBy
         Select Case WhereAmI(False, False)
@@ -446,7 +446,7 @@ Partial Public Class frmEstimate
 
 #Region "Filter"
     Private Sub NomenclaturesFilter_DataChanged(sender As Object, e As CommandDataEventArgs)
-        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenFilter(CType(e, CommandEventArgs).Command.Data)
+        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenFilter(e.Command.Data)
     End Sub
     Public Sub NomenFilter(Filter As String) Implements QDAPI.IMacrosFrmEstimate.NomenFilter
         Select Case WhereAmI(False, False)
@@ -470,7 +470,7 @@ Partial Public Class frmEstimate
 
 #Region "Color"
     Private Sub NomenclaturesColor_DataChanged(sender As Object, e As CommandDataEventArgs)
-        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenColor(CType(e, CommandEventArgs).Command.Data)
+        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenColor(e.Command.Data)
     End Sub
     Public Sub NomenColor(Color As String) Implements QDAPI.IMacrosFrmEstimate.NomenColor
         Select Case WhereAmI(False, False)
@@ -495,7 +495,7 @@ Partial Public Class frmEstimate
 
 #Region "Mode affichage"
     Private Sub NomenclaturesMode_DataChanged(sender As Object, e As CommandDataEventArgs)
-        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenMode(CType(e, CommandEventArgs).Command.Data)
+        If Not (MDIChildHandler.AdaptRibbonBusy) Then NomenMode(e.Command.Data)
     End Sub
     Public Sub NomenMode(Mode As String) Implements QDAPI.IMacrosFrmEstimate.NomenMode
         Select Case WhereAmI(False, False)
