@@ -547,7 +547,7 @@ Partial Public Class frmEstimate
 
     Private Sub WorkbookView1_MyDoubleClick(sender As MelneRia.MyWorkbookView, e As MelneRia.MyWorkbookView.myEventParams) Handles wbViewBoQ.MyDoubleClick, wbViewGantt.MyDoubleClick, wbViewNomen.MyDoubleClick, wbViewWBSMinutes.MyDoubleClick
         ' Only the BoQ view reacts to a double click.
-        Select Case CType(sender, System.Windows.Forms.Control).Name
+        Select Case sender.Name
             Case "wbViewBoQ"
                 clBoq.DoubleClick()
             Case "wbViewMinutes"

@@ -49,7 +49,7 @@ Partial Public Class frmEstimate
     Private Sub WorkbookView1_MyDragDrop(sender As MyWorkbookView, data As System.Windows.Forms.IDataObject, range As IRange, ByRef completed As Boolean) Handles wbViewBoQ.MyDragDrop, wbViewMinutes.MyDragDrop, wbViewNomen.MyDragDrop
 
 
-        Select Case CType(sender, MyWorkbookView).Name
+        Select Case sender.Name
 
             Case "wbViewBoQ"
                 completed = clBoq.DragDrop(sender, data, range)
@@ -93,7 +93,7 @@ Partial Public Class frmEstimate
     ''' </summary>
     Private Sub WorkbookView1_MyMouseWheel(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewBoQ.MyMouseWheel, wbViewGantt.MyMouseWheel, wbViewMinutes.MyMouseWheel, wbViewNomen.MyMouseWheel, wbViewWBSMinutes.MyMouseWheel
 
-        Select Case CType(sender, MyWorkbookView).Name
+        Select Case sender.Name
             Case "wbViewBoQ"
                 clBoq.Scroll(e.deltarows)
                 e.handled = True
@@ -122,7 +122,7 @@ Partial Public Class frmEstimate
     Private Sub WorkbookView1_MyDelete(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewGantt.MyDelete, wbViewMinutes.MyDelete, wbViewNomen.MyDelete, wbViewWBSMinutes.MyDelete
 
 
-        Select Case CType(sender, MyWorkbookView).Name
+        Select Case sender.Name
 
             Case "wbViewBoQ"
 
@@ -144,7 +144,7 @@ Partial Public Class frmEstimate
         ' The shared stopwatch restarts on every end of edit, before any sheet handler runs.
         MdlCommonQDV.stopWatch = Stopwatch.StartNew()
 
-        Select Case CType(sender, MyWorkbookView).Name
+        Select Case sender.Name
 
             Case "wbViewBoQ"
                 ' BeginUpdate is paired with EndUpdate in Finally, so the BoQ view is released
@@ -231,7 +231,7 @@ Partial Public Class frmEstimate
     ''' </summary>
     Private Sub WorkbookView1_MySearchNext(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewBoQ.MySearchNext, wbViewGantt.MySearchNext, wbViewMinutes.MySearchNext, wbViewNomen.MySearchNext, wbViewWBSMinutes.MySearchNext
 
-        Select Case CType(sender, MyWorkbookView).Name
+        Select Case sender.Name
 
             Case "wbViewBoQ"
                 clBoq.SearchNext()
@@ -258,7 +258,7 @@ Partial Public Class frmEstimate
     Private Sub WorkbookView1_MyArrowHandling(sender As MyWorkbookView, e As MyWorkbookView.myEventParams) Handles wbViewGantt.MyArrowHandling, wbViewMinutes.MyArrowHandling, wbViewNomen.MyArrowHandling, wbViewWBSMinutes.MyArrowHandling
 
         Try
-            Select Case CType(sender, MyWorkbookView).Name
+            Select Case sender.Name
                 Case "wbViewBoQ"
 
 
