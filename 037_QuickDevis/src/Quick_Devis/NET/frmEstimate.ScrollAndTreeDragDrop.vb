@@ -213,7 +213,7 @@ Namespace Quick_Devis.NET
                     ' On outline overhead sheets of these types, identified by cell IV2, the
                     ' protection error is suppressed without any message. Other protected-sheet
                     ' errors go to the default display.
-                    If CType(sender, Object) Is wbViewOverhead AndAlso
+                    If sender Is wbViewOverhead AndAlso
                         Not IsNothing(WorkbookView.ActiveWorksheet) AndAlso WorkbookView.ActiveWorksheet.WindowInfo.DisplayOutline Then
 
                         Select Case WorkbookView.ActiveWorksheet.Cells("IV2").Text
