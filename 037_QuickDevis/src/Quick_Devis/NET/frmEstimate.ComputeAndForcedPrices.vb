@@ -171,11 +171,11 @@ Partial Public Class frmEstimate
                 .MustCancel = False
                 .UserDefinedObject = Nothing
             End With
-            Dim TEmp = .RunEventsMacro(EventName, mc)
+            Dim CancelRequested = .RunEventsMacro(EventName, mc)
             If mc.MustCancel Then
-                TEmp = True
+                CancelRequested = True
             End If
-            Return TEmp
+            Return CancelRequested
         End With
 
     End Function
