@@ -17,8 +17,7 @@ Public Class frmContextMenuReportMain
 
   Sub AttachContextMenu()
 
-    Dim wbv As SpreadsheetGear.Windows.Forms.WorkbookView = clReport.wbView
-    wbv.ContextMenuStrip = ContextMenuHeader
+    clReport.wbView.ContextMenuStrip = ContextMenuHeader
     ' Enabled state is copied from the application commands only here, so it stays as it was at
     ' attach time until AttachContextMenu runs again.
     PasteNameToolStripMenuItem.Enabled = Elegant.Ui.ApplicationCommands.PasteName.Enabled
@@ -28,9 +27,8 @@ Public Class frmContextMenuReportMain
 
   Sub DetachContextMenu()
 
-    Dim wbv As SpreadsheetGear.Windows.Forms.WorkbookView = clReport.wbView
     ' Clears whatever menu the view holds, even one set elsewhere.
-    wbv.ContextMenuStrip = Nothing
+    clReport.wbView.ContextMenuStrip = Nothing
 
   End Sub
 
