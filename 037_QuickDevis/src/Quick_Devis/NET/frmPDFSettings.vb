@@ -123,8 +123,7 @@ Public Class frmPDFSettings
         Dim dlg As New SaveFileDialog
         Try
             dlg.Title = My.Resources.Resources.SaveReportProfile
-            Dim flter As String = "PDF (*.pdf)|*.pdf"
-            dlg.Filter = flter
+            dlg.Filter = "PDF (*.pdf)|*.pdf"
             dlg.CheckPathExists = True
             If MatchingEstimate.MyAPI.MainSettings.DirProfiles <> "" Then
                 dlg.RestoreDirectory = True
