@@ -38,9 +38,7 @@ Partial Public Class frmEstimate
                     End If
                 End If
 
-                Dim tvw As System.Windows.Forms.TreeView = Me.TreeView1
-
-                ConformToSelectedtag(tvw.SelectedNode, True)
+                ConformToSelectedtag(Me.TreeView1.SelectedNode, True)
 
 
             Catch ex As Exception
