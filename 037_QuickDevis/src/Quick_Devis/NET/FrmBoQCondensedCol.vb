@@ -171,8 +171,7 @@ Partial Public Class frmBoQCondensedCol
     Private Sub BtnDefaultName_Click(sender As Object, e As EventArgs) Handles BtnDefaultName.Click
         Dim frm As New MelneRia.frmPasteName(Me.Cell, GetNames(), Nothing, False)
         If frm.ShowDialog() = DialogResult.OK Then
-            Dim str As String = frm.SelectedValue
-            Me.txtShownName.Text = str
+            Me.txtShownName.Text = frm.SelectedValue
             btnOK.Focus()
         End If
         frm.Dispose()
