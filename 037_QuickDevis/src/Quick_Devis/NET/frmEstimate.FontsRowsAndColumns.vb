@@ -32,8 +32,8 @@ Partial Public Class frmEstimate
 
     ' Both "A" and "B" go to clBoq. Case "O" has no body, and an unmatched code falls through, so
     ' nothing is applied in either case.
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.HorAlign(HorAlign)
       Case "B"
@@ -72,8 +72,8 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.Font(ButtonID, Checked)
       Case "B"
@@ -106,8 +106,8 @@ Partial Public Class frmEstimate
   ''' The connector is not consulted here, so only local grids receive colour markers.
   ''' </summary>
   Public Sub SetColorMarker(ColorMark As String)
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
       Case "B"
       Case "M"
@@ -140,8 +140,8 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.FontSizeChanged(Size)
       Case "B"
@@ -177,8 +177,8 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.FontNameChanged(FontName)
       Case "B"
@@ -202,8 +202,8 @@ Partial Public Class frmEstimate
 #Region "Cells"
 
   Private Sub RowHeight_Executed(sender As Object, e As CommandExecutedEventArgs)
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.RowHeight()
       Case "B"
@@ -233,8 +233,8 @@ Partial Public Class frmEstimate
       CurrentConnector.AutofitRowHeight_Executed(Nothing, Nothing)
       Return
     End If
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.AutofitRowHeight()
       Case "B"
@@ -249,8 +249,8 @@ Partial Public Class frmEstimate
   ''' width.
   ''' </summary>
   Private Sub ColumnWidth_Executed(sender As Object, e As CommandExecutedEventArgs)
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.ColumnWidth()
       Case "B"
@@ -275,8 +275,8 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.ColumnWidth(ColumnWidth)
       Case "B"
@@ -304,8 +304,8 @@ Partial Public Class frmEstimate
       CurrentConnector.AutofitColumnWidth_Executed(Nothing, Nothing)
       Return
     End If
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.AutofitColumnwidth()
       Case "B"
@@ -326,8 +326,8 @@ Partial Public Class frmEstimate
 
   Private Sub DefaultWidth_Executed(sender As Object, e As CommandExecutedEventArgs)
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.DefaultWidth()
       Case "B"
@@ -345,8 +345,8 @@ Partial Public Class frmEstimate
       CurrentConnector.SetDefaultWidth(Width)
       Return
     End If
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.DefaultWidth(Width)
       Case "B"
@@ -368,9 +368,9 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
+    Dim CurrentTab As String = WhereAmI(False, False)
 
-    Select Case a
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.HideColumns()
       Case "B"
@@ -393,9 +393,9 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
+    Dim CurrentTab As String = WhereAmI(False, False)
 
-    Select Case a
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.UnHideColumns()
       Case "B"
@@ -421,8 +421,8 @@ Partial Public Class frmEstimate
       Return
     End If
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.LockCells(Locked)
       Case "B"
@@ -437,8 +437,8 @@ Partial Public Class frmEstimate
   ''' </summary>
   Private Sub FormatCells_Executed(sender As Object, e As CommandExecutedEventArgs)
 
-    Dim a As String = WhereAmI(False, False)
-    Select Case a
+    Dim CurrentTab As String = WhereAmI(False, False)
+    Select Case CurrentTab
       Case "A"
         Me.clBoq.FormatCells(MelneRia.FormatCells.CategoryFlags.None)
       Case "B"
