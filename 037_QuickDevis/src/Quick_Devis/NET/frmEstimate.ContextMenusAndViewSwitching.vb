@@ -25,72 +25,72 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub RemoveAllDerogationsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RemoveAllDerogationsToolStripMenuItem.Click
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "B" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "B" Then
             clBoq.RemoveAllDerogations()
 
         End If
     End Sub
 
     Private Sub ContextMenuOverheadCut_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadCut.Click
-        Dim tmp As String = WhereAmI(False, False)
+        Dim CurrentTab As String = WhereAmI(False, False)
         ' Each overhead context command acts only when WhereAmI reports the overhead sheet "O".
         ' Anywhere else it does nothing.
-        If tmp = "O" Then
+        If CurrentTab = "O" Then
             clOverhead.Cut()
 
         End If
     End Sub
     Private Sub ContextMenuOverheadCopy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadCopy.Click
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.Copy()
 
         End If
     End Sub
     Private Sub ContextMenuOverheadPaste_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadPaste.Click
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.Paste(SpreadsheetGear.PasteType.All, SpreadsheetGear.PasteOperation.None, False, False)
         End If
     End Sub
     Private Sub ContextMenuOverheadPasteSpecial_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadPasteSpecial.Click
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.PasteSpecial()
         End If
     End Sub
     Private Sub ContextMenuOverheadErase_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContextMenuOverheadErase.Click
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.Delete(False)
 
         End If
     End Sub
     Private Sub ContextMenuOverheadInsertRows_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.clGuiConnector.InsertRows()
 
         End If
     End Sub
     Private Sub ContextMenuOverheadRemoveRows_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.clGuiConnector.DeleteRows()
 
         End If
     End Sub
     Private Sub ContextMenuOverheadInsertColumns_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.clGuiConnector.InsertColumns()
 
         End If
     End Sub
     Private Sub ContextMenuOverheadRemoveColumns_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tmp As String = WhereAmI(False, False)
-        If tmp = "O" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "O" Then
             clOverhead.clGuiConnector.DeleteColumns()
 
         End If
@@ -145,21 +145,21 @@ Partial Public Class frmEstimate
                 ' Only one general search window exists at a time. An open one is not re-shown or
                 ' switched to Replace mode.
                 If GeneralSearch Is Nothing Then
-                    Dim tmp As String = WhereAmI(False, False)
+                    Dim CurrentTab As String = WhereAmI(False, False)
                     ' Only the condensed and expanded BoQ views pass a write-back delegate. The
                     ' other views get Nothing.
-                    If tmp = "B" Then
+                    If CurrentTab = "B" Then
                         GeneralSearch = New MelneRia.FrmSearch(wbViewBoQ, Replace, MyAPI, ApplicationCommands.Replace.Enabled, Nothing, clUndo, AddressOf SetExpandedWbsCellWithUndo, WhereAmI(False, False))
-                    ElseIf tmp = "A" Then
+                    ElseIf CurrentTab = "A" Then
                         GeneralSearch = New MelneRia.FrmSearch(wbViewBoQ, Replace, MyAPI, ApplicationCommands.Replace.Enabled, Nothing, clUndo, AddressOf SetCondensedWbsCellWithUndo, WhereAmI(False, False))
 
-                    ElseIf tmp = "N" Then
+                    ElseIf CurrentTab = "N" Then
                         GeneralSearch = New MelneRia.FrmSearch(wbViewNomen, Replace, MyAPI, ApplicationCommands.Replace.Enabled, Nothing, clUndo, Nothing, WhereAmI(False, False))
-                    ElseIf tmp = "P2" Then
+                    ElseIf CurrentTab = "P2" Then
                         GeneralSearch = New MelneRia.FrmSearch(wbViewGantt, Replace, MyAPI, ApplicationCommands.Replace.Enabled, Nothing, clUndo, Nothing, WhereAmI(False, False))
-                    ElseIf tmp = "C2" Then
+                    ElseIf CurrentTab = "C2" Then
                         GeneralSearch = New MelneRia.FrmSearch(wbViewWBSMinutes, Replace, MyAPI, ApplicationCommands.Replace.Enabled, Nothing, clUndo, Nothing, WhereAmI(False, False))
-                    ElseIf tmp = "R" Then
+                    ElseIf CurrentTab = "R" Then
                         GeneralSearch = New MelneRia.FrmSearch(wbViewReports, Replace, MyAPI, ApplicationCommands.Replace.Enabled, Nothing, clUndo, Nothing, WhereAmI(False, False))
                     End If
                     GeneralSearch.Show(Me)
@@ -228,8 +228,8 @@ Partial Public Class frmEstimate
     Private Sub BoQF4ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BoQF4ToolStripMenuItem.Click, BoQF4ToolStripMenuItem2.Click, BoQF4ToolStripMenuItem3.Click, BoQF4ToolStripMenuItem4.Click, BoQF4ToolStripMenuItem6.Click, BoQToolStripMenuItem.Click, ExpandedBoQToolStripMenuItem.Click
         ' This uses WhereAmI(False, False). SwitchToBoQ uses WhereAmI(True, False) and may see a
         ' different location. In C1 or C2, only the main tab changes here, not the secondary pane.
-        Dim Tmp As String = WhereAmI(False, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Tabs.ContainsKey("B") Then
                 TabControl1.SelectedIndex = Tabs("B")
             End If
@@ -239,8 +239,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub DetailedViewToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DetailedViewToolStripMenuItem.Click, DetailedViewToolStripMenuItem2.Click, DetailedViewToolStripMenuItem3.Click, DetailedViewToolStripMenuItem6.Click, MinutesToolStripMenuItem.Click, MinutesToolStripMenuItem1.Click, MinutesToolStripMenuItem2.Click
-        Dim Tmp As String = WhereAmI(False, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Tabs.ContainsKey("M") Then
                 TabControl1.SelectedIndex = Tabs("M")
             End If
@@ -250,8 +250,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub NomenclaturesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NomenclaturesToolStripMenuItem.Click, NomenclaturesToolStripMenuItem2.Click, NomenclaturesToolStripMenuItem3.Click, NomenclaturesToolStripMenuItem4.Click, NomenclaturesToolStripMenuItem5.Click, NomenclaturesToolStripMenuItem6.Click, NomenclaturesToolStripMenuItem7.Click
-        Dim Tmp As String = WhereAmI(False, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Tabs.ContainsKey("N") Then
                 TabControl1.SelectedIndex = Tabs("N")
             End If
@@ -261,8 +261,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub OverheadSheetToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OverheadSheetToolStripMenuItem.Click, OverheadSheetToolStripMenuItem2.Click, OverheadSheetToolStripMenuItem3.Click, OverheadSheetToolStripMenuItem4.Click, OverheadSheetToolStripMenuItem6.Click, OverheadToolStripMenuItem.Click, OverheadToolStripMenuItem1.Click
-        Dim Tmp As String = WhereAmI(False, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(False, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Tabs.ContainsKey("O") Then
                 TabControl1.SelectedIndex = Tabs("O")
             End If
@@ -280,8 +280,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub WBSToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WBSToolStripMenuItem.Click, WBSToolStripMenuItem2.Click, WBSToolStripMenuItem3.Click, WBSToolStripMenuItem4.Click, WBSToolStripMenuItem5.Click, WBSToolStripMenuItem6.Click, WBSToolStripMenuItem7.Click
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "C2" Then
             Try
                 ' Makes SwitchView return at once while SwitchWBSView runs. The flag is reset in
                 ' Finally even if the switch throws.
@@ -298,8 +298,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Private Sub GanttToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GanttToolStripMenuItem.Click, GanttToolStripMenuItem2.Click, GanttToolStripMenuItem3.Click, GanttToolStripMenuItem4.Click, GanttToolStripMenuItem5.Click, GanttToolStripMenuItem6.Click, GanttToolStripMenuItem7.Click
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "P2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "P2" Then
             SwitchPlannerView(TabRightPlanner)
         ElseIf Tabs.ContainsKey("P") Then
             TabControl1.SelectedIndex = Tabs("P")
@@ -365,8 +365,8 @@ Partial Public Class frmEstimate
         MyBase.OnKeyPress(e)
     End Sub
     Friend Sub SwitchToBoQ(Optional ToCondensed As Boolean = False)
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Me.RightTabControl.TabPages.Contains(Me.TabRightWBS) Then
                 ' The overhead view is closed before CurrentViewInBoQ is replaced. After that,
                 ' this method no longer tracks it as the current view.
@@ -398,8 +398,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Friend Sub SwitchToMinutes(Optional DatabaseView As Boolean = False, Optional OverheadMinuteView As Boolean = False)
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Me.RightTabControl.TabPages.Contains(Me.TabRightMinutes) Then
                 If CurrentViewInBoQ Is wbViewOverhead Then
                     clOverhead.CloseView(True)
@@ -445,8 +445,8 @@ Partial Public Class frmEstimate
     End Sub
 
     Friend Sub SwitchToHat(Optional DatabaseView As Boolean = False, Optional OverheadMinuteView As Boolean = False)
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Me.RightTabControl.TabPages.Contains(Me.TabRightHat) Then
                 If CurrentViewInBoQ Is wbViewOverhead Then
                     clOverhead.CloseView(True)
@@ -487,8 +487,8 @@ Partial Public Class frmEstimate
         End If
     End Sub
     Friend Sub SwitchToNomenclatures()
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Me.RightTabControl.TabPages.Contains(Me.TabRightNomen) Then
                 If CurrentViewInBoQ Is wbViewOverhead Then
                     clOverhead.CloseView(True)
@@ -509,8 +509,8 @@ Partial Public Class frmEstimate
         End If
     End Sub
     Friend Sub SwitchToOverhead()
-        Dim Tmp As String = WhereAmI(True, False)
-        If Tmp = "C1" OrElse Tmp = "C2" Then
+        Dim CurrentTab As String = WhereAmI(True, False)
+        If CurrentTab = "C1" OrElse CurrentTab = "C2" Then
             If Me.RightTabControl.TabPages.Contains(Me.TabRightOverhead) Then
                 ' The overhead view is not closed here because it is the target view.
                 EditEnabled = False
