@@ -41,10 +41,10 @@ Partial Public Class frmEstimate
         Try
 
             Dim BottomWorkbookview, MainWorkbookView As MelneRia.MyWorkbookView
-            Dim TempWHere As String = WhereAmI(False, False)
+            Dim CurrentTab As String = WhereAmI(False, False)
 
 
-            Select Case TempWHere
+            Select Case CurrentTab
                 Case "M"
                     MainWorkbookView = wbViewMinutes
                     BottomWorkbookview = wbViewMinutesBottom

@@ -473,47 +473,47 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
         InsertParent()
     End Sub
     Public Sub InsertParent() Implements QDAPI.IMacrosFrmEstimate.InsertParent
-        Dim RectiveTab As String = WhereAmI()
+        Dim CurrentTab As String = WhereAmI()
         ' Branches can only be created on the overhead tab.
-        If RectiveTab = "O" Then clOverhead.CreateABranch()
+        If CurrentTab = "O" Then clOverhead.CreateABranch()
     End Sub
     Private Sub DeleteParent_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         DeleteParent()
     End Sub
     Public Sub DeleteParent() Implements QDAPI.IMacrosFrmEstimate.DeleteParent
-        Dim RectiveTab As String = WhereAmI()
-        If RectiveTab = "O" Then clOverhead.RemoveBranch()
+        Dim CurrentTab As String = WhereAmI()
+        If CurrentTab = "O" Then clOverhead.RemoveBranch()
     End Sub
     Private Sub Manual_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         ' While the ribbon is being synchronized by code, toggle changes are ignored, so setting a
         ' button state does not re-apply the spreading mode.
         If MDIChildHandler.AdaptRibbonBusy Then Exit Sub
-        Dim RectiveTab As String = WhereAmI()
+        Dim CurrentTab As String = WhereAmI()
         ' Acts only on the toggle being switched on. The toggle switched off in the same group
         ' passes False and is ignored.
-        If RectiveTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("MANUAL")
+        If CurrentTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("MANUAL")
     End Sub
     Private Sub ManualAided_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         If MDIChildHandler.AdaptRibbonBusy Then Exit Sub
 
-        Dim RectiveTab As String = WhereAmI()
-        If RectiveTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("AIDED")
+        Dim CurrentTab As String = WhereAmI()
+        If CurrentTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("AIDED")
     End Sub
     Private Sub AutomaticWithCurve_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         If MDIChildHandler.AdaptRibbonBusy Then Exit Sub
-        Dim RectiveTab As String = WhereAmI()
-        If RectiveTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("AUTOMATIC")
+        Dim CurrentTab As String = WhereAmI()
+        If CurrentTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("AUTOMATIC")
     End Sub
     Private Sub PropagateFormula_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         If MDIChildHandler.AdaptRibbonBusy Then Exit Sub
-        Dim RectiveTab As String = WhereAmI()
-        If RectiveTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("FORMULA")
+        Dim CurrentTab As String = WhereAmI()
+        If CurrentTab = "O" AndAlso CBool(e.Command.Data) Then SetSpreadingInCash("FORMULA")
     End Sub
     Public Sub SetSpreadingInCash(ByVal HowToSpread As String)
-        Dim RectiveTab As String = WhereAmI()
+        Dim CurrentTab As String = WhereAmI()
         ' Spreading modes are passed as the strings MANUAL, AIDED, AUTOMATIC and FORMULA. Any
         ' other tab ignores the call.
-        If RectiveTab = "O" Then clOverhead.AutoManualSpreading(HowToSpread)
+        If CurrentTab = "O" Then clOverhead.AutoManualSpreading(HowToSpread)
     End Sub
 
     Private Sub SelectCurve_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
@@ -523,9 +523,9 @@ Implements IEstimateOptions, QDAPI.IMacrosFrmEstimate, QDVUserAPI.IExecutionCont
     End Sub
 
     Public Sub SelectCurve(Curve As String)
-        Dim RectiveTab As String = WhereAmI()
+        Dim CurrentTab As String = WhereAmI()
         'SELECT A CURVE
-        If RectiveTab = "O" Then clOverhead.SelectCurveChanged(Curve)
+        If CurrentTab = "O" Then clOverhead.SelectCurveChanged(Curve)
     End Sub
     Private Sub RemoveCurve_Executed(ByVal sender As Object, ByVal e As Elegant.Ui.CommandExecutedEventArgs)
         RemoveCurve()
