@@ -80,7 +80,7 @@ Partial Friend Class GemBoxProcess
         End If
 
 
-        Dim ThewbBook As IWorkbook = CType(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook
+        Dim ThewbBook As IWorkbook = frmEstimate.wbViewBoQ.ActiveWorkbook
         Dim MainSheet As IValues = CType(ThewbBook.Worksheets(0), IValues)
         Dim EstimSheet As IValues = CType(ThewbBook.Worksheets(1), IValues)
 

@@ -100,7 +100,7 @@ Partial Friend Class GemBoxProcess
     ''' field that is not found leaves its position value unchanged.
     ''' </summary>
     Private Sub GetPositionOfWBSAppendixesColumns()
-        Dim MainSheet As SpreadsheetGear.Advanced.Cells.IValues = DirectCast(DirectCast(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook.Worksheets.Item(1), SpreadsheetGear.IWorksheet)
+        Dim MainSheet As SpreadsheetGear.Advanced.Cells.IValues = frmEstimate.wbViewBoQ.ActiveWorkbook.Worksheets.Item(1)
 
         Dim FieldsFound As Boolean = False
 
