@@ -164,7 +164,7 @@ Partial Public Class clPlanner
 
                         If ColNames.ContainsKey("Text") Then
                             iCol = ColNames.Item("Text")
-                            CType(BaseItem, BaseItemText).Text = iWorksheet.Cells(iRow, iCol).Text
+                            BaseItem.Text = iWorksheet.Cells(iRow, iCol).Text
 
                         End If
                         If isTask Then
@@ -329,7 +329,7 @@ Partial Public Class clPlanner
                         If ColNames.ContainsKey("Owner") Then
                             iCol = ColNames.Item("Owner")
                             If iWorksheet.Cells(iRow, iCol).Text <> "" Then
-                                CType(BaseItem, BaseItemTextProperties).SetProperty("Owner", iWorksheet.Cells(iRow, iCol).Text)
+                                BaseItem.SetProperty("Owner", iWorksheet.Cells(iRow, iCol).Text)
                             End If
                         End If
 

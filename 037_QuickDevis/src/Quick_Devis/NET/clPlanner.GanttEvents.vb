@@ -50,9 +50,9 @@ Partial Public Class clPlanner
     Private Sub FillValue(wsheet As SpreadsheetGear.IWorksheet, row As Integer, col As Integer, key As String, item As KS.Gantt.GanttItem, levels As Dictionary(Of KS.Gantt.GanttItem, Integer), rows As Dictionary(Of KS.Gantt.GanttItem, Integer))
         Select Case key
             Case "Text"
-                wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItemText).Text
+                wsheet.Cells(row, col).Value = item.Text
             Case "MyASAP"
-                wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItemTextProperties).GetProperty(key)
+                wsheet.Cells(row, col).Value = item.GetProperty(key)
             Case "StartDate"
                 ' Dates are written as OLE Automation serial numbers, so the cells hold numeric
                 ' dates.
@@ -89,16 +89,16 @@ Partial Public Class clPlanner
                     wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.TaskItem).PercentDone
                 End If
             Case "Owner"
-                wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItemTextProperties).GetProperty(key)
+                wsheet.Cells(row, col).Value = item.GetProperty(key)
             Case "Key"
                 wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItem).Key
             Case "MyDuration"
-                wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItemTextProperties).GetProperty(key)
+                wsheet.Cells(row, col).Value = item.GetProperty(key)
             Case "TaskType"
                 ' Task types stored in the UI language are written as their invariant-culture
                 ' text, so the export reads the same in any UI language. A value matching none of
                 ' these is written unchanged.
-                Dim tasktype As String = CStr(DirectCast(item, KS.Gantt.BaseItemTextProperties).GetProperty(key))
+                Dim tasktype As String = CStr(item.GetProperty(key))
                 Select Case tasktype
                     Case My.Resources.Resources.Fixed_Duration
                         tasktype = My.Resources.Resources.ResourceManager.GetString("Fixed_Duration", System.Globalization.CultureInfo.InvariantCulture)
@@ -113,7 +113,7 @@ Partial Public Class clPlanner
                 End Select
                 wsheet.Cells(row, col).Value = tasktype
             Case "Milestone"
-                wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItemTextProperties).GetProperty(key)
+                wsheet.Cells(row, col).Value = item.GetProperty(key)
         End Select
 
         ' Only the col 0 call records the row and the depth, so col 0 must be written exactly once
@@ -161,7 +161,7 @@ Partial Public Class clPlanner
         ' cancels the whole operation.
         If estimate.Transparency AndAlso estimate.UserPath <> "" Then
             For Each Item As KS.Gantt.GanttItem In Gantt1.SelectedItems
-                Dim Owner As String = CType(CType(Item, KS.Gantt.BaseItemTextProperties).GetProperty("Owner"), String)
+                Dim Owner As String = CType(Item.GetProperty("Owner"), String)
                 If Owner Is Nothing OrElse Not Owner.StartsWith(estimate.UserPath) Then
                     MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForNotOwnedItems, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                     e.Cancel = True
@@ -232,7 +232,7 @@ Partial Public Class clPlanner
 
         If estimate.Transparency AndAlso estimate.UserPath <> "" Then
             For Each Item As KS.Gantt.GanttItem In Gantt1.SelectedItems
-                Dim Owner As String = CType(CType(Item, KS.Gantt.BaseItemTextProperties).GetProperty("Owner"), String)
+                Dim Owner As String = CType(Item.GetProperty("Owner"), String)
                 If Owner Is Nothing OrElse Not Owner.StartsWith(estimate.UserPath) Then
                     MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForNotOwnedItems, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                     e.Cancel = True
@@ -249,7 +249,7 @@ Partial Public Class clPlanner
     Private Sub Gantt_BeforeAddItem2Group(sender As Object, e As KS.Gantt.GanttItemTargetCancelEventArgs)
         If _CalledFromMacros Then Exit Sub
         If estimate.Transparency AndAlso estimate.UserPath <> "" Then
-            Dim Owner As String = CType(CType(e.Item, KS.Gantt.BaseItemTextProperties).GetProperty("Owner"), String)
+            Dim Owner As String = CType(e.Item.GetProperty("Owner"), String)
             If Owner Is Nothing OrElse Not Owner.StartsWith(estimate.UserPath) Then
                 MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForNotOwnedItems, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                 e.Cancel = True
@@ -260,7 +260,7 @@ Partial Public Class clPlanner
     Private Sub Gantt_BeforeRemoveItemFromGroup(sender As Object, e As KS.Gantt.GanttItemTargetCancelEventArgs)
         If _CalledFromMacros Then Exit Sub
         If estimate.Transparency AndAlso estimate.UserPath <> "" Then
-            Dim Owner As String = CType(CType(e.Item, KS.Gantt.BaseItemTextProperties).GetProperty("Owner"), String)
+            Dim Owner As String = CType(e.Item.GetProperty("Owner"), String)
             If Owner Is Nothing OrElse Not Owner.StartsWith(estimate.UserPath) Then
                 MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForNotOwnedItems, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                 e.Cancel = True
@@ -274,7 +274,7 @@ Partial Public Class clPlanner
 
         If estimate.Transparency AndAlso estimate.UserPath <> "" Then
             For Each Item As KS.Gantt.GanttItem In Gantt1.SelectedItems
-                Dim Owner As String = CType(CType(Item, KS.Gantt.BaseItemTextProperties).GetProperty("Owner"), String)
+                Dim Owner As String = CType(Item.GetProperty("Owner"), String)
                 If Owner Is Nothing OrElse Not Owner.StartsWith(estimate.UserPath) Then
                     'We won't be able to do a resize/change the item's dates whereas the item doesn't belong to the transparency
                     MdlCommonQDV.MsgBox(My.Resources.Resources.NotAllowedForNotOwnedItems, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
@@ -294,14 +294,14 @@ Partial Public Class clPlanner
         'Calling properly gantt.add or gantt.addnewemptytask always add a user property (empty string) to each existing items.
         If e.Item.ItemType <> KS.Gantt.GanttItemType.Link Then
             ' Links get no Owner, so the ownership checks read Nothing for them.
-            DirectCast(e.Item, KS.Gantt.BaseItemTextProperties).SetProperty("Owner", estimate.UserPath)
+            e.Item.SetProperty("Owner", estimate.UserPath)
         End If
 
         If e.Item.ItemType = KS.Gantt.GanttItemType.Task Then
             QDAPI.Common.GanttToProperties(DirectCast(e.Item, KS.Gantt.TaskItem))
         ElseIf e.Item.ItemType = KS.Gantt.GanttItemType.Link Then
             ' Every new link starts with Priority "1".
-            DirectCast(e.Item, KS.Gantt.BaseItemTextProperties).SetProperty("Priority", "1")
+            e.Item.SetProperty("Priority", "1")
         End If
 
         ' The label is cleared once the add is done, so the next operation does not reuse it.

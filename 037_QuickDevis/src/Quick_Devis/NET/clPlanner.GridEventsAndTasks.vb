@@ -99,7 +99,7 @@ Partial Public Class clPlanner
                 If Not String.IsNullOrEmpty(sOwner) Then
                     Dim tasks = Gantt1.Tasks.Where(Function(t) t.ParentGroup Is e.Item)
                     For Each task In tasks
-                        CType(task, KS.Gantt.BaseItemTextProperties).SetProperty("Owner", sOwner)
+                        task.SetProperty("Owner", sOwner)
                     Next
                 End If
             ElseIf e.Item.ParentItem IsNot Nothing Then
