@@ -72,7 +72,7 @@ Namespace Quick_Devis.NET
             ' guard.
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportCurrenciesOnTotals = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportCurrenciesOnTotals = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -91,7 +91,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportPricesPerUnit = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportPricesPerUnit = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -110,7 +110,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportReferencesInColumnItem = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportReferencesInColumnItem = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -131,7 +131,7 @@ Namespace Quick_Devis.NET
 
                 ' The new value is stored first and checked afterwards, so on a conflict it has to
                 ' be put back.
-                ReportSettings.TakeAllRowsRegardlessTheirQuantities = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.TakeAllRowsRegardlessTheirQuantities = CBool(e.Command.Data)
 
                 If ReportSettings.TakeAllRowsRegardlessTheirQuantities Then
 
@@ -171,7 +171,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportNonSignificantZerosInReferences = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportNonSignificantZerosInReferences = CBool(e.Command.Data)
 
                 MsgBox("Not supported so far!", MsgBoxStyle.Exclamation)
 
@@ -192,7 +192,7 @@ Namespace Quick_Devis.NET
 
                 ' Gridlines are a display toggle only. Nothing is written to ReportSettings and
                 ' the profile is not saved.
-                ShowGridlines(CBool(CType(e, CommandEventArgs).Command.Data))
+                ShowGridlines(CBool(e.Command.Data))
 
             End If
 
@@ -208,7 +208,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportColorGroups = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportColorGroups = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -227,7 +227,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportColorBase = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportColorBase = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -246,7 +246,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportColorMakers = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportColorMakers = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -265,7 +265,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportNoHeadersInExport = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportNoHeadersInExport = CBool(e.Command.Data)
 
                 ' No ReFill here, because the option only affects exports and the sheet on screen
                 ' stays as it is.
@@ -349,7 +349,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportSubTotalsTitleColor = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportSubTotalsTitleColor = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -369,7 +369,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportDescriptionsOnSubTotals = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportDescriptionsOnSubTotals = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -388,7 +388,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportIgnoreBOQStructure = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportIgnoreBOQStructure = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -408,7 +408,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportSortAndGroupRows = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportSortAndGroupRows = CBool(e.Command.Data)
 
                 ' Sort and group wins over listing all rows. TakeAllRowsRegardlessTheirQuantities
                 ' is cleared silently, without the message its own handler shows.
@@ -443,7 +443,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportCoCWithDatabase = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportCoCWithDatabase = CBool(e.Command.Data)
 
                 ' Database and table modes are exclusive. Switching one on turns the other off and
                 ' forces ignore BOQ structure and sort and group on. Switching it off leaves those
@@ -490,7 +490,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportCoCWithTable = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportCoCWithTable = CBool(e.Command.Data)
 
                 ' Mirror of the database mode: table mode turns database mode off and forces
                 ' ignore BOQ structure and sort and group on.
@@ -537,7 +537,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportPageBreakBeforeOptions = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportPageBreakBeforeOptions = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -557,7 +557,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                ReportSettings.ReportAccurateSellingPrices = CBool(CType(e, CommandEventArgs).Command.Data)
+                ReportSettings.ReportAccurateSellingPrices = CBool(e.Command.Data)
 
                 SaveProfile()
                 ReFill()
@@ -665,7 +665,7 @@ Namespace Quick_Devis.NET
                 ' The part choice is only applied when the report sits in an estimate window with
                 ' a multi-report container. Otherwise it is ignored.
                 If frmEstimate IsNot Nothing AndAlso MultiReport IsNot Nothing Then
-                    MultiReport.SelectPart(CType(CType(e, CommandEventArgs).Command.Data, String))
+                    MultiReport.SelectPart(CType(e.Command.Data, String))
                 End If
 
             End If
@@ -683,7 +683,7 @@ Namespace Quick_Devis.NET
 
                 ' A checked toggle selects its header area. Unchecking any header toggle calls the
                 ' same UnSelectHeader.
-                If CBool(CType(e, CommandEventArgs).Command.Data) Then
+                If CBool(e.Command.Data) Then
 
                     SelectHeader(EHeader.FirstHeader)
 
@@ -706,7 +706,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                If CBool(CType(e, CommandEventArgs).Command.Data) Then
+                If CBool(e.Command.Data) Then
 
                     SelectHeader(EHeader.NextHeader)
 
@@ -729,7 +729,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                If CBool(CType(e, CommandEventArgs).Command.Data) Then
+                If CBool(e.Command.Data) Then
 
                     SelectHeader(EHeader.OptionHeader)
 
@@ -753,7 +753,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                If CBool(CType(e, CommandEventArgs).Command.Data) Then
+                If CBool(e.Command.Data) Then
 
                     SelectHeader(EHeader.BottomHeader)
 
@@ -776,7 +776,7 @@ Namespace Quick_Devis.NET
 
             If Not MDIChildHandler.AdaptRibbonBusy Then
 
-                If CBool(CType(e, CommandEventArgs).Command.Data) Then
+                If CBool(e.Command.Data) Then
 
                     SelectHeader(EHeader.WBSBottomHeader)
 

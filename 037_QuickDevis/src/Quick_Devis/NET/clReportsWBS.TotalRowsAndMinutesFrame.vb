@@ -135,7 +135,7 @@ Partial Public Class clReportsWBS
     Protected Overrides Sub ReportValueAddedTaxRows_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         ' Changes raised while the ribbon is being adapted are ignored.
         If Not MDIChildHandler.AdaptRibbonBusy Then
-            ReportSettings.ReportTotalIncludingVAT = CBool(DirectCast(e, CommandEventArgs).Command.Data)
+            ReportSettings.ReportTotalIncludingVAT = CBool(e.Command.Data)
             ' Including and excluding VAT are exclusive. Turning one on clears the other, and
             ' turning one off leaves the other as it is.
             If ReportSettings.ReportTotalIncludingVAT Then ReportSettings.ReportTotalExcludingVAT = False
@@ -145,7 +145,7 @@ Partial Public Class clReportsWBS
 
     Protected Overrides Sub ReportGrandTotalRow_DataChanged(ByVal sender As Object, ByVal e As Elegant.Ui.CommandDataEventArgs)
         If Not MDIChildHandler.AdaptRibbonBusy Then
-            ReportSettings.ReportTotalExcludingVAT = CBool(DirectCast(e, CommandEventArgs).Command.Data)
+            ReportSettings.ReportTotalExcludingVAT = CBool(e.Command.Data)
             If ReportSettings.ReportTotalExcludingVAT Then ReportSettings.ReportTotalIncludingVAT = False
             HandleTotalAndVatRows()
         End If
