@@ -272,8 +272,7 @@ Namespace Quick_Devis.NET
 
 		Private Function GetPictureFromFile(FileName As String) As Picture
 
-			Dim PictureToInsert = New Picture(document, FileName)
-			Return PictureToInsert
+			Return New Picture(document, FileName)
 		End Function
 	End Class
 End Namespace
