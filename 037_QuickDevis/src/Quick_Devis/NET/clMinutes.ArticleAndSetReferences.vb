@@ -107,8 +107,7 @@ Partial Public Class clMinutes
         End If
         Dim TaskId As String = GetTaskId(row)
         Dim Il As String = GetLineNr(row)
-        Dim TotalLines As Integer = CInt(estimate.GetLastLineOfSet(actcellintdepth, TaskId, CInt(Il)) - CDbl(Il) + 1)
-        Return TotalLines
+        Return CInt(estimate.GetLastLineOfSet(actcellintdepth, TaskId, CInt(Il)) - CDbl(Il) + 1)
     End Function
     Friend Sub DbaseInsertSetReference(ByVal DbaseInfo As QDVDatabaseInfo, ByVal Taskindex As String, ByVal LineNrs As List(Of Integer), ByVal SingleRow As Boolean, Optional ByVal Implicit As Boolean = False, Optional ByVal ForInsertionFromUserAPI As Boolean = False, Optional ByVal TheReferenceOfSet As String = "", Optional ByVal TheQuantityOfSet As Double = 0)
         Dim db As GroupDatabase = Nothing
