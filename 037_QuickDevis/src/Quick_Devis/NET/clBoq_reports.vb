@@ -237,9 +237,7 @@ Partial Public Class clBoq
         ' returned.
         Me.ExpandedWorksheet.Range(Format(CurrentInsertionPoint + 1, "0") & ":" & Format(CurrentInsertionPoint + NbRowsToAdd, "0")).EntireRow.Insert()
 
-        Dim NextInsertionPoint As Integer = CurrentInsertionPoint + NbRowsToAdd
-
-        Return NextInsertionPoint
+        Return CurrentInsertionPoint + NbRowsToAdd
     End Function
 
 
