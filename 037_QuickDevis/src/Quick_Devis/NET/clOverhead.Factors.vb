@@ -360,7 +360,7 @@ Partial Public Class clOverhead
         ' Skipped only when both columns are below 1.
         If Not (ColumnFactor1 < 1 And ColumnFactor2 < 1) Then
 
-            Dim rAbsoluteFactor As IRange = Sheet.Range(CInt(IIf(FromRow > 0 And ToRow >= FromRow, FromRow, 11)), CInt(ColumnFactor1), CInt(IIf(FromRow > 0 And ToRow >= FromRow, ToRow, 10 + nbRows)), CInt(ColumnFactor2))
+            Dim rAbsoluteFactor As IRange = Sheet.Range(CInt(IIf(FromRow > 0 And ToRow >= FromRow, FromRow, 11)), ColumnFactor1, CInt(IIf(FromRow > 0 And ToRow >= FromRow, ToRow, 10 + nbRows)), ColumnFactor2)
             Dim rAbsoluteFactorHidden As IRange = Sheet.Range(CInt(IIf(FromRow > 0 And ToRow >= FromRow, FromRow, 11)), 245, CInt(IIf(FromRow > 0 And ToRow >= FromRow, ToRow, 10 + nbRows)), 245)
 
             Dim ColAbsoluteFactor As String = Num2Column(ColumnFactor1)
@@ -387,12 +387,12 @@ Partial Public Class clOverhead
             Next
 
             'Subtotals cells
-            If ColumnFactor1 > 0 AndAlso Sheet.Cells(11 + nbRows, CInt(ColumnFactor1)).Value <> 0 Then
-                Sheet.Cells(11 + nbRows, CInt(ColumnFactor1)).Value = 0
+            If ColumnFactor1 > 0 AndAlso Sheet.Cells(11 + nbRows, ColumnFactor1).Value <> 0 Then
+                Sheet.Cells(11 + nbRows, ColumnFactor1).Value = 0
             End If
 
-            If ColumnFactor2 > 0 AndAlso Sheet.Cells(11 + nbRows, CInt(ColumnFactor2)).Value <> 0 Then
-                Sheet.Cells(11 + nbRows, CInt(ColumnFactor2)).Value = 0
+            If ColumnFactor2 > 0 AndAlso Sheet.Cells(11 + nbRows, ColumnFactor2).Value <> 0 Then
+                Sheet.Cells(11 + nbRows, ColumnFactor2).Value = 0
             End If
 
         End If
