@@ -447,8 +447,8 @@ Partial Public MustInherit Class clReports
         End Try
 
         Dim Row As Integer = 0
-        RangeSelect = ExpandedWorksheet.Cells(Row, CInt(ColumnToTheLeft))
-        Dim rng As SpreadsheetGear.IRange = ExpandedWorksheet.Cells(Row, CInt(ColumnToTheLeft), Row, ColumnToTheLeft + NrColumns - 1).EntireColumn
+        RangeSelect = ExpandedWorksheet.Cells(Row, ColumnToTheLeft)
+        Dim rng As SpreadsheetGear.IRange = ExpandedWorksheet.Cells(Row, ColumnToTheLeft, Row, ColumnToTheLeft + NrColumns - 1).EntireColumn
         wbView.ActiveWorksheetWindowInfo.SetSelection(rng, RangeSelect, 0)
         wbView.ActiveWorksheetWindowInfo.SetSelection(rng, RangeSelect, 0)
 
