@@ -22,7 +22,7 @@ Partial Public Class clBoq
     Private Sub ISpecialCommands_InsertColumnsSpecial(InsertedRange As IRange, ColumnID As String) Implements ISpecialCommands.InsertColumnsSpecial
 
         Dim ExceptionRange As IRange
-        ExceptionRange = GetValidRange(ValidRangeType.ForMoveColumns, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.EntireColumn)
+        ExceptionRange = GetValidRange(ValidRangeType.ForMoveColumns, wbView.RangeSelection.EntireColumn)
 
         ' This lock is applied before any of the Unlock calls below.
         ExceptionRange.Locked = True
@@ -37,7 +37,7 @@ Partial Public Class clBoq
         ' Editable fields are unlocked here only for a free column (empty ID) and only while
         ' bWithSub is False. Only the first selected column is passed.
         If ColumnID = "" And Not bWithSub Then
-            UnlockEditableFieldsForColumn(DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column)
+            UnlockEditableFieldsForColumn(wbView.RangeSelection.Column)
         End If
 
         Dim SpecialColNames() As String
@@ -50,19 +50,19 @@ Partial Public Class clBoq
         ' including the underscore IDs and the Gantt IDs.
         If ColumnID.Contains("$") Then
             If SpecialColNames.Count >= 4 AndAlso SpecialColNames(3) = "Field" Then
-                ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                            0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                                            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Value = "ExpandedField"
+                ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column,
+                                            0, wbView.RangeSelection.Column +
+                                            wbView.RangeSelection.ColumnCount - 1).Value = "ExpandedField"
             Else
-                ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                            0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                                            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Value = "Expanded"
+                ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column,
+                                            0, wbView.RangeSelection.Column +
+                                            wbView.RangeSelection.ColumnCount - 1).Value = "Expanded"
             End If
 
         Else
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                        0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Value = "User"
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column,
+                                        0, wbView.RangeSelection.Column +
+                                        wbView.RangeSelection.ColumnCount - 1).Value = "User"
         End If
 
         Dim LastColumn As Integer
@@ -78,9 +78,9 @@ Partial Public Class clBoq
 
         ' ColumnID is the same for every selected column, so all of them get the same content
         ' apart from the free-column numbers.
-        For L = DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column To _
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1
+        For L = wbView.RangeSelection.Column To _
+            wbView.RangeSelection.Column +
+                wbView.RangeSelection.ColumnCount - 1
 
             ' Row 1 holds the column's reference number.
             ExpandedWorksheet.Cells(1, L).Value = LastColumn
@@ -286,7 +286,7 @@ Partial Public Class clBoq
 
                                     ExpandedWorksheet.Cells(11, L).Formula = ExpandedWorksheet.Cells(10, TargetColumn).Formula
                                     ExpandedWorksheet.Cells(0, TargetColumn).EntireColumn.Copy(
-                                        ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column).EntireColumn, 4, 0, False, False)
+                                        ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column).EntireColumn, 4, 0, False, False)
                                 End If
                             End If
                     End Select
@@ -299,42 +299,42 @@ Partial Public Class clBoq
 
         If ColumnID = "_MergingDate" Then
 
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.ColumnWidth = 18
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.NumberFormat = "dd/MM/yyyy hh:mm:ss"
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 2
-            ExpandedWorksheet.Cells(10, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 10, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).HorizontalAlignment = 2
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.ColumnWidth = 18
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.NumberFormat = "dd/MM/yyyy hh:mm:ss"
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 2
+            ExpandedWorksheet.Cells(10, wbView.RangeSelection.Column, 10, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).HorizontalAlignment = 2
 
         ElseIf ColumnID = "_Allocate_SYSOverheadAmount" Then
 
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.ColumnWidth = 18
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.ColumnWidth = 18
             ' "0.00%" shows 0.125 as 12.50%.
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.NumberFormat = "0.00%"
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 2
-            ExpandedWorksheet.Cells(10, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 10, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).HorizontalAlignment = 2
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.NumberFormat = "0.00%"
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 2
+            ExpandedWorksheet.Cells(10, wbView.RangeSelection.Column, 10, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).HorizontalAlignment = 2
 
         Else
 
             ' Only the first selected column's width is tested. If it is under 10, all selected
             ' columns become 10 wide. No width is reduced here.
-            If ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column).ColumnWidth < 10 Then
-                ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0,
-                    DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                    DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.ColumnWidth = 10
+            If ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column).ColumnWidth < 10 Then
+                ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0,
+                    wbView.RangeSelection.Column +
+                    wbView.RangeSelection.ColumnCount - 1).EntireColumn.ColumnWidth = 10
             End If
 
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0,
-                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.NumberFormat = "General"
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0,
+                        wbView.RangeSelection.Column +
+                        wbView.RangeSelection.ColumnCount - 1).EntireColumn.NumberFormat = "General"
 
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0,
-                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 0
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0,
+                        wbView.RangeSelection.Column +
+                        wbView.RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 0
 
             ' This is set after the whole-column alignment, so the caption row keeps alignment 2
             ' while the rest of the column has 0.
-            ExpandedWorksheet.Cells(10, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 10,
-                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).HorizontalAlignment = 2
+            ExpandedWorksheet.Cells(10, wbView.RangeSelection.Column, 10,
+                        wbView.RangeSelection.Column +
+                        wbView.RangeSelection.ColumnCount - 1).HorizontalAlignment = 2
 
         End If
 
@@ -342,7 +342,7 @@ Partial Public Class clBoq
         ' alignment to 0.
         If ColumnID = "_Document" OrElse ColumnID = "_Workbook" OrElse ColumnID = "_HasWBSVariables" OrElse ColumnID = "_VariablesWorkbook" Then
 
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 2
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.HorizontalAlignment = 2
 
         End If
 
@@ -405,13 +405,13 @@ Partial Public Class clBoq
 
                 If ColumnID = "TaskInGantt" Then
                     ' Of the Gantt columns, only TaskInGantt gets its editable fields unlocked.
-                    UnlockEditableFieldsForColumn(DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column)
+                    UnlockEditableFieldsForColumn(wbView.RangeSelection.Column)
                 End If
 
             Case Else
 
                 If SpecialColumnStr <> "" Then
-                    UnlockLanguageFieldsForColumn(DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column)
+                    UnlockLanguageFieldsForColumn(wbView.RangeSelection.Column)
 
                     ' Any error from the copy is ignored and the insert carries on.
                     Try
@@ -420,10 +420,10 @@ Partial Public Class clBoq
                         ' upper-case IDs. Every other language ID copies from the unit column.
                         If ColumnID.StartsWith("Description".ToUpper) Then
                             ExpandedWorksheet.Cells(0, ColumnDesc).EntireColumn.Copy(
-                                ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column).EntireColumn, 4, 0, False, False)
+                                ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column).EntireColumn, 4, 0, False, False)
                         Else
                             ExpandedWorksheet.Cells(0, ColumnUnit).EntireColumn.Copy(
-                                ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column).EntireColumn, 4, 0, False, False)
+                                ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column).EntireColumn, 4, 0, False, False)
                         End If
                     Catch ex As Exception
 
@@ -440,26 +440,26 @@ Partial Public Class clBoq
         ' AutoFit runs after the widths set above, so for any non-empty ID the content decides the
         ' final width. Free columns keep the width set above.
         If ColumnID <> "" Then
-            ExpandedWorksheet.Cells(0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, 0, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column + DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).EntireColumn.AutoFit()
+            ExpandedWorksheet.Cells(0, wbView.RangeSelection.Column, 0, wbView.RangeSelection.Column + wbView.RangeSelection.ColumnCount - 1).EntireColumn.AutoFit()
         End If
 
         Dim RowsInfo As RowInfo = GetRowsInfo()
 
         ' Rows FirstRowInExpanded to LastNormalRow, and OptionHeaderRow to LastRowInExpanded, get
         ' the same two borders with the same line style.
-        ExpandedWorksheet.Cells(RowsInfo.FirstRowInExpanded, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                                             RowsInfo.LastNormalRow, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Borders(3).LineStyle = 6
-        ExpandedWorksheet.Cells(RowsInfo.FirstRowInExpanded, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                                             RowsInfo.LastNormalRow, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Borders(4).LineStyle = 6
+        ExpandedWorksheet.Cells(RowsInfo.FirstRowInExpanded, wbView.RangeSelection.Column,
+                                                             RowsInfo.LastNormalRow, wbView.RangeSelection.Column +
+                            wbView.RangeSelection.ColumnCount - 1).Borders(3).LineStyle = 6
+        ExpandedWorksheet.Cells(RowsInfo.FirstRowInExpanded, wbView.RangeSelection.Column,
+                                                             RowsInfo.LastNormalRow, wbView.RangeSelection.Column +
+                            wbView.RangeSelection.ColumnCount - 1).Borders(4).LineStyle = 6
 
-        ExpandedWorksheet.Cells(RowsInfo.OptionHeaderRow, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                RowsInfo.LastRowInExpanded, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Borders(3).LineStyle = 6
-        ExpandedWorksheet.Cells(RowsInfo.OptionHeaderRow, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column,
-                                RowsInfo.LastRowInExpanded, DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column +
-                            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount - 1).Borders(4).LineStyle = 6
+        ExpandedWorksheet.Cells(RowsInfo.OptionHeaderRow, wbView.RangeSelection.Column,
+                                RowsInfo.LastRowInExpanded, wbView.RangeSelection.Column +
+                            wbView.RangeSelection.ColumnCount - 1).Borders(3).LineStyle = 6
+        ExpandedWorksheet.Cells(RowsInfo.OptionHeaderRow, wbView.RangeSelection.Column,
+                                RowsInfo.LastRowInExpanded, wbView.RangeSelection.Column +
+                            wbView.RangeSelection.ColumnCount - 1).Borders(4).LineStyle = 6
 
     End Sub
 

@@ -251,11 +251,11 @@ Partial Public Class clBoq
         End If
         Dim DtRow As DataRow = dtBoQ.Rows.Item(0)
 
-        Dim enableBeforeCalc As SpreadsheetGear.Calculation = CType(Me.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculation
+        Dim enableBeforeCalc As SpreadsheetGear.Calculation = Me.wbView.ActiveWorkbookSet.Calculation
         ' Calculation is manual during the writes and is restored in Finally only if it was not
         ' manual before, so a caller already in manual mode keeps it.
         If enableBeforeCalc <> SpreadsheetGear.Calculation.Manual Then
-            CType(Me.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
+            Me.wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
         End If
 
 
@@ -310,7 +310,7 @@ Partial Public Class clBoq
 
         Finally
             If enableBeforeCalc <> SpreadsheetGear.Calculation.Manual Then
-                CType(Me.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculation = enableBeforeCalc
+                Me.wbView.ActiveWorkbookSet.Calculation = enableBeforeCalc
             End If
         End Try
 
