@@ -151,7 +151,7 @@ Public Class clGuiConnectorOverheadReport
         If ImportFromExcel2(Filename, MessageBeforeImport, False) Then
             Dim tmpWb As SpreadsheetGear.IWorkbook
 
-            tmpWb = CType(Me.clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook
+            tmpWb = Me.clReport.wbView.ActiveWorkbook
 
             ' Loop over a copy, so that NativeSheetRemoved can change NativeSheets without
             ' disturbing the enumeration.

@@ -198,7 +198,7 @@ Partial Public Class clMultiReports
             Dim info As New clMultiReportSettings.ReportInfo
             info.Position = part.Position
             info.Name = part.Name
-            info.ReportBlob = DirectCast(part.Report.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks(2).SaveToMemory(CType(2, SpreadsheetGear.FileFormat))
+            info.ReportBlob = part.Report.wbView.ActiveWorkbookSet.Workbooks(2).SaveToMemory(CType(2, SpreadsheetGear.FileFormat))
             MultiReportSettings.Reports(info.Position - 1) = info
         Next
         MultiReportSettings.Serialize(filename)
@@ -415,7 +415,7 @@ Partial Public Class clMultiReports
                 Select Case action
                     Case ActionWhenChanged.Refill
                         If NeedsRefill OrElse Guid = part.Guid Then
-                            DirectCast(part.Report.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.CalculateFullRebuild()
+                            part.Report.wbView.ActiveWorkbookSet.CalculateFullRebuild()
                             part.Report.SaveProfile("")
                             part.Report.ReFill("", True, False)
                         End If

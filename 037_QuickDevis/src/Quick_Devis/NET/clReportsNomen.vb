@@ -57,16 +57,16 @@ Public Class clReportsNomen
         MyBase.Initialize()
 
         ' Workbook 0 is taken before the others are closed, so this reference stays valid.
-        NomenWbook = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks(0)
+        NomenWbook = wbView.ActiveWorkbookSet.Workbooks(0)
         NomenWsheet = NomenWbook.Worksheets(0)
 
         VarColsNomen = estimate.GetColumnDefinitionMap(QDAPI.Estimate.View.Nomenclatures, True, "")
 
-        If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Count >= 2 Then
+        If wbView.ActiveWorkbookSet.Workbooks.Count >= 2 Then
             ' Closing from the highest index down keeps the remaining indexes valid while the
             ' collection shrinks; only workbook 0 remains.
-            For i As Integer = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Count - 1 To 1 Step -1
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks(i).Close()
+            For i As Integer = wbView.ActiveWorkbookSet.Workbooks.Count - 1 To 1 Step -1
+                wbView.ActiveWorkbookSet.Workbooks(i).Close()
             Next
         End If
 
@@ -161,7 +161,7 @@ Public Class clReportsNomen
 
         'And merge the single header cells in a way corresponding to the other reports
         'merge cells to form additional fields
-        MelneRia.WbkViewUtility.MergeHeaderFields(CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView), wsheet, HeaderRow1, 26, MaxPos, Nothing, Nothing, True)
+        MelneRia.WbkViewUtility.MergeHeaderFields(wbView, wsheet, HeaderRow1, 26, MaxPos, Nothing, Nothing, True)
 
         'resize the columns of our minutes
         MelneRia.WbkViewUtility.AdaptMinutesHeader(wsheet, HeaderRow1, HeaderRow2, MaxPos)
@@ -182,7 +182,7 @@ Public Class clReportsNomen
                 Dim MaxPos As Integer = 0
 
                 'Add a default worksheet
-                wbook = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Add
+                wbook = wbView.ActiveWorkbookSet.Workbooks.Add
                 ' This is a scratch workbook for building the frame. It is closed at the end, so
                 ' everything that must stay has to be copied out before then.
                 wsheet = wbook.Worksheets(0)
@@ -241,7 +241,7 @@ Public Class clReportsNomen
                 '--- Copy to the report-workbook
                 Dim ReportWbook As SpreadsheetGear.IWorkbook
                 'add a named range to be able to adapt the widths of the repaginated wsheet tot those of the original worksheet
-                ReportWbook = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks(2)
+                ReportWbook = wbView.ActiveWorkbookSet.Workbooks(2)
 
                 'we remove the existing names
                 For Each defname As SpreadsheetGear.IName In ReportWbook.Names
@@ -346,7 +346,7 @@ Public Class clReportsNomen
             Try
                 ' Calculation stays manual while the nomenclature sheet is written; the Finally
                 ' sets it back to automatic and recalculates even after an error.
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
+                wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
 
                 ' MaxCol and NotAllowedCols must be current before FillInBooksNext copies rows.
                 FillColumnTables()
@@ -374,7 +374,7 @@ Public Class clReportsNomen
                 ' NomenWsheet is the sheet FillInBooksNext copies from in blocks.
                 NomenclaturesApi.WriteNomenclaturesWbook(estimate, NomenSettings, clPageBreak.HiddenSheet, NomenWsheet)
 
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BackgroundCalculation = False
+                wbView.BackgroundCalculation = False
 
                 Unprotect()
 
@@ -385,8 +385,8 @@ Public Class clReportsNomen
             Catch ex As Exception
                 MdlCommonQDV.MyError(ex, True)
             Finally
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Automatic
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculate()
+                wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Automatic
+                wbView.ActiveWorkbookSet.Calculate()
             End Try
         End If
     End Sub
@@ -402,14 +402,14 @@ Public Class clReportsNomen
             Dim ReturnResult As Integer
 
             ' Saved so the selection can be put back in the Finally.
-            Dim SelectedRange As SpreadsheetGear.IRange = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+            Dim SelectedRange As SpreadsheetGear.IRange = wbView.RangeSelection
 
             Try
                 State = ClassState.Busy
 
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BeginUpdate()
+                wbView.BeginUpdate()
 
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
+                wbView.ActiveWorkbookSet.Calculation = SpreadsheetGear.Calculation.Manual
 
                 Unprotect()
 
@@ -488,19 +488,19 @@ Public Class clReportsNomen
                 Dim DisplayReference As String = ""
                 ' The display starts at AA, column index 26, the first report column, and runs to
                 ' MaxCol and the current row on the first sheet of the second workbook.
-                DisplayReference &= CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks(1).Worksheets(0).Name & "!AA1:" & QDAPI.Common.GetColumnAsLetters(MaxCol) & FillVarsBase.CurrentRowInexpanded
+                DisplayReference &= wbView.ActiveWorkbookSet.Workbooks(1).Worksheets(0).Name & "!AA1:" & QDAPI.Common.GetColumnAsLetters(MaxCol) & FillVarsBase.CurrentRowInexpanded
 
-                XPane = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheetWindowInfo.Panes.Count - 1
-                YPane = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheetWindowInfo.Panes(XPane).ScrollRow
+                XPane = wbView.ActiveWorksheetWindowInfo.Panes.Count - 1
+                YPane = wbView.ActiveWorksheetWindowInfo.Panes(XPane).ScrollRow
 
                 ' The visible range is extended only on the first block, while the report is under
                 ' 300 rows, or when the view is scrolled to within 200 rows of the end of the
                 ' current display; otherwise the display is left as it is. The Replace expects the
                 ' current display reference to carry the prefix "Report!".
                 If FillVarsBase.CurrentRowInexpanded < 300 OrElse .FirstBlock _
-                    OrElse YPane > ExpandedWorksheet.Cells(CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).DisplayReference.Replace("Report!", "")).RowCount - 200 _
+                    OrElse YPane > ExpandedWorksheet.Cells(wbView.DisplayReference.Replace("Report!", "")).RowCount - 200 _
                 Then
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).DisplayReference = DisplayReference
+                    wbView.DisplayReference = DisplayReference
                     ' The pager control left from an earlier fill is discarded once, on the first
                     ' block of this fill.
                     If .FirstBlock Then
@@ -547,11 +547,11 @@ Public Class clReportsNomen
             Finally
                 ' The selection saved before the block is restored and the update is ended even
                 ' after an error. State goes back to Idle so selection events are handled again.
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).Refresh()
+                wbView.Refresh()
 
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection = SelectedRange
+                wbView.RangeSelection = SelectedRange
 
-                CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).EndUpdate()
+                wbView.EndUpdate()
 
                 State = ClassState.Idle
             End Try
@@ -565,9 +565,9 @@ Public Class clReportsNomen
 
         State = ClassState.Busy
 
-        Dim SelectedRange As SpreadsheetGear.IRange = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+        Dim SelectedRange As SpreadsheetGear.IRange = wbView.RangeSelection
 
-        CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BeginUpdate()
+        wbView.BeginUpdate()
 
         Unprotect()
 
@@ -578,7 +578,7 @@ Public Class clReportsNomen
 
             ' Column-width mode ends, and protection returns, as soon as the selection is no
             ' longer entire columns.
-            If ColumnWidthMode And (Not CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.IsEntireColumns) Then
+            If ColumnWidthMode And (Not wbView.RangeSelection.IsEntireColumns) Then
                 ColumnWidthMode = False
                 Protect()
             End If
@@ -613,9 +613,9 @@ Public Class clReportsNomen
                     Dim ActCell As SpreadsheetGear.IRange
                     ' The active cell is kept and reactivated after the selection is widened, so
                     ' the view does not scroll.
-                    ActCell = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveCell
+                    ActCell = wbView.ActiveCell
 
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection = ActiveExpandedWB.Cells(rangeAddress).EntireColumn
+                    wbView.RangeSelection = ActiveExpandedWB.Cells(rangeAddress).EntireColumn
 
                     ActCell.Activate()
 
@@ -625,7 +625,7 @@ Public Class clReportsNomen
                     'In the header this range is from a different workbook, but after RangeSelectionChanged we need to reassign the range to select it
                     'Easy way: remember it in a private variable
                     '20120904: change selection on full columns!
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection = ActiveExpandedWB.Cells(0, 0, 0, MaxCol).EntireColumn
+                    wbView.RangeSelection = ActiveExpandedWB.Cells(0, 0, 0, MaxCol).EntireColumn
                 Case Else
                     'do nothing
             End Select
@@ -639,7 +639,7 @@ Public Class clReportsNomen
         Finally
             State = ClassState.Idle
             Protect()
-            CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).EndUpdate()
+            wbView.EndUpdate()
         End Try
 
         ' Format painter handling runs after the Finally, outside the busy state. Once a cell was
@@ -656,7 +656,7 @@ Public Class clReportsNomen
             'in format cells mode
             If Elegant.Ui.ApplicationCommands.FormatPainter.Data Then
                 If Elegant.Ui.MainForm.FormatPainterCellClicked Then
-                    CType(MyGuiConnector, MelneRia.clGuiConnector).PasteSpecial(CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection, SpreadsheetGear.PasteType.All, SpreadsheetGear.PasteOperation.None, False, False)
+                    CType(MyGuiConnector, MelneRia.clGuiConnector).PasteSpecial(wbView.RangeSelection, SpreadsheetGear.PasteType.All, SpreadsheetGear.PasteOperation.None, False, False)
 
                     AdaptRibbon()
                 End If
@@ -675,10 +675,10 @@ Public Class clReportsNomen
 
             Dim MyContext As QDAPI.Common.Context = GetContext()
 
-            If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection IsNot Nothing Then
+            If wbView.RangeSelection IsNot Nothing Then
                 Dim rangeSelection As SpreadsheetGear.IRange
 
-                rangeSelection = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+                rangeSelection = wbView.RangeSelection
 
                 '20111102 when full columns are selected -> only use the first row of the report
                 If FirstRowInExpanded > 0 AndAlso rangeSelection.IsEntireColumns Then
@@ -721,12 +721,12 @@ Public Class clReportsNomen
                 Return Context
             End If
 
-            If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection Is Nothing Then
+            If wbView.RangeSelection Is Nothing Then
                 Return Nothing
             Else
                 '20150902 Even if the range is fixed for Nomenclatures, this will make it easier to adapt later
                 'for other purposes in case this different.
-                If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Row = 0 Then
+                If wbView.RangeSelection.Row = 0 Then
                     If RangeIsDescription() Then
                         Context = QDAPI.Common.Context.NomenDescription
                     Else
@@ -753,7 +753,7 @@ Public Class clReportsNomen
     Private Function RangeType() As TypeOfRange
         Dim rangeSelection As SpreadsheetGear.IRange
 
-        rangeSelection = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+        rangeSelection = wbView.RangeSelection
 
         If Header <> clReports.EHeader.NoHeader Then
             Return TypeOfRange.HeaderSheet
@@ -802,7 +802,7 @@ Public Class clReportsNomen
     Private Function RangeIsDescription() As Boolean
         Dim rangeSelection As SpreadsheetGear.IRange
 
-        rangeSelection = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+        rangeSelection = wbView.RangeSelection
 
         If (rangeSelection Is Nothing) OrElse rangeSelection.AreaCount > 1 OrElse rangeSelection.ColumnCount > 1 OrElse rangeSelection.Row > 0 OrElse ExpandedWorksheet.Cells(7, rangeSelection.Column).Text <> "Description" Then
             Return False
@@ -818,7 +818,7 @@ Public Class clReportsNomen
     Private Function RangeContainsDescription() As Boolean
         Dim rangeSelection As SpreadsheetGear.IRange
 
-        rangeSelection = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+        rangeSelection = wbView.RangeSelection
 
         'We evaluate the situation where a single range contains multiple areas
         For Each rngArea As SpreadsheetGear.IRange In rangeSelection.Areas
@@ -836,9 +836,9 @@ Public Class clReportsNomen
 
     Public Overrides Sub InsertColumnsWithBreakdown()
         Dim SelectedCols As New Dictionary(Of Integer, Boolean)
-        SelectedCols.Add(CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Column, True)
+        SelectedCols.Add(wbView.RangeSelection.Column, True)
 
-        If Not CheckIfMergedInHeaders(SelectedCols) AndAlso MelneRia.WbkViewColumns.CheckIsColumnsInsertAllowed(CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection) Then
+        If Not CheckIfMergedInHeaders(SelectedCols) AndAlso MelneRia.WbkViewColumns.CheckIsColumnsInsertAllowed(wbView.RangeSelection) Then
             Dim frmAddColumns As MelneRia.frmInsertColumns
             frmAddColumns = New MelneRia.frmInsertColumns(Me, MelneRia.frmInsertColumns.InsertType.DefaultColumns, Nothing)
             If frmAddColumns.ListByName.Count > 0 Then
@@ -876,10 +876,10 @@ Public Class clReportsNomen
         Dim GroupColumnCount As Integer
         Dim MappedfromSelection As New Dictionary(Of Integer, Integer)
 
-        GroupColumnCount = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveCell.Column
+        GroupColumnCount = wbView.ActiveCell.Column
         ' With ReplaceCurrentSelection the selected columns are reused, so only the shortfall is
         ' inserted.
-        Dim ColumnsInsertedInBand% = If(ReplaceCurrentSelection = True, CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.ColumnCount, 0)
+        Dim ColumnsInsertedInBand% = If(ReplaceCurrentSelection = True, wbView.RangeSelection.ColumnCount, 0)
 
         If GroupColumnCount <> 0 Then
             Dim TotalColCount As Integer = Math.Max(ColCount, ColumnsInsertedInBand)
@@ -897,7 +897,7 @@ Public Class clReportsNomen
             'The outer columns will always be inserted
             Dim FirstCol As Integer = -1, LastCol As Integer = -1
 
-            ActiveExpandedWB = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+            ActiveExpandedWB = wbView.ActiveWorksheet
 
             Unprotect()
 
@@ -1061,9 +1061,9 @@ Public Class clReportsNomen
     ''' selection blocks the whole deletion.
     ''' </summary>
     Friend Overrides Function DeleteColumnsAllowed() As Boolean
-        For Each Range As SpreadsheetGear.IRange In CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+        For Each Range As SpreadsheetGear.IRange In wbView.RangeSelection
             For ColNr As Integer = Range.Column To Range.Column + Range.ColumnCount - 1
-                If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(7, ColNr).Value = "Description" Then
+                If wbView.ActiveWorksheet.Cells(7, ColNr).Value = "Description" Then
                     Return False
                 End If
             Next
@@ -1089,7 +1089,7 @@ Public Class clReportsNomen
                 Case TypeOfRange.Columns
                     'text for first column in favorite buttons is adapted
 
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ContextMenuStrip = frmEstimate.ContextMenuBoqHeaders
+                    wbView.ContextMenuStrip = frmEstimate.ContextMenuBoqHeaders
 
                     frmEstimate.InsertColumnFromExpandedWBSToolStripMenuItem.Visible = False
                     frmEstimate.InsertSpecialColumnToolStripMenuItem.Enabled = False
@@ -1113,7 +1113,7 @@ Public Class clReportsNomen
                     frmEstimate.NativeColumnTitlesmultilanguageToolStripMenuItem.Enabled = frmEstimate.EditEnabled
                 Case TypeOfRange.Sheet
                     'columns or rows are selected
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ContextMenuStrip = Nothing
+                    wbView.ContextMenuStrip = Nothing
             End Select
         End If
     End Sub
@@ -1149,7 +1149,7 @@ Public Class clReportsNomen
 
     Public Sub ColumnsInsert(ByVal Columns() As String) Implements MelneRia.IEditColumns.ColumnsInsert
         '20130411 moved begin update to the beginning
-        CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BeginUpdate()
+        wbView.BeginUpdate()
 
         ' The undo stack is reset before any column is inserted.
         clUndo.InitUndoStack()
@@ -1175,7 +1175,7 @@ Public Class clReportsNomen
                 MdlCommonQDV.MyError(ex, True)
             End If
         Finally
-            CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).EndUpdate()
+            wbView.EndUpdate()
         End Try
     End Sub
 
@@ -1432,7 +1432,7 @@ Public Class clReportsNomen
                 End If
             End If
         Next
-        CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculate()
+        wbView.ActiveWorkbookSet.Calculate()
         MergeHeaderTitles(0)
         If RepaintReport Then
             SaveProfile("")

@@ -67,8 +67,8 @@ Public Class clReportsPivot
                 .CurrentSettings.EditMode = .EditEnabled
                 ' Copies the selection's font and colours into the current settings before
                 ' AdaptRibbon, so the ribbon shows the selected cell's formatting.
-                If DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection IsNot Nothing Then
-                    Dim rsource As SpreadsheetGear.IRange = DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+                If wbView.RangeSelection IsNot Nothing Then
+                    Dim rsource As SpreadsheetGear.IRange = wbView.RangeSelection
                     If rsource IsNot Nothing Then
                         .CurrentSettings.FontName = rsource.Font.Name
                         .CurrentSettings.FontSize = CInt(rsource.Font.Size)
@@ -102,16 +102,16 @@ Public Class clReportsPivot
 
     Private Sub ShowDummyReport()
         ' The placeholder has no pivot data, so the pivot context menu is removed.
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ContextMenuStrip = Nothing
+        wbView.ContextMenuStrip = Nothing
         Dim wb As SpreadsheetGear.IWorkbook = SpreadsheetGear.Factory.GetWorkbook(System.Windows.Forms.Application.CurrentCulture)
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook = wb
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BackgroundCalculation = False
-        Dim shp As SpreadsheetGear.Shapes.IShape = Utility.InsertControl(DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells("B2"), SpreadsheetGear.Shapes.FormControlType.Button)
+        wbView.ActiveWorkbook = wb
+        wbView.BackgroundCalculation = False
+        Dim shp As SpreadsheetGear.Shapes.IShape = Utility.InsertControl(wbView.ActiveWorksheet.Cells("B2"), SpreadsheetGear.Shapes.FormControlType.Button)
         shp.TextFrame.Characters.Text = My.Resources.Resources.CreateReport
         ' This name must match the string checked in Delaytimer_Tick, or clicking the button does
         ' nothing.
         shp.Name = "CreateReport"
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheetWindowInfo.DisplayHeadings = (frmEstimate IsNot Nothing AndAlso frmEstimate.EditEnabled)
+        wbView.ActiveWorksheetWindowInfo.DisplayHeadings = (frmEstimate IsNot Nothing AndAlso frmEstimate.EditEnabled)
     End Sub
 
     Friend Overrides Function ReFill(Optional ByVal ProfileFile As String = "", Optional ByVal KeepCurrentReportType As Boolean = True, Optional ByVal Complete As Boolean = False) As Boolean
@@ -146,7 +146,7 @@ Public Class clReportsPivot
             ProfInfo.Worksheets.Add()
             ReportSettings.SaveSettings(ProfInfo.Worksheets(4))
             PivotSettings.ReportSettings = ProfInfo.SaveToMemory(SpreadsheetGear.FileFormat.OpenXMLWorkbook)
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook.SaveToMemory(SpreadsheetGear.FileFormat.CSV)
+            wbView.ActiveWorkbook.SaveToMemory(SpreadsheetGear.FileFormat.CSV)
             PivotSettings.PivotTemplate = PivotTemplate
             PivotSettings.Serialize(filename)
         End If
@@ -200,20 +200,20 @@ Public Class clReportsPivot
 
     Private Sub NewWbView()
         wbView = New MyWorkbookView
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BackgroundCalculation = False
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).AllowChartExplorer = False
+        wbView.BackgroundCalculation = False
+        wbView.AllowChartExplorer = False
         ' Editing and explorer tools are turned off so the user cannot change the generated sheet.
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).AllowEditCommands = False
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).AllowRangeExplorer = False
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).AllowShapeExplorer = False
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).AllowWorkbookDesigner = False
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).AllowWorkbookExplorer = False
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ExtraColor = Color.LightSteelBlue
+        wbView.AllowEditCommands = False
+        wbView.AllowRangeExplorer = False
+        wbView.AllowShapeExplorer = False
+        wbView.AllowWorkbookDesigner = False
+        wbView.AllowWorkbookExplorer = False
+        wbView.ExtraColor = Color.LightSteelBlue
         If frmEstimate IsNot Nothing Then
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).FormulaBar = frmEstimate.FormulaBar2
+            wbView.FormulaBar = frmEstimate.FormulaBar2
         End If
         ' Handlers are added once per view; NewWbView runs only from the constructors.
-        AddHandler DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ShapeAction, AddressOf wbView_ShapeAction
+        AddHandler wbView.ShapeAction, AddressOf wbView_ShapeAction
         AddHandler DelayTimer.Tick, AddressOf Delaytimer_Tick
         ShowDummyReport()
     End Sub
@@ -244,11 +244,11 @@ Public Class clReportsPivot
             Exit Sub
         Else
             wb.FullName = estimate.FullPathOnDisk
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook = wb
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BackgroundCalculation = False
+            wbView.ActiveWorkbook = wb
+            wbView.BackgroundCalculation = False
             ' Protected with an empty password so report cells are read-only. Export and PDF code
             ' unprotect with the same empty password.
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Protect("")
+            wbView.ActiveWorksheet.Protect("")
             ' Created once and reused; attached only in edit mode.
             If MyContextMenuHeader Is Nothing Then
                 MyContextMenuHeader = New frmContextMenuReportPivot(Me)
@@ -257,7 +257,7 @@ Public Class clReportsPivot
                 MyContextMenuHeader.AttachContextMenu()
             End If
 
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheetWindowInfo.DisplayHeadings = (frmEstimate IsNot Nothing AndAlso frmEstimate.EditEnabled)
+            wbView.ActiveWorksheetWindowInfo.DisplayHeadings = (frmEstimate IsNot Nothing AndAlso frmEstimate.EditEnabled)
         End If
     End Sub
 
@@ -284,7 +284,7 @@ Public Class clReportsPivot
         ' The displayed workbook is copied through an OpenXML round-trip into a separate workbook
         ' set. Unprotecting and changing window options then affect only the copy.
         Dim wbSet As SpreadsheetGear.IWorkbookSet = SpreadsheetGear.Factory.GetWorkbookSet(New System.Globalization.CultureInfo(My.Application.Culture.Name))
-        Dim sm As Byte() = DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook.SaveToMemory(SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+        Dim sm As Byte() = wbView.ActiveWorkbook.SaveToMemory(SpreadsheetGear.FileFormat.OpenXMLWorkbook)
         Dim wb1 As SpreadsheetGear.IWorkbook = wbSet.Workbooks.OpenFromMemory(sm)
         wb1.WindowInfo.DisplayHorizontalScrollBar = True
         wb1.WindowInfo.DisplayVerticalScrollBar = True
@@ -300,8 +300,8 @@ Public Class clReportsPivot
     Friend Overrides Sub Zoom(RealFactor As Integer)
         ' Zoom applies only with a form and an active sheet; the form's slider is kept at the same
         ' value.
-        If frmEstimate IsNot Nothing AndAlso DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet IsNot Nothing Then
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheetWindowInfo.Zoom = RealFactor
+        If frmEstimate IsNot Nothing AndAlso wbView.ActiveWorksheet IsNot Nothing Then
+            wbView.ActiveWorksheetWindowInfo.Zoom = RealFactor
             frmEstimate.SetSliderValue(RealFactor, True)
         End If
     End Sub
@@ -350,7 +350,7 @@ Public Class clReportsPivot
     End Sub
 
     Friend Sub SetPageSetup()
-        With DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.PageSetup
+        With wbView.ActiveWorksheet.PageSetup
             .FitToPages = True
             ' One page wide. FitToPagesTall 0 lets the height run to as many pages as needed.
             .FitToPagesWide = 1
@@ -396,7 +396,7 @@ Public Class clReportsPivot
             MultiReport.SetPageSetup(False)
             Dim copies As Integer = frm.Copies
             Dim printobj As New Elegant.Ui.MainForm.PrintObject
-            printobj.WorkSheet = DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+            printobj.WorkSheet = wbView.ActiveWorksheet
             Dim doc As System.Drawing.Printing.PrintDocument = frmEstimate.MainForm.CreatePrintDocument(printobj)
             ' Settings kept from an earlier print are reused only for the same printer; otherwise
             ' the new printer's settings become the kept ones.
@@ -518,16 +518,16 @@ Public Class clReportsPivot
         If wb Is Nothing Then
             Exit Sub
         Else
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook = wb
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).BackgroundCalculation = False
-            DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Protect("")
+            wbView.ActiveWorkbook = wb
+            wbView.BackgroundCalculation = False
+            wbView.ActiveWorksheet.Protect("")
         End If
     End Sub
 
     Public Overrides Sub StartEditEndEdit(EditMode As Boolean)
         MyBase.StartEditEndEdit(EditMode)
         ' Headings and the header context menu follow edit mode; the menu is created on first use.
-        DirectCast(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheetWindowInfo.DisplayHeadings = frmEstimate.EditEnabled
+        wbView.ActiveWorksheetWindowInfo.DisplayHeadings = frmEstimate.EditEnabled
         If frmEstimate.EditEnabled Then
             If MyContextMenuHeader Is Nothing Then
                 MyContextMenuHeader = New frmContextMenuReportPivot(Me)

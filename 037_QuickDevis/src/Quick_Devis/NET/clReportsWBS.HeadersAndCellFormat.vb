@@ -190,7 +190,7 @@ Partial Public Class clReportsWBS : Inherits clReports : Implements IEditColumns
                 End If
             End If
         Next
-        CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Calculate() : MergeHeaderTitles(MaxCol1)
+        wbView.ActiveWorkbookSet.Calculate() : MergeHeaderTitles(MaxCol1)
         ' Saving the profile before refilling lets the refill pick up the new titles.
         If RepaintReport Then
             SaveProfile("")
@@ -307,7 +307,7 @@ Partial Public Class clReportsWBS : Inherits clReports : Implements IEditColumns
     Friend Overrides Function GetValidRange(Rangetype As clReports.ValidRangeType, Optional Range As IRange = Nothing) As IRange
         ' With no range given, the current selection is used, and no estimate form means no valid
         ' range at all.
-        If Range Is Nothing Then Range = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+        If Range Is Nothing Then Range = wbView.RangeSelection
         If frmEstimate Is Nothing Then Return Nothing
         Dim RowWhereIAm As String = frmEstimate.WhereAmI(False, False)
         ' Rows are restricted only in this position and outside context 37. Otherwise the range is

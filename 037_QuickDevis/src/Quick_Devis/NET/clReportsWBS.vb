@@ -143,21 +143,21 @@ Namespace Quick_Devis.NET
 
         Friend Overrides Sub Initialize()
             MyBase.Initialize()
-            If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Count >= 2 Then
+            If wbView.ActiveWorkbookSet.Workbooks.Count >= 2 Then
                 ' Closing from the last index down keeps the indexes of the workbooks not yet
                 ' closed stable. Only the workbook at index 0 remains.
-                For i As Integer = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Count - 1 To 1 Step -1
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks(i).Close()
+                For i As Integer = wbView.ActiveWorkbookSet.Workbooks.Count - 1 To 1 Step -1
+                    wbView.ActiveWorkbookSet.Workbooks(i).Close()
                 Next
             End If
             ' The engine starts loading the structure only when exactly one workbook is left in
             ' the set.
-            If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Count = 1 Then
+            If wbView.ActiveWorkbookSet.Workbooks.Count = 1 Then
                 EngineVars.State = EFillState.LoadWBS
                 EngineTimer.Enabled = True
             End If
             Try
-                If CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbookSet.Workbooks.Count = 1 Then
+                If wbView.ActiveWorkbookSet.Workbooks.Count = 1 Then
                     ' Sheet 0 of the structure workbook is the condensed view and sheet 1 the
                     ' expanded one. ExpandedWorksheet and ExpandedWBSWorksheet refer to the same
                     ' sheet.

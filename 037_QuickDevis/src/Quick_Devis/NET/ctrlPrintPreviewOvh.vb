@@ -19,7 +19,7 @@ Public Class ctrlPrintPreviewOvh
                 Dim printobj As New Elegant.Ui.MainForm.PrintObject
                 Dim localprintdocument As System.Drawing.Printing.PrintDocument
 
-                printobj.WorkSheet = CType(_clReport.wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet
+                printobj.WorkSheet = _clReport.wbView.ActiveWorksheet
                 localprintdocument = Mainform.CreatePrintDocument(printobj)
 
 
