@@ -396,10 +396,10 @@ Partial Public Class clMinutes
             ' the placeholder =N/A().
             For Each var As String In Estimate.GetGlobalVariables(-1).Keys
                 If GlobalVarsUsedInConditionalFormatting.ToUpper.Contains(var.ToUpper) Then
-                    CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook.Names.Add(var, "=N/A()")
+                    wbView.ActiveWorkbook.Names.Add(var, "=N/A()")
                 End If
             Next
-            Call Estimate.FillWorkBookWithGlobalVariables(CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook)
+            Call Estimate.FillWorkBookWithGlobalVariables(wbView.ActiveWorkbook)
         End If
         ' The lists are handed to the view only after every column has been processed.
         wbView.ValidationList = MelneRia.MyWorkbookView.ConvertToValidationListInfos(ValidationList)
@@ -518,11 +518,11 @@ Partial Public Class clMinutes
         ' restored around the change so the user's selection is kept. The two header rows stay
         ' frozen.
         If wsheet.WindowInfo.SplitColumns <> MinutesSplitColumns Then
-            Dim selectioRange = CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection
+            Dim selectioRange = wbView.RangeSelection
             wsheet.WindowInfo.SplitColumns = MinutesSplitColumns
             wsheet.WindowInfo.SplitRows = 2
             wsheet.WindowInfo.FreezePanes = True
-            CType(wbView, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection = selectioRange
+            wbView.RangeSelection = selectioRange
         End If
 
         ' The right edge of the last frozen column gets a dash-dot line that marks the freeze
