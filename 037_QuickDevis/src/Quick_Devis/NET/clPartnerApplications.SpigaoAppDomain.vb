@@ -129,20 +129,20 @@ Partial Public Class clPartnerApplications
         Try
             Dim sSel As String = frmEstimate.WhereAmI(False, False)
             If sSel = "A" Then ' ****************************************** BOQ
-                Dim rSel As Integer = CType(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Row
-                Dim sb As String = CType(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(rSel, 220).Text.Trim
+                Dim rSel As Integer = frmEstimate.wbViewBoQ.RangeSelection.Row
+                Dim sb As String = frmEstimate.wbViewBoQ.ActiveWorksheet.Cells(rSel, 220).Text.Trim
                 If sb.Length = 24 Then
                     TaskGuid = Myestimate.GetGuidFromHexIndex(sb)
                 End If
             ElseIf sSel = "B" Then ' ************************************** PROJECT
                 ' The project view is read through wbViewBoQ. The search walks upward no further
                 ' than row 12. If it finds nothing, TaskGuid stays empty.
-                Dim rSel As Integer = CType(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Row
-                Dim sBoQ As String = CType(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(rSel, 0).Text.Trim
+                Dim rSel As Integer = frmEstimate.wbViewBoQ.RangeSelection.Row
+                Dim sBoQ As String = frmEstimate.wbViewBoQ.ActiveWorksheet.Cells(rSel, 0).Text.Trim
                 If sBoQ.Length <> 24 Then
                     Dim r As Integer
                     For r = rSel To 12 Step -1
-                        sBoQ = CType(frmEstimate.wbViewBoQ, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(r, 0).Text.Trim
+                        sBoQ = frmEstimate.wbViewBoQ.ActiveWorksheet.Cells(r, 0).Text.Trim
                         If sBoQ.Length = 24 Then
                             Exit For
                         End If
@@ -152,15 +152,15 @@ Partial Public Class clPartnerApplications
                     TaskGuid = Myestimate.GetGuidFromHexIndex(sBoQ)
                 End If
             ElseIf sSel = "M" Then ' ************************************** MINUTES
-                Dim rSel As Integer = CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).RangeSelection.Row
-                Dim sMin As String = CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(rSel, 1001).Text.Trim
-                Dim lMinLevel As Integer = CInt(CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(rSel, 1002).Value)
+                Dim rSel As Integer = frmEstimate.wbViewMinutes.RangeSelection.Row
+                Dim sMin As String = frmEstimate.wbViewMinutes.ActiveWorksheet.Cells(rSel, 1001).Text.Trim
+                Dim lMinLevel As Integer = CInt(frmEstimate.wbViewMinutes.ActiveWorksheet.Cells(rSel, 1002).Value)
                 If sMin.Length <> 24 Then
                     ' The minutes view searches downward instead. The level is re-read with each
                     ' row so it matches the row found.
-                    For r As Integer = rSel To CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.UsedRange.Row + CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.UsedRange.RowCount - 1
-                        sMin = CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(r, 1001).Text.Trim
-                        lMinLevel = CInt(CType(frmEstimate.wbViewMinutes, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorksheet.Cells(r, 1002).Value)
+                    For r As Integer = rSel To frmEstimate.wbViewMinutes.ActiveWorksheet.UsedRange.Row + frmEstimate.wbViewMinutes.ActiveWorksheet.UsedRange.RowCount - 1
+                        sMin = frmEstimate.wbViewMinutes.ActiveWorksheet.Cells(r, 1001).Text.Trim
+                        lMinLevel = CInt(frmEstimate.wbViewMinutes.ActiveWorksheet.Cells(r, 1002).Value)
                         If sMin.Length = 24 Then
                             Exit For
                         End If
