@@ -26,7 +26,7 @@ Partial Class GemBoxProcess
         Dim sheetWithAnalysis As SpreadsheetGear.IWorksheet
         ' SpreadsheetGear worksheet indexes are zero-based, so this is the second sheet of the
         ' workbook.
-        sheetWithAnalysis = CType(Me.frmEstimate.wbViewBoQ, WorkbookView).ActiveWorkbook.Worksheets(1)
+        sheetWithAnalysis = Me.frmEstimate.wbViewBoQ.ActiveWorkbook.Worksheets(1)
         Dim foundr As SpreadsheetGear.IRange
         With sheetWithAnalysis
             ' Whole-cell search in column 0 from row 12 down to the last used row; Nothing when
