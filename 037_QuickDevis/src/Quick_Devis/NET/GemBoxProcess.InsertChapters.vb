@@ -453,7 +453,7 @@ Partial Friend Class GemBoxProcess
 
                     End If
 
-                    Dim miner(10000) As String
+                    Dim MinuteDocumentPaths(10000) As String
 
                     Dim MinuteCount As Integer = 0
 
@@ -576,7 +576,7 @@ Partial Friend Class GemBoxProcess
 
                                     If Not IsNothing(myoBJ) Then
                                         ' Paths are collected only while fewer than 1000 are held,
-                                        ' and blank entries are ignored. miner has 10001 slots, 0
+                                        ' and blank entries are ignored. MinuteDocumentPaths has 10001 slots, 0
                                         ' to 10000.
                                         If MinuteCount < 1000 Then
                                             For zi As Integer = 0 To UBound(myoBJ, 1)
@@ -584,7 +584,7 @@ Partial Friend Class GemBoxProcess
 
                                                 If myoBJ(zi).Trim <> "" Then
 
-                                                    miner(MinuteCount) = myoBJ(zi)
+                                                    MinuteDocumentPaths(MinuteCount) = myoBJ(zi)
 
                                                     MinuteCount += 1
 
@@ -700,13 +700,13 @@ Partial Friend Class GemBoxProcess
 
                                         Dim c As Integer = 0
 
-                                        ' Every slot of miner is scanned and cleared after use, so
+                                        ' Every slot of MinuteDocumentPaths is scanned and cleared after use, so
                                         ' each collected document is inserted only once.
                                         Do
 
 
 
-                                            If miner(c) <> "" Then
+                                            If MinuteDocumentPaths(c) <> "" Then
 
                                                 Dim ErrStr3 As String = ""
 
@@ -716,15 +716,15 @@ Partial Friend Class GemBoxProcess
                                                     ' missing or unreadable file becomes an error
                                                     ' paragraph in the document and sets
                                                     ' GlobalErrorWasMet instead of stopping the export.
-                                                    If System.IO.File.Exists(miner(c)) Then
-                                                        GemBox.Document.DocumentModel.Load(miner(c), GemBox.Document.LoadOptions.DocxDefault)
+                                                    If System.IO.File.Exists(MinuteDocumentPaths(c)) Then
+                                                        GemBox.Document.DocumentModel.Load(MinuteDocumentPaths(c), GemBox.Document.LoadOptions.DocxDefault)
                                                     Else
-                                                        ErrStr3 = My.Resources.Resources.CannotReadDocument & " " & miner(c)
+                                                        ErrStr3 = My.Resources.Resources.CannotReadDocument & " " & MinuteDocumentPaths(c)
                                                         GlobalErrorWasMet = True
                                                     End If
 
                                                 Catch ex As Exception
-                                                    ErrStr3 = My.Resources.Resources.CannotReadDocument & " " & miner(c) & " " & ex.Message
+                                                    ErrStr3 = My.Resources.Resources.CannotReadDocument & " " & MinuteDocumentPaths(c) & " " & ex.Message
                                                     GlobalErrorWasMet = True
                                                 End Try
 
@@ -732,7 +732,7 @@ Partial Friend Class GemBoxProcess
 
                                                     ' Insert document
 
-                                                    AnotherDocument = InsertDocumentInSection(miner(c), TheSection, RunIndex + 1, AddCounter, "", "", -1, "", 0)
+                                                    AnotherDocument = InsertDocumentInSection(MinuteDocumentPaths(c), TheSection, RunIndex + 1, AddCounter, "", "", -1, "", 0)
 
                                                 Else
 
@@ -753,7 +753,7 @@ Partial Friend Class GemBoxProcess
 
                                                 End If
 
-                                                miner(c) = ""
+                                                MinuteDocumentPaths(c) = ""
 
                                             End If
 
