@@ -578,9 +578,9 @@ Partial Class GemBoxProcess
                                     Else
                                         Dim ToIncludeInMiddleOfTableA As Boolean = False
                                         Dim PositionInMiddleOfTableA As Integer = 0
-                                        Dim MyRowThatww As TableRow = GetProperlyMergedRow(ToPopulateAWBS, IndexOfWBSInPattern, MinuteTable, ToIncludeInMiddleOfTableA, PositionInMiddleOfTableA)
+                                        Dim ProperlyMergedRow As TableRow = GetProperlyMergedRow(ToPopulateAWBS, IndexOfWBSInPattern, MinuteTable, ToIncludeInMiddleOfTableA, PositionInMiddleOfTableA)
 
-                                        MinuteTable.Rows.Insert(BeginRowInMinutesToAdd, MyRowThatww)
+                                        MinuteTable.Rows.Insert(BeginRowInMinutesToAdd, ProperlyMergedRow)
                                         BeginRowInMinutesToAdd = BeginRowInMinutesToAdd + 1
                                     End If
                                 End If
