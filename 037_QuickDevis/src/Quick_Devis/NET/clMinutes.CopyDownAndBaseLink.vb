@@ -363,14 +363,14 @@ Partial Public Class clMinutes
     End Sub
 
     Private Sub AdaptChangedRow(Taskindex As String, Linenumber As Integer, row As Integer, Optional InsertIfMultipleRows As Boolean = False)
-        ' sterf ends as the row's offset below the header of the nearest loaded task at or above
+        ' OffsetBelowHeader ends as the row's offset below the header of the nearest loaded task at or above
         ' it, or 100000 if none; a task at row 20 with 2 header rows and row 25 gives 3.
-        Dim sterf As Integer = 100000
+        Dim OffsetBelowHeader As Integer = 100000
         For Each t In TasksLoaded.Keys
             If TasksLoaded(t).row <= row Then
-                Dim sterf1 = row - (TasksLoaded(t).row + TasksLoaded(t).nrRowsInHeader)
-                If sterf > sterf1 Then
-                    sterf = sterf1
+                Dim TaskOffset = row - (TasksLoaded(t).row + TasksLoaded(t).nrRowsInHeader)
+                If OffsetBelowHeader > TaskOffset Then
+                    OffsetBelowHeader = TaskOffset
                 End If
             End If
         Next
@@ -408,7 +408,7 @@ Partial Public Class clMinutes
             If TasksLoaded(t).ParentTask = Taskindex Then 'which tasks have to be verified
                 ' The same offset is applied inside every loaded task of this parent, so each copy
                 ' of the line is refreshed at its matching row.
-                row = TasksLoaded(t).row + TasksLoaded(t).nrRowsInHeader + sterf
+                row = TasksLoaded(t).row + TasksLoaded(t).nrRowsInHeader + OffsetBelowHeader
                 If ActualViewType = ViewType.Database AndAlso StoredLastLineNr > 0 AndAlso StoredLastLineNr < Hostinglinenumber Then Hostinglinenumber = StoredLastLineNr
                 estimate.GetRowInfo(t, Linenumber, Hostinglinenumber, dicReturnColumnswithList, Not frmEstimate.ShowAlwaysExpanded AndAlso MinutesGrouped, False, If(frmEstimate.ShowAlwaysExpanded, True, False), True, 0, False, 0, False, True, False)
                 If InsertIfMultipleRows And dicReturnColumnswithList("LineNumber").Count > 1 Then
