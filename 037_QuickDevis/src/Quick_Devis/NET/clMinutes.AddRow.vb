@@ -616,7 +616,7 @@ Partial Public Class clMinutes
                                         Cells.SetText(ActualRow, Columns, My.Resources.Resources.Gantt_Multiple)
                                         If estimate.GanttFeature = Estimate.EGantt.Task Then wsheet.Cells(ActualRow, Columns).Font.Color = Colors.Red
                                     Else
-                                        Dim Tagii As Boolean = False
+                                        Dim EqualsDefaultValue As Boolean = False
                                         Select Case FormatDefiner.FromWhichTable
                                             Case FromWhichTableEnum.ListCob
                                                 ' tmpParam holds a single entry, so Values(0) is the
@@ -626,11 +626,11 @@ Partial Public Class clMinutes
                                                     tmpParam.Add(ColDefiner.ColumnId, Fields(ColDefiner.ColumnId)(RowId).ToString)
                                                     estimate.AdaptVirtualFields(tmpParam, "")
                                                     If tmpParam.Values(0).ToString = FormatDefiner.DefaultValueTextField Then
-                                                        Tagii = True
+                                                        EqualsDefaultValue = True
                                                     End If
                                                 End If
                                         End Select
-                                        If Tagii = True Then
+                                        If EqualsDefaultValue = True Then
                                             ' A value equal to the default is written as five
                                             ' spaces instead of the value itself.
                                             Cells.SetText(ActualRow, Columns, "     ")
