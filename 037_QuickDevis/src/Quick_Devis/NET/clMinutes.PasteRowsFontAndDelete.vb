@@ -269,8 +269,7 @@ Partial Public Class clMinutes
                     End Select
 
                     If NextGroup > 0 Then
-                        Dim aarde = tag
-                        Select Case aarde
+                        Select Case tag
                             Case "White"
                             Case "Yellow"
                             Case "Green"
