@@ -89,8 +89,7 @@ Class clRecentProfiles
     End Sub
     Public Function SelectProfile(MyAPI As QDAPI.Common) As String
         Dim MyForm = New frmReportProfiles(MyAPI, _ProfileFiles, FileNameDat)
-        Dim MyEssai = MyForm.ShowDialog()
-        If MyEssai = Windows.Forms.DialogResult.OK Then
+        If MyForm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Return MyForm.FileName
         Else
             ' A cancelled dialog returns an empty string.
