@@ -523,7 +523,7 @@ Partial Class GemBoxProcess
                             Dim i As Int32
                             For i = 0 To UBound(MyStringTableOfStayInPlace)
 
-                                Dim DocumentMephi As String = ""
+                                Dim DocumentErrorMessage As String = ""
                                 ' A missing file gives an error row and sets GlobalErrorWasMet,
                                 ' unless missing files are ignored, in which case an empty merged
                                 ' row takes its place.
@@ -534,19 +534,19 @@ Partial Class GemBoxProcess
                                         Try
                                             DocumentToManage = GemBox.Document.DocumentModel.Load(MyStringTableOfStayInPlace(i), GemBox.Document.LoadOptions.DocxDefault)
                                         Catch exgem As Exception
-                                            DocumentMephi = My.Resources.Resources.CannotReadDocumentError & " " & MyStringTableOfStayInPlace(i) & vbCrLf & vbCrLf & exgem.Message
+                                            DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & MyStringTableOfStayInPlace(i) & vbCrLf & vbCrLf & exgem.Message
                                         End Try
                                     Else
                                         Try
                                             PicturetoManage = GetPictureFromFile(MyStringTableOfStayInPlace(i))
                                         Catch exgem As Exception
-                                            DocumentMephi = My.Resources.Resources.CannotReadDocumentError & " " & MyStringTableOfStayInPlace(i) & vbCrLf & vbCrLf & exgem.Message
+                                            DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & MyStringTableOfStayInPlace(i) & vbCrLf & vbCrLf & exgem.Message
                                         End Try
                                     End If
 
-                                    If DocumentMephi = "" Then
+                                    If DocumentErrorMessage = "" Then
 
-                                        DocumentMephi = clGemBoxInAPI.RemoveChar13and10and9(DocumentMephi)
+                                        DocumentErrorMessage = clGemBoxInAPI.RemoveChar13and10and9(DocumentErrorMessage)
 
                                         ' This is the case of a document directly inserted into the minute table. We will find the cell that is horizontally merged and set the text inside.
                                         Dim ToIncludeInMiddleOfTable As Boolean = False
@@ -573,7 +573,7 @@ Partial Class GemBoxProcess
                                 Else
                                     If Not ds.IgnoreAllMissingFiles Then
 
-                                        DocumentMephi = My.Resources.Resources.CannotAccessInRowDoc & " " & MyStringTableOfStayInPlace(i)
+                                        DocumentErrorMessage = My.Resources.Resources.CannotAccessInRowDoc & " " & MyStringTableOfStayInPlace(i)
                                         GlobalErrorWasMet = True
                                     Else
                                         Dim ToIncludeInMiddleOfTableA As Boolean = False
@@ -586,14 +586,14 @@ Partial Class GemBoxProcess
                                 End If
 
                                 ' Here we will add the document to the word document
-                                If Not DocumentMephi = "" Then
-                                    DocumentMephi = clGemBoxInAPI.RemoveChar13and10and9(DocumentMephi)
+                                If Not DocumentErrorMessage = "" Then
+                                    DocumentErrorMessage = clGemBoxInAPI.RemoveChar13and10and9(DocumentErrorMessage)
                                     ' Messages go into one cell spanning the last row's column
                                     ' count, so they run across the whole table.
                                     Dim dm3 As New TableRow(document,
                                             New TableCell(document,
                                                           New Block() {
-                                                               New Paragraph(document, DocumentMephi)}) With {.ColumnSpan = GetColumnCountOfLastRow(MinuteTable)})
+                                                               New Paragraph(document, DocumentErrorMessage)}) With {.ColumnSpan = GetColumnCountOfLastRow(MinuteTable)})
                                     MinuteTable.Rows.Insert(BeginRowInMinutesToAdd, dm3)
                                     BeginRowInMinutesToAdd = BeginRowInMinutesToAdd + 1
                                 End If
@@ -629,7 +629,7 @@ Partial Class GemBoxProcess
                     If ToIncludeDocument Then
                         If ds.PatternMinutes.DocumentsStayInTables Or ToPopulateAWBS Then
                             Dim stringa As String = Me.frmEstimate.MyAPI.GetQdvTempFileName("docx", "QDVtemp_", False)
-                            Dim DocumentMephi As String = ""
+                            Dim DocumentErrorMessage As String = ""
 
                             ' The blob is looked up by task identifier and the row's LineNumber;
                             ' an empty or missing blob writes no file and is handled as a missing
@@ -650,17 +650,17 @@ Partial Class GemBoxProcess
                                     Try
                                         DocumentToManage = GemBox.Document.DocumentModel.Load(stringa, GemBox.Document.LoadOptions.DocxDefault)
                                     Catch ex As Exception
-                                        DocumentMephi = My.Resources.Resources.CannotReadDocumentError & " " & stringa & vbCrLf & vbCrLf & ex.Message
+                                        DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & stringa & vbCrLf & vbCrLf & ex.Message
                                     End Try
                                 Else
                                     Try
                                         PicturetoManage = GetPictureFromFile(stringa)
                                     Catch ex As Exception
-                                        DocumentMephi = My.Resources.Resources.CannotReadDocumentError & " " & stringa & vbCrLf & vbCrLf & ex.Message
+                                        DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & stringa & vbCrLf & vbCrLf & ex.Message
                                     End Try
                                 End If
 
-                                If DocumentMephi = "" Then
+                                If DocumentErrorMessage = "" Then
 
                                     ' This is the case of a document directly inserted into the minute table. We will find the cell that is horizontally merged and set the text inside.
                                     Dim ToIncludeInMiddleOfTable As Boolean = False
@@ -686,9 +686,9 @@ Partial Class GemBoxProcess
                             Else
                                 If Not ds.IgnoreAllMissingFiles Then
 
-                                    DocumentMephi = My.Resources.Resources.CannotAccessInRowDoc & " " & stringa
+                                    DocumentErrorMessage = My.Resources.Resources.CannotAccessInRowDoc & " " & stringa
                                     GlobalErrorWasMet = True
-                                ElseIf DocumentMephi = "" Then
+                                ElseIf DocumentErrorMessage = "" Then
                                     Dim dm3 As New TableRow(document,
                                         New TableCell(document,
                                                       New Block() {
@@ -700,13 +700,13 @@ Partial Class GemBoxProcess
                             End If
 
                             ' Here we will add the document to the word document
-                            If Not DocumentMephi = "" Then
+                            If Not DocumentErrorMessage = "" Then
 
-                                DocumentMephi = clGemBoxInAPI.RemoveChar13and10and9(DocumentMephi)
+                                DocumentErrorMessage = clGemBoxInAPI.RemoveChar13and10and9(DocumentErrorMessage)
                                 Dim dm3 As New TableRow(document,
                                     New TableCell(document,
                                                   New Block() {
-                                                       New Paragraph(document, DocumentMephi)}) With {.ColumnSpan = GetColumnCountOfLastRow(MinuteTable)})
+                                                       New Paragraph(document, DocumentErrorMessage)}) With {.ColumnSpan = GetColumnCountOfLastRow(MinuteTable)})
                                 MinuteTable.Rows.Insert(BeginRowInMinutesToAdd, dm3)
                                 BeginRowInMinutesToAdd = BeginRowInMinutesToAdd + 1
                             End If
