@@ -153,22 +153,22 @@ Partial Public Class LoadSettings
             NavigationBar.Enabled = False
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
-            Dim Alles As QDAPI.Estimate = Nothing
+            Dim SourceEstimate As QDAPI.Estimate = Nothing
             Try
                 ' Reset before opening so that a failed read leaves NoGantt. The real value is
                 ' stored only after a successful read.
                 _ganttInSourceSelected = QDAPI.Estimate.EGantt.NoGantt
                 If QDAPI.Common.IsReadonly(FullPathToSource) Then
                     frmestimate.EstimateHandler.DoNotUpgradeEstimate = True
-                    Alles = estimate.MyAPI.OpenEstimate(FullPathToSource, True,
+                    SourceEstimate = estimate.MyAPI.OpenEstimate(FullPathToSource, True,
                                                         "")
-                    StoredPassword = Alles.PassWord
+                    StoredPassword = SourceEstimate.PassWord
                 Else
-                    Alles = estimate.MyAPI.OpenEstimate(FullPathToSource, 1, False, 0, "", "", False)
-                    StoredPassword = Alles.PassWord
+                    SourceEstimate = estimate.MyAPI.OpenEstimate(FullPathToSource, 1, False, 0, "", "", False)
+                    StoredPassword = SourceEstimate.PassWord
                 End If
 
-                Dim ColumnDefinerMap = Alles.GetColumnDefinitionMap(CType(-1, QDAPI.Estimate.View), False, "")
+                Dim ColumnDefinerMap = SourceEstimate.GetColumnDefinitionMap(CType(-1, QDAPI.Estimate.View), False, "")
                 SetOfFieldsInSource = New Dictionary(Of String, String)
                 SetOfFields = New Dictionary(Of String, String)
                 ' Keys are prefixed by kind: "$" for a set of fields, "#" for a list column, "!"
@@ -193,7 +193,7 @@ Partial Public Class LoadSettings
                         End If
                     End If
                 Next
-                Dim sourceWorkbook = Alles.GetOverheadWorkbook
+                Dim sourceWorkbook = SourceEstimate.GetOverheadWorkbook
                 Dim myItemWorkbook = estimate.GetOverheadWorkbook
                 For Each ws As SpreadsheetGear.IWorksheet In sourceWorkbook.Worksheets
                     If QDAPI.Estimate.IsUserSheet(ws) Then
@@ -224,11 +224,11 @@ Partial Public Class LoadSettings
                 Next
                 ' This runs while the source is still open, because it reads WBSFeature and
                 ' GanttFeature from it.
-                DisableEnableControls(Alles)
-                _ganttInSourceSelected = Alles.GanttFeature
+                DisableEnableControls(SourceEstimate)
+                _ganttInSourceSelected = SourceEstimate.GanttFeature
 
-                Alles.CloseEstimate()
-                Alles = Nothing
+                SourceEstimate.CloseEstimate()
+                SourceEstimate = Nothing
 
                 ' This runs after both dictionaries are rebuilt for this source. Entries from any
                 ' earlier source were dropped when the dictionaries were recreated.
@@ -248,7 +248,7 @@ Partial Public Class LoadSettings
             Finally
                 ' The upgrade suppression applies to one read only, so it is cleared on every exit
                 ' path.
-                If Alles IsNot Nothing Then Alles.CloseEstimate()
+                If SourceEstimate IsNot Nothing Then SourceEstimate.CloseEstimate()
                 frmestimate.EstimateHandler.DoNotUpgradeEstimate = False
                 WaitMessage.Visible = False
                 ListBox1.Visible = True
