@@ -87,8 +87,8 @@ Partial Public Class clBoq
         For Each sRange As IRange In Range.Areas
             For col As Integer = sRange.Column To sRange.Column + sRange.ColumnCount - 1
                 If ExpandedWorksheet.Cells(8, col).Text.Contains("C") Then
-                    If MinutesFields.ContainsKey(CStr(ExpandedWorksheet.Cells(7, col).Text)) Then
-                        If MinutesFields(CStr(ExpandedWorksheet.Cells(7, col).Text)).FieldFormat = FieldFormat.FieldDate Then
+                    If MinutesFields.ContainsKey(ExpandedWorksheet.Cells(7, col).Text) Then
+                        If MinutesFields(ExpandedWorksheet.Cells(7, col).Text).FieldFormat = FieldFormat.FieldDate Then
                             datesFound = True
                         Else
                             NonDatesFound = True

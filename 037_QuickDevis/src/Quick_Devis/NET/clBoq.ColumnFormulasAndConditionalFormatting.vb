@@ -504,7 +504,7 @@ Partial Public Class clBoq
             While iCol <= 16
                 Dim mc As IRange = CondensedWorksheet.Cells(0, iCol).MergeArea
                 If mc.ColumnCount = 1 Then
-                    If CStr(CondensedWorksheet.Cells(1, iCol).Text) = "" Then
+                    If CondensedWorksheet.Cells(1, iCol).Text = "" Then
                         LorsaTro.Common.CommonUtility.SafeMergeRange(CondensedWorksheet.Cells(0, iCol, 1, iCol))
                         CondensedWorksheet.Cells(0, iCol, 1, iCol).Borders.LineStyle = LineStyle.None
                     End If
