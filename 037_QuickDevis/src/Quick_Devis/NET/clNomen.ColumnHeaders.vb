@@ -117,7 +117,7 @@ Partial Public Class clNomen
 
         Dim TmpList As List(Of String)
 
-        Dim NrOfFields As Integer = CInt(VarInfoOnPosition.Count)
+        Dim NrOfFields As Integer = VarInfoOnPosition.Count
         i = 0
 
         Do While i <= NrOfFields - 1
