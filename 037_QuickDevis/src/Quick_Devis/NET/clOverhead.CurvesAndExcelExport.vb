@@ -221,7 +221,7 @@ Partial Public Class clOverhead
 
         Dim IsCashSheet As Boolean = False
         If sh.Cells("IV2").Text = "CASHDATA" Then
-            MyComment = CType(sh.Cells(wbView.ActiveCell.Row, 9).Text, String).ToUpper.Trim
+            MyComment = sh.Cells(wbView.ActiveCell.Row, 9).Text.ToUpper.Trim
             IsCashSheet = True
         Else
             MyComment = If(wbView.ActiveCell.Comment IsNot Nothing, wbView.ActiveCell.Comment.ToString(), "")
@@ -345,7 +345,7 @@ Partial Public Class clOverhead
 
                     Dim StartAvail As Integer = EndStandard
                     For i As Integer = EndStandard + 1 To wbView.ActiveWorksheet.UsedRange.RowCount - 1
-                        If CType(wbView.ActiveWorksheet.Cells(i, 255).Text, String) = "TOTAL CORE ESTIMATE" Then
+                        If wbView.ActiveWorksheet.Cells(i, 255).Text = "TOTAL CORE ESTIMATE" Then
                             StartAvail = i - 1
                             Exit For
                         End If
@@ -398,7 +398,7 @@ Partial Public Class clOverhead
 
                     Dim StartAvail As Integer = EndStandard
                     For i As Integer = EndStandard + 1 To wbView.ActiveWorksheet.UsedRange.RowCount - 1
-                        If CType(wbView.ActiveWorksheet.Cells(i, 255).Text, String) = "TOTAL CORE ESTIMATE" Then
+                        If wbView.ActiveWorksheet.Cells(i, 255).Text = "TOTAL CORE ESTIMATE" Then
                             StartAvail = i - 1
                             Exit For
                         End If
