@@ -233,7 +233,7 @@ Partial Public Class clPlanner
 
                         Dim s_PositionOnScreen As String = CStr(o_PositionOnScreen)
 
-                        If CStr(s_PositionOnScreen.Trim) <> "" Then
+                        If s_PositionOnScreen.Trim <> "" Then
                             PaneB1Val = CInt(ConversionObject.USStringToDouble(s_PositionOnScreen.Trim))
 
                         End If
