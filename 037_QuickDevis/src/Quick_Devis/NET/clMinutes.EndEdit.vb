@@ -550,8 +550,8 @@ Partial Public Class clMinutes : Implements MelneRia.IEditColumns
                                         Dim TestValue As String = autoListValue
                                         If Not IsNothing(TestValue) AndAlso TestValue.EndsWith("}") Then
                                             ' There is a reference for a new-style database and {references of the flagged item}
-                                            Dim FirstParenth As Integer = CInt(TestValue.IndexOf("{") + 1)
-                                            Dim SecondParenth As Integer = CInt(TestValue.IndexOf("}"))
+                                            Dim FirstParenth As Integer = TestValue.IndexOf("{") + 1
+                                            Dim SecondParenth As Integer = TestValue.IndexOf("}")
 
                                             If FirstParenth > 0 And SecondParenth > FirstParenth Then
                                                 TestValue = TestValue.Substring(FirstParenth, SecondParenth - FirstParenth)
