@@ -325,14 +325,14 @@ Partial Public Class clOverhead
 
             Sh = wbView.ActiveWorksheet
 
-            VariableName = CType(Sh.Range("IV2").MergeArea.Text, String)
+            VariableName = Sh.Range("IV2").MergeArea.Text
 
             Select Case VariableName
                 Case "LIST BOX", "MATERIAL", "WORKFORCE", "TIMEFRAMEM", "TIMEFRAMEW", "CURRENCIES"
 
                     ' Position of Row TOTAL CORE ESTIMATE 
                     EndStandard = 12
-                    If CType(wbView.ActiveWorksheet.Range("IV2").MergeArea.Text, String) = "CURRENCIES" Then
+                    If wbView.ActiveWorksheet.Range("IV2").MergeArea.Text = "CURRENCIES" Then
                         EndStandard = 11
                     End If
 
@@ -378,14 +378,14 @@ Partial Public Class clOverhead
 
             Sh = wbView.ActiveWorksheet
 
-            VariableName = CType(Sh.Range("IV2").MergeArea.Text, String)
+            VariableName = Sh.Range("IV2").MergeArea.Text
 
             Select Case VariableName
                 Case "LIST BOX", "MATERIAL", "WORKFORCE", "TIMEFRAMEM", "TIMEFRAMEW", "CURRENCIES"
 
                     ' Position of Row TOTAL CORE ESTIMATE 
                     EndStandard = 12
-                    If CType(wbView.ActiveWorksheet.Range("IV2").MergeArea.Text, String) = "CURRENCIES" Then
+                    If wbView.ActiveWorksheet.Range("IV2").MergeArea.Text = "CURRENCIES" Then
                         EndStandard = 11
                     End If
 
