@@ -100,7 +100,7 @@ Namespace Quick_Devis.NET
                             AndAlso (goodRange.Column = 0 OrElse goodRange.Column = 1) Then
 
                             'Check if pasted range contains structure info
-                            isOutline = CBool(tempWbk.ActiveWorksheet.Cells(0, 0).Text.StartsWith("{") AndAlso tempWbk.ActiveWorksheet.Cells(0, 0).Text.Substring(2, 1) = "}")
+                            isOutline = tempWbk.ActiveWorksheet.Cells(0, 0).Text.StartsWith("{") AndAlso tempWbk.ActiveWorksheet.Cells(0, 0).Text.Substring(2, 1) = "}"
                             If isOutline Then 'If the range to be pasted contains outline information
 
                                 If goodRange.Column = 0 Then
