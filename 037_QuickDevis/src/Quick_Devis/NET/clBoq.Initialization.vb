@@ -332,7 +332,7 @@ Partial Public Class clBoq
                     If GetContextOfCol(col, False) = QDAPI.Common.Context.ColumnInUser Then
                         Dim specialParameter As String = ""
                         Dim specialType As frmSpecialColumn.SpecialColumnType = frmSpecialColumn.GetSpecialColumnType(ExpandedWorksheet.Cells(7, col).Text, specialParameter)
-                        If specialType <> CType(1, frmSpecialColumn.SpecialColumnType) AndAlso specialType <> CType(2, frmSpecialColumn.SpecialColumnType) Then
+                        If specialType <> frmSpecialColumn.SpecialColumnType.DescriptionLanguage AndAlso specialType <> frmSpecialColumn.SpecialColumnType.UnitLanguage Then
                             CreateSumFields(col, False)
                         End If
                     End If

@@ -88,9 +88,9 @@ Partial Public Class clReportsWBS : Inherits clReports : Implements IEditColumns
                     Case Else
                         Dim SpecialVariable As String = ""
                         Select Case frmSpecialColumn.GetSpecialColumnType(variable, SpecialVariable)
-                            Case CType(1, frmSpecialColumn.SpecialColumnType)
+                            Case frmSpecialColumn.SpecialColumnType.DescriptionLanguage
                                 ParentName = TranslateFormula("=[BoQXLS_Description] & " & Chr(34) & vbCrLf & "(" & SpecialVariable & ")" & Chr(34), Multilang)
-                            Case CType(2, frmSpecialColumn.SpecialColumnType)
+                            Case frmSpecialColumn.SpecialColumnType.UnitLanguage
                                 ParentName = TranslateFormula("=[BoQXLS_Unit] & " & Chr(34) & vbCrLf & "(" & SpecialVariable & ")" & Chr(34), Multilang)
                             Case Else
                                 Dim ColDef As New ColumnDefiner
