@@ -684,13 +684,13 @@ Partial Public Class clBoq
             Dim field As WbsField = WbsFieldsRepository.GetFieldByMnemonic(mnemonic)
             If field IsNot Nothing Then
                 Dim useNumericId As Boolean = False
-                ' Kind 3 fields always use the numeric form. Kind 4 fields use it only when the
-                ' second "+" part of their constructed id contains "C". A NumericID of 42 gives
+                ' Breakdown fields always use the numeric form. Progress field references use it only
+                ' when the second "+" part of their constructed id contains "C". A NumericID of 42 gives
                 ' "[#42]".
                 Select Case field.Kind
-                    Case CType(3, WbsFieldKind)
+                    Case WbsFieldKind.BreakdownField
                         useNumericId = True
-                    Case CType(4, WbsFieldKind)
+                    Case WbsFieldKind.ProgressFieldReference
                         Dim constructedIdParts As String() = field.ConstructedID.Split("+"c)
                         If constructedIdParts.Length > 1 AndAlso constructedIdParts(1).Contains("C") Then
                             useNumericId = True
