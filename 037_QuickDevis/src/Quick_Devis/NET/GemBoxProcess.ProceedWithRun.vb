@@ -578,11 +578,11 @@ Partial Class GemBoxProcess
 			' A 7-column table carries a variable name and value in columns 0 and 1, and every
 			' other field moves right by two. In that case the type is read from column 2.
 			If GetColumnCountOfLastRow(SourceTable) = 5 Or GetColumnCountOfLastRow(SourceTable) = 7 Then
-				Dim tayDecalMain As Integer = 0
+				Dim ColumnOffset As Integer = 0
 				If GetColumnCountOfLastRow(SourceTable) = 5 Then
-					tayDecalMain = 0
+					ColumnOffset = 0
 				ElseIf GetColumnCountOfLastRow(SourceTable) = 7 Then
-					tayDecalMain = 2
+					ColumnOffset = 2
 				End If
 
 
@@ -592,14 +592,14 @@ Partial Class GemBoxProcess
 				End If
 				For i As Integer = 2 To SourceTable.Rows.Count - 1
 					Dim row As TableRow = SourceTable.Rows(i)
-					Dim RawPricesType As String = UCase(Trim(GetWholeTextInCell(row.Cells(0 + tayDecalMain))))
-					Dim Name As String = UCase(Trim(GetWholeTextInCell(row.Cells(1 + tayDecalMain))))
-					Dim Bookmark As String = UCase(Trim(GetWholeTextInCell(row.Cells(2 + tayDecalMain))))
-					Dim FitToPage As String = UCase(Trim(GetWholeTextInCell(row.Cells(3 + tayDecalMain))))
-					Dim AdjustRowHeight As String = UCase(Trim(GetWholeTextInCell(row.Cells(4 + tayDecalMain))))
+					Dim RawPricesType As String = UCase(Trim(GetWholeTextInCell(row.Cells(0 + ColumnOffset))))
+					Dim Name As String = UCase(Trim(GetWholeTextInCell(row.Cells(1 + ColumnOffset))))
+					Dim Bookmark As String = UCase(Trim(GetWholeTextInCell(row.Cells(2 + ColumnOffset))))
+					Dim FitToPage As String = UCase(Trim(GetWholeTextInCell(row.Cells(3 + ColumnOffset))))
+					Dim AdjustRowHeight As String = UCase(Trim(GetWholeTextInCell(row.Cells(4 + ColumnOffset))))
 					Dim VariableName As String = ""
 					Dim VariableValue As String = ""
-					If tayDecalMain = 2 Then
+					If ColumnOffset = 2 Then
 						VariableName = UCase(Trim(GetWholeTextInCell(row.Cells(0))))
 						VariableValue = UCase(Trim(GetWholeTextInCell(row.Cells(1))))
 					End If
