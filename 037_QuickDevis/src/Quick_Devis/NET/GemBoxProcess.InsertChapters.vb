@@ -676,13 +676,13 @@ Partial Friend Class GemBoxProcess
 
                                             Dim ALineNumber As Integer = ColsToExtract("LineNumber")(PopAddCounter)
 
-                                            Dim anrtffile As Byte() = estimate.GetRowInfoBlob(AHexIndex, ALineNumber, "EmbeddedWord", Nothing)
+                                            Dim EmbeddedWordBlob As Byte() = estimate.GetRowInfoBlob(AHexIndex, ALineNumber, "EmbeddedWord", Nothing)
 
-                                            If Not IsNothing(anrtffile) Then
+                                            If Not IsNothing(EmbeddedWordBlob) Then
 
-                                                If anrtffile.Length > 0 Then
+                                                If EmbeddedWordBlob.Length > 0 Then
 
-                                                    estimate.MyAPI.MyBlobManager.ByteArrayToFile(anrtffile, ResultingTemp1)
+                                                    estimate.MyAPI.MyBlobManager.ByteArrayToFile(EmbeddedWordBlob, ResultingTemp1)
 
                                                     AnotherDocument = InsertDocumentInSection(ResultingTemp1, TheSection, RunIndex + 1, AddCounter, "", "", -1, AHexIndex, ALineNumber)
 
@@ -793,13 +793,13 @@ Partial Friend Class GemBoxProcess
 
                                         Dim ALineNumber As Integer = ColsToExtract("LineNumber")(ccol)
 
-                                        Dim anrtffile As Byte() = estimate.GetRowInfoBlob(AHexIndex, ALineNumber, "EmbeddedWord", Nothing)
+                                        Dim EmbeddedWordBlob As Byte() = estimate.GetRowInfoBlob(AHexIndex, ALineNumber, "EmbeddedWord", Nothing)
 
-                                        If Not IsNothing(anrtffile) Then
+                                        If Not IsNothing(EmbeddedWordBlob) Then
 
-                                            If anrtffile.Length > 0 Then
+                                            If EmbeddedWordBlob.Length > 0 Then
 
-                                                estimate.MyAPI.MyBlobManager.ByteArrayToFile(anrtffile, ResultingTemp1)
+                                                estimate.MyAPI.MyBlobManager.ByteArrayToFile(EmbeddedWordBlob, ResultingTemp1)
 
                                                 Dim DocumentOffset As Integer = 0
                                                 If ds.IncludeMinutes = 0 Then
