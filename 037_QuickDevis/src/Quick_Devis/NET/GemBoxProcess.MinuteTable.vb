@@ -422,21 +422,21 @@ Partial Class GemBoxProcess
                                 Dim varwbs = Trim(UCase(ds.PatternWBS(IndexOfWBSInPattern).FieldsOfMinutesOfWBS(i)))
                                 If (varwbs = "DESCRIPTION" Or Left(varwbs, Len("DESCRIPTION_")) = "DESCRIPTION_") Then
 
-                                    Dim Thapar As Paragraph = clGemBoxInAPI.PlaceTextInCell(MyNewRow.Cells(i), Trim(KeyRangeInGroup), document)
+                                    Dim KeyParagraph As Paragraph = clGemBoxInAPI.PlaceTextInCell(MyNewRow.Cells(i), Trim(KeyRangeInGroup), document)
 
-                                    For Each modifier As Run In Thapar.GetChildElements(True, ElementType.Run)
+                                    For Each modifier As Run In KeyParagraph.GetChildElements(True, ElementType.Run)
                                         modifier.CharacterFormat.Bold = True
                                         modifier.CharacterFormat.FontColor = GemBox.Document.Color.Black
                                         modifier.CharacterFormat.UnderlineStyle = UnderlineType.Single
                                     Next
 
-                                    Thapar.ParagraphFormat.Alignment = GemBox.Document.HorizontalAlignment.Left
+                                    KeyParagraph.ParagraphFormat.Alignment = GemBox.Document.HorizontalAlignment.Left
                                     ' Emptying the cell before and after the insert leaves the
                                     ' heading paragraph as the cell's only block.
                                     While MyNewRow.Cells(i).Blocks.Count > 0
                                         MyNewRow.Cells(i).Blocks.RemoveAt(0)
                                     End While
-                                    MyNewRow.Cells(i).Blocks.Insert(0, Thapar)
+                                    MyNewRow.Cells(i).Blocks.Insert(0, KeyParagraph)
                                     While MyNewRow.Cells(i).Blocks.Count > 1
                                         MyNewRow.Cells(i).Blocks.RemoveAt(1)
                                     End While
