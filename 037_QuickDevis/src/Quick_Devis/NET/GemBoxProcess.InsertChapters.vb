@@ -106,9 +106,9 @@ Partial Friend Class GemBoxProcess
                 ' HexIndex looked up for the root document.
                 Dim RootHexIndex As String = "001".PadRight(24, "0"c)
 
-                Dim somedocument As String = "WHERE ProgressStatementItBelongs = @ProgressStatement AND ColumnID = '_Document' AND BOQHexIndex = @HexIndex"
+                Dim DocumentWhereClause As String = "WHERE ProgressStatementItBelongs = @ProgressStatement AND ColumnID = '_Document' AND BOQHexIndex = @HexIndex"
 
-                Dim acomm As System.Data.SQLite.SQLiteCommand = New System.Data.SQLite.SQLiteCommand("Select Anydocument,TextValue from BOQ b Inner Join DataBoQFreeCols d ON b.RowID = d.IDInBoQ " & somedocument, estimate.EstimateConnection)
+                Dim acomm As System.Data.SQLite.SQLiteCommand = New System.Data.SQLite.SQLiteCommand("Select Anydocument,TextValue from BOQ b Inner Join DataBoQFreeCols d ON b.RowID = d.IDInBoQ " & DocumentWhereClause, estimate.EstimateConnection)
                 acomm.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
                 acomm.Parameters.AddWithValue("@HexIndex", RootHexIndex)
                 Dim adapt As System.Data.SQLite.SQLiteDataAdapter = New System.Data.SQLite.SQLiteDataAdapter(acomm)
