@@ -122,14 +122,14 @@ Partial Friend Class GemBoxProcess
                 ' inserted.
                 If rowcount = 1 Then
 
-                    Dim rtffile As Byte() = dt.Rows(0)("Anydocument")
+                    Dim DocumentBlob As Byte() = dt.Rows(0)("Anydocument")
                     Dim ResultingTemp1 As String = frmEstimate.MyAPI.GetQdvTempFileName("docx", "QDVtemp_", False)
 
 
                     ' Only a non-empty blob is written to the temp file.
-                    If rtffile.Length > 0 Then
+                    If DocumentBlob.Length > 0 Then
 
-                        estimate.MyAPI.MyBlobManager.ByteArrayToFile(rtffile, ResultingTemp1)
+                        estimate.MyAPI.MyBlobManager.ByteArrayToFile(DocumentBlob, ResultingTemp1)
 
                     End If
 
@@ -429,13 +429,13 @@ Partial Friend Class GemBoxProcess
                         ' row matches.
                         If rowcount = 1 Then
 
-                            Dim rtffile As Byte() = dt.Rows(0)("Anydocument")
+                            Dim DocumentBlob As Byte() = dt.Rows(0)("Anydocument")
                             Dim ResultingTemp1 As String = frmEstimate.MyAPI.GetQdvTempFileName("docx", "QDVtemp_", False)
 
 
-                            If rtffile.Length > 0 Then
+                            If DocumentBlob.Length > 0 Then
 
-                                estimate.MyAPI.MyBlobManager.ByteArrayToFile(rtffile, ResultingTemp1)
+                                estimate.MyAPI.MyBlobManager.ByteArrayToFile(DocumentBlob, ResultingTemp1)
 
                             End If
 
