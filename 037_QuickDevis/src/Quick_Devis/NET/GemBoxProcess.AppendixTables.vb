@@ -16,7 +16,7 @@ Partial Class GemBoxProcess
             If IsNothing(Para.Parent) Then
                 Return Nothing
             ElseIf Para.Parent.ElementType = ElementType.Section Then
-                PositionInSection = CType(Para.Parent, Section).Blocks.IndexOf(CType(Para, Block))
+                PositionInSection = CType(Para.Parent, Section).Blocks.IndexOf(Para)
                 GetParentSection = Para.Parent
             Else
                 If IsNothing(Para.Parent.Parent) Then
@@ -63,7 +63,7 @@ Partial Class GemBoxProcess
             If IsNothing(Para.Parent) Then
                 GetParentTableCell = Nothing
             ElseIf Para.Parent.ElementType = ElementType.TableCell Then
-                PositionInTableCell = CType(Para.Parent, Tables.TableCell).Blocks.IndexOf(CType(Para, Block))
+                PositionInTableCell = CType(Para.Parent, Tables.TableCell).Blocks.IndexOf(Para)
                 GetParentTableCell = Para.Parent
             Else
                 If IsNothing(Para.Parent.Parent) Then
@@ -168,10 +168,10 @@ Partial Class GemBoxProcess
         ' positions stay valid.
         For r = PositionInAppendixesTablesArray To 0 Step -1
             If Not IsNothing(Tables(r)) Then
-                Dim Position As Integer = MySection.Blocks.IndexOf(CType(Tables(r), Block))
+                Dim Position As Integer = MySection.Blocks.IndexOf(Tables(r))
                 MySection.Blocks.RemoveAt(Position)
                 Dim para As New GemBox.Document.Paragraph(DocumentToInsertFrom)
-                MySection.Blocks.Insert(Position, CType(para, Block))
+                MySection.Blocks.Insert(Position, para)
             End If
         Next
     End Sub

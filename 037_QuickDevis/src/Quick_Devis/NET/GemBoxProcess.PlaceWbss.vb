@@ -65,7 +65,7 @@ Partial Friend Class GemBoxProcess
                         Return String.Format(My.Resources.Resources.BookmarkNotValid, oBookmark.Name)
                     End If
                 End If
-                Dim index As Integer = objSect.Blocks.IndexOf(CType(objPar, Block))
+                Dim index As Integer = objSect.Blocks.IndexOf(objPar)
                 Dim WBSboqPattern As PatternForWBS = ds.PatternWBS(i)
                 Dim hexIndex As String = ""
                 Dim wbsBeginAtRow As Integer = 0
