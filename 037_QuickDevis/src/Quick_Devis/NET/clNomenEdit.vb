@@ -466,9 +466,9 @@ Partial Public Class clNomen
         ' Without a drop target the current selection is used; otherwise the target becomes the
         ' selection. Data other than article references is ignored, and True is always returned.
         If range Is Nothing Then
-            range = CType(wbView, MyWorkbookView).RangeSelection
+            range = wbView.RangeSelection
         Else
-            CType(wbView, MyWorkbookView).RangeSelection = range
+            wbView.RangeSelection = range
         End If
 
         If data.GetDataPresent(MelneRia.DragDrop.DragArticleRefs) Then
