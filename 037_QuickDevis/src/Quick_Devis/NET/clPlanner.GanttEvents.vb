@@ -91,7 +91,7 @@ Partial Public Class clPlanner
             Case "Owner"
                 wsheet.Cells(row, col).Value = item.GetProperty(key)
             Case "Key"
-                wsheet.Cells(row, col).Value = DirectCast(item, KS.Gantt.BaseItem).Key
+                wsheet.Cells(row, col).Value = item.Key
             Case "MyDuration"
                 wsheet.Cells(row, col).Value = item.GetProperty(key)
             Case "TaskType"
