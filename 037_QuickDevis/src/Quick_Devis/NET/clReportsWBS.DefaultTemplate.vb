@@ -142,14 +142,14 @@ Namespace Quick_Devis.NET
 
                     MaxCol2 = CreateMinutesFrame(ExpandedWorksheet)
 
-                    DirectCast(Me, clReports).Zoom(frmEstimate.MinutesZoom)
+                    Zoom(frmEstimate.MinutesZoom)
 
                 Case clReportSettings.ReportTypes.WBS, clReportSettings.ReportTypes.CallOffContract
 
                     ExpandedWorksheet = estimate.GetWBSWorkbook().Worksheets(1)
 
                     MaxCol2 = GetMaxCol(ExpandedWorksheet)
-                    DirectCast(Me, clReports).Zoom(frmEstimate.BoQZoomB)
+                    Zoom(frmEstimate.BoQZoomB)
 
                 Case Else
                     ' Other report types leave the template as the base class built it.
