@@ -38,7 +38,7 @@ Partial Public MustInherit Class clReports
             ' Every part of the multi-report has its own settings and hidden sheet written before
             ' the combined profile is saved.
             For Each part In parts.Values
-                Dim rep As clReports = CType(part.Report, clReports)
+                Dim rep As clReports = part.Report
                 With rep.wbView
                     Dim currentrange = .RangeSelection
                     ' DisplayReference is cleared before the sheets are written and restored by
