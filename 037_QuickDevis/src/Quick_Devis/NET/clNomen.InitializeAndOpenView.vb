@@ -338,7 +338,7 @@ Partial Public Class clNomen
             ReinitFlag = True
         End If
         ReferenceColumnID = info.Reference
-        Openview(CType(info.RefValue, String), refresh)
+        Openview(info.RefValue, refresh)
     End Sub
 
     Friend Overloads Sub Openview(taskindex As String, Refresh As Boolean)
