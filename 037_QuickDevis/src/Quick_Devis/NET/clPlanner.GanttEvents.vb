@@ -30,11 +30,11 @@ Partial Public Class clPlanner
             ReloopAgain = False
             For Each item As KS.Gantt.GanttItem In rows.Keys
                 If levels(item) = 0 Then
-                    If levels(DirectCast(item.ParentItem, KS.Gantt.GanttItem)) = 0 Then
+                    If levels(item.ParentItem) = 0 Then
                         ReloopAgain = True
                         Continue For
                     Else
-                        levels(item) = levels(DirectCast(item.ParentItem, KS.Gantt.GanttItem)) + 1
+                        levels(item) = levels(item.ParentItem) + 1
                     End If
                 End If
             Next
@@ -124,8 +124,8 @@ Partial Public Class clPlanner
             If item.ParentItemKey = "" OrElse item.ParentItem Is Nothing Then
                 levels.Add(item, 1)
             Else
-                If levels.ContainsKey(DirectCast(item.ParentItem, KS.Gantt.GanttItem)) AndAlso levels(DirectCast(item.ParentItem, KS.Gantt.GanttItem)) > 0 Then
-                    levels.Add(item, levels(DirectCast(item.ParentItem, KS.Gantt.GanttItem)) + 1)
+                If levels.ContainsKey(item.ParentItem) AndAlso levels(item.ParentItem) > 0 Then
+                    levels.Add(item, levels(item.ParentItem) + 1)
                 Else
                     levels.Add(item, 0)
                 End If
