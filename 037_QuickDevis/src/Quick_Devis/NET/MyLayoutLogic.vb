@@ -118,7 +118,7 @@ Public Class MyLayoutLogic : Inherits LayoutLogicStandard
             AllItems.Add(Task.Key, Task)
             cmd.Parameters("@Key").Value = If(Task.Key = Nothing, "", Task.Key)
             cmd.Parameters("@ParentKey").Value =
-                If(Task.ParentItem Is Nothing, "", CType(Task.ParentItem, GanttItem).Key)
+                If(Task.ParentItem Is Nothing, "", Task.ParentItem.Key)
             If PlannerIsShownAsAWBS = False Then
                 cmd.Parameters("@StartDate").Value = Task.StartDate.ToOADate
                 cmd.Parameters("@EndDate").Value = Task.EndDate.ToOADate
