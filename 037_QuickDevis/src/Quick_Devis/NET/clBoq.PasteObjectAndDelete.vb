@@ -48,12 +48,10 @@ Partial Public Class clBoq
             'get information teh clipboard
 
             'Check for monoselection
-            'BUG 163
             If wbView.RangeSelection.AreaCount <> 1 Then
                 MsgBox(My.Resources.Resources.BoQ_Msg_CopyNotInMultipleAreas, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                 Exit Sub
             End If
-            'BUG 163
 
             Dim dateNotBeingCopied = wbView.ActiveCell.NumberFormat.Contains("dd") OrElse (wbView.ActiveCell.NumberFormat.Contains("yy") OrElse wbView.ActiveCell.NumberFormat.Contains("mm"))
             Dim Data As LorsaTro.Common.ClipBoardData
@@ -284,13 +282,11 @@ Partial Public Class clBoq
                     Exit Sub
                 End If
 
-                'BUG 163
                 If Data.NbRows <> 1 Or Data.NbCols <> 1 Or
                   wbView.RangeSelection.AreaCount > 1 Or wbView.RangeSelection.CellCount > 1 Then
                     MsgBox(My.Resources.Resources.BoQ_Msg_CopyNotInMultipleCells, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
                     Exit Sub
                 End If
-                'BUG 163
 
                 If wbView.RangeSelection.Locked Then
                     MsgBox(My.Resources.Resources.BoQ_Msg_CopyNotOnLockedCells, MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning, Nothing)
@@ -448,11 +444,11 @@ Partial Public Class clBoq
         Return Result
     End Function
 
-	'BUG 133398 called to set NA in case of no rates
+	'called to set NA in case of no rates
 	Friend Sub SetNAinSellingPrices()
 		' Selects the minute rows of the current progress statement that are not in forced mode.
 		' The statement is bound as a parameter.
-		Dim Command = New SQLite.SQLiteCommand("Select BoQPosOnscreen From BoQ Where ProgressStatementItBelongs = @ProgressStatement AND BoqIsAMinute = 1 and BoQForcedMode = 0 and BoQHexIndex Like '001%'", estimate.EstimateConnection)	'BUG 133398 BoQHexIndex Like '001%' eliminates minutes in allied subtasks
+		Dim Command = New SQLite.SQLiteCommand("Select BoQPosOnscreen From BoQ Where ProgressStatementItBelongs = @ProgressStatement AND BoqIsAMinute = 1 and BoQForcedMode = 0 and BoQHexIndex Like '001%'", estimate.EstimateConnection)	'BoQHexIndex Like '001%' eliminates minutes in allied subtasks
 		Command.Parameters.AddWithValue("@ProgressStatement", estimate.ProgressStatement)
 		Dim DataAdapter As New SQLite.SQLiteDataAdapter(Command)
 		Dim datareader As New DataTable
@@ -471,7 +467,6 @@ Partial Public Class clBoq
 			wbView.EndUpdate()
 		End Try
 	End Sub
-	'BUG 133398 called to set NA in case of no rates
 
 
 	Friend Sub AdaptValues(ByVal taskindex As String)
