@@ -60,7 +60,7 @@ Partial Public Class clMinutes
             End If
 
         Catch ex As QDAPIException
-            ' Bug 6496: When inserting multiple references it's possible we try inserting a Set-reference
+            ' When inserting multiple references it's possible we try inserting a Set-reference
             clUndo.RollBackTransaction()
             ' Error 30176 is only a warning for implicit insertion; explicit insertion reports it
             ' as an error.
@@ -90,7 +90,7 @@ Partial Public Class clMinutes
         Dim actcellintdepth As Integer = CType(wsheet.Cells(row, depthcol).Value, Integer)
         Dim actdepth As Integer = actcellintdepth
 
-        ' Bug 5988: Single-clicking on the '+' will not select the entire set
+        ' Single-clicking on the '+' will not select the entire set
         If wsheet.Cells(row, 0).Text = My.Resources.Resources.General_SymbolPlus OrElse actcellintdepth = 0 Then
             wbView.RangeSelection = wsheet.Cells(row, wbView.ActiveCell.Column, row, wbView.ActiveCell.Column + 1)
         Else
@@ -235,7 +235,7 @@ Partial Public Class clMinutes
                         If ds.Tables(0).Rows.Count = 0 Then
                             If SingleRow Then
                                 If Implicit Then
-                                    ' Bug 6496: Sets cannot be inserted implicitly
+                                    ' Sets cannot be inserted implicitly
                                     If estimate.EditingOptions.GetFlag(clEditingOptions.FL.ShowMessageHiddenReference) Then
                                         MsgBox(String.Format(My.Resources.Resources.TheReferenceCouldNotBeFound, Reference), MsgBoxStyle.Exclamation, My.Resources.Resources.General_Warning)
                                     End If
