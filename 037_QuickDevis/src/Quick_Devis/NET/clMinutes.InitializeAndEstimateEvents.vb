@@ -180,7 +180,7 @@ Partial Public Class clMinutes
                     ' Step and tensioner changes matter only when the affected task is currently
                     ' loaded.
                     If TasksLoadedContainsKey(e.TaskHexID) Then Invalidated = True
-                Case Estimate.WhatIsChanged.TendAbstractAdded, Estimate.WhatIsChanged.TendAbstractDeleted 'Ticket #312 Des tendeurs sans quantité ne doivent plus être pris en charge
+                Case Estimate.WhatIsChanged.TendAbstractAdded, Estimate.WhatIsChanged.TendAbstractDeleted 'Des tendeurs sans quantité ne doivent plus être pris en charge
                     If TasksLoadedContainsKey(e.TaskHexID) Then Invalidated = True
                 Case Estimate.WhatIsChanged.SurfacetreatmentChanged
                     Invalidated = True
