@@ -62,7 +62,7 @@ Namespace Quick_Devis.NET
                         'This is either a subsequent row in a virtual expanded group- or individual row definition, or a row in an expanded group definition 
                         'containing only virtual row definitions (expanded group definitions with only real rows are handled later through text variables 
                         ' and certainly not like this as it would delete entire minutes);
-                        ti = "YYYYYYYYYYYYYYYYYYYYYYYY" 'REDMINE #5391
+                        ti = "YYYYYYYYYYYYYYYYYYYYYYYY"
                         If Cells(Row, COL_Nomen_RowCount).Number = 1 Then
                             'individual line
                             If Not firstvalid Then
@@ -115,7 +115,7 @@ Namespace Quick_Devis.NET
                         'not be done. 
                         '----------------------------------------------------------------------------------------------
                         'If DifferentiatorForArticles and user changes a number of cells, then a write per minute has to be done because UpdateSingleRow 
-                        ' will create a new article and change the article number of all minutes! REDMINE #5378
+                        ' will create a new article and change the article number of all minutes!
                         '-------------------------------------------------------------------------------
                         'In all other cases (key and cut deletions of a cel and paste) fields will be same for all Minutes; 
                         'A single call to SetNomData is sufficient!
