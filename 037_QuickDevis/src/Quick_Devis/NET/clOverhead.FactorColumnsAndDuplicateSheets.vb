@@ -406,7 +406,6 @@ Partial Public Class clOverhead
 
         Try
             wbView.BeginUpdate()
-            'Turn to True to resolve Bug #1199
             SheetEdited = True
 
             If FieldItems Is Nothing Then FieldItems = New List(Of String)
