@@ -1222,7 +1222,6 @@ changeRow:
             ' and right edges over the whole frame. Every visible column gets its own left and
             ' right edges over the part outside the free area.
             For c0 As Integer = 26 To MaxCol
-                'bug fix - added below lines - bug 1.00.13
                 If mBOQUser.Cells(0, c0).EntireColumn.Hidden = False Then
                     If LeftColumn = 0 Then
                         LeftColumn = c0
