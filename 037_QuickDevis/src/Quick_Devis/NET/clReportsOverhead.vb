@@ -978,7 +978,6 @@ Public Class clReportsOverhead
                 wks.Cells("A1").Select()
             End If
 
-            '#3199
             For Each cell As IRange In wks.UsedRange.Cells
                 ' A cell whose font colour equals its fill colour is cleared, so text that cannot
                 ' be seen on screen is not carried into the export.
