@@ -407,7 +407,7 @@ Partial Public Class clReportsWBS
                 If HeaderRowInExpanded > 0 AndAlso Not Me.ExpandedWorksheet.Cells(HeaderRowInExpanded, 0).EntireRow.Hidden Then
                     ' Column 26 is AA, the first column of the display range.
                     For c As Integer = 26 To Me.MaxCol 'Copy "sum" value from totals' cell to header's one
-                        'Excluding desc cells (Fix bug #1795 and # 1814)
+                        'Excluding desc cells
                         Dim IsDesc As Boolean = False
                         For Each l As Integer In Me.ColumnDescLanguagesProgress.Keys
                             If Me.ColumnDescLanguagesProgress.Item(l).ContainsKey(c) Then IsDesc = True
