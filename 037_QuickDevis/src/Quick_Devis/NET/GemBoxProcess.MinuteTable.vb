@@ -628,7 +628,7 @@ Partial Class GemBoxProcess
                     End If
                     If ToIncludeDocument Then
                         If ds.PatternMinutes.DocumentsStayInTables Or ToPopulateAWBS Then
-                            Dim stringa As String = Me.frmEstimate.MyAPI.GetQdvTempFileName("docx", "QDVtemp_", False)
+                            Dim EmbeddedDocumentPath As String = Me.frmEstimate.MyAPI.GetQdvTempFileName("docx", "QDVtemp_", False)
                             Dim DocumentErrorMessage As String = ""
 
                             ' The blob is looked up by task identifier and the row's LineNumber;
@@ -640,23 +640,23 @@ Partial Class GemBoxProcess
                             Dim blob() As Byte = estimate.GetRowInfoBlob(IdentifierToTask, NummerInTask, "EmbeddedWord", BlobRowType)
                             If Not blob Is Nothing AndAlso blob.Length > 0 Then
                                 ' Two cases can occur. Either the document is a word one, either it is another one (pdf, excel...).In that case, pdf or picture
-                                estimate.MyAPI.MyBlobManager.ByteArrayToFile(blob, stringa)
+                                estimate.MyAPI.MyBlobManager.ByteArrayToFile(blob, EmbeddedDocumentPath)
                             End If
 
-                            If File.Exists(stringa) Then
+                            If File.Exists(EmbeddedDocumentPath) Then
                                 Dim DocumentToManage As GemBox.Document.DocumentModel = Nothing
                                 Dim PicturetoManage As GemBox.Document.Picture = Nothing
-                                If (Path.GetExtension(stringa).ToLower = ".docx") Then
+                                If (Path.GetExtension(EmbeddedDocumentPath).ToLower = ".docx") Then
                                     Try
-                                        DocumentToManage = GemBox.Document.DocumentModel.Load(stringa, GemBox.Document.LoadOptions.DocxDefault)
+                                        DocumentToManage = GemBox.Document.DocumentModel.Load(EmbeddedDocumentPath, GemBox.Document.LoadOptions.DocxDefault)
                                     Catch ex As Exception
-                                        DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & stringa & vbCrLf & vbCrLf & ex.Message
+                                        DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & EmbeddedDocumentPath & vbCrLf & vbCrLf & ex.Message
                                     End Try
                                 Else
                                     Try
-                                        PicturetoManage = GetPictureFromFile(stringa)
+                                        PicturetoManage = GetPictureFromFile(EmbeddedDocumentPath)
                                     Catch ex As Exception
-                                        DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & stringa & vbCrLf & vbCrLf & ex.Message
+                                        DocumentErrorMessage = My.Resources.Resources.CannotReadDocumentError & " " & EmbeddedDocumentPath & vbCrLf & vbCrLf & ex.Message
                                     End Try
                                 End If
 
@@ -682,11 +682,11 @@ Partial Class GemBoxProcess
                                     DocumentToManage = Nothing
                                     PicturetoManage = Nothing
                                 End If
-                                File.Delete(stringa)
+                                File.Delete(EmbeddedDocumentPath)
                             Else
                                 If Not ds.IgnoreAllMissingFiles Then
 
-                                    DocumentErrorMessage = My.Resources.Resources.CannotAccessInRowDoc & " " & stringa
+                                    DocumentErrorMessage = My.Resources.Resources.CannotAccessInRowDoc & " " & EmbeddedDocumentPath
                                     GlobalErrorWasMet = True
                                 ElseIf DocumentErrorMessage = "" Then
                                     Dim dm3 As New TableRow(document,
