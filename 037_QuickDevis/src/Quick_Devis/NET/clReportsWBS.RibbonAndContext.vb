@@ -388,7 +388,7 @@ Partial Public Class clReportsWBS
             If DetailedValues(i, 15) IsNot Nothing AndAlso CInt(DetailedValues(i, 15).Number) = 7 Then
                 ' Row height scales with the spacing setting. Example: Spacing 8 gives 104 / 8 =
                 ' 13 and Spacing 10 gives 16.25.
-                ExpandedWorksheet.Cells(i, 0).EntireRow.RowHeight = CInt(Spacing * 13) / 8
+                ExpandedWorksheet.Cells(i, 0).EntireRow.RowHeight = Spacing * 13 / 8
             End If
         Next
 
