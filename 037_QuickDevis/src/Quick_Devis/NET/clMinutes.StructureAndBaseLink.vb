@@ -439,7 +439,7 @@ Partial Public Class clMinutes
             If varcols.ContainsKey(VarName) Then
                 Dim kvp As QDAPI.ColumnDefiner = varcols(VarName)
                 If kvp.PositionOfField <= 0 AndAlso kvp.SystemPositionOfField <= 0 Then
-                    SetSystemPositionOfField(varcols, CStr(VarName), iPos)
+                    SetSystemPositionOfField(varcols, VarName, iPos)
                     iPos += 1
                 End If
             End If
