@@ -40,8 +40,8 @@ Partial Public Class clBoq
             Dim TaskIndexToInsert As String
             Select Case wbView.ActiveTabIndex
                 Case 0
-                    TaskIndexToInsert = CondensedValues(range.Row, 220).Text
-                    RowToStartInsert = CondensedValues(range.Row, 226).Number - 1
+                    TaskIndexToInsert = CondensedValues(range.Row, Column.TaskIndexInCondensed).Text
+                    RowToStartInsert = CondensedValues(range.Row, Column.ExpandedIndexInCondensed).Number - 1
                 Case 1
                     TaskIndexToInsert = DetailedValues(range.Row, 0).Text
                     RowToStartInsert = range.Row
@@ -134,7 +134,7 @@ Partial Public Class clBoq
 
                     Select Case wbView.ActiveTabIndex
                         Case 0
-                            Tasks4Minutes.Add("", CondensedValues(range.Row, 220).Text)
+                            Tasks4Minutes.Add("", CondensedValues(range.Row, Column.TaskIndexInCondensed).Text)
                             If CondensedValues(range.Row, 1) IsNot Nothing Then
                                 Description = CondensedValues(range.Row, 1).Text
                             End If
@@ -238,7 +238,7 @@ Partial Public Class clBoq
             ' The dragged data is the source workbook view; its form is taken as the source
             ' estimate for DragBranches.
             Dim Drag As frmEstimate = CType(CType(data.GetData(MelneRia.DragDrop.DragBranches), MyWorkbookView).FindForm, frmEstimate)
-            Dim TaskIndex As String = CondensedValues(range.Row, 220).Text
+            Dim TaskIndex As String = CondensedValues(range.Row, Column.TaskIndexInCondensed).Text
             frmEstimate.DragBranches(Drag, TaskIndex)
             wbView.RangeSelection = wbView.ActiveWorksheet.Cells(wbView.ActiveCell.Row, 0, wbView.ActiveCell.Row, 19)
             Return True
@@ -444,7 +444,7 @@ Partial Public Class clBoq
         For CurrentRow As Integer = RowInfo.FirstRowInCondensed To RowInfo.LastRowInCondensed
             If GetTaskOfRow(CurrentRow) = Branch Then
                 ' Nothing is moved for a branch row whose column 221 holds 1.
-                If CondensedWorksheet.Cells(CurrentRow, 221).Value <> 1 Then
+                If CondensedWorksheet.Cells(CurrentRow, Column.IsAMinute).Value <> 1 Then
                     Dim WhatToFind As String = SignificantPart(Branch)
 ContinueWithNext:
                     Dim ExpRowInfo = GetRowsInfo()
