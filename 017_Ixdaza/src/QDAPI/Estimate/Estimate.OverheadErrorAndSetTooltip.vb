@@ -2,9 +2,7 @@ Namespace QDAPI
 
     Partial Public Class Estimate
 
-        ' Fields of helper-5's nested classes (Estimate.Types.vb) that callers of helper-15's members
-        ' read, added by helper-15 through partial declarations (noted in /tmp/team/requests.md, so
-        ' they are not declared twice).
+        ' Further fields of nested classes declared in Estimate.Types.vb.
 
         ''' <summary>The amounts an error of the overhead tells (038 EstimateCalculation.Compute.vb:185-207).</summary>
         Partial Public Class OverheadErrorData
