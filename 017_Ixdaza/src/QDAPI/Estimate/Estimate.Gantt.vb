@@ -201,8 +201,8 @@ Namespace QDAPI
 
         ''' <summary>
         ''' Which tasks of the planner a child estimate keeps when it is shared out (037
-        ''' EstimateSharing from Ixdaza.CommonApi.Sharing.GanttTaskExportType; declared here by
-        ''' helper-15 beside its only user, same numbers as GanttTaskExportType).
+        ''' EstimateSharing from Ixdaza.CommonApi.Sharing.GanttTaskExportType; declared here beside
+        ''' its only user, same numbers as GanttTaskExportType).
         ''' </summary>
         Public Enum PlannerSharing
             AllTasks = 0

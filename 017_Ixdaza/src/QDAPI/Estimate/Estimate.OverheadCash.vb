@@ -109,8 +109,8 @@ Namespace QDAPI
                         shift = Math.Max(shift, CInt(CellNumber(sheet, r, cashColumn + 1)))
                     End If
                 Next
-                ' TimeFramesKinds must be a record (requested from helper-5); while it is still an
-                ' enum the frames cannot be described and the overhead is taken as having none.
+                ' While TimeFramesKinds is an enum the frames cannot be described and the overhead is
+                ' taken as having none.
                 If GetType(TimeFramesKinds).IsEnum Then Continue For
                 Dim frame As Object = Activator.CreateInstance(GetType(TimeFramesKinds))
                 frame.TimeFrameID = SheetSetOfFieldsOf(sheet)

@@ -40,9 +40,7 @@ Namespace QDAPI
 
 End Namespace
 
-' Declared here by helper-15 because it blocked GetInputFieldsInUserApiFormatFromBlob and 012's build
-' (requested from helper-5 in /tmp/team/requests.md); helper-5 may move it into FldTypesEnum.vb beside
-' SetImageType (then this block goes away).
+' The inputs of a set as the user API passes them (SetImageType of the same namespace is in FldTypesEnum.vb).
 Namespace Ixdaza.CommonApi.SetImageManagement
 
     ''' <summary>The inputs of a set (the fields its user typed) as the user API gives and takes them.</summary>
