@@ -75,9 +75,9 @@ namespace QDVExtractData
             int Start = 1;
             int PreviousCount = 0;
             bool IsQuote = false;
-            int num = Strings.Len(Text);
+            int textLength = Strings.Len(Text);
             int i = 1;
-            while (i <= num)
+            while (i <= textLength)
             {
                 if (Operators.CompareString(Strings.Mid(Text, i, 1), "\"", false) == 0)
                 {
@@ -100,9 +100,9 @@ namespace QDVExtractData
                 }
                 checked { ++i; }
             }
-            int num2 = PreviousCount - 1;
+            int lastParamIndex = PreviousCount - 1;
             int j = 0;
-            while (j <= num2)
+            while (j <= lastParamIndex)
             {
                 if (Operators.CompareString(Param[j].Trim(), "", false) != 0)
                 {
@@ -255,9 +255,9 @@ namespace QDVExtractData
             else
             {
                 // Every sheet is flagged to be kept, so the output workbook contains all overhead
-                // sheets. An empty sheet array gives num = -1 and the loop does not run.
-                int num = checked(OutOverheadSheetInformation.Length - 1);
-                for (int i = 0; i <= num; i = checked(i + 1))
+                // sheets. An empty sheet array gives lastSheetIndex = -1 and the loop does not run.
+                int lastSheetIndex = checked(OutOverheadSheetInformation.Length - 1);
+                for (int i = 0; i <= lastSheetIndex; i = checked(i + 1))
                 {
                     OutOverheadSheetInformation[i].MustKeepSheet = true;
                 }
