@@ -264,8 +264,8 @@ namespace QDVExtractData
                 InterfaceQDV.InterfaceQDV.QDVInterface.OverheadSheetInformation OverheadInformation = new InterfaceQDV.InterfaceQDV.QDVInterface.OverheadSheetInformation();
                 OverheadInformation.SheetInfo = OutOverheadSheetInformation;
                 // Only the sheet array from the earlier query is carried over into a new
-                // information object. The format is cast from 0.
-                Errors = MyEstimate.ExtractOverhead(FullPathToOverhead, (InterfaceQDV.InterfaceQDV.QDVInterface.XLFormat)0, 0, OverheadInformation);
+                // information object.
+                Errors = MyEstimate.ExtractOverhead(FullPathToOverhead, InterfaceQDV.InterfaceQDV.QDVInterface.XLFormat.OpenXML, 0, OverheadInformation);
                 if (Operators.CompareString(Errors, "", false) != 0)
                 {
                     Console.WriteLine(Errors);
