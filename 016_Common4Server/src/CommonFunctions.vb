@@ -1401,8 +1401,7 @@ Public Module CommonFunctions
     Public Function GetChecksum(ByVal FileName As String) As String
         Using stream As FileStream = File.OpenRead(FileName)
             Dim sha As New System.Security.Cryptography.SHA1Managed()
-            Dim checksum As String = BitConverter.ToString(sha.ComputeHash(stream)).Replace("-", String.Empty)
-            Return checksum
+            Return BitConverter.ToString(sha.ComputeHash(stream)).Replace("-", String.Empty)
         End Using
     End Function
 
