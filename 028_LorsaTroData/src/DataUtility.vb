@@ -150,8 +150,7 @@ Public Class DataUtility
                                              Optional ByVal pDefaultValue As String = "") As String
         ' Only Nothing and DBNull take the default; an empty string is returned unchanged, and
         ' other values go through VB string conversion.
-        Dim returnValue As String = If(IsDBNull(pCellValue) OrElse pCellValue Is Nothing, pDefaultValue, pCellValue)
-        Return returnValue
+        Return If(IsDBNull(pCellValue) OrElse pCellValue Is Nothing, pDefaultValue, pCellValue)
     End Function
 
     ''' <summary>
