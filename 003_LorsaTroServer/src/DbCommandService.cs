@@ -256,8 +256,7 @@ public class DbCommandService : DbCommand, IDisposable
                 throw new LorsaTro.Data.DatabaseNotAccessibleException(DB.Server, DB.DatabaseName, false, null);
             }
 
-            var dbDataReader = new DBDataReaderService(resultList);
-            return dbDataReader;
+            return new DBDataReaderService(resultList);
         }
         catch (Exception ex)
         {
