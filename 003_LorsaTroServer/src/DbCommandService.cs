@@ -118,7 +118,6 @@ public class DbCommandService : DbCommand, IDisposable
     public Task<byte[]> GetInflateByteArray()
     {
         InstatiateClient();
-        var intPtr_inflatedByteSize = new TaskCompletionSource<byte[]>();
         return null;
     }
 
@@ -269,11 +268,9 @@ public class DbCommandService : DbCommand, IDisposable
         try
         {
             InstatiateClient();
-            int NbParams = parametersList.Count;
             int intPtr_AffectedRows = -1;
             string cmd = commandTextValue;
 
-            var request = new HttpRequestMessage(HttpMethod.Get, "http://yoursitehere/");
             var command = new
             {
                 query = cmd,
