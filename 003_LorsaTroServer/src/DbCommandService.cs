@@ -269,11 +269,10 @@ public class DbCommandService : DbCommand, IDisposable
         {
             InstatiateClient();
             int intPtr_AffectedRows = -1;
-            string cmd = commandTextValue;
 
             var command = new
             {
-                query = cmd,
+                query = commandTextValue,
                 parameters = ParametersService,
                 db = DB,
             };
@@ -321,33 +320,28 @@ public class DbCommandService : DbCommand, IDisposable
                 {
                     var withBlock = db;
                     int leftLength = NextPartPos("Data Source=".Length, connectionString.Length, _PosDatabaseName, _PosProxy, _Posuser, _Pospass, _PosIntegrated) - "Data Source=".Length;
-                    string text = connectionString.Substring("Data Source=".Length, leftLength);
-                    withBlock.Server = text;
+                    withBlock.Server = connectionString.Substring("Data Source=".Length, leftLength);
                     if (_PosDatabaseName > -1)
                     {
                         int DatabaseNameLEN = NextPartPos(_PosDatabaseName + ";Initial Catalog=".Length, connectionString.Length, _PosProxy, _Posuser, _Pospass, _PosIntegrated) - (_PosDatabaseName + ";Initial Catalog=".Length);
-                        string DatabaseName = connectionString.Substring(_PosDatabaseName + ";Initial Catalog=".Length, DatabaseNameLEN);
-                        withBlock.DatabaseName = DatabaseName;
+                        withBlock.DatabaseName = connectionString.Substring(_PosDatabaseName + ";Initial Catalog=".Length, DatabaseNameLEN);
                     }
 
                     if (_Posuser > -1)
                     {
                         int usernameLen = NextPartPos(_Posuser + ";User ID=".Length, connectionString.Length, _PosDatabaseName, _PosProxy, _Pospass) - (_Posuser + ";User ID=".Length);
-                        string username = connectionString.Substring(_Posuser + ";User ID=".Length, usernameLen);
-                        withBlock.Username = username;
+                        withBlock.Username = connectionString.Substring(_Posuser + ";User ID=".Length, usernameLen);
                     }
 
                     if (_Pospass > -1)
                     {
                         int contentLen2 = NextPartPos(_Pospass + ";Password=".Length, connectionString.Length, _PosDatabaseName, _PosProxy, _Posuser) - (_Pospass + ";Password=".Length);
-                        string password = connectionString.Substring(_Pospass + ";Password=".Length, contentLen2);
-                        withBlock.Password = password;
+                        withBlock.Password = connectionString.Substring(_Pospass + ";Password=".Length, contentLen2);
                     }
 
                     if (_PosProxy > -1)
                     {
-                        string proxy = connectionString.Substring(_PosProxy + ";Proxy=".Length);
-                        withBlock.Proxy = proxy;
+                        withBlock.Proxy = connectionString.Substring(_PosProxy + ";Proxy=".Length);
                     }
                 }
             }
