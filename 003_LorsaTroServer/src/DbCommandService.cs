@@ -268,7 +268,7 @@ public class DbCommandService : DbCommand, IDisposable
         try
         {
             InstatiateClient();
-            int intPtr_AffectedRows = -1;
+            int affectedRows = -1;
 
             var command = new
             {
@@ -283,7 +283,7 @@ public class DbCommandService : DbCommand, IDisposable
             if (responsesMsg.IsSuccessStatusCode)
             {
                 var rslt = Newtonsoft.Json.JsonConvert.DeserializeObject(responsesMsg.Content.ReadAsStringAsync().Result);
-                int.TryParse(Conversions.ToString(rslt), out intPtr_AffectedRows);
+                int.TryParse(Conversions.ToString(rslt), out affectedRows);
             }
             else
             {
@@ -295,7 +295,7 @@ public class DbCommandService : DbCommand, IDisposable
                 throw new LorsaTro.Data.DatabaseNotAccessibleException(DB.Server, DB.DatabaseName, false, null);
             }
 
-            return intPtr_AffectedRows;
+            return affectedRows;
         }
         catch (Exception ex)
         {
