@@ -78,7 +78,7 @@ namespace LorsaTro.Server
         protected override DbCommand CreateDbCommand()
         {
             var cmd = new DbCommandService();
-            cmd.Connection = (DbConnection)this;
+            cmd.Connection = this;
             cmd.InstatiateClient(client);
             return cmd;
         }
