@@ -228,8 +228,7 @@ Partial Public Class EstimateCalculation
         If estimate.GanttFeature = Estimate.EGantt.None Then Return 0
 
         Dim plannerSheet As IWorksheet = Workbook.Worksheets(TabNamePlanner)
-        Dim NbRows As Integer = estimate.GetNbOfRows(plannerSheet)
-        Return NbRows
+        Return estimate.GetNbOfRows(plannerSheet)
     End Function
 
     Private Sub ImplementBasicFormulas(ByVal CashData As IWorksheet, ByVal StartingRow As Int32,
