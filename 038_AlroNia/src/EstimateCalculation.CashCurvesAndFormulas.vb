@@ -139,10 +139,9 @@ Partial Public Class EstimateCalculation
                 Exit Sub
             End If
 
-            Dim NbRows As Integer = NbRowsInPlanner
             ' For example, 10 planner rows give 12 + 20 + 36 = 68. The old layout then uses rows
             ' 68, 70, 72, 77 and 78.
-            Dim TotalRow As Integer = 12 + NbRows * 2 + 36
+            Dim TotalRow As Integer = 12 + NbRowsInPlanner * 2 + 36
 
             Dim DataForDetailsSource As Boolean = False
 
