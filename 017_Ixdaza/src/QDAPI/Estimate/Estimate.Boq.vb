@@ -55,7 +55,7 @@ Namespace QDAPI
                 If description = "" AndAlso TypeOf item("BoQDataMemo") Is Byte() Then
                     Try
                         Dim image = BlobManager.GetBoqTaskImage(DirectCast(item("BoQDataMemo"), Byte()))
-                        If image IsNot Nothing AndAlso image.BoQTaskBuffer IsNot Nothing AndAlso image.BoQTaskBuffer.Length > 0 Then description = CStr(image.BoQTaskBuffer(0).Description)
+                        If image IsNot Nothing AndAlso image.BoQTaskBuffer IsNot Nothing AndAlso image.BoQTaskBuffer.Length > 0 Then description = image.BoQTaskBuffer(0).Description
                     Catch ex As Exception
                     End Try
                 End If

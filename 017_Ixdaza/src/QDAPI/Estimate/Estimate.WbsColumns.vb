@@ -79,7 +79,7 @@ Namespace QDAPI
 
         ''' <summary>Writes the value of a free column on a WBS item: a number is kept as a number, anything else as text.</summary>
         Public Sub WriteFreeColumnValue(HexID As String, ColumnID As String, Value As Object)
-            Dim rowID = GetRowIDOfTask(CStr(HexID))
+            Dim rowID = GetRowIDOfTask(HexID)
             If rowID < 0 Then Return
             Dim number As Double
             Dim isNumber = Value IsNot Nothing AndAlso Not TypeOf Value Is String AndAlso Double.TryParse(Convert.ToString(Value, Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, number)
