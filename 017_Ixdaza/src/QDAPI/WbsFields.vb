@@ -994,7 +994,7 @@ Namespace QDAPI
             Dim columns As New Dictionary(Of String, Integer) From {{id, 0}}
             Const ViewName As String = "WbsBreakdownValues"
             Try
-                es.CreateMinutesView(CType(0, Estimate.ViewType), columns, ViewName)
+                es.CreateMinutesView(Estimate.ViewType.Nomenclatures, columns, ViewName)
                 Dim table = es.GetDataTable("SELECT DISTINCT [" & id.Replace("]", "]]") & "] AS V FROM temp." & ViewName &
                                             " WHERE ProgressStatementItBelongs = @Version AND LineNumber > 0", Estimate.P("@Version", es.ProgressStatement))
                 For Each row As DataRow In table.Rows

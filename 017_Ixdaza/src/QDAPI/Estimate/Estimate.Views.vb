@@ -166,7 +166,7 @@ Namespace QDAPI
                 If withItems Then
                     Dim quantity As String = If(IsBase, "ba.Quantity", "mn.Quantity")
                     Dim itemQuantity As String = If(CInt(Usage) = 4, "1", "COALESCE(bq.BoQInternalQuantity, 1)")
-                    Dim ganttShare As String = If(ViewKind = CType(1, ViewType), " * COALESCE(Gantt1.Percent, 100) / 100", "")
+                    Dim ganttShare As String = If(ViewKind = ViewType.Gantt, " * COALESCE(Gantt1.Percent, 100) / 100", "")
                     statement.Append(", ").Append(quantity).Append(" * ").Append(itemQuantity).Append(ganttShare).Append(" AS QtyPart1s")
                     statement.Append(", ").Append(itemQuantity).Append(ganttShare).Append(" AS QtyPart2s")
                     ' the nomenclatures multiply the amounts of a row by the quantity of its item, apart for the items that are options

@@ -109,7 +109,7 @@ Namespace QDAPI
 
         ''' <summary>Writes a global variable of the current version; an existing variable keeps its access.</summary>
         Public Function WriteGlobalVariable(VarName As String, VarType As EGlobalVarType, Value As Object) As Boolean
-            Dim access As EGlobalVarAccess = CType(0, EGlobalVarAccess)
+            Dim access As EGlobalVarAccess = EGlobalVarAccess.ReadWrite
             Dim existing = GlobalVars.Rows.Find(VarName)
             If existing IsNot Nothing Then access = CType(CInt(existing("Access")), EGlobalVarAccess)
             Return WriteGlobalVariable(VarName, VarType, Value, access)
