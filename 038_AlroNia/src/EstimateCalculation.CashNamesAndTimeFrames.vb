@@ -384,11 +384,11 @@ Partial Public Class EstimateCalculation
                                         ' Cells are 0-based but A1 formulas are 1-based, hence the
                                         ' + 1. For example, FirstLine = 40 gives "=K41-H41", which
                                         ' is end date minus start date.
-                                        CashData.Cells(FirstLine, 9).Formula = "=K" & FirstLine + CInt(1.ToString) & "-H" & FirstLine + CInt(1.ToString)
+                                        CashData.Cells(FirstLine, 9).Formula = "=K" & FirstLine + 1 & "-H" & FirstLine + 1
                                         ' Sums the spread values from column S to the last used
                                         ' column on the same row. For example, FirstLine = 40
                                         ' gives "=SUM(S41:<letters of LastColumn>41)".
-                                        CashData.Cells(FirstLine, 6).Formula = "=SUM(S" & FirstLine + CInt(1.ToString) & ":" & GetSpreadsheetLetters(LastColumn) & FirstLine + CInt(1.ToString) & ")"
+                                        CashData.Cells(FirstLine, 6).Formula = "=SUM(S" & FirstLine + 1 & ":" & GetSpreadsheetLetters(LastColumn) & FirstLine + 1 & ")"
                                         FirstLine += 1
                                     End If
                                 End If
@@ -577,9 +577,9 @@ Partial Public Class EstimateCalculation
                         CashData.Cells(CounterRow, 10).Value = ""
                     End If
                     'on change aussi la formule de la colonne
-                    CashData.Cells(CounterRow, 9).Formula = "=K" & CounterRow + CInt(1.ToString) & "-H" & CounterRow + CInt(1.ToString)
+                    CashData.Cells(CounterRow, 9).Formula = "=K" & CounterRow + 1 & "-H" & CounterRow + 1
                     'Total formula
-                    CashData.Cells(CounterRow, 6).Formula = "=SUM(S" & CounterRow + CInt(1.ToString) & ":" & GetSpreadsheetLetters(LastColumn) & CounterRow + CInt(1.ToString) & ")"
+                    CashData.Cells(CounterRow, 6).Formula = "=SUM(S" & CounterRow + 1 & ":" & GetSpreadsheetLetters(LastColumn) & CounterRow + 1 & ")"
 
                 End If
                 '

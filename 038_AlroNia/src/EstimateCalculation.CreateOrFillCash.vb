@@ -174,14 +174,14 @@ Partial Public Class EstimateCalculation
                         ' sheet-name quoting do not count as a change. Any other difference in
                         ' label or sum forces the blocks to be rebuilt.
                         Dim titi As String = CashData.Cells(CashPositionRowTimeFrames, 1).Formula.ToLower.Replace("'", "")
-                        Dim tata As String = "=""" & TimeFrames(i).TimeFrameID & """&"" - ""&'" & TimeFrames(i).TimeFrameID & "'!A" & (TimeFrames(i).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ""
+                        Dim tata As String = "=""" & TimeFrames(i).TimeFrameID & """&"" - ""&'" & TimeFrames(i).TimeFrameID & "'!A" & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ""
                         tata = tata.ToLower.Replace("'", "")
                         If titi <> tata Then
                             bDateMustBeModified = True
                             Exit For
                         End If
                         titi = CashData.Cells(CashPositionRowTimeFrames, 5).Formula.ToLower.Replace("'", "")
-                        tata = "=SUM('" & TimeFrames(i).TimeFrameID.ToLower & "'!" & TimeFrames(i).StartColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ":" & TimeFrames(i).EndColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ")"
+                        tata = "=SUM('" & TimeFrames(i).TimeFrameID.ToLower & "'!" & TimeFrames(i).StartColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ":" & TimeFrames(i).EndColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ")"
                         tata = tata.ToLower.Replace("'", "")
                         If titi <> tata Then
                             bDateMustBeModified = True
@@ -230,14 +230,14 @@ Partial Public Class EstimateCalculation
                 If nbRowsWithPayment > 0 Then
                     For iFormulaOnEntry As Integer = 0 To TimeFrames.Length - 1
                         If TimeFrames(iFormulaOnEntry).HasCashFlow Then
-                            CashData.Cells(RowIndexInCash, 1).Formula = "=""" & TimeFrames(iFormulaOnEntry).TimeFrameID & """&"" - ""&'" & TimeFrames(iFormulaOnEntry).TimeFrameID & "'!A" & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ""
-                            CashData.Cells(RowIndexInCash, 5).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ")"
-                            CashData.Cells(RowIndexInCash, 6).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + CInt(1.ToString)).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + CInt(1.ToString)).ToString & ")"
-                            CashData.Cells(RowIndexInCash, 7).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + CInt(1.ToString)).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + CInt(1.ToString)).ToString & ")"
+                            CashData.Cells(RowIndexInCash, 1).Formula = "=""" & TimeFrames(iFormulaOnEntry).TimeFrameID & """&"" - ""&'" & TimeFrames(iFormulaOnEntry).TimeFrameID & "'!A" & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + 1).ToString & ""
+                            CashData.Cells(RowIndexInCash, 5).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + 1).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + 1).ToString & ")"
+                            CashData.Cells(RowIndexInCash, 6).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + 1).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + 1).ToString & ")"
+                            CashData.Cells(RowIndexInCash, 7).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + 1).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + 1).ToString & ")"
                             ' Column D shows E minus C only when both are non-zero, otherwise 0.
                             ' For example, row index 20 gives =IF(AND(E21<>0;C21<>0);E21-C21;0),
                             ' using the locale's list separator.
-                            CashData.Cells(RowIndexInCash, 3).Formula = "=IF(AND(E" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & "<>0" & ListSeparator & "C" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & "<>0)" & ListSeparator & "E" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & "-C" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & ListSeparator & "0)"
+                            CashData.Cells(RowIndexInCash, 3).Formula = "=IF(AND(E" & (RowIndexInCash + 1).ToString & "" & "<>0" & ListSeparator & "C" & (RowIndexInCash + 1).ToString & "" & "<>0)" & ListSeparator & "E" & (RowIndexInCash + 1).ToString & "" & "-C" & (RowIndexInCash + 1).ToString & "" & ListSeparator & "0)"
                             RowIndexInCash += 1
                         End If
                     Next
@@ -245,11 +245,11 @@ Partial Public Class EstimateCalculation
                     RowIndexInCash = 15 + nbTotalRowsInPlannerAndTimeFrames + nbRowsInPlanner
                     For iFormulaOnEntry As Integer = 0 To TimeFrames.Length - 1
                         If TimeFrames(iFormulaOnEntry).HasCashFlow Then
-                            CashData.Cells(RowIndexInCash, 1).Formula = "=""" & TimeFrames(iFormulaOnEntry).TimeFrameID & """&"" - ""&'" & TimeFrames(iFormulaOnEntry).TimeFrameID & "'!A" & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ""
-                            CashData.Cells(RowIndexInCash, 5).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + CInt(1.ToString)).ToString & ")"
-                            CashData.Cells(RowIndexInCash, 6).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + CInt(1.ToString)).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + CInt(1.ToString)).ToString & ")"
-                            CashData.Cells(RowIndexInCash, 7).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + CInt(1.ToString)).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + CInt(1.ToString)).ToString & ")"
-                            CashData.Cells(RowIndexInCash, 3).Formula = "=IF(AND(E" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & "<>0" & ListSeparator & "C" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & "<>0)" & ListSeparator & "E" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & "-C" & (RowIndexInCash + CInt(1.ToString)).ToString & "" & ListSeparator & "0)"
+                            CashData.Cells(RowIndexInCash, 1).Formula = "=""" & TimeFrames(iFormulaOnEntry).TimeFrameID & """&"" - ""&'" & TimeFrames(iFormulaOnEntry).TimeFrameID & "'!A" & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + 1).ToString & ""
+                            CashData.Cells(RowIndexInCash, 5).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + 1).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheet + 1).ToString & ")"
+                            CashData.Cells(RowIndexInCash, 6).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + 1).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOverhead + 1).ToString & ")"
+                            CashData.Cells(RowIndexInCash, 7).Formula = "=SUM('" & TimeFrames(iFormulaOnEntry).TimeFrameID.ToLower & "'!" & TimeFrames(iFormulaOnEntry).StartColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + 1).ToString & ":" & TimeFrames(iFormulaOnEntry).EndColumnForCosts & (TimeFrames(iFormulaOnEntry).RowPositionInSourceSheetForOptionalArea + 1).ToString & ")"
+                            CashData.Cells(RowIndexInCash, 3).Formula = "=IF(AND(E" & (RowIndexInCash + 1).ToString & "" & "<>0" & ListSeparator & "C" & (RowIndexInCash + 1).ToString & "" & "<>0)" & ListSeparator & "E" & (RowIndexInCash + 1).ToString & "" & "-C" & (RowIndexInCash + 1).ToString & "" & ListSeparator & "0)"
                             RowIndexInCash += 1
                         End If
                     Next
