@@ -116,7 +116,7 @@ Public Class InterfaceMsProject
                 ' This returns a message instead of a file. The Finally block still restores the
                 ' view, and the row is reported 1-based as x + 1.
                 If CurrentGanttItem.StartDate > CDate("#1/1/3000#") Or CurrentGanttItem.EndDate > CDate("#1/1/3000#") Then
-                    Return String.Format(My.Resources.Resources.InvalidDate, x + CDbl(1.ToString))
+                    Return String.Format(My.Resources.Resources.InvalidDate, x + 1.0)
                 End If
 
                 DateStart = CurrentGanttItem.StartDate
