@@ -122,9 +122,6 @@ Public Class InterfaceMsProject
                 DateStart = CurrentGanttItem.StartDate
                 DateFinish = CurrentGanttItem.EndDate
                 Dim NumDaysDuration As Integer = CInt(CurrentGanttItem.DurationDays)
-                Dim DurationTs As TimeSpan = CurrentGanttItem.BaseDuration
-                Dim ThisTaskDescName As String = CurrentGanttItem.Description
-                Dim ThisTaskType0 = CurrentGanttItem.ItemType
                 ThisTaskName = CurrentGanttItem.Text
 
                 'calculating the duration for the current instance 
