@@ -191,7 +191,6 @@ Public Class DatabaseManagement
             End Using
         Catch exSub As Exception
             WriteToLogFile(exSub.Message)
-            Dim mess = exSub.Message
             Throw exSub
         Finally
             ' Leaves the connection closed on every exit, including after an exception.
@@ -235,7 +234,6 @@ Public Class DatabaseManagement
             End Using
         Catch exSub As Exception
             WriteToLogFile(exSub.Message)
-            Dim mess = exSub.Message
             Throw exSub
         Finally
             If Connection.State = ConnectionState.Open Then
@@ -265,7 +263,6 @@ Public Class DatabaseManagement
             End Using
         Catch exSub As Exception
             WriteToLogFile(exSub.Message)
-            Dim mess = exSub.Message
             Throw exSub
         Finally
             If Connection.State = ConnectionState.Open Then
@@ -291,7 +288,6 @@ Public Class DatabaseManagement
             projValues = GetProjectData(projectID, projectVersion, layers.Keys.ToList)
         Catch exSub As Exception
             WriteToLogFile(exSub.Message)
-            Dim mess = exSub.Message
             Throw exSub
         Finally
             If Connection.State = ConnectionState.Open Then
