@@ -374,9 +374,6 @@ Partial Public Class EstimateCalculation
             Dim ScenarioName = estimate.GetCurrentScenarioName()
             estimate.setScenarioCommentToQuantityColumn(ScenarioName)
 
-            Dim X1 As Double = ReadStopwatch.ElapsedMilliseconds
-            Dim X2 As Double = Stopwatch2.ElapsedMilliseconds
-
             ' A mismatch overrides any earlier code with 2.
             If CheckForMisMatch(True, Forced, ForcedSynchroToPM, WhereAmI, counter) = False Then
 
