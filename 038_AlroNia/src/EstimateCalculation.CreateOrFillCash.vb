@@ -173,17 +173,17 @@ Partial Public Class EstimateCalculation
                         ' Both formulas are lower-cased and stripped of apostrophes, so case and
                         ' sheet-name quoting do not count as a change. Any other difference in
                         ' label or sum forces the blocks to be rebuilt.
-                        Dim titi As String = CashData.Cells(CashPositionRowTimeFrames, 1).Formula.ToLower.Replace("'", "")
-                        Dim tata As String = "=""" & TimeFrames(i).TimeFrameID & """&"" - ""&'" & TimeFrames(i).TimeFrameID & "'!A" & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ""
-                        tata = tata.ToLower.Replace("'", "")
-                        If titi <> tata Then
+                        Dim formulaInCash As String = CashData.Cells(CashPositionRowTimeFrames, 1).Formula.ToLower.Replace("'", "")
+                        Dim expectedFormula As String = "=""" & TimeFrames(i).TimeFrameID & """&"" - ""&'" & TimeFrames(i).TimeFrameID & "'!A" & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ""
+                        expectedFormula = expectedFormula.ToLower.Replace("'", "")
+                        If formulaInCash <> expectedFormula Then
                             bDateMustBeModified = True
                             Exit For
                         End If
-                        titi = CashData.Cells(CashPositionRowTimeFrames, 5).Formula.ToLower.Replace("'", "")
-                        tata = "=SUM('" & TimeFrames(i).TimeFrameID.ToLower & "'!" & TimeFrames(i).StartColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ":" & TimeFrames(i).EndColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ")"
-                        tata = tata.ToLower.Replace("'", "")
-                        If titi <> tata Then
+                        formulaInCash = CashData.Cells(CashPositionRowTimeFrames, 5).Formula.ToLower.Replace("'", "")
+                        expectedFormula = "=SUM('" & TimeFrames(i).TimeFrameID.ToLower & "'!" & TimeFrames(i).StartColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ":" & TimeFrames(i).EndColumnForCosts & (TimeFrames(i).RowPositionInSourceSheet + 1).ToString & ")"
+                        expectedFormula = expectedFormula.ToLower.Replace("'", "")
+                        If formulaInCash <> expectedFormula Then
                             bDateMustBeModified = True
                             Exit For
                         End If
