@@ -89,7 +89,7 @@ namespace ProMoPlus_API
                 colName = Convert.ToChar(65 + iModulo).ToString() + colName;
                 // Drops the letter just emitted and shifts one base-26 digit; for i = 27, iModulo
                 // is 0 and i becomes 1, so the result is "AA".
-                i = (int)Convert.ToDouble((i - iModulo) / 26d);
+                i = (int)((i - iModulo) / 26d);
             }
             return colName;
         }
