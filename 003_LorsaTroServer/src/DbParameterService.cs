@@ -139,7 +139,7 @@ namespace LorsaTro.Server
                     valueVal = value.GetHashCode();
                     return;
                 }
-                valueVal = (object)value;
+                valueVal = value;
             }
         }
     }
