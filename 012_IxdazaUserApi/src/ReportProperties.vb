@@ -337,16 +337,16 @@ Public Class ReportProperties
         ' The value is passed on as it stands, with no conversion. It must already be of the
         ' property's type: a Boolean for a Boolean? or a PaperSize for PaperSize. A string such
         ' as "True" for a Boolean? makes SetValue throw.
-        Dim strValue As Object = pair.Value
+        Dim newValue As Object = pair.Value
 
         ' An empty paper size means A4. It is replaced before SetValue, because an empty string
         ' cannot be assigned to PaperSize?. This mapping applies to PaperSize only. Empty
         ' strings for the string options are stored as they are.
-        If p.Name = "PaperSize" AndAlso String.IsNullOrEmpty(Convert.ToString(strValue)) Then
-          strValue = SpreadsheetGear.PaperSize.A4
+        If p.Name = "PaperSize" AndAlso String.IsNullOrEmpty(Convert.ToString(newValue)) Then
+          newValue = SpreadsheetGear.PaperSize.A4
         End If
 
-        p.SetValue(Me, strValue, Nothing)
+        p.SetValue(Me, newValue, Nothing)
       End If
     Next
 
