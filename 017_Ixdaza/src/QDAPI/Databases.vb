@@ -1094,10 +1094,10 @@ Namespace QDAPI
                         .SetDepth = CInt(num(8)), .AlwaysImport = If(ws.Cells(r, 10).Text = "Y", 1, 0), .Bold = If(ws.Cells(r, 11).Text = "Y", 1, 0),
                         .Italic = If(ws.Cells(r, 12).Text = "Y", 1, 0), .Underline = If(ws.Cells(r, 13).Text = "Y", 1, 0), .Color = CInt(num(15))}
                     If a.DatabaseName = "VIRTUALARTICLE" Then a.DatabaseName = ""
-                    Dim c0 = 16
-                    While ws.Cells(r, c0).Text <> ""
-                        a.Fields(ws.Cells(r, c0).Text) = ws.Cells(r, c0 + 2).Value
-                        c0 += 3
+                    Dim fieldColumn = 16
+                    While ws.Cells(r, fieldColumn).Text <> ""
+                        a.Fields(ws.Cells(r, fieldColumn).Text) = ws.Cells(r, fieldColumn + 2).Value
+                        fieldColumn += 3
                     End While
                     result.Articles.Add(a)
                 Next
