@@ -546,7 +546,7 @@ Namespace QDAPI
                                          ByVal Progress As Object, ByVal EstimateName As String) As String
             Dim tasks As New List(Of Estimate.WBSInfoForAnalytics)(If(TasksToTake, New List(Of Estimate.WBSInfoForAnalytics)))
             If RequiresOverheadMinute Then tasks.Add(New Estimate.WBSInfoForAnalytics With {.HexID = Common.OverheadMinuteIndex, .IsAMinute = True})
-            If RequiresDatabaseOfEstimate Then tasks.Add(New Estimate.WBSInfoForAnalytics With {.HexID = "YYYYYYYYYYYYYYYYYYYYYYYY", .IsAMinute = True})
+            If RequiresDatabaseOfEstimate Then tasks.Add(New Estimate.WBSInfoForAnalytics With {.HexID = Estimate.DatabaseOfEstimateIndex, .IsAMinute = True})
             Return CreateDataSource(HeadItem, DateOfIssue, Wbs, tasks, LinesToInclude, OutputSheet, WbsColumns, MinutesColumns, GlobalVariablesColumns,
                                     GroupsCollapsed, True, Ranges, Version, InternalQuantityOfTheBranch, MainBranchIsAnOption, Progress, True, EstimateName)
         End Function

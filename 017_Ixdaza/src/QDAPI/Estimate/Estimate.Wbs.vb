@@ -414,8 +414,8 @@ Namespace QDAPI
                 Next
                 ' What is left in the minute of the root, and in the special minutes asked for.
                 Dim emptied As New List(Of String) From {Root}
-                If EmptyDatabaseOfTheEstimate Then emptied.Add("YYYYYYYYYYYYYYYYYYYYYYYY")
-                If EmptyOverheadCostsTask Then emptied.Add("ZZZZZZZZZZZZZZZZZZZZZZZZ")
+                If EmptyDatabaseOfTheEstimate Then emptied.Add(DatabaseOfEstimateIndex)
+                If EmptyOverheadCostsTask Then emptied.Add(HatIndex)
                 For Each taskIndex In emptied
                     DeleteMinuteRows(taskIndex, 1)
                 Next
