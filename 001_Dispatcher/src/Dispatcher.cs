@@ -40,23 +40,23 @@ namespace Dispatcher
             foreach (var method in api.GetType().GetMethods())
             {
                 List<Attribute> atts = method.GetCustomAttributes().ToList();
-                ActionHandlerAttribute x = null;
-                AuthorizeClaimsAttribute clx = null;
+                ActionHandlerAttribute handlerAttribute = null;
+                AuthorizeClaimsAttribute claimsAttribute = null;
                 if (atts.Count > 0)
                 {
                     foreach (Attribute a in atts)
                     {
                         if (a.GetType() == typeof(ActionHandlerAttribute))
                         {
-                            x = (ActionHandlerAttribute)a;
+                            handlerAttribute = (ActionHandlerAttribute)a;
                         }
                         if (a.GetType() == typeof(AuthorizeClaimsAttribute))
                         {
-                            clx = (AuthorizeClaimsAttribute)a;
+                            claimsAttribute = (AuthorizeClaimsAttribute)a;
                         }
                     }
                 }
-                RegisterMethod(x, clx, method, api);
+                RegisterMethod(handlerAttribute, claimsAttribute, method, api);
             }
         }
 
