@@ -173,7 +173,7 @@ namespace Dispatcher
                                 {
                                     try
                                     {
-                                        task = (WorkTask)queue.GetResultFromWorkQueue();
+                                        task = queue.GetResultFromWorkQueue();
 
                                         if (!task.Abort)
                                         {
