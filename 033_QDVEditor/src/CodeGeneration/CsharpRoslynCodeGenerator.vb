@@ -40,8 +40,7 @@ Namespace CodeGeneration
             If tok.Count = 0 Then Return -1
             Dim cbrace = tok.Last()
             Dim pt = RoslynHelper.GetPointFromPosition(Parser.Repository.Document, cbrace.SpanStart)
-            Dim intPos = txt.TextPointToAbsolutePosition(pt)
-            Return intPos
+            Return txt.TextPointToAbsolutePosition(pt)
         End Function
 
         Protected Overrides Function InsertEventHandler(t As Microsoft.CodeAnalysis.Diagnostics.SyntaxNodeAnalysisContext, component As EventTargetDescriptor, e As ComponentModel.EventDescriptor) _
@@ -537,8 +536,7 @@ Namespace CodeGeneration
             Dim endt = typ.ChildNodes.Where(Function(item) Microsoft.CodeAnalysis.VisualBasic.VisualBasicExtensions.Kind(item) = Microsoft.CodeAnalysis.VisualBasic.SyntaxKind.EndClassStatement).FirstOrDefault()
             If endt Is Nothing Then Return -1
             Dim pt = RoslynHelper.GetPointFromPosition(Parser.Repository.Document, endt.SpanStart)
-            Dim intPos = txt.TextPointToAbsolutePosition(pt)
-            Return intPos
+            Return txt.TextPointToAbsolutePosition(pt)
         End Function
 
         Protected Overrides Function InsertEventHandler(t As Microsoft.CodeAnalysis.Diagnostics.SyntaxNodeAnalysisContext, component As EventTargetDescriptor, e As ComponentModel.EventDescriptor) _
