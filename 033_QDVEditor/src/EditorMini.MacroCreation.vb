@@ -61,8 +61,7 @@ Partial Public Class EditorMini
 #Region "Process the MINI macro"
 
     Private Sub BuildAndOpenNewEventsMacro()
-        Dim unifiedCode = Me.GenerateDefaultEventsCode()
-        OpenAllEventsMacroFromCode(unifiedCode)
+        OpenAllEventsMacroFromCode(Me.GenerateDefaultEventsCode())
     End Sub
 
     Private Function GenerateDefaultEventsCode() As String
@@ -93,8 +92,7 @@ Partial Public Class EditorMini
         Next
 
         ' Generate a unified macro with all events ready
-        Dim unifiedCode = EventMacro.GenerateUnifiedEventsMacro(existingEventMacros)
-        Return unifiedCode
+        Return EventMacro.GenerateUnifiedEventsMacro(existingEventMacros)
     End Function
 
     ''' <summary>
