@@ -807,8 +807,7 @@ Class MacroDebugger
 
         ' Runs on the thread pool so that blocking on Result does not deadlock the UI thread.
         ' Failures surface wrapped in AggregateException.
-        Dim x = Task.Run(Async Function() Await Debugger.GetExecutionPositionAsync()).Result
-        Return x
+        Return Task.Run(Async Function() Await Debugger.GetExecutionPositionAsync()).Result
     End Function
 
 #End Region
