@@ -514,8 +514,7 @@ Friend Class EmbeddedResourcesProcessor
 
     Private Shared Function GetAbsolutePath(basePath As String, relativePath As String) As String
         Try
-            Dim absolutePath As String = New Uri(New Uri(basePath), relativePath).LocalPath
-            Return absolutePath
+            Return New Uri(New Uri(basePath), relativePath).LocalPath
         Catch
             Return basePath
         Finally
