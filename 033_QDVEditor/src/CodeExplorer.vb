@@ -228,58 +228,58 @@ Partial Friend Class CodeExplorer
     Public Shared Function GetNodeImageIndex(ByVal node As SyntaxNode) As Integer
         If RoslynHelper.IsCsharp(node) Then
             Select Case CType(node.RawKind, CSharp.SyntaxKind)
-                Case CType(CSharp.SyntaxKind.ClassDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.ClassDeclaration
                     Return 1
-                Case CType(CSharp.SyntaxKind.ConstructorDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.ConstructorDeclaration
                     Return 42
-                Case CType(CSharp.SyntaxKind.DelegateDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.DelegateDeclaration
                     Return 11
-                Case CType(CSharp.SyntaxKind.DestructorDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.DestructorDeclaration
                     Return 42
-                Case CType(CSharp.SyntaxKind.EnumDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.EnumDeclaration
                     Return 16
-                Case CType(CSharp.SyntaxKind.EventDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.EventDeclaration
                     Return 26
-                Case CType(CSharp.SyntaxKind.FieldDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.FieldDeclaration
                     Return 31
-                Case CType(CSharp.SyntaxKind.IndexerDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.IndexerDeclaration
                     Return 52
-                Case CType(CSharp.SyntaxKind.InterfaceDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.InterfaceDeclaration
                     Return 36
-                Case CType(CSharp.SyntaxKind.MethodDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.MethodDeclaration
                     Return 42
-                Case CType(CSharp.SyntaxKind.NamespaceDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.NamespaceDeclaration
                     Return 47
-                Case CType(CSharp.SyntaxKind.PropertyDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.PropertyDeclaration
                     Return 52
-                Case CType(CSharp.SyntaxKind.StructDeclaration, CSharp.SyntaxKind)
+                Case CSharp.SyntaxKind.StructDeclaration
                     Return 57
                 Case Else
                     Return -1
             End Select
         Else
             Select Case CType(node.RawKind, VisualBasic.SyntaxKind)
-                Case CType(VisualBasic.SyntaxKind.ClassBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.ClassBlock
                     Return 1
-                Case CType(VisualBasic.SyntaxKind.ConstructorBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.ConstructorBlock
                     Return 42
-                Case CType(VisualBasic.SyntaxKind.DelegateSubStatement, VisualBasic.SyntaxKind), CType(VisualBasic.SyntaxKind.DelegateFunctionStatement, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.DelegateSubStatement, VisualBasic.SyntaxKind.DelegateFunctionStatement
                     Return 11
-                Case CType(VisualBasic.SyntaxKind.EnumBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.EnumBlock
                     Return 16
-                Case CType(VisualBasic.SyntaxKind.EventBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.EventBlock
                     Return 26
-                Case CType(VisualBasic.SyntaxKind.FieldDeclaration, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.FieldDeclaration
                     Return 31
-                Case CType(VisualBasic.SyntaxKind.InterfaceBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.InterfaceBlock
                     Return 36
-                Case CType(VisualBasic.SyntaxKind.SubBlock, VisualBasic.SyntaxKind), CType(VisualBasic.SyntaxKind.FunctionBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.SubBlock, VisualBasic.SyntaxKind.FunctionBlock
                     Return 42
-                Case CType(VisualBasic.SyntaxKind.NamespaceBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.NamespaceBlock
                     Return 47
-                Case CType(VisualBasic.SyntaxKind.PropertyBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.PropertyBlock
                     Return 52
-                Case CType(VisualBasic.SyntaxKind.StructureBlock, VisualBasic.SyntaxKind)
+                Case VisualBasic.SyntaxKind.StructureBlock
                     Return 57
                 Case Else
                     Return -1
