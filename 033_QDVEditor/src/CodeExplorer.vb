@@ -195,7 +195,7 @@ Partial Friend Class CodeExplorer
     Public Shared Function GetImageIndexScopeOffset(ByVal symbol As ISymbol, ByVal baseImageIndex As Integer) As Integer
         If symbol IsNot Nothing Then
             Return GetImageIndexScopeOffset(symbol.DeclaredAccessibility)
-        ElseIf baseImageIndex = 47 Then
+        ElseIf baseImageIndex = MemberImageIndex.[Namespace] Then
             Return GetImageIndexScopeOffset(Accessibility.NotApplicable)
         Else
             Return GetImageIndexScopeOffset(Accessibility.Private)
@@ -229,58 +229,58 @@ Partial Friend Class CodeExplorer
         If RoslynHelper.IsCsharp(node) Then
             Select Case CType(node.RawKind, CSharp.SyntaxKind)
                 Case CSharp.SyntaxKind.ClassDeclaration
-                    Return 1
+                    Return MemberImageIndex.[Class]
                 Case CSharp.SyntaxKind.ConstructorDeclaration
-                    Return 42
+                    Return MemberImageIndex.Method
                 Case CSharp.SyntaxKind.DelegateDeclaration
-                    Return 11
+                    Return MemberImageIndex.[Delegate]
                 Case CSharp.SyntaxKind.DestructorDeclaration
-                    Return 42
+                    Return MemberImageIndex.Method
                 Case CSharp.SyntaxKind.EnumDeclaration
-                    Return 16
+                    Return MemberImageIndex.[Enum]
                 Case CSharp.SyntaxKind.EventDeclaration
-                    Return 26
+                    Return MemberImageIndex.[Event]
                 Case CSharp.SyntaxKind.FieldDeclaration
-                    Return 31
+                    Return MemberImageIndex.Field
                 Case CSharp.SyntaxKind.IndexerDeclaration
-                    Return 52
+                    Return MemberImageIndex.[Property]
                 Case CSharp.SyntaxKind.InterfaceDeclaration
-                    Return 36
+                    Return MemberImageIndex.[Interface]
                 Case CSharp.SyntaxKind.MethodDeclaration
-                    Return 42
+                    Return MemberImageIndex.Method
                 Case CSharp.SyntaxKind.NamespaceDeclaration
-                    Return 47
+                    Return MemberImageIndex.[Namespace]
                 Case CSharp.SyntaxKind.PropertyDeclaration
-                    Return 52
+                    Return MemberImageIndex.[Property]
                 Case CSharp.SyntaxKind.StructDeclaration
-                    Return 57
+                    Return MemberImageIndex.Struct
                 Case Else
                     Return -1
             End Select
         Else
             Select Case CType(node.RawKind, VisualBasic.SyntaxKind)
                 Case VisualBasic.SyntaxKind.ClassBlock
-                    Return 1
+                    Return MemberImageIndex.[Class]
                 Case VisualBasic.SyntaxKind.ConstructorBlock
-                    Return 42
+                    Return MemberImageIndex.Method
                 Case VisualBasic.SyntaxKind.DelegateSubStatement, VisualBasic.SyntaxKind.DelegateFunctionStatement
-                    Return 11
+                    Return MemberImageIndex.[Delegate]
                 Case VisualBasic.SyntaxKind.EnumBlock
-                    Return 16
+                    Return MemberImageIndex.[Enum]
                 Case VisualBasic.SyntaxKind.EventBlock
-                    Return 26
+                    Return MemberImageIndex.[Event]
                 Case VisualBasic.SyntaxKind.FieldDeclaration
-                    Return 31
+                    Return MemberImageIndex.Field
                 Case VisualBasic.SyntaxKind.InterfaceBlock
-                    Return 36
+                    Return MemberImageIndex.[Interface]
                 Case VisualBasic.SyntaxKind.SubBlock, VisualBasic.SyntaxKind.FunctionBlock
-                    Return 42
+                    Return MemberImageIndex.Method
                 Case VisualBasic.SyntaxKind.NamespaceBlock
-                    Return 47
+                    Return MemberImageIndex.[Namespace]
                 Case VisualBasic.SyntaxKind.PropertyBlock
-                    Return 52
+                    Return MemberImageIndex.[Property]
                 Case VisualBasic.SyntaxKind.StructureBlock
-                    Return 57
+                    Return MemberImageIndex.Struct
                 Case Else
                     Return -1
             End Select
@@ -303,7 +303,7 @@ Partial Friend Class CodeExplorer
             node = nodes.Add(text)
             node.Text = text
             Dim symbol As ISymbol = snode.SemanticModel.GetDeclaredSymbol(snode.Node)
-            If symbol Is Nothing AndAlso imageIndex = 31 Then
+            If symbol Is Nothing AndAlso imageIndex = MemberImageIndex.Field Then
                 ' A field declaration has no symbol of its own, so its first declared variable is used.
                 Dim declarator As SyntaxNode = snode.Node.DescendantNodes().FirstOrDefault( _
                     Function(n) TypeOf n Is VariableDeclaratorSyntax OrElse TypeOf n Is VisualBasic.Syntax.ModifiedIdentifierSyntax)
