@@ -286,7 +286,7 @@ Friend Class CodeElementSelector
             Dim imageIndex As Integer = 0
             Dim virtualDisplayName As String = Nothing
             If IsVirtualNode(item.Node, virtualDisplayName) Then
-                imageIndex = 26
+                imageIndex = CodeExplorer.MemberImageIndex.[Event]
                 imageIndex += CodeExplorer.GetImageIndexScopeOffset(Microsoft.CodeAnalysis.Accessibility.Public)
             Else
                 imageIndex = CodeExplorer.GetNodeImageIndex(item.Node)
@@ -362,7 +362,7 @@ Friend Class CodeElementSelector
             Dim isHandlerNode = False
             If IsVirtualNode(item.Node, virtualDisplayName) Then
                 isHandlerNode = True
-                imageIndex = 26
+                imageIndex = CodeExplorer.MemberImageIndex.[Event]
                 imageIndex += CodeExplorer.GetImageIndexScopeOffset(Microsoft.CodeAnalysis.Accessibility.Public)
             Else
                 imageIndex = CodeExplorer.GetNodeImageIndex(item.Node)
