@@ -243,14 +243,14 @@ Partial Public Class EditorMini
         If Me.MacroOwner IsNot Nothing Then
             ' This project only supplies QDVName, which is used as the short name for the listing
             ' and for new macros.
-            Dim temp = New MacroProject(3, Me.QdvTempDirectory)
+            Dim shortNameSource = New MacroProject(3, Me.QdvTempDirectory)
             If (Not Me.IsEventsManagerMode) Then
-                temp.MacroType = MacroProject.MacroTypeEnum.MINI
+                shortNameSource.MacroType = MacroProject.MacroTypeEnum.MINI
             Else
-                temp.MacroType = MacroProject.MacroTypeEnum.EVENTS
+                shortNameSource.MacroType = MacroProject.MacroTypeEnum.EVENTS
             End If
-            temp.MacroOwner = Me.MacroOwner
-            Me._SmallName = temp.QDVName
+            shortNameSource.MacroOwner = Me.MacroOwner
+            Me._SmallName = shortNameSource.QDVName
 
             LoadAllMacros(Me._SmallName)
             LoadFieldsList()

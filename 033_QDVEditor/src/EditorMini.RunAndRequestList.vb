@@ -568,8 +568,8 @@ Partial Public Class EditorMini
             Dim txt As String = SelectedRequestName
 
             If QDAPI.Common.MsgBox(String.Format(My.Resources.RemoveRequest, txt), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.RemoveRequest2, MsgBoxResult.No) = MsgBoxResult.Yes Then
-                Dim miniMacroType As Integer = 3
-                Dim miniMacroProject As New MacroProject(miniMacroType, QdvTempDirectory)
+                Dim proxyVersionNumber As Integer = 3
+                Dim miniMacroProject As New MacroProject(proxyVersionNumber, QdvTempDirectory)
                 Dim ID As String = CType(LstFiles.SelectedItems(0).Tag, String)
                 miniMacroProject.MacroOwner = MacroOwner
                 If Not IsEventsManagerMode Then
