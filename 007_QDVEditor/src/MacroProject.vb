@@ -463,8 +463,8 @@ Class MacroProject
             End If
             mainMacroNode = New EditorTreeNode
             mainMacroNode.NodeType = EditorTreeNode.NodeTypeEnum.NODE_MACRO
-            mainMacroNode.ImageIndex = 15
-            mainMacroNode.SelectedImageIndex = 15
+            mainMacroNode.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
+            mainMacroNode.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
             mainMacroNode.Text = MacroName
             mainMacroNode.Name = MacroName
             mainMacroNode.NodeMacroProject = Me
@@ -503,8 +503,8 @@ Class MacroProject
                             Dim nodeText As String = Replace(fileInfo.Name, Me.MacroID & ".", "", 1, -1, CompareMethod.Text)
                             nodeText = Replace(nodeText, ".FORM", "", 1, -1, CompareMethod.Text)
                             NewNodeInTree = CreateCodeFileNode(fileInfo.FullName, nodeText, EditorTreeNode.NodeTypeEnum.NODE_FORM, False)
-                            NewNodeInTree.ImageIndex = 12
-                            NewNodeInTree.SelectedImageIndex = 12
+                            NewNodeInTree.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_VB_FILE
+                            NewNodeInTree.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_VB_FILE
                             ' The designer node is held here and attached under the next
                             ' ".FORM.vb" node processed. Pairing therefore depends only on the
                             ' sort order, not on a name match.
@@ -548,8 +548,8 @@ Class MacroProject
                             Dim parentFormNode = mainMacroNode.Nodes.Find(parentFormTextDesigner, False).FirstOrDefault()
                             nodeText = Replace(nodeText, ".FORM", "", 1, -1, CompareMethod.Text)
                             NewNodeInTree = CreateCodeFileNode(fileInfo.FullName, nodeText, EditorTreeNode.NodeTypeEnum.NODE_FORM, False)
-                            NewNodeInTree.ImageIndex = 11
-                            NewNodeInTree.SelectedImageIndex = 11
+                            NewNodeInTree.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_CS_FILE
+                            NewNodeInTree.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_CS_FILE
                             parentFormNode.Nodes.Add(NewNodeInTree)
 
                         ElseIf InStr(fileInfo.Name, ".FORM.cs", CompareMethod.Text) > 0 Then
@@ -596,8 +596,8 @@ Class MacroProject
         MacroNode.NodeMacroProject = Me
         MacroNode.Text = MacroName
         MacroNode.Name = MacroName
-        MacroNode.SelectedImageIndex = 15
-        MacroNode.ImageIndex = 15
+        MacroNode.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
+        MacroNode.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
         MacroNode.NodeType = EditorTreeNode.NodeTypeEnum.NODE_MACRO
         QDVNode.Nodes.Add(MacroNode)
         MacroTreeView.SelectedNode = MacroNode

@@ -788,8 +788,8 @@ Public Class MacroProject
             End If
             ChildNodeMacroName = New EditorTreeNode
             ChildNodeMacroName.NodeType = EditorTreeNode.NodeTypeEnum.NODE_MACRO
-            ChildNodeMacroName.ImageIndex = 15
-            ChildNodeMacroName.SelectedImageIndex = 15
+            ChildNodeMacroName.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
+            ChildNodeMacroName.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
             ChildNodeMacroName.Text = _MacroName
             ChildNodeMacroName.Name = _MacroName
             ChildNodeMacroName.NodeMacroProject() = Me
@@ -829,8 +829,8 @@ Public Class MacroProject
                             Dim formName As String = Replace(CodeFile.Name, _MacroID & ".", "", Compare:=CompareMethod.Text)
                             formName = Replace(formName, ".FORM", "", Compare:=CompareMethod.Text)
                             CodeFileNode = CreateCodeFileNode(CodeFile.FullName, formName, EditorTreeNode.NodeTypeEnum.NODE_FORM, False)
-                            CodeFileNode.ImageIndex = 12    'NOT UD : because we don't want to see the designer files
-                            CodeFileNode.SelectedImageIndex = 12
+                            CodeFileNode.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_VB_FILE    'NOT UD : because we don't want to see the designer files
+                            CodeFileNode.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_VB_FILE
                             FormDesignerNode = CodeFileNode
                         ElseIf InStr(CodeFile.Name, ".FORM.vb", CompareMethod.Text) > 0 Then
                             ' "MACROABC.Main.FORM.vb" becomes "Main.vb". The held designer node,
@@ -873,8 +873,8 @@ Public Class MacroProject
                             Dim FormListNode = ChildNodeMacroName.Nodes.Find(formName, False).FirstOrDefault()
                             formNam = Replace(formNam, ".FORM", "", Compare:=CompareMethod.Text)
                             CodeFileNode = CreateCodeFileNode(CodeFile.FullName, formNam, EditorTreeNode.NodeTypeEnum.NODE_FORM, False)
-                            CodeFileNode.ImageIndex = 11    'UD: because we want to see the designer files
-                            CodeFileNode.SelectedImageIndex = 11
+                            CodeFileNode.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_CS_FILE    'UD: because we want to see the designer files
+                            CodeFileNode.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_CS_FILE
                             FormListNode.Nodes.Add(CodeFileNode)
                         ElseIf InStr(CodeFile.Name, ".FORM.cs", CompareMethod.Text) > 0 Then
                             Dim formName As String = Replace(CodeFile.Name, _MacroID & ".", "", Compare:=CompareMethod.Text)
@@ -924,8 +924,8 @@ Public Class MacroProject
         retNode.NodeMacroProject() = Me
         retNode.Text = MacroName
         retNode.Name = MacroName
-        retNode.SelectedImageIndex = 15
-        retNode.ImageIndex = 15
+        retNode.SelectedImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
+        retNode.ImageIndex = EditorTreeNode.NodeTypeEnum.NODE_MACRO
         retNode.NodeType() = EditorTreeNode.NodeTypeEnum.NODE_MACRO
         QDVNode.Nodes.Add(retNode)
         MacroTreeView.SelectedNode = retNode
