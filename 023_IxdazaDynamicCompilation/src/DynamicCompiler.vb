@@ -33,10 +33,8 @@ Public Class DynamicCompiler
 
         Select Case macroLanguage
             Case "VB.NET"
-                CodeDomProvider = CType(CodeDomProvider, VBCodeProvider)
                 CodeDomProvider = New VBCodeProvider(providerOptions)
             Case "C#"
-                CodeDomProvider = CType(CodeDomProvider, Microsoft.CSharp.CSharpCodeProvider)
                 CodeDomProvider = New Microsoft.CSharp.CSharpCodeProvider(providerOptions)
             Case Else
                 MsgBoxForCompilation(compileOptions, My.Resources.LanguageNotSupported, MsgBoxStyle.Critical)
