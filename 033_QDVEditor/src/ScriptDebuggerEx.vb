@@ -76,14 +76,13 @@ Friend Class ScriptDebuggerEx
         If frame.Function Is Nothing Then
             Return Result.Fail("Process has no current function.")
         End If
-        Dim newip = CInt(ip)
         Dim errorcode As Integer
         ' CanSetIP is checked first so that an illegal offset comes back as a failed Result with
         ' the Win32 message, rather than as an exception from SetIP.
-        If Not frame.CorFrame.CanSetIP(newip, errorcode) Then
+        If Not frame.CorFrame.CanSetIP(ip, errorcode) Then
             Return Result.Fail(New Win32Exception(errorcode).Message)
         End If
-        frame.CorFrame.SetIP(newip)
+        frame.CorFrame.SetIP(ip)
         Return Result.Ok()
     End Function
     Private Function GetMethodLastIP() As Integer
