@@ -30,7 +30,7 @@ namespace Ixdaza.Gantt.Dialogs
             string sResourceName = "Enum_" + t.Name;
             // The resource "Enum_<TypeName>" holds display texts separated by '|', in declaration
             // order. A missing resource gives null and Split throws.
-            string sDescriptionsString = (string)Resources.ResourceManager.GetString(sResourceName);
+            string sDescriptionsString = Resources.ResourceManager.GetString(sResourceName);
             List<string> DescriptionsList = new List<string>();
             foreach (string sDescription in sDescriptionsString.Split('|'))
             {
@@ -88,7 +88,7 @@ namespace Ixdaza.Gantt.Dialogs
             c.ImageList = iml;
 
             string sResourceName = "Enum_" + t.Name;
-            string[] sDescriptions = ((string)Resources.ResourceManager.GetString(sResourceName)).Split('|');
+            string[] sDescriptions = Resources.ResourceManager.GetString(sResourceName).Split('|');
             c.Items.Clear();
             int count = 0;
             foreach (object o in Enum.GetValues(t))
