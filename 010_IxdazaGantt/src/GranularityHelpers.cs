@@ -208,7 +208,7 @@ namespace Ixdaza.Gantt
         public static System.TimeSpan MinTimespanForGranularity (Granularities granularity)
 		{
             // The span of one step, for example 1/24 day for a value of 24.
-            return System.TimeSpan.FromDays((double)GetDayQuotient(granularity));
+            return System.TimeSpan.FromDays(GetDayQuotient(granularity));
 		}
 	}
 }
