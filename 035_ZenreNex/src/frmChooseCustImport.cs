@@ -48,7 +48,7 @@ namespace ZenreNex
 				ZenreNex.Globals.ThisAddIn.Application.AskToUpdateLinks = false;
 
 				//workbook
-				wb = ZenreNex.Globals.ThisAddIn.Application.Workbooks.Open((string)dlg.FileName, Type.Missing, true, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+				wb = ZenreNex.Globals.ThisAddIn.Application.Workbooks.Open(dlg.FileName, Type.Missing, true, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 				clbSHEETS.Items.Clear();
 				// Interop worksheet indexes start at 1.
 				for (int nSheet = 1; nSheet <= wb.Worksheets.Count; nSheet++)
