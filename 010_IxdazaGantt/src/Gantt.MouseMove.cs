@@ -779,13 +779,11 @@ namespace Ixdaza.Gantt {
                                 {
                                     if ((this.tmrMoveDirection == 1))
                                     {
-                                        System.DateTime foo = this.BarSizingDates[i].AddDays(addeddate).Subtract(this.BarMovingDeltaLeft);
-                                        dtt = foo;
+                                        dtt = this.BarSizingDates[i].AddDays(addeddate).Subtract(this.BarMovingDeltaLeft);
                                     }
                                     else
                                     {
-                                        System.DateTime foo = this.BarSizingDates[i].AddDays(addeddate).Add(this.BarMovingDeltaRight);
-                                        dtt = foo;
+                                        dtt = this.BarSizingDates[i].AddDays(addeddate).Add(this.BarMovingDeltaRight);
                                     }
 
                                     if (bControl)
@@ -813,13 +811,11 @@ namespace Ixdaza.Gantt {
                                 {
                                     if ((this.tmrMoveDirection == 1))
                                     {
-                                        System.DateTime foo = this.BarSizingDates[i].AddDays(-addeddate).Subtract(this.BarMovingDeltaLeft);
-                                        dtt = foo;
+                                        dtt = this.BarSizingDates[i].AddDays(-addeddate).Subtract(this.BarMovingDeltaLeft);
                                     }
                                     else
                                     {
-                                        System.DateTime foo = this.BarSizingDates[i].AddDays(-addeddate).Add(this.BarMovingDeltaRight);
-                                        dtt = foo;
+                                        dtt = this.BarSizingDates[i].AddDays(-addeddate).Add(this.BarMovingDeltaRight);
                                     }
 
                                     if (bControl)
