@@ -436,10 +436,10 @@ Public Class VsProject
 
         Dim projectName = NormalizeSolutionProjectNameOrPath(macro.MacroName)
         ' Rename vbproj file
-        Dim tmp = vsProjectFile
-        vsProjectFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(tmp))
+        Dim extractedFile = vsProjectFile
+        vsProjectFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(extractedFile))
         ' File.Move throws if a different file with the target name already exists in the folder.
-        File.Move(tmp, vsProjectFile)
+        File.Move(extractedFile, vsProjectFile)
         ' replace project name GUID by a new one
         Dim newVbProjGuid As String = Guid.NewGuid().ToString("B").ToUpper()
         Dim s = File.ReadAllText(vsProjectFile)
@@ -453,9 +453,9 @@ Public Class VsProject
         InsertCommonItemsInVsProjectFile(macro, vsProjectFile)
 
         ' Rename sln file
-        tmp = solutionFile
-        solutionFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(tmp))
-        File.Move(tmp, solutionFile)
+        extractedFile = solutionFile
+        solutionFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(extractedFile))
+        File.Move(extractedFile, solutionFile)
         s = File.ReadAllText(solutionFile)
         s = s.Replace("{00841198-8698-44EA-A59C-6D10EBC42723}", newVbProjGuid)
         ' In the .sln only the quoted name and the quoted file name are replaced.
@@ -601,9 +601,9 @@ Public Class VsProject
 
         Dim projectName = NormalizeSolutionProjectNameOrPath(macro.MacroName)
         ' Rename csProj file
-        Dim tmp = vsProjectFile
-        vsProjectFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(tmp))
-        File.Move(tmp, vsProjectFile)
+        Dim extractedFile = vsProjectFile
+        vsProjectFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(extractedFile))
+        File.Move(extractedFile, vsProjectFile)
         ' replace project name GUID by a new one
         Dim newCsProjGuid As String = Guid.NewGuid().ToString("B").ToUpper()
         Dim s = File.ReadAllText(vsProjectFile)
@@ -614,9 +614,9 @@ Public Class VsProject
         InsertCommonItemsInVsProjectFile(macro, vsProjectFile)
 
         ' Rename sln file
-        tmp = solutionFile
-        solutionFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(tmp))
-        File.Move(tmp, solutionFile)
+        extractedFile = solutionFile
+        solutionFile = Path.Combine(solutionFolder, projectName + Path.GetExtension(extractedFile))
+        File.Move(extractedFile, solutionFile)
         s = File.ReadAllText(solutionFile)
         s = s.Replace("{00841198-8698-44EA-A59C-6D10EBC42723}", newCsProjGuid)
         s = s.Replace("""MacroProjectCsharp""", String.Format("""{0}""", projectName))
