@@ -210,13 +210,13 @@ Partial Public Class EditorMini
                 ' nbOffset 4 and colNumber 9. With no marker it stays 0 and colNumber is 5.
                 Dim nbOffset As Integer = 0
 
-                Dim temp As String = sBefore.ToString.ToLower
-                Dim temp3 As Integer = InStr(temp, "'Custom lines start here".ToLower)
-                If temp3 > 0 Then
-                    For i As Integer = 1 To temp3
-                        Dim temp2 As String
-                        temp2 = Mid(temp, i, 1)
-                        If temp2 = vbLf Then
+                Dim lowerCode As String = sBefore.ToString.ToLower
+                Dim markerPosition As Integer = InStr(lowerCode, "'Custom lines start here".ToLower)
+                If markerPosition > 0 Then
+                    For i As Integer = 1 To markerPosition
+                        Dim currentChar As String
+                        currentChar = Mid(lowerCode, i, 1)
+                        If currentChar = vbLf Then
                             nbOffset += 1
                         End If
 
@@ -434,14 +434,14 @@ Partial Public Class EditorMini
     ''' example, "001002" followed by eighteen zeros gives "001002", and an all-zero tag gives "".
     ''' </summary>
     Private Function Nozero(ByVal ScopeLevel As String) As String
-        Dim tmp As String
+        Dim trimmedLevel As String
 
-        tmp = ScopeLevel.ToString.Substring(0, 24)
+        trimmedLevel = ScopeLevel.ToString.Substring(0, 24)
 
-        While InStr(tmp, "000") <> 0
-            tmp = tmp.Substring(0, InStr(tmp, "000") - 1)
+        While InStr(trimmedLevel, "000") <> 0
+            trimmedLevel = trimmedLevel.Substring(0, InStr(trimmedLevel, "000") - 1)
         End While
-        Return tmp
+        Return trimmedLevel
 
     End Function
 
