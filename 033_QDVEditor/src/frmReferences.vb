@@ -153,25 +153,25 @@ Friend Class frmReferences
 
     Private Sub ButtonOK_Click(sender As Object, e As EventArgs) Handles ButtonOK.Click
 
-        Dim tmpList As New List(Of String)
+        Dim checkedList As New List(Of String)
 
         For i As Integer = 0 To Me.CheckedListBox1.Items.Count - 1
             If Me.CheckedListBox1.GetItemChecked(i) Then
-                tmpList.Add(Me.CheckedListBox1.Items(i).ToString)
+                checkedList.Add(Me.CheckedListBox1.Items(i).ToString)
             End If
         Next
 
         For i As Integer = 0 To Me.CheckedListBox2.Items.Count - 1
             If Me.CheckedListBox2.GetItemChecked(i) Then
-                tmpList.Add(Me.CheckedListBox2.Items(i).ToString)
+                checkedList.Add(Me.CheckedListBox2.Items(i).ToString)
             End If
         Next
 
         For i As Integer = 0 To Me.CheckedListBox3.Items.Count - 1
             If Me.CheckedListBox3.GetItemChecked(i) Then
-                Dim tmp = TryCast(Me.CheckedListBox3.Items(i), TypeLibInfo)
-                If tmp IsNot Nothing Then
-                    tmpList.Add(tmp.UniqueKey)
+                Dim comReference = TryCast(Me.CheckedListBox3.Items(i), TypeLibInfo)
+                If comReference IsNot Nothing Then
+                    checkedList.Add(comReference.UniqueKey)
                 End If
             End If
         Next
@@ -179,15 +179,15 @@ Friend Class frmReferences
         Dim HasDiff As Boolean = False
         ' Both lists are sorted and then compared position by position, so the same names in
         ' another order do not count as a change.
-        If tmpList.Count <> InitialCheckedList.Count Then
+        If checkedList.Count <> InitialCheckedList.Count Then
             HasDiff = True
         End If
 
         If HasDiff = False Then
-            tmpList.Sort(StringComparer.Ordinal)
+            checkedList.Sort(StringComparer.Ordinal)
             InitialCheckedList.Sort(StringComparer.Ordinal)
-            For i As Integer = 0 To tmpList.Count - 1
-                If InitialCheckedList(i).Trim <> tmpList(i).Trim Then
+            For i As Integer = 0 To checkedList.Count - 1
+                If InitialCheckedList(i).Trim <> checkedList(i).Trim Then
                     HasDiff = True
                     Exit For
                 End If
@@ -217,9 +217,9 @@ Friend Class frmReferences
             Me.ComReferences.Clear()
             For i As Integer = 0 To Me.CheckedListBox3.Items.Count - 1
                 If Me.CheckedListBox3.GetItemChecked(i) Then
-                    Dim tmp = TryCast(Me.CheckedListBox3.Items(i), TypeLibInfo)
-                    If tmp IsNot Nothing Then
-                        Me.ComReferences.Add(tmp.UniqueKey, tmp)
+                    Dim comReference = TryCast(Me.CheckedListBox3.Items(i), TypeLibInfo)
+                    If comReference IsNot Nothing Then
+                        Me.ComReferences.Add(comReference.UniqueKey, comReference)
                     End If
                 End If
             Next
