@@ -88,10 +88,10 @@ namespace ZenreNex
             Microsoft.Office.Interop.Excel.Range xlCell = null;
             Microsoft.Office.Interop.Excel.Range xlHeaders = null;
 
-            string temp = Global.goExcelCommonFeatures.ParameterGetAsString(Global.QDVXLS_ParamQDVImportColumns, string.Empty);
-            if (!string.IsNullOrEmpty(temp))
+            string importColumnsJson = Global.goExcelCommonFeatures.ParameterGetAsString(Global.QDVXLS_ParamQDVImportColumns, string.Empty);
+            if (!string.IsNullOrEmpty(importColumnsJson))
             {
-                columnsToImport = JSONTools.FromJSONString<Dictionary<string, List<string>>>(temp);
+                columnsToImport = JSONTools.FromJSONString<Dictionary<string, List<string>>>(importColumnsJson);
             }
 
             Microsoft.Office.Interop.Excel.Worksheet xlSourceSheet = sh;
@@ -118,14 +118,14 @@ namespace ZenreNex
 
 
             // Where do values begin?
-            var temp2 = Global.ParameterGetAsString(Global.QDVXLS_ParamQDVImportStartingPosition);
-            xlCell = xlSourceSheet.Range[temp2];
+            var importStartingPosition = Global.ParameterGetAsString(Global.QDVXLS_ParamQDVImportStartingPosition);
+            xlCell = xlSourceSheet.Range[importStartingPosition];
 
 
             // How many columns are they?
-            foreach (var zz1 in columnsToImport.Keys)
+            foreach (var columnsKey in columnsToImport.Keys)
             {
-                NbValues += columnsToImport[zz1].Count;
+                NbValues += columnsToImport[columnsKey].Count;
             }
 
             // The first key selects the branch: "[WBS]" builds from the work-breakdown table, and
@@ -204,17 +204,17 @@ namespace ZenreNex
 
                         for (int i = 0; i < NbColumns; i++)
                         {
-                            var zz3 = columnsToImport.Values.ElementAt(0)[i];
-                            var zz4 = Global.goDealWithEstimate.myEstimate.WbsFieldsRepository.EvaluateLocalizedFormula(wbsFields.Where(x => x.Mnemonic == zz3).First().FieldName);
+                            var mnemonic = columnsToImport.Values.ElementAt(0)[i];
+                            var columnTitle = Global.goDealWithEstimate.myEstimate.WbsFieldsRepository.EvaluateLocalizedFormula(wbsFields.Where(x => x.Mnemonic == mnemonic).First().FieldName);
                             // The title of attribute i goes to col + 4 + 2i and "Option" goes to
                             // the cell after it. This lines up with the value and flag cells
                             // written for each data row.
                             xlRange = xlSourceSheet.Cells[xlHeaders.Row, xlHeaders.Column + 3 + 2 * i];
-                            xlRange.Value2 = zz4;
+                            xlRange.Value2 = columnTitle;
                             xlRange = xlSourceSheet.Cells[xlHeaders.Row, xlHeaders.Column + 3 + 2 * i + 1];
                             xlRange.Value2 = "Option";
 
-                            ImportAttributesTitles.Add(zz4); // Title for future save
+                            ImportAttributesTitles.Add(columnTitle); // Title for future save
                         }
 
                         if (wbs != null)
@@ -226,33 +226,33 @@ namespace ZenreNex
                             int actualCol = col;
                             int actualOffsetRow = 0;
 
-                            foreach (DataRow zz1 in wbs.Rows)
+                            foreach (DataRow wbsRow in wbs.Rows)
                             {
                                 // A row counts as a total row only when the flag equals exactly 1.
                                 // Any non-zero IsOptional value counts as optional.
-                                bool withTotal = (Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf("WBS_RowWithTotal")]) == 1);
-                                bool optional = (Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf("WBS_IsOptional")]) != 0);
-                                int level = Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf("WBS_Level")]);
-                                var v1 = zz1["WBS_Guid"];
+                                bool withTotal = (Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf("WBS_RowWithTotal")]) == 1);
+                                bool optional = (Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf("WBS_IsOptional")]) != 0);
+                                int level = Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf("WBS_Level")]);
+                                var v1 = wbsRow["WBS_Guid"];
 
                                 // Column col holds the row GUID. It is the key for matching rows
                                 // and is hidden at the end.
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol];
                                 xlRange.Value = v1;
 
-                                v1 = zz1["WBS_Level"];
+                                v1 = wbsRow["WBS_Level"];
 
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 1];
                                 xlRange.Value = v1;
                                 xlRange.Style = GetStyleFromLevelAndPosition(level, withTotal, 1, optional);
 
-                                v1 = zz1["WBS_Item"];
+                                v1 = wbsRow["WBS_Item"];
 
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 2];
                                 xlRange.Value = v1;
                                 xlRange.Style = GetStyleFromLevelAndPosition(level, withTotal, 1, optional);
 
-                                v1 = zz1["WBS_Description"];
+                                v1 = wbsRow["WBS_Description"];
 
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 3];
                                 // The level-0 row is always labelled "Total" instead of its own
@@ -262,7 +262,7 @@ namespace ZenreNex
 
                                 for (int i = 0; i < NbColumns; i++)
                                 {
-                                    v1 = zz1[columnsToImport.Values.ElementAt(0)[i]];
+                                    v1 = wbsRow[columnsToImport.Values.ElementAt(0)[i]];
                                     xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 4 + 2 * i];
                                     xlRange.Value = v1;
                                     xlRange.Style = GetStyleFromLevelAndPosition(level, withTotal, 2, optional);
@@ -293,9 +293,9 @@ namespace ZenreNex
                     // reference, for example "$B$2:$F$40".
                     xlSourceSheet.Name = Global.gvQDV_MAPPING;
 
-                    var temp1 = xlSourceSheet.Range[xlSourceSheet.Cells[row, col], xlSourceSheet.Cells[endRow, topRightMappingTable]].Address;
-                    string temp1B = xlSourceSheet.Name + "!" + temp1;
-                    Global.ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, temp1B);
+                    var mappingAddress = xlSourceSheet.Range[xlSourceSheet.Cells[row, col], xlSourceSheet.Cells[endRow, topRightMappingTable]].Address;
+                    string mappingPosition = xlSourceSheet.Name + "!" + mappingAddress;
+                    Global.ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, mappingPosition);
                     Global.ParameterSet(Global.QDVXLS_ParamQDVNbValues, NbColumns);
                     Global.ParameterSet(Global.QDVXLS_ParamQDVPosLevel, 1);
                     Global.ParameterSet(Global.QDVXLS_ParamQDVPosItem, 2);
@@ -327,15 +327,15 @@ namespace ZenreNex
                     var xStepKey = columnsToImport.Keys.ToList()[0];
                     var xAttributes = columnsToImport.ElementAt(0).Value;
 
-                    string[] zz2T = xAttributes.ToArray();
-                    // GetValueFromFreeList fills zz3T through ref. Its entries are used as the
+                    string[] attributeNames = xAttributes.ToArray();
+                    // GetValueFromFreeList fills attributeTitles through ref. Its entries are used as the
                     // column titles and saved as labels.
-                    string[] zz3T = new string[NbColumns];
+                    string[] attributeTitles = new string[NbColumns];
 
                     // Determine end
                     int endRow = row;
 
-                    using (System.Data.DataTable wbs = Global.goDealWithEstimate.GetValueFromFreeList(Global.goDealWithEstimate.myEstimate, xStepKey, zz2T, ref zz3T))
+                    using (System.Data.DataTable wbs = Global.goDealWithEstimate.GetValueFromFreeList(Global.goDealWithEstimate.myEstimate, xStepKey, attributeNames, ref attributeTitles))
                     {
                         // Header - Titre
                         xlRange = xlSourceSheet.Cells[row, col + 1];
@@ -351,16 +351,16 @@ namespace ZenreNex
 
                         for (int i = 0; i < NbColumns; i++)
                         {
-                            var zz3 = zz2T[i];
-                            var zz4 = zz3T[i];
+                            var mnemonic = attributeNames[i];
+                            var columnTitle = attributeTitles[i];
                             // Titles go to col + 1 + 3 + 2i = col + 4 + 2i, the same column as
                             // that attribute's values.
                             xlCellToMerge = xlSourceSheet.Cells[xlHeaders.Row, xlHeaders.Column + 4 + 2 * i - 1];
-                            xlCellToMerge.Value2 = zz4;
+                            xlCellToMerge.Value2 = columnTitle;
                             xlCellToMerge = xlSourceSheet.Cells[xlHeaders.Row, xlHeaders.Column + 4 + 2 * i];
                             xlCellToMerge.Value2 = "Option";
 
-                            ImportAttributesTitles.Add(zz4); // Title for future save
+                            ImportAttributesTitles.Add(columnTitle); // Title for future save
                         }
 
 
@@ -373,10 +373,10 @@ namespace ZenreNex
                             int actualCol = col;
                             int actualOffsetRow = 0;
 
-                            foreach (DataRow zz1 in wbs.Rows)
+                            foreach (DataRow wbsRow in wbs.Rows)
                             {
-                                int level = Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf("WBS_Level")]);
-                                bool withTotal = (Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf("WBS_RowWithTotal")]) == 1);
+                                int level = Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf("WBS_Level")]);
+                                bool withTotal = (Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf("WBS_RowWithTotal")]) == 1);
 
                                 bool optional = false;
                                 // This first pass only decides the style of the depth, item and
@@ -385,7 +385,7 @@ namespace ZenreNex
                                 bool atLeastOneOption = false;
                                 for (int i = 0; i < NbColumns; i++)
                                 {
-                                    optional = (Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf(zz2T[i] + "_OPTION")]) != 0);
+                                    optional = (Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf(attributeNames[i] + "_OPTION")]) != 0);
                                     if (optional)
                                     {
                                         atLeastOneOption = true;
@@ -393,22 +393,22 @@ namespace ZenreNex
                                 }
 
 
-                                var v1 = zz1["WBS_Guid"];
+                                var v1 = wbsRow["WBS_Guid"];
 
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol];
                                 xlRange.Value = v1;
 
-                                v1 = zz1["WBS_Level"];
+                                v1 = wbsRow["WBS_Level"];
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 1];
                                 xlRange.Value = v1;
                                 // The level is clamped to 0 or 1, so free-list rows only ever use
                                 // level-0 and level-1 styles.
                                 xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 1, atLeastOneOption);
-                                v1 = zz1["WBS_Item"];
+                                v1 = wbsRow["WBS_Item"];
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 2];
                                 xlRange.Value = v1;
                                 xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 1, atLeastOneOption);
-                                v1 = zz1["WBS_Description"];
+                                v1 = wbsRow["WBS_Description"];
                                 xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 3];
                                 xlRange.Value = v1;
                                 xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 1, atLeastOneOption);
@@ -422,13 +422,13 @@ namespace ZenreNex
 
                                 for (int i = 0; i < NbColumns; i++)
                                 {
-                                    optional = (Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf(zz2T[i] + "_OPTION")]) != 0);
+                                    optional = (Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf(attributeNames[i] + "_OPTION")]) != 0);
                                     if (optional)
                                     {
                                         atLeastOneOption = true;
                                     }
 
-                                    v1 = zz1[zz2T[i]];
+                                    v1 = wbsRow[attributeNames[i]];
                                     xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 4 + i * 2];
                                     xlRange.Value = v1;
                                     // Value cells on the main row always use the non-option style,
@@ -448,33 +448,33 @@ namespace ZenreNex
                                 {
                                     actualOffsetRow++;
 
-                                    v1 = zz1["WBS_Guid"].ToString() + "_OPTION";
+                                    v1 = wbsRow["WBS_Guid"].ToString() + "_OPTION";
 
 
                                     xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol];
                                     xlRange.Value = v1;
 
-                                    v1 = zz1["WBS_Level"];
+                                    v1 = wbsRow["WBS_Level"];
                                     xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 1];
                                     xlRange.Value = v1;
                                     xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 1, atLeastOneOption);
-                                    v1 = zz1["WBS_Item"];
+                                    v1 = wbsRow["WBS_Item"];
                                     xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 2];
                                     xlRange.Value = v1;
                                     xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 1, atLeastOneOption);
-                                    v1 = zz1["WBS_Description"];
+                                    v1 = wbsRow["WBS_Description"];
                                     xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 3];
                                     xlRange.Value = v1;
                                     xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 1, atLeastOneOption);
 
                                     for (int i = 0; i < NbColumns; i++)
                                     {
-                                        optional = (Convert.ToInt32(zz1.ItemArray[wbs.Columns.IndexOf(zz2T[i] + "_OPTION")]) != 0);
+                                        optional = (Convert.ToInt32(wbsRow.ItemArray[wbs.Columns.IndexOf(attributeNames[i] + "_OPTION")]) != 0);
 
                                         // The option row shows each attribute's "_OPTION" value.
                                         // The check mark and the option style appear only where
                                         // that attribute's flag is non-zero.
-                                        v1 = zz1[zz2T[i] + "_OPTION"];
+                                        v1 = wbsRow[attributeNames[i] + "_OPTION"];
                                         xlRange = xlSourceSheet.Cells[actualRow + actualOffsetRow, actualCol + 4 + i * 2];
                                         xlRange.Value = v1;
                                         xlRange.Style = GetStyleFromLevelAndPosition((level > 0) ? 1 : 0, withTotal, 2, true);
@@ -515,9 +515,9 @@ namespace ZenreNex
                     xlRange.EntireColumn.AutoFit();
                     xlSourceSheet.Name = Global.gvQDV_MAPPING;
 
-                    var temp1 = xlSourceSheet.Range[xlSourceSheet.Cells[row, col], xlSourceSheet.Cells[endRow, topRightMappingTable]].Address;
-                    string temp1B = xlSourceSheet.Name + "!" + temp1;
-                    Global.ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, temp1B);
+                    var mappingAddress = xlSourceSheet.Range[xlSourceSheet.Cells[row, col], xlSourceSheet.Cells[endRow, topRightMappingTable]].Address;
+                    string mappingPosition = xlSourceSheet.Name + "!" + mappingAddress;
+                    Global.ParameterSet(Global.QDVXLS_ParamQDVImportStartingPosition, mappingPosition);
                     Global.ParameterSet(Global.QDVXLS_ParamQDVNbValues, NbColumns);
                     Global.ParameterSet(Global.QDVXLS_ParamQDVPosLevel, 1);
                     Global.ParameterSet(Global.QDVXLS_ParamQDVPosItem, 2);
@@ -535,10 +535,10 @@ namespace ZenreNex
             xlCells.Hidden = true;
 
             // Get infos on workbook - All folders are not opened
-            var temp1C = Global.ParameterGetAsString(Global.QDVXLS_ParamQDVFileName, string.Empty);
-            if (!string.IsNullOrEmpty(temp1C))
+            var qdvFileName = Global.ParameterGetAsString(Global.QDVXLS_ParamQDVFileName, string.Empty);
+            if (!string.IsNullOrEmpty(qdvFileName))
             {
-                var fileInfo = new System.IO.FileInfo(temp1C);
+                var fileInfo = new System.IO.FileInfo(qdvFileName);
                 long fileSize = fileInfo.Length;
                 long fileDateTime = fileInfo.LastWriteTimeUtc.Ticks;
                 // in Bytes
