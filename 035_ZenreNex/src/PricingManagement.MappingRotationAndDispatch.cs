@@ -466,17 +466,17 @@ namespace ZenreNex
                 string operation = ((selectedTarget.StartsWith("=SUMIF")) ? "SUMIF" : "AVERAGEIF");
 
                 // on cherche si le critère du sumif est sous forme d'un entier
-                string temp01 = clStringEx.Extract(selectedTarget, 1, "(");
-                string temp02 = clStringEx.Extract(clStringEx.Extract(temp01, 2, ","), 0, ")");
-                string sumifTargetRange = clStringEx.Extract(temp01, 0, ",");
-                string sumifCriteria = clStringEx.Extract(temp01, 1, ",");
+                string sumifArguments = clStringEx.Extract(selectedTarget, 1, "(");
+                string sumifSumRange = clStringEx.Extract(clStringEx.Extract(sumifArguments, 2, ","), 0, ")");
+                string sumifTargetRange = clStringEx.Extract(sumifArguments, 0, ",");
+                string sumifCriteria = clStringEx.Extract(sumifArguments, 1, ",");
 
                 // Only a criteria made entirely of digits is accepted. Text, cell references or
                 // expressions as criteria are ignored without a message.
                 if (clStringEx.IsAllDigits(sumifCriteria))
                 {
                     // on met a jour le mapping
-                    recursivecomputation(ref sh, operation, sumifTargetRange, sumifCriteria, temp02, switchedValue);
+                    recursivecomputation(ref sh, operation, sumifTargetRange, sumifCriteria, sumifSumRange, switchedValue);
                 }
             }
         }
