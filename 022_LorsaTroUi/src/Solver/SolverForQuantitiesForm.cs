@@ -95,8 +95,8 @@ namespace LorsaTro.Ui.Solver
 			workbookView1.SetBehavior(behavior);
 
 			//Loop to read the layout and initializing the sheets
-			string tmp = null;
-			string tmp2 = null;
+			string roundingMode = null;
+			string roundingFormula = null;
 			string roundQuantityValue = null;
 			string roundQuantityForQEvalValue = null;
 			int rowQEval = 0, rowQEval_WBS = 0;
@@ -169,44 +169,44 @@ namespace LorsaTro.Ui.Solver
 					{
 						if (tmpKey == "ROUND_QUANTITY" || tmpKey == "ROUND_QUANTITYFORQEVAL")
 						{
-							tmp = (string)fieldAdju.Value;
+							roundingMode = (string)fieldAdju.Value;
 							if (tmpKey == "ROUND_QUANTITY")
 							{
-								roundQuantityValue = tmp;
+								roundQuantityValue = roundingMode;
 
 							}
 							else
 							{
-								roundQuantityForQEvalValue = tmp;
+								roundQuantityForQEvalValue = roundingMode;
 							}
 
 							tmpWSh.Cells[RowIndex, 0].Value = "X";
-							if (tmp.StartsWith("Ceiling"))
+							if (roundingMode.StartsWith("Ceiling"))
 							{
-								int NbreDec = Convert.ToInt32(tmp.Replace("Ceiling", "").Trim());
+								int NbreDec = Convert.ToInt32(roundingMode.Replace("Ceiling", "").Trim());
 								tmpWSh.Cells[RowIndex, 4].Value = NbreDec;
 								// Cell E8 of the calculation sheet holds the rounding formula. Its
 								// ROUNDDOWN is rewritten to ROUNDUP for "Ceiling" or ROUND for
 								// "Round", and "Floor" keeps ROUNDDOWN. The text after the mode is
 								// the number of decimals, e.g. "Round 2" gives 2. Any text that is
 								// not an integer makes Convert.ToInt32 throw.
-								tmp2 = tmpWSh.Cells[7, 4].Formula;
-								tmp2 = tmp2.Replace("ROUNDDOWN(", "ROUNDUP(");
-								tmpWSh.Cells[7, 4].Formula = tmp2;
+								roundingFormula = tmpWSh.Cells[7, 4].Formula;
+								roundingFormula = roundingFormula.Replace("ROUNDDOWN(", "ROUNDUP(");
+								tmpWSh.Cells[7, 4].Formula = roundingFormula;
 								break;
 							}
-							if (tmp.StartsWith("Round"))
+							if (roundingMode.StartsWith("Round"))
 							{
-								int NbreDec = Convert.ToInt32(tmp.Replace("Round", "").Trim());
+								int NbreDec = Convert.ToInt32(roundingMode.Replace("Round", "").Trim());
 								tmpWSh.Cells[RowIndex, 4].Value = NbreDec;
-								tmp2 = tmpWSh.Cells[7, 4].Formula;
-								tmp2 = tmp2.Replace("ROUNDDOWN(", "ROUND(");
-								tmpWSh.Cells[7, 4].Formula = tmp2;
+								roundingFormula = tmpWSh.Cells[7, 4].Formula;
+								roundingFormula = roundingFormula.Replace("ROUNDDOWN(", "ROUND(");
+								tmpWSh.Cells[7, 4].Formula = roundingFormula;
 								break;
 							}
-							if (tmp.StartsWith("Floor"))
+							if (roundingMode.StartsWith("Floor"))
 							{
-								int NbreDec = Convert.ToInt32(tmp.Replace("Floor", "").Trim());
+								int NbreDec = Convert.ToInt32(roundingMode.Replace("Floor", "").Trim());
 								tmpWSh.Cells[RowIndex, 4].Value = NbreDec;
 							}
 							break;
@@ -291,12 +291,12 @@ namespace LorsaTro.Ui.Solver
 			Dictionary<string, int> Rows = new Dictionary<string, int>();
 			for (int RowIndex = 1; RowIndex < tmpWSh.UsedRange.RowCount; RowIndex++)
 			{
-				string tmp3 = tmpWSh.Cells[RowIndex, 1].Text.Trim();
-				if (!string.IsNullOrEmpty(tmp3))
+				string rowLabel = tmpWSh.Cells[RowIndex, 1].Text.Trim();
+				if (!string.IsNullOrEmpty(rowLabel))
 				{
 					// Labels are stored in upper case. A duplicate label on the sheet makes Add
 					// throw.
-					Rows.Add(tmp3.ToUpper().Trim(), RowIndex);
+					Rows.Add(rowLabel.ToUpper().Trim(), RowIndex);
 				}
 			}
 
@@ -584,12 +584,12 @@ namespace LorsaTro.Ui.Solver
 			}
 
 			//Alert of any invalid input
-			string tmp = theStringValueEntered;
+			string enteredValue = theStringValueEntered;
 			double valueToSeek = 0;
 			bool gotError = false;
 			try
 			{
-				valueToSeek = System.Convert.ToDouble(tmp);
+				valueToSeek = System.Convert.ToDouble(enteredValue);
 			}
 			catch (Exception)
 			{
@@ -601,7 +601,7 @@ namespace LorsaTro.Ui.Solver
 
 			if (gotError)
 			{
-				System.Windows.Forms.MessageBox.Show(string.Format(QDAPI.My.Resources.Resources.InputInvalid, tmp), QDAPI.My.Resources.Resources.WrongValue, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+				System.Windows.Forms.MessageBox.Show(string.Format(QDAPI.My.Resources.Resources.InputInvalid, enteredValue), QDAPI.My.Resources.Resources.WrongValue, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 				return;
 			}
 
@@ -699,7 +699,7 @@ namespace LorsaTro.Ui.Solver
 			if (!succeed)
 			{
 				//show "The solver cannot resolve with the input provided"
-				System.Windows.Forms.MessageBox.Show(string.Format(QDAPI.My.Resources.Resources.SolverCannotResolve, tmp, "\r\n"), QDAPI.My.Resources.Resources.SolverCannotReach, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+				System.Windows.Forms.MessageBox.Show(string.Format(QDAPI.My.Resources.Resources.SolverCannotResolve, enteredValue, "\r\n"), QDAPI.My.Resources.Resources.SolverCannotReach, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 				Cancelled = true;
 			}
 			else
