@@ -109,8 +109,7 @@ namespace ZenreNex {
 									else {
 										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = "";
 									}
-									var tmp = string.Format("=R{0}C{1}", i, j);
-									formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = tmp;
+									formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = string.Format("=R{0}C{1}", i, j);
 								}
 							}
 							else {
@@ -133,8 +132,7 @@ namespace ZenreNex {
 									else {
 										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = "";
 									}
-									var tmp = string.Format("=R{0}C{1}*R{2}C{3}", i, j, i, firstRow - 6);
-									formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = tmp;
+									formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = string.Format("=R{0}C{1}*R{2}C{3}", i, j, i, firstRow - 6);
 								}
 							}
 						}
@@ -214,8 +212,7 @@ namespace ZenreNex {
 								if (!rowTotal.Contains(i)) {
 									if (!curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)].ToString().StartsWith("=")) {
 										curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)] = curAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)];
-										var tmp = string.Format("=R{0}C{1}", i, j);
-										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = tmp;
+										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = string.Format("=R{0}C{1}", i, j);
 									}
 									else {
 										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = "";
@@ -237,8 +234,7 @@ namespace ZenreNex {
 												curRangeFormula[(i - firstColumn + 1), (j - firstRow + 1)] = 0;
 											}
 										}
-										var tmp = string.Format("=R{0}C{1}*R{2}C{3}", i, j, firstColumn - 3, j);
-										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = tmp;
+										formulaAllSuppciRange[(i - firstColumn + 1), (j - firstRow + 1)] = string.Format("=R{0}C{1}*R{2}C{3}", i, j, firstColumn - 3, j);
 
 									}
 									else {
@@ -253,14 +249,12 @@ namespace ZenreNex {
 						if (qdvc2CustomerPvValue == "V") {
 							// SUMIF uses column 2 equal to 0 to pick the non-total entries. Their
 							// sum must be exactly 1, that is 100%, for "OK".
-							var tmpControl = string.Format("=IF(SUMIF(R{0}C2:R{1}C2,0,R{2}C{3}:R{4}C{5})=1,\"OK\",\"NON OK\")", firstColumn, lastColumn, firstColumn, j, lastColumn, j);
-							initializeRow[1, (j - firstRow + 1)] = tmpControl;
+							initializeRow[1, (j - firstRow + 1)] = string.Format("=IF(SUMIF(R{0}C2:R{1}C2,0,R{2}C{3}:R{4}C{5})=1,\"OK\",\"NON OK\")", firstColumn, lastColumn, firstColumn, j, lastColumn, j);
 						}
 						else {
 							// Here the summed entries, rounded to 2 decimals, must match the
 							// rounded value in the column three left of the block on that line.
-							var tmpControl = string.Format("=IF(ROUND(SUMIF(R{0}C2:R{1}C2,0,R{2}C{3}:R{4}C{5}),2)=ROUND(R{6}C{7},2),\"OK\",\"NON OK\")", firstColumn, lastColumn, firstColumn, j, lastColumn, j, firstColumn - 3, j);
-							initializeRow[1, (j - firstRow + 1)] = tmpControl;
+							initializeRow[1, (j - firstRow + 1)] = string.Format("=IF(ROUND(SUMIF(R{0}C2:R{1}C2,0,R{2}C{3}:R{4}C{5}),2)=ROUND(R{6}C{7},2),\"OK\",\"NON OK\")", firstColumn, lastColumn, firstColumn, j, lastColumn, j, firstColumn - 3, j);
 						}
 					}
 				}
