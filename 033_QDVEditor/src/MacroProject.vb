@@ -538,10 +538,10 @@ Public Class MacroProject
         End If
 
 
-        Dim ff As New DirectoryInfo(_MacroPath)
-        Dim ff2 = ff.GetFiles(_MacroID & ".*.vb")
+        Dim macroFolder As New DirectoryInfo(_MacroPath)
+        Dim vbFiles = macroFolder.GetFiles(_MacroID & ".*.vb")
         If ForEditing Then
-            For Each CodeFile In ff2
+            For Each CodeFile In vbFiles
                 ' Only ".vb" files are scanned, and any file containing ".CLASS.vb" binds the
                 ' item. If several match, the last one wins.
                 If InStr(CodeFile.Name, ".CLASS.vb", CompareMethod.Text) > 0 Then
