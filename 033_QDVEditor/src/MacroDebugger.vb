@@ -323,9 +323,9 @@ Class MacroDebugger
             editor.QdvEnvironment.QdvTemDirectory,
             "QDV_macros_bin_debug")
 
-        Dim res0 As Boolean = scriptRun.Compile
+        Dim isCompiled As Boolean = scriptRun.Compile
         res.Errors = scriptRun.ScriptHost.CompilerErrors
-        res.IsSuccessful = res0
+        res.IsSuccessful = isCompiled
         res.TargetAssemblyName = scriptRun.ScriptHost.ExecutableModulePath
         result = res
         Return result
