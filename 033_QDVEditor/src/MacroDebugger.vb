@@ -271,7 +271,7 @@ Class MacroDebugger
     ''' without any report.
     ''' </summary>
     Private Function CompileMacroForDebug() As ScriptCompilationResult
-        Dim result, res As ScriptCompilationResult
+        Dim res As ScriptCompilationResult
 
         res = New ScriptCompilationResult
         res.IsSuccessful = False
@@ -327,8 +327,7 @@ Class MacroDebugger
         res.Errors = scriptRun.ScriptHost.CompilerErrors
         res.IsSuccessful = isCompiled
         res.TargetAssemblyName = scriptRun.ScriptHost.ExecutableModulePath
-        result = res
-        Return result
+        Return res
     End Function
 
     ''' <summary>
