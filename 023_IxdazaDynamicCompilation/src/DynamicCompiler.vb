@@ -442,18 +442,14 @@ Public Class DynamicCompiler
     Private Function CodeTextContainsAccessToWorkbooks(Code As String) As String
 
 
-        Dim ReturnString As String
         Dim CrearString As String = Code.ToLower()
 
         If CrearString.Contains("GetWorkbook(".ToLower) Then
-            ReturnString = My.Resources.CodeContainsWorkbookAccess
-            Return ReturnString
+            Return My.Resources.CodeContainsWorkbookAccess
         ElseIf CrearString.Contains("GetLockOnWorkbook(".ToLower) Then
-            ReturnString = My.Resources.CodeContainsWorkbookAccess
-            Return ReturnString
+            Return My.Resources.CodeContainsWorkbookAccess
         ElseIf CrearString.Contains("ReleaseLockOnWorkbook(".ToLower) Then
-            ReturnString = My.Resources.CodeContainsWorkbookAccess
-            Return ReturnString
+            Return My.Resources.CodeContainsWorkbookAccess
         End If
 
         Return ""
@@ -466,15 +462,12 @@ Public Class DynamicCompiler
     Private Function CodeTextContainsRunMacroStatements(Code As String) As String
 
 
-        Dim ReturnString As String
         Dim CrearString As String = Code.ToLower()
 
         If CrearString.Contains("Run_Request(".ToLower) Then
-            ReturnString = My.Resources.CodeContainsMacrosCall
-            Return ReturnString
+            Return My.Resources.CodeContainsMacrosCall
         ElseIf CrearString.Contains("Run_Macro(".ToLower) Then
-            ReturnString = My.Resources.CodeContainsMacrosCall
-            Return ReturnString
+            Return My.Resources.CodeContainsMacrosCall
         End If
 
         Return ""
