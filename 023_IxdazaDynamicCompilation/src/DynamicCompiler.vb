@@ -442,13 +442,13 @@ Public Class DynamicCompiler
     Private Function CodeTextContainsAccessToWorkbooks(Code As String) As String
 
 
-        Dim CrearString As String = Code.ToLower()
+        Dim lowerCode As String = Code.ToLower()
 
-        If CrearString.Contains("GetWorkbook(".ToLower) Then
+        If lowerCode.Contains("GetWorkbook(".ToLower) Then
             Return My.Resources.CodeContainsWorkbookAccess
-        ElseIf CrearString.Contains("GetLockOnWorkbook(".ToLower) Then
+        ElseIf lowerCode.Contains("GetLockOnWorkbook(".ToLower) Then
             Return My.Resources.CodeContainsWorkbookAccess
-        ElseIf CrearString.Contains("ReleaseLockOnWorkbook(".ToLower) Then
+        ElseIf lowerCode.Contains("ReleaseLockOnWorkbook(".ToLower) Then
             Return My.Resources.CodeContainsWorkbookAccess
         End If
 
@@ -462,11 +462,11 @@ Public Class DynamicCompiler
     Private Function CodeTextContainsRunMacroStatements(Code As String) As String
 
 
-        Dim CrearString As String = Code.ToLower()
+        Dim lowerCode As String = Code.ToLower()
 
-        If CrearString.Contains("Run_Request(".ToLower) Then
+        If lowerCode.Contains("Run_Request(".ToLower) Then
             Return My.Resources.CodeContainsMacrosCall
-        ElseIf CrearString.Contains("Run_Macro(".ToLower) Then
+        ElseIf lowerCode.Contains("Run_Macro(".ToLower) Then
             Return My.Resources.CodeContainsMacrosCall
         End If
 
