@@ -138,8 +138,7 @@ namespace ZenreNex
             // Seeds the new zone's value number format from the first existing zone that has a
             // non-blank one, so new zones match earlier ones. With no zones, or none with a
             // format, the null-conditional leaves it null.
-            var z = Global.TargetOrigins.FirstOrDefault(x => !String.IsNullOrWhiteSpace(x.Value.ColPosValueNumberFormat)).Value?.ColPosValueNumberFormat;
-            o.ColPosValueNumberFormat = z;
+            o.ColPosValueNumberFormat = Global.TargetOrigins.FirstOrDefault(x => !String.IsNullOrWhiteSpace(x.Value.ColPosValueNumberFormat)).Value?.ColPosValueNumberFormat;
 
             Global.TargetOrigins.Add(k, o);
             RefreshPane("PRICING");
