@@ -265,14 +265,14 @@ Friend Class RemotingExecutionContextProvider
     End Sub
 
     Public Sub CancelExecution() Implements QDVUserAPI.IExecutionContextProvider.CancelExecution
-        Dim cancelOpration = dispatcher.BeginInvoke(New Action(AddressOf executionContextProvider.CancelExecution),
+        Dim cancelOperation = dispatcher.BeginInvoke(New Action(AddressOf executionContextProvider.CancelExecution),
                                                     System.Windows.Threading.DispatcherPriority.Send)
         Dim waitTime = TimeSpan.FromSeconds(5)
-        Select Case cancelOpration.Wait(waitTime)
+        Select Case cancelOperation.Wait(waitTime)
             Case System.Windows.Threading.DispatcherOperationStatus.Pending
-                cancelOpration.Abort()
+                cancelOperation.Abort()
             Case System.Windows.Threading.DispatcherOperationStatus.Executing
-                cancelOpration.Wait()
+                cancelOperation.Wait()
             Case Else
                 ' Do nothing
         End Select
