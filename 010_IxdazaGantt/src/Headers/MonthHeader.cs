@@ -60,8 +60,8 @@ namespace Ixdaza.Gantt.Headers
             dtTemp = dtStart;
 
             PixelsPerDay = m_GanttControl.PixelsPerDay;
-            nLeftX = (int)(((TimeSpan)(dtTemp.Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
-            nRightX = (int)(((TimeSpan)(dtTemp.AddMonths(1).Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+            nLeftX = (int)(dtTemp.Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
+            nRightX = (int)(dtTemp.AddMonths(1).Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
 
             ForegroundBrush = new SolidBrush(m_FormatStyle.ForegroundStyle.Color);
 
@@ -104,11 +104,11 @@ namespace Ixdaza.Gantt.Headers
                 nMonth++;
 
                 nLeftX = nRightX;
-                nRightX = (int)(((TimeSpan)(dtTemp.AddMonths(1).Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+                nRightX = (int)(dtTemp.AddMonths(1).Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
             }
             // The partial first month spans from x = 0 to the first boundary, so its label has
             // only that width to fit in.
-            nRightX = (int)(((TimeSpan)(dtStart.Subtract(m_GanttControl.StartDate))).TotalDays * m_GanttControl.PixelsPerDay);
+            nRightX = (int)(dtStart.Subtract(m_GanttControl.StartDate).TotalDays * m_GanttControl.PixelsPerDay);
             if (bShowYear)
             {
                 sMonth = m_GanttControl.StartDate.ToString("MMM") + " " + m_GanttControl.StartDate.Year.ToString();

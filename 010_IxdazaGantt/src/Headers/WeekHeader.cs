@@ -58,8 +58,8 @@ namespace Ixdaza.Gantt.Headers
             DateTime dtTemp = dtStart;
 
             PixelsPerDay = m_GanttControl.PixelsPerDay;
-            nLeftX = (int)(((TimeSpan)(dtTemp.Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
-            nRightX = (int)(((TimeSpan)(dtTemp.AddDays(7).Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+            nLeftX = (int)(dtTemp.Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
+            nRightX = (int)(dtTemp.AddDays(7).Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
             nFirstTickX = -1;
 
             while (nLeftX < Bounds.Right)
@@ -85,7 +85,7 @@ namespace Ixdaza.Gantt.Headers
                 dtTemp = dtStart.AddDays(nDayOfWeekFromZero);
                 nDayOfWeekFromZero += 7;
                 nLeftX = nRightX;
-                nRightX = (int)(((TimeSpan)(dtTemp.AddDays(7).Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+                nRightX = (int)(dtTemp.AddDays(7).Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
             }
             // nFirstTickX bounds the width available for the label of the partial first week.
             if (nFirstTickX < 0)

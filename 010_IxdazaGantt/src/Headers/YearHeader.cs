@@ -54,7 +54,7 @@ namespace Ixdaza.Gantt.Headers
             dtTemp = dtStart;
 
             PixelsPerDay = m_GanttControl.PixelsPerDay;
-            nLeftX = (int)(((TimeSpan)(dtTemp.Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+            nLeftX = (int)(dtTemp.Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
             while (nLeftX < Bounds.Right)
             {
                 // Unlike the month and week headers, yTop is not offset by Bounds.Y here.
@@ -62,10 +62,10 @@ namespace Ixdaza.Gantt.Headers
                 gfx.DrawString(dtTemp.ToString("yyyy"), m_FormatStyle.ForegroundStyle.Font, ForegroundBrush, nLeftX + 4 + Bounds.X, yTop + 4);
 
                 dtTemp = dtStart.AddYears(nYear);
-                nLeftX = (int)(((TimeSpan)(dtTemp.Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+                nLeftX = (int)(dtTemp.Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
                 nYear++;
             }
-            nRightX = (int)(((TimeSpan)(dtStart.Subtract(m_GanttControl.StartDate))).TotalDays * PixelsPerDay);
+            nRightX = (int)(dtStart.Subtract(m_GanttControl.StartDate).TotalDays * PixelsPerDay);
             sYear = m_GanttControl.StartDate.ToString("yyyy");
             // The partial first year is labelled only if its text plus 4 pixels fits before the
             // first year line.
