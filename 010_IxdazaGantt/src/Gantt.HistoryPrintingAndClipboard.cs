@@ -505,21 +505,21 @@ namespace Ixdaza.Gantt
                             editForm = new ResourceEditDialog();
                             // A resource header row edits the resource it belongs to, not the
                             // task.
-                            editForm.Edit(this, (BaseItemText)(ResourceItem)item.ParentItem);
+                            editForm.Edit(this, (ResourceItem)item.ParentItem);
                         }
                         else
                         {
                             editForm = new TaskEditDialog();
-                            editForm.Edit(this, (BaseItemText)(TaskItem)item);
+                            editForm.Edit(this, (TaskItem)item);
                         }
                         break;
                     case GanttItemType.ResourceItem:
                         editForm = new ResourceEditDialog();
-                        editForm.Edit(this, (BaseItemText)(ResourceItem)item);
+                        editForm.Edit(this, (ResourceItem)item);
                         break;
                     case GanttItemType.GroupItem:
                         editForm = new GroupEditDialog();
-                        editForm.Edit(this, (BaseItemText)(GroupItem)item);
+                        editForm.Edit(this, (GroupItem)item);
                         break;
                 }
                 if (editForm != null)
@@ -544,7 +544,7 @@ namespace Ixdaza.Gantt
         {
             Cursor.Current = Cursors.WaitCursor;
             ProjectSettingsDialog f = new ProjectSettingsDialog();
-            f.Edit(this, (BaseItemText)m_Project);
+            f.Edit(this, m_Project);
             f.ShowDialog(this);
             f.Dispose();
         }
