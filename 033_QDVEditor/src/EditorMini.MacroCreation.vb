@@ -77,7 +77,7 @@ Partial Public Class EditorMini
         ' Organize default code for existing events inside the unified macro
         Dim existingEventMacros As New Dictionary(Of String, EventMacro)()
 
-        Dim allowedEventsForThisElement = DirectCast(Me.MacroOwner, Ixdaza.Macro.IMacroContainer).GetAllowedEvents()
+        Dim allowedEventsForThisElement = Me.MacroOwner.GetAllowedEvents()
         For Each entry In resourceSet
             Dim item As DictionaryEntry = entry
             ' The allowed-events list holds full resource keys, including the "event_" prefix (6
@@ -181,7 +181,7 @@ Partial Public Class EditorMini
         If MacroOwner Is Nothing Then
             Return
         End If
-        Dim AllDirMacros = DirectCast(Me.MacroOwner, Ixdaza.Macro.IMacroContainer).GetAllMacros()
+        Dim AllDirMacros = Me.MacroOwner.GetAllMacros()
         If (Me.IsEventsManagerMode = True) Then
             Me.LstMacros.Items.Clear()
             If AllDirMacros.Count > 0 Then
