@@ -1340,9 +1340,9 @@ Friend Class CodeElementSelector
 
                                 If memberNode IsNot Nothing Then
 
-                                    Dim evenntHandlerMethod As SyntaxNodeAnalysisContext = GetNodeAnnotation(Of SyntaxNodeAnalysisContext)(memberNode, EVENT_HANDLER_METHOD_NODE_ATTR)
+                                    Dim eventHandlerMethod As SyntaxNodeAnalysisContext = GetNodeAnnotation(Of SyntaxNodeAnalysisContext)(memberNode, EVENT_HANDLER_METHOD_NODE_ATTR)
 
-                                    If evenntHandlerMethod.Node IsNot Nothing Then
+                                    If eventHandlerMethod.Node IsNot Nothing Then
                                         Exit For
                                     End If
                                 End If
