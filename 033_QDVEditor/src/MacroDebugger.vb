@@ -291,9 +291,9 @@ Class MacroDebugger
             Next
 
             Dim dirs = di.GetDirectories
-            For Each ff In dirs
+            For Each subFolder In dirs
                 Try
-                    ff.Delete(True)
+                    subFolder.Delete(True)
                 Catch
                 End Try
             Next
