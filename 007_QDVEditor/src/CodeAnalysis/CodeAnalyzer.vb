@@ -51,8 +51,8 @@ Implements IEventResolver
         End If
         ' Only child nodes are walked, so tokens and trivia are never matched.
         For Each currNode In rootNode.ChildNodes()
-            Dim fF = FindFirstNodeRecursively(currNode, nodeKind)
-            If fF IsNot Nothing Then Return fF
+            Dim match = FindFirstNodeRecursively(currNode, nodeKind)
+            If match IsNot Nothing Then Return match
         Next
         ' Returns Nothing when no node in the subtree matches.
         Return Nothing
