@@ -307,8 +307,8 @@ Namespace CodeAnalysis
                     j = i
                     ' j stops on the first non-identifier character after the run (or on the last
                     ' character), so val can include that one trailing character, usually a space.
-                    ' For "if x", val is "if " with a = 0 and b = 1, and the replacement is "If"
-                    ' plus one space.
+                    ' For "if x", val is "if " with leadingSpaces = 0 and trailingSpaces = 1, and
+                    ' the replacement is "If" plus one space.
                     While j < len - 1 And colorData(j).Data _
                        = VbLexerToken.Identifier
                         j += 1
@@ -320,19 +320,19 @@ Namespace CodeAnalysis
                     o = reswords(val.ToLower().Trim())
 
                     If o IsNot Nothing Then
-                        Dim a As Integer = 0
+                        Dim leadingSpaces As Integer = 0
                         Dim k As Integer = 0
                         For k = 0 To val.Length - 1
                             If val.Substring(k, 1) = " " Then
-                                a += 1
+                                leadingSpaces += 1
                             Else
                                 Exit For
                             End If
                         Next
-                        Dim b As Integer = 0
+                        Dim trailingSpaces As Integer = 0
                         For k = val.Length - 1 To 0 Step -1
                             If val.Substring(k, 1) = " " Then
-                                b += 1
+                                trailingSpaces += 1
                             Else
                                 Exit For
                             End If
@@ -348,13 +348,14 @@ Namespace CodeAnalysis
                         LocalizeResword(res)
 
                         ' This is an ordinal comparison against the untrimmed val, which still has
-                        ' its surrounding spaces. Those spaces are put back through Space(a) and
-                        ' Space(b), so only the keyword text itself changes.
+                        ' its surrounding spaces. Those spaces are put back through
+                        ' Space(leadingSpaces) and Space(trailingSpaces), so only the keyword text
+                        ' itself changes.
                         If res <> val Then
 
                             If Not CaseSensitive Then
                                 undo = New TextUndo(i, j - i + 1, _
-                                   Space(a) & res & Space(b))
+                                   Space(leadingSpaces) & res & Space(trailingSpaces))
                             Else
                                 undo = New TextUndo(i, j - i + 1, _
                                    val)
