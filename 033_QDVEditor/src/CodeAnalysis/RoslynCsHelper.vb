@@ -86,11 +86,11 @@ Partial Class RoslynCsHelper
 
             ' The backward search for a dot starts at the first "<", so dots inside generic
             ' arguments are kept: "A.B<C.D>" gives "B<C.D>".
-            Dim inx1 As Integer = fullname.IndexOf("<")
+            Dim genericStart As Integer = fullname.IndexOf("<")
             Dim dot As Integer
 
-            If inx1 >= 0 Then
-                dot = fullname.LastIndexOf("."c, inx1)
+            If genericStart >= 0 Then
+                dot = fullname.LastIndexOf("."c, genericStart)
             Else
                 dot = fullname.LastIndexOf("."c)
             End If
