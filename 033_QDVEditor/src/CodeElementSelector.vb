@@ -912,14 +912,14 @@ Friend Class CodeElementSelector
             Dim vn As SyntaxNode
             Dim eh As SyntaxNodeAnalysisContext
 
-            For Each typ In targetEvents
-                vn = CreateVirtualNode(typ.Name, RoslynHelper.IsCsharp(eventTarget.Node))
-                vn = AddNodeAnnotation(vn, EVENT_HANDLER_DESCRIPTOR_ATTR, typ)
+            For Each targetEvent In targetEvents
+                vn = CreateVirtualNode(targetEvent.Name, RoslynHelper.IsCsharp(eventTarget.Node))
+                vn = AddNodeAnnotation(vn, EVENT_HANDLER_DESCRIPTOR_ATTR, targetEvent)
 
                 ' Each event entry carries the handler found for it (empty if none), its parent
                 ' type and its target. Without the target, picking the entry raises Action None.
                 If Me.EventResolver IsNot Nothing AndAlso eventTargetDesc IsNot Nothing Then
-                    eh = Me.EventResolver.FindEventHandler(typeNode, New CodeAnalysis.EventInfo(typ.Name, eventTargetDesc))
+                    eh = Me.EventResolver.FindEventHandler(typeNode, New CodeAnalysis.EventInfo(targetEvent.Name, eventTargetDesc))
                     vn = AddNodeAnnotation(vn, EVENT_HANDLER_METHOD_NODE_ATTR, eh)
                     vn = AddNodeAnnotation(vn, PARENT_TYPE_NODE_ATTR, typeNode)
                     vn = AddNodeAnnotation(vn, EVENT_TARGET_DESCRIPTOR_ATTR, eventTargetDesc)
@@ -930,8 +930,8 @@ Friend Class CodeElementSelector
 
             eventsList.Sort(eventsComparer)
 
-            For Each typ In eventsList
-                cbMethods.Items.Add(New ComboBoxItem(typ, model.GetDeclaredSymbol(typ), model))
+            For Each eventNode In eventsList
+                cbMethods.Items.Add(New ComboBoxItem(eventNode, model.GetDeclaredSymbol(eventNode), model))
             Next
         End If
 
