@@ -618,10 +618,11 @@ namespace Ixdaza.Gantt
 
             if (m_ItemTextDisplay != ItemTextDisplayModes.None)
             {
-                // w1 tracks the leftmost bar edge and w2 the furthest right edge of a bar plus its
-                // label. Bars at 100 (width 50) and 300 (width 80, label 40) give 420 - 100 = 320.
-                int w1 = Int32.MaxValue, w2 = Int32.MinValue;
-                int w3 = 0;
+                // minLeft tracks the leftmost bar edge and maxRight the furthest right edge of a
+                // bar plus its label. Bars at 100 (width 50) and 300 (width 80, label 40) give
+                // 420 - 100 = 320.
+                int minLeft = Int32.MaxValue, maxRight = Int32.MinValue;
+                int itemWidth = 0;
                 String s;
                 using (Graphics g = CreateGraphics())
                 {
@@ -631,8 +632,8 @@ namespace Ixdaza.Gantt
                         {
                             if (item.IsVisibleExpanded && item.RowIndex >= 0 && item.StartDate != DateTime.MaxValue)
                             {
-                                if (item.Bounds.Left < w1) { w1 = item.Bounds.Left; }
-                                w3 = item.Bounds.Width;
+                                if (item.Bounds.Left < minLeft) { minLeft = item.Bounds.Left; }
+                                itemWidth = item.Bounds.Width;
                                 // Resource header rows draw no label, so only their bar width
                                 // counts.
                                 if (!item.IsResourceHeaderItem)
@@ -640,10 +641,10 @@ namespace Ixdaza.Gantt
                                     s = GetItemDisplayText(item);
                                     if (!String.IsNullOrEmpty(s))
                                     {
-                                        w3 += (int)g.MeasureString(s, item.FormatStyle.ForegroundStyle.Font).Width;
+                                        itemWidth += (int)g.MeasureString(s, item.FormatStyle.ForegroundStyle.Font).Width;
                                     }
                                 }
-                                if ((w3 + item.Bounds.Left) > w2) { w2 = w3 + item.Bounds.Left; }
+                                if ((itemWidth + item.Bounds.Left) > maxRight) { maxRight = itemWidth + item.Bounds.Left; }
                             }
                         }
 
@@ -651,14 +652,14 @@ namespace Ixdaza.Gantt
                         {
                             if (item.IsVisibleExpanded && item.RowIndex >= 0 && item.StartDate != DateTime.MaxValue)
                             {
-                                if (item.RowIndex >= 0 && item.Bounds.Left < w1) { w1 = item.Bounds.Left; }
-                                w3 = item.Bounds.Width;
+                                if (item.RowIndex >= 0 && item.Bounds.Left < minLeft) { minLeft = item.Bounds.Left; }
+                                itemWidth = item.Bounds.Width;
                                 s = GetItemDisplayText(item);
                                 if (!String.IsNullOrEmpty(s))
                                 {
-                                    w3 += (int)g.MeasureString(s, item.FormatStyle.ForegroundStyle.Font).Width;
+                                    itemWidth += (int)g.MeasureString(s, item.FormatStyle.ForegroundStyle.Font).Width;
                                 }
-                                if ((w3 + item.Bounds.Left) > w2) { w2 = w3 + item.Bounds.Left; }
+                                if ((itemWidth + item.Bounds.Left) > maxRight) { maxRight = itemWidth + item.Bounds.Left; }
                             }
                         }
                     }
@@ -670,26 +671,26 @@ namespace Ixdaza.Gantt
                         {
                             if (item.IsVisibleExpanded && item.RowIndex >= 0 && item.StartDate != DateTime.MaxValue)
                             {
-                                if (item.Bounds.Left < w1) { w1 = item.Bounds.Left; }
-                                w3 = item.Bounds.Width;
+                                if (item.Bounds.Left < minLeft) { minLeft = item.Bounds.Left; }
+                                itemWidth = item.Bounds.Width;
                                 if (!item.IsResourceHeaderItem)
                                 {
                                     s = GetItemDisplayText(item);
                                     if (!String.IsNullOrEmpty(s))
                                     {
-                                        w3 += (int)g.MeasureString(s, item.FormatStyle.ForegroundStyle.Font).Width;
+                                        itemWidth += (int)g.MeasureString(s, item.FormatStyle.ForegroundStyle.Font).Width;
                                     }
                                 }
-                                if ((w3 + item.Bounds.Left) > w2) { w2 = w3 + item.Bounds.Left; }
+                                if ((itemWidth + item.Bounds.Left) > maxRight) { maxRight = itemWidth + item.Bounds.Left; }
                             }
                         }
                     }
                 }
 
                 // If no item qualified, the width derived from the dates is kept.
-                if (w1 != Int32.MaxValue && w2 != Int32.MinValue)
+                if (minLeft != Int32.MaxValue && maxRight != Int32.MinValue)
                 {
-                    w = w2 - w1;
+                    w = maxRight - minLeft;
                 }
             }
             return w;
