@@ -489,7 +489,7 @@ Friend Class EmbeddedResourcesProcessor
     End Function
 
     Private Shared Function GetRelativePath(ByVal absoluteFilePath As String, ByVal basePath As String) As String
-        Dim blnRelativePath As String = Nothing
+        Dim relativePath As String = Nothing
         Try
             'Specifie le chemin d'accès absolu du fichier
             Dim uriPath As New Uri(absoluteFilePath)
@@ -500,16 +500,16 @@ Friend Class EmbeddedResourcesProcessor
             Dim uriRacine As New Uri(basePath)
             'Obtient la variable relativePath
             Dim uriRelativePath As Uri = uriRacine.MakeRelativeUri(uriPath)
-            blnRelativePath = uriRelativePath.ToString
+            relativePath = uriRelativePath.ToString
             If basePath.Contains("\") Then
-                blnRelativePath = blnRelativePath.Replace("/", "\")
+                relativePath = relativePath.Replace("/", "\")
                 ' MakeRelativeUri escapes characters such as spaces as %20, so they are
                 ' decoded back to plain file-system names.
-                blnRelativePath = Uri.UnescapeDataString(blnRelativePath)
+                relativePath = Uri.UnescapeDataString(relativePath)
             End If
         Catch ex As Exception
         End Try
-        Return blnRelativePath
+        Return relativePath
     End Function
 
     Private Shared Function GetAbsolutePath(basePath As String, relativePath As String) As String
