@@ -108,7 +108,7 @@ Partial Public Class EditorMini
         ' AddHandlersToEdit again, as the cancel path and the end of the method do.
         Me.RemoveHandlersToEdit()
 
-        Dim NewMacroProject = New MacroProject(3, Me.QdvTempDirectory)
+        Dim NewMacroProject = New MacroProject(QDVUserAPI.ProxyVersion.ProxyVersionNumber, Me.QdvTempDirectory)
         If (Not Me.IsEventsManagerMode) Then
             NewMacroProject.MacroType = MacroProject.MacroTypeEnum.MINI
         Else
@@ -243,7 +243,7 @@ Partial Public Class EditorMini
         If Me.MacroOwner IsNot Nothing Then
             ' This project only supplies QDVName, which is used as the short name for the listing
             ' and for new macros.
-            Dim shortNameSource = New MacroProject(3, Me.QdvTempDirectory)
+            Dim shortNameSource = New MacroProject(QDVUserAPI.ProxyVersion.ProxyVersionNumber, Me.QdvTempDirectory)
             If (Not Me.IsEventsManagerMode) Then
                 shortNameSource.MacroType = MacroProject.MacroTypeEnum.MINI
             Else

@@ -568,8 +568,7 @@ Partial Public Class EditorMini
             Dim txt As String = SelectedRequestName
 
             If QDAPI.Common.MsgBox(String.Format(My.Resources.RemoveRequest, txt), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, My.Resources.RemoveRequest2, MsgBoxResult.No) = MsgBoxResult.Yes Then
-                Dim proxyVersionNumber As Integer = 3
-                Dim miniMacroProject As New MacroProject(proxyVersionNumber, QdvTempDirectory)
+                Dim miniMacroProject As New MacroProject(QDVUserAPI.ProxyVersion.ProxyVersionNumber, QdvTempDirectory)
                 Dim ID As String = CType(LstFiles.SelectedItems(0).Tag, String)
                 miniMacroProject.MacroOwner = MacroOwner
                 If Not IsEventsManagerMode Then
