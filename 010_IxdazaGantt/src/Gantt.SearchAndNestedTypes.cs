@@ -10,16 +10,15 @@ namespace Ixdaza.Gantt
     {
         public void ShowSearchDialog()
         {
-            bool flag = false;
+            bool accepted = false;
             {
                 // The dialog edits m_SearchSettings. It is disposed before the search runs, and
                 // the search runs only when the user confirms with OK.
                 SearchDialog formSearch = new SearchDialog(m_SearchSettings);
-                bool accepted = DialogResult.OK == formSearch.ShowDialog(this);
-                flag = accepted;
+                accepted = DialogResult.OK == formSearch.ShowDialog(this);
                 formSearch.Dispose();
             }
-            if (flag)
+            if (accepted)
             {
                 Search();
             }
