@@ -194,7 +194,7 @@ Public Class WebForm
                 If TypeOf Me.AcceptButton Is Windows.Forms.Button Then
                     WebData.AcceptButton = DirectCast(Me.AcceptButton, Windows.Forms.Button).Name
                 ElseIf TypeOf Me.AcceptButton Is Elegant.Ui.Button Then
-                    WebData.AcceptButton = DirectCast(DirectCast(Me.AcceptButton, Elegant.Ui.Button), Control).Name
+                    WebData.AcceptButton = DirectCast(Me.AcceptButton, Elegant.Ui.Button).Name
                 End If
             End If
 
@@ -202,7 +202,7 @@ Public Class WebForm
                 If TypeOf Me.CancelButton Is Windows.Forms.Button Then
                     WebData.CancelButton = DirectCast(Me.CancelButton, Windows.Forms.Button).Name
                 ElseIf TypeOf Me.CancelButton Is Elegant.Ui.Button Then
-                    WebData.CancelButton = DirectCast(DirectCast(Me.CancelButton, Elegant.Ui.Button), Control).Name
+                    WebData.CancelButton = DirectCast(Me.CancelButton, Elegant.Ui.Button).Name
                 End If
             End If
         End If
