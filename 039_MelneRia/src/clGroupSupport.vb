@@ -27,8 +27,8 @@ Public Class clGroupSupport
     ''' </summary>
     Public Shared Sub AdaptDefaultWbook(ByRef wbook As IWorkbook, articlesSheet As IWorksheet)
         Dim wb As IWorkbook = OpenDefaultArticlesWorkbook()
-        CType(articlesSheet, ISheet).MoveBefore(CType(wbook.Worksheets(0), ISheet))
-        CType(CType(wb.Worksheets("Data"), ISheet).CopyAfter(articlesSheet), IWorksheet).Name = "Data"
+        articlesSheet.MoveBefore(wbook.Worksheets(0))
+        CType(wb.Worksheets("Data").CopyAfter(articlesSheet), IWorksheet).Name = "Data"
         articlesSheet.Range("A1").EntireRow.Value = wb.Worksheets(0).Range("A1").EntireRow.Value
         articlesSheet.Range("A1").RowHeight = wb.Worksheets(0).Range("A1").RowHeight
         wb.Worksheets(0).Range.Copy(articlesSheet.Range, PasteType.Formats)
@@ -102,8 +102,8 @@ Public Class clGroupSupport
                             crange.SetText(row, 11, If(.Bold = 1, "Y", ""))
                             crange.SetText(row, 12, If(.Italic = 1, "Y", ""))
                             crange.SetText(row, 13, If(.Underline = 1, "Y", ""))
-                            crange.SetNumber(row, 15, CInt(.Color))
-                            crange.SetText(row, 14, If(CInt(.Color) > 0, .Color.ToString, ""))
+                            crange.SetNumber(row, 15, .Color)
+                            crange.SetText(row, 14, If(.Color > 0, .Color.ToString, ""))
                             If .Fields IsNot Nothing Then
                                 ' Each field takes three columns from column 16: the name goes in
                                 ' the first, the value in the third, and the middle one is left
