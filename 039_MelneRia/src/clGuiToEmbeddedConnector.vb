@@ -91,7 +91,7 @@ Public Class clGuiToEmbeddedConnector
         ' Skipped while the ribbon is being adapted, so setting the toggle programmatically does
         ' not switch editing on or off.
         If MDIChildHandler.AdaptRibbonBusy Then Return
-        If CType(CType(e, Elegant.Ui.CommandEventArgs).Command.Data, Boolean) Then
+        If CType(e.Command.Data, Boolean) Then
             clEmbed.EnableEditing()
 
         Else
