@@ -505,7 +505,7 @@ Partial Public Class frmSetManager
         If MDIChildHandler.AdaptRibbonBusy Then Exit Sub
 
         ' The toggle acts only when its data is False.
-        If CType(e, Elegant.Ui.CommandEventArgs).Command.Data Then Exit Sub
+        If e.Command.Data Then Exit Sub
 
         ' First of all test the currently associated database
         If CurrentDbase.path = 0 Then
@@ -567,7 +567,7 @@ Partial Public Class frmSetManager
         If MDIChildHandler.AdaptRibbonBusy Then Exit Sub
 
         ' The toggle's data is written straight to GroupDB.CentralizedStorage.
-        GroupDB.CentralizedStorage = CType(e, Elegant.Ui.CommandEventArgs).Command.Data
+        GroupDB.CentralizedStorage = e.Command.Data
 
     End Sub
     Private Sub HideLevels_Executed(sender As Object, e As Elegant.Ui.CommandExecutedEventArgs)
