@@ -553,7 +553,7 @@ Public Class frmFormulaEditor
             With Me.SelectedConditionalRule.CellFormat
                 If newFormat.FontBold <> -3 Then .FontBold = newFormat.FontBold
                 If newFormat.FontItalic <> -3 Then .FontItalic = newFormat.FontItalic
-                If newFormat.FontUnderline <> CInt(-3) Then .FontUnderline = newFormat.FontUnderline
+                If newFormat.FontUnderline <> -3 Then .FontUnderline = newFormat.FontUnderline
                 If newFormat.FontStrikeThrough <> -3 Then .FontStrikeThrough = newFormat.FontStrikeThrough
                 ' An explicit colour resets its palette index to -3 so the index cannot override
                 ' it. The index checks run afterwards, so an index the dialog also returns still
@@ -564,7 +564,7 @@ Public Class frmFormulaEditor
                 If newFormat.ColorIndex <> -3 Then .ColorIndex = newFormat.ColorIndex
                 If newFormat.BackColorIndex <> -3 Then .BackColorIndex = newFormat.BackColorIndex
                 If newFormat.PatternColorIndex <> -3 Then .PatternColorIndex = newFormat.PatternColorIndex
-                If newFormat.PatternStyle <> CInt(-3) Then .PatternStyle = newFormat.PatternStyle
+                If newFormat.PatternStyle <> -3 Then .PatternStyle = newFormat.PatternStyle
             End With
         End If
     End Sub
