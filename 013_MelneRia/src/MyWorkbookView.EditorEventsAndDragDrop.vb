@@ -186,7 +186,7 @@ Partial Public Class MyWorkbookView
             If fromF2InTextBox Then
                 ' The text and caret are read first because the box is disposed by the calls that
                 ' follow.
-                TheEntry = CStr(Me.myText.Text)
+                TheEntry = Me.myText.Text
                 Dim textposition As Integer = Me.myText.SelectionStart
                 Dim length As Integer = Me.myText.SelectionLength
                 LeaveEditMode(EditMode)

@@ -73,10 +73,10 @@ Partial Public Class MyWorkbookView
 
             Select Case dropPosition
                 Case DropPosition.Above, DropPosition.Below, DropPosition.HorizontalMiddle
-                    ShiftPanel.Size = New System.Drawing.Size(CInt(Me.Width), 4)
+                    ShiftPanel.Size = New System.Drawing.Size(Me.Width, 4)
                     ShiftPanel.Location = New System.Drawing.Point(0, CInt(y1))
                 Case DropPosition.Right, DropPosition.Left
-                    ShiftPanel.Size = New System.Drawing.Size(4, CInt(Me.Height))
+                    ShiftPanel.Size = New System.Drawing.Size(4, Me.Height)
                     ShiftPanel.Location = New System.Drawing.Point(CInt(x1), 0)
                 Case DropPosition.Cell
                     ShiftPanel.Size = New System.Drawing.Size(CInt(x2 - x1), CInt(y2 - y1))
