@@ -50,7 +50,7 @@ Public Class MDIChildHandler
                     Dim addText As Integer = 0
                     While NewWIndowList.ContainsKey(FormNAme)
                         addText += 1
-                        FormNAme = CStr(MyNameParts(UBound(MyNameParts))) & addText
+                        FormNAme = MyNameParts(UBound(MyNameParts)) & addText
                     End While
                     NewWIndowList.Add(FormNAme, MDIChild)
                 Next
@@ -181,7 +181,7 @@ Public Class MDIChildHandler
         If mdiModeOn Then
             ' Children are hidden while the form is attached. They are then shown again in their
             ' earlier child-index order at their earlier locations.
-            CType(MainFormInstance, System.Windows.Forms.Control).SuspendLayout()
+            MainFormInstance.SuspendLayout()
             Dim IndexList As New SortedList(Of Integer, Form)
             Dim LocationList As New Dictionary(Of Form, Point)
             For Each MDIChild In MDIChildForms
@@ -204,7 +204,7 @@ Public Class MDIChildHandler
             PositionNewForm(frm)
             frm.Activate()
 
-            CType(MainFormInstance, System.Windows.Forms.Control).ResumeLayout()
+            MainFormInstance.ResumeLayout()
         Else
             ' Removed from the list before detaching. As an owned form it stays above the main
             ' form.
