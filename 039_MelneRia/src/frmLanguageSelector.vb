@@ -217,7 +217,7 @@ Public Class frmLanguageSelector
     Private Sub lvwBooks_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListView2.ColumnClick
         SortColumn = e.Column
 
-        Call ColumnClick(ListView2, CInt(SortColumn))
+        Call ColumnClick(ListView2, SortColumn)
     End Sub
 
     Private m_SortingColumn As ColumnHeader
