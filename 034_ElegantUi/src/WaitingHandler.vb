@@ -35,8 +35,8 @@ Friend Class WaitingHandler
                 _waitingBarDlg = New WaitingBarDialog(_operationName, _maxValue, _autoProgress)
                 With _waitingBarDlg
                     .StartPosition = FormStartPosition.Manual
-                    .Left = CInt(_parentRight - 100 - .Width)
-                    .Top = CInt(_parentBottom - 100 - .Height)
+                    .Left = _parentRight - 100 - .Width
+                    .Top = _parentBottom - 100 - .Height
                     .TopMost = True
                     .StartWaiting()
                 End With
