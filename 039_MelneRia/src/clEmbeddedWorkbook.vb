@@ -771,7 +771,7 @@ Public Class clEmbeddedWorkbook
     ''' </summary>
     Public Sub AdaptRibbon()
         If Not wbView Is Nothing Then
-            If QDAPI.Common.UsageOfAPI = QDAPI.Common.Usage.APISpreadsheetgearExtension OrElse (hostingForm.MdiParent IsNot Nothing AndAlso CType(mainform.ActiveMdiChild, Form) Is hostingForm) Then
+            If QDAPI.Common.UsageOfAPI = QDAPI.Common.Usage.APISpreadsheetgearExtension OrElse (hostingForm.MdiParent IsNot Nothing AndAlso mainform.ActiveMdiChild Is hostingForm) Then
                 Dim context As QDAPI.Common.Context = If(wbView.EditEnabled, QDAPI.Common.Context.WorkBookEmbeddedEditing, QDAPI.Common.Context.WorkBookEmbeddedViewing)
                 Dim CurrentRange As IRange = wbView.RangeSelection
                 If CurrentRange Is Nothing Then Exit Sub
@@ -1057,14 +1057,14 @@ Public Class clEmbeddedWorkbook
     ''' </summary>
     Private Sub AdaptToVisibleArea()
         If wbView.EditEnabled Then
-            For Each sheet As IWorksheet In CType(wbView.ActiveWorkbook, IWorkbook).Worksheets
+            For Each sheet As IWorksheet In wbView.ActiveWorkbook.Worksheets
                 sheet.WindowInfo.DisplayHeadings = True
                 sheet.WindowInfo.DisplayGridlines = True
             Next
             wbView.DisplayReference = ""
         Else
             Dim VisibleAreaString As String = ""
-            For Each sheet As IWorksheet In CType(wbView.ActiveWorkbook, IWorkbook).Worksheets
+            For Each sheet As IWorksheet In wbView.ActiveWorkbook.Worksheets
                 sheet.WindowInfo.DisplayHeadings = False
                 sheet.WindowInfo.DisplayGridlines = False
                 sheet.Protect()
