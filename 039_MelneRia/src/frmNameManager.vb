@@ -442,7 +442,7 @@ Partial Public Class frmNameManager
             Dim defname As SpreadsheetGear.IName = wbook.Names(RefersTo)
             If defname IsNot Nothing AndAlso defname.RefersToRange IsNot Nothing Then
                 Dim wks As SpreadsheetGear.IWorksheet = defname.RefersToRange.Worksheet
-                If CType(wks, SpreadsheetGear.ISheet).Visible = SpreadsheetGear.SheetVisibility.Visible Then
+                If wks.Visible = SpreadsheetGear.SheetVisibility.Visible Then
                     wbview.ActiveSheet = wks
                     defname.RefersToRange.Select()
                 End If
