@@ -66,9 +66,9 @@ Public Class clMyGuiConnector2
                     ' Count - 2 is the last listed sheet before the move-to-end entry. With sheets
                     ' C and D listed, Count is 3 and index 1 gives D.
                     Dim stringlast As String = sheets(sheets.Count - 2)             'last sheet in the view
-                    CType(wbview.ActiveWorksheet, ISheet).MoveAfter(wbview.ActiveWorkbook.Worksheets(stringlast))
+                    wbview.ActiveWorksheet.MoveAfter(wbview.ActiveWorkbook.Worksheets(stringlast))
                 Else
-                    CType(wbview.ActiveWorksheet, ISheet).MoveBefore(wbview.ActiveWorkbook.Worksheets(frmMoveSheet.SelectedSheet))
+                    wbview.ActiveWorksheet.MoveBefore(wbview.ActiveWorkbook.Worksheets(frmMoveSheet.SelectedSheet))
                 End If
                 ChangesDone = True
                 ' The dialog is disposed on both the OK and the cancel branch.
