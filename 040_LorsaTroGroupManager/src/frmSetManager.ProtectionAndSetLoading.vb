@@ -128,8 +128,8 @@ Partial Public Class frmSetManager
       wbView2.BeginUpdate()
       Timer1.Stop()
       Dim MyGroupID As Int64 = -1
-      If wbView1.RangeSelection.RowCount = 1 And Not (CType(GroupSheet.Cells(wbView1.ActiveCell.Row, ColRowID), IRange) Is Nothing) Then
-        Dim c = CType(GroupSheet.Cells(wbView1.ActiveCell.Row, ColRowID), IRange)
+      If wbView1.RangeSelection.RowCount = 1 And Not (GroupSheet.Cells(wbView1.ActiveCell.Row, ColRowID) Is Nothing) Then
+        Dim c = GroupSheet.Cells(wbView1.ActiveCell.Row, ColRowID)
         ' IIf evaluates both branches. A non-numeric cell gives -1.
         MyGroupID = IIf(IsNumeric(c.Value), c.Value, -1)
       End If
