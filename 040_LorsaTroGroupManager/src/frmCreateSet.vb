@@ -689,7 +689,7 @@ Public Class frmCreateSet
                     ' Remove Extra values on Items in Articles
                     For loA As Integer = 0 To ArticlesImage.Articles.Count - 1
                         Dim article As QDAPI.ArticleDatabase.ArticlesImage.ArticlesImg = ArticlesImage.Articles(loA)
-                        CType(article.Fields, Dictionary(Of String, Object)).Remove(skey)
+                        article.Fields.Remove(skey)
                     Next
                 End If
             Next
