@@ -47,13 +47,13 @@ Public Class clTreeTableWorkbookView
 
     Public Sub New(ArtDB As ArticleDatabase, langCode As String)
         MyBase.New()
-        _conMgr = DirectCast(ArtDB, QDVDatabase).ConMgr
+        _conMgr = ArtDB.ConMgr
         Init(langCode)
     End Sub
 
     Public Sub New(GroupDB As GroupDatabase, langCode As String)
         MyBase.New()
-        _conMgr = DirectCast(GroupDB, QDVDatabase).ConMgr
+        _conMgr = GroupDB.ConMgr
 
         Init(langCode)
     End Sub
