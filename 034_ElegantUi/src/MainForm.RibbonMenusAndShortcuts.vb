@@ -483,7 +483,7 @@ Partial Public Class MainForm
 
         Select Case ctrl
             Case "ButtonOpenFavoriteDatabase"
-                CType(Me.DropDownOpenDatabases, Control).DefaultLargeImage = My.Resources.base_de_donnee_etoile_32
+                Me.DropDownOpenDatabases.DefaultLargeImage = My.Resources.base_de_donnee_etoile_32
 
         End Select
     End Sub
@@ -496,12 +496,12 @@ Partial Public Class MainForm
         If AllwaysDisableControls.Contains(ctrl) Then AllwaysDisableControls.Remove(ctrl)
         Select Case ctrl
             Case "ButtonOpenFavoriteDatabase"
-                CType(Me.DropDownOpenDatabases, Control).DefaultLargeImage = My.Resources.articles_favorite_32
-                CType(Me.DropDownOpenDatabases, Control).DefaultSmallImage = My.Resources.articles_favoris_16
+                Me.DropDownOpenDatabases.DefaultLargeImage = My.Resources.articles_favorite_32
+                Me.DropDownOpenDatabases.DefaultSmallImage = My.Resources.articles_favoris_16
 
             Case "ButtonOpenFavoriteDatabaseGrey"
-                CType(Me.DropDownOpenDatabases, Control).DefaultLargeImage = My.Resources.articles_favorite_grey_32
-                CType(Me.DropDownOpenDatabases, Control).DefaultSmallImage = My.Resources.articles_favoris_grey_16
+                Me.DropDownOpenDatabases.DefaultLargeImage = My.Resources.articles_favorite_grey_32
+                Me.DropDownOpenDatabases.DefaultSmallImage = My.Resources.articles_favoris_grey_16
         End Select
     End Sub
 
@@ -512,14 +512,14 @@ Partial Public Class MainForm
     Public Sub AdaptSplitButtonFieldsManager(ByVal Choice As String) Implements IGuiInterface.AdaptSplitButtonFieldsManager
         If Choice = "WBS" Then
 
-            CType(SplitButtonFieldsManager, Control).DefaultLargeImage = My.Resources.Field_Manager_WBS_32
+            SplitButtonFieldsManager.DefaultLargeImage = My.Resources.Field_Manager_WBS_32
 
         Else
             If Choice = "Minutes" Then
-                CType(SplitButtonFieldsManager, Control).DefaultLargeImage = My.Resources.Field_Manager_Minute_32
+                SplitButtonFieldsManager.DefaultLargeImage = My.Resources.Field_Manager_Minute_32
 
             Else
-                CType(SplitButtonFieldsManager, Control).DefaultLargeImage = My.Resources.Field_Manager_Minute_32
+                SplitButtonFieldsManager.DefaultLargeImage = My.Resources.Field_Manager_Minute_32
             End If
         End If
 
