@@ -236,11 +236,11 @@ Partial Public Class MainForm
         ' Only the first line of customers_manual.txt is used. It holds either a URL or a file
         ' name relative to the startup folder. If the file is absent, CustomersManual keeps its
         ' previous value.
-        Dim str As String = CommonUtility.ApplicationStartupPath
-        Dim str4 As String = "customers_manual.txt"
-        If File.Exists(str & "\" & str4) Then
-            Using writer As New StreamReader(str & "\" & str4)
-                CustomersManual = writer.ReadLine
+        Dim startupPath As String = CommonUtility.ApplicationStartupPath
+        Dim manualFileName As String = "customers_manual.txt"
+        If File.Exists(startupPath & "\" & manualFileName) Then
+            Using reader As New StreamReader(startupPath & "\" & manualFileName)
+                CustomersManual = reader.ReadLine
             End Using
         End If
         If CustomersManual <> "" Then
@@ -258,15 +258,15 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ButtonHelpPageMyHelp_Click(sender As Object, e As EventArgs) Handles ButtonHelpPageMyHelp.Click
-        Dim str As String = CommonUtility.ApplicationStartupPath
+        Dim startupPath As String = CommonUtility.ApplicationStartupPath
         Try
             ' The check is case-sensitive, so "HTTP..." is treated as a file name. A relative file
             ' that does not exist is silently ignored.
             If CustomersManual.StartsWith("http") Then
                 Diagnostics.Process.Start(CustomersManual)
             Else
-                If File.Exists(str & "\" & CustomersManual) Then
-                    Diagnostics.Process.Start(str & "\" & CustomersManual)
+                If File.Exists(startupPath & "\" & CustomersManual) Then
+                    Diagnostics.Process.Start(startupPath & "\" & CustomersManual)
                 End If
             End If
 
