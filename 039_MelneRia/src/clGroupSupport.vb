@@ -110,7 +110,6 @@ Public Class clGroupSupport
                                 ' untouched. The second field uses columns 19 and 21.
                                 Dim row2 As Integer = 16
                                 For Each Key As String In .Fields.Keys
-                                    Dim row3 As Integer = row2 + 1
                                     Dim row4 As Integer = row2 + 2
                                     crange.SetText(row, row2, Key)
                                     If TypeOf .Fields(Key) Is String Then
