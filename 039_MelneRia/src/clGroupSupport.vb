@@ -53,12 +53,12 @@ Public Class clGroupSupport
         Dim NrOfArticles As Integer = ArticlesImage.Articles.Count
         Dim wsheet As IWorksheet = wbook.Worksheets(0)
         Dim crange As Advanced.Cells.IValues = wsheet
-        Dim i0 As Integer = 0
+        Dim firstIndex As Integer = 0
         ' With KeepDepths outside cof/converter use, the first article is skipped and nothing is
         ' written unless there are at least two.
-        If KeepDepths AndAlso Not isForCofOrConverter Then i0 = 1
+        If KeepDepths AndAlso Not isForCofOrConverter Then firstIndex = 1
 
-        If NrOfArticles > i0 Then
+        If NrOfArticles > firstIndex Then
 
             Try
                 Dim row As Integer
@@ -74,7 +74,7 @@ Public Class clGroupSupport
                 row = RowToInsert
                 Dim i As Integer
 
-                For i = i0 To NrOfArticles - 1
+                For i = firstIndex To NrOfArticles - 1
                     With ArticlesImage.Articles(i)
                         ' Articles from .grp or .qdb databases are always written, and other
                         ' articles only when not skipping virtual ones. The row advances only for
@@ -108,29 +108,29 @@ Public Class clGroupSupport
                                 ' Each field takes three columns from column 16: the name goes in
                                 ' the first, the value in the third, and the middle one is left
                                 ' untouched. The second field uses columns 19 and 21.
-                                Dim row2 As Integer = 16
+                                Dim nameColumn As Integer = 16
                                 For Each Key As String In .Fields.Keys
-                                    Dim row4 As Integer = row2 + 2
-                                    crange.SetText(row, row2, Key)
+                                    Dim valueColumn As Integer = nameColumn + 2
+                                    crange.SetText(row, nameColumn, Key)
                                     If TypeOf .Fields(Key) Is String Then
-                                        crange.SetText(row, row4, .Fields(Key).ToString)
+                                        crange.SetText(row, valueColumn, .Fields(Key).ToString)
 
                                     ElseIf TypeOf .Fields(Key) Is Date Then
                                         ' A date that cannot be written leaves the cell empty.
                                         ' Values that are neither strings, dates nor numeric are
                                         ' skipped.
                                         Try
-                                            wsheet.Cells(row, row4).Value = .Fields(Key)
+                                            wsheet.Cells(row, valueColumn).Value = .Fields(Key)
                                         Catch ex As Exception
 
                                         End Try
                                     Else
 
                                         If IsNumeric(.Fields(Key)) Then
-                                            crange.SetNumber(row, row4, CDbl(.Fields(Key)))
+                                            crange.SetNumber(row, valueColumn, CDbl(.Fields(Key)))
                                         End If
                                     End If
-                                    row2 = row2 + 3
+                                    nameColumn = nameColumn + 3
                                 Next
                             End If
                             row += 1
