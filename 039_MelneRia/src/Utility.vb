@@ -402,12 +402,12 @@ Public Class Utility
     ''' gives AA, and 701 gives ZZ.
     ''' </summary>
     Public Shared Function GetSpreadsheetLetters(ByVal iCol As Integer) As String
-        Dim num As Integer = iCol + 1
+        Dim columnNumber As Integer = iCol + 1
         Dim sb As String = String.Empty
-        While num > 0
-            Dim num2 As Integer = (num - 1) Mod 26
-            sb = Convert.ToChar(65 + num2).ToString() + sb
-            num = CInt(Fix((num - num2) / 26))
+        While columnNumber > 0
+            Dim letterIndex As Integer = (columnNumber - 1) Mod 26
+            sb = Convert.ToChar(65 + letterIndex).ToString() + sb
+            columnNumber = CInt(Fix((columnNumber - letterIndex) / 26))
         End While
         Return sb
     End Function
