@@ -630,10 +630,10 @@ Public Class frmFormulaEditor
             rule.Filter = ""
             rule.CellFormat = New FormatCellsData()
             Dim newIndex As Integer = InsertRule(rule, dialog.InsertPosition)
-            Dim tmp As Boolean = Me.ignore_cmbRule_SelectedIndexChanged
+            Dim wasIgnoring As Boolean = Me.ignore_cmbRule_SelectedIndexChanged
             Me.ignore_cmbRule_SelectedIndexChanged = True
             Me.cmbRule.SelectedIndex = newIndex
-            Me.ignore_cmbRule_SelectedIndexChanged = tmp
+            Me.ignore_cmbRule_SelectedIndexChanged = wasIgnoring
             UpdateRuleControls()
         Else
             Me.cmbRule.SelectedIndex = Me.SelectedRuleIdx
@@ -712,7 +712,7 @@ Public Class frmFormulaEditor
         AdjustColumn(ListView1, New Integer() {31, 25, 18, 24})
     End Sub
     Private Sub BtnDeleteRule_Click(sender As Object, e As EventArgs) Handles BtnDeleteRule.Click
-        Dim tmp As Boolean = Me.ignore_cmbRule_SelectedIndexChanged
+        Dim wasIgnoring As Boolean = Me.ignore_cmbRule_SelectedIndexChanged
         Try
             ' The list must keep at least one rule, so the last remaining rule is blanked instead
             ' of removed.
@@ -729,13 +729,13 @@ Public Class frmFormulaEditor
                 UpdateNamesInRulesComboBox()
                 cmbRule.SelectedIndex = 0
                 ' Restored before UpdateRuleControls, which is called directly to load rule 0.
-                Me.ignore_cmbRule_SelectedIndexChanged = tmp
+                Me.ignore_cmbRule_SelectedIndexChanged = wasIgnoring
                 UpdateRuleControls()
             End If
         Catch ex As Exception
 
         Finally
-            Me.ignore_cmbRule_SelectedIndexChanged = tmp
+            Me.ignore_cmbRule_SelectedIndexChanged = wasIgnoring
         End Try
     End Sub
 End Class
