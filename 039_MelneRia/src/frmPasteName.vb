@@ -101,52 +101,52 @@ Public Class frmPasteName
             If Not ListView1.FocusedItem Is Nothing Then
                 Dim Numberformat As String = "General"
                 Dim fmt As FieldFormat = FieldFormat.Text
-                Dim n2 As String = Me.ListView1.FocusedItem.Text
-                Dim pos2 As Integer = n2.IndexOf(" ")
-                If Not values(n2) Is Nothing Then
+                Dim pastedName As String = Me.ListView1.FocusedItem.Text
+                Dim spacePos As Integer = pastedName.IndexOf(" ")
+                If Not values(pastedName) Is Nothing Then
                     ' Keys containing "[" are cut at the first space; the shortened key must also
                     ' exist in values, or the lookups below throw and the warning is shown.
-                    If n2.Contains("[") And pos2 > 0 Then
-                        n2 = n2.Substring(0, pos2)
+                    If pastedName.Contains("[") And spacePos > 0 Then
+                        pastedName = pastedName.Substring(0, spacePos)
                     End If
                     Dim RefersTo As String = ""
-                    If TypeOf Me.values(n2) Is Double OrElse TypeOf Me.values(n2) Is Integer Then
-                        RefersTo = "=" & Me.values(n2)
-                    ElseIf TypeOf Me.values(n2) Is Date Then
-                        RefersTo = "=" & CDate(values(n2)).ToOADate
+                    If TypeOf Me.values(pastedName) Is Double OrElse TypeOf Me.values(pastedName) Is Integer Then
+                        RefersTo = "=" & Me.values(pastedName)
+                    ElseIf TypeOf Me.values(pastedName) Is Date Then
+                        RefersTo = "=" & CDate(values(pastedName)).ToOADate
                         Numberformat = CommonFunctions.GetDefaultDateTimeFormat
-                    ElseIf values(n2).startswith("!") AndAlso values(n2).endswith("!") Then
+                    ElseIf values(pastedName).startswith("!") AndAlso values(pastedName).endswith("!") Then
                         ' Trim removes every leading and trailing "!"; what remains becomes the
                         ' cell's number format, and the name itself refers to an empty string.
-                        Numberformat = values(n2).trim("!")
+                        Numberformat = values(pastedName).trim("!")
 
                         RefersTo = "="""""
-                    ElseIf values(n2).startswith("$") AndAlso values(n2).endswith("$") Then
-                        Numberformat = values(n2).trim("$")
+                    ElseIf values(pastedName).startswith("$") AndAlso values(pastedName).endswith("$") Then
+                        Numberformat = values(pastedName).trim("$")
                         ' "$" values use the same scheme, but the format is converted as a formula
                         ' field format.
                         fmt = FieldFormat.Formula
                         RefersTo = "="""""
                     Else
-                        RefersTo = "=""" & Me.values(n2) & """"
+                        RefersTo = "=""" & Me.values(pastedName) & """"
                     End If
                     ' A workbook name is defined only for a direct reference; progress and version
                     ' formulas take the variable by its text.
                     If Me.cmbProgress.SelectedItem = "" AndAlso Me.txtVersion.Text = "" Then
                         ' An existing name with a non-empty RefersTo is kept, so pasting never
                         ' overwrites a value already in the workbook.
-                        If Me.cell.WorkSheet.Workbook.Names(n2) Is Nothing OrElse Me.cell.WorkSheet.Workbook.Names(n2).RefersTo = "" Then
+                        If Me.cell.WorkSheet.Workbook.Names(pastedName) Is Nothing OrElse Me.cell.WorkSheet.Workbook.Names(pastedName).RefersTo = "" Then
 
-                            Me.cell.WorkSheet.Workbook.Names.Add(n2, RefersTo)
+                            Me.cell.WorkSheet.Workbook.Names.Add(pastedName, RefersTo)
                         End If
-                        Me.cell.WorkSheet.Workbook.Names(n2).Name = n2
+                        Me.cell.WorkSheet.Workbook.Names(pastedName).Name = pastedName
 
                     End If
                 End If
 
                 If Not Me.commandlauncher Is Nothing Then
-                    If n2.Contains("[") And pos2 > 0 Then
-                        n2 = n2.Substring(0, pos2)
+                    If pastedName.Contains("[") And spacePos > 0 Then
+                        pastedName = pastedName.Substring(0, spacePos)
                     End If
                     ' The edit and the formatting sit in one undo transaction, so a single undo
                     ' reverts both.
@@ -155,11 +155,11 @@ Public Class frmPasteName
 
                         ' ListSeparator keeps the argument separator matching the locale, e.g.
                         ' =GetVariableFromProgress("GLV_X";"-3") where it is ";".
-                        Me.commandlauncher.ExcelEditCell(Me.cell, "=GetVariableFromProgress(""" & n2 & """" & QDAPI.Common.ListSeparator & """" & Me.cmbProgress.SelectedItem & """)", False)
+                        Me.commandlauncher.ExcelEditCell(Me.cell, "=GetVariableFromProgress(""" & pastedName & """" & QDAPI.Common.ListSeparator & """" & Me.cmbProgress.SelectedItem & """)", False)
                     ElseIf Me.txtVersion.Visible AndAlso Me.txtVersion.Text <> "" Then
-                        Me.commandlauncher.ExcelEditCell(Me.cell, "=GetVariableFromVersion(""" & n2 & """" & QDAPI.Common.ListSeparator & """" & Me.txtVersion.Text & """)", False)
+                        Me.commandlauncher.ExcelEditCell(Me.cell, "=GetVariableFromVersion(""" & pastedName & """" & QDAPI.Common.ListSeparator & """" & Me.txtVersion.Text & """)", False)
                     Else
-                        Me.commandlauncher.ExcelEditCell(Me.cell, "=" & n2, False)
+                        Me.commandlauncher.ExcelEditCell(Me.cell, "=" & pastedName, False)
                     End If
                     Dim fcd As New FormatCellsData
                     fcd.WrapText = TriStateEx.Tri_Yes
@@ -175,11 +175,11 @@ Public Class frmPasteName
                 ' SelectedValue is set even without a command launcher, so the caller can write
                 ' the formula itself.
                 If Me.cmbProgress.Visible AndAlso Me.cmbProgress.SelectedItem <> "" Then
-                    Me.SelectedValue = "=GetVariableFromProgress(""" & n2 & """" & QDAPI.Common.ListSeparator & """" & Me.cmbProgress.SelectedItem & """)"
+                    Me.SelectedValue = "=GetVariableFromProgress(""" & pastedName & """" & QDAPI.Common.ListSeparator & """" & Me.cmbProgress.SelectedItem & """)"
                 ElseIf Me.txtVersion.Visible AndAlso Me.txtVersion.Text <> "" Then
-                    Me.SelectedValue = "=GetVariableFromVersion(""" & n2 & """" & QDAPI.Common.ListSeparator & """" & Me.txtVersion.Text & """)"
+                    Me.SelectedValue = "=GetVariableFromVersion(""" & pastedName & """" & QDAPI.Common.ListSeparator & """" & Me.txtVersion.Text & """)"
                 Else
-                    Me.SelectedValue = "=" & n2
+                    Me.SelectedValue = "=" & pastedName
                 End If
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 Me.Close()
