@@ -463,22 +463,22 @@ Partial Public Class frmNameManager
         Dim alfa As Double = Math.Log10(W) - 2.6
         alfa = If(alfa < 0, 0, alfa)
         W = (gridView.Width / (8.3 - alfa))
-        Dim resta, resta1 As Double
-        Dim dummy As Double = W * 0.33
-        grid.Cells(1, Cols.Name).ColumnWidth = dummy
+        Dim nameExcess, refersToExcess As Double
+        Dim thirdWidth As Double = W * 0.33
+        grid.Cells(1, Cols.Name).ColumnWidth = thirdWidth
         ' Name is capped at 50 and Refers To at 40, and the excess goes to Comment. At 1000 px,
         ' Refers To is cut from 41.8 to 40, so Comment gets 41.8 + 1.8 = 43.6.
-        If dummy > 50 Then
+        If thirdWidth > 50 Then
             grid.Cells(1, Cols.Name).ColumnWidth = 50
-            resta = dummy - 50
+            nameExcess = thirdWidth - 50
         End If
-        dummy = W * 0.33
+        thirdWidth = W * 0.33
         grid.Cells(1, Cols.RefersTo).ColumnWidth = W * 0.33
-        If dummy > 40 Then
+        If thirdWidth > 40 Then
             grid.Cells(1, Cols.RefersTo).ColumnWidth = 40
-            resta1 = dummy - 40
+            refersToExcess = thirdWidth - 40
         End If
-        grid.Cells(1, Cols.Comment).ColumnWidth = W * 0.33 + resta + resta1
+        grid.Cells(1, Cols.Comment).ColumnWidth = W * 0.33 + nameExcess + refersToExcess
     End Sub
 
     ''' <summary>
