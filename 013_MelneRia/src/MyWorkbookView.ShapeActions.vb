@@ -96,7 +96,6 @@ Partial Public Class MyWorkbookView
                                     End If
 
                                     If InputRange IsNot Nothing And Not Sheet2Is_Invalid Then
-                                        'Jira Ticket #266 - Bug - Translation for Prompt Message
 
                                         If CheckIfPrompt(S(5)) Then
                                             ' The array matches the input range's shape. Numbers
@@ -416,7 +415,6 @@ Partial Public Class MyWorkbookView
                                             End If
 
                                             If Not HasFailed AndAlso CheckIfPrompt(S(5)) Then
-                                                'Jira Ticket #373 - Undone tasks from 141 - Improvement
                                                 If StartDate <> Nothing Then
                                                     _CallingForm.Cloverhead.EditStartDateOfTimeFrame(StartDate, TimeFrames.ToUpper)
                                                 End If
@@ -459,7 +457,6 @@ Partial Public Class MyWorkbookView
                                         If Not QDAPI.Estimate.IsUserSheet(InputRange.Worksheet) Then
                                             common.MsgBox(My.Resources.CannotWriteToNativeSheets, MsgBoxStyle.Exclamation, My.Resources.General_Information)
                                         ElseIf CheckIfPrompt(S(5)) Then
-                                            'Jira Ticket #266 - Bug - Translation for Prompt Message
                                             Dim PW As Boolean = InputRange.Worksheet.ProtectContents()
                                             InputRange.Worksheet.Unprotect("")
                                             ' A range in another workbook is cleared directly and
@@ -748,7 +745,6 @@ Partial Public Class MyWorkbookView
                                             ' acknowledge flag set below. For this reason no
                                             ' OperationSucess message is shown in this branch.
                                             _CallingForm.Cloverhead.ChangeCalcModeTimer.Interval = 100
-                                            'Jira Ticket # 359 - bug: loading a NEW file for TEMPLATE.
                                             'frmMain.ChangeCalcModeTimer.Enabled = False does Not work, it needs beta  frmMain.ChangeCalcModeTimer.Enabled = True Though.
                                             _CallingForm.Cloverhead.ChangeCalcModeTimer.Enabled = True
                                             ' These properties are read by Cloverhead when the
@@ -804,7 +800,6 @@ Partial Public Class MyWorkbookView
                                                 HasFailed = True
                                         End Select
                                         If Not HasFailed Then
-                                            'Jira Ticket #285 - And Jira Ticket #462
                                             _CallingForm.EstimateCalc.SetMustHandleTargetValue(SetToTarget)
                                             If MustAcknowledge Then
                                                 common.MsgBox(My.Resources.OperationSucess, MsgBoxStyle.Information)
@@ -861,7 +856,6 @@ Partial Public Class MyWorkbookView
                                         If Not QDAPI.Estimate.IsUserSheet(DRange.Worksheet) Then
                                             common.MsgBox(My.Resources.CannotWriteToNativeSheets, MsgBoxStyle.Exclamation, My.Resources.General_Information)
                                         ElseIf CheckIfPrompt(S(5)) Then
-                                            'Jira Ticket #266 - Bug - Translation for Prompt Message
                                             Dim PW As Boolean = DRange.Worksheet.ProtectContents()
                                             DRange.Worksheet.Unprotect("")
                                             ' When either range is in another workbook, the copy
