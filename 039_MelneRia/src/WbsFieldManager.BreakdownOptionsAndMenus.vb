@@ -221,18 +221,18 @@ Partial Public Class WbsFieldManager
 
     Private Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
 
-        Dim tmp As String = ""
+        Dim exportFileName As String = ""
 
         ' Version 11 gets the legacy .xls format; every other value gets .xlsx. The file is then
         ' opened with whatever application is associated with that extension.
         If Elegant.Ui.MainForm.ExcelVersion = 11 Then
-            tmp = qdvApi.GetQdvTempFileName("xls", "QDVtemp_", True)
-            wbView.ActiveWorkbook.SaveAs(tmp, SpreadsheetGear.FileFormat.Excel8)
+            exportFileName = qdvApi.GetQdvTempFileName("xls", "QDVtemp_", True)
+            wbView.ActiveWorkbook.SaveAs(exportFileName, SpreadsheetGear.FileFormat.Excel8)
         Else
-            tmp = qdvApi.GetQdvTempFileName("xlsx", "QDVtemp_", True)
-            wbView.ActiveWorkbook.SaveAs(tmp, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+            exportFileName = qdvApi.GetQdvTempFileName("xlsx", "QDVtemp_", True)
+            wbView.ActiveWorkbook.SaveAs(exportFileName, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
         End If
-        System.Diagnostics.Process.Start(tmp)
+        System.Diagnostics.Process.Start(exportFileName)
 
     End Sub
 
