@@ -528,11 +528,11 @@ Public Class clDynamicScrolling
                 ' The row is removed from the cached list of every sort and filter, so switching
                 ' back to another one does not show deleted rows.
                 For Each key In _scrollingKeys
-                    Dim tmp As List(Of Long) = key.Value
-                    If tmp Is Nothing Then Continue For
-                    keyIdx = tmp.IndexOf(rowid)
+                    Dim keyRowIds As List(Of Long) = key.Value
+                    If keyRowIds Is Nothing Then Continue For
+                    keyIdx = keyRowIds.IndexOf(rowid)
                     If keyIdx <> C_INDEX_NOT_FOUND Then
-                        tmp.RemoveAt(keyIdx)
+                        keyRowIds.RemoveAt(keyIdx)
                     End If
                 Next
 
