@@ -350,7 +350,7 @@ Partial Public Class MainForm
                 If Not TypeOf SubControlButton Is Separator Then
                     ' Only RibbonGroup children receive Spreading, so Estimate controls inside
                     ' a ribbon group get it.
-                    EnableHandleControl(Cell, View, Context, CurrentSettings, DisableControls, CType(SubControlButton, Control), locked, Context2, ProfileInfo, Spreading)
+                    EnableHandleControl(Cell, View, Context, CurrentSettings, DisableControls, SubControlButton, locked, Context2, ProfileInfo, Spreading)
                 End If
             Next
         ElseIf TypeOf Control Is Panel Then
