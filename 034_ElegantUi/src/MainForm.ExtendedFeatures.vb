@@ -503,9 +503,7 @@ Partial Public Class MainForm
                     ' The serializer is built for the MacroInfo type, so the XML root must match
                     ' MacroInfo or Deserialize throws and the Catch returns Nothing.
                     Dim serializer As New XmlSerializer(New MacroInfo().GetType())
-                    Dim MyMacroInfo As New MacroInfo()
-                    MyMacroInfo = DirectCast(serializer.Deserialize(reader), MacroInfo)
-                    Return MyMacroInfo
+                    Return DirectCast(serializer.Deserialize(reader), MacroInfo)
                 End Using
             Else
                 Return Nothing
