@@ -67,7 +67,6 @@ Public Class frmSearch
     ''' <returns>index of the first visible sheet</returns>
     ''' <remarks></remarks>
     Private Function GetFirstVisibleSheet(ByVal StartingSheet As Integer) As Integer
-        Dim rstSheets As Integer
         Dim i As Integer
 
         i = StartingSheet
@@ -77,8 +76,7 @@ Public Class frmSearch
         If StartingSheet > FirstSheet Then
             Do While i <= Me.wbview.ActiveWorkbook.Worksheets.Count - 1
                 If Me.wbview.ActiveWorkbook.Worksheets(i).Visible = SpreadsheetGear.SheetVisibility.Visible Then
-                    rstSheets = i
-                    Return rstSheets
+                    Return i
                 End If
                 i = i + 1
             Loop
@@ -86,8 +84,7 @@ Public Class frmSearch
                 i = 0
                 Do While i <= FirstSheet
                     If Me.wbview.ActiveWorkbook.Worksheets(i).Visible = SpreadsheetGear.SheetVisibility.Visible Then
-                        rstSheets = i
-                        Return rstSheets
+                        Return i
                     End If
                     i = i + 1
                 Loop
@@ -95,16 +92,14 @@ Public Class frmSearch
         ElseIf StartingSheet < FirstSheet Then
             Do While i <= FirstSheet
                 If Me.wbview.ActiveWorkbook.Worksheets(i).Visible = SpreadsheetGear.SheetVisibility.Visible Then
-                    rstSheets = i
-                    Return rstSheets
+                    Return i
                 End If
                 i = i + 1
             Loop
         End If
 
         ' Returning FirstSheet tells ActivateNextSheet that the round is complete.
-        rstSheets = FirstSheet
-        Return rstSheets
+        Return FirstSheet
     End Function
 
     ''' <summary>
