@@ -98,7 +98,7 @@ Public Class frmOpenMacro
    ''' </summary>
    Public Sub RefreshMacroList(ByVal KeepItemAsSelected As Boolean)
       Dim MyString As String = ""
-      If KeepItemAsSelected = True Then 'Bug 0976 K
+      If KeepItemAsSelected = True Then
          ' The ID is captured before Items.Clear, because clearing drops the selection.
          MyString = GetSelectedID
       End If
@@ -135,7 +135,6 @@ Public Class frmOpenMacro
                 ' If nothing was selected before the refresh, nothing is re-selected and no sort
                 ' is run.
                 If MyString <> "" Then
-               'bug 0976 K
                     If lstFiles.Items.Count > 0 Then
                         ColumnClick(lstFiles, SortColumn)
                         For Each Yourlistviewitem As ListViewItem In lstFiles.Items
@@ -172,7 +171,7 @@ Public Class frmOpenMacro
             If DirectCast(MacroOwner, IMacroContainer).IsMacroEditableInQdv(Name, "#NORMAL#" & MyID) = True Then
                InitializeEditor()
                EditorConnector.OpenMacro(MacroOwner, Name, MyID)
-               Me.Close() 'bug 0178
+               Me.Close()
             Else
                lstFiles.SelectedItems.Item(0).Selected = True
                lstFiles.SelectedItems(0).Focused = True
@@ -215,9 +214,7 @@ Public Class frmOpenMacro
       Dim editorProvider As IEditorProvider
 
       If Not EditorConnector.IsEditorOpened Then
-         ' Bug 0468 R- Start
          DirectCast(EditorConnector, IEditorServer).DisconnectEditor()
-         ' Bug 0468 R- End
          editorProvider = New RemotingEditorProvider(EditorConnector)
          editorProvider.CreateEditor()
          editorProvider.WaitUntilEditorIsConnected(120)
@@ -230,7 +227,7 @@ Public Class frmOpenMacro
 
          ' Because new macro creation automatically opens them, we do not need to open them from this window.
          EditorConnector.OpenNewMacro(MacroOwner)
-         Me.Close() 'bug 0178
+         Me.Close()
       Else
          QDAPI.Common.MsgBox(My.Resources.NoEstimateIsOpen, MsgBoxStyle.Information, My.Resources.General_Information)
       End If
@@ -304,7 +301,6 @@ Public Class frmOpenMacro
                         Exit Sub
                     End Try
                 End If
-                'End bug 0672
 
                 Try
                     ' A failed extraction only shows a message. The existence check below decides
@@ -450,7 +446,6 @@ Public Class frmOpenMacro
             Catch ex As Exception
                 QDAPI.Common.MsgBox(ex.Message, MsgBoxStyle.Exclamation)
             End Try
-            'end bug 1716
       End If
 
    End Sub
