@@ -614,7 +614,6 @@ Public Class Utility
     ''' </summary>
     Public Shared Function ReferencesOnRow(formula As String, row As Integer) As Boolean
         formula = formula.ToUpper
-        'CR bug 1716
         formula = formula.Replace("NUM2WORDS", "")
         Dim res As String = ""
         Dim IsInTextRegion As Boolean = False
