@@ -161,34 +161,34 @@ Public Class frmCustomHeader
     End Sub
 
     Private Function CombineTextAndFormat(ByVal ctrl As System.Windows.Forms.TextBox) As String
-        Dim formar As String = ""
+        Dim headerCode As String = ""
         ' Calibri regular at size 11 is the default and is written with no prefix. "Regular" fills
         ' the style slot when there is neither bold nor italic.
         If ctrl.Font.Name <> "Calibri" OrElse ctrl.Font.Bold OrElse ctrl.Font.Italic Then
-            formar = "&""" + ctrl.Font.Name + ","
-            If ctrl.Font.Bold Then formar += "Bold "
-            If ctrl.Font.Italic Then formar += "Italic "
-            If formar.EndsWith(",") Then formar += "Regular "
-            formar = formar.TrimEnd
-            formar += """"
+            headerCode = "&""" + ctrl.Font.Name + ","
+            If ctrl.Font.Bold Then headerCode += "Bold "
+            If ctrl.Font.Italic Then headerCode += "Italic "
+            If headerCode.EndsWith(",") Then headerCode += "Regular "
+            headerCode = headerCode.TrimEnd
+            headerCode += """"
         End If
         ' A size outside fontsizes is silently dropped, so it reads back as 11.
         If ctrl.Font.Size <> 11 Then
             If fontsizes.Contains(CInt(ctrl.Font.Size).ToString) Then
-                formar += "&" + CInt(ctrl.Font.Size).ToString
+                headerCode += "&" + CInt(ctrl.Font.Size).ToString
             End If
         End If
         ' Example: Arial bold 14 with "Page &[Page]" is stored as "&""Arial,Bold""&14Page &P".
-        formar += ctrl.Text
-        formar = formar.Replace("&[Page]", "&P")
-        formar = formar.Replace("&[Pages]", "&N")
-        formar = formar.Replace("&[Date]", "&D")
-        formar = formar.Replace("&[Time]", "&T")
-        formar = formar.Replace("&[Path]", "&Z")
-        formar = formar.Replace("&[File]", "&F")
-        formar = formar.Replace("&[Scenario]", "&S")
+        headerCode += ctrl.Text
+        headerCode = headerCode.Replace("&[Page]", "&P")
+        headerCode = headerCode.Replace("&[Pages]", "&N")
+        headerCode = headerCode.Replace("&[Date]", "&D")
+        headerCode = headerCode.Replace("&[Time]", "&T")
+        headerCode = headerCode.Replace("&[Path]", "&Z")
+        headerCode = headerCode.Replace("&[File]", "&F")
+        headerCode = headerCode.Replace("&[Scenario]", "&S")
 
-        Return formar
+        Return headerCode
     End Function
 
     Private Sub frmCustomHeader_Load(sender As Object, e As EventArgs) Handles MyBase.Load
