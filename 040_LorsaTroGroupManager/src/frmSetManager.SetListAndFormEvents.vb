@@ -479,23 +479,23 @@ Partial Public Class frmSetManager
         If rowIdx < 2 Or rowIdx > MaxRow Then
             Exit Sub
         End If
-        Dim AlloVal As String = "0"
+        Dim quantityText As String = "0"
         ' Without a digit, the quantity toggles: a 0 in column 0 becomes "1", and anything else
         ' becomes "0".
         If digit = vbNullChar Then
-            If GroupSheet.Cells(rowIdx, 0).Value = 0 Then AlloVal = "1"
+            If GroupSheet.Cells(rowIdx, 0).Value = 0 Then quantityText = "1"
         Else
             ' While Ctrl stays held, digits accumulate. Ctrl+1 then Ctrl+2 gives "12". Releasing
             ' Ctrl resets this in KeyUp.
             If mSelectingArticle Then
-                AlloVal = GroupSheet.Cells(rowIdx, ColQuantity).Text & digit
+                quantityText = GroupSheet.Cells(rowIdx, ColQuantity).Text & digit
             Else
-                AlloVal = CStr(digit)
+                quantityText = CStr(digit)
             End If
             mSelectingArticle = True
 
         End If
-        AdaptQuantity(AlloVal)
+        AdaptQuantity(quantityText)
     End Sub
 
     Private Sub frmGroupManager_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _
