@@ -143,9 +143,8 @@ Public Class MDIChildHandler
 
 
     Public Shared Sub AddForm(frm As Form, Optional adaptWinSelection As Boolean = True)
-        Dim MyMainform As MainForm = MainFormInstance
         ' MdiParent must be set before PositionNewForm, which reads newForm.Parent.
-        frm.MdiParent = MyMainform
+        frm.MdiParent = MainFormInstance
         If adaptWinSelection Then
             PositionNewForm(frm)
         End If
