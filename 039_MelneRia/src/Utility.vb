@@ -1491,8 +1491,7 @@ Public Class Utility
     Public Shared Function GetWordDocumentToImport() As String
         Dim frmOpenFile As New OpenFileDialog
         frmOpenFile.Title = My.Resources.OpenFileToImportFrom
-        Dim filter As String = My.Resources.FILEDIALOG_WORD_FILTER
-        frmOpenFile.Filter = filter
+        frmOpenFile.Filter = My.Resources.FILEDIALOG_WORD_FILTER
         frmOpenFile.CheckFileExists = True
         frmOpenFile.ShowDialog()
 
