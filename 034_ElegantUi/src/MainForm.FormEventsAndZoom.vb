@@ -534,8 +534,7 @@ Partial Public Class MainForm
                     ' the caption and image as they were.
                     If tgnButton.Pressed Then
                         'set the caption and image of drpDwn
-                        Dim img As Image = tgnButton.DefaultLargeImage
-                        drpDwn.DefaultLargeImage = img
+                        drpDwn.DefaultLargeImage = tgnButton.DefaultLargeImage
                         drpDwn.Text = tgnButton.Text
                         drpDwn.DescriptionText = tgnButton.DescriptionText
                     End If
@@ -593,9 +592,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ShowContextualTabsCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ShowContextualTabsCheckBox.CheckedChanged
-        Dim visible As Boolean = ShowContextualTabsCheckBox.Checked
-
-        ReportingContextualTab.Visible = visible
+        ReportingContextualTab.Visible = ShowContextualTabsCheckBox.Checked
 
     End Sub
 
