@@ -190,8 +190,7 @@ Partial Public Class WbsFieldManager
         ' Validation list for field content as formula (telling which other fields with quantity of realisation can be used in the formula)
         Dim lstVals As New List(Of String)
         For Each fld In Me.fieldsRepository.Validator.GetValidProgressFields(Me.editedFields.Values)
-            Dim mnemo = fld.Mnemonic
-            lstVals.Add(mnemo)
+            lstVals.Add(fld.Mnemonic)
         Next
         ' The blank entry sorts first with the default string order, so the list offers an empty
         ' choice.
