@@ -511,9 +511,9 @@ Partial Public Class frmSelectDatabase
                 ' The file name is appended with no separator, so _currentDirectoryCmb must
                 ' already end with one. For example, "C:\Db\" becomes
                 ' "C:\Db\GeneralDerogate.xlsx".
-                Dim tmp = _currentDirectoryCmb & "GeneralDerogate.xlsx"
+                Dim derogateFilePath = _currentDirectoryCmb & "GeneralDerogate.xlsx"
                 Try
-                    Dim fileinfo = New IO.FileInfo(tmp)
+                    Dim fileinfo = New IO.FileInfo(derogateFilePath)
                     Dim fileexist = fileinfo.Exists
                     Dim writeOK = fileinfo.IsReadOnly
                     ' The checkbox is visible when the file is absent, or when it exists and is
