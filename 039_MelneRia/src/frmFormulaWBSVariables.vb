@@ -213,14 +213,14 @@ Public Class frmFormulaWBSVariables
                     ' "." becomes the decimal separator before CDbl, which parses with the current
                     ' culture, so "1.5" also reads as 1.5 where the comma is the separator. Any
                     ' value CDbl rejects is shown as 1E+70 instead of failing.
-                    Dim dummy As String = CollSorted("QEVAL").Replace(".", QDAPI.Common.DecimalSeparator)
-                    Dim dummyOutput As Double
+                    Dim valueText As String = CollSorted("QEVAL").Replace(".", QDAPI.Common.DecimalSeparator)
+                    Dim numericValue As Double
                     Try
-                        dummyOutput = CDbl(dummy)
+                        numericValue = CDbl(valueText)
                     Catch ex As Exception
-                        dummyOutput = 1.0E+70
+                        numericValue = 1.0E+70
                     End Try
-                    Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 1).Value = dummyOutput
+                    Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 1).Value = numericValue
                     Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 2).Value = My.Resources.Resources.Set_JustSet
                 End If
                 i += 1
@@ -237,15 +237,15 @@ Public Class frmFormulaWBSVariables
                     Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 1).Value = "'" & (pair.Value).ToString.Replace("""", "")
                     Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 2).Value = My.Resources.Resources.Set_JustSet
                 Else
-                    Dim dummy As String = pair.Value.Replace(".", QDAPI.Common.DecimalSeparator)
-                    Dim dummyOutput As Double
+                    Dim valueText As String = pair.Value.Replace(".", QDAPI.Common.DecimalSeparator)
+                    Dim numericValue As Double
                     Try
-                        dummyOutput = CDbl(dummy)
+                        numericValue = CDbl(valueText)
                     Catch ex As Exception
-                        dummyOutput = 1.0E+70
+                        numericValue = 1.0E+70
                     End Try
 
-                    Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 1).Value = dummyOutput
+                    Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 1).Value = numericValue
                     Me.wbViewWBSVariables.ActiveWorksheet.Cells(i, 2).Value = My.Resources.Resources.Set_JustSet
                 End If
                 i += 1
