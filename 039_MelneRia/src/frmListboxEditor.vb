@@ -17,8 +17,8 @@ Public Class frmListboxEditor
         End If
         ' Only CR/LF at the ends is trimmed, so blank lines between entries still become empty
         ' entries; "a\r\nb\r\n" gives "a|b".
-        Dim temp As String = txtList.Text.Trim(ControlChars.Cr, ControlChars.Lf)
-        ListboxData = temp.Replace(vbCrLf, "|")
+        Dim trimmedList As String = txtList.Text.Trim(ControlChars.Cr, ControlChars.Lf)
+        ListboxData = trimmedList.Replace(vbCrLf, "|")
 
         If AllowUnitsAndFreeInput Then
             If chkUnits.Checked Then
@@ -69,12 +69,12 @@ Public Class frmListboxEditor
     End Sub
 
     Private Sub btnInfo_MouseHover(sender As Object, e As EventArgs) Handles btnInfo.MouseHover
-        Dim tmp As Point
+        Dim hintLocation As Point
         ' This puts the hint label left of the button with a 3 px gap, 16 px below the button's
         ' top.
-        tmp.X = btnInfo.Location.X - Me.lblText.Width - 3
-        tmp.Y = btnInfo.Location.Y + 16
-        Me.lblText.Location = tmp
+        hintLocation.X = btnInfo.Location.X - Me.lblText.Width - 3
+        hintLocation.Y = btnInfo.Location.Y + 16
+        Me.lblText.Location = hintLocation
         Me.lblText.Visible = True
     End Sub
 
