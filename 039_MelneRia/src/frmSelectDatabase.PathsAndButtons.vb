@@ -601,23 +601,23 @@ Partial Public Class frmSelectDatabase
     Private Sub GenerateGeneralDerogate(BrowserFromLocalExist As Boolean)
         For Each ks As ListViewItem In lwDatabases.Items
             Dim prefix As New PrefixXlsx
-            Dim temp As New PrefixXlsx
+            Dim entry As New PrefixXlsx
             ' Entries are matched by Name alone, whatever their nbPath. A matched entry is
             ' overwritten in the list and takes the current SelectedPathNo. Each list item needs
             ' at least five columns.
             prefix = ListGeneralDerogate.Find(Function(g) g.Name = ks.SubItems(0).Text)
-            If Not IsNothing(prefix) Then temp = prefix
-            temp.nbPath = SelectedPathNo
-            temp.Name = ks.SubItems(0).Text
-            temp.DateFile = ks.SubItems(1).Text
-            temp.Version = Val(ks.SubItems(2).Text)
-            temp.FullName = ks.SubItems(3).Text
-            temp.Prefix = ks.SubItems(4).Text
+            If Not IsNothing(prefix) Then entry = prefix
+            entry.nbPath = SelectedPathNo
+            entry.Name = ks.SubItems(0).Text
+            entry.DateFile = ks.SubItems(1).Text
+            entry.Version = Val(ks.SubItems(2).Text)
+            entry.FullName = ks.SubItems(3).Text
+            entry.Prefix = ks.SubItems(4).Text
             If IsNothing(prefix) Then
-                ListGeneralDerogate.Add(temp)
+                ListGeneralDerogate.Add(entry)
             Else
                 Dim index = ListGeneralDerogate.FindIndex(Function(g) g.Name = ks.SubItems(0).Text)
-                ListGeneralDerogate(index) = temp
+                ListGeneralDerogate(index) = entry
             End If
         Next
     End Sub
