@@ -664,9 +664,9 @@ Partial Public Class frmSelectDatabase
                             ' The index advances for each option entry tried, so an unresolved
                             ' one is skipped and the next empty slot takes the following entry.
                             If OptionIndexFavorite < nbDB Then
-                                Dim tmp As List(Of String) = _estimateOptions.FavoriteDatabases.GetRange(OptionIndexFavorite, 1)
+                                Dim favoriteRange As List(Of String) = _estimateOptions.FavoriteDatabases.GetRange(OptionIndexFavorite, 1)
 
-                                Dim databaseInfoOptions = FavoritesUtility.GetDatabaseInfo(_myAPI, tmp(0))
+                                Dim databaseInfoOptions = FavoritesUtility.GetDatabaseInfo(_myAPI, favoriteRange(0))
                                 If databaseInfoOptions IsNot Nothing Then
 
                                     ' A database already in the list is only selected, never added
