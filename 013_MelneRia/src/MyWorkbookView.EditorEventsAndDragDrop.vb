@@ -484,17 +484,17 @@ Partial Public Class MyWorkbookView
             ' Enter with an autolist present always reports the entry, so the host receives
             ' AutoListValue even when the text is unchanged.
             If originalText <> myText.Text OrElse (ChangeAlwaysWhenAutolist AndAlso helpresult <> False) Then valueChanged = True
-            Dim tmp As String = myText.Text
+            Dim entryText As String = myText.Text
             ' This strips trailing line breaks. For example, "abc" followed by CR LF becomes
             ' "abc". Stripping alone counts as a change.
-            For checkpos As Integer = tmp.Length To 1 Step -1
-                Dim G As String = Mid(tmp, checkpos, 1)
+            For checkpos As Integer = entryText.Length To 1 Step -1
+                Dim G As String = Mid(entryText, checkpos, 1)
                 If G <> vbCr AndAlso G <> vbLf Then
-                    tmp = Strings.Left(tmp, checkpos)
+                    entryText = Strings.Left(entryText, checkpos)
                     Exit For
                 End If
             Next
-            If myText.Text <> tmp Then valueChanged = True
+            If myText.Text <> entryText Then valueChanged = True
             Controls.Remove(myText)
             myText.Dispose()
             myText = Nothing
@@ -503,26 +503,26 @@ Partial Public Class MyWorkbookView
             ' sign and is left as typed.
             If ActiveCell.NumberFormat.EndsWith("%") AndAlso Not ActiveCell.NumberFormat.EndsWith("\%") Then
                 'Dont take care of "\%"
-                If tmp.EndsWith("%") Then
-                    Dim WithoutPercentSign As String = tmp.Substring(0, tmp.Length - 1)
-                    If IsNumeric(WithoutPercentSign) Then tmp = WithoutPercentSign
+                If entryText.EndsWith("%") Then
+                    Dim WithoutPercentSign As String = entryText.Substring(0, entryText.Length - 1)
+                    If IsNumeric(WithoutPercentSign) Then entryText = WithoutPercentSign
                 End If
-                If IsNumeric(tmp) Then
-                    Dim x As Double = CDbl(tmp)
+                If IsNumeric(entryText) Then
+                    Dim x As Double = CDbl(entryText)
                     x /= 100
-                    tmp = x.ToString
+                    entryText = x.ToString
                 End If
             End If
             Me.Select()
             If valueChanged Then
                 Dim myEventParams As New myEventParams
-                myEventParams.entry = tmp
+                myEventParams.entry = entryText
                 myEventParams.AutoListValue = selectedvalue
                 If Behavior.ConvertDateEntriesToOADate Then
                     ' If the text cannot be read as a date, the entry is passed on as plain text.
                     Try ' enter dates only written with two digits e.g 2.3.16 means the year 2016 not 0016
                         If ActiveCell.NumberFormatType = NumberFormatType.Date OrElse ActiveCell.NumberFormatType = NumberFormatType.DateTime Then
-                            Dim myDate As DateTime = CDate(tmp)
+                            Dim myDate As DateTime = CDate(entryText)
                             myEventParams.entry = myDate.ToOADate().ToString
                         End If
                     Catch ex As Exception
@@ -540,7 +540,7 @@ Partial Public Class MyWorkbookView
         Dim valuechanged As Boolean = False
         If ListMode Then
             LeaveEditMode(ListMode)
-            Dim tmp As String = ""
+            Dim entryText As String = ""
             Select Case myList.ValidationInfo.ListKind
                 Case ValidationListKind.List
                     ' An item written as "<...>" is always reported as an entry, even when the
@@ -554,7 +554,7 @@ Partial Public Class MyWorkbookView
                     valuechanged = myList.OriginalSelectionDiffersFromCurrent()
             End Select
             If valuechanged Then
-                tmp = myList.GetTextFromSelectedItems()
+                entryText = myList.GetTextFromSelectedItems()
             End If
             Controls.Remove(myList.ListBox)
             myList.ListBox.Dispose()
@@ -562,7 +562,7 @@ Partial Public Class MyWorkbookView
             Me.Select()
             If valuechanged Then
                 Dim myEventParams As New myEventParams
-                myEventParams.entry = tmp
+                myEventParams.entry = entryText
                 RaiseEvent MyEndEdit(Me, myEventParams)
                 returnValue = Not myEventParams.cancel
             Else
