@@ -1597,19 +1597,19 @@ Friend Class ArticleWbkView
     Private Sub GetColumnDefinitionMapInternal()
         VarCols = ActiveArticleDatabase.GetColumnDefinitionMap()
         Dim a As ColumnDefiner = VarCols("RowID")
-        Dim smplp As Integer = a.PositionOfField
+        Dim rowIdPosition As Integer = a.PositionOfField
         ' RowID is never shown as a normal column. If it has a visible position, it is taken out
         ' and every later visible column shifts left by one. Example: RowID at 3 and columns at 4
         ' and 5 become columns at 3 and 4.
-        If smplp > 0 Then
+        If rowIdPosition > 0 Then
             a.PositionOfField = -1
             VarCols("RowID") = a
-            Dim dn As Integer = smplp
+            Dim nextPosition As Integer = rowIdPosition
             ' Order By buffers all values before the loop starts, so writing back into VarCols
             ' here does not break the enumeration.
-            For Each k As ColumnDefiner In (From t As ColumnDefiner In VarCols.Values Where t.PositionOfField > smplp Order By t.PositionOfField)
-                k.PositionOfField = dn
-                dn = dn + 1
+            For Each k As ColumnDefiner In (From t As ColumnDefiner In VarCols.Values Where t.PositionOfField > rowIdPosition Order By t.PositionOfField)
+                k.PositionOfField = nextPosition
+                nextPosition = nextPosition + 1
                 VarCols(k.ColumnId) = k
             Next
         End If
