@@ -1579,9 +1579,9 @@ Public Class frmArticleManager
     ''' </summary>
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
         If e.KeyCode = Keys.Decimal And DecimalSeparator = "," Then
-            Dim me1 As New KeyEventArgs(Keys.Oemcomma Or If(e.Control, Keys.Control, Keys.None))
+            Dim commaArgs As New KeyEventArgs(Keys.Oemcomma Or If(e.Control, Keys.Control, Keys.None))
             KeysDecimal = True
-            MyBase.OnKeyDown(me1)
+            MyBase.OnKeyDown(commaArgs)
         Else
             KeysDecimal = False
             MyBase.OnKeyDown(e)
@@ -1591,8 +1591,8 @@ Public Class frmArticleManager
 
     Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
         If e.KeyCode = Keys.Decimal And KeysDecimal Then
-            Dim me1 As New KeyEventArgs(Keys.Oemcomma Or If(e.Control, Keys.Control, Keys.None))
-            MyBase.OnKeyUp(me1)
+            Dim commaArgs As New KeyEventArgs(Keys.Oemcomma Or If(e.Control, Keys.Control, Keys.None))
+            MyBase.OnKeyUp(commaArgs)
         Else
             MyBase.OnKeyUp(e)
         End If
