@@ -711,7 +711,7 @@ Public Class frmCreateSet
                                          GroupPars.Manufacturer, GroupPars.UserField, GroupPars.KeepDepths)
 
             Dim image() As Byte = clGroupSupport.CreateDefaultWbook(Me.ArticlesImage, lstExtraFields.CheckedItems.Count, GroupPars.KeepDepths, False, False)
-            Dim surbytes() As Byte = myAPI.CompressByteArray(image, "MyName")
+            Dim compressedImage() As Byte = myAPI.CompressByteArray(image, "MyName")
             Dim Params As New Dictionary(Of String, Object)
             Params.Add("RowID", _RowID)
             If GroupPars.Unit <> "" Then
@@ -753,7 +753,7 @@ Public Class frmCreateSet
             End If
             ' SetImage is added last, after all field values, and everything is then written in
             ' one WriteGroupInfo call.
-            Params.Add("SetImage", surbytes)
+            Params.Add("SetImage", compressedImage)
             GroupDB.WriteGroupInfo(Params)
 
             ' For GroupManager only. To go to Database and OK
