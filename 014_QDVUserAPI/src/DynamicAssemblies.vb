@@ -137,8 +137,7 @@ Friend Class DynamicAssemblies
     Private Shared Function GetChecksum(ByVal FileName As String) As String
         Using stream As FileStream = File.OpenRead(FileName)
             Dim sha As New System.Security.Cryptography.SHA1Managed()
-            Dim checksum As String = BitConverter.ToString(sha.ComputeHash(stream)).Replace("-", String.Empty)
-            Return checksum
+            Return BitConverter.ToString(sha.ComputeHash(stream)).Replace("-", String.Empty)
         End Using
     End Function
 
@@ -398,8 +397,7 @@ Friend Class DynamicAssemblies
             ' Macros\es\Foo.resources.dll for Foo.dll and culture es.
             If File.Exists(path) Then
                 Dim firtLoad As Boolean = True
-                Dim assy = GetOrCreateAssembly(path, firtLoad)
-                Return assy
+                Return GetOrCreateAssembly(path, firtLoad)
             Else
                 'try embedded
                 'EMBEDDED_SATELLITE_ASSEMBLY PREFIX CONVENTION ON COMPILING
@@ -411,8 +409,7 @@ Friend Class DynamicAssemblies
                         ' The "@" suffix keeps the embedded satellite's cache path distinct from
                         ' any real file path.
                         Dim embeddedVirtualFullPath = $"{parentInstanceInfo.DllFileFullPath}@{embeddedResName}"
-                        Dim assy = GetOrCreateAssembly(strm, embeddedVirtualFullPath, firtLoad)
-                        Return assy
+                        Return GetOrCreateAssembly(strm, embeddedVirtualFullPath, firtLoad)
                     End If
                 End Using
             End If
