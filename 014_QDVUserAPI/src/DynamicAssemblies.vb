@@ -79,14 +79,14 @@ Friend Class DynamicAssemblies
         Else
             ' Loading from a byte array leaves the DLL on disk unlocked. The loaded assembly stays
             ' in the AppDomain even after a newer build of the same file is loaded.
-            Dim diskAssembly = File.ReadAllBytes(DLLFileFullPath)
+            Dim dllContentBytes = File.ReadAllBytes(DLLFileFullPath)
             ' Symbols are used only when a .pdb with the same base name sits beside the DLL.
             Dim pdbFile = System.IO.Path.ChangeExtension(DLLFileFullPath, ".pdb")
             If File.Exists(pdbFile) Then
                 Dim symbols = File.ReadAllBytes(pdbFile)
-                assy = System.Reflection.Assembly.Load(diskAssembly, symbols)
+                assy = System.Reflection.Assembly.Load(dllContentBytes, symbols)
             Else
-                assy = System.Reflection.Assembly.Load(diskAssembly)
+                assy = System.Reflection.Assembly.Load(dllContentBytes)
             End If
             CacheAssembly(assy, DLLFileFullPath, crc)
             FirstLoadInThisSession = True
@@ -396,8 +396,8 @@ Friend Class DynamicAssemblies
             ' Disk lookup first, in a culture subfolder beside the macro DLL, for example
             ' Macros\es\Foo.resources.dll for Foo.dll and culture es.
             If File.Exists(path) Then
-                Dim firtLoad As Boolean = True
-                Return GetOrCreateAssembly(path, firtLoad)
+                Dim firstLoad As Boolean = True
+                Return GetOrCreateAssembly(path, firstLoad)
             Else
                 'try embedded
                 'EMBEDDED_SATELLITE_ASSEMBLY PREFIX CONVENTION ON COMPILING
@@ -405,11 +405,11 @@ Friend Class DynamicAssemblies
                 Dim embeddedResName = $"EMBEDDED_SATELLITE_ASSEMBLY.{nameToFind.CultureName}.resources.dll"
                 Using strm = args.RequestingAssembly.GetManifestResourceStream(embeddedResName)
                     If strm IsNot Nothing Then
-                        Dim firtLoad As Boolean = True
+                        Dim firstLoad As Boolean = True
                         ' The "@" suffix keeps the embedded satellite's cache path distinct from
                         ' any real file path.
                         Dim embeddedVirtualFullPath = $"{parentInstanceInfo.DllFileFullPath}@{embeddedResName}"
-                        Return GetOrCreateAssembly(strm, embeddedVirtualFullPath, firtLoad)
+                        Return GetOrCreateAssembly(strm, embeddedVirtualFullPath, firstLoad)
                     End If
                 End Using
             End If
