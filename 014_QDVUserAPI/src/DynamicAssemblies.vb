@@ -151,7 +151,7 @@ Friend Class DynamicAssemblies
     ''' </summary>
     Private Shared Function ExistsNewerAssembly(ByVal dllFullFile As String, timeToCompare As DateTime)
         Return AssemblyInstances.Values.Any(Function(i) i.DllFileFullPath.Equals(dllFullFile, StringComparison.CurrentCultureIgnoreCase) _
-                                                        AndAlso CType(timeToCompare < i.CreationTime, Boolean))
+                                                        AndAlso timeToCompare < i.CreationTime)
     End Function
 
 #End Region
