@@ -459,7 +459,7 @@ Friend Class EstimateMiniMacroPreprocessor
         For lIdxA = 0 To UBound(sLines)
             ' Words are split on single spaces, so a reference is recognised only within one
             ' word. A bracketed name containing a space is broken across two words.
-            sWords = Split(sLines(lIdxA).Trim + " ", CStr(" "))
+            sWords = Split(sLines(lIdxA).Trim + " ", " ")
             ' -- go through each word in current line
             For lIdxB = 0 To UBound(sWords)
                 Dim sW As String = Trim(sWords(lIdxB))
@@ -603,7 +603,7 @@ Friend Class EstimateMiniMacroPreprocessor
         ' Lines are not trimmed here; each already begins with its first word because the
         ' previous pass rebuilt them with single spaces.
         For lIdxA = 0 To UBound(sLines)
-            sWords = Split(sLines(lIdxA) + " ", CStr(" "))
+            sWords = Split(sLines(lIdxA) + " ", " ")
             ' -- go through each word in current line
             For lIdxB = 0 To UBound(sWords)
                 Dim sW As String = Trim(sWords(lIdxB))
