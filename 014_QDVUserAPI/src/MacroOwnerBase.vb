@@ -275,7 +275,7 @@ Friend MustInherit Class MacroOwnerBase
 				IO.File.Delete(EventsMacroFile)
 			Catch ex As Exception
 				QDAPI.Common.MsgBox(String.Format(My.Resources.CannotDeleteFile, EventsMacroFile), MsgBoxStyle.Exclamation, String.Format(My.Resources.CannotRunMacroForEvents, MacroIdentifier))
-				Return CBool(False)
+				Return False
 			End Try
 		End If
 		If IO.File.Exists(EventsMacroDllFile) Then
@@ -283,7 +283,7 @@ Friend MustInherit Class MacroOwnerBase
 				IO.File.Delete(EventsMacroDllFile)
 			Catch ex As Exception
 				QDAPI.Common.MsgBox(String.Format(My.Resources.CannotDeleteFile, EventsMacroDllFile), MsgBoxStyle.Exclamation, String.Format(My.Resources.CannotRunMacroForEvents, MacroIdentifier))
-				Return CBool(False)
+				Return False
 			End Try
 		End If
 		Try
@@ -291,7 +291,7 @@ Friend MustInherit Class MacroOwnerBase
 		Catch
 			Dim tmpSt As String = String.Format(My.Resources.CannotExtractEventsMacro, EventsMacroFile)
 			QDAPI.Common.MsgBox(tmpSt, MsgBoxStyle.Exclamation, String.Format(My.Resources.CannotRunMacroForEvents, MacroIdentifier))
-			Return CBool(False)
+			Return False
 		End Try
 
 		If IO.File.Exists(EventsMacroFile) = True Then
