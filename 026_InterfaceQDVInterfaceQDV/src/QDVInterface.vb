@@ -1842,22 +1842,19 @@ Public Class QDVInterface
 
         Public ReadOnly Property SheetName As String
             Get
-                Dim ThisSheetName As String = PrivateSheetName
-                Return ThisSheetName
+                Return PrivateSheetName
             End Get
         End Property
 
         Public ReadOnly Property SheetLocalizedName As String
             Get
-                Dim ThisSheetLocalizedName As String = PrivateSheetLocalizedName
-                Return ThisSheetLocalizedName
+                Return PrivateSheetLocalizedName
             End Get
         End Property
 
         Public ReadOnly Property SheetType() As TypeOfSheet
             Get
-                Dim ThisSheetType As TypeOfSheet = PrivateSheetType
-                Return ThisSheetType
+                Return PrivateSheetType
             End Get
         End Property
 
