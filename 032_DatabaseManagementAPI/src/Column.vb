@@ -460,8 +460,7 @@ Public Class Column
     Public ReadOnly Property LstColumns As Columns
         Get
             ' The column list is fetched on each read and is not cached.
-            Dim columnsNew As Columns = Columns.LstColumns(BelongsToID, filename)
-            Return columnsNew
+            Return Columns.LstColumns(BelongsToID, filename)
         End Get
     End Property
 
