@@ -490,7 +490,7 @@ Partial Public Class DB_API
         Catch ex As Exception
             Utility.MyError(ex, False)
         End Try
-        Return CDbl(0)
+        Return 0
     End Function
 
     'replaces the point or comma with the locale format for the number separator
