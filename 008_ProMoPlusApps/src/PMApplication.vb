@@ -388,8 +388,7 @@ Public Class PMApplication
 
     Public Function ListPermissionGranted(source As String, listPerm As PMListPermission) As Boolean
         ' The xlreports list is open to every user, whatever their permissions.
-        Dim result = CurrentUser.IsAdmin OrElse CurrentUser.HasListPermission(source, listPerm) OrElse source = ListTableEnum.xlreports.ToString()
-        Return result
+        Return CurrentUser.IsAdmin OrElse CurrentUser.HasListPermission(source, listPerm) OrElse source = ListTableEnum.xlreports.ToString()
     End Function
 
     Public Function ProjectPermissionGranted(source As String, listPerm As PMListPermission, projectLevelID As String) As Boolean
