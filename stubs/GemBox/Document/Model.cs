@@ -252,8 +252,7 @@ namespace GemBox.Document
         /// <summary>Imports an element of another document into this one.</summary>
         public T Import<T>(T source, bool deepClone, bool useDestinationStyles = false) where T : Element
         {
-            var copy = (T)source.CloneTo(this);
-            return copy;
+            return (T)source.CloneTo(this);
         }
 
         internal override string TextContent => string.Join("", Sections.Select(s => s.TextContent));
