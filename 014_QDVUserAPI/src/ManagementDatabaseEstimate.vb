@@ -90,7 +90,7 @@ Friend Class ManagementDatabaseEstimate
                 Dim numberingException As New NotSupportedException("The estimate number cannot be set, if numbering rules are applied.")
                 ' The error ID travels in Data under "QdvExceptionID" because this is not a
                 ' QdvApiException.
-                numberingException.Data.Add("QdvExceptionID", CType(25020, ErrorIDs))
+                numberingException.Data.Add("QdvExceptionID", ErrorIDs.CannotSetEstimateNumberInManagementDb)
                 Throw numberingException
             End If
 
@@ -338,7 +338,7 @@ Friend Class ManagementDatabaseEstimate
 
         If internalColumn Is Nothing Then
             Dim columnException As New ArgumentOutOfRangeException($"The specified column {columnName} doesn't exist in the table.")
-            columnException.Data.Add("QdvExceptionID", CType(25014, ErrorIDs))
+            columnException.Data.Add("QdvExceptionID", ErrorIDs.ColumnDoesntExistInManagementDb)
             Throw columnException
         End If
 

@@ -118,7 +118,7 @@ Friend Class WbsVariables
             Return result
 
         Catch ex As Exception
-            Throw New QdvApiException(String.Format("Couldn't read the WBS variable {0}.", variableName), CType(10982, ErrorIDs), ex)
+            Throw New QdvApiException(String.Format("Couldn't read the WBS variable {0}.", variableName), ErrorIDs.CannotReadWbsVariable, ex)
         End Try
 
     End Function
