@@ -315,7 +315,7 @@ Friend Class ManagementDatabaseEstimate
 
                         ' Columns of UseWhat 6 hold Julian day numbers and are returned as
                         ' DateTime.
-                        If internalColumn.UseWhatEnum = CType(6, UseWhat) Then
+                        If internalColumn.UseWhatEnum = UseWhat.datum Then
                             value = QDAPI.Common.DateTimeFromJulianDay(Convert.ToDouble(value), 0)
                         End If
 
@@ -389,7 +389,7 @@ Friend Class ManagementDatabaseEstimate
                     ' Any numeric type is widened to Double for UseWhat 0 columns, so Integer
                     ' 5 is stored as Double 5.0. TryParse reads the string produced by
                     ' ToString under the same culture.
-                    If internalColumn.UseWhatEnum = CType(0, UseWhat) AndAlso IsNumber(newValue) Then
+                    If internalColumn.UseWhatEnum = UseWhat.numeric AndAlso IsNumber(newValue) Then
                         Dim convertedNumber As Double
 
                         If Double.TryParse(newValue.ToString, convertedNumber) Then
@@ -407,7 +407,7 @@ Friend Class ManagementDatabaseEstimate
 
                         If newValue IsNot Nothing Then
                             Select Case internalColumn.UseWhatEnum
-                                Case CType(0, UseWhat)
+                                Case UseWhat.numeric
                                     If Not TypeOf newValue Is Double Then
                                         expectedException = True
                                     End If
