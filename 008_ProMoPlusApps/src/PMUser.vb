@@ -191,7 +191,7 @@ Public Class PMUser
                 UserLevelID = dr.GetString(1)
                 UserName = dr.GetString(2)
                 Administrator = dr.GetString(4)
-                _userPermissions = If(IsAdmin, CType(15, PMUserPermission), dr.GetInt32(5))
+                _userPermissions = If(IsAdmin, PMUserPermission.All, dr.GetInt32(5))
                 AuthLevel = dr.GetInt32(6)
                 UserType = dr.GetByte(8)
                 Password = If(UserType = PMUserType.Application, dr.GetString(3), "")
