@@ -581,7 +581,7 @@ Partial Friend Class Wbs
             ' Free is always set and each Allow flag adds one context. AllowBranches with
             ' AllowTotals gives Free Or Structure Or Totals. The previous edit context is
             ' replaced, not merged.
-            Dim newEditContext As Ixdaza.CommonApi.WbsFieldAllowedContext = CType(0, Ixdaza.CommonApi.WbsFieldAllowedContext)
+            Dim newEditContext As Ixdaza.CommonApi.WbsFieldAllowedContext = Ixdaza.CommonApi.WbsFieldAllowedContext.None
             newEditContext = newEditContext Or Ixdaza.CommonApi.WbsFieldAllowedContext.Free
 
             If AllowBranches Then newEditContext = newEditContext Or Ixdaza.CommonApi.WbsFieldAllowedContext.Structure
