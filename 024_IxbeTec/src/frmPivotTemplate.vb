@@ -288,7 +288,7 @@ Public Class frmPivotTemplate
 
         ' Centres a 16 x 12 point box in the cell. For example, a cell spanning 100 to 148 points
         ' gets a left edge at 124 - 8 = 116.
-        Dim shape As IShape = wsheet.Shapes.AddFormControl(FormControlType.CheckBox, CDbl((cleft + cRight) / 2 - cwidth / 2), CDbl((cTop + cBottom) / 2 - cheight / 2), cwidth, cheight)
+        Dim shape As IShape = wsheet.Shapes.AddFormControl(FormControlType.CheckBox, (cleft + cRight) / 2 - cwidth / 2, (cTop + cBottom) / 2 - cheight / 2, cwidth, cheight)
         shape.TextFrame.Characters.Text = ""
 
         ' The cell value is read before the control is linked and written back afterwards, so the
