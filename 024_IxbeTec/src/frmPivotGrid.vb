@@ -687,7 +687,7 @@ Public Class frmPivotGrid
         Dim filelist As List(Of String) = rcent.ProfileFiles
         cmbTemplate.Items.AddRange(filelist.ToArray)
         If filelist.Contains(CurrentTemplate) Then
-            cmbTemplate.SelectedItem = CType(CurrentTemplate, Object)
+            cmbTemplate.SelectedItem = CurrentTemplate
         Else
             If cmbTemplate.Items.Count > 0 Then
                 cmbTemplate.SelectedIndex = 0
