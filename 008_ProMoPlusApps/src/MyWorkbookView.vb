@@ -631,7 +631,7 @@ Public Class MyWorkbookView
 					If Not entry Is Nothing Then
 						Select Case entry.Type
 							Case PMControlType.TEXTBOX
-								Dim newValue As String = CStr(myEditControl.Text)
+								Dim newValue As String = myEditControl.Text
 								' This reverses the times-100 scaling of percentage cells done
 								' when the editor opened. Typing 25 reports 0.25. Unparsable text
 								' is reported as typed.
