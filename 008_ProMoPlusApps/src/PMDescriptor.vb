@@ -780,7 +780,7 @@ Public Class PMDescriptor
                             shName), ViewModeE), False).Where(
                             Function(c) c.CellAddress = cellAddress AndAlso Not c.Visible).Select(Function(c) c).FirstOrDefault
                 Dim inactifControl = PMInactiveControls(kcle).Where(
-                            Function(c) c.Visible AndAlso CStr(c.Parent.Name).ToLower = shName).Select(Function(c) c).FirstOrDefault
+                            Function(c) c.Visible AndAlso c.Parent.Name.ToLower = shName).Select(Function(c) c).FirstOrDefault
 
                 If activeControl IsNot Nothing AndAlso inactifControl IsNot Nothing Then
                     CommonUtility.WriteToLog(String.Format("    Switch controls {0}({1}) - {2}({3})", activeControl.ControlName, activeControl.ColumnName, inactifControl.ControlName, inactifControl.ColumnName))
@@ -1004,7 +1004,7 @@ Public Class PMDescriptor
         If String.IsNullOrEmpty(colName) Then Return Nothing
 
         Dim ctl As PMControl = (From c As PMControl In Me.PMcontrols.Values
-                                Where c.ColumnName = colName AndAlso CStr(c.Parent.Name).ToLower = view.ToString).FirstOrDefault
+                                Where c.ColumnName = colName AndAlso c.Parent.Name.ToLower = view.ToString).FirstOrDefault
         Return ctl
     End Function
 
@@ -1036,7 +1036,7 @@ Public Class PMDescriptor
     Public Function GetPMControl(ByVal rng As IRange) As PMControl
         If rng Is Nothing Then Return Nothing
         Dim ctl As PMControl = Nothing
-        PMcontrols.TryGetValue(CStr(rng.Worksheet.Name.ToLower + "." + rng.EntireMergeArea.Address), ctl)
+        PMcontrols.TryGetValue(rng.Worksheet.Name.ToLower + "." + rng.EntireMergeArea.Address, ctl)
         Return ctl
     End Function
 
