@@ -518,18 +518,16 @@ Public Class MyWorkbookView
 
 				If _editMode Then
 					Dim Height As Double = bottom - top
-					' Left2 holds the vertical position and Top2 the horizontal one. Point(Top2,
-					' Left2) below is therefore (x, y).
 					Dim Width As Double = right - Math.Max(left, 0) + 1
-					Dim Left2 As Integer = CInt((top - scrollTop) + splitTop)
+					Dim editorTop As Integer = CInt((top - scrollTop) + splitTop)
 					' The editor is clipped at the view's edge, leaving room for a visible scroll
 					' bar.
-					If Left2 + Height > Me.Height Then
-						Height = Me.Height - Left2 - (If(Me.ActiveWorkbookWindowInfo.DisplayHorizontalScrollBar, SystemInformation.HorizontalScrollBarHeight, 0))
+					If editorTop + Height > Me.Height Then
+						Height = Me.Height - editorTop - (If(Me.ActiveWorkbookWindowInfo.DisplayHorizontalScrollBar, SystemInformation.HorizontalScrollBarHeight, 0))
 					End If
-					Dim Top2 As Integer = Math.Max(CInt(left - scrollLeft + splitLeft), 0)
-					If Top2 + Width > Me.Width Then
-						Width = Me.Width - Top2 - (If(Me.ActiveWorkbookWindowInfo.DisplayVerticalScrollBar, SystemInformation.VerticalScrollBarWidth, 0))
+					Dim editorLeft As Integer = Math.Max(CInt(left - scrollLeft + splitLeft), 0)
+					If editorLeft + Width > Me.Width Then
+						Width = Me.Width - editorLeft - (If(Me.ActiveWorkbookWindowInfo.DisplayVerticalScrollBar, SystemInformation.VerticalScrollBarWidth, 0))
 					End If
 
 					' A checked list box gets five cell heights and a list box 5 extra pixels. A
@@ -543,7 +541,7 @@ Public Class MyWorkbookView
 						Height += SystemInformation.HorizontalScrollBarHeight
 					End If
 
-					myEditControl.Location = New System.Drawing.Point(Top2, Left2)
+					myEditControl.Location = New System.Drawing.Point(editorLeft, editorTop)
 					myEditControl.Size = New System.Drawing.Size(CInt(Width), CInt(Height))
 					'TEST Start
 					myEditControl.Update()
