@@ -1836,8 +1836,8 @@ Public Class frmAnalytics
         End If
         UnBlockCheckedChanged = True
         Dim Count As Integer = 0
-        Dim Count2 As Integer = 0
-        Dim Count7 As Integer = 0
+        Dim CountMin As Integer = 0
+        Dim CountGlb As Integer = 0
         Dim CountTrue As Integer = 0
         For Each ColNode As DevExpress.XtraTreeList.Nodes.TreeListNode In nodeWBS.Nodes
             If ColNode.Item(0).ToString.ToLower = "true" Then
@@ -1865,7 +1865,7 @@ Public Class frmAnalytics
                 If _SellingPriceDependentVarsAndCols.Contains(("{Minutes}" & ColNode.Item(1).ToString).ToLower) Then
                     ColNode.Item(0) = False
                     ColNode.Item(4) = False
-                    Count2 += 1
+                    CountMin += 1
                 Else
                     CountTrue += 1
                 End If
@@ -1884,7 +1884,7 @@ Public Class frmAnalytics
                 If _SellingPriceDependentVarsAndCols.Contains(("{GlobalVariables}" & ColNode.Item(1).ToString).ToLower) Then
                     ColNode.Item(0) = False
                     ColNode.Item(4) = False
-                    Count7 += 1
+                    CountGlb += 1
                 Else
                     CountTrue += 1
                 End If
@@ -1901,7 +1901,7 @@ Public Class frmAnalytics
         EnableButtons()
 
         UnBlockCheckedChanged = True
-        MsgBox(String.Format(My.Resources.DataDeselected, Count.ToString, vbCrLf, Count2.ToString, Count7.ToString), MsgBoxStyle.Information, My.Resources.FieldsWereDeselected)
+        MsgBox(String.Format(My.Resources.DataDeselected, Count.ToString, vbCrLf, CountMin.ToString, CountGlb.ToString), MsgBoxStyle.Information, My.Resources.FieldsWereDeselected)
 
     End Sub
     ''' <summary>
