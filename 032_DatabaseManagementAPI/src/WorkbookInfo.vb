@@ -2029,13 +2029,13 @@ Public Class WorkbookInfo
                                             ' Columns with IDToShow other than 0 are not imported
                                             ' into new estimates.
                                             If c.IDToShow <> 0 Then Continue For
-                                            Dim cell11 = cells(row, header.Value)
+                                            Dim fieldCell = cells(row, header.Value)
                                             Dim val As Object = Nothing
-                                            If cell11 IsNot Nothing Then
-                                                If cell11.Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
-                                                    val = cell11.Number
-                                                ElseIf cell11.Type = SpreadsheetGear.Advanced.Cells.ValueType.Text Then
-                                                    val = cell11.Text
+                                            If fieldCell IsNot Nothing Then
+                                                If fieldCell.Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
+                                                    val = fieldCell.Number
+                                                ElseIf fieldCell.Type = SpreadsheetGear.Advanced.Cells.ValueType.Text Then
+                                                    val = fieldCell.Text
                                                 End If
                                             End If
                                             ' List-box cells hold a 1-based index into
@@ -2078,13 +2078,13 @@ Public Class WorkbookInfo
                                         If {6, 7}.Contains(header.Key.RowID) Then
                                             Continue For
                                         End If
-                                        Dim cell22 = cells(row, header.Value)
+                                        Dim fieldCell = cells(row, header.Value)
                                         Dim value As Object = Nothing
-                                        If cell22 IsNot Nothing Then
-                                            If cell22.Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
-                                                value = cell22.Number
-                                            ElseIf cell22.Type = SpreadsheetGear.Advanced.Cells.ValueType.Text Then
-                                                value = cell22.Text
+                                        If fieldCell IsNot Nothing Then
+                                            If fieldCell.Type = SpreadsheetGear.Advanced.Cells.ValueType.Number Then
+                                                value = fieldCell.Number
+                                            ElseIf fieldCell.Type = SpreadsheetGear.Advanced.Cells.ValueType.Text Then
+                                                value = fieldCell.Text
                                             End If
                                             If value IsNot Nothing AndAlso value.ToString() <> "" Then
                                                 showBoxError = True
