@@ -34,8 +34,8 @@ Partial Public Class DB_API
             If estimate.IsNew Then  'it means that object is not in database table, you must add it
                 If estimate.Guid Is Nothing Then estimate.Guid = Guid.NewGuid.ToString
 
-                Dim temp As String = ""
-                Dim temp2 As String = ""
+                Dim columnNames As String = ""
+                Dim parameterNames As String = ""
                 Dim queryStart As String = "INSERT INTO Estimates (GUID, projectver, EstimateNumber, EstimatedPrice, Price, Currency, BoundDateTime, PostponedDateTime, Title, Comment, lastqdvpath "
                 ' All nineteen DatabaseRow columns are always written, so on update a slot whose
                 ' rowID has no matching row is set to an empty string.
@@ -43,14 +43,14 @@ Partial Public Class DB_API
                     Dim element As DatabaseRow = estimate.DatabaseRows.FirstOrDefault(Function(eo) eo.BelongsToID = i)
                     Dim g As String = ""
                     If element IsNot Nothing Then g = element.Guid
-                    temp &= ", DatabaseRow" & i
-                    temp2 &= ", @DatabaseRow" & i
+                    columnNames &= ", DatabaseRow" & i
+                    parameterNames &= ", @DatabaseRow" & i
                     ' element.Guid may be Nothing, so an empty string is stored instead.
                     c.Parameters.Add(New SQLiteParameter("@DatabaseRow" & i, If(g, "")))
                 Next
                 ' Column names and parameter names are appended in the same loop, so both lists
                 ' stay in the same order.
-                Dim queryString As String = queryStart & temp & " ) VALUES (@EstimateGuid, @Projectver, @EstimateNumber, @EstimatedPrice, @Price, @Currency, @BoundDateTime, @PostponedDateTime, @Title, @Comment, @lastqdvpath " & temp2 & " )"
+                Dim queryString As String = queryStart & columnNames & " ) VALUES (@EstimateGuid, @Projectver, @EstimateNumber, @EstimatedPrice, @Price, @Currency, @BoundDateTime, @PostponedDateTime, @Title, @Comment, @lastqdvpath " & parameterNames & " )"
                 c.Parameters.Add(New SQLiteParameter("@EstimateGuid", estimate.Guid))
                 c.CommandText = queryString
                 logger.Trace(c.CommandText)
