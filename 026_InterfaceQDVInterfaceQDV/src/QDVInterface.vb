@@ -699,19 +699,19 @@ Public Class QDVInterface
                 ReturnColl.GlobalVariableArray(i) = New GlobalVariable()
             Next
 
-            Dim i2 As Integer = 0
+            Dim varIndex As Integer = 0
             For Each VarName As String In VarNames
                 'this variable may not exist
                 Dim varInfo As Qdv.UserApi.GlobalVariableInfo = TheVersion.GlobalVariables.GetVariableInfo(VarName)
 
-                ReturnColl.GlobalVariableArray(i2).TheVariableName = VarName
+                ReturnColl.GlobalVariableArray(varIndex).TheVariableName = VarName
 
                 If varInfo.Access = Global.Ixdaza.UserApi.GlobalVariableAccess.ReadOnly Then
-                    ReturnColl.GlobalVariableArray(i2).TheVariablePermissions = GlobalVariable.Permissions.IsReadOnly
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariablePermissions = GlobalVariable.Permissions.IsReadOnly
                 ElseIf varInfo.Access = Global.Ixdaza.UserApi.GlobalVariableAccess.WriteOnly Then
-                    ReturnColl.GlobalVariableArray(i2).TheVariablePermissions = GlobalVariable.Permissions.IsWriteOnly
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariablePermissions = GlobalVariable.Permissions.IsWriteOnly
                 Else
-                    ReturnColl.GlobalVariableArray(i2).TheVariablePermissions = GlobalVariable.Permissions.IsReadWrite
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariablePermissions = GlobalVariable.Permissions.IsReadWrite
                 End If
 
                 ' The type decides which one of the three value fields is meaningful; the
@@ -720,24 +720,24 @@ Public Class QDVInterface
                 ' exception reaches the caller.
                 If varInfo.Type = Global.Ixdaza.UserApi.GlobalVariableType.Text Then
 
-                    ReturnColl.GlobalVariableArray(i2).TheVariableType = GlobalVariable.TypeOfVar.IsText
-                    ReturnColl.GlobalVariableArray(i2).TheVariableNumber = 0
-                    ReturnColl.GlobalVariableArray(i2).TheVariableText = CStr(varInfo.Value)
-                    ReturnColl.GlobalVariableArray(i2).TheVariableDate = DateTime.MinValue
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableType = GlobalVariable.TypeOfVar.IsText
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableNumber = 0
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableText = CStr(varInfo.Value)
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableDate = DateTime.MinValue
 
                 ElseIf varInfo.Type = Global.Ixdaza.UserApi.GlobalVariableType.[Date] Then
 
-                    ReturnColl.GlobalVariableArray(i2).TheVariableType = GlobalVariable.TypeOfVar.IsDate
-                    ReturnColl.GlobalVariableArray(i2).TheVariableText = ""
-                    ReturnColl.GlobalVariableArray(i2).TheVariableNumber = 0
-                    ReturnColl.GlobalVariableArray(i2).TheVariableDate = CDate(varInfo.Value)
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableType = GlobalVariable.TypeOfVar.IsDate
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableText = ""
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableNumber = 0
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableDate = CDate(varInfo.Value)
 
                 Else
 
-                    ReturnColl.GlobalVariableArray(i2).TheVariableType = GlobalVariable.TypeOfVar.IsNumeric
-                    ReturnColl.GlobalVariableArray(i2).TheVariableText = ""
-                    ReturnColl.GlobalVariableArray(i2).TheVariableNumber = CDbl(varInfo.Value)
-                    ReturnColl.GlobalVariableArray(i2).TheVariableDate = DateTime.MinValue
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableType = GlobalVariable.TypeOfVar.IsNumeric
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableText = ""
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableNumber = CDbl(varInfo.Value)
+                    ReturnColl.GlobalVariableArray(varIndex).TheVariableDate = DateTime.MinValue
 
                 End If
 
@@ -749,7 +749,7 @@ Public Class QDVInterface
                     ' does not read EditAllowed.
                     Select Case UCase(Left(VarName, 4))
                         Case "GLV_"
-                            ReturnColl.GlobalVariableArray(i2).TheEditAllowed = GlobalVariable.CanEdit.Can_Edit
+                            ReturnColl.GlobalVariableArray(varIndex).TheEditAllowed = GlobalVariable.CanEdit.Can_Edit
                         Case "SYS_"
                             'back to old situation 2012-11-19 to avoir counters errors: When variable doesn't exist, return cannot write so that no further action is atempted. If  write to variable fails, exception is thrown.
                             'A variable that doesn't exist is cannot write
@@ -758,26 +758,26 @@ Public Class QDVInterface
                                 ' Read-only ones, including the one that may not exist, come
                                 ' back as Cannot_Edit.
                                 Case Global.Ixdaza.UserApi.GlobalVariableAccess.WriteOnly, Global.Ixdaza.UserApi.GlobalVariableAccess.ReadWrite
-                                    ReturnColl.GlobalVariableArray(i2).TheEditAllowed = GlobalVariable.CanEdit.Can_Edit
+                                    ReturnColl.GlobalVariableArray(varIndex).TheEditAllowed = GlobalVariable.CanEdit.Can_Edit
 
                                 Case Else
-                                    ReturnColl.GlobalVariableArray(i2).TheEditAllowed = GlobalVariable.CanEdit.Cannot_Edit
+                                    ReturnColl.GlobalVariableArray(varIndex).TheEditAllowed = GlobalVariable.CanEdit.Cannot_Edit
                             End Select
                         Case Else
-                            ReturnColl.GlobalVariableArray(i2).TheEditAllowed = GlobalVariable.CanEdit.Cannot_Edit
+                            ReturnColl.GlobalVariableArray(varIndex).TheEditAllowed = GlobalVariable.CanEdit.Cannot_Edit
                     End Select
 
                 Else
-                    ReturnColl.GlobalVariableArray(i2).TheEditAllowed = GlobalVariable.CanEdit.Cannot_Edit
+                    ReturnColl.GlobalVariableArray(varIndex).TheEditAllowed = GlobalVariable.CanEdit.Cannot_Edit
                 End If
 
-                ReturnColl.GlobalVariableArray(i2).HasBeenChanged = False
-                i2 += 1
+                ReturnColl.GlobalVariableArray(varIndex).HasBeenChanged = False
+                varIndex += 1
             Next VarName
 
             ' An estimate without variables yields Nothing, not an empty array. Callers must
             ' test for Nothing before reading Length.
-            If i2 = 0 Then ReturnColl.GlobalVariableArray = Nothing
+            If varIndex = 0 Then ReturnColl.GlobalVariableArray = Nothing
 
             Return ReturnColl
         End Function
