@@ -1021,12 +1021,12 @@ Public Class frmAnalyticsReports
             Next
 
             ' Save file
-            Dim FullPath2 As String = MyAPI.GetUserProfilePath & "QDVAnalyticsReports.xml"
+            Dim ReportsListPath As String = MyAPI.GetUserProfilePath & "QDVAnalyticsReports.xml"
 
             Dim writer As StreamWriter = Nothing
             Dim MustDeleteFile As Boolean = False
             Try
-                writer = New StreamWriter(FullPath2)
+                writer = New StreamWriter(ReportsListPath)
                 Dim ser As XmlSerializer = New XmlSerializer(ListOfAllReports.GetType())
                 ser.Serialize(writer, ListOfAllReports)
             Catch ex As Exception
@@ -1039,7 +1039,7 @@ Public Class frmAnalyticsReports
             End Try
             If MustDeleteFile Then
                 Try
-                    File.Delete(FullPath2)
+                    File.Delete(ReportsListPath)
                 Catch
                 End Try
             End If
