@@ -57,25 +57,25 @@ Public Class frmSumEstimates
 
     Private Sub btnAddEstimates_Click(sender As Object, e As EventArgs) Handles btnAddEstimates.Click
         Try
-            Dim OpenFileDialog2 As New OpenFileDialog()
-            OpenFileDialog2.Title = My.Resources.Resources.SelectEstimates
+            Dim OpenFileDlg As New OpenFileDialog()
+            OpenFileDlg.Title = My.Resources.Resources.SelectEstimates
 
             'l'object OpenFileDlg doit disposer d'un filtre sur les fichiers d'évaluation
-            With OpenFileDialog2
+            With OpenFileDlg
                 ' The estimate filter is appended to the dialog's existing filter text.
                 .Filter = .Filter & My.Resources.Resources.EstimateSettings_Dlg_Filter1
 
             End With
 
-            OpenFileDialog2.Multiselect = True
+            OpenFileDlg.Multiselect = True
             If Settings.DirEstimates <> "" Then
-                OpenFileDialog2.InitialDirectory = Settings.DirEstimates
+                OpenFileDlg.InitialDirectory = Settings.DirEstimates
             End If
 
-            OpenFileDialog2.CheckFileExists = True
+            OpenFileDlg.CheckFileExists = True
             ' The dialog result is not checked; on Cancel FileNames is empty and nothing is added.
-            OpenFileDialog2.ShowDialog()
-            For Each file As String In OpenFileDialog2.FileNames
+            OpenFileDlg.ShowDialog()
+            For Each file As String In OpenFileDlg.FileNames
                 ' Duplicate paths are skipped, and clearing LoadedFromFile makes the next view
                 ' reload the data.
                 If Not estimates.Contains(file) Then
