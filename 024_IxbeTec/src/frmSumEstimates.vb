@@ -110,14 +110,11 @@ Public Class frmSumEstimates
     Private Sub btnBrowse_Click(sender As Object, e As EventArgs) Handles btnBrowse.Click
         Dim file As String
 
-        Dim FilterPivot1 As String
         Dim OpenFileDlg As OpenFileDialog
         OpenFileDlg = New OpenFileDialog()
 
         OpenFileDlg.Title = My.Resources.Resources.LoadPivotTemplate
-        FilterPivot1 = My.Resources.Resources.PivotTemplates
-
-        OpenFileDlg.Filter = FilterPivot1
+        OpenFileDlg.Filter = My.Resources.Resources.PivotTemplates
         If Settings.DirPivotTemplates <> "" Then
             OpenFileDlg.InitialDirectory = Settings.DirPivotTemplates
         End If
