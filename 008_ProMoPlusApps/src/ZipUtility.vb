@@ -5,10 +5,8 @@ Public Class ZipUtility
     Private Shared logger As NLog.Logger = NLog.LogManager.GetCurrentClassLogger
 
     Public Shared Function GetTempDir() As String
-        Dim pathTempDir As String = ""
         ' The result always ends with a backslash, so a file name can be appended directly.
-        pathTempDir = Environment.GetEnvironmentVariable("Temp") & "\"
-        Return pathTempDir
+        Return Environment.GetEnvironmentVariable("Temp") & "\"
     End Function
 
     ''' <summary>
