@@ -112,8 +112,8 @@ Friend Class DistributionCurve
         Try
             ' Curves must be loaded before FillPeriods can resolve the mnemonic.
             underlyingEstimate.EsClReadCurves.EnsureRepartitionCurvesAreLoaded(underlyingEstimate)
-            Dim bool As Boolean = False
-            Return underlyingEstimate.EsClReadCurves.FillPeriods(underlyingEstimate, value, Mnemonic, periodsCount, firstPeriodPart, endPeriodPart, bool, unit)
+            Dim dataRead As Boolean = False
+            Return underlyingEstimate.EsClReadCurves.FillPeriods(underlyingEstimate, value, Mnemonic, periodsCount, firstPeriodPart, endPeriodPart, dataRead, unit)
         Catch ex As Exception
             ' Error code 10850; the inner message is repeated in the text.
             Throw New QdvApiException("Cannot split value according to distribution curve: " & ex.Message, 10850, ex)
