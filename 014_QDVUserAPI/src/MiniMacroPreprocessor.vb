@@ -283,12 +283,10 @@ Public MustInherit Class MiniMacroPreprocessor
     ''' split the If Then blocks in the code block
     ''' </summary>
     Protected Function BuildCodeBlocks(ByVal Code As String) As String()
-        Dim CodeBlocks() As String
         Dim Delimiter As String = "End If"
         ' Delimiters are dropped from the pieces; code ending in End If yields a trailing empty
         ' block.
-        CodeBlocks = Regex.Split(Code, Delimiter, RegexOptions.IgnoreCase)
-        Return CodeBlocks
+        Return Regex.Split(Code, Delimiter, RegexOptions.IgnoreCase)
     End Function
 
     ''' <summary>
