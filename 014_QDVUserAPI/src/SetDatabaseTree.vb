@@ -20,13 +20,11 @@ Friend Class SetDatabaseTree
 
     Public Overrides Property KeyField As DatabaseTreeKeyField
         Get
-            Dim retVal As DatabaseTreeKeyField
             Dim intKeyField As Double = 0.0
             ' The key field is stored as a Double under "TreeStructureBound". It is cast to
             ' IndexFields before being mapped to the public enum.
             intKeyField = setDb.GetInformationValue("TreeStructureBound", 0)
-            retVal = FromInternalFormat(CType(intKeyField, QDAPI.QDVDatabase.IndexFields))
-            Return retVal
+            Return FromInternalFormat(CType(intKeyField, QDAPI.QDVDatabase.IndexFields))
         End Get
         Set(value As DatabaseTreeKeyField)
             Dim inter As QDAPI.QDVDatabase.IndexFields
