@@ -530,32 +530,32 @@ Friend MustInherit Class MacroOwnerBase
 		Dim macroID As String = ""
 		' Returns Nothing with e filled when the package cannot be prepared. macroID receives the
 		' prefix, which is later joined with macroName to form the complete ID.
-		Dim ZipFileToExtraxt As String = GetMacroZipFileForExecution(macroNameOrPath, e, macroID, forMiniRequest)
-		If ZipFileToExtraxt Is Nothing Then
+		Dim ZipFileToExtract As String = GetMacroZipFileForExecution(macroNameOrPath, e, macroID, forMiniRequest)
+		If ZipFileToExtract Is Nothing Then
 			Return
 		End If
 
-		Dim tmpFolder As String = IO.Path.GetDirectoryName(ZipFileToExtraxt) & "\"
+		Dim tmpFolder As String = IO.Path.GetDirectoryName(ZipFileToExtract) & "\"
 		' The package is named after the macro ID without its prefix, or after the file name for
 		' an external macro. The dll and the rebuilt zip use the same base name.
-		Dim macroName As String = IO.Path.GetFileNameWithoutExtension(IO.Path.GetFileName(ZipFileToExtraxt))
+		Dim macroName As String = IO.Path.GetFileNameWithoutExtension(IO.Path.GetFileName(ZipFileToExtract))
 		Dim RecompiledMacroFile As String = macroName & ".zip"
 		RecompiledMacroFile = IO.Path.Combine(tmpFolder, RecompiledMacroFile)
 		Dim DllName As String = macroName & ".dll"
 		DllName = IO.Path.Combine(tmpFolder, DllName)
 
-		If IO.File.Exists(ZipFileToExtraxt) = False Then
+		If IO.File.Exists(ZipFileToExtract) = False Then
 			Return
 		End If
 
-		QdvMacro.ExtractFilesFromMacroZip(ZipFileToExtraxt, DllName, QdvApi.GeneralTempDirectory, "*.dll", True)
+		QdvMacro.ExtractFilesFromMacroZip(ZipFileToExtract, DllName, QdvApi.GeneralTempDirectory, "*.dll", True)
 		If IO.File.Exists(DllName) Then
 
 			If forMiniRequest = False Then
 
 				Dim executionResult = RunCompiledNormalMacro(DllName, messageStack, context, RefreshMacroOwnerFirst, False)
 				If executionResult = MacroExecutionResult.NeedsRecompilation Then
-					If RecompileMacro(ZipFileToExtraxt, macroNameOrPath, macroName, DllName, False, False, IO.Path.GetFileName(RecompiledMacroFile), CompileOptions.DllCreation) = 0 Then
+					If RecompileMacro(ZipFileToExtract, macroNameOrPath, macroName, DllName, False, False, IO.Path.GetFileName(RecompiledMacroFile), CompileOptions.DllCreation) = 0 Then
 						Dim secondResult = RunCompiledNormalMacro(DllName, messageStack, context, RefreshMacroOwnerFirst, True)
 						If secondResult = MacroExecutionResult.Ok Then
 							If Not IO.File.Exists(RecompiledMacroFile) Then
@@ -585,7 +585,7 @@ Friend MustInherit Class MacroOwnerBase
 				' to the caller.
 				Dim executionResult = RunCompiledNormalOrMiniMacro(DllName, wbsScope, includeDbOfEstimate, includeOverheadMinute, True, "", Nothing, messageStack, context, RefreshMacroOwnerFirst, False)
 				If executionResult = MacroExecutionResult.NeedsRecompilation Then
-					If RecompileMacro(ZipFileToExtraxt, macroNameOrPath, macroName, DllName, True, False, IO.Path.GetFileName(RecompiledMacroFile), CompileOptions.DllCreation) = 0 Then
+					If RecompileMacro(ZipFileToExtract, macroNameOrPath, macroName, DllName, True, False, IO.Path.GetFileName(RecompiledMacroFile), CompileOptions.DllCreation) = 0 Then
 						Dim secondResult = RunCompiledNormalOrMiniMacro(DllName, wbsScope, includeDbOfEstimate, includeOverheadMinute, True, "", Nothing, messageStack, context, RefreshMacroOwnerFirst, True)
 						If secondResult = 0 Then
 							If Not IO.File.Exists(RecompiledMacroFile) Then
@@ -696,18 +696,18 @@ Friend MustInherit Class MacroOwnerBase
 			tmpFolder = GetMacroTmpFolderForExecution()
 		End If
 
-		Dim ZipFileToExtraxt As String = MacroName & ".QDVMACRO"
-		ZipFileToExtraxt = IO.Path.Combine(tmpFolder, ZipFileToExtraxt)
+		Dim ZipFileToExtract As String = MacroName & ".QDVMACRO"
+		ZipFileToExtract = IO.Path.Combine(tmpFolder, ZipFileToExtract)
 		Dim DllName As String = MacroName & ".dll"
 		DllName = IO.Path.Combine(tmpFolder, DllName)
 
 		' Previous copies are removed so the extraction below cannot leave an older package in
 		' place.
-		If IO.File.Exists(ZipFileToExtraxt) Then
+		If IO.File.Exists(ZipFileToExtract) Then
 			Try
-				IO.File.Delete(ZipFileToExtraxt)
+				IO.File.Delete(ZipFileToExtract)
 			Catch ex As Exception
-				err.ErrorMessage = String.Format(My.Resources.CannotDeleteFile, ZipFileToExtraxt)
+				err.ErrorMessage = String.Format(My.Resources.CannotDeleteFile, ZipFileToExtract)
 				err.ErrorNumber = 3
 				Return Nothing
 			End Try
@@ -733,18 +733,18 @@ Friend MustInherit Class MacroOwnerBase
 
 		Try
 			If MacroIsExternal Then
-				IO.File.Copy(MacroNameOrPath, ZipFileToExtraxt, True)
+				IO.File.Copy(MacroNameOrPath, ZipFileToExtract, True)
 			Else
-				GetMacroZipFile(Prefix & MacroName, ZipFileToExtraxt, True)
+				GetMacroZipFile(Prefix & MacroName, ZipFileToExtract, True)
 			End If
 		Catch
-			Dim tmpSt As String = String.Format(My.Resources.CannotExtractMacro, ZipFileToExtraxt)
+			Dim tmpSt As String = String.Format(My.Resources.CannotExtractMacro, ZipFileToExtract)
 			err.ErrorMessage = tmpSt
 			err.ErrorNumber = 5
 			Return Nothing
 		End Try
 
-		Return ZipFileToExtraxt
+		Return ZipFileToExtract
 	End Function
 
 	Protected Friend Shared Function IsMacroExternal(MacroNameOrPath As String) As Boolean
