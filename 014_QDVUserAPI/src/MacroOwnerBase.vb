@@ -289,8 +289,7 @@ Friend MustInherit Class MacroOwnerBase
 		Try
 			GetMacroZipFile(EventsMacroCompleteID, EventsMacroFile, True)
 		Catch
-			Dim tmpSt As String = String.Format(My.Resources.CannotExtractEventsMacro, EventsMacroFile)
-			QDAPI.Common.MsgBox(tmpSt, MsgBoxStyle.Exclamation, String.Format(My.Resources.CannotRunMacroForEvents, MacroIdentifier))
+			QDAPI.Common.MsgBox(String.Format(My.Resources.CannotExtractEventsMacro, EventsMacroFile), MsgBoxStyle.Exclamation, String.Format(My.Resources.CannotRunMacroForEvents, MacroIdentifier))
 			Return False
 		End Try
 
@@ -738,8 +737,7 @@ Friend MustInherit Class MacroOwnerBase
 				GetMacroZipFile(Prefix & MacroName, ZipFileToExtract, True)
 			End If
 		Catch
-			Dim tmpSt As String = String.Format(My.Resources.CannotExtractMacro, ZipFileToExtract)
-			err.ErrorMessage = tmpSt
+			err.ErrorMessage = String.Format(My.Resources.CannotExtractMacro, ZipFileToExtract)
 			err.ErrorNumber = 5
 			Return Nothing
 		End Try
