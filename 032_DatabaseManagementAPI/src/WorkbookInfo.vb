@@ -1729,7 +1729,7 @@ Public Class WorkbookInfo
         Endd()
     End Sub
 
-    Private Sub FormatColum(ByVal cells As IRange)
+    Private Sub FormatColumnHeader(ByVal cells As IRange)
         Try
             If cells.Borders IsNot Nothing Then
                 cells.Borders.LineStyle = LineStyle.Continuous
@@ -1758,7 +1758,7 @@ Public Class WorkbookInfo
             If BelongsToID > 0 Then headRow = 0
             Dim cells = c(headRow + 1, col.Position, rowTotal + 1, col.Position)
             cells.HorizontalAlignment = col.Alignment.GetHashCode()
-            FormatColum(c(headRow, col.Position))
+            FormatColumnHeader(c(headRow, col.Position))
             If col.Mnemonic <> "None" Then
                 cells.Font.Name = col.FontFamily
                 cells.Font.Bold = col.Bold
