@@ -133,16 +133,16 @@ Public Class AnalyticReporting
 
         Try
             Dim Flags As Dictionary(Of String, Object) = QDAPI.clQDVAnalytics.GetFlagsFromReport(reportPath)
-            Dim Temp As Object = Nothing
+            Dim flagValue As Object = Nothing
 
-            If Flags.TryGetValue("GroupsMustBeCollapsed", Temp) Then
+            If Flags.TryGetValue("GroupsMustBeCollapsed", flagValue) Then
                 ' Convert.ToBoolean accepts Booleans, numbers (non-zero is True) and the strings
                 ' "True"/"False". Any other string throws, which surfaces as 10930.
-                RetVal.GroupsMustBeCollapsed = Convert.ToBoolean(Temp)
+                RetVal.GroupsMustBeCollapsed = Convert.ToBoolean(flagValue)
             End If
 
-            If Flags.TryGetValue("RequiresAccurateSellingPrices", Temp) Then
-                RetVal.RequiresAccurateSellingPrices = Convert.ToBoolean(Temp)
+            If Flags.TryGetValue("RequiresAccurateSellingPrices", flagValue) Then
+                RetVal.RequiresAccurateSellingPrices = Convert.ToBoolean(flagValue)
             End If
         Catch ex As Exception
             Throw New QdvApiException(String.Format("Cannot read options in report: {0}", reportPath), 10930, ex)
