@@ -106,7 +106,7 @@ namespace GemBox.Document.Tables
         protected override Element CloneCore(bool cloneChildren)
         {
             var t = new Table(Document) { TableFormat = TableFormat.Clone() };
-            if (cloneChildren) foreach (var r in Rows) t.Rows.Add((TableRow)r.Clone(true));
+            if (cloneChildren) foreach (var r in Rows) t.Rows.Add(r.Clone(true));
             return t;
         }
     }
@@ -128,7 +128,7 @@ namespace GemBox.Document.Tables
         protected override Element CloneCore(bool cloneChildren)
         {
             var r = new TableRow(Document) { RowFormat = RowFormat.Clone() };
-            if (cloneChildren) foreach (var c in Cells) r.Cells.Add((TableCell)c.Clone(true));
+            if (cloneChildren) foreach (var c in Cells) r.Cells.Add(c.Clone(true));
             return r;
         }
     }
