@@ -909,9 +909,9 @@ Public Class frmPivotGrid
                 If fld.Options.ShowInCustomizationForm AndAlso fld.SummaryType <> PivotSummaryType.Max AndAlso fld.SummaryType <> PivotSummaryType.Min AndAlso fld.SummaryType <> PivotSummaryType.Average AndAlso fld.SummaryType <> PivotSummaryType.Count Then
                     If GridView1.Columns(fld.FieldName) Is Nothing Then
                         GridView1.Columns.AddField(fld.FieldName)
-                        GridView1.Columns(fld.FieldName).Caption = DirectCast(Grid.Fields.Item(fld.FieldName), PivotGridField).Caption
-                        GridView1.Columns(fld.FieldName).DisplayFormat.FormatType = DirectCast(Grid.Fields.Item(fld.FieldName), PivotGridField).CellFormat.FormatType
-                        GridView1.Columns(fld.FieldName).DisplayFormat.FormatString = DirectCast(Grid.Fields.Item(fld.FieldName), PivotGridField).CellFormat.FormatString
+                        GridView1.Columns(fld.FieldName).Caption = Grid.Fields.Item(fld.FieldName).Caption
+                        GridView1.Columns(fld.FieldName).DisplayFormat.FormatType = Grid.Fields.Item(fld.FieldName).CellFormat.FormatType
+                        GridView1.Columns(fld.FieldName).DisplayFormat.FormatString = Grid.Fields.Item(fld.FieldName).CellFormat.FormatString
                         GridView1.Columns(fld.FieldName).AppearanceCell.BackColor = Grid.Fields.Item(fld.FieldName).Appearance.Cell.BackColor
                         GridView1.Columns(fld.FieldName).AppearanceCell.TextOptions.HAlignment = Grid.Fields.Item(fld.FieldName).Appearance.Cell.TextOptions.HAlignment
 
