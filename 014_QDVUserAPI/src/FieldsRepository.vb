@@ -77,7 +77,7 @@ Friend Class SetDbFieldsRepository
         For Each colDef In underlyingSetDB.GetColumnDefinitionMap(False).Values
             ' DirectCast throws InvalidCastException if the group database is not a
             ' QDVDatabase.
-            Dim fld As IField = New Field(DirectCast(underlyingSetDB, QDAPI.QDVDatabase).QdvApi, colDef.ColumnId)
+            Dim fld As IField = New Field(underlyingSetDB.QdvApi, colDef.ColumnId)
             fld.FieldNameMultilingual.RawString = colDef.ShownFieldName : fld.ParentNameMultilingual.RawString = colDef.ParentName
             result.Add(fld)
         Next

@@ -23,7 +23,7 @@ Partial Public Class QDVArticleDatabase
     ''' </summary>
     Public ReadOnly Property DbConnection As Data.Common.DbConnection Implements Ixdaza.UserApi.IArticleDatabase.DbConnection
         Get
-            Return CType(_CurrentArticleDatabase, QDVDatabase).ConMgr.Connection
+            Return _CurrentArticleDatabase.ConMgr.Connection
         End Get
     End Property
 
@@ -56,7 +56,7 @@ Partial Public Class QDVArticleDatabase
 
     Public ReadOnly Property FullPathToDatabase As String Implements IArticleDatabase.FullPathToDatabase
         Get
-            Return CType(_CurrentArticleDatabase, QDVDatabase).FullPathToDb
+            Return _CurrentArticleDatabase.FullPathToDb
         End Get
     End Property
 
@@ -153,7 +153,7 @@ Partial Public Class QDVArticleDatabase
                 _CurrentArticleDatabase.Close()
             Catch ex As Exception
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("CloseArticleDatabase",
-                                                           $"Cannot close article database: {CType(_CurrentArticleDatabase, QDVDatabase).FullPathToDb}" &
+                                                           $"Cannot close article database: {_CurrentArticleDatabase.FullPathToDb}" &
                                        vbNewLine & vbNewLine & ex.Message)
             End Try
 
@@ -247,8 +247,8 @@ Partial Public Class QDVArticleDatabase
 
         est.RecordArticle(task,
                           linenr,
-                          CType(_CurrentArticleDatabase, QDVDatabase).DatabaseInfo.PathNo,
-                          CType(_CurrentArticleDatabase, QDVDatabase).DatabaseInfo.Name,
+                          _CurrentArticleDatabase.DatabaseInfo.PathNo,
+                          _CurrentArticleDatabase.DatabaseInfo.Name,
                           overwriteIfExist)
     End Sub
 
@@ -677,8 +677,8 @@ Partial Public Class QDVArticleDatabase
 
         est.RecordArticle(taskindex,
                           linenr,
-                          CType(_CurrentArticleDatabase, QDVDatabase).DatabaseInfo.PathNo,
-                          CType(_CurrentArticleDatabase, QDVDatabase).DatabaseInfo.Name,
+                          _CurrentArticleDatabase.DatabaseInfo.PathNo,
+                          _CurrentArticleDatabase.DatabaseInfo.Name,
                           overwriteIfExist)
     End Sub
 

@@ -24,13 +24,13 @@ Friend Class QdvSetDatabaseClass
   ''' </summary>
   ReadOnly Property FullPathToDatabase As String Implements ISetDatabase.FullPathToDatabase
     Get
-      Return DirectCast(UnderlyingSetDB, QDVDatabase).FullPathToDb
+      Return UnderlyingSetDB.FullPathToDb
     End Get
   End Property
 
   ReadOnly Property DbConnection As DbConnection Implements ISetDatabase.DbConnection
     Get
-      Return DirectCast(UnderlyingSetDB, QDVDatabase).ConMgr.Connection
+      Return UnderlyingSetDB.ConMgr.Connection
     End Get
   End Property
 
@@ -89,7 +89,7 @@ Friend Class QdvSetDatabaseClass
           End If
           ' The cast fails if setDB is not a QDVDatabase. Every method here relies on that cast
           ' and on QdvApi.
-          If IsNothing(DirectCast(setDB, QDVDatabase).QdvApi) Then
+          If IsNothing(setDB.QdvApi) Then
               ' The global message is only filled if no earlier error set it. The exception is
               ' thrown either way.
               ErrorHandling.SetGlobalErrorMessageIfEmpty("New", My.Resources.Resources.CannotInitializeInterface, -1)
@@ -120,7 +120,7 @@ Friend Class QdvSetDatabaseClass
           Dim wbook As Byte() = clGroupSupport.CreateDefaultWbook(Nothing, 0, False, False, False)
           ' Stored images are always compressed, because ReadWorkbookForSet inflates whatever it
           ' finds.
-          Dim setImage As Byte() = DirectCast(UnderlyingSetDB, QDVDatabase).QdvApi.CompressByteArray(wbook, "MyName")
+          Dim setImage As Byte() = UnderlyingSetDB.QdvApi.CompressByteArray(wbook, "MyName")
           Dim infoToChange As New Dictionary(Of String, Object)
           infoToChange.Add("RowID", groupID)
           infoToChange.Add("SetImage", setImage)
@@ -135,7 +135,7 @@ Friend Class QdvSetDatabaseClass
       Public Function GetAllSets() As IList(Of ISet) Implements ISetDatabase.GetAllSets
           Dim setList As New List(Of ISet)()
 
-          Using cmd As DbCommand = DirectCast(UnderlyingSetDB, QDVDatabase).ConMgr.CreateCommand()
+          Using cmd As DbCommand = UnderlyingSetDB.ConMgr.CreateCommand()
               cmd.CommandText = String.Format("SELECT RowID, Reference, Description, Family, UserDefinedField, Manufacturer, KeepDepths FROM Groups")
               ' The reader is not in a Using block, so it is closed in Finally. The command is
               ' disposed when the Using block ends.
@@ -167,7 +167,7 @@ Friend Class QdvSetDatabaseClass
 
       Public Function GetSet(setId As Long) As ISet Implements ISetDatabase.GetSet
           Dim setProxy As ISet = Nothing
-          Using cmd As DbCommand = DirectCast(UnderlyingSetDB, QDVDatabase).ConMgr.CreateCommand()
+          Using cmd As DbCommand = UnderlyingSetDB.ConMgr.CreateCommand()
               ' setId is a Long, so it is formatted into the SQL without quoting.
               cmd.CommandText = String.Format("SELECT RowID, Reference, Description, Family, UserDefinedField, Manufacturer, KeepDepths FROM Groups WHERE RowID = {0}", setId)
               Dim reader As DbDataReader = cmd.ExecuteReader()
@@ -196,7 +196,7 @@ Friend Class QdvSetDatabaseClass
 
       Public Function GetSet(setReference As String) As ISet Implements ISetDatabase.GetSet
           Dim setProxy As ISet = Nothing
-          Using cmd As DbCommand = DirectCast(UnderlyingSetDB, QDVDatabase).ConMgr.CreateCommand()
+          Using cmd As DbCommand = UnderlyingSetDB.ConMgr.CreateCommand()
               ' SQLString quotes the reference. If several sets share a reference, only the
               ' first row returned is used, and the query does not fix which one that is.
               cmd.CommandText = String.Format("SELECT RowID, Reference, Description, Family, UserDefinedField, Manufacturer, KeepDepths FROM Groups WHERE Reference = {0}", SQLString(setReference))
@@ -288,7 +288,7 @@ Friend Class QdvSetDatabaseClass
     Dim wbook As SpreadsheetGear.IWorkbook = Nothing
     Try
       Dim setImageAsDBValue As Object
-      Using cmd As DbCommand = DirectCast(UnderlyingSetDB, QDVDatabase).ConMgr.CreateCommand("Select SetImage From Groups Where RowID = " & setId)
+      Using cmd As DbCommand = UnderlyingSetDB.ConMgr.CreateCommand("Select SetImage From Groups Where RowID = " & setId)
         setImageAsDBValue = cmd.ExecuteScalar()
       End Using
           Dim setImageAsBlob As Byte()
@@ -297,7 +297,7 @@ Friend Class QdvSetDatabaseClass
           ' was never written still opens.
           If (Not IsDBNull(setImageAsDBValue)) AndAlso setImageAsDBValue IsNot Nothing Then
               setImageAsBlob = CType(setImageAsDBValue, Byte())
-              setImageAsByteArray_NotZipped = DirectCast(UnderlyingSetDB, QDVDatabase).QdvApi.InflateByteArray(setImageAsBlob)
+              setImageAsByteArray_NotZipped = UnderlyingSetDB.QdvApi.InflateByteArray(setImageAsBlob)
           Else
               setImageAsByteArray_NotZipped = clGroupSupport.CreateDefaultWbook(Nothing, 0, False, False, False)
           End If
@@ -319,7 +319,7 @@ Friend Class QdvSetDatabaseClass
           'update set
           Dim setImage() As Byte = wbook.SaveToMemory(SpreadsheetGear.FileFormat.Excel8)
           ' Macro manage compression / de-compression automatically so we need to compress the content in order to create a uniform structure
-          Dim compressedSetImage As Byte() = DirectCast(UnderlyingSetDB, QDVDatabase).QdvApi.CompressByteArray(setImage, "MyName")
+          Dim compressedSetImage As Byte() = UnderlyingSetDB.QdvApi.CompressByteArray(setImage, "MyName")
           Dim infoToChange As New Dictionary(Of String, Object)
           infoToChange.Add("RowID", setId)
           infoToChange.Add("SetImage", compressedSetImage)

@@ -184,11 +184,11 @@ namespace QDV_Macro
     ''' InvalidCastException. Name and FullName are read once here and are not refreshed later.
     ''' </summary>
     Sub New(ByVal setDB As QDVSetDatabaseClass, ByVal callingContextProvider As IExecutionContextProvider)
-        MyBase.New(CType(setDB.UnderlyingSetDB, QDAPI.QDVDatabase).QdvApi, callingContextProvider)
+        MyBase.New(setDB.UnderlyingSetDB.QdvApi, callingContextProvider)
         Me.setDB = setDB
         underlyingSetDB = setDB.UnderlyingSetDB
-        _FullName = CType(underlyingSetDB, QDAPI.QDVDatabase).DatabaseInfo.FullName
-        _Name = CType(underlyingSetDB, QDAPI.QDVDatabase).DatabaseInfo.Name
+        _FullName = underlyingSetDB.DatabaseInfo.FullName
+        _Name = underlyingSetDB.DatabaseInfo.Name
     End Sub
 
     Public Overrides Sub GetMacroZipFile(ByVal macroID As String, ByVal savingLocation As String, Optional replace As Boolean = True)
