@@ -393,7 +393,7 @@ Partial Friend Class Minute
                 underlyingEstimate.ProgressStatement = Task.Wbs.Version.Version
                 ' A parse that returns Nothing throws 10970. The outer Catch then raises the same
                 ' number again, wrapping the first exception.
-                Dim setImage As SetImageManagement.InputFieldsFromSetImage = QDAPI.Estimate.GetInputFieldsInUserApiFormatFromBlob(DirectCast(underlyingEstimate.GetRowInfoBlob(Task.HexID, rowNr, "SetImage"), Byte()))
+                Dim setImage As SetImageManagement.InputFieldsFromSetImage = QDAPI.Estimate.GetInputFieldsInUserApiFormatFromBlob(underlyingEstimate.GetRowInfoBlob(Task.HexID, rowNr, "SetImage"))
                 If Not IsNothing(setImage) Then
                     Return setImage
                 Else
