@@ -835,7 +835,7 @@ Partial Public Class QDVEstimate
     End Function
 
     Private Sub RecordArticle(task As Ixdaza.UserApi.ITask, lineNr As Integer, databasePath As Integer, databaseSource As String, Optional overwriteIfExist As Boolean = True) Implements IEstimate.RecordArticle
-        CurrentEstimate.RecordArticle(task.HexID, lineNr, databasePath, databaseSource, overwriteIfExist, False, False, False, CType(CurrentEstimate.GetAllArticleFields(), Dictionary(Of String, Object)), False)
+        CurrentEstimate.RecordArticle(task.HexID, lineNr, databasePath, databaseSource, overwriteIfExist, False, False, False, CurrentEstimate.GetAllArticleFields(), False)
     End Sub
 
     Private Function StoreFileToEstimate(FullPathToFile As String, Optional FileId As String = "", Optional DisplayName As String = "") As String Implements IEstimate.StoreFileToEstimate
