@@ -282,7 +282,7 @@ Friend Class WorksheetManager
     End Function
 
     Public Function GetColumnPositionFromLetters(ByVal columnLetters As String) As Integer Implements IWorksheetManager.GetColumnPositionFromLetters
-        Return CInt(LorsaTro.Common.CommonUtility.GetColumnAsNumber(columnLetters))
+        Return LorsaTro.Common.CommonUtility.GetColumnAsNumber(columnLetters)
     End Function
 
     ''' <summary>
