@@ -1078,8 +1078,8 @@ Partial Public Class QDVGantt
         If Not IsNothing(TaskToRemove) OrElse Not IsNothing(GroupToRemove) Then
             ' Asks if to remove:
             Dim itemName As String = String.Format("{0} ({1})", uniqueIdentifier,
-                                                    If(IsNothing(GroupToRemove), CType(TaskToRemove, KS.Gantt.BaseItemText).Text,
-                                                       CType(GroupToRemove, KS.Gantt.BaseItemText).Text))
+                                                    If(IsNothing(GroupToRemove), TaskToRemove.Text,
+                                                       GroupToRemove.Text))
             If showConfirmationMessage Then
                 ' The default button is No. Any answer other than Yes returns False and leaves the
                 ' diagram and the modified flags unchanged.
@@ -1552,7 +1552,7 @@ Partial Public Class QDVGantt
                             New GanttItemInfo(CurrentSelectedItem.ParentItemKey, CurrentSelectedItem.RowIndex)
                     NewItemGanttProperty.UniqueIdentifier = CurrentSelectedItem.Key
                     ' The cast to BaseItemText gives tasks and groups their text alike.
-                    NewItemGanttProperty.DescriptionText = CType(CurrentSelectedItem, BaseItemText).Text
+                    NewItemGanttProperty.DescriptionText = CurrentSelectedItem.Text
                     NewItemGanttProperty.StartDate = CurrentSelectedItem.StartDate
                     NewItemGanttProperty.EndDate = CurrentSelectedItem.EndDate
                     NewItemGanttProperty.DurationInDays = CurrentSelectedItem.DurationDays
