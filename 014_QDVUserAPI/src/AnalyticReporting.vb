@@ -110,7 +110,7 @@ Public Class AnalyticReporting
         ' An empty string means success; any other text is the failure reason and is wrapped with
         ' code 10910.
         If ErrorMessage <> "" Then
-            Throw New QdvApiException(String.Format("Cannot display report!{0}{1}", vbCrLf, ErrorMessage), 10910)
+            Throw New QdvApiException(String.Format("Cannot display report!{0}{1}", vbCrLf, ErrorMessage), ErrorIDs.CannotDisplayReport)
         End If
     End Sub
 
@@ -120,7 +120,7 @@ Public Class AnalyticReporting
             ' inside the Try and is also reported as 10920.
             QDAPI.clQDVAnalytics.SetLanguageForStimulsoftUserInterface(languageCode.ToUpper)
         Catch ex As Exception
-            Throw New QdvApiException(String.Format("Cannot set the language for Stimulsoft UI: {0}", languageCode), 10920, ex)
+            Throw New QdvApiException(String.Format("Cannot set the language for Stimulsoft UI: {0}", languageCode), ErrorIDs.CannotSetStimulsoftUiLanguage, ex)
         End Try
     End Sub
 
@@ -145,7 +145,7 @@ Public Class AnalyticReporting
                 RetVal.RequiresAccurateSellingPrices = Convert.ToBoolean(flagValue)
             End If
         Catch ex As Exception
-            Throw New QdvApiException(String.Format("Cannot read options in report: {0}", reportPath), 10930, ex)
+            Throw New QdvApiException(String.Format("Cannot read options in report: {0}", reportPath), ErrorIDs.CannotReadReportOptions, ex)
         End Try
 
         Return RetVal
@@ -154,7 +154,7 @@ Public Class AnalyticReporting
     Private Sub DisplayExcelReport(reportPath As String, dataSourcePath As String, Optional macroToExecute As String = Nothing) Implements Ixdaza.UserApi.IAnalyticReporting.DisplayExcelReport
         Dim ErrorMessage As String = _ClQDVAnalytics.DiplayExcelReportFromDataSource(reportPath, dataSourcePath)
         If ErrorMessage <> "" Then
-            Throw New QdvApiException(String.Format("Cannot display report!{0}{1}", vbCrLf, ErrorMessage), 10910)
+            Throw New QdvApiException(String.Format("Cannot display report!{0}{1}", vbCrLf, ErrorMessage), ErrorIDs.CannotDisplayReport)
         End If
     End Sub
 
@@ -169,7 +169,7 @@ Public Class AnalyticReporting
         Dim ErrorMessage As String = QDAPI.clQDVAnalytics.GetFieldsReservedNamesInExcelReport(reportPath, GroupsMustBeCollapsed, RequiresSellingPrices, InitialExcelMacroInvokedByQdv)
 
         If ErrorMessage <> "" Then
-            Throw New QdvApiException(String.Format("Cannot read options in report: {0}{1}{2}", reportPath, vbCrLf, ErrorMessage), 10930)
+            Throw New QdvApiException(String.Format("Cannot read options in report: {0}{1}{2}", reportPath, vbCrLf, ErrorMessage), ErrorIDs.CannotReadReportOptions)
         End If
 
         RetVal.GroupsMustBeCollapsed = GroupsMustBeCollapsed
@@ -278,10 +278,10 @@ Public Class AnalyticReporting
             If ExistedDataSheet <> "" And IsNothing(NewDataSet) Then
                 Return ExistedDataSheet
             Else
-                Throw New QdvApiException(String.Format("Cannot merge data sources!{0}{1}{2}", vbCrLf, NewDataSet(0), NewDataSet(1)), 10940)
+                Throw New QdvApiException(String.Format("Cannot merge data sources!{0}{1}{2}", vbCrLf, NewDataSet(0), NewDataSet(1)), ErrorIDs.CannotMergeDataSources)
             End If
         Catch ex As Exception
-            Throw New QdvApiException(String.Format("Cannot merge data sources!"), 10940, ex)
+            Throw New QdvApiException(String.Format("Cannot merge data sources!"), ErrorIDs.CannotMergeDataSources, ex)
         Finally
             ' Delete temp worksheet files
             If Not IsNothing(TempListOfFiles) Then
@@ -310,10 +310,10 @@ Public Class AnalyticReporting
                                                                                 ReadCurveFromPlannerDataSheet, FieldInWBSDataToCheckToTakeRowIntoAccount, _
                                                                                 ValueFieldInWBSDataMustHave, Ixdaza.UserApi.Granularity.Month)
         Catch ex As Exception
-            Throw New QdvApiException("Cannot add and populate planner-like sheet! Error: " & ex.Message, 10855, ex)
+            Throw New QdvApiException("Cannot add and populate planner-like sheet! Error: " & ex.Message, ErrorIDs.CannotCreateNewTimeSheetAccordingToPlanner, ex)
         End Try
         If ErrorMessage <> "" Then
-            Throw New QdvApiException(ErrorMessage, 10855)
+            Throw New QdvApiException(ErrorMessage, ErrorIDs.CannotCreateNewTimeSheetAccordingToPlanner)
         End If
     End Sub
 
@@ -328,10 +328,10 @@ Public Class AnalyticReporting
                                                                                 ReadCurveFromPlannerDataSheet, FieldInWBSDataToCheckToTakeRowIntoAccount, _
                                                                                 ValueFieldInWBSDataMustHave, Granularity)
         Catch ex As Exception
-            Throw New QdvApiException("Cannot add and populate planner-like sheet! Error: " & ex.Message, 10855, ex)
+            Throw New QdvApiException("Cannot add and populate planner-like sheet! Error: " & ex.Message, ErrorIDs.CannotCreateNewTimeSheetAccordingToPlanner, ex)
         End Try
         If ErrorMessage <> "" Then
-            Throw New QdvApiException(ErrorMessage, 10855)
+            Throw New QdvApiException(ErrorMessage, ErrorIDs.CannotCreateNewTimeSheetAccordingToPlanner)
         End If
     End Sub
 
@@ -339,7 +339,7 @@ Public Class AnalyticReporting
         Try
             Return QDAPI.clQDVAnalytics.GetFieldsRequestedByStimulsoftReportForAPI(reportPath)
         Catch ex As Exception
-            Throw New QdvApiException(String.Format("Cannot read fields from report: {0}", reportPath), 10900, ex)
+            Throw New QdvApiException(String.Format("Cannot read fields from report: {0}", reportPath), ErrorIDs.CannotReadReportFields, ex)
         End Try
     End Function
 
@@ -347,7 +347,7 @@ Public Class AnalyticReporting
         Try
             Return QDAPI.clQDVAnalytics.GetFieldsRequestedByExcelReportForAPI(reportPath)
         Catch ex As Exception
-            Throw New QdvApiException(String.Format("Cannot read fields from report: {0}", reportPath), 10900, ex)
+            Throw New QdvApiException(String.Format("Cannot read fields from report: {0}", reportPath), ErrorIDs.CannotReadReportFields, ex)
         End Try
     End Function
 
