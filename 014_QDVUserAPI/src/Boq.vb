@@ -183,10 +183,10 @@ Friend Class Boq
                 Case Else
                     ' This exception is caught just below and thrown again wrapped, with the same
                     ' message and code.
-                    Throw New Ixdaza.UserApi.IxdazaApiException("Unknown workbook provided!", 10835)
+                    Throw New Ixdaza.UserApi.IxdazaApiException("Unknown workbook provided!", ApiErrorCode.CannotGetReadOnlyCopyOfWorkbook)
             End Select
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, 10835, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, ApiErrorCode.CannotGetReadOnlyCopyOfWorkbook, ex)
         End Try
         If IsNothing(ResultWB) = False Then
             If wbParameters.KeepProtected = False Then
@@ -205,7 +205,7 @@ Friend Class Boq
             End If
         Else
             ' Reached when the copy came back as Nothing without an exception.
-            Throw New Ixdaza.UserApi.IxdazaApiException(String.Format("Cannot get workbook: {0}!", msg), 10835)
+            Throw New Ixdaza.UserApi.IxdazaApiException(String.Format("Cannot get workbook: {0}!", msg), ApiErrorCode.CannotGetReadOnlyCopyOfWorkbook)
         End If
         Return ResultWB
     End Function
