@@ -116,7 +116,7 @@ Friend Class DistributionCurve
             Return underlyingEstimate.EsClReadCurves.FillPeriods(underlyingEstimate, value, Mnemonic, periodsCount, firstPeriodPart, endPeriodPart, dataRead, unit)
         Catch ex As Exception
             ' Error code 10850; the inner message is repeated in the text.
-            Throw New QdvApiException("Cannot split value according to distribution curve: " & ex.Message, 10850, ex)
+            Throw New QdvApiException("Cannot split value according to distribution curve: " & ex.Message, ErrorIDs.CannotSplitValueAccordingToDistributionCurve, ex)
         End Try
     End Function
 End Class
