@@ -95,7 +95,7 @@ Friend Class ManagementDatabaseEstimate
             End If
 
             If String.IsNullOrEmpty(value) Then
-                Throw New QdvApiException($"The estimate number is empty.", 25018)
+                Throw New QdvApiException($"The estimate number is empty.", ErrorIDs.InvalidEstimateNumberInManagementDb)
             End If
             Dim originalValue = underlyingEstimate.EstimateNumber
 
@@ -113,7 +113,7 @@ Friend Class ManagementDatabaseEstimate
                     End If
 
                     If estimateAlreadyExistsInTable Then
-                        Throw New QdvApiException($"The estimate number already exists in the management database: '{value}'", 25018)
+                        Throw New QdvApiException($"The estimate number already exists in the management database: '{value}'", ErrorIDs.InvalidEstimateNumberInManagementDb)
                     End If
                 End If
                 underlyingEstimate.EstimateNumber = value
@@ -253,7 +253,7 @@ Friend Class ManagementDatabaseEstimate
 
         If hasValidEstimateNumber Then
             Dim tempEstimateNumber = EstimateNumber
-            Throw New QdvApiException($"The estimate number is empty, invalid or it already exists in the management database: '{tempEstimateNumber}'", 25018)
+            Throw New QdvApiException($"The estimate number is empty, invalid or it already exists in the management database: '{tempEstimateNumber}'", ErrorIDs.InvalidEstimateNumberInManagementDb)
         End If
 
         Try
@@ -262,7 +262,7 @@ Friend Class ManagementDatabaseEstimate
             UnderlyingDb.Save(underlyingEstimate, throwOnError:=True)
             _IsDirty = False
         Catch ex As Exception
-            Throw New QdvApiException("Couldn't save the estimate.", 25016, ex)
+            Throw New QdvApiException("Couldn't save the estimate.", ErrorIDs.CannotSaveEstimateInManagementDb, ex)
         End Try
     End Sub
 
@@ -325,7 +325,7 @@ Friend Class ManagementDatabaseEstimate
         Catch ex As Exception
             ' Any failure, including a conversion error, is rethrown with ID 25010 and the
             ' column name.
-            Throw New QdvApiException($"Couldn't read the value of the field: {columnName}", 25010, ex)
+            Throw New QdvApiException($"Couldn't read the value of the field: {columnName}", ErrorIDs.CannotReadManagementDbField, ex)
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Friend Class ManagementDatabaseEstimate
                             ' The new row is looked up before the old link is removed, so an
                             ' unknown GUID leaves the existing link in place.
                             If newRow Is Nothing Then
-                                Throw New QdvApiException($"Couldn't write the value of the field {columnName}, the row {newValue.ToString} doesn't exist.", 25012)
+                                Throw New QdvApiException($"Couldn't write the value of the field {columnName}, the row {newValue.ToString} doesn't exist.", ErrorIDs.CannotWriteManagementDbField)
                             End If
                             DeleteDbRowWithChildren(row)
                             underlyingEstimate.DatabaseRows.Add(newRow)
@@ -415,7 +415,7 @@ Friend Class ManagementDatabaseEstimate
                         End If
 
                         If expectedException Then
-                            Throw New QdvApiException($"Couldn't write the value of the estimate: {columnName}", 25012)
+                            Throw New QdvApiException($"Couldn't write the value of the estimate: {columnName}", ErrorIDs.CannotWriteManagementDbField)
                         End If
                     End If
                 End If
@@ -451,7 +451,7 @@ Friend Class ManagementDatabaseEstimate
     Private Sub EnsureEstimateVersionIsEditable()
         ' Layer 0 is the latest version, and only that version may be edited.
         If Version <> 0 Then
-            Throw New QdvApiException("The estimate version is not editable. Editable version must be the latest one.", 10114)
+            Throw New QdvApiException("The estimate version is not editable. Editable version must be the latest one.", ErrorIDs.EstimateVersionIsNotEditable)
         End If
     End Sub
 
