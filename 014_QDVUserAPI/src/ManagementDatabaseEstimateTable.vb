@@ -34,7 +34,7 @@ Friend Class ManagementDatabaseEstimateTable
                 End If
             Next
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.IxdazaApiException("Couldn't delete the estimate.", 25022, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException("Couldn't delete the estimate.", ApiErrorCode.CannotDeleteEstimateInManagementDb, ex)
         End Try
     End Sub
 
@@ -57,7 +57,7 @@ Friend Class ManagementDatabaseEstimateTable
             If internalDeletedEstimateToDelete IsNot Nothing AndAlso internalDeletedEstimateToDelete.Guid IsNot Nothing Then
                 estimateNumber = internalDeletedEstimateToDelete.Guid
             End If
-            Throw New Ixdaza.UserApi.IxdazaApiException($"Couldn't delete the estimate {estimateNumber}.", 25022, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException($"Couldn't delete the estimate {estimateNumber}.", ApiErrorCode.CannotDeleteEstimateInManagementDb, ex)
         End Try
 
         '// Insert new and update existing estimates.
@@ -128,7 +128,7 @@ Friend Class ManagementDatabaseEstimateTable
         ' Version 0 is the basic estimate; the new version is built from it.
         Dim internalBasicEstimate = GetInternalEstimate(estimateGuid, 0)
         If internalBasicEstimate Is Nothing Then
-            Throw New Ixdaza.UserApi.IxdazaApiException($"Couldn't create the new version. The estimate {estimateGuid} doesn't exist.", 25024)
+            Throw New Ixdaza.UserApi.IxdazaApiException($"Couldn't create the new version. The estimate {estimateGuid} doesn't exist.", ApiErrorCode.CannotInsertEstimateInManagementDb)
         End If
         ' Reading Estimates here also builds _Estimates, so it is not Nothing when the new version
         ' is added below.
@@ -190,7 +190,7 @@ Friend Class ManagementDatabaseEstimateTable
 
             Return newVersionEstimate
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.IxdazaApiException("Couldn't insert the new estimate.", 25024, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException("Couldn't insert the new estimate.", ApiErrorCode.CannotInsertEstimateInManagementDb, ex)
         End Try
     End Function
 
@@ -210,7 +210,7 @@ Friend Class ManagementDatabaseEstimateTable
             _Estimates.Add(estimate)
             Return estimate
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.IxdazaApiException("Couldn't insert the new estimate.", 25024, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException("Couldn't insert the new estimate.", ApiErrorCode.CannotInsertEstimateInManagementDb, ex)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Friend Class ManagementDatabaseEstimateTable
     ''' </summary>
     Private Sub EnsureVersioningIsEnabled()
         If Not UnderlyingDb.Setting.timeTrackingEnabled Then
-            Throw New Ixdaza.UserApi.IxdazaApiException(My.Resources.Resources.Manage_TimeTracking, 25026)
+            Throw New Ixdaza.UserApi.IxdazaApiException(My.Resources.Resources.Manage_TimeTracking, ApiErrorCode.EstimateVersioningNotEnabledInManagementDb)
         End If
     End Sub
 
