@@ -26,7 +26,7 @@ Friend MustInherit Class ManagementDatabaseTable
             ' reported with code 10835.
             newWb = WorksheetManager.CopyWorkbook((DirectCast(Me.workbookInfo.Book, SpreadsheetGear.Windows.Forms.WorkbookView).ActiveWorkbook), wbParameters.FileFormat)
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, 10835, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, ApiErrorCode.CannotGetReadOnlyCopyOfWorkbook, ex)
         End Try
 
         If Not IsNothing(newWb) Then
@@ -49,7 +49,7 @@ Friend MustInherit Class ManagementDatabaseTable
             End If
         Else
             ' Raised when the copy returned Nothing without throwing.
-            Throw New Ixdaza.UserApi.IxdazaApiException("Cannot get management DB table workbook!", 10835)
+            Throw New Ixdaza.UserApi.IxdazaApiException("Cannot get management DB table workbook!", ApiErrorCode.CannotGetReadOnlyCopyOfWorkbook)
         End If
 
         Return newWb
