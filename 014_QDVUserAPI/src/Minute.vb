@@ -398,14 +398,14 @@ Partial Friend Class Minute
                     Return setImage
                 Else
                     SetGlobalErrorMessageIfEmpty("GetSetImageAsListOfInput", $"{My.Resources.Resources.ErrorReadingField} SetImage", -1)
-                    Throw New QdvApiException($"{My.Resources.Resources.CannotParseDataFromSetImage} SetImage", 10970)
+                    Throw New QdvApiException($"{My.Resources.Resources.CannotParseDataFromSetImage} SetImage", ErrorIDs.CannotParseDataFromSetImage)
                 End If
             Finally
                 underlyingEstimate.ProgressStatement = hold
             End Try
         Catch ex As Exception
             SetGlobalErrorMessageIfEmpty("GetSetImageAsListOfInput", $"{My.Resources.Resources.ErrorReadingField} SetImage{ControlChars.NewLine}{ex.Message}", -1)
-            Throw New QdvApiException($"{My.Resources.Resources.CannotParseDataFromSetImage} SetImage", 10970, ex)
+            Throw New QdvApiException($"{My.Resources.Resources.CannotParseDataFromSetImage} SetImage", ErrorIDs.CannotParseDataFromSetImage, ex)
         End Try
     End Function
 
@@ -953,7 +953,7 @@ Partial Friend Class Minute
             ' False creates the group, while UngroupRows passes True.
             underlyingEstimate.SetStatusOfGroup(Task.HexID, firstRow, lastRow, False)
         Catch ex As Exception
-            Throw New QdvApiException("Cannot group or ungroup rows.", 11002, ex)
+            Throw New QdvApiException("Cannot group or ungroup rows.", ErrorIDs.CannotGroupOrUngroupRows, ex)
         End Try
     End Sub
 
@@ -970,7 +970,7 @@ Partial Friend Class Minute
         Try
             underlyingEstimate.SetStatusOfGroup(Task.HexID, firstRow, lastRow, True)
         Catch ex As Exception
-            Throw New QdvApiException("Cannot group or ungroup rows.", 11002, ex)
+            Throw New QdvApiException("Cannot group or ungroup rows.", ErrorIDs.CannotGroupOrUngroupRows, ex)
         End Try
     End Sub
 
