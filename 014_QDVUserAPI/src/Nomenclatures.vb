@@ -255,7 +255,7 @@ Friend Class Nomenclatures
                 ' This exception is wrapped by both catch blocks, so the original cause sits
                 ' two levels down in InnerException.
                 If (IsNothing(nomenclaturesWbookResult))
-                    Throw new QdvApiException(My.Resources.CannotCreateNomenclatures, 10820)
+                    Throw new QdvApiException(My.Resources.CannotCreateNomenclatures, ErrorIDs.CannotCreateNomenclatures)
                 End If
                 ' Headings and gridlines are only switched on here; when ShowGridLines is
                 ' False the workbook is left as built.
@@ -421,7 +421,7 @@ Friend Class Nomenclatures
             Next
             Return ret
         Catch ex As Exception
-            Throw New QdvApiException("Cannot get column mappings for the nomenclatures.", 10847, ex)
+            Throw New QdvApiException("Cannot get column mappings for the nomenclatures.", ErrorIDs.CannotGetColumnMappingsForNomenclatures, ex)
         End Try
     End Function
     
