@@ -248,7 +248,7 @@ Friend Class QdvEnvironment
         Catch ex As Exception
             ' Any failure is rethrown with code 10860, and the original exception is kept as the
             ' inner exception.
-            Throw New QdvApiException(My.Resources.CannotGetQDVTempFileName, 10860, ex)
+            Throw New QdvApiException(My.Resources.CannotGetQDVTempFileName, ErrorIDs.CannotGetIxdazaTempFileName, ex)
         End Try
     End Function
 
@@ -256,7 +256,7 @@ Friend Class QdvEnvironment
         Try
             Return qdvApi.GetDatabasePath(PathNumber, False, False)
         Catch ex As Exception
-            Throw New QdvApiException(String.Format(My.Resources.CannotGetDatabasePath, PathNumber.ToString()), 10861, ex)
+            Throw New QdvApiException(String.Format(My.Resources.CannotGetDatabasePath, PathNumber.ToString()), ErrorIDs.DatabasePathIsInvalid, ex)
         End Try
     End Function
 
@@ -266,7 +266,7 @@ Friend Class QdvEnvironment
             ' 10862.
             Return QDAPI.Common.GetLatestDatabaseInDirectory(FullPathToDatabase)
         Catch ex As Exception
-            Throw New QdvApiException(String.Format(My.Resources.ErrorGettingLatestDatabase, FullPathToDatabase), 10862, ex)
+            Throw New QdvApiException(String.Format(My.Resources.ErrorGettingLatestDatabase, FullPathToDatabase), ErrorIDs.CannotGetLatestDatabaseInFolder, ex)
         End Try
     End Function
 
