@@ -532,7 +532,7 @@ Partial Public Class QDVEstimate
                     CurrentEstimate.CloseEstimate()
                 End If
             Catch ex As Exception
-                Throw New QdvApiException($"Cannot close estimate: {CurrentEstimate.RealName}", 405, ex)
+                Throw New QdvApiException($"Cannot close estimate: {CurrentEstimate.RealName}", ErrorIDs.CannotCloseEstimate, ex)
             End Try
         End If
 
@@ -863,7 +863,7 @@ Partial Public Class QDVEstimate
                 If bWrongIfFormat Then
                     Dim text As String = "Error in StoreFileToEstimate: " + String.Format("The ID: {0} must be 32 Hex chars!", FileId)
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", String.Format("The ID: {0} must be 32 Hex chars!", FileId), -1)
-                    Throw New Ixdaza.UserApi.IxdazaApiException(text, 223)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotStoreFileToEstimateWrongFileId)
                 End If
 
             Else
@@ -874,7 +874,7 @@ Partial Public Class QDVEstimate
                 If Not System.IO.File.Exists(FullPathToFile) Then
                     Dim text As String = "Error in StoreFileToEstimate: " + String.Format("The file: {0} doesn't exist!", FullPathToFile)
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", String.Format("The file: {0} doesn't exist!", FullPathToFile), -1)
-                    Throw New Ixdaza.UserApi.IxdazaApiException(text, 213)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotStoreFileToEstimateFileDoesntExist)
                 End If
                 FileId = strID
             End If
@@ -893,7 +893,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in StoreFileToEstimate: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("StoreFileToEstimate", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.IxdazaApiException(text, 214, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotStoreFileToEstimate, ex)
         End Try
     End Function
 
@@ -911,7 +911,7 @@ Partial Public Class QDVEstimate
                 If File.Exists(FullPathToFile) Then
                     Dim text As String = "Error in ExtractFileFromEstimate: " + String.Format("The file: {0} already exists!", FullPathToFile)
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractFileFromEstimate", String.Format("The file: {0} already exists!", FullPathToFile), -1)
-                    Throw New Ixdaza.UserApi.IxdazaApiException(text, 211)
+                    Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotExtractFileFromEstimateFileExists)
                 End If
             End If
 
@@ -920,7 +920,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in ExtractFileFromEstimate: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractFileFromEstimate", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.IxdazaApiException(text, 212, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotExtractFileFromEstimate, ex)
         End Try
     End Sub
 
@@ -930,7 +930,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in RemoveFileFromEstimate: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveFileFromEstimate", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.IxdazaApiException(text, 215, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotRemoveFileFromEstimate, ex)
         End Try
     End Sub
 
@@ -953,7 +953,7 @@ Partial Public Class QDVEstimate
         Catch ex As Exception
             Dim text As String = "Error in GetListOfEmbeddedFiles: " + String.Format("Error: {0}!", ex.Message)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetListOfEmbeddedFiles", String.Format("Error: {0}!", ex.Message), -1)
-            Throw New Ixdaza.UserApi.IxdazaApiException(text, 217, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(text, ErrorIDs.CannotGetListOfEmbeddedFiles, ex)
         End Try
     End Function
 
@@ -990,7 +990,7 @@ Partial Public Class QDVEstimate
         Try
             Return CurrentEstimate._InterfaceFrmEstimate.GetReport(Me.qdvApi, Me.CurrentEstimate, "", profileFile, props, exportType)
         Catch ex As Exception
-            Throw New Ixdaza.UserApi.IxdazaApiException(My.Resources.CannotCreateReportProfile + vbCrLf + vbCrLf + ex.Message, 10839, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(My.Resources.CannotCreateReportProfile + vbCrLf + vbCrLf + ex.Message, ErrorIDs.CannotGetReportWorkbook, ex)
         End Try
     End Function
 
