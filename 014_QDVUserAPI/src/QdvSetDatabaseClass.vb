@@ -337,7 +337,7 @@ Friend Class QdvSetDatabaseClass
           Catch ex As Exception
               ' Wraps any failure, including one from GetGroupInfo, keeping the cause as the
               ' inner exception.
-              Throw New QdvApiException("Cannot read a field value in the set.", 15000, ex)
+              Throw New QdvApiException("Cannot read a field value in the set.", ErrorIDs.CannotReadDBField, ex)
           End Try
       End Function
 
@@ -350,7 +350,7 @@ Friend Class QdvSetDatabaseClass
               setInfos.Add(mnemonic, value)
               UnderlyingSetDB.WriteGroupInfo(setInfos)
           Catch ex As Exception
-              Throw New QdvApiException("Cannot write a field value in the set.", 15000, ex)
+              Throw New QdvApiException("Cannot write a field value in the set.", ErrorIDs.CannotWriteDBField, ex)
           End Try
 
       End Sub
