@@ -1280,7 +1280,7 @@ Partial Friend Class Wbs
         Catch ex As Exception
             Dim errMsg As String = "Failed to create new sub-task: " & ex.Message
             SetGlobalErrorMessageIfEmpty("CreateNewSubTask", errMsg)
-            Throw New QdvApiException(errMsg, 10408, ex)
+            Throw New QdvApiException(errMsg, ErrorIDs.FailedToCreateNewSubTask, ex)
         End Try
         Return ResultingTask
     End Function
@@ -1309,7 +1309,7 @@ Partial Friend Class Wbs
         Catch ex As Exception
             Dim errMsg As String = "Failed to create new task: " & ex.Message
             SetGlobalErrorMessageIfEmpty("CreateNewTask", errMsg)
-            Throw New QdvApiException(errMsg, 10407, ex)
+            Throw New QdvApiException(errMsg, ErrorIDs.FailedToCreateNewTask, ex)
         End Try
         Return ResultingTask
     End Function
@@ -1330,10 +1330,10 @@ Partial Friend Class Wbs
             If ex.ErrorNumber = 30217 Then  'errMsgOnlyInMacro
                 Throw New NotSupportedException("This method cannot be called from an external client, only from a macro.")
             Else
-                Throw New QdvApiException("Failed to copy the task: " & ex.Message, 10411, ex)
+                Throw New QdvApiException("Failed to copy the task: " & ex.Message, ErrorIDs.FailedToCopyTask, ex)
             End If
         Catch ex As Exception
-            Throw New QdvApiException("Failed to copy the task: " & ex.Message, 10411, ex)
+            Throw New QdvApiException("Failed to copy the task: " & ex.Message, ErrorIDs.FailedToCopyTask, ex)
         End Try
     End Sub
 
@@ -1371,10 +1371,10 @@ Partial Friend Class Wbs
             If ex.ErrorNumber = 30217 Then  'errMsgOnlyInMacro
                 Throw New NotSupportedException("This method cannot be called from an external client, only from a macro.")
             Else
-                Throw New QdvApiException("Failed to paste the task: " & ex.Message, 10412, ex)
+                Throw New QdvApiException("Failed to paste the task: " & ex.Message, ErrorIDs.FailedToPasteTask, ex)
             End If
         Catch ex As Exception
-            Throw New QdvApiException("Failed to paste the task: " & ex.Message, 10412, ex)
+            Throw New QdvApiException("Failed to paste the task: " & ex.Message, ErrorIDs.FailedToPasteTask, ex)
         End Try
 
         Return ResultingTask
@@ -1397,10 +1397,10 @@ Partial Friend Class Wbs
             If ex.ErrorNumber = 30217 Then  'errMsgOnlyInMacro
                 Throw New NotSupportedException("This method cannot be called from an external client, only from a macro.")
             Else
-                Throw New QdvApiException("Failed to paste the task: " & ex.Message, 10412, ex)
+                Throw New QdvApiException("Failed to paste the task: " & ex.Message, ErrorIDs.FailedToPasteTask, ex)
             End If
         Catch ex As Exception
-            Throw New QdvApiException("Failed to paste the task: " & ex.Message, 10412, ex)
+            Throw New QdvApiException("Failed to paste the task: " & ex.Message, ErrorIDs.FailedToPasteTask, ex)
         End Try
     End Function
 
@@ -1685,18 +1685,18 @@ Partial Friend Class Wbs
 
         ' check that the child task has no linked parent
         If GetLinkParentTask(childTask) IsNot Nothing Then
-            Throw New QdvApiException("Cannot create link between two tasks. The child task is already linked to some parent task.", 11000)
+            Throw New QdvApiException("Cannot create link between two tasks. The child task is already linked to some parent task.", ErrorIDs.CannotCreateTaskLink)
         End If
 
         Try
             If Not underlyingEstimate.LinkTasks(parentTask.HexID, childTask.HexID, recalculate) Then
-                Throw New QdvApiException("Cannot create link between two tasks.", 11000)
+                Throw New QdvApiException("Cannot create link between two tasks.", ErrorIDs.CannotCreateTaskLink)
             End If
         Catch ex As QdvApiException
             ' Exceptions raised above are rethrown unchanged so they are not wrapped twice.
             Throw
         Catch ex As Exception
-            Throw New QdvApiException(ex.Message, 11000, ex)
+            Throw New QdvApiException(ex.Message, ErrorIDs.CannotCreateTaskLink, ex)
         End Try
     End Sub
 
@@ -2312,7 +2312,7 @@ Partial Friend Class Wbs
             ' Every change below is made on the copy. The estimate's own workbook is not modified.
             WbsClone = WorksheetManager.CopyWorkbook(underlyingEstimate.GetWBSWorkbook(Version.Version), wbParameters.FileFormat)
         Catch ex As Exception
-            Throw New QdvApiException(ex.Message, 10835, ex)
+            Throw New QdvApiException(ex.Message, ErrorIDs.CannotGetReadOnlyCopyOfWorkbook, ex)
         End Try
 
         If Not IsNothing(WbsClone) Then
@@ -2353,7 +2353,7 @@ Partial Friend Class Wbs
             End If
         Else
             ' A copy that returns Nothing is reported with the same id as a copy that throws.
-            Throw New QdvApiException("Cannot get WBS workbook!", 10835)
+            Throw New QdvApiException("Cannot get WBS workbook!", ErrorIDs.CannotGetReadOnlyCopyOfWorkbook)
         End If
 
         Return WbsClone
@@ -2496,7 +2496,7 @@ Partial Friend Class Wbs
         If version Is Nothing Then Throw New ArgumentNullException("version")
         ' Only version 0, the current one, is editable, and only while it is not frozen.
         If (version.Version <> 0 OrElse version.Estimate.IsCurrentVersionFrozen) Then
-            Throw New QdvApiException("The estimate version is not editable. Editable version must be the current (active) one and not frozen.", 10114)
+            Throw New QdvApiException("The estimate version is not editable. Editable version must be the current (active) one and not frozen.", ErrorIDs.EstimateVersionIsNotEditable)
         End If
     End Sub
 
@@ -2505,7 +2505,7 @@ Partial Friend Class Wbs
 
         ' Like EnsureEstimateVersionIsEditable but frozen is accepted. Only version 0 passes.
         If version.Version <> 0 Then
-            Throw New QdvApiException("The estimate version is not editable. Editable version must be the current (active).", 10114)
+            Throw New QdvApiException("The estimate version is not editable. Editable version must be the current (active).", ErrorIDs.EstimateVersionIsNotEditable)
         End If
     End Sub
 
@@ -2526,12 +2526,12 @@ Partial Friend Class Wbs
         ' So, since there is no possibility of fixing the small mode problems, this method calls a method that disables repainting in small mode. 
 
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
-            Throw New QdvApiException("Must be called from macros or requests!", 10859)
+            Throw New QdvApiException("Must be called from macros or requests!", ErrorIDs.RefreshWbsValidationListsMustBeCalledFromMacros)
         End If
         Try
             underlyingEstimate._InterfaceFrmEstimate.RefreshValidationListsInWBS()
         Catch ex As Exception
-            Throw New QdvApiException(ex.Message, 10858, ex)
+            Throw New QdvApiException(ex.Message, ErrorIDs.CannotRefreshWbsValidationLists, ex)
         End Try
     End Sub
 
