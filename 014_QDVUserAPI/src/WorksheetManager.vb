@@ -203,7 +203,7 @@ Friend Class WorksheetManager
         Catch ex As Exception
             ' Any failure, including a Nothing sheet, is rethrown as QdvApiException with the
             ' original as the inner exception.
-            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, 10837, ex)
+            Throw New Ixdaza.UserApi.IxdazaApiException(ex.Message, ErrorIDs.ProblemInOverheadWorkbook, ex)
         End Try
     End Function
 
