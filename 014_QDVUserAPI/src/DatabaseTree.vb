@@ -136,7 +136,7 @@ Friend MustInherit Class DatabaseTree
             TreeTable.SetTreeItem(connectionMgr, dbItem)
         Catch ex As Exception
             Throw New QdvApiException($"Cannot write the tree item (family code='{item.Code}') in the database.",
-                                      10880, ex)
+                                      ErrorIDs.CannotWriteTreeItemToDb, ex)
         End Try
     End Sub
 
