@@ -136,7 +136,7 @@ Partial Friend Class Minute
     ''' <param name="ColumnNamesWithValues">Dictionary with keys for COlumn names and values for needed to be updated.</param>
     Public Sub SetFieldValue(ByVal LineNr As Integer, ByVal ColumnNamesWithValues As Dictionary(Of String, Object)) Implements IMinute.SetFieldValue
         Wbs.EnsureEstimateVersionIsEditable(Task.Wbs.Version)
-        Dim errorNumber As Integer = 17
+        Dim errorNumber As Integer = ErrorIDs.CannotWriteToField
         Try
             ' The TaskInGantt key is matched case-sensitively here, while the single-field
             ' overload ignores case. The value type is recognised by the end of its type name.
