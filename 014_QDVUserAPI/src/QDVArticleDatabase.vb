@@ -407,7 +407,7 @@ Partial Public Class QDVArticleDatabase
 
         Catch ex As QDAPIException
             'Throw particular exception depending on the error number of the article database.
-            Dim errorCode As Integer = 10867
+            Dim errorCode As Integer = ErrorIDs.CannotFindArticle
             Dim errorMessage As String = "Couldn't find the specified article."
             Select Case ex.ErrorNumber
                 Case 30112, 30167
