@@ -1076,14 +1076,14 @@ Partial Public Class QDVEstimate
             res = CurrentEstimate._InterfaceFrmEstimate.ReadProjectDataFromUserAPI()
         Catch ex As Exception
             Dim ErrMsg As String = My.Resources.CannotReadFromManagement + vbCrLf + vbCrLf + ex.Message
-            Dim errNum As Integer = 400
+            Dim errNum As Integer = ErrorIDs.CannotReadFromManagementDatabase
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ReadFromManagementDatabase", ErrMsg, -1)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum, ex)
         End Try
 
         If res = False Then
             Dim ErrMsg As String = My.Resources.CannotReadFromManagement
-            Dim errNum As Integer = 400
+            Dim errNum As Integer = ErrorIDs.CannotReadFromManagementDatabase
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ReadFromManagementDatabase", ErrMsg, -1)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum)
         End If
@@ -1101,14 +1101,14 @@ Partial Public Class QDVEstimate
             res = CurrentEstimate._InterfaceFrmEstimate.WriteProjectDataFromUserAPI(GlobalVariablesInError)
         Catch ex As Exception
             Dim ErrMsg As String = My.Resources.CannotWriteToManagement + vbCrLf + vbCrLf + ex.Message
-            Dim errNum As Integer = 401
+            Dim errNum As Integer = ErrorIDs.CannotWriteToManagementDatabase
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteToManagementDatabase", ErrMsg, -1)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum, ex)
         End Try
 
         If res = False Then
             Dim ErrMsg As String = My.Resources.CannotWriteToManagement
-            Dim errNum As Integer = 401
+            Dim errNum As Integer = ErrorIDs.CannotWriteToManagementDatabase
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteToManagementDatabase", ErrMsg, -1)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum)
         End If
@@ -1136,14 +1136,14 @@ Partial Public Class QDVEstimate
             Dim FullPathToReturn = CurrentEstimate.SaveEstimate(FullPath, OverwriteExistingFile, True)
             If IsNothing(FullPathToReturn) Then
                 Dim ErrMsg As String = My.Resources.CannotSaveEstimateToDisk
-                Dim errNum As Integer = 402
+                Dim errNum As Integer = ErrorIDs.CannotSaveEstimateToDisk
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("SaveEstimateToDisk", My.Resources.CannotSaveEstimateToDisk, -1)
                 Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum)
             End If
 
         Catch ex As Exception
             Dim ErrMsg As String = My.Resources.CannotSaveEstimateToDisk + vbCrLf + vbCrLf + ex.Message
-            Dim errNum As Integer = 402
+            Dim errNum As Integer = ErrorIDs.CannotSaveEstimateToDisk
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SaveEstimateToDisk", My.Resources.CannotSaveEstimateToDisk + vbCrLf + vbCrLf + ex.Message, -1)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, errNum, ex)
         End Try
