@@ -63,7 +63,7 @@ Partial Public Class QDVGantt
 
         ' Check -            
         If IsNothing(parentGroup) Then
-            Dim errorNum2 As Integer = 20009
+            Dim errorNum2 As Integer = ApiErrorCode.NoGanttGroupWithIdentifier
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrorHandling.PostError("GetChildIDsOfGroup", errorNum2, parentGroupIdentifier), errorNum2)
         End If
 
@@ -183,7 +183,7 @@ Partial Public Class QDVGantt
         If _ClassIsReadOnly Then
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", errorMsg)
-            Dim ErrNum As Integer = 20005
+            Dim ErrNum As Integer = ApiErrorCode.GanttIsReadOnly
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, ErrNum)
         End If
 
@@ -191,7 +191,7 @@ Partial Public Class QDVGantt
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim errorMsg As String = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", errorMsg)
-            Dim errorNum As Integer = 20004
+            Dim errorNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
@@ -203,7 +203,7 @@ Partial Public Class QDVGantt
         End Try
         If IsNothing(ParentGroup) Then
             Dim ErrMsg As String = "Identifier: " & parentGroupIdentifier & " doesn't match any existing group!"
-            Dim ErrNum As Integer = 20009
+            Dim ErrNum As Integer = ApiErrorCode.NoGanttGroupWithIdentifier
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", ErrMsg)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
@@ -228,7 +228,7 @@ Partial Public Class QDVGantt
             Catch ue As Exception
                 Dim ErrMsg As String = "Cannot remove item whose identifier is: " & childItemIdentifier & "!" & vbCrLf _
                                        & vbCrLf & ue.Message
-                Dim ErrNum As Integer = 20025
+                Dim ErrNum As Integer = ApiErrorCode.CannotDeleteGanttItem
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveChildFromGroup", ErrMsg)
                 Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, ue)
             Finally
@@ -830,7 +830,7 @@ Partial Public Class QDVGantt
         ' Estimate is open?
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim ErrMsg As String = "GetGanttItemIdentifierAtPosition must be called from an open estimate!"
-            Dim ErrNum As Integer = 20004
+            Dim ErrNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrMsg)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
@@ -843,14 +843,14 @@ Partial Public Class QDVGantt
                 result = ItemResult.Key
             Else
                 Dim ErrMsg As String = String.Format("No Gantt item match row number {0}!", RowPosition.ToString)
-                Dim ErrNum As Integer = 20022
+                Dim ErrNum As Integer = ApiErrorCode.NoGanttItemAtPosition
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrMsg)
                 Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
             End If
         Catch uex As Exception
             Dim ErrMsg As String = String.Format("Cannot get Gantt item identifier whose row number is {0}!", RowPosition.ToString) & vbCrLf & vbCrLf _
                 & uex.Message
-            Dim ErrNum As Integer = 20024
+            Dim ErrNum As Integer = ApiErrorCode.CannotGetGanttItemIdentifierAtPosition
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemIdentifierAtPosition", ErrMsg)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         End Try
@@ -863,7 +863,7 @@ Partial Public Class QDVGantt
         ' Estimate is open?
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim ErrMsg As String = "GetGanttItemFromIdentifier must be called from an open estimate!"
-            Dim ErrNum As Integer = 20004
+            Dim ErrNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrMsg)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
@@ -971,14 +971,14 @@ Partial Public Class QDVGantt
                 End If
             Else
                 Dim ErrMsg As String = String.Format("No Gantt item match the identifier {0}!", uniqueIdentifier)
-                Dim ErrNum As Integer = 20013
+                Dim ErrNum As Integer = ApiErrorCode.NoGanttItemWithIdentifier
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrMsg)
                 Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
             End If
         Catch uex As Exception
             Dim ErrMsg As String = String.Format("Cannot get Gantt item whose identifier is {0}!", uniqueIdentifier) & vbCrLf & vbCrLf _
                 & uex.Message
-            Dim ErrNum As Integer = 20026
+            Dim ErrNum As Integer = ApiErrorCode.CannotGetGanttItemFromIdentifier
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetGanttItemFromIdentifier", ErrMsg)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End Try
@@ -995,7 +995,7 @@ Partial Public Class QDVGantt
         If _ClassIsReadOnly Then
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGanttWithConfirmation", errorMsg)
-            Dim errorNum As Integer = 20005
+            Dim errorNum As Integer = ApiErrorCode.GanttIsReadOnly
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
@@ -1003,7 +1003,7 @@ Partial Public Class QDVGantt
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim errorMsg As String = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGanttWithConfirmation", errorMsg)
-            Dim errorNum As Integer = 20004
+            Dim errorNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
@@ -1031,7 +1031,7 @@ Partial Public Class QDVGantt
         Catch uex As Exception
             Dim ErrMsg As String = "Cannot delete all Gantt tasks!" & vbCrLf & uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyGantt", ErrMsg)
-            Dim ErrNum As Integer = 20003
+            Dim ErrNum As Integer = ApiErrorCode.CannotEmptyGantt
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         Finally
             ' --- the next lines are needed to avoid dependent item to prompt its parent when the item is moved in Gantt 
@@ -1046,7 +1046,7 @@ Partial Public Class QDVGantt
         If _ClassIsReadOnly Then
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", errorMsg)
-            Dim errorNum As Integer = 20005
+            Dim errorNum As Integer = ApiErrorCode.GanttIsReadOnly
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
@@ -1054,7 +1054,7 @@ Partial Public Class QDVGantt
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim errorMsg As String = "Must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", errorMsg)
-            Dim errorNum As Integer = 20004
+            Dim errorNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
@@ -1116,7 +1116,7 @@ Partial Public Class QDVGantt
             Catch uex As Exception
                 ErrMsg = String.Format("Cannot delete Gantt item {0}!", itemName) & vbCrLf & vbCrLf & uex.Message
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", ErrMsg)
-                Dim ErrNum As Integer = 20025
+                Dim ErrNum As Integer = ApiErrorCode.CannotDeleteGanttItem
                 Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
             Finally
                 _Estimate._InterfaceFrmEstimate._CalledFromMacros = False
@@ -1127,7 +1127,7 @@ Partial Public Class QDVGantt
             ' Obtains error message:
             ErrMsg = String.Format("Cannot get Gantt item whose reference is: {0}!", uniqueIdentifier)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveGanttItem", ErrMsg)
-            Dim ErrNum As Integer = 20013
+            Dim ErrNum As Integer = ApiErrorCode.NoGanttItemWithIdentifier
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
@@ -1328,7 +1328,7 @@ Partial Public Class QDVGantt
             ' Writes are refused for any Gantt version other than 0.
             Dim errorMsg As String = "Cannot write to Gantt in this context!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteItemToGanttDiagram", errorMsg)
-            Dim errorNum As Integer = 20005
+            Dim errorNum As Integer = ApiErrorCode.GanttIsReadOnly
             Throw New Ixdaza.UserApi.IxdazaApiException(errorMsg, errorNum)
         End If
 
@@ -1496,7 +1496,7 @@ Partial Public Class QDVGantt
         Catch uex As Exception
             Dim ErrMsg As String = "Cannot write to Gantt Item" & vbCrLf & vbCrLf & uex.Message
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteTaskToGantt", ErrMsg)
-            Dim ErrNum As Integer = 20027
+            Dim ErrNum As Integer = ApiErrorCode.CannotWriteItemToGanttDiagram
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
         End Try
 
@@ -1537,7 +1537,7 @@ Partial Public Class QDVGantt
         ' Estimate is open?
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim ErrMsg As String = "GetAllGanttTasks must be called from an open estimate!"
-            Dim ErrNum As Integer = 20004
+            Dim ErrNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrMsg)
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
@@ -1608,7 +1608,7 @@ Partial Public Class QDVGantt
             Catch uex As Exception
                 Dim ErrMsg As String = "Cannot get Selected Gantt items list!" & vbCrLf & vbCrLf _
                        & uex.Message
-                Dim ErrNum As Integer = 20028
+                Dim ErrNum As Integer = ApiErrorCode.CannotGetSelectedGanttItems
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAllGanttItems", ErrMsg)
                 Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum, uex)
             End Try
@@ -1700,7 +1700,7 @@ Partial Public Class QDVGantt
         If IsNothing(_Estimate._InterfaceFrmEstimate) Then
             Dim ErrMsg As String = "WriteGanttAssignationToWBS must be called from an open estimate!"
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteGanttAssignationToWBS", ErrMsg)
-            Dim ErrNum As Integer = 20004
+            Dim ErrNum As Integer = ApiErrorCode.MustBeCalledFromOpenedEstimate
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
 
@@ -1723,7 +1723,7 @@ Partial Public Class QDVGantt
                                               PropagationInWbs, AdaptParentInWBS, Nothing) Then
             Dim ErrMsg As String = String.Format("Cannot assign Gantt task {0} to WBS!", ganttTaskUniqueID)
             ErrorHandling.SetGlobalErrorMessageIfEmpty("WriteGanttAssignationToWBS", ErrMsg)
-            Dim ErrNum As Integer = 20094
+            Dim ErrNum As Integer = ApiErrorCode.CannotAssignGanttTaskToWbs
             Throw New Ixdaza.UserApi.IxdazaApiException(ErrMsg, ErrNum)
         End If
         ' Set modified
