@@ -229,7 +229,7 @@ Partial Public Class QDVWBS
             Return New AnalyticReporting(_CallingQDVEstimate, Version)
         Catch ex As Exception
             Dim errorMessage As String = "Cannot get analytic reporting tools!" & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10830
+            Dim errorCode As Integer = ErrorIDs.CannotGetAnalyticReportingTools
             ErrorHandling.SetGlobalErrorMessageIfEmpty("GetAnalyticReportingTools", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -261,7 +261,7 @@ Partial Public Class QDVWBS
 
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
             Dim errorMessage As String = My.Resources.ComputeAllMustBeCalledFromMacros
-            Dim errorCode As Integer = 10800
+            Dim errorCode As Integer = ErrorIDs.ComputeAllMustBeCalledFromMacros
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ComputeAll", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -276,14 +276,14 @@ Partial Public Class QDVWBS
                 If QDAPI.Common.GetSilentMessageStack().Length > 0 Then
                     errorMessage &= vbCrLf & QDAPI.Common.GetSilentMessageStack()(0)
                 End If
-                Dim errorCode As Integer = 10801
+                Dim errorCode As Integer = ErrorIDs.CannotComputeAllFromMacro
                 Throw New QdvApiException(errorMessage, errorCode)
             End If
         Catch ex As QdvApiException
             Throw
         Catch ex As Exception
             Dim errorMessage As String = My.Resources.CannotComputeAllFromMacro & vbCrLf & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10801
+            Dim errorCode As Integer = ErrorIDs.CannotComputeAllFromMacro
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ComputeAll", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         Finally
@@ -315,7 +315,7 @@ Partial Public Class QDVWBS
 
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
             Dim errorMessage As String = My.Resources.ComputeCostsMustBeCalledFromMacros
-            Dim errorCode As Integer = 10805
+            Dim errorCode As Integer = ErrorIDs.ComputeCostsMustBeCalledFromMacros
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ComputeCostsOnly", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -324,7 +324,7 @@ Partial Public Class QDVWBS
             underlyingEstimate._InterfaceFrmEstimate.UserComputeCostsOnly()
         Catch ex As Exception
             Dim errorMessage As String = My.Resources.CannotComputeCostsFromMacro & vbCrLf & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10806
+            Dim errorCode As Integer = ErrorIDs.CannotComputeCostsFromMacro
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ComputeCostsOnly", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -346,7 +346,7 @@ Partial Public Class QDVWBS
 
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
             Dim errorMessage As String = My.Resources.ForceSellingPricesMustBeCalledFromAnEstimate
-            Dim errorCode As Integer = 10809
+            Dim errorCode As Integer = ErrorIDs.ForceSellingPricesMustBeCalledFromMacros
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ForceSellingPrices", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -367,7 +367,7 @@ Partial Public Class QDVWBS
             End Select
         Catch ex As Exception
             Dim errorMessage As String = My.Resources.CannotForceSellingPricesFromMacro & vbCrLf & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10810
+            Dim errorCode As Integer = ErrorIDs.CannotForceSellingPrices
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ForceSellingPrices", errorMessage, -1)
             mustFail = True
             Throw New QdvApiException(errorMessage, errorCode, ex)
@@ -375,7 +375,7 @@ Partial Public Class QDVWBS
 
         If Not mustFail AndAlso Not result Then
             Dim errorMessage As String = My.Resources.CannotForceSellingPricesFromMacro
-            Dim errorCode As Integer = 10810
+            Dim errorCode As Integer = ErrorIDs.CannotForceSellingPrices
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ForceSellingPrices", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -386,7 +386,7 @@ Partial Public Class QDVWBS
 
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
             Dim errorMessage As String = My.Resources.ChangeCalculationModeMustBeCalledFromAnEstimate
-            Dim errorCode As Integer = 10815
+            Dim errorCode As Integer = ErrorIDs.SetCalculationModeMustBeCalledFromMacros
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetCalculationMode", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -415,14 +415,14 @@ Partial Public Class QDVWBS
             result = underlyingEstimate._InterfaceFrmEstimate.ChangeCalculationMode(CalcModeAsInteger, RestoreWhatAsInteger)
         Catch ex As Exception
             Dim errorMessage As String = My.Resources.CannotChangeCalculationModeFromMacros & vbCrLf & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10816
+            Dim errorCode As Integer = ErrorIDs.CannotSetCalculationMode
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetCalculationMode", errorMessage, -1)
             mustFail = True
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
         If Not result = "" AndAlso Not mustFail Then
             Dim errorMessage As String = My.Resources.CannotChangeCalculationModeFromMacros & vbCrLf & vbCrLf & result
-            Dim errorCode As Integer = 10816
+            Dim errorCode As Integer = ErrorIDs.CannotSetCalculationMode
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetCalculationMode", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -485,7 +485,7 @@ Partial Public Class QDVWBS
         End If
         If IsNothing(underlyingEstimate._InterfaceFrmEstimate) Then
             Dim errorMessage As String = My.Resources.CannotSetTargetValueFlag
-            Dim errorCode As Integer = 10848
+            Dim errorCode As Integer = ErrorIDs.CannotSetTargetValueFlag
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetUseTargetValue", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -495,14 +495,14 @@ Partial Public Class QDVWBS
             underlyingEstimate._InterfaceFrmEstimate.SetUseTargetValue(UseTargetValue)
         Catch ex As Exception
             Dim errorMessage As String = My.Resources.CannotSetTargetValueFlag & vbCrLf & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10848
+            Dim errorCode As Integer = ErrorIDs.CannotSetTargetValueFlag
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetUseTargetValue", errorMessage, -1)
             mustFail = True
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
         If Not result = "" AndAlso Not mustFail Then
             Dim errorMessage As String = My.Resources.CannotSetTargetValueFlag & vbCrLf & vbCrLf & result
-            Dim errorCode As Integer = 10848
+            Dim errorCode As Integer = ErrorIDs.CannotSetTargetValueFlag
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetUseTargetValue", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode)
         End If
@@ -626,7 +626,7 @@ Partial Public Class QDVWBS
                                                           WhereType), WhereIsCaseSensitive)
                         If Not success Then
                             Dim errorMessage As String = "Couldn't update minute values."
-                            Dim errorCode As Integer = 10700
+                            Dim errorCode As Integer = ErrorIDs.CannotUpdateMinuteValues
                             ErrorHandling.SetGlobalErrorMessageIfEmpty("UpdateMinuteValues", errorMessage, -1)
                             Throw New QdvApiException(errorMessage, errorCode)
                         End If
@@ -635,7 +635,7 @@ Partial Public Class QDVWBS
             Next
         Catch ex As Exception
             Dim errorMessage As String = ex.Message
-            Dim errorCode As Integer = 10700
+            Dim errorCode As Integer = ErrorIDs.CannotUpdateMinuteValues
             ErrorHandling.SetGlobalErrorMessageIfEmpty("UpdateMinuteValues", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -681,7 +681,7 @@ Partial Public Class QDVWBS
             End If
         Catch ex As Exception
             Dim errorMessage As String = "Cannot SetMinuteFieldValueUponCriteria!" & vbCrLf & ex.Message
-            Dim errorCode As Integer = 34
+            Dim errorCode As Integer = ErrorIDs.CannotSetMinuteFieldValueUponCriteria
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetMinuteFieldValueUponCriteria", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -731,7 +731,7 @@ Partial Public Class QDVWBS
             underlyingEstimate.EmptyCompleteWBS(EmptyDatabaseOfTheEstimate, EmptyOverheadCostsTask)
         Catch ex As Exception
             Dim errorMessage As String = "Failed to empty estimate: " & ex.Message
-            Dim errorCode As Integer = 10406
+            Dim errorCode As Integer = ErrorIDs.FailedToEmptyEstimate
             ErrorHandling.SetGlobalErrorMessageIfEmpty("EmptyCompleteEstimate", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -743,7 +743,7 @@ Partial Public Class QDVWBS
             underlyingEstimate.RemoveTotalModeEverywhere()
         Catch ex As Exception
             Dim errorMessage As String = "Failed to remove Total mode: " & ex.Message
-            Dim errorCode As Integer = 10500
+            Dim errorCode As Integer = ErrorIDs.FailedToRemoveTotalModeEverywhere
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveTotalModeEverywhere", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -777,7 +777,7 @@ Partial Public Class QDVWBS
             underlyingEstimate.ClearSetsAndMakeGroupsSets(PreserveSets)
         Catch ex As Exception
             Dim errorMessage As String = "Failed to make groups sets: " & ex.Message
-            Dim errorCode As Integer = 10650
+            Dim errorCode As Integer = ErrorIDs.FailedToMakeGroupsSets
             ErrorHandling.SetGlobalErrorMessageIfEmpty("MakeGroupsSets", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -812,7 +812,7 @@ Partial Public Class QDVWBS
             underlyingEstimate.RemoveAllRowsHavingNoSellingPrice()
         Catch ex As Exception
             Dim errorMessage As String = "Failed to remove all rows having no selling price: " & ex.Message
-            Dim errorCode As Integer = 10651
+            Dim errorCode As Integer = ErrorIDs.FailedToRemoveAllRowsHavingNoSellingPrice
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveAllRowsHavingNoSellingPrice", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -881,7 +881,7 @@ Partial Public Class QDVWBS
             End If
         Catch ex As Exception
             Dim errorMessage As String = "Failed to set visible mode flags to minute column: " & ex.Message
-            Dim errorCode As Integer = 10559
+            Dim errorCode As Integer = ErrorIDs.FailedToSetMinuteColumnVisibleMode
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetMinuteColumnVisibleMode", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -908,7 +908,7 @@ Partial Public Class QDVWBS
             End If
         Catch ex As Exception
             Dim errorMessage As String = "Failed to set formula to minute column: " & ex.Message
-            Dim errorCode As Integer = 10601
+            Dim errorCode As Integer = ErrorIDs.FailedToSetMinuteColumnFormula
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetMinuteColumnFormula", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -925,7 +925,7 @@ Partial Public Class QDVWBS
                 Catch ex As Exception
                     Dim errorMessage As String =
                             "Failed to remove the database of the estimate." & vbCrLf & ex.Message
-                    Dim errorCode As Integer = 10560
+                    Dim errorCode As Integer = ErrorIDs.FailedToRemoveAllLinksToDatabaseOfTheEstimate1
                     ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveAllLinksToDatabaseOfTheEstimate", errorMessage, -1)
                     Throw New QdvApiException(errorMessage, errorCode, ex)
                 End Try
@@ -933,7 +933,7 @@ Partial Public Class QDVWBS
         Catch ex As Exception
             Dim errorMessage As String =
                     "Failed to remove all links to the database of the estimate." & vbCrLf & ex.Message
-            Dim errorCode As Integer = 10561
+            Dim errorCode As Integer = ErrorIDs.FailedToRemoveAllLinksToDatabaseOfTheEstimate2
             ErrorHandling.SetGlobalErrorMessageIfEmpty("RemoveAllLinksToDatabaseOfTheEstimate", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -994,7 +994,7 @@ Partial Public Class QDVWBS
                 MacroToBeExecuted, Version)
             If Not result = "" Then
                 Dim errorMessage As String = "Cannot create Word document " & TargetFile & "." & result
-                Dim errorCode As Integer = 10604
+                Dim errorCode As Integer = ErrorIDs.CannotCreateWordDocument1
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("CreateWordDocument", errorMessage, -1)
                 Throw New QdvApiException(errorMessage, errorCode)
             End If
@@ -1002,7 +1002,7 @@ Partial Public Class QDVWBS
             Throw
         Catch ex As Exception
             Dim errorMessage As String = "Cannot create Word document " & TargetFile & ". " & ex.Message
-            Dim errorCode As Integer = 10605
+            Dim errorCode As Integer = ErrorIDs.CannotCreateWordDocument2
             ErrorHandling.SetGlobalErrorMessageIfEmpty("CreateWordDocument", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -1015,7 +1015,7 @@ Partial Public Class QDVWBS
                 FullPathToOutputFile, Version)
             If Not result = "" Then
                 Dim errorMessage As String = "Cannot extract Word template " & NameOfWordTemplate & ". " & result
-                Dim errorCode As Integer = 10606
+                Dim errorCode As Integer = ErrorIDs.CannotExtractWordTemplate1
                 ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractWordTemplate", errorMessage, -1)
                 Throw New QdvApiException(errorMessage, errorCode)
             End If
@@ -1023,7 +1023,7 @@ Partial Public Class QDVWBS
             Throw
         Catch ex As Exception
             Dim errorMessage As String = "Cannot extract Word template " & NameOfWordTemplate & ". " & ex.Message
-            Dim errorCode As Integer = 10607
+            Dim errorCode As Integer = ErrorIDs.CannotExtractWordTemplate2
             ErrorHandling.SetGlobalErrorMessageIfEmpty("ExtractWordTemplate", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -1038,7 +1038,7 @@ Partial Public Class QDVWBS
         Catch ex As Exception
             Dim errorMessage As String = "Cannot update rows from databases in whole estimate!" & vbCrLf &
                                          ex.Message
-            Dim errorCode As Integer = 166
+            Dim errorCode As Integer = ErrorIDs.CannotUpdateWholeEstimateFromDatabases
             ErrorHandling.SetGlobalErrorMessageIfEmpty("UpdateWholeEstimateFromDatabases", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
@@ -1054,7 +1054,7 @@ Partial Public Class QDVWBS
         Catch ex As Exception
             Dim errorMessage As String = "Cannot update sets in the estimate from databases!" & vbCrLf &
                                          ex.Message
-            Dim errorCode As Integer = 170
+            Dim errorCode As Integer = ErrorIDs.CannotUpdateSetsFromDatabases
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
 
@@ -1070,7 +1070,7 @@ Partial Public Class QDVWBS
         Catch ex As Exception
             Dim errorMessage As String = "Cannot update sets in the estimate from databases!" & vbCrLf &
                                          ex.Message
-            Dim errorCode As Integer = 170
+            Dim errorCode As Integer = ErrorIDs.CannotUpdateSetsFromDatabases
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
 
@@ -1082,7 +1082,7 @@ Partial Public Class QDVWBS
             underlyingEstimate._InterfaceFrmEstimate.SetVatRate(VatRate)
         Catch ex As Exception
             Dim errorMessage As String = "Cannot set VAT rate!" & vbCrLf & ex.Message
-            Dim errorCode As Integer = 187
+            Dim errorCode As Integer = ErrorIDs.CannotSetVatRate
             ErrorHandling.SetGlobalErrorMessageIfEmpty("SetVATRate", errorMessage, -1)
             Throw New QdvApiException(errorMessage, errorCode, ex)
         End Try
