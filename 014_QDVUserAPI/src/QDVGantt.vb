@@ -63,8 +63,8 @@ Partial Public Class QDVGantt
 
         ' Check -            
         If IsNothing(parentGroup) Then
-            Dim errorNum2 As Integer = ApiErrorCode.NoGanttGroupWithIdentifier
-            Throw New Ixdaza.UserApi.IxdazaApiException(ErrorHandling.PostError("GetChildIDsOfGroup", errorNum2, parentGroupIdentifier), errorNum2)
+            Dim errorNum As Integer = ApiErrorCode.NoGanttGroupWithIdentifier
+            Throw New Ixdaza.UserApi.IxdazaApiException(ErrorHandling.PostError("GetChildIDsOfGroup", errorNum, parentGroupIdentifier), errorNum)
         End If
 
         ' add tasks :
