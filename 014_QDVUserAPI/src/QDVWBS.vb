@@ -1260,7 +1260,7 @@ Partial Public Class QDVWBS
             result = Me.Wbs.CreateNewTask(task).HexID
         Catch ex As Exception
             ErrorMessage = "Failed to create new task: " & ex.Message
-            ErrorNumber = 10407
+            ErrorNumber = ErrorIDs.FailedToCreateNewTask
             ErrorHandling.SetGlobalErrorMessageIfEmpty("CreateNewTask", ErrorMessage, -1)
             Return ""
         End Try
@@ -1277,7 +1277,7 @@ Partial Public Class QDVWBS
             result = Me.Wbs.CreateNewSubTask(task).HexID
         Catch ex As Exception
             ErrorMessage = "Failed to create new sub-task: " & ex.Message
-            ErrorNumber = 10408
+            ErrorNumber = ErrorIDs.FailedToCreateNewSubTask
             ErrorHandling.SetGlobalErrorMessageIfEmpty("CreateNewSubTask", ErrorMessage, -1)
             Return ""
         End Try
@@ -1433,7 +1433,7 @@ Partial Public Class QDVWBS
             ErrorHandling.SetGlobalErrorMessageIfEmpty("DeleteRowFromMinute", ErrorMessage, -1)
         Catch ex As Exception
             ErrorMessage = ex.Message
-            ErrorNumber = 37
+            ErrorNumber = ErrorIDs.CannotDeleteRowFromMinute
             ErrorHandling.SetGlobalErrorMessageIfEmpty("DeleteRowFromMinute", ErrorMessage, -1)
         End Try
     End Sub
@@ -1448,7 +1448,7 @@ Partial Public Class QDVWBS
             ErrorHandling.SetGlobalErrorMessageIfEmpty("InsertRowsIntoMinute", ErrorMessage, -1)
         Catch ex As Exception
             ErrorMessage = ex.Message
-            ErrorNumber = 36
+            ErrorNumber = ErrorIDs.CannotInsertRowsIntoMinute
             ErrorHandling.SetGlobalErrorMessageIfEmpty("InsertRowsIntoMinute", ErrorMessage, -1)
         End Try
     End Sub
