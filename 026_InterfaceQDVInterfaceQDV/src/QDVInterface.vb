@@ -1127,7 +1127,7 @@ Public Class QDVInterface
                 CreateNewTask = Wbs.CreateNewTask(Wbs.GetTask(FromTaskIndex)).HexID
             Catch ex As Exception
                 ErrorMessage = "Failed to create new task: " & ex.Message
-                ErrorNumber = 10407
+                ErrorNumber = Global.Ixdaza.UserApi.ErrorIDs.FailedToCreateNewTask
                 Return ""
             End Try
 
@@ -1149,7 +1149,7 @@ Public Class QDVInterface
 
             Catch ex As Exception
                 ErrorMessage = "Failed to create new task: " & ex.Message
-                ErrorNumber = 10407
+                ErrorNumber = Global.Ixdaza.UserApi.ErrorIDs.FailedToCreateNewTask
                 Return ""
             End Try
 
@@ -1170,7 +1170,7 @@ Public Class QDVInterface
                 CreateNewSubTask = Wbs.CreateNewSubTask(Wbs.GetTask(FromTaskIndex)).HexID
             Catch ex As Exception
                 ErrorMessage = "Failed to create new sub-task: " & ex.Message
-                ErrorNumber = 10408
+                ErrorNumber = Global.Ixdaza.UserApi.ErrorIDs.FailedToCreateNewSubTask
                 Return ""
             End Try
 
@@ -1190,7 +1190,7 @@ Public Class QDVInterface
 
             Catch ex As Exception
                 ErrorMessage = "Failed to create new sub-task: " & ex.Message
-                ErrorNumber = 10408
+                ErrorNumber = Global.Ixdaza.UserApi.ErrorIDs.FailedToCreateNewSubTask
                 Return ""
 
             End Try
@@ -1248,7 +1248,7 @@ Public Class QDVInterface
                 UserApiEstimate.CurrentVersion.Wbs.GetTask(HexID).Minute.InsertRows(RowToInsertAfter, NumberOfRows)
             Catch ex As Exception
                 ErrorMessage = "Cannot insert rows into minute!" & vbCrLf & ex.Message
-                ErrorNumber = 36
+                ErrorNumber = Global.Ixdaza.UserApi.ErrorIDs.CannotInsertRowsIntoMinute
             End Try
 
         End Sub
@@ -1268,7 +1268,7 @@ Public Class QDVInterface
                 UserApiEstimate.CurrentVersion.Wbs.GetTask(HexID).Minute.DeleteRow(RowToDeleteFrom, NumberOfRows, RecalcTask)
             Catch ex As Exception
                 ErrorMessage = "Cannot delete rows from minute!" & vbCrLf & ex.Message
-                ErrorNumber = 37
+                ErrorNumber = Global.Ixdaza.UserApi.ErrorIDs.CannotDeleteRowFromMinute
             End Try
 
         End Sub
