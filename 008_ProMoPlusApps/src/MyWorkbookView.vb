@@ -793,8 +793,8 @@ Public Class MyWorkbookView
 			Dim iRange As IRange = Nothing
 			Dim cellCol As Integer = 0
 			Dim cellRow As Integer = 0
-			Dim Stop2 As Double
-			Dim Stop1 As Double
+			Dim dropX As Double
+			Dim dropY As Double
 			Dim screenLocation As Point = PointToClient(Cursor.Position)
 			iRange = LocationToRange(screenLocation)
 			If Not IsNothing(iRange) Then
@@ -806,55 +806,55 @@ Public Class MyWorkbookView
 
 					Select Case position
 						Case DropPosition.Above, DropPosition.Left
-							' Stop2 receives the x and Stop1 the y coordinate. Above and Left use
-							' the cell's top-left corner, Below and Right the corner of the next
-							' row and column, and HorizontalMiddle the vertical midpoint.
-							RangeToLocation(cellRow, cellCol, Stop2, Stop1)
+							' Above and Left use the cell's top-left corner, Below and Right the
+							' corner of the next row and column, and HorizontalMiddle the vertical
+							' midpoint.
+							RangeToLocation(cellRow, cellCol, dropX, dropY)
 						Case DropPosition.Below, DropPosition.Right
-							RangeToLocation(cellRow + 1, cellCol + 1, Stop2, Stop1)
+							RangeToLocation(cellRow + 1, cellCol + 1, dropX, dropY)
 						Case DropPosition.HorizontalMiddle
-							RangeToLocation(cellRow, cellCol, Stop2, Stop1)
-							Dim _Stop2 As Double
-							Dim _Stop1 As Double
-							RangeToLocation(cellRow + 1, cellCol + 1, _Stop2, _Stop1)
-							Stop1 = (Stop1 + _Stop1) / 2
+							RangeToLocation(cellRow, cellCol, dropX, dropY)
+							Dim nextX As Double
+							Dim nextY As Double
+							RangeToLocation(cellRow + 1, cellCol + 1, nextX, nextY)
+							dropY = (dropY + nextY) / 2
 					End Select
 
 					If ActiveWorksheetWindowInfo.Panes.Count = 4 Then
-						Dim splitStop2 As Double
-						Dim splitStop1 As Double
-						Dim scroll2 As Double
-						Dim scroll1 As Double
-						RangeToLocation(ActiveWorksheetWindowInfo.SplitRows, ActiveWorksheetWindowInfo.SplitColumns, splitStop2, splitStop1, SpreadsheetGear.Controls.RangeLocationFlags.TopLeft)
-						RangeToLocation(ActiveWorksheetWindowInfo.Panes(3).ScrollRow, ActiveWorksheetWindowInfo.Panes(3).ScrollColumn, scroll2, scroll1, SpreadsheetGear.Controls.RangeLocationFlags.TopLeft)
-						Stop2 += (splitStop2 - scroll2)
-						Stop1 += (splitStop1 - scroll1)
+						Dim splitX As Double
+						Dim splitY As Double
+						Dim scrollX As Double
+						Dim scrollY As Double
+						RangeToLocation(ActiveWorksheetWindowInfo.SplitRows, ActiveWorksheetWindowInfo.SplitColumns, splitX, splitY, SpreadsheetGear.Controls.RangeLocationFlags.TopLeft)
+						RangeToLocation(ActiveWorksheetWindowInfo.Panes(3).ScrollRow, ActiveWorksheetWindowInfo.Panes(3).ScrollColumn, scrollX, scrollY, SpreadsheetGear.Controls.RangeLocationFlags.TopLeft)
+						dropX += (splitX - scrollX)
+						dropY += (splitY - scrollY)
 					ElseIf ActiveWorksheetWindowInfo.Panes.Count = 2 Then
-						Dim splitStop2 As Double
-						Dim splitStop1 As Double
-						Dim scroll2 As Double
-						Dim scroll1 As Double
-						RangeToLocation(ActiveWorksheetWindowInfo.SplitRows, ActiveWorksheetWindowInfo.SplitColumns, splitStop2, splitStop1, SpreadsheetGear.Controls.RangeLocationFlags.None)
-						RangeToLocation(ActiveWorksheetWindowInfo.Panes(1).ScrollRow, ActiveWorksheetWindowInfo.Panes(1).ScrollColumn, scroll2, scroll1, SpreadsheetGear.Controls.RangeLocationFlags.None)
-						Stop2 += (splitStop2 - scroll2)
-						Stop1 += (splitStop1 - scroll1)
+						Dim splitX As Double
+						Dim splitY As Double
+						Dim scrollX As Double
+						Dim scrollY As Double
+						RangeToLocation(ActiveWorksheetWindowInfo.SplitRows, ActiveWorksheetWindowInfo.SplitColumns, splitX, splitY, SpreadsheetGear.Controls.RangeLocationFlags.None)
+						RangeToLocation(ActiveWorksheetWindowInfo.Panes(1).ScrollRow, ActiveWorksheetWindowInfo.Panes(1).ScrollColumn, scrollX, scrollY, SpreadsheetGear.Controls.RangeLocationFlags.None)
+						dropX += (splitX - scrollX)
+						dropY += (splitY - scrollY)
 					End If
 
 					Select Case position
 						Case DropPosition.Above, DropPosition.Below, DropPosition.HorizontalMiddle
-							Dim right As Double
-							Dim bottom As Double
+							Dim mergeLeft As Double
+							Dim mergeTop As Double
 							' For vertical positions the marker covers the target's merge area
-							' from its top-left corner. It does not use Stop2, Stop1 or the pane
+							' from its top-left corner. It does not use dropX, dropY or the pane
 							' offsets.
-							RangeToLocation(Selection.EntireMergeArea.Row, Selection.EntireMergeArea.Column, right, bottom, SpreadsheetGear.Controls.RangeLocationFlags.None)
+							RangeToLocation(Selection.EntireMergeArea.Row, Selection.EntireMergeArea.Column, mergeLeft, mergeTop, SpreadsheetGear.Controls.RangeLocationFlags.None)
 							ShiftPanel.Size = New Size(CInt(Selection.EntireMergeArea.Width * 1.33), CInt(Selection.EntireMergeArea.Height * 1.3))
-							ShiftPanel.Location = New Point(CInt(right), CInt(bottom))
+							ShiftPanel.Location = New Point(CInt(mergeLeft), CInt(mergeTop))
 						Case DropPosition.Left, DropPosition.Right
 							' For horizontal positions the marker is a 4-pixel bar over the full
 							' height at the computed x.
 							ShiftPanel.Size = New Size(4, Me.Height)
-							ShiftPanel.Location = New Point(CInt(Stop2), 0)
+							ShiftPanel.Location = New Point(CInt(dropX), 0)
 					End Select
 
 					ShiftPanel.Visible = True
