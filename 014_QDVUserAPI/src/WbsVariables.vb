@@ -113,9 +113,7 @@ Friend Class WbsVariables
             ' nothing matches, and that is wrapped into the QdvApiException below.
             Dim internalVariable As QDAPI.Estimate.WBSVarInfo = underlyingEstimate.GetWBSVariablesForBranchOrTask(Task.HexID, False, Task.Wbs.Version.Version, False).Values.First(Function([var]) [var].VarName.Equals(variableName, StringComparison.CurrentCultureIgnoreCase))
 
-            Dim result As WbsVariableInfo = ConvertFromInternalFormat(internalVariable)
-
-            Return result
+            Return ConvertFromInternalFormat(internalVariable)
 
         Catch ex As Exception
             Throw New QdvApiException(String.Format("Couldn't read the WBS variable {0}.", variableName), ErrorIDs.CannotReadWbsVariable, ex)
