@@ -44,9 +44,9 @@ Public Class PMSheetColumnNamesLoader
 						columnName = PMcolumns("projects." & sanitizedColumnName).SerieValueColumnAlias
 					ElseIf sanitizedColumnName Like "id_*" Then
 						' "id_client" becomes "client".
-						Dim sanitizedColumnName2 As String = sanitizedColumnName.Substring(3, sanitizedColumnName.Length - 3)
-						If PMcolumns.ContainsKey("projects." & sanitizedColumnName2) Then
-							columnName = PMcolumns("projects." & sanitizedColumnName2).ColumnAlias
+						Dim nameWithoutIdPrefix As String = sanitizedColumnName.Substring(3, sanitizedColumnName.Length - 3)
+						If PMcolumns.ContainsKey("projects." & nameWithoutIdPrefix) Then
+							columnName = PMcolumns("projects." & nameWithoutIdPrefix).ColumnAlias
 						Else
 							PMapp.AddNotPassedValidation(New PMColumnNotExistsException(rptSheet.Name, sanitizedColumnName))
 						End If
@@ -111,8 +111,8 @@ Public Class PMSheetColumnNamesLoader
                             If PMcolumns.ContainsKey("projects." + originalColumnName) Then
                                 columnName = PMcolumns("projects." + originalColumnName).SerieValueColumnAlias
                             ElseIf originalColumnName Like "id_*" Then
-                                Dim sanitizedColumnName2 As String = originalColumnName.Substring(3, originalColumnName.Length - 3)
-                                If PMcolumns.ContainsKey("projects." & sanitizedColumnName2) Then columnName = PMcolumns("projects." + sanitizedColumnName2).ColumnAlias
+                                Dim nameWithoutIdPrefix As String = originalColumnName.Substring(3, originalColumnName.Length - 3)
+                                If PMcolumns.ContainsKey("projects." & nameWithoutIdPrefix) Then columnName = PMcolumns("projects." + nameWithoutIdPrefix).ColumnAlias
                             ElseIf originalColumnName Like "by(*)" Then
                                 ' "by(region)" with formulaCount 1 gives "groupby=1=region".
                                 columnName = "groupby=" + formulaCount.ToString + "=" + originalColumnName.Substring(3, originalColumnName.Length - 4)
