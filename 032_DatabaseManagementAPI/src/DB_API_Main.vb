@@ -357,19 +357,19 @@ Partial Public Class DB_API
                             ' Estimate2.
                             If ReturnValue.FirstOrDefault(Function(est) est.RowID = RowIDOfestimatesTable) Is Nothing Then
                                 'get all values in db-row
-                                Dim OrdRowGUID As Integer = itbRangeEstimates.GetOrdinal("BoundDateTime")
-                                Dim OrdRowGUID2 As Integer = itbRangeEstimates.GetOrdinal("PostponedDateTime")
+                                Dim OrdBoundDateTime As Integer = itbRangeEstimates.GetOrdinal("BoundDateTime")
+                                Dim OrdPostponedDateTime As Integer = itbRangeEstimates.GetOrdinal("PostponedDateTime")
                                 Dim BoundDateTime As Double = 0.0 'has to be double
                                 ' If GetDouble fails, the error is logged for this row and the
                                 ' value stays 0.0 so the estimate still loads.
                                 Try
-                                    BoundDateTime = itbRangeEstimates.GetDouble(OrdRowGUID)
+                                    BoundDateTime = itbRangeEstimates.GetDouble(OrdBoundDateTime)
                                 Catch ex As Exception
                                     Utility.MyError(ex, False)
                                 End Try
                                 Dim PostponedDateTime As Double = 0.0
                                 Try
-                                    PostponedDateTime = itbRangeEstimates.GetDouble(OrdRowGUID2)
+                                    PostponedDateTime = itbRangeEstimates.GetDouble(OrdPostponedDateTime)
                                 Catch ex As Exception
                                     Utility.MyError(ex, False)
                                 End Try
