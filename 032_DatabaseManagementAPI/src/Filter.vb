@@ -248,17 +248,17 @@ Public Class Filter
                         Catch ex As Exception
                             toValue = Double.MaxValue
                         End Try
-                        Dim value2 As Double = 0.0
+                        Dim numericValue As Double = 0.0
                         Try
                             If (value IsNot Nothing) Then
                                 ' A missing or unconvertible value counts as 0, so such a record
                                 ' is kept only when 0 lies inside the range.
-                                value2 = value
+                                numericValue = value
                             End If
                         Catch ex As Exception
                         End Try
                         ' Both bounds are inclusive.
-                        If (Not (value2 >= fromValue And value2 <= toValue)) Then
+                        If (Not (numericValue >= fromValue And numericValue <= toValue)) Then
                             AllFiltersTrue = False
                         End If
                     ElseIf (filt.Col.UseWhatEnum = UseWhat.datum) Then
