@@ -746,9 +746,9 @@ Public Class WorkbookInfo
                                             row += 1
                                             If substractLayersPrice = "" Then
                                                 Dim colPrice = Columns.GetPriceColumn(filename)
-                                                Dim colPrice2 = Columns.GetEstimatePriceColumn(filename)
+                                                Dim colEstimatePrice = Columns.GetEstimatePriceColumn(filename)
                                                 BcolumnLetter = DB_API.ColumnLetter(colPrice.Position)
-                                                EstimateColumnLetter = DB_API.ColumnLetter(colPrice2.Position)
+                                                EstimateColumnLetter = DB_API.ColumnLetter(colEstimatePrice.Position)
                                             End If
                                             ' Cell indexes are zero-based and A1 references are
                                             ' one-based, hence row + 1. For example, a layer
@@ -864,9 +864,9 @@ Public Class WorkbookInfo
 
                 If BcolumnLetter = "" Then
                     Dim colPrice = Columns.GetPriceColumn(filename)
-                    Dim colPrice2 = Columns.GetEstimatePriceColumn(filename)
+                    Dim colEstimatePrice = Columns.GetEstimatePriceColumn(filename)
                     BcolumnLetter = DB_API.ColumnLetter(colPrice.Position)
-                    EstimateColumnLetter = DB_API.ColumnLetter(colPrice2.Position)
+                    EstimateColumnLetter = DB_API.ColumnLetter(colEstimatePrice.Position)
                 End If
                 ' Layer rows already registered below the insertion point move down by
                 ' lstOld.Count. Their references are removed from the subtract strings, rewritten
@@ -925,9 +925,9 @@ Public Class WorkbookInfo
                 Next
                 If BcolumnLetter = "" Then
                     Dim colPrice = Columns.GetPriceColumn(filename)
-                    Dim colPrice2 = Columns.GetEstimatePriceColumn(filename)
+                    Dim colEstimatePrice = Columns.GetEstimatePriceColumn(filename)
                     BcolumnLetter = DB_API.ColumnLetter(colPrice.Position)
-                    EstimateColumnLetter = DB_API.ColumnLetter(colPrice2.Position)
+                    EstimateColumnLetter = DB_API.ColumnLetter(colEstimatePrice.Position)
                 End If
                 ' Undoes what expanding registered: each layer row reference is dropped from the
                 ' subtract strings and the list, and subtotal rows below move back up one row per
@@ -983,12 +983,12 @@ Public Class WorkbookInfo
             If row = 0 Then row = DB.LstEstimates.Count
             Dim cells As IRange = Book.ActiveWorkbook.ActiveWorksheet.Cells
             Dim colPrice = Columns.GetPriceColumn(filename)
-            Dim colPrice2 = Columns.GetEstimatePriceColumn(filename)
+            Dim colEstimatePrice = Columns.GetEstimatePriceColumn(filename)
             Dim lstCols = Columns.LstColumns(0, filename).LstColumnsVisible
             ' The label goes into the visible column just left of whichever price column comes
             ' first. If that price column is the first visible column, no label is written.
             Dim prPos As Integer = lstCols.IndexOf(colPrice)
-            Dim estPos As Integer = lstCols.IndexOf(colPrice2)
+            Dim estPos As Integer = lstCols.IndexOf(colEstimatePrice)
             Dim _FindPos As Integer = prPos
             If prPos < 0 OrElse (estPos > 0 AndAlso estPos < prPos) Then
                 _FindPos = estPos
@@ -1023,7 +1023,7 @@ Public Class WorkbookInfo
             c.Borders.LineStyle = LineStyle.Continuous
             c.Borders.Weight = BorderWeight.Hairline
             Dim BcolumnLetter = DB_API.ColumnLetter(colPrice.Position)
-            Dim EstimateColumnLetter = DB_API.ColumnLetter(colPrice2.Position)
+            Dim EstimateColumnLetter = DB_API.ColumnLetter(colEstimatePrice.Position)
             Dim BelsumFormula = ""
             Dim estSumFormula = ""
             ' Formulas with the currency check are used for primary subtotals when only one level
@@ -1084,7 +1084,7 @@ Public Class WorkbookInfo
                 End If
             End If
             cells(row, colPrice.Position).Formula = BelsumFormula
-            cells(row, colPrice2.Position).Formula = estSumFormula
+            cells(row, colEstimatePrice.Position).Formula = estSumFormula
             Dim bel = cells(row, colPrice.Position).HasFormula
             cells(row, 0).RowHeight = 16
             ' -1 in the hidden id column marks a row that does not belong to an estimate.
@@ -1093,8 +1093,8 @@ Public Class WorkbookInfo
             If colPrice.NumberFormat <> "general" Then
                 cells(row, colPrice.Position).NumberFormat = colPrice.NumberFormat
             End If
-            If colPrice2.NumberFormat <> "general" Then
-                cells(row, colPrice2.Position).NumberFormat = colPrice2.NumberFormat
+            If colEstimatePrice.NumberFormat <> "general" Then
+                cells(row, colEstimatePrice.Position).NumberFormat = colEstimatePrice.NumberFormat
             End If
             Endd(True)
         Catch ex As Exception
