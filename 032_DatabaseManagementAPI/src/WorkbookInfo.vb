@@ -1865,12 +1865,12 @@ Public Class WorkbookInfo
                 If firstHeader IsNot Nothing AndAlso firstHeader = "Unique Identifier" Then
                     idRow = col
                 End If
-                Dim firstHeader1 = firstHeader
+                Dim headerWithoutSortMark = firstHeader
                 If firstHeader.Contains("<< ") OrElse firstHeader.Contains(">> ") Then
-                    firstHeader1 = firstHeader.Replace("<< ", "").Replace(">> ", "").Trim()
+                    headerWithoutSortMark = firstHeader.Replace("<< ", "").Replace(">> ", "").Trim()
                 End If
                 ' A header matches either as written or with the sort prefix removed.
-                Dim c = allCols.FirstOrDefault(Function(c2) (c2.FirstHeader = firstHeader) OrElse (c2.FirstHeader = firstHeader1))
+                Dim c = allCols.FirstOrDefault(Function(c2) (c2.FirstHeader = firstHeader) OrElse (c2.FirstHeader = headerWithoutSortMark))
                 If c IsNot Nothing Then
                     lstHeaders.Add(c, col)
                 End If
