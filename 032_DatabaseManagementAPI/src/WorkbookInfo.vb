@@ -1979,12 +1979,12 @@ Public Class WorkbookInfo
                                 If parentRow IsNot Nothing Then
                                     guidparent = parentRow.Guid
                                 End If
-                                Dim row1 As New DatabaseRow(filename)
-                                row1.BelongsToID = BelongsToID
+                                Dim newRow As New DatabaseRow(filename)
+                                newRow.BelongsToID = BelongsToID
                                 ' New rows get a new Guid and the current parent row's Guid as
                                 ' parent, so they appear under the parent shown now.
-                                row1.Guid = Guid.NewGuid.ToString()
-                                row1.GUIDParent = guidparent
+                                newRow.Guid = Guid.NewGuid.ToString()
+                                newRow.GUIDParent = guidparent
                                 For Each header In lstHeaders
                                     Dim value = cells(row, header.Value)
                                     Dim val As Object = Nothing
@@ -1996,13 +1996,13 @@ Public Class WorkbookInfo
                                         End If
                                     End If
                                     If Not val Is Nothing Then
-                                        row1.SetFieldValue(header.Key, val)
+                                        newRow.SetFieldValue(header.Key, val)
                                     End If
                                 Next
-                                row1.Save(False)
+                                newRow.Save(False)
                                 rowsSkipped += 1
                                 If parentRow IsNot Nothing Then
-                                    lstDRowsValue.Add(row1)
+                                    lstDRowsValue.Add(newRow)
                                 End If
                             ElseIf hasValues Then
                                 showBoxError = True
