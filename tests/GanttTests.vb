@@ -139,4 +139,28 @@ Public Class GanttTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ASavedChartReadsBackAndAFileOfOtherTypesIsRefused()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            Dim design = g.AddTask(Monday, Monday.AddDays(2), "Design")
+            design.AddResource(g.AddResource("Alice", "Engineer", 50))
+            design.SetProperty("Owner", "Bob")
+            design.Icons.Add(New Bitmap(4, 4))
+            design.FormatStyle.ForegroundStyle.Font = New Font("Arial", 9, FontStyle.Bold)
+            Dim file = IO.Path.GetTempFileName()
+            Try
+                g.SerializeData(file)
+                g.DeSerializeData(file)
+                Assert.Equal("Bob", g.Tasks.FindItemByKey(design.Key).GetProperty("Owner"))
+                Using s As New IO.FileStream(file, IO.FileMode.Create)
+                    Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(s, New ArrayList)
+                End Using
+                Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() g.DeSerializeData(file))
+            Finally
+                IO.File.Delete(file)
+            End Try
+        End Using
+    End Sub
+
 End Class
