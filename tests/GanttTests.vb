@@ -163,4 +163,20 @@ Public Class GanttTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheEarliestStartFollowsTheStartOrTheEndOfThePredecessorByTheRelation()
+        Using f As New Form
+            Dim g = ShownGantt(f)
+            g.LayoutLogic.CalcCPMParams = True
+            Dim design = g.AddTask(Monday, Monday.AddDays(2), "Design")
+            Dim sameStart = g.AddTask(Monday, Monday.AddDays(1), "Same start")
+            Dim sameEnd = g.AddTask(Monday, Monday.AddDays(1), "Same end")
+            sameStart.AddDependence(design, 0, TaskRelationTypes.StartStart)
+            sameEnd.AddDependence(design, 0, TaskRelationTypes.EndEnd)
+            g.AutoMoveItems()
+            Assert.Equal(design.StartDate, sameStart.cpm_ES)
+            Assert.Equal(design.EndDate - sameEnd.BaseDuration, sameEnd.cpm_ES)
+        End Using
+    End Sub
+
 End Class

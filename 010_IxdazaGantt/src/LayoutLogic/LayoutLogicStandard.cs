@@ -331,10 +331,10 @@ namespace Ixdaza.Gantt.LayoutLogic
                                         dtes_pred = t_succ.ShiftDate(t_pred.EndDate, dep.DelayDays, dep.DelayDurationType, ShiftDirections.Forward);
                                         break;
                                     case TaskRelationTypes.StartStart:
-                                        dtes_pred = t_succ.ShiftDate(t_pred.EndDate, dep.DelayDays, dep.DelayDurationType, ShiftDirections.Forward).Subtract(t_succ.BaseDuration);
+                                        dtes_pred = t_succ.ShiftDate(t_pred.StartDate, dep.DelayDays, dep.DelayDurationType, ShiftDirections.Forward);
                                         break;
                                     case TaskRelationTypes.EndEnd:
-                                        dtes_pred = t_succ.ShiftDate(t_pred.StartDate, dep.DelayDays, dep.DelayDurationType, ShiftDirections.Forward);
+                                        dtes_pred = t_succ.ShiftDate(t_pred.EndDate, dep.DelayDays, dep.DelayDurationType, ShiftDirections.Forward).Subtract(t_succ.BaseDuration);
                                         break;
                                     case TaskRelationTypes.StartEnd:
                                         dtes_pred = t_succ.ShiftDate(t_pred.StartDate, dep.DelayDays, dep.DelayDurationType, ShiftDirections.Forward).Subtract(t_succ.BaseDuration);
