@@ -43,9 +43,10 @@ namespace Ixdaza.Gantt.Dialogs
         public static void FillComboEx(ComboBox c, System.Type t)
         {
             string[] sToDisplay = ComboBoxHelpers.EnumToStringArray(t);
-            c.Items.Clear();
-            // DataSource is cleared before the list is rebuilt so the old binding is dropped.
+            // DataSource is cleared before the list is rebuilt so the old binding is dropped; a
+            // bound combo refuses Items.Clear.
             c.DataSource = null;
+            c.Items.Clear();
             List<ComboPair> dataSource = new List<ComboPair>();
             int count=0;
 
@@ -68,6 +69,7 @@ namespace Ixdaza.Gantt.Dialogs
         public static void FillComboEx(DataGridViewComboBoxColumn c, System.Type t)
         {
             string[] sToDisplay = ComboBoxHelpers.EnumToStringArray(t);
+            c.DataSource = null;
             c.Items.Clear(); ;
             List<ComboPair> dataSource = new List<ComboPair>();
             int count = 0;
