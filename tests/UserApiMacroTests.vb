@@ -258,6 +258,17 @@ public class Startup {
     End Sub
 
     <Fact>
+    Public Sub ThePlannerOfAnEarlierVersionIsGivenReadOnly()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        OpenEstimateWithATask(folder, task, es)
+        ' as a legacy macro asks for the planner of version 1
+        Dim userEstimate = DirectCast(UserApiObjectFactory.CreateQdvEstimate(es, Nothing), QDVEstimate)
+        Dim gantt As Ixdaza.UserApi.IGantt = New QDVGantt(userEstimate, 1)
+        Assert.Equal(Ixdaza.UserApi.ErrorIDs.GanttIsReadOnly, Assert.Throws(Of Ixdaza.UserApi.IxdazaApiException)(Sub() gantt.EmptyGantt(False)).Id)
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
     Public Sub AMacroWhoseFolderHoldsAFileAddedTwiceRuns()
         Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
         Dim owner = OpenEstimateWithATask(folder, task, es)

@@ -1154,9 +1154,9 @@ Partial Public Class QDVGantt
 
     Private Sub SetGanttShownAsWBS()
         ' Looks if the Gantt diagram is a WBS one :
-        Dim TestGanttBehavior As Object = _GanttDiagram.Project.GetProperty("Behavior")
+        Dim TestGanttBehavior As Object = _GanttDiagram?.Project.GetProperty("Behavior")
         ' The diagram counts as WBS-oriented only when the project's "Behavior" property is "WBS".
-        ' A missing property counts as not WBS.
+        ' A missing property, or no diagram (a version other than 0), counts as not WBS.
         If Not IsNothing(TestGanttBehavior) Then
             If CStr(TestGanttBehavior) = "WBS" Then
                 _GanttShownAsWBS = True
