@@ -292,6 +292,35 @@ End Namespace
     End Sub
 
     <Fact>
+    Public Sub AMacroReportsItsProgressToItsOwner()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        Assert.False(RunMacro(owner, folder, "MacroTick.vb", "VB.NET",
+"Namespace QDV_Macro
+Public Class Startup
+    Public Event Tick(currentTick As Decimal, maxTick As Integer, ByRef exitRequested As Boolean)
+    Private Shared current As Startup
+    Public Sub New()
+        current = Me
+    End Sub
+    Public Shared Sub EntryMethod(ByVal Es As Ixdaza.UserApi.IEstimate, ByVal Context As Ixdaza.UserApi.ICallingContext)
+        current.Report()
+    End Sub
+    Private Sub Report()
+        RaiseEvent Tick(1, 2, False)
+    End Sub
+End Class
+End Namespace
+", New List(Of String)))
+        ' the compiled macro run again as the program runs it, its progress listened to
+        Dim ticks As New List(Of Decimal)
+        AddHandler owner.ExecutionProgressTick, Sub(currentTick As Decimal, maxTick As Integer, ByRef exitRequested As Boolean) ticks.Add(currentTick)
+        owner.RunCompiledNormalMacro(Path.Combine(folder, "MacroTick.dll"), Nothing, owner.GetContextForUserMacros("", False, False), False, False)
+        Assert.Equal(New Decimal() {1D}, ticks)
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
     Public Sub AMiniMacroIsPreprocessedAndRuns()
         Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
         Dim owner = OpenEstimateWithATask(folder, task, es)

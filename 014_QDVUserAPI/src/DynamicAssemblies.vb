@@ -304,7 +304,7 @@ Friend Class DynamicAssemblies
                 ' Both flags are restored in the Finally block, whatever the macro does.
                 Dim prevMustBeSilent As Boolean = QDAPI.Common.MustBeSilent
                 QDAPI.Common.MustBeSilent = True
-                AddEventHandler(myType, "Tick", "TickHandler")
+                AddEventHandler(myTypeInstance, myType, "Tick", "TickHandler")
                 Dim prevDoNotFireEvents As Boolean = Me.QdvProxy.DoNotFireEvents
                 Try
 
@@ -335,7 +335,7 @@ Friend Class DynamicAssemblies
                     End If
                 Finally
                     Me.QdvProxy.DoNotFireEvents = prevDoNotFireEvents
-                    RemoveEventHandler(myType, "Tick", "TickHandler")
+                    RemoveEventHandler(myTypeInstance, myType, "Tick", "TickHandler")
                     QDAPI.Common.MustBeSilent = prevMustBeSilent
                 End Try
             Finally
@@ -443,7 +443,7 @@ Friend Class DynamicAssemblies
             Dim prevMustBeSilent As Boolean = QDAPI.Common.MustBeSilent
             QDAPI.Common.MustBeSilent = True
             If Not forEvents Then
-                AddEventHandler(myType, "Tick", "TickHandler")
+                AddEventHandler(myTypeInstance, myType, "Tick", "TickHandler")
             End If
             Try
 
@@ -461,7 +461,7 @@ Friend Class DynamicAssemblies
                     QDAPI.Common.MsgBox(ErrorRunningRequest & " " & ControlChars.NewLine & ControlChars.NewLine & msg, MsgBoxStyle.Exclamation)
                 End If
             Finally
-                RemoveEventHandler(myType, "Tick", "TickHandler")
+                RemoveEventHandler(myTypeInstance, myType, "Tick", "TickHandler")
                 QDAPI.Common.MustBeSilent = prevMustBeSilent
             End Try
         Finally
@@ -497,7 +497,7 @@ Friend Class DynamicAssemblies
     ''' without progress reporting. CreateDelegate needs the event's delegate to match TickHandler's
     ''' signature.
     ''' </summary>
-    Private Sub AddEventHandler(type As Type, eventName As String, localHandlerMethodName As String)
+    Private Sub AddEventHandler(target As Object, type As Type, eventName As String, localHandlerMethodName As String)
         Try
             ' Get the EventInfo object for the desired event.
             Dim eventInfo As System.Reflection.EventInfo = type.GetEvent(eventName)
@@ -513,7 +513,7 @@ Friend Class DynamicAssemblies
                 Dim addHandlerInvokeParameters(0) As [Object]
                 addHandlerInvokeParameters(0) = handler
                 ' Invoke the "add" method of the event to attach the event handler.
-                addHandlerMethodInfo.Invoke(Me, addHandlerInvokeParameters)
+                addHandlerMethodInfo.Invoke(target, addHandlerInvokeParameters)
 
                 If (Not GetDelegateReturnType(delegateType) Is GetType(Void)) Then
                     Throw New ApplicationException("Delegate has a return type.")
@@ -527,7 +527,7 @@ Friend Class DynamicAssemblies
     ''' Removal matches by delegate equality (same target and method), so a freshly created delegate
     ''' detaches the one added earlier.
     ''' </summary>
-    Private Sub RemoveEventHandler(type As Type, eventName As String, localHandlerMethodName As String)
+    Private Sub RemoveEventHandler(target As Object, type As Type, eventName As String, localHandlerMethodName As String)
         Try
             ' Get the EventInfo object for the desired event.
             Dim eventInfo As System.Reflection.EventInfo = type.GetEvent(eventName)
@@ -543,7 +543,7 @@ Friend Class DynamicAssemblies
                 Dim removeHandlerInvokeParameters(0) As [Object]
                 removeHandlerInvokeParameters(0) = handler
                 ' Invoke the "remove" method of the event to detach the event handler.
-                removeHandlerMethodInfo.Invoke(Me, removeHandlerInvokeParameters)
+                removeHandlerMethodInfo.Invoke(target, removeHandlerInvokeParameters)
 
                 If (Not GetDelegateReturnType(delegateType) Is GetType(Void)) Then
                     Throw New ApplicationException("Delegate has a return type.")
