@@ -234,6 +234,21 @@ public class Startup {
     End Sub
 
     <Fact>
+    Public Sub TheCurrenciesSheetIsFoundApartFromTheSummarySheet()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        Dim owner = OpenEstimateWithATask(folder, task, es)
+        Dim overhead = SpreadsheetGear.Factory.GetWorkbook()
+        While overhead.Worksheets.Count < 2
+            overhead.Worksheets.Add()
+        End While
+        overhead.Worksheets(0).Cells("IV2").Value = "SUMMARY"
+        overhead.Worksheets(1).Cells("IV2").Value = "CURRENCIES"
+        Dim sheets = owner.GetContextForUserMacros("", False, False).IxdazaManager.WorksheetManager
+        Assert.Same(overhead.Worksheets(1), sheets.GetNativeWorksheet(overhead, Ixdaza.UserApi.NativeSheetType.Currencies))
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
     Public Sub AMinuteFieldIsReadWhenAnEarlierFieldIsLeftUnread()
         Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
         OpenEstimateWithATask(folder, task, es)

@@ -1,9 +1,6 @@
 Public Enum NativeSheetType
     Summary = 1
-    ''' <summary>
-    ''' Shares the value 1 with Summary, so the two cannot be told apart at run time.
-    ''' </summary>
-    Currencies = 1
+    Currencies = 16
     Material_Set_Of_Field = 2
     Workforce_Set_Of_Field = 3
     Material_Time_Frame = 4

@@ -632,12 +632,8 @@ Public Class QDVAPIFunctions
 
     <Obsolete("Use Qdv.UserApi.NativeSheetType instead.")>
     Enum NativeSheetType
-        ''' <summary>
-        ''' Summary and Currencies both hold 1, so a stored or passed value of 1 cannot tell the
-        ''' two sheets apart.
-        ''' </summary>
         Summary = 1
-        Currencies = 1
+        Currencies = 16
         Material_Set_Of_Field = 2
         Workforce_Set_Of_Field = 3
         Material_Time_Frame = 4

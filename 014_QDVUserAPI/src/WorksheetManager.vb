@@ -34,6 +34,9 @@ Friend Class WorksheetManager
             Case Ixdaza.UserApi.NativeSheetType.SUMMARY
                 searchID = "SUMMARY"
                 searchForSpecial = True
+            Case Ixdaza.UserApi.NativeSheetType.CURRENCIES
+                searchID = "CURRENCIES"
+                searchForSpecial = True
             Case Ixdaza.UserApi.NativeSheetType.MATERIAL
                 searchID = "MATERIAL"
             Case Ixdaza.UserApi.NativeSheetType.WORKFORCE
