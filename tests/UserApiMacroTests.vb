@@ -206,11 +206,17 @@ public class Startup {
         Dim code = Path.Combine(folder, "costs")
         Directory.CreateDirectory(code)
         IO.File.WriteAllText(Path.Combine(code, "Costs.vb"), "Namespace QDV_Macro" & vbCrLf & "End Namespace" & vbCrLf)
+        ' written for proxy version 3
+        IO.File.WriteAllText(Path.Combine(code, "Costs.properties.xml"), "<NewDataSet><MacroData><StartupClass>Startup</StartupClass><MacroVersionNumber>3</MacroVersionNumber></MacroData></NewDataSet>")
         Dim zip = Path.Combine(folder, "costs.zip")
         owner.QdvApi.StretchDirectory(code, zip)
         owner.SaveMacro("#NORMAL#COSTS", zip, "Labour/Material")
         owner.ConvertAllMacrosToEstimateFileVersion(286D)
         Assert.Equal("Labour/Material", owner.GetAllMacros()("#NORMAL#COSTS"))
+        ' file version 286 goes with proxy version 1
+        Using converted = Ixdaza.Macro.QdvMacro.CreateFromMacroContainer("Labour/Material", "#NORMAL#COSTS", owner, 3)
+            Assert.Equal(1, converted.MacroVersion)
+        End Using
         es.CloseEstimate()
     End Sub
 

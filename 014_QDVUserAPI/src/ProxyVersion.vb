@@ -23,17 +23,17 @@ Public Module ProxyVersion
     Public Const ProxyVersionNumber As Integer = 3
 
     ''' <summary>
-    ''' Values below 286 give 1, values from 286 up to but not including 287 give 2, and values of
-    ''' 287 and above give 3. For example, 286.5 gives 2 and 288 gives 3. The value -1 is reserved
+    ''' Values below 287 give 1, values from 287 up to but not including 288 give 2, and values of
+    ''' 288 and above give 3. For example, 286.05 gives 1 and 288.06 gives 3. The value -1 is reserved
     ''' and returns ProxyVersionNumber.
     ''' </summary>
     Friend Function GetProxyVersionFromEstimateFileVersion(estimateFileVersion As Decimal) As Integer
         If estimateFileVersion = -1D Then Return ProxyVersionNumber ' for tests
 
-        If estimateFileVersion < 286D Then
+        If estimateFileVersion < 287D Then
             Return 1
         Else
-            If estimateFileVersion < 287D Then
+            If estimateFileVersion < 288D Then
                 Return 2
             Else
                 Return 3
