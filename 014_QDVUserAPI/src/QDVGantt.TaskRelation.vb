@@ -50,10 +50,7 @@ Partial Public Class QDVGantt : Implements ILegacyQdvGantt, Ixdaza.UserApi.IGant
         Private Property RelationType2 As GanttTaskRelationType Implements IGanttTaskRelation.RelationType
         Private Property RelationMode2 As GanttTaskRelationMode Implements IGanttTaskRelation.RelationMode
 
-        ''' <summary>
-        ''' Friend, so macro code outside this assembly cannot read or set the delay.
-        ''' </summary>
-        Friend Property DelayDays As Double
+        Public Property DelayDays As Double
 
         ''' <summary>
         ''' Defaults: empty task ID, zero delay, and both enums at their zero value.
