@@ -92,6 +92,22 @@ Public Class ReportsTests
             End Try
             Assert.Equal({"Quick_Devis.NET.frmPrintPreview"}, shown.Select(Function(s) s.Split(":"c)(0)).Distinct())
             Assert.True(pages >= 1, "pages " & pages & EstimateModulesTests.ErrorsSince(before))
+            ' a report part whose profile names a printer of another computer (kept as it is, as a multi-report's parts keep it)
+            ' is previewed on this computer's default printer
+            CType(EstimateModulesTests.Friendly(report, "ReportSettings"), clReportSettings).PrinterName = "Printer of another computer"
+            pages = -1 : tries = 0
+            t = EstimateWindowTests.AnswerDialogsSoon(shown, Function(f)
+                                                                 Dim preview = f.Controls.Find("PrintPreviewControl", True).FirstOrDefault()
+                                                                 If preview IsNot Nothing Then pages = CInt(EstimateModulesTests.Friendly(preview, "PageCount"))
+                                                                 tries += 1
+                                                                 Return pages = 0 AndAlso tries < 20
+                                                             End Function)
+            Try
+                GetType(frmEstimate).GetMethod("PrintPreview_Executed", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w, {Nothing, Nothing})
+            Finally
+                t.Stop()
+            End Try
+            Assert.True(pages >= 1, "pages " & pages & EstimateModulesTests.ErrorsSince(before))
         Finally
             GiveTheWaitingBarItsWindow(mainWindow)
             EstimateModulesTests.CloseWindow(w)

@@ -42,33 +42,28 @@ Public Class ctrlPrintPreview
                 testprintables.Add(printables.Item(0))
                 Dim TestDocument As New MyPrintDocument(_clReport, testprintables, 1, 1, 1, endpage)
 
-                Dim printernameeq As Boolean = False
                 If Reportsettings.PrinterName <> "" Then
                     For Each pname As String In PrinterSettings.InstalledPrinters
                         If pname = Reportsettings.PrinterName Then
                             TestDocument.PrinterSettings.PrinterName = Reportsettings.PrinterName
-                            printernameeq = True
                             Exit For
                         End If
                     Next
                 End If
 
-                ' The preview and the spinner are set up only when the configured printer is
-                ' installed. Otherwise the preview stays empty.
-                If printernameeq Then
-                    PrintPreviewControl.Document = TestDocument
-                    NumericUpDown1.Minimum = 1
-                    ' Until the total is known the spinner allows up to 10000 pages and the label
-                    ' shows "?".
-                    NumericUpDown1.Maximum = If(endpage = -1, 10000, endpage)
-                    NumericUpDown1.Value = 1
-                    lblPages.Text = If(endpage = -1, "?", endpage.ToString)
+                ' Without the configured printer installed, the preview uses the default printer.
+                PrintPreviewControl.Document = TestDocument
+                NumericUpDown1.Minimum = 1
+                ' Until the total is known the spinner allows up to 10000 pages and the label
+                ' shows "?".
+                NumericUpDown1.Maximum = If(endpage = -1, 10000, endpage)
+                NumericUpDown1.Value = 1
+                lblPages.Text = If(endpage = -1, "?", endpage.ToString)
 
-                    PrintPreviewControl.StartPage = 0
+                PrintPreviewControl.StartPage = 0
 
-                    If value IsNot Nothing Then
-                        AddHandler TestDocument.EndPrint, AddressOf PrintDocument_EndPrint
-                    End If
+                If value IsNot Nothing Then
+                    AddHandler TestDocument.EndPrint, AddressOf PrintDocument_EndPrint
                 End If
             End If
         End Set
