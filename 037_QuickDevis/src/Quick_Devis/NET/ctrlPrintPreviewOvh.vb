@@ -24,8 +24,6 @@ Public Class ctrlPrintPreviewOvh
 
 
 
-                Dim IsSet As Boolean = False
-
                 'Set the prechoosen printer.
 
                 If Not (Reportsettings.PrinterName = "") Then
@@ -35,7 +33,6 @@ Public Class ctrlPrintPreviewOvh
                         ' case-sensitive comparison.
                         If cPrinter = Reportsettings.PrinterName Then
                             localprintdocument.PrinterSettings.PrinterName = Reportsettings.PrinterName
-                            IsSet = True
                             GoTo onEnd
                         End If
                     Next
@@ -43,12 +40,8 @@ onEnd:
 
                 End If
 
-                If IsSet Then
-                    ' The document is only replaced when the preset printer is installed;
-                    ' otherwise the preview keeps its previous document, which is Nothing on first
-                    ' use.
-                    PrintPreviewControl.Document = localprintdocument
-                End If
+                ' Without the preset printer installed, the preview uses the default printer.
+                PrintPreviewControl.Document = localprintdocument
             End If
         End Set
     End Property
