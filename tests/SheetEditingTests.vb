@@ -74,6 +74,28 @@ Public Class SheetEditingTests
     End Sub
 
     ''' <summary>
+    ''' In edit mode the first item of the Workforce sheet (hours) is counted in minutes and given 2 as its time per unit;
+    ''' Compute all leaves the edit, and its time per unit is again that of a minute in hours.
+    ''' </summary>
+    <Fact>
+    Public Sub LeavingTheEditGivesTheFirstItemInMinutesTheTimeOfAMinute()
+        Dim w = EstimateWindowTests.OpenNewEstimateWindow()
+        Try
+            Dim view = OverheadView(w)
+            Dim workforce = view.ActiveWorkbook.Worksheets("Workforce")
+            workforce.Select()
+            CType(EstimateModulesTests.Friendly(w, "StartEditEndEditToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+            Assert.True(TypeIntoCell(view, 11, 0, "Masons"))
+            Assert.True(TypeIntoCell(view, 11, 2, "Minute"))
+            Assert.True(TypeIntoCell(view, 11, 3, "2"))
+            w.ComputeAll()
+            Assert.Equal(1 / 60, CDbl(workforce.Cells("D12").Value), 9)
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' On the Currencies sheet a dollar typed at 0.9 (in euros, the currency of the estimate); a double click on the currency
     ''' of the estimate (F3) lists the sheet's currencies, and with the dollar chosen its rate is 1.
     ''' </summary>

@@ -29,8 +29,8 @@ Partial Public Class clOverhead
                         DefaultUnit = .Cells("$H$3").Text
                     End If
 
-                    ' Rows run from index 12 to 11 + nbRows; with nbRows = 0 nothing is checked.
-                    For nr As Integer = 12 To 11 + nbRows
+                    ' Rows run from index 11 to 10 + nbRows; with nbRows = 0 nothing is checked.
+                    For nr As Integer = 11 To 10 + nbRows
                         ' On TIMEFRAMEW sheets, only rows whose column 5 type is
                         ' RowTypesForMixedTimeFrames(0) keep a unit and coefficient. Other rows
                         ' are cleared to empty and 0. Rows of that type get the default unit and 1
