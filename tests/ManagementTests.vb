@@ -125,4 +125,16 @@ Public Class ManagementTests
         bridge.CloseConnection()
     End Sub
 
+    <Fact>
+    Public Sub AnInactiveProMoPlusProjectIsNotReportedValid()
+        Dim file = Path.Combine(Path.GetTempPath(), "pm_" & Guid.NewGuid().ToString("N") & ".s3db")
+        ProMoPlus.Apps.PMGlobal.MasterConMgr = New LorsaTro.Data.ConnectionManager(LorsaTro.Data.EProvider.SQLite, file)
+        ProMoPlus.Apps.PMGlobal.MasterConMgr.ExecuteNonQuery("CREATE TABLE projects (id INTEGER, isactive INTEGER, lastchgdate DATETIME)")
+        ProMoPlus.Apps.PMGlobal.MasterConMgr.ExecuteNonQuery("INSERT INTO projects VALUES (1, 0, '2024-01-01 10:00:00')")
+        ProMoPlus.Apps.PMGlobal.PMDesc = New ProMoPlus.Apps.PMDescriptor(Nothing)
+        ProMoPlus.Apps.PMGlobal.PMDesc.CurrentProject.id = 1
+        Dim ucc As New ProMoPlus.Apps.UCC(Nothing, "") With {.ProjectLastChange = New Date(2024, 1, 1, 10, 0, 0)}
+        Assert.False(ucc.IsCurrentProjectValid)
+    End Sub
+
 End Class

@@ -409,7 +409,7 @@ Public Class UCC
     ''' </summary>
     Public ReadOnly Property IsCurrentProjectValid() As Boolean Implements IUCCManagement.IsCurrentProjectValid
         Get
-            Dim lastChange As Object = CDate(MasterConMgr.ExecuteScalar("select lastchgdate from projects where isactive = 1 and id = " & PMDesc.CurrentProject.id.ToString()))
+            Dim lastChange As Object = MasterConMgr.ExecuteScalar("select lastchgdate from projects where isactive = 1 and id = " & PMDesc.CurrentProject.id.ToString())
             Return lastChange IsNot Nothing AndAlso CDate(lastChange) <= _lastChgDate
         End Get
     End Property
