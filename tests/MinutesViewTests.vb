@@ -58,6 +58,22 @@ Public Class MinutesViewTests
     End Sub
 
     <Fact>
+    Public Sub ARowMadeBoldOnTheRibbonIsDrawnBoldAndNotStruckThrough()
+        Dim w As frmEstimate = Nothing
+        Try
+            NewTaskInMinutes(w)
+            Dim view = w.wbViewMinutes
+            Assert.True(TypeIntoCell(view, 3, Column(w, "Description"), "Cable 3x2.5"))
+            view.ActiveWorksheet.Cells(3, Column(w, "Description")).Select()
+            CType(EstimateModulesTests.Friendly(EstimateWindowTests.TheProgram().MainWindow, "ToggleButtonBold"), Elegant.Ui.ToggleButton).PerformClick()
+            Dim font = view.ActiveWorksheet.Cells(3, Column(w, "Description")).Font
+            Assert.Equal({True, False}, {font.Bold, font.Strikethrough})
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SwitchingToTheMinutesShowsNoMessage()
         Dim w As frmEstimate = Nothing
         Dim shown As New List(Of String)

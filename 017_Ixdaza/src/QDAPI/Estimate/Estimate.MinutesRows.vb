@@ -217,8 +217,8 @@ Namespace QDAPI
         End Sub
 
         ''' <summary>
-        ''' Sets the font style and the colour mark of rows (kept in FreeField: characters 4 to 7 bold,
-        ''' italic, strikeout, underline; 8 the colour). -1 leaves an attribute as it is.
+        ''' Sets the font style and the colour mark of rows (kept in FreeField: characters 4 to 7 strikeout,
+        ''' italic, bold, underline; 8 the colour). -1 leaves an attribute as it is.
         ''' </summary>
         Public Sub SetAttributesOnRow(TaskIndex As String, FirstRow As Integer, LastRow As Integer, Bold As Integer, Italic As Integer, Underline As Integer,
                                       Striked As Integer, Optional Color As ColorMarking = CType(-1, ColorMarking))
@@ -227,9 +227,9 @@ Namespace QDAPI
                 For Each row As DataRow In GetDataTable("SELECT RowID, FreeField FROM Minutes WHERE ProgressStatementItBelongs = @Version AND TaskIndex = @Task AND LineNumber >= @From AND LineNumber <= @To",
                                                         P("@Version", ProgressStatement), P("@Task", TaskIndex), P("@From", FirstRow), P("@To", LastRow)).Rows
                     Dim chars = CStr(row("FreeField")).PadRight(12, " "c).ToCharArray()
-                    If Bold <> -1 Then chars(4) = If(Bold <> 0, "X"c, " "c)
+                    If Striked <> -1 Then chars(4) = If(Striked <> 0, "X"c, " "c)
                     If Italic <> -1 Then chars(5) = If(Italic <> 0, "X"c, " "c)
-                    If Striked <> -1 Then chars(6) = If(Striked <> 0, "X"c, " "c)
+                    If Bold <> -1 Then chars(6) = If(Bold <> 0, "X"c, " "c)
                     If Underline <> -1 Then chars(7) = If(Underline <> 0, "X"c, " "c)
                     If CInt(Color) <> -1 Then chars(8) = ColorMarkLetter(Color)
                     ExecSql("UPDATE Minutes SET FreeField = @Free WHERE RowID = @ID", P("@Free", New String(chars)), P("@ID", row("RowID")))
