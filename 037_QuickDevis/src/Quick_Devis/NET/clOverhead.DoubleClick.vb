@@ -285,15 +285,14 @@ Partial Public Class clOverhead
                 Try
 
                     clUndo.UnitOfTheList(cell, newunit)
+                    ' Quantities are rescaled inside the undo transaction, using the unit captured
+                    ' before the dialog, so they are not rescaled when the unit change fails.
+                    AdaptAllBasicUnits(ws, oldunit, newunit)
                     clUndo.CommitTransaction()
                 Catch ex As System.Exception
                     clUndo.RollBackTransaction()
                     MyError(ex)
                 End Try
-
-                ' Quantities are rescaled outside the undo transaction, using the unit captured
-                ' before the dialog.
-                AdaptAllBasicUnits(ws, oldunit, newunit)
             End If
         Finally
             ws.Protect()
