@@ -197,6 +197,45 @@ Public Class EstimateDialogsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The report's Allowance window: a new password typed, its confirmation typed otherwise and OK pressed; the warning
+    ''' shown, the window stays open for the user to type them again; OK then keeps the new password.
+    ''' </summary>
+    <Fact>
+    Public Sub AnUnconfirmedNewPasswordKeepsTheAllowanceWindowOpen()
+        Dim w = EstimateModulesTests.OpenNewEstimate("allowance_" & Guid.NewGuid().ToString("N"))
+        Dim mainWindow = ReportsTests.TakeTheWaitingBarsWindow()
+        Try
+            ReportsTests.OpenReportOfANewUser(w)
+            Dim result As DialogResult? = Nothing
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.ReportAllowance,
+                Function(f)
+                    If f.GetType().Name <> "frmLockProfile" Then Return False
+                    If result Is Nothing Then
+                        result = DialogResult.Abort
+                        f.BeginInvoke(Sub()
+                                          CType(Friendly(f, "btnChangePW"), Button).PerformClick()
+                                          CType(Friendly(f, "txtNew"), TextBox).Text = "north"
+                                          CType(Friendly(f, "txtConfirm"), TextBox).Text = "south"
+                                          CType(Friendly(f, "btnOK"), Button).PerformClick()
+                                          result = f.DialogResult
+                                          CType(Friendly(f, "txtNew"), TextBox).Text = "north"
+                                          CType(Friendly(f, "txtConfirm"), TextBox).Text = "north"
+                                          CType(Friendly(f, "btnOK"), Button).PerformClick()
+                                      End Sub)
+                    End If
+                    Return result = DialogResult.Abort
+                End Function)
+            ' the warning (kept silent by the program under test)
+            Assert.Single(QDAPI.Common.GetSilentMessageStack())
+            Assert.Equal(DialogResult.None, result.Value)
+            Assert.Equal("north", CType(Friendly(Friendly(w, "clReports"), "ReportSettings"), clReportSettings).ReportPassWord)
+        Finally
+            ReportsTests.GiveTheWaitingBarItsWindow(mainWindow)
+            EstimateModulesTests.CloseWindow(w)
+        End Try
+    End Sub
+
     ''' <summary>The ribbon's user management: the user empties the name of contributor "a_b" and presses OK; "axb" stays.</summary>
     <Fact>
     Public Sub AContributorDeletedLeavesTheOneItsNameWouldMatchAsAPattern()

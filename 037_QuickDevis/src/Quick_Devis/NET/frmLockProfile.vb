@@ -67,8 +67,10 @@ Public Class frmLockProfile
             Exit Sub
         End If
 
-        ' An open change is applied first so the password saved below is the confirmed new one.
+        ' An open change is applied first so the password saved below is the confirmed new one. A
+        ' change that is not confirmed stays open, and the dialog with it.
         ValidPassword()
+        If btnChangePW.Text = My.Resources.Resources.General_Apply Then Exit Sub
         clReport.ReportSettings.ReportPassWord = txtPassword.Text
         clReport.ReportSettings.ReportLocked = ChkLockUnlock.Checked
         ' The changed settings are shared with the other reports, keyed by this report's Guid.
