@@ -224,9 +224,9 @@ Public Class frmContractDatabase
             treeStructureBoundOn = CType(CType(Me.cmbTreeStructureField.SelectedItem, LorsaTro.Common.NameValuePair(Of String, Integer)).Value, QDVDatabase.IndexFields)
             ' A WBS column named like the index field, with or without the "WBS_" prefix, would
             ' have its value replaced by the tree path below, so the user confirms first. When no
-            ' column matches, ColumnID is Nothing.
+            ' column matches, col is Nothing.
             Dim col As QDAPI.Common.ColumnsWBS = (From itm In Me.estimate.GetColumnDefinitionWBS.Values Where itm.ColumnID = treeStructureBoundOn.ToString Or itm.ColumnID = "WBS_" & treeStructureBoundOn.ToString).FirstOrDefault
-            If col.ColumnID IsNot Nothing Then
+            If col?.ColumnID IsNot Nothing Then
                 If MessageBox.Show(String.Format(My.Resources.Resources.COF_WBSFieldForAutoStructuredField, col.ShownName, treeStructureBoundOn.ToString), My.Application.Info.ProductName, _
                                    MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.No Then Exit Sub
             End If
