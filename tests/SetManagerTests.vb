@@ -523,4 +523,73 @@ Public Class SetManagerTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The estimate's Build contract database with its contract articles appended to the sets: the user declines the
+    ''' contract database; the sets, which take their prices from it, are not built, and no error is shown.
+    ''' </summary>
+    <Fact>
+    Public Sub SetsPricedByTheContractDatabaseAreNotBuiltWhenItIsDeclined()
+        Dim p = TheProgram()
+        If p.Api.GetDatabasePath(1) = "" Then p.Api.WriteDatabasePath(1, Path.Combine(p.Folder, "databases"))
+        Directory.CreateDirectory(p.Api.GetDatabasePath(1))
+        Dim sets = NewSetDatabase(p.Api, p.Api.GetDatabasePath(1))
+        ' picked in this order: the sets, the contract articles, the cost articles
+        Dim picks As New Queue(Of String)({sets, NewArticleDatabase(p.Api, p.Api.GetDatabasePath(1)), NewArticleDatabase(p.Api, p.Api.GetDatabasePath(1))})
+        Dim w = EstimateWindowTests.NewEstimateInFront()
+        Try
+            ' a task of the WBS, inserted from the tree as the user does
+            w.TreeView1.SelectedNode = w.TreeView1.Nodes(0)
+            EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.InsertSubTask)
+            Dim before = EstimateModulesTests.ErrorLength()
+            Dim state = ""
+            Dim shown = EstimateWindowTests.Click(Elegant.Ui.ApplicationCommands.BuildContractDatabase,
+                Function(f)
+                    If TypeOf f Is MelneRia.frmSelectDatabase Then
+                        Dim item = CType(EstimateModulesTests.Friendly(f, "lwDatabases"), ListView).Items.Cast(Of ListViewItem).FirstOrDefault(Function(it) CStr(it.Tag).EndsWith(Path.GetFileName(picks.Peek())))
+                        If item Is Nothing Then Return False
+                        picks.Dequeue()
+                        item.Selected = True
+                        CType(EstimateModulesTests.Friendly(f, "btnOpen"), Button).PerformClick()
+                        Return True
+                    ElseIf f.GetType().Name = "MessageBoxForm" Then
+                        ' the question on the contract database answered No
+                        f.Controls.OfType(Of Button).Single(Function(b) b.Text = "No").PerformClick()
+                        Return True
+                    ElseIf TypeOf f Is Quick_Devis.NET.frmContractBuild Then
+                        ' the rows of a set build, all recorded
+                        CType(EstimateModulesTests.Friendly(f, "btnRecordAll"), Button).PerformClick()
+                        Return True
+                    ElseIf TypeOf f Is Quick_Devis.NET.frmContractDatabase Then
+                        If state = "" Then
+                            state = "building"
+                            f.BeginInvoke(Sub()
+                                              CType(EstimateModulesTests.Friendly(f, "ckbCreateContract"), CheckBox).Checked = True
+                                              CType(EstimateModulesTests.Friendly(f, "ckbAppendArticles"), CheckBox).Checked = True
+                                              ' the sets added to the set database, the cost database kept as it is
+                                              CType(EstimateModulesTests.Friendly(f, "CheckBoxEmptySetDb"), CheckBox).Checked = False
+                                              CType(EstimateModulesTests.Friendly(f, "CheckBoxEmptyCostDb"), CheckBox).Checked = False
+                                              For Each b In {"btnSetsDatabase", "btnContractArticles", "btnLinkedArticles"}
+                                                  CType(EstimateModulesTests.Friendly(f, b), Button).PerformClick()
+                                              Next
+                                              CType(EstimateModulesTests.Friendly(f, "btnBuild"), Button).PerformClick()
+                                              state = "built"
+                                          End Sub)
+                        End If
+                        Return state <> "built"
+                    End If
+                    Return False
+                End Function)
+            Dim errors = EstimateModulesTests.ErrorsSince(before)
+            Report(shown)
+            Assert.Equal("built", state)
+            Assert.Empty(picks)
+            Assert.Equal("", errors)
+            Dim db = p.Api.OpenGroupDatabase(sets, True)
+            Assert.Equal(-1L, db.GetGroupRowID("1.1"))
+            db.Close()
+        Finally
+            EstimateWindowTests.CloseWindow(w)
+        End Try
+    End Sub
+
 End Class

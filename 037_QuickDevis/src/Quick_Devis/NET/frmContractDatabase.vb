@@ -215,7 +215,8 @@ Public Class frmContractDatabase
     End Sub
     ''' <summary>
     ''' The contract database is built first so its image can be handed to the set build. With
-    ''' ckbCreateArticles checked, only the contract database is built.
+    ''' ckbCreateArticles checked, only the contract database is built. With ckbAppendArticles
+    ''' checked, the sets are built only when that image is there (not declined or cancelled).
     ''' </summary>
     Private Sub btnBuild_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBuild.Click
         Try
@@ -249,7 +250,7 @@ Public Class frmContractDatabase
                     Me._waitBar.StopProcess()
                 End If
             End If
-            If Not Me.ckbCreateArticles.Checked Then
+            If Not Me.ckbCreateArticles.Checked AndAlso Not (Me.ckbAppendArticles.Checked AndAlso contractArtDbImage Is Nothing) Then
                 If Me.setsDbInfo Is Nothing OrElse (Me.setsDbInfo IsNot Nothing AndAlso Not Me.setsDbInfo.Exists) Then
                     MessageBox.Show(My.Resources.Resources.COF_SelectCOFSetDatabase, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
