@@ -435,4 +435,38 @@ Public Class MelneRiaJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheBreakdownTabShowsTheNameOfAFieldWithoutBreakdownOptions()
+        Dim p = EstimateWindowTests.TheProgram()
+        Dim file = Path.Combine(p.Folder, "wbs_" & Guid.NewGuid().ToString("N") & ".qdv")
+        p.Api.CreateEstimate(file, True)
+        Dim es = p.Api.OpenEstimate(file, 1, True)
+        Try
+            ' a breakdown field expanded per level: a row of its own on the breakdown tab, without breakdown options
+            Dim fld = es.WbsFieldsRepository.CreateFieldInstance(Ixdaza.CommonApi.WbsFieldKind.BreakdownField, "MyLevel")
+            fld.BreakdownInfo.Kind = Ixdaza.CommonApi.WbsBreakdownFieldKind.FieldPerLevelExpanded
+            es.WbsFieldsRepository.AddField(fld)
+            Dim manager As New MelneRia.WbsFieldManager(p.Api, es.WbsFieldsRepository, es)
+            Dim view = CType(Find(manager, "wbView"), MelneRia.MyWorkbookView)
+            Dim shownName As String = Nothing
+            Dim t = EstimateWindowTests.AnswerDialogsSoon(New List(Of String),
+                        Function(f)
+                            If f IsNot manager OrElse shownName IsNot Nothing Then Return False
+                            view.ActiveWorkbook.Worksheets(1).Select()
+                            shownName = view.ActiveWorkbook.Worksheets(1).Cells(2, 3).Text
+                            Press(f, "btnCancel")
+                            Return True
+                        End Function)
+            Try
+                manager.ShowDialog(False, -1)
+            Finally
+                t.Stop()
+            End Try
+            Assert.Equal("MyLevel", shownName)
+            manager.Dispose()
+        Finally
+            es.CloseEstimate()
+        End Try
+    End Sub
+
 End Class

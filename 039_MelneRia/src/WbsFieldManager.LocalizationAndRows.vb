@@ -464,7 +464,7 @@ Partial Public Class WbsFieldManager
                     ' identifies which field's breakdown options to edit.
                     wbView.AddButton(Me.ActiveSheet.Cells(row, 15), My.Resources.WbsFieldManager_EditBreakdownOptions, BUTTON_NAME_PREFIX_BREAKDOWN_OPTIONS & field.NumericID.ToString)
                 Else
-                    Me.ActiveSheetValues.SetText(row, 3, "")
+                    Me.ActiveSheetValues.SetText(row, 15, "")
                 End If
             End If
 
