@@ -166,13 +166,43 @@ Public Class MelneRiaJobsTests
     Public Sub TheSearchFindsACell()
         Using sheet As New Sheet
             sheet.Cells("D7").Value = "needle here"
+            sheet.Cells("F9").Value = "a needle"
             sheet.Cells("A1").Select()
             Elegant.Ui.ApplicationCommands.Find.Execute()
             Dim search = Application.OpenForms.OfType(Of MelneRia.frmSearch)().Single()
             Try
                 Find(search, "cmbText").Text = "needle"
-                Press(search, "btnSearch")
+                Dim said As New List(Of String)
+                Dim pressNext = Sub()
+                                    said.Clear()
+                                    QDAPI.Common.EmptySilentMessageStack()
+                                    Dim t = EstimateWindowTests.AnswerDialogsSoon(said)
+                                    Try
+                                        Press(search, "btnSearch")
+                                    Finally
+                                        t.Stop()
+                                    End Try
+                                    said.AddRange(If(QDAPI.Common.GetSilentMessageStack(), {}))
+                                End Sub
+                pressNext()
                 Assert.Equal("$D$7", sheet.View.ActiveCell.Address)
+                ' Next goes on to the second cell, and the press after it tells that the search came round
+                pressNext()
+                Assert.Equal("$F$9", sheet.View.ActiveCell.Address)
+                Assert.Empty(said)
+                pressNext()
+                Assert.Equal({"End of search reached"}, said)
+                ' Replace all with a replacement that holds the searched text changes each cell once; past a bound the
+                ' cells are emptied, which ends a search that keeps coming round
+                Dim moves = 0
+                AddHandler sheet.View.RangeSelectionChanged, Sub(s, e)
+                                                                 moves += 1
+                                                                 If moves > 20 Then sheet.Cells("D7:F9").ClearContents()
+                                                             End Sub
+                CType(Find(search, "TabFind"), TabControl).SelectedTab = CType(Find(search, "Tab2Replace"), TabPage)
+                Find(search, "cmbReplace").Text = "needles"
+                Press(search, "BtnReplaceAll")
+                Assert.Equal({"needles here", "a needles"}, {sheet.Cells("D7").Text, sheet.Cells("F9").Text})
             Finally
                 search.Close()
             End Try

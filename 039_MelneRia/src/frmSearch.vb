@@ -258,7 +258,7 @@ Public Class frmSearch
             ' Static locals keep the search position between clicks. It restarts when the user has
             ' moved the active cell, the column restriction changed, or Reinit was called. AndAlso
             ' binds tighter than OrElse, so the column test applies only when a column is given.
-            If curCell Is Nothing OrElse curCell IsNot wbview.ActiveCell OrElse restrictToColumn > -1 AndAlso curCell.Column <> restrictToColumn OrElse ReInitSearch Then
+            If curCell Is Nothing OrElse curCell.Address <> wbview.ActiveCell.Address OrElse restrictToColumn > -1 AndAlso curCell.Column <> restrictToColumn OrElse ReInitSearch Then
                 ReInitSearch = False
                 curCell = Nothing
                 FirstCell = Nothing
