@@ -267,6 +267,16 @@ public class Startup {
     End Sub
 
     <Fact>
+    Public Sub AMinutesFieldSetToIntegerThroughTheUserApiReadsBackAsInteger()
+        Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
+        OpenEstimateWithATask(folder, task, es)
+        Dim field = DirectCast(UserApiObjectFactory.CreateQdvEstimate(es, Nothing), Ixdaza.UserApi.IEstimate).GetMinutesFieldManager().AddField("COUNTED", "Counted")
+        field.ColumnType = Ixdaza.CommonApi.FieldColumnType.Integer
+        Assert.Equal(Ixdaza.CommonApi.FieldColumnType.Integer, field.ColumnType)
+        es.CloseEstimate()
+    End Sub
+
+    <Fact>
     Public Sub ATaskKeepsItsWorkbookAndItsDocumentApart()
         Dim folder As String = Nothing, task As String = Nothing, es As Estimate = Nothing
         OpenEstimateWithATask(folder, task, es)

@@ -127,7 +127,7 @@ Public Class MinutesFieldProperties
 				Case My.Resources.FieldManager_FieldTypeDate
 					Return CommonApi.FieldColumnType.Date
                 Case My.Resources.FieldManager_FieldTypeInteger
-                    Return CommonApi.FieldColumnType.Double
+                    Return CommonApi.FieldColumnType.Integer
                 Case My.Resources.FieldManager_FieldTypeDouble
 					Return CommonApi.FieldColumnType.Double
 				Case My.Resources.FieldManager_FieldTypeText
