@@ -512,8 +512,8 @@ Public Class PlannerSettings
                 WorkbookView1.ActiveWorkbook.Worksheets(0).Cells(0, I + FirstColumn).Value = TitleString + " " + MyTable(I, 0)
                 If I + FirstColumn - 1 > PreviousMainPeriod Then
                     WorkbookView1.ActiveWorkbook.Worksheets(0).Range(0, PreviousMainPeriod, 0, I + FirstColumn - 1).Merge()
-                    PreviousMainPeriod = I + FirstColumn
                 End If
+                PreviousMainPeriod = I + FirstColumn
             End If
 
             WorkbookView1.ActiveWorkbook.Worksheets(0).Cells(1, I + FirstColumn).Value = MyTable(I, 1)
